@@ -1,0 +1,34 @@
+''' <summary>
+''' Blank page with no logic of its own.
+''' </summary>
+Public Class kbblank
+    Inherits System.Web.UI.Page
+    Protected WithEvents Form1 As System.Web.UI.HtmlControls.HtmlForm
+
+#Region " Web Form Designer Generated Code "
+
+    'This call is required by the Web Form Designer.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+
+    End Sub
+
+    'NOTE: The following placeholder declaration is required by the Web Form Designer.
+    'Do not delete or move it.
+    Private designerPlaceholderDeclaration As System.Object
+
+    ''' <summary>
+    ''' InitializeComponent is empty, so this does nothing further.
+    ''' </summary>
+    Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
+        'CODEGEN: This method call is required by the Web Form Designer
+        'Do not modify it using the code editor.
+        InitializeComponent()
+    End Sub
+
+#End Region
+
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        'Put user code to initialize the page here
+    End Sub
+
+End Class

@@ -1,0 +1,79 @@
+Imports System.Web.Services
+Imports System.Web.Services.Protocols
+Imports System.ComponentModel
+Imports System.Xml
+Imports Microsoft.Practices.EnterpriseLibrary.Common
+Imports Microsoft.Practices.EnterpriseLibrary.Data
+Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
+Imports System.Data
+Imports System.Data.Common
+Imports System.Data.SqlClient
+
+<System.Web.Services.WebService(Namespace:="http://tempuri.org/")> _
+Public Class country_state_service
+    Inherits System.Web.Services.WebService
+
+#Region " Web Services Designer Generated Code "
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Web Services Designer.
+        InitializeComponent()
+
+        'Add your own initialization code after the InitializeComponent() call
+
+    End Sub
+
+    'Required by the Web Services Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Web Services Designer
+    'It can be modified using the Web Services Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+    End Sub
+
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        'CODEGEN: This procedure is required by the Web Services Designer
+        'Do not modify it using the code editor.
+        If disposing Then
+            If Not (components Is Nothing) Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+#End Region
+
+    Private oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
+    Private strConnect As String = oGlobalSettings.CRMDSN
+    Private strSQL As String
+
+    <WebMethod()> _
+     Public Function GetStatesByCountry(ByVal CountryID As Integer) As XmlDocument
+
+        Dim oDoc As New XmlDocument
+        Dim strBuild As String = "<NewDataSet><NotFound /></NewDataSet>"
+
+        strSQL = "Select * From tbl_VCRMStateProvince Inner Join tbl_VCRMCountries On " &
+          "tbl_VCRMCountries.CountryID = tbl_VCRMStateProvince.CountryID  " &
+          "Where tbl_VCRMStateProvince.CountryID = " & CountryID &
+          " Order By StateName"
+
+        Dim db As Database = New SqlDatabase(strConnect)
+        Dim ds As DataSet = db.ExecuteDataSet(CommandType.Text, strSQL)
+
+        If ds.Tables(0).Rows.Count > 0 Then
+            strBuild = ds.GetXml
+        End If
+
+        oDoc.LoadXml(strBuild)
+        Return oDoc
+
+    End Function
+
+
+End Class

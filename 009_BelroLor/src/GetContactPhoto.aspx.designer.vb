@@ -1,0 +1,5 @@
+Partial Public Class GetContactPhoto
+
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+End Class

@@ -1,0 +1,5 @@
+Partial Public Class GetOrganizationLogo
+
+    Protected WithEvents Form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+
+End Class

@@ -1,0 +1,79 @@
+Imports System.Web.Services
+Imports System
+Imports AlreRen.belroLor.Library
+
+
+<System.Web.Services.WebService(Namespace:="http://tempuri.org/")> _
+Public Class crm_report
+    Inherits System.Web.Services.WebService
+
+    ' *** Variables
+    Private oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
+    Private strConnect As String = oGlobalSettings.CRMDSN
+
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Web Services Designer.
+        InitializeComponent()
+
+        'Add your own initialization code after the InitializeComponent() call
+    End Sub
+
+    'Required by the Web Services Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Web Services Designer
+    'It can be modified using the Web Services Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+    End Sub
+
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
+        'CODEGEN: This procedure is required by the Web Services Designer
+        'Do not modify it using the code editor.
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    ' *************************************************************************
+    ' Web Services
+    ' *************************************************************************    
+    <WebMethod()> _
+    Public Function GetReportByID(ByVal intReportID As Integer) As System.Xml.XmlDocument
+        ' *** Instantiate the report details object
+        Dim objReportDetails As New ReportDetails
+        objReportDetails.ConnectionString = strConnect
+
+        ' *** XML Document
+        Dim xmlDoc As New System.Xml.XmlDocument
+
+        ' *** Get the report by ID
+        objReportDetails.ID = intReportID
+        objReportDetails.GetReportDetails()
+
+        ' *** Need to encode certain characters
+        objReportDetails.Name = Replace(objReportDetails.Name, "&", "&amp;")
+        objReportDetails.Description = Replace(objReportDetails.Description, "&", "&amp;")
+
+        ' *** Begin generating the xml document
+        Dim strXML As String = "<ReportDetails>" & _
+                                    "<ReportID>" & objReportDetails.ID.ToString & "</ReportID>" & _
+                                    "<ReportName>" & objReportDetails.Name & "</ReportName>" & _
+                                    "<Description>" & objReportDetails.Description & "</Description>" & _
+                                    "<ReportData>" & objReportDetails.Report & "</ReportData>" & _
+                                "</ReportDetails>"
+
+
+        ' *** String Version - Used for converting into XMLDocument object
+        strXML = "<SystemReport>" & strXML & "</SystemReport>"
+
+        ' *** Load XML
+        xmlDoc.LoadXml(strXML)
+
+        Return xmlDoc
+    End Function
+End Class

@@ -1,0 +1,14 @@
+Option Strict On
+Option Explicit On
+
+Partial Public Class updatetemplate_list
+
+    '''<summary>
+    '''dgTemplates control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents dgTemplates As Global.System.Web.UI.WebControls.DataGrid
+End Class

@@ -1,0 +1,28 @@
+Imports System.IO
+Imports AlreRen.belroLor.Library
+
+
+Public Class versaAssetsViewLog
+    Inherits System.Web.UI.Page
+    Private oGlobalSettings As New GlobalSettings
+    Private _strDebugLogFileName As String = "versaAssetsImport_Log.txt"
+
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        _strDebugLogFileName = oGlobalSettings.TempFolder & "\" & _strDebugLogFileName
+        Dim logfile As String = _strDebugLogFileName
+
+        Try
+            Dim sr As StreamReader = File.OpenText(logfile)
+
+            Do While sr.Peek() >= 0
+                txtLog.Value = txtLog.Value & sr.ReadLine & vbCrLf
+            Loop
+
+            sr.Close()
+
+        Catch ex As Exception
+
+        End Try
+
+    End Sub
+End Class

@@ -1,0 +1,2 @@
+Partial Public Class versaContax_Search_Panels
+End Class
