@@ -560,7 +560,7 @@ Public Class SRSContacts
         ' get details in private properties
 
         Dim Database As SqlDatabase
-        Dim DR As Data.SqlClient.SqlDataReader
+        Dim DR As SqlClient.SqlDataReader
         Dim SQLstmt As String
 
         ' ConnectionString must be set before the call, and ID selects the row by RecNum.
@@ -749,7 +749,7 @@ Public Class SRSContacts
         ' if the record does not exist then create a new Record otherwise edit current record
 
         Dim Database As SqlDatabase
-        Dim DR As Data.SqlClient.SqlDataReader
+        Dim DR As SqlClient.SqlDataReader
         Dim Cmd As DbCommand
         Dim SQLstmt As String
         Dim ReturnVal As Integer
