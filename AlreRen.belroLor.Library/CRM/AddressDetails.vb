@@ -50,52 +50,52 @@ Public Class AddressDetails
         Dim strSQL As String = "SELECT A.*, S.StateName AS StateNameText, C.CountryName AS CountryNameText FROM tbl_VCRMAddresses A " &
             "LEFT OUTER JOIN tbl_VCRMStateProvince S ON S.StateID = A.StateID LEFT OUTER JOIN tbl_VCRMCountries C ON C.CountryID = A.CountryID "
         Dim blnFound As Boolean = False
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim cmd As SqlCommand
             If AddressID.Equals(Guid.Empty) Then
-                cmd = NewCommand(cn, strSQL & "WHERE A.ParentID = @ParentID AND A.ParentTypeID = @ParentTypeID AND A.AddressNumber = @AddressNumber",
+                cmd = CRMNewCommand(cn, strSQL & "WHERE A.ParentID = @ParentID AND A.ParentTypeID = @ParentTypeID AND A.AddressNumber = @AddressNumber",
                                  "@ParentID", ParentID, "@ParentTypeID", ParentTypeID, "@AddressNumber", AddressNumber)
             Else
-                cmd = NewCommand(cn, strSQL & "WHERE A.AddressID = @AddressID", "@AddressID", AddressID)
+                cmd = CRMNewCommand(cn, strSQL & "WHERE A.AddressID = @AddressID", "@AddressID", AddressID)
             End If
             Using dr As SqlDataReader = cmd.ExecuteReader()
                 blnFound = dr.Read()
                 If blnFound Then
-                    AddressID = DBGuid(dr("AddressID"))
-                    ParentID = DBGuid(dr("ParentID"))
-                    ParentTypeID = DBInt(dr("ParentTypeID"))
-                    AddressNumber = DBInt(dr("AddressNumber"))
-                    AddressTypeID = DBInt(dr("AddressTypeID"))
+                    AddressID = CRMGuid(dr("AddressID"))
+                    ParentID = CRMGuid(dr("ParentID"))
+                    ParentTypeID = CRMInt(dr("ParentTypeID"))
+                    AddressNumber = CRMInt(dr("AddressNumber"))
+                    AddressTypeID = CRMInt(dr("AddressTypeID"))
                 End If
-                AddressName = If(blnFound, DBStr(dr("AddressName")), "")
-                Address1 = If(blnFound, DBStr(dr("Address1")), "")
-                Address2 = If(blnFound, DBStr(dr("Address2")), "")
-                Address3 = If(blnFound, DBStr(dr("Address3")), "")
-                City = If(blnFound, DBStr(dr("City")), "")
-                StateID = If(blnFound, DBInt(dr("StateID")), 0)
-                Zip = If(blnFound, DBStr(dr("Zip")), "")
-                CountryID = If(blnFound, DBInt(dr("CountryID")), 0)
-                EmailAddress1 = If(blnFound, DBStr(dr("EmailAddress1")), "")
-                EmailAddress2 = If(blnFound, DBStr(dr("EmailAddress2")), "")
-                EmailAddress3 = If(blnFound, DBStr(dr("EmailAddress3")), "")
-                Telephone1 = If(blnFound, DBStr(dr("Telephone1")), "")
-                Telephone2 = If(blnFound, DBStr(dr("Telephone2")), "")
-                Telephone3 = If(blnFound, DBStr(dr("Telephone3")), "")
-                Fax1 = If(blnFound, DBStr(dr("Fax1")), "")
-                Fax2 = If(blnFound, DBStr(dr("Fax2")), "")
-                WebSiteURL = If(blnFound, DBStr(dr("WebsiteURL")), "")
-                FTPSiteURL = If(blnFound, DBStr(dr("FTPSiteURL")), "")
-                IsMailingAddress = If(blnFound, DBBool(dr("IsMailingAddress")), False)
-                IsPrivate = If(blnFound, DBBool(dr("IsPrivate")), False)
-                LinkToOrganization = If(blnFound, DBBool(dr("LinkToOrganization")), False)
-                ScheduledMaintenance = If(blnFound, DBDate(dr("ScheduledMaintenance")), Date.MinValue)
-                MaintenanceNotes = If(blnFound, DBStr(dr("ScheduledMaintenanceNotes")), "")
-                CreatedBy = If(blnFound, DBInt(dr("CreatedBy")), 0)
-                LastUpdatedBy = If(blnFound, DBInt(dr("LastUpdatedBy")), 0)
-                _StateName = If(blnFound, DBStr(dr("StateNameText")), "")
-                _CountryName = If(blnFound, DBStr(dr("CountryNameText")), "")
-                _DateEntered = If(blnFound, DBDate(dr("DateEntered")), Date.MinValue)
-                _LastUpdated = If(blnFound, DBDate(dr("LastUpdated")), Date.MinValue)
+                AddressName = If(blnFound, CRMStr(dr("AddressName")), "")
+                Address1 = If(blnFound, CRMStr(dr("Address1")), "")
+                Address2 = If(blnFound, CRMStr(dr("Address2")), "")
+                Address3 = If(blnFound, CRMStr(dr("Address3")), "")
+                City = If(blnFound, CRMStr(dr("City")), "")
+                StateID = If(blnFound, CRMInt(dr("StateID")), 0)
+                Zip = If(blnFound, CRMStr(dr("Zip")), "")
+                CountryID = If(blnFound, CRMInt(dr("CountryID")), 0)
+                EmailAddress1 = If(blnFound, CRMStr(dr("EmailAddress1")), "")
+                EmailAddress2 = If(blnFound, CRMStr(dr("EmailAddress2")), "")
+                EmailAddress3 = If(blnFound, CRMStr(dr("EmailAddress3")), "")
+                Telephone1 = If(blnFound, CRMStr(dr("Telephone1")), "")
+                Telephone2 = If(blnFound, CRMStr(dr("Telephone2")), "")
+                Telephone3 = If(blnFound, CRMStr(dr("Telephone3")), "")
+                Fax1 = If(blnFound, CRMStr(dr("Fax1")), "")
+                Fax2 = If(blnFound, CRMStr(dr("Fax2")), "")
+                WebSiteURL = If(blnFound, CRMStr(dr("WebsiteURL")), "")
+                FTPSiteURL = If(blnFound, CRMStr(dr("FTPSiteURL")), "")
+                IsMailingAddress = If(blnFound, CRMBool(dr("IsMailingAddress")), False)
+                IsPrivate = If(blnFound, CRMBool(dr("IsPrivate")), False)
+                LinkToOrganization = If(blnFound, CRMBool(dr("LinkToOrganization")), False)
+                ScheduledMaintenance = If(blnFound, CRMDate(dr("ScheduledMaintenance")), Date.MinValue)
+                MaintenanceNotes = If(blnFound, CRMStr(dr("ScheduledMaintenanceNotes")), "")
+                CreatedBy = If(blnFound, CRMInt(dr("CreatedBy")), 0)
+                LastUpdatedBy = If(blnFound, CRMInt(dr("LastUpdatedBy")), 0)
+                _StateName = If(blnFound, CRMStr(dr("StateNameText")), "")
+                _CountryName = If(blnFound, CRMStr(dr("CountryNameText")), "")
+                _DateEntered = If(blnFound, CRMDate(dr("DateEntered")), Date.MinValue)
+                _LastUpdated = If(blnFound, CRMDate(dr("LastUpdated")), Date.MinValue)
             End Using
             cmd.Dispose()
             _CreatedByName = CRMUserName(cn, CreatedBy)
@@ -106,21 +106,21 @@ Public Class AddressDetails
 
     ''' <summary>Writes the address; one not stored yet gets a new AddressID.</summary>
     Public Sub Set_AddressDetails()
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim blnExists As Boolean = False
             If AddressID.Equals(Guid.Empty) Then
-                Using cmd As SqlCommand = NewCommand(cn, "SELECT AddressID FROM tbl_VCRMAddresses WHERE ParentID = @ParentID AND ParentTypeID = @ParentTypeID AND AddressNumber = @AddressNumber",
+                Using cmd As SqlCommand = CRMNewCommand(cn, "SELECT AddressID FROM tbl_VCRMAddresses WHERE ParentID = @ParentID AND ParentTypeID = @ParentTypeID AND AddressNumber = @AddressNumber",
                                                      "@ParentID", ParentID, "@ParentTypeID", ParentTypeID, "@AddressNumber", AddressNumber)
                     Using dr As SqlDataReader = cmd.ExecuteReader()
                         If dr.Read() Then
-                            AddressID = DBGuid(dr("AddressID"))
+                            AddressID = CRMGuid(dr("AddressID"))
                             blnExists = True
                         End If
                     End Using
                 End Using
                 If Not blnExists Then AddressID = Guid.NewGuid()
             Else
-                blnExists = Exists(cn, "SELECT AddressID FROM tbl_VCRMAddresses WHERE AddressID = @AddressID", "@AddressID", AddressID)
+                blnExists = CRMExists(cn, "SELECT AddressID FROM tbl_VCRMAddresses WHERE AddressID = @AddressID", "@AddressID", AddressID)
             End If
             Dim strSQL As String
             If blnExists Then
@@ -141,7 +141,7 @@ Public Class AddressDetails
                     "@EmailAddress2, @EmailAddress3, @Telephone1, @Telephone2, @Telephone3, @Fax1, @Fax2, @WebsiteURL, @FTPSiteURL, @IsMailingAddress, " &
                     "@IsPrivate, @LinkToOrganization, @ScheduledMaintenance, @ScheduledMaintenanceNotes, @CreatedBy, @LastUpdated, @LastUpdatedBy, @LastUpdated)"
             End If
-            Execute(cn, strSQL, "@AddressID", AddressID, "@ParentID", ParentID, "@ParentTypeID", ParentTypeID, "@AddressNumber", AddressNumber,
+            CRMExecute(cn, strSQL, "@AddressID", AddressID, "@ParentID", ParentID, "@ParentTypeID", ParentTypeID, "@AddressNumber", AddressNumber,
                     "@AddressTypeID", AddressTypeID, "@AddressName", AddressName, "@Address1", Address1, "@Address2", Address2,
                     "@Address3", Address3, "@City", City, "@StateID", StateID, "@Zip", Zip, "@CountryID", CountryID,
                     "@EmailAddress1", EmailAddress1, "@EmailAddress2", EmailAddress2, "@EmailAddress3", EmailAddress3,

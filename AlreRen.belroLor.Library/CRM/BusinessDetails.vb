@@ -37,35 +37,35 @@ Public Class BusinessDetails
     ''' <summary>Reads the link with ContactID and OrganizationNumber. False when there is none.</summary>
     Public Function GetContactOrganization() As Boolean
         Dim blnFound As Boolean = False
-        Using cn As SqlConnection = Connect(ConnectionString)
-            Using cmd As SqlCommand = NewCommand(cn, "SELECT CO.*, O.Name1 AS OrgName FROM tbl_VCRMContactOrganization CO LEFT OUTER JOIN tbl_VCRMOrganization O " &
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
+            Using cmd As SqlCommand = CRMNewCommand(cn, "SELECT CO.*, O.Name1 AS OrgName FROM tbl_VCRMContactOrganization CO LEFT OUTER JOIN tbl_VCRMOrganization O " &
                     "ON O.OrganizationID = CO.OrganizationID WHERE CO.ContactID = @ContactID AND CO.OrganizationNumber = @OrganizationNumber",
                     "@ContactID", ContactID, "@OrganizationNumber", OrganizationNumber)
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     If dr.Read() Then
                         blnFound = True
-                        OrganizationID = DBGuid(dr("OrganizationID"))
-                        AddressID = DBGuid(dr("AddressID"))
-                        Name1 = DBStr(dr("Name1"))
-                        If Not OrganizationID.Equals(Guid.Empty) AndAlso DBStr(dr("OrgName")) <> "" Then Name1 = DBStr(dr("OrgName"))
-                        JobTitle = DBStr(dr("JobTitle"))
-                        EmployeeID = DBStr(dr("EmployeeID"))
-                        OrganizationLevel1 = DBStr(dr("OrganizationLevel1"))
-                        OrganizationLevel2 = DBStr(dr("OrganizationLevel2"))
-                        OrganizationLevel3 = DBStr(dr("OrganizationLevel3"))
-                        OrganizationLevel4 = DBStr(dr("OrganizationLevel4"))
-                        ManagerName = DBStr(dr("ManagerName"))
-                        ManagerPhone = DBStr(dr("ManagerPhone"))
-                        AssistantName = DBStr(dr("AssistantName"))
-                        AssistantPhone = DBStr(dr("AssistantPhone"))
-                        Notes = DBStr(dr("Notes"))
-                        IsPrimaryOrganization = DBBool(dr("IsPrimaryOrganization"))
-                        ScheduledMaintenance = DBDate(dr("ScheduledMaintenance"))
-                        ScheduledMaintenanceNotes = DBStr(dr("ScheduledMaintenanceNotes"))
-                        CreatedBy = DBInt(dr("CreatedBy"))
-                        LastUpdatedBy = DBInt(dr("LastUpdatedBy"))
-                        _DateEntered = DBDate(dr("DateEntered"))
-                        _LastUpdated = DBDate(dr("LastUpdated"))
+                        OrganizationID = CRMGuid(dr("OrganizationID"))
+                        AddressID = CRMGuid(dr("AddressID"))
+                        Name1 = CRMStr(dr("Name1"))
+                        If Not OrganizationID.Equals(Guid.Empty) AndAlso CRMStr(dr("OrgName")) <> "" Then Name1 = CRMStr(dr("OrgName"))
+                        JobTitle = CRMStr(dr("JobTitle"))
+                        EmployeeID = CRMStr(dr("EmployeeID"))
+                        OrganizationLevel1 = CRMStr(dr("OrganizationLevel1"))
+                        OrganizationLevel2 = CRMStr(dr("OrganizationLevel2"))
+                        OrganizationLevel3 = CRMStr(dr("OrganizationLevel3"))
+                        OrganizationLevel4 = CRMStr(dr("OrganizationLevel4"))
+                        ManagerName = CRMStr(dr("ManagerName"))
+                        ManagerPhone = CRMStr(dr("ManagerPhone"))
+                        AssistantName = CRMStr(dr("AssistantName"))
+                        AssistantPhone = CRMStr(dr("AssistantPhone"))
+                        Notes = CRMStr(dr("Notes"))
+                        IsPrimaryOrganization = CRMBool(dr("IsPrimaryOrganization"))
+                        ScheduledMaintenance = CRMDate(dr("ScheduledMaintenance"))
+                        ScheduledMaintenanceNotes = CRMStr(dr("ScheduledMaintenanceNotes"))
+                        CreatedBy = CRMInt(dr("CreatedBy"))
+                        LastUpdatedBy = CRMInt(dr("LastUpdatedBy"))
+                        _DateEntered = CRMDate(dr("DateEntered"))
+                        _LastUpdated = CRMDate(dr("LastUpdated"))
                     End If
                 End Using
             End Using
@@ -79,9 +79,9 @@ Public Class BusinessDetails
 
     ''' <summary>Writes the link, adding it when the contact has no organisation with this number.</summary>
     Public Sub SetContactOrganization()
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim strSQL As String
-            If Exists(cn, "SELECT ContactID FROM tbl_VCRMContactOrganization WHERE ContactID = @ContactID AND OrganizationNumber = @OrganizationNumber",
+            If CRMExists(cn, "SELECT ContactID FROM tbl_VCRMContactOrganization WHERE ContactID = @ContactID AND OrganizationNumber = @OrganizationNumber",
                       "@ContactID", ContactID, "@OrganizationNumber", OrganizationNumber) Then
                 strSQL = "UPDATE tbl_VCRMContactOrganization SET OrganizationID = @OrganizationID, AddressID = @AddressID, Name1 = @Name1, " &
                     "JobTitle = @JobTitle, EmployeeID = @EmployeeID, OrganizationLevel1 = @OrganizationLevel1, OrganizationLevel2 = @OrganizationLevel2, " &
@@ -100,7 +100,7 @@ Public Class BusinessDetails
                     "@LastUpdatedBy, @LastUpdated)"
             End If
             ' Organisation number 1 is the contact's primary organisation.
-            Execute(cn, strSQL, "@ContactID", ContactID, "@OrganizationNumber", OrganizationNumber, "@OrganizationID", OrganizationID,
+            CRMExecute(cn, strSQL, "@ContactID", ContactID, "@OrganizationNumber", OrganizationNumber, "@OrganizationID", OrganizationID,
                     "@AddressID", AddressID, "@Name1", Name1, "@JobTitle", JobTitle, "@EmployeeID", EmployeeID,
                     "@OrganizationLevel1", OrganizationLevel1, "@OrganizationLevel2", OrganizationLevel2, "@OrganizationLevel3", OrganizationLevel3,
                     "@OrganizationLevel4", OrganizationLevel4, "@ManagerName", ManagerName, "@ManagerPhone", ManagerPhone,

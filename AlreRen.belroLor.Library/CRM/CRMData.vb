@@ -10,7 +10,7 @@ Friend Module CRMData
     ''' The connection string a class was given, or else the DSN connection string of the
     ''' application's config file.
     ''' </summary>
-    Friend Function Connect(ByVal strConnectionString As String) As SqlConnection
+    Friend Function CRMConnect(ByVal strConnectionString As String) As SqlConnection
         If strConnectionString = "" AndAlso ConfigurationManager.ConnectionStrings("DSN") IsNot Nothing Then
             strConnectionString = ConfigurationManager.ConnectionStrings("DSN").ConnectionString
         End If
@@ -19,16 +19,16 @@ Friend Module CRMData
         Return cn
     End Function
 
-    Friend Function NewCommand(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As SqlCommand
+    Friend Function CRMNewCommand(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As SqlCommand
         Dim cmd As New SqlCommand(strSQL, cn)
         For i As Integer = 0 To NamesAndValues.Length - 2 Step 2
-            AddParam(cmd, CStr(NamesAndValues(i)), NamesAndValues(i + 1))
+            CRMAddParam(cmd, CStr(NamesAndValues(i)), NamesAndValues(i + 1))
         Next
         Return cmd
     End Function
 
     ''' <summary>Nothing, an empty Guid as a key of nothing and Date.MinValue are written as NULL.</summary>
-    Friend Sub AddParam(ByVal cmd As SqlCommand, ByVal strName As String, ByVal Value As Object)
+    Friend Sub CRMAddParam(ByVal cmd As SqlCommand, ByVal strName As String, ByVal Value As Object)
         Dim p As SqlParameter
         If Value Is Nothing Then
             p = New SqlParameter(strName, SqlDbType.NVarChar)
@@ -55,50 +55,50 @@ Friend Module CRMData
         cmd.Parameters.Add(p)
     End Sub
 
-    Friend Function Exists(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As Boolean
-        Using cmd As SqlCommand = NewCommand(cn, strSQL, NamesAndValues)
+    Friend Function CRMExists(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As Boolean
+        Using cmd As SqlCommand = CRMNewCommand(cn, strSQL, NamesAndValues)
             Using dr As SqlDataReader = cmd.ExecuteReader()
                 Return dr.Read()
             End Using
         End Using
     End Function
 
-    Friend Function Execute(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As Integer
-        Using cmd As SqlCommand = NewCommand(cn, strSQL, NamesAndValues)
+    Friend Function CRMExecute(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As Integer
+        Using cmd As SqlCommand = CRMNewCommand(cn, strSQL, NamesAndValues)
             Return cmd.ExecuteNonQuery()
         End Using
     End Function
 
     ''' <summary>True when the reader has the column; queries set up by users may leave some out.</summary>
-    Friend Function HasColumn(ByVal dr As IDataRecord, ByVal strName As String) As Boolean
+    Friend Function CRMHasColumn(ByVal dr As IDataRecord, ByVal strName As String) As Boolean
         For i As Integer = 0 To dr.FieldCount - 1
             If String.Compare(dr.GetName(i), strName, True) = 0 Then Return True
         Next
         Return False
     End Function
 
-    Friend Function DBStr(ByVal Value As Object) As String
+    Friend Function CRMStr(ByVal Value As Object) As String
         If Value Is Nothing OrElse IsDBNull(Value) Then Return ""
         Return Value.ToString()
     End Function
 
-    Friend Function DBInt(ByVal Value As Object) As Integer
+    Friend Function CRMInt(ByVal Value As Object) As Integer
         If Value Is Nothing OrElse IsDBNull(Value) Then Return 0
         Return CInt(Value)
     End Function
 
-    Friend Function DBDbl(ByVal Value As Object) As Double
+    Friend Function CRMDbl(ByVal Value As Object) As Double
         If Value Is Nothing OrElse IsDBNull(Value) Then Return 0
         Return CDbl(Value)
     End Function
 
-    Friend Function DBBool(ByVal Value As Object) As Boolean
+    Friend Function CRMBool(ByVal Value As Object) As Boolean
         If Value Is Nothing OrElse IsDBNull(Value) Then Return False
         If TypeOf Value Is String Then Return (CStr(Value) = "1" OrElse String.Compare(CStr(Value), "True", True) = 0)
         Return CBool(Value)
     End Function
 
-    Friend Function DBDate(ByVal Value As Object) As Date
+    Friend Function CRMDate(ByVal Value As Object) As Date
         If Value Is Nothing OrElse IsDBNull(Value) Then Return Date.MinValue
         If TypeOf Value Is String Then
             If IsDate(Value) Then Return CDate(Value)
@@ -107,7 +107,7 @@ Friend Module CRMData
         Return CDate(Value)
     End Function
 
-    Friend Function DBGuid(ByVal Value As Object) As Guid
+    Friend Function CRMGuid(ByVal Value As Object) As Guid
         If Value Is Nothing OrElse IsDBNull(Value) Then Return Guid.Empty
         If TypeOf Value Is Guid Then Return CType(Value, Guid)
         Dim g As Guid
@@ -118,9 +118,9 @@ Friend Module CRMData
     ''' <summary>First and last name of a belroLor user (tbl_Users), "" for none.</summary>
     Friend Function CRMUserName(ByVal cn As SqlConnection, ByVal intUserID As Integer) As String
         If intUserID = 0 Then Return ""
-        Using cmd As SqlCommand = NewCommand(cn, "SELECT FirstName, LastName FROM tbl_Users WHERE UserID = @UserID", "@UserID", intUserID)
+        Using cmd As SqlCommand = CRMNewCommand(cn, "SELECT FirstName, LastName FROM tbl_Users WHERE UserID = @UserID", "@UserID", intUserID)
             Using dr As SqlDataReader = cmd.ExecuteReader()
-                If dr.Read() Then Return Trim(DBStr(dr("FirstName")) & " " & DBStr(dr("LastName")))
+                If dr.Read() Then Return Trim(CRMStr(dr("FirstName")) & " " & CRMStr(dr("LastName")))
             End Using
         End Using
         Return ""

@@ -65,7 +65,7 @@ Public Class ContactDetails
 
     ''' <summary>Reads the contact with ContactID. False when there is none.</summary>
     Public Function Get_ContactDetails() As Boolean
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Return Load(cn, "SELECT " & FIELDS & " FROM tbl_VCRMContact WHERE ContactID = @ContactID", "@ContactID", ContactID)
         End Using
     End Function
@@ -80,7 +80,7 @@ Public Class ContactDetails
         Dim strMiddle As String = ""
         If aName.Length > 1 Then strLast = aName(aName.Length - 1)
         If aName.Length > 2 Then strMiddle = String.Join(" ", aName, 1, aName.Length - 2)
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             If aName.Length > 2 Then
                 Return Load(cn, "SELECT " & FIELDS & " FROM tbl_VCRMContact WHERE FirstName = @FirstName AND MiddleName = @MiddleName AND LastName = @LastName AND (ToBeDeleted IS NULL OR ToBeDeleted = 0)",
                             "@FirstName", strFirst, "@MiddleName", strMiddle, "@LastName", strLast)
@@ -92,60 +92,60 @@ Public Class ContactDetails
 
     Private Function Load(ByVal cn As SqlConnection, ByVal strSQL As String, ByVal ParamArray NamesAndValues() As Object) As Boolean
         Dim blnFound As Boolean = False
-        Using cmd As SqlCommand = NewCommand(cn, strSQL, NamesAndValues)
+        Using cmd As SqlCommand = CRMNewCommand(cn, strSQL, NamesAndValues)
             Using dr As SqlDataReader = cmd.ExecuteReader()
                 If dr.Read() Then
                     blnFound = True
-                    ContactID = DBGuid(dr("ContactID"))
-                    Salutation = DBStr(dr("Salutation"))
-                    FirstName = DBStr(dr("FirstName"))
-                    MiddleName = DBStr(dr("MiddleName"))
-                    LastName = DBStr(dr("LastName"))
-                    KnownAs = DBStr(dr("KnownAs"))
-                    Postnominals = DBStr(dr("Postnominals"))
-                    Username = DBStr(dr("Username"))
-                    ContactTypeID = DBInt(dr("ContactTypeID"))
-                    GenderID = DBInt(dr("GenderID"))
-                    MaritalID = DBInt(dr("MaritalID"))
-                    RatingID = DBInt(dr("RatingID"))
-                    ContactMethodID = DBInt(dr("ContactMethodID"))
-                    Birthday = DBDate(dr("Birthday"))
-                    Anniversary = DBDate(dr("Anniversary"))
-                    SpousesName = DBStr(dr("SpousesName"))
-                    Notes = DBStr(dr("Notes"))
-                    DoNotEMail = DBBool(dr("DoNotEMail"))
-                    DoNotMail = DBBool(dr("DoNotMail"))
-                    DoNotPhone = DBBool(dr("DoNotPhone"))
-                    DoNotFax = DBBool(dr("DoNotFax"))
-                    CanLogon = DBBool(dr("CanLogon"))
-                    CanManageProfile = DBBool(dr("CanManageProfile"))
-                    Culture = DBStr(dr("Culture"))
-                    Timezone = DBStr(dr("Timezone"))
-                    SupportEmail = DBStr(dr("SupportEmail"))
-                    SupportSubject = DBStr(dr("SupportSubject"))
-                    TrackJob = DBBool(dr("TrackJob"))
-                    TrackName = DBBool(dr("TrackName"))
-                    ScheduledMaintenance = DBDate(dr("ScheduledMaintenance"))
-                    ScheduledMaintenanceNotes = DBStr(dr("ScheduledMaintenanceNotes"))
-                    CreatedBy = DBInt(dr("CreatedBy"))
-                    _DateEntered = DBDate(dr("DateEntered"))
-                    LastUpdatedBy = DBInt(dr("LastUpdatedBy"))
-                    _LastUpdated = DBDate(dr("LastUpdated"))
+                    ContactID = CRMGuid(dr("ContactID"))
+                    Salutation = CRMStr(dr("Salutation"))
+                    FirstName = CRMStr(dr("FirstName"))
+                    MiddleName = CRMStr(dr("MiddleName"))
+                    LastName = CRMStr(dr("LastName"))
+                    KnownAs = CRMStr(dr("KnownAs"))
+                    Postnominals = CRMStr(dr("Postnominals"))
+                    Username = CRMStr(dr("Username"))
+                    ContactTypeID = CRMInt(dr("ContactTypeID"))
+                    GenderID = CRMInt(dr("GenderID"))
+                    MaritalID = CRMInt(dr("MaritalID"))
+                    RatingID = CRMInt(dr("RatingID"))
+                    ContactMethodID = CRMInt(dr("ContactMethodID"))
+                    Birthday = CRMDate(dr("Birthday"))
+                    Anniversary = CRMDate(dr("Anniversary"))
+                    SpousesName = CRMStr(dr("SpousesName"))
+                    Notes = CRMStr(dr("Notes"))
+                    DoNotEMail = CRMBool(dr("DoNotEMail"))
+                    DoNotMail = CRMBool(dr("DoNotMail"))
+                    DoNotPhone = CRMBool(dr("DoNotPhone"))
+                    DoNotFax = CRMBool(dr("DoNotFax"))
+                    CanLogon = CRMBool(dr("CanLogon"))
+                    CanManageProfile = CRMBool(dr("CanManageProfile"))
+                    Culture = CRMStr(dr("Culture"))
+                    Timezone = CRMStr(dr("Timezone"))
+                    SupportEmail = CRMStr(dr("SupportEmail"))
+                    SupportSubject = CRMStr(dr("SupportSubject"))
+                    TrackJob = CRMBool(dr("TrackJob"))
+                    TrackName = CRMBool(dr("TrackName"))
+                    ScheduledMaintenance = CRMDate(dr("ScheduledMaintenance"))
+                    ScheduledMaintenanceNotes = CRMStr(dr("ScheduledMaintenanceNotes"))
+                    CreatedBy = CRMInt(dr("CreatedBy"))
+                    _DateEntered = CRMDate(dr("DateEntered"))
+                    LastUpdatedBy = CRMInt(dr("LastUpdatedBy"))
+                    _LastUpdated = CRMDate(dr("LastUpdated"))
                 End If
             End Using
         End Using
         If blnFound Then
             _CreatedByName = CRMUserName(cn, CreatedBy)
             _LastUpdatedByName = CRMUserName(cn, LastUpdatedBy)
-            Using cmd As SqlCommand = NewCommand(cn, "SELECT CO.OrganizationID, CO.AddressID, CO.Name1 AS LinkName, O.Name1 AS OrgName " &
+            Using cmd As SqlCommand = CRMNewCommand(cn, "SELECT CO.OrganizationID, CO.AddressID, CO.Name1 AS LinkName, O.Name1 AS OrgName " &
                     "FROM tbl_VCRMContactOrganization CO LEFT OUTER JOIN tbl_VCRMOrganization O ON O.OrganizationID = CO.OrganizationID " &
                     "WHERE CO.ContactID = @ContactID AND CO.OrganizationNumber = 1", "@ContactID", ContactID)
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     If dr.Read() Then
-                        _OrganizationID = DBGuid(dr("OrganizationID"))
-                        _AddressID = DBGuid(dr("AddressID"))
-                        OrganizationName = DBStr(dr("OrgName"))
-                        If _OrganizationID.Equals(Guid.Empty) Then OrganizationName = DBStr(dr("LinkName"))
+                        _OrganizationID = CRMGuid(dr("OrganizationID"))
+                        _AddressID = CRMGuid(dr("AddressID"))
+                        OrganizationName = CRMStr(dr("OrgName"))
+                        If _OrganizationID.Equals(Guid.Empty) Then OrganizationName = CRMStr(dr("LinkName"))
                     End If
                 End Using
             End Using
@@ -155,12 +155,12 @@ Public Class ContactDetails
 
     ''' <summary>Writes the contact; a new one gets a new ContactID.</summary>
     Public Sub Set_ContactDetails()
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim blnExists As Boolean = False
             If ContactID.Equals(Guid.Empty) Then
                 ContactID = Guid.NewGuid()
             Else
-                blnExists = Exists(cn, "SELECT ContactID FROM tbl_VCRMContact WHERE ContactID = @ContactID", "@ContactID", ContactID)
+                blnExists = CRMExists(cn, "SELECT ContactID FROM tbl_VCRMContact WHERE ContactID = @ContactID", "@ContactID", ContactID)
             End If
             Dim strSQL As String
             If blnExists Then
@@ -182,7 +182,7 @@ Public Class ContactDetails
                     "@DoNotPhone, @DoNotFax, @CanLogon, @CanManageProfile, @Culture, @Timezone, @SupportEmail, @SupportSubject, @TrackJob, @TrackName, " &
                     "@ScheduledMaintenance, @ScheduledMaintenanceNotes, @CreatedBy, @LastUpdated, @LastUpdatedBy, @LastUpdated, 0, 0, 0)"
             End If
-            Execute(cn, strSQL, "@ContactID", ContactID, "@Salutation", Salutation, "@FirstName", FirstName, "@MiddleName", MiddleName,
+            CRMExecute(cn, strSQL, "@ContactID", ContactID, "@Salutation", Salutation, "@FirstName", FirstName, "@MiddleName", MiddleName,
                     "@LastName", LastName, "@KnownAs", KnownAs, "@Postnominals", Postnominals, "@Username", Username,
                     "@ContactTypeID", ContactTypeID, "@GenderID", GenderID, "@MaritalID", MaritalID, "@RatingID", RatingID,
                     "@ContactMethodID", ContactMethodID, "@Birthday", Birthday, "@Anniversary", Anniversary, "@SpousesName", SpousesName,
@@ -192,7 +192,7 @@ Public Class ContactDetails
                     "@ScheduledMaintenance", ScheduledMaintenance, "@ScheduledMaintenanceNotes", ScheduledMaintenanceNotes,
                     "@CreatedBy", CreatedBy, "@LastUpdatedBy", LastUpdatedBy, "@LastUpdated", Now)
             If strPassword IsNot Nothing Then
-                Execute(cn, "UPDATE tbl_VCRMContact SET Password = @Password WHERE ContactID = @ContactID", "@Password", strPassword, "@ContactID", ContactID)
+                CRMExecute(cn, "UPDATE tbl_VCRMContact SET Password = @Password WHERE ContactID = @ContactID", "@Password", strPassword, "@ContactID", ContactID)
             End If
         End Using
     End Sub

@@ -67,8 +67,8 @@ Public Class ContactLookup
     End Function
 
     Private Function Field(ByVal dr As SqlDataReader, ByVal strName As String) As String
-        If Not HasColumn(dr, strName) Then Return ""
-        Return DBStr(dr(strName)).ToString()
+        If Not CRMHasColumn(dr, strName) Then Return ""
+        Return CRMStr(dr(strName)).ToString()
     End Function
 
 End Class

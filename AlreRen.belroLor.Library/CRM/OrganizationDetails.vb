@@ -38,49 +38,49 @@ Public Class OrganizationDetails
     ''' </summary>
     Public Function Get_OrganizationDetails(ByVal OrganizationNumber As Integer) As Boolean
         Dim blnFound As Boolean = False
-        Using cn As SqlConnection = Connect(ConnectionString)
-            Using cmd As SqlCommand = NewCommand(cn, "SELECT * FROM tbl_VCRMOrganization WHERE OrganizationID = @OrganizationID", "@OrganizationID", OrganizationID)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
+            Using cmd As SqlCommand = CRMNewCommand(cn, "SELECT * FROM tbl_VCRMOrganization WHERE OrganizationID = @OrganizationID", "@OrganizationID", OrganizationID)
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     If dr.Read() Then
                         blnFound = True
-                        Name1 = DBStr(dr("Name1"))
-                        Name2 = DBStr(dr("Name2"))
-                        Description = DBStr(dr("Description"))
-                        PrimaryContactID = DBGuid(dr("PrimaryContactID"))
-                        AccountManagerID = DBInt(dr("AccountManagerID"))
-                        LeadSourceID = DBInt(dr("LeadSourceID"))
-                        OrganizationTypeID = DBInt(dr("OrganizationTypeID"))
-                        IndustryID = DBInt(dr("IndustryID"))
-                        ContactMethodID = DBInt(dr("ContactMethodID"))
-                        RatingID = DBInt(dr("RatingID"))
-                        DoNotEMail = DBBool(dr("DoNotEMail"))
-                        DoNotMail = DBBool(dr("DoNotMail"))
-                        DoNotPhone = DBBool(dr("DoNotPhone"))
-                        DoNotFax = DBBool(dr("DoNotFax"))
-                        ScheduledMaintenance = DBDate(dr("ScheduledMaintenance"))
-                        ScheduledMaintenanceNotes = DBStr(dr("ScheduledMaintenanceNotes"))
-                        CreatedBy = DBInt(dr("CreatedBy"))
-                        LastUpdatedBy = DBInt(dr("LastUpdatedBy"))
-                        _DateEntered = DBDate(dr("DateEntered"))
-                        _LastUpdated = DBDate(dr("LastUpdated"))
+                        Name1 = CRMStr(dr("Name1"))
+                        Name2 = CRMStr(dr("Name2"))
+                        Description = CRMStr(dr("Description"))
+                        PrimaryContactID = CRMGuid(dr("PrimaryContactID"))
+                        AccountManagerID = CRMInt(dr("AccountManagerID"))
+                        LeadSourceID = CRMInt(dr("LeadSourceID"))
+                        OrganizationTypeID = CRMInt(dr("OrganizationTypeID"))
+                        IndustryID = CRMInt(dr("IndustryID"))
+                        ContactMethodID = CRMInt(dr("ContactMethodID"))
+                        RatingID = CRMInt(dr("RatingID"))
+                        DoNotEMail = CRMBool(dr("DoNotEMail"))
+                        DoNotMail = CRMBool(dr("DoNotMail"))
+                        DoNotPhone = CRMBool(dr("DoNotPhone"))
+                        DoNotFax = CRMBool(dr("DoNotFax"))
+                        ScheduledMaintenance = CRMDate(dr("ScheduledMaintenance"))
+                        ScheduledMaintenanceNotes = CRMStr(dr("ScheduledMaintenanceNotes"))
+                        CreatedBy = CRMInt(dr("CreatedBy"))
+                        LastUpdatedBy = CRMInt(dr("LastUpdatedBy"))
+                        _DateEntered = CRMDate(dr("DateEntered"))
+                        _LastUpdated = CRMDate(dr("LastUpdated"))
                     End If
                 End Using
             End Using
             If Not blnFound Then Return False
             Dim cmdContact As SqlCommand
             If PrimaryContactID.Equals(Guid.Empty) Then
-                cmdContact = NewCommand(cn, "SELECT C.ContactID, C.FirstName, C.MiddleName, C.LastName FROM tbl_VCRMContact C INNER JOIN tbl_VCRMContactOrganization CO " &
+                cmdContact = CRMNewCommand(cn, "SELECT C.ContactID, C.FirstName, C.MiddleName, C.LastName FROM tbl_VCRMContact C INNER JOIN tbl_VCRMContactOrganization CO " &
                     "ON CO.ContactID = C.ContactID WHERE CO.OrganizationID = @OrganizationID AND CO.OrganizationNumber = @OrganizationNumber",
                     "@OrganizationID", OrganizationID, "@OrganizationNumber", OrganizationNumber)
             Else
-                cmdContact = NewCommand(cn, "SELECT ContactID, FirstName, MiddleName, LastName FROM tbl_VCRMContact WHERE ContactID = @ContactID", "@ContactID", PrimaryContactID)
+                cmdContact = CRMNewCommand(cn, "SELECT ContactID, FirstName, MiddleName, LastName FROM tbl_VCRMContact WHERE ContactID = @ContactID", "@ContactID", PrimaryContactID)
             End If
             Using dr As SqlDataReader = cmdContact.ExecuteReader()
                 If dr.Read() Then
-                    PrimaryContactID = DBGuid(dr("ContactID"))
-                    _PrimaryContact = DBStr(dr("FirstName"))
-                    If DBStr(dr("MiddleName")) <> "" Then _PrimaryContact &= " " & DBStr(dr("MiddleName"))
-                    If DBStr(dr("LastName")) <> "" Then _PrimaryContact &= " " & DBStr(dr("LastName"))
+                    PrimaryContactID = CRMGuid(dr("ContactID"))
+                    _PrimaryContact = CRMStr(dr("FirstName"))
+                    If CRMStr(dr("MiddleName")) <> "" Then _PrimaryContact &= " " & CRMStr(dr("MiddleName"))
+                    If CRMStr(dr("LastName")) <> "" Then _PrimaryContact &= " " & CRMStr(dr("LastName"))
                     _PrimaryContact = Trim(_PrimaryContact)
                 End If
             End Using
@@ -93,12 +93,12 @@ Public Class OrganizationDetails
     End Function
 
     Public Sub Set_OrganizationDetails()
-        Using cn As SqlConnection = Connect(ConnectionString)
+        Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim blnExists As Boolean = False
             If OrganizationID.Equals(Guid.Empty) Then
                 OrganizationID = Guid.NewGuid()
             Else
-                blnExists = Exists(cn, "SELECT OrganizationID FROM tbl_VCRMOrganization WHERE OrganizationID = @OrganizationID", "@OrganizationID", OrganizationID)
+                blnExists = CRMExists(cn, "SELECT OrganizationID FROM tbl_VCRMOrganization WHERE OrganizationID = @OrganizationID", "@OrganizationID", OrganizationID)
             End If
             Dim strSQL As String
             If blnExists Then
@@ -115,7 +115,7 @@ Public Class OrganizationDetails
                     "@ContactMethodID, @RatingID, @DoNotEMail, @DoNotMail, @DoNotPhone, @DoNotFax, @ScheduledMaintenance, @ScheduledMaintenanceNotes, " &
                     "@CreatedBy, @LastUpdated, @LastUpdatedBy, @LastUpdated, 0, 0, 0)"
             End If
-            Execute(cn, strSQL, "@OrganizationID", OrganizationID, "@Name1", Name1, "@Name2", Name2, "@Description", Description,
+            CRMExecute(cn, strSQL, "@OrganizationID", OrganizationID, "@Name1", Name1, "@Name2", Name2, "@Description", Description,
                     "@PrimaryContactID", PrimaryContactID, "@AccountManagerID", AccountManagerID, "@LeadSourceID", LeadSourceID,
                     "@OrganizationTypeID", OrganizationTypeID, "@IndustryID", IndustryID, "@ContactMethodID", ContactMethodID,
                     "@RatingID", RatingID, "@DoNotEMail", DoNotEMail, "@DoNotMail", DoNotMail, "@DoNotPhone", DoNotPhone,
