@@ -1,0 +1,560 @@
+' Stand-in for SQL Server: reads T-SQL into tokens and writes the PostgreSQL statement that does the same
+' (names, TOP, CONVERT/CAST, date functions, table hints, case-insensitive LIKE, variables as literals).
+Imports System.Globalization
+
+Public Enum TokKind
+    Ident
+    QIdent
+    Var
+    SysVar
+    Str
+    Num
+    Hex
+    Op
+End Enum
+
+Public Class Token
+    Public Kind As TokKind
+    Public Text As String
+    Public Upper As String
+    Public Pos As Integer
+
+    Public Sub New(kind As TokKind, text As String, pos As Integer)
+        Me.Kind = kind
+        Me.Text = text
+        Me.Upper = text.ToUpperInvariant()
+        Me.Pos = pos
+    End Sub
+
+    Public Function IsWord(ParamArray words As String()) As Boolean
+        Return Kind = TokKind.Ident AndAlso Array.IndexOf(words, Upper) >= 0
+    End Function
+
+    Public Function IsOp(s As String) As Boolean
+        Return Kind = TokKind.Op AndAlso Text = s
+    End Function
+
+    Public Overrides Function ToString() As String
+        Return Text
+    End Function
+End Class
+
+''' <summary>An error to hand back to the client as a SQL Server error.</summary>
+Public Class TSqlException
+    Inherits Exception
+    Public Number As Integer
+    Public Severity As Integer
+    Public State As Integer = 1
+
+    Public Sub New(number As Integer, message As String, Optional severity As Integer = 16)
+        MyBase.New(message)
+        Me.Number = number
+        Me.Severity = severity
+    End Sub
+End Class
+
+''' <summary>What a translation needs from the statement's surroundings.</summary>
+Public Interface ITranslateContext
+    Function RenderVariable(name As String) As String
+    Function RowCount() As Long
+    Function TranCount() As Integer
+    Sub SeeName(name As String)
+End Interface
+
+Public Module Translator
+    Private ReadOnly PgReserved As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "limit", "analyse", "analyze", "array", "asymmetric", "both", "do", "leading", "trailing", "only", "placing", "returning",
+        "symmetric", "variadic", "window", "lateral", "freeze", "verbose", "ilike", "notnull", "concurrently", "collation",
+        "tablesample", "order", "group"}
+
+    Private ReadOnly TableHints As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
+        "NOLOCK", "READUNCOMMITTED", "UPDLOCK", "ROWLOCK", "HOLDLOCK", "NOWAIT", "READPAST", "TABLOCK", "TABLOCKX", "PAGLOCK",
+        "XLOCK", "INDEX", "FORCESEEK", "SERIALIZABLE", "REPEATABLEREAD", "READCOMMITTED", "READCOMMITTEDLOCK", "NOEXPAND"}
+
+    ' ---------------- tokens ----------------
+
+    Public Function Tokenize(sql As String) As List(Of Token)
+        Dim res As New List(Of Token)
+        Dim i = 0, n = sql.Length
+        While i < n
+            Dim c = sql(i)
+            If Char.IsWhiteSpace(c) Then
+                i += 1
+            ElseIf c = "-"c AndAlso i + 1 < n AndAlso sql(i + 1) = "-"c Then
+                While i < n AndAlso sql(i) <> vbLf(0)
+                    i += 1
+                End While
+            ElseIf c = "/"c AndAlso i + 1 < n AndAlso sql(i + 1) = "*"c Then
+                Dim depth = 0
+                Do
+                    If i + 1 < n AndAlso sql(i) = "/"c AndAlso sql(i + 1) = "*"c Then
+                        depth += 1 : i += 2
+                    ElseIf i + 1 < n AndAlso sql(i) = "*"c AndAlso sql(i + 1) = "/"c Then
+                        depth -= 1 : i += 2
+                    Else
+                        i += 1
+                    End If
+                Loop While depth > 0 AndAlso i < n
+            ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c) Then
+                Dim start = i
+                If c <> "'"c Then i += 1
+                i += 1
+                Dim sb As New StringBuilder()
+                While i < n
+                    If sql(i) = "'"c Then
+                        If i + 1 < n AndAlso sql(i + 1) = "'"c Then
+                            sb.Append("'"c) : i += 2
+                        Else
+                            i += 1 : Exit While
+                        End If
+                    Else
+                        sb.Append(sql(i)) : i += 1
+                    End If
+                End While
+                res.Add(New Token(TokKind.Str, sb.ToString(), start))
+            ElseIf c = "["c OrElse c = """"c Then
+                Dim close = If(c = "["c, "]"c, """"c)
+                Dim start = i
+                i += 1
+                Dim sb As New StringBuilder()
+                While i < n
+                    If sql(i) = close Then
+                        If i + 1 < n AndAlso sql(i + 1) = close Then
+                            sb.Append(close) : i += 2
+                        Else
+                            i += 1 : Exit While
+                        End If
+                    Else
+                        sb.Append(sql(i)) : i += 1
+                    End If
+                End While
+                res.Add(New Token(TokKind.QIdent, sb.ToString(), start))
+            ElseIf c = "@"c Then
+                Dim start = i
+                i += 1
+                Dim sys = i < n AndAlso sql(i) = "@"c
+                If sys Then i += 1
+                While i < n AndAlso (Char.IsLetterOrDigit(sql(i)) OrElse "_#$@".IndexOf(sql(i)) >= 0)
+                    i += 1
+                End While
+                res.Add(New Token(If(sys, TokKind.SysVar, TokKind.Var), sql.Substring(start, i - start), start))
+            ElseIf c = "0"c AndAlso i + 1 < n AndAlso (sql(i + 1) = "x"c OrElse sql(i + 1) = "X"c) Then
+                Dim start = i
+                i += 2
+                While i < n AndAlso Uri.IsHexDigit(sql(i))
+                    i += 1
+                End While
+                res.Add(New Token(TokKind.Hex, sql.Substring(start + 2, i - start - 2), start))
+            ElseIf Char.IsDigit(c) OrElse (c = "."c AndAlso i + 1 < n AndAlso Char.IsDigit(sql(i + 1))) Then
+                Dim start = i
+                While i < n AndAlso (Char.IsDigit(sql(i)) OrElse sql(i) = "."c)
+                    i += 1
+                End While
+                If i < n AndAlso (sql(i) = "e"c OrElse sql(i) = "E"c) AndAlso i + 1 < n AndAlso (Char.IsDigit(sql(i + 1)) OrElse ((sql(i + 1) = "-"c OrElse sql(i + 1) = "+"c) AndAlso i + 2 < n AndAlso Char.IsDigit(sql(i + 2)))) Then
+                    i += 2
+                    While i < n AndAlso Char.IsDigit(sql(i))
+                        i += 1
+                    End While
+                End If
+                res.Add(New Token(TokKind.Num, sql.Substring(start, i - start), start))
+            ElseIf Char.IsLetter(c) OrElse c = "_"c OrElse c = "#"c Then
+                Dim start = i
+                While i < n AndAlso (Char.IsLetterOrDigit(sql(i)) OrElse "_#$".IndexOf(sql(i)) >= 0)
+                    i += 1
+                End While
+                res.Add(New Token(TokKind.Ident, sql.Substring(start, i - start), start))
+            Else
+                Dim two = If(i + 1 < n, sql.Substring(i, 2), "")
+                If two = ">=" OrElse two = "<=" OrElse two = "<>" OrElse two = "!=" OrElse two = "!<" OrElse two = "!>" OrElse
+                   two = "+=" OrElse two = "-=" OrElse two = "*=" OrElse two = "/=" OrElse two = "||" OrElse two = "::" Then
+                    res.Add(New Token(TokKind.Op, two, i)) : i += 2
+                Else
+                    res.Add(New Token(TokKind.Op, c.ToString(), i)) : i += 1
+                End If
+            End If
+        End While
+        Return res
+    End Function
+
+    ' ---------------- literals and names ----------------
+
+    Public Function Literal(s As String) As String
+        Return "'" & s.Replace("'", "''") & "'"
+    End Function
+
+    Public Function QuoteIdent(name As String) As String
+        Dim l = name.ToLowerInvariant()
+        If l.Length > 0 AndAlso (Char.IsLetter(l(0)) OrElse l(0) = "_"c) AndAlso l.All(Function(ch) Char.IsLetterOrDigit(ch) OrElse ch = "_"c) AndAlso Not PgReserved.Contains(l) Then Return l
+        Return """" & l.Replace("""", """""") & """"
+    End Function
+
+    ''' <summary>A value as a PostgreSQL literal; strings stay untyped so PostgreSQL fits them to their use, as SQL Server converts.</summary>
+    Public Function ValueLiteral(v As Object) As String
+        Dim inv = CultureInfo.InvariantCulture
+        If v Is Nothing OrElse TypeOf v Is DBNull Then Return "NULL"
+        If TypeOf v Is String Then Return Literal(DirectCast(v, String))
+        If TypeOf v Is Boolean Then Return If(DirectCast(v, Boolean), "true", "false")
+        If TypeOf v Is Integer OrElse TypeOf v Is Long OrElse TypeOf v Is Short OrElse TypeOf v Is Byte Then Return Convert.ToString(v, inv)
+        If TypeOf v Is Decimal Then
+            Dim s = DirectCast(v, Decimal).ToString(inv)
+            Return If(s.StartsWith("-"), "(" & s & ")", s)
+        End If
+        If TypeOf v Is Double OrElse TypeOf v Is Single Then
+            Dim s = Convert.ToDouble(v).ToString("R", inv)
+            Return "(" & s & ")::float8"
+        End If
+        If TypeOf v Is Date Then Return "timestamp '" & DirectCast(v, Date).ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
+        If TypeOf v Is DateTimeOffset Then Return "timestamp '" & DirectCast(v, DateTimeOffset).DateTime.ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
+        If TypeOf v Is Guid Then Return "'" & DirectCast(v, Guid).ToString().ToUpperInvariant() & "'"
+        If TypeOf v Is TimeSpan Then Return "time '" & DirectCast(v, TimeSpan).ToString() & "'"
+        If TypeOf v Is Byte() Then Return "'\x" & BitConverter.ToString(DirectCast(v, Byte())).Replace("-", "") & "'::bytea"
+        Return Literal(Convert.ToString(v, inv))
+    End Function
+
+    Public Class SqlTypeInfo
+        Public PgType As String
+        Public IsString As Boolean
+        Public IsDate As Boolean
+        Public Length As Integer = -1
+        Public TokenCount As Integer
+        Public IsIdentityCapable As Boolean
+    End Class
+
+    ''' <summary>Maps a T-SQL type (tokens from start) to its PostgreSQL type.</summary>
+    Public Function MapType(toks As IList(Of Token), start As Integer) As SqlTypeInfo
+        Dim info As New SqlTypeInfo()
+        Dim name = toks(start).Text.ToUpperInvariant()
+        Dim args As New List(Of String)
+        Dim i = start + 1
+        If i < toks.Count AndAlso toks(i).IsOp("(") Then
+            i += 1
+            While i < toks.Count AndAlso Not toks(i).IsOp(")")
+                If Not toks(i).IsOp(",") Then args.Add(toks(i).Text)
+                i += 1
+            End While
+            i += 1
+        End If
+        info.TokenCount = i - start
+        Dim a0 = If(args.Count > 0, args(0), Nothing)
+        Select Case name
+            Case "NVARCHAR", "VARCHAR", "CHAR", "NCHAR", "NTEXT", "TEXT", "SYSNAME", "XML", "CHARACTER", "NATIONAL"
+                info.PgType = "citext"
+                info.IsString = True
+                Dim len As Integer
+                If a0 IsNot Nothing AndAlso Integer.TryParse(a0, len) Then info.Length = len
+            Case "INT", "INTEGER" : info.PgType = "integer" : info.IsIdentityCapable = True
+            Case "BIGINT" : info.PgType = "bigint" : info.IsIdentityCapable = True
+            Case "SMALLINT", "TINYINT" : info.PgType = "smallint" : info.IsIdentityCapable = True
+            Case "BIT" : info.PgType = "boolean"
+            Case "DECIMAL", "NUMERIC", "DEC"
+                info.PgType = "numeric(" & If(a0, "18") & "," & If(args.Count > 1, args(1), "0") & ")"
+                info.IsIdentityCapable = args.Count < 2 OrElse args(1) = "0"
+            Case "MONEY" : info.PgType = "numeric(19,4)"
+            Case "SMALLMONEY" : info.PgType = "numeric(10,4)"
+            Case "FLOAT" : info.PgType = "double precision"
+            Case "REAL" : info.PgType = "real"
+            Case "DATETIME" : info.PgType = "timestamp(3)" : info.IsDate = True
+            Case "SMALLDATETIME" : info.PgType = "timestamp(0)" : info.IsDate = True
+            Case "DATETIME2" : info.PgType = "timestamp" : info.IsDate = True
+            Case "DATE" : info.PgType = "date" : info.IsDate = True
+            Case "TIME" : info.PgType = "time"
+            Case "DATETIMEOFFSET" : info.PgType = "timestamptz" : info.IsDate = True
+            Case "UNIQUEIDENTIFIER" : info.PgType = "uuid"
+            Case "VARBINARY", "BINARY", "IMAGE", "TIMESTAMP", "ROWVERSION" : info.PgType = "bytea"
+            Case "SQL_VARIANT" : info.PgType = "text"
+            Case Else : info.PgType = QuoteIdent(toks(start).Text)
+        End Select
+        Return info
+    End Function
+
+    ''' <summary>Index of the token closing the parenthesis opened at open.</summary>
+    Public Function MatchParen(toks As IList(Of Token), open As Integer, Optional limit As Integer = -1) As Integer
+        If limit < 0 Then limit = toks.Count
+        Dim depth = 0
+        For i = open To limit - 1
+            If toks(i).IsOp("(") Then depth += 1
+            If toks(i).IsOp(")") Then
+                depth -= 1
+                If depth = 0 Then Return i
+            End If
+        Next
+        Throw New TSqlException(102, "Incorrect syntax near '('.", 15)
+    End Function
+
+    ''' <summary>Ranges [s, e) of the top-level comma-separated pieces in [s, e).</summary>
+    Public Function SplitTop(toks As IList(Of Token), s As Integer, e As Integer, Optional sep As String = ",") As List(Of Tuple(Of Integer, Integer))
+        Dim res As New List(Of Tuple(Of Integer, Integer))
+        Dim depth = 0, caseDepth = 0, st = s
+        For i = s To e - 1
+            Dim t = toks(i)
+            If t.IsOp("(") Then depth += 1
+            If t.IsOp(")") Then depth -= 1
+            If t.IsWord("CASE") Then caseDepth += 1
+            If t.IsWord("END") AndAlso caseDepth > 0 Then caseDepth -= 1
+            If depth = 0 AndAlso caseDepth = 0 AndAlso t.IsOp(sep) Then
+                res.Add(Tuple.Create(st, i))
+                st = i + 1
+            End If
+        Next
+        If e > st OrElse res.Count > 0 Then res.Add(Tuple.Create(st, e))
+        Return res
+    End Function
+
+    ' ---------------- expressions and statements ----------------
+
+    Public Function Translate(toks As IList(Of Token), ctx As ITranslateContext) As String
+        Return Translate(toks, 0, toks.Count, ctx)
+    End Function
+
+    Public Function Translate(toks As IList(Of Token), s As Integer, e As Integer, ctx As ITranslateContext) As String
+        Dim out As New List(Of String)
+        Dim limits As New Dictionary(Of Integer, String)
+        Dim depth = 0
+        Dim i = s
+        While i < e
+            Dim t = toks(i)
+            Dim nextTok = If(i + 1 < e, toks(i + 1), Nothing)
+            Select Case t.Kind
+                Case TokKind.Str
+                    out.Add(Literal(t.Text))
+                Case TokKind.Num
+                    out.Add(t.Text)
+                Case TokKind.Hex
+                    out.Add("'\x" & t.Text & "'::bytea")
+                Case TokKind.Var
+                    out.Add(ctx.RenderVariable(t.Text))
+                Case TokKind.SysVar
+                    out.Add(SystemVariable(t.Upper, ctx))
+                Case TokKind.Op
+                    Select Case t.Text
+                        Case "("
+                            ' a table hint without WITH: tbl (NOLOCK)
+                            If nextTok IsNot Nothing AndAlso nextTok.Kind = TokKind.Ident AndAlso TableHints.Contains(nextTok.Text) AndAlso i + 2 < e AndAlso toks(i + 2).IsOp(")") Then
+                                i += 3
+                                Continue While
+                            End If
+                            depth += 1
+                            out.Add("(")
+                        Case ")"
+                            If limits.ContainsKey(depth) Then
+                                out.Add("LIMIT " & limits(depth))
+                                limits.Remove(depth)
+                            End If
+                            depth -= 1
+                            out.Add(")")
+                        Case "!<" : out.Add(">=")
+                        Case "!>" : out.Add("<=")
+                        Case Else : out.Add(t.Text)
+                    End Select
+                Case TokKind.Ident, TokKind.QIdent
+                    ' a (multi-part) name?
+                    Dim parts As New List(Of Token) From {t}
+                    Dim j = i + 1
+                    While j + 1 < e AndAlso toks(j).IsOp(".")
+                        Dim p = toks(j + 1)
+                        If p.Kind = TokKind.Ident OrElse p.Kind = TokKind.QIdent OrElse p.IsOp("*") Then
+                            parts.Add(p) : j += 2
+                        ElseIf p.IsOp(".") Then
+                            parts.Add(Nothing) : j += 1
+                        Else
+                            Exit While
+                        End If
+                    End While
+                    If parts.Count > 1 OrElse t.Kind = TokKind.QIdent Then
+                        For Each p In parts
+                            If p IsNot Nothing AndAlso p.Kind <> TokKind.Op Then ctx.SeeName(p.Text)
+                        Next
+                        out.Add(TranslateName(parts))
+                        i = j
+                        Continue While
+                    End If
+                    Dim handled = TranslateWord(toks, i, e, depth, out, limits, ctx)
+                    If handled >= 0 Then
+                        i = handled
+                        Continue While
+                    End If
+                    ctx.SeeName(t.Text)
+                    If PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
+                        out.Add(QuoteIdent(t.Text))
+                    ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" Then
+                        out.Add("tds_sys." & t.Text.ToLowerInvariant())
+                    Else
+                        out.Add(t.Text)
+                    End If
+            End Select
+            i += 1
+        End While
+        For Each kv In limits.OrderByDescending(Function(x) x.Key)
+            out.Add("LIMIT " & kv.Value)
+        Next
+        Return String.Join(" ", out)
+    End Function
+
+    Private Function IsKeywordUse(toks As IList(Of Token), i As Integer, e As Integer) As Boolean
+        Dim t = toks(i)
+        Select Case t.Upper
+            Case "ORDER", "GROUP" : Return i + 1 < e AndAlso toks(i + 1).IsWord("BY")
+            Case "ONLY" : Return i > 0 AndAlso toks(i - 1).IsWord("ROWS", "ROW")
+        End Select
+        Return False
+    End Function
+
+    Private Function SystemVariable(name As String, ctx As ITranslateContext) As String
+        Select Case name
+            Case "@@IDENTITY" : Return "tds_identity()"
+            Case "@@ROWCOUNT" : Return ctx.RowCount().ToString(CultureInfo.InvariantCulture)
+            Case "@@ERROR" : Return "0"
+            Case "@@TRANCOUNT" : Return ctx.TranCount().ToString(CultureInfo.InvariantCulture)
+            Case "@@VERSION" : Return Literal("Microsoft SQL Server " & TdsSession.ServerVersion.ToString() & " (stand-in on PostgreSQL)")
+            Case "@@SPID" : Return "pg_backend_pid()"
+            Case "@@SERVERNAME" : Return Literal(Environment.MachineName)
+            Case "@@FETCH_STATUS" : Return "0"
+            Case "@@LANGUAGE" : Return "'us_english'"
+            Case "@@DATEFIRST" : Return "7"
+        End Select
+        Throw New TSqlException(137, "Must declare the scalar variable """ & name & """.", 15)
+    End Function
+
+    Private Function TranslateName(parts As List(Of Token)) As String
+        Dim names = parts.Select(Function(p) If(p Is Nothing, "", If(p.Kind = TokKind.Op, "*", p.Text))).ToList()
+        Dim n = names.Count
+        Dim last = names(n - 1)
+        Dim lastLower = last.ToLowerInvariant()
+        Dim schema = If(n >= 2, names(n - 2).ToLowerInvariant(), "")
+        Dim q = Function(x As String) If(x = "*", "*", QuoteIdent(x))
+        If n >= 2 AndAlso schema = "information_schema" Then Return "tds_sys.is_" & lastLower
+        If n >= 2 AndAlso schema = "sys" Then
+            If lastLower = "server_principals" OrElse lastLower = "sql_logins" Then Return "tds_sys.sys_server_principals"
+            Return "tds_sys.sys_" & lastLower
+        End If
+        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
+        If n >= 3 AndAlso (schema = "dbo" OrElse schema = "") Then Return QuoteIdent(names(n - 3)) & "." & q(last)
+        If n = 2 AndAlso schema = "dbo" Then Return q(last)
+        Return String.Join(".", names.Select(Function(x) q(x)))
+    End Function
+
+    ''' <summary>T-SQL words that need rewriting; returns the next index or -1 when the word stays.</summary>
+    Private Function TranslateWord(toks As IList(Of Token), i As Integer, e As Integer, depth As Integer, out As List(Of String),
+                                   limits As Dictionary(Of Integer, String), ctx As ITranslateContext) As Integer
+        Dim t = toks(i)
+        Dim callOpen = i + 1 < e AndAlso toks(i + 1).IsOp("(")
+        Select Case t.Upper
+            Case "SELECT"
+                out.Add("SELECT")
+                Dim j = i + 1
+                If j < e AndAlso toks(j).IsWord("DISTINCT", "ALL") Then
+                    out.Add(toks(j).Text) : j += 1
+                End If
+                If j < e AndAlso toks(j).IsWord("TOP") Then
+                    Dim limitSql As String
+                    If toks(j + 1).IsOp("(") Then
+                        Dim close = MatchParen(toks, j + 1, e)
+                        limitSql = "(" & Translate(toks, j + 2, close, ctx) & ")"
+                        j = close + 1
+                    Else
+                        limitSql = Translate(toks, j + 1, j + 2, ctx)
+                        j += 2
+                    End If
+                    If j < e AndAlso toks(j).IsWord("PERCENT") Then
+                        j += 1
+                        limitSql = Nothing
+                    End If
+                    If j + 1 < e AndAlso toks(j).IsWord("WITH") AndAlso toks(j + 1).IsWord("TIES") Then j += 2
+                    If limitSql IsNot Nothing Then limits(depth) = limitSql
+                End If
+                Return j
+            Case "TOP"
+                ' UPDATE TOP (n) / DELETE TOP (n): no limit in PostgreSQL's UPDATE/DELETE; drop it
+                If callOpen Then Return MatchParen(toks, i + 1, e) + 1
+                Return i + 2
+            Case "WITH"
+                If callOpen AndAlso i + 2 < e AndAlso toks(i + 2).Kind = TokKind.Ident AndAlso TableHints.Contains(toks(i + 2).Text) Then
+                    Return MatchParen(toks, i + 1, e) + 1
+                End If
+            Case "LIKE"
+                out.Add("ILIKE")
+                Return i + 1
+            Case "COLLATE"
+                Return i + 2
+            Case "ISNULL"
+                If callOpen Then
+                    out.Add("coalesce")
+                    Return i + 1
+                End If
+            Case "DATEDIFF", "DATEADD", "DATEPART", "DATENAME"
+                If callOpen AndAlso i + 2 < e AndAlso (toks(i + 2).Kind = TokKind.Ident OrElse toks(i + 2).Kind = TokKind.Str) Then
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim args = SplitTop(toks, i + 3, close)
+                    Dim sb As New StringBuilder(t.Text.ToLowerInvariant() & "(" & Literal(toks(i + 2).Text))
+                    For Each a In args.Skip(1)
+                        sb.Append(", (" & Translate(toks, a.Item1, a.Item2, ctx) & ")")
+                    Next
+                    sb.Append(")")
+                    out.Add(sb.ToString())
+                    Return close + 1
+                End If
+            Case "CONVERT", "TRY_CONVERT"
+                If callOpen Then
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim args = SplitTop(toks, i + 2, close)
+                    Dim ty = MapType(toks, args(0).Item1)
+                    Dim expr = Translate(toks, args(1).Item1, args(1).Item2, ctx)
+                    Dim style = If(args.Count > 2, Translate(toks, args(2).Item1, args(2).Item2, ctx), Nothing)
+                    out.Add(ConvertSql(ty, expr, style))
+                    Return close + 1
+                End If
+            Case "CAST", "TRY_CAST"
+                If callOpen Then
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim asAt = -1, d = 0
+                    For k = i + 2 To close - 1
+                        If toks(k).IsOp("(") Then d += 1
+                        If toks(k).IsOp(")") Then d -= 1
+                        If d = 0 AndAlso toks(k).IsWord("AS") Then asAt = k
+                    Next
+                    If asAt > 0 Then
+                        Dim ty = MapType(toks, asAt + 1)
+                        out.Add(ConvertSql(ty, Translate(toks, i + 2, asAt, ctx), Nothing))
+                        Return close + 1
+                    End If
+                End If
+            Case "COUNT", "COUNT_BIG"
+                If callOpen Then
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim sqlCount = "count(" & Translate(toks, i + 2, close, ctx) & ")"
+                    If t.Upper = "COUNT" AndAlso Not (close + 1 < e AndAlso toks(close + 1).IsWord("OVER")) Then sqlCount &= "::int"
+                    out.Add(sqlCount)
+                    Return close + 1
+                End If
+            Case "IIF"
+                If callOpen Then
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim args = SplitTop(toks, i + 2, close)
+                    out.Add("(CASE WHEN " & Translate(toks, args(0).Item1, args(0).Item2, ctx) & " THEN " & Translate(toks, args(1).Item1, args(1).Item2, ctx) &
+                            " ELSE " & Translate(toks, args(2).Item1, args(2).Item2, ctx) & " END)")
+                    Return close + 1
+                End If
+            Case "CHAR", "NCHAR"
+                If callOpen Then
+                    out.Add("chr")
+                    Return i + 1
+                End If
+            Case "SUBSTRING"
+                If callOpen Then
+                    out.Add("substr")
+                    Return i + 1
+                End If
+        End Select
+        Return -1
+    End Function
+
+    Public Function ConvertSql(ty As SqlTypeInfo, expr As String, style As String) As String
+        If ty.IsString Then
+            Dim core = "tds_fmt(" & expr & ", " & If(style, "0") & ")"
+            If ty.Length > 0 Then Return "CAST(left(" & core & ", " & ty.Length & ") AS citext)"
+            Return core
+        End If
+        If ty.IsDate AndAlso style IsNot Nothing Then Return "CAST(tds_todate((" & expr & ")::text, " & style & ") AS " & ty.PgType & ")"
+        Return "CAST(" & expr & " AS " & ty.PgType & ")"
+    End Function
+End Module
