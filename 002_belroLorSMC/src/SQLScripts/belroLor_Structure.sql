@@ -2290,7 +2290,10 @@ CREATE TABLE [dbo].[tbl_VCRMAddresses] (
 	[Telephone2] nvarchar(255) NULL,
 	[Telephone3] nvarchar(255) NULL,
 	[WebsiteURL] nvarchar(255) NULL,
-	[Zip] nvarchar(255) NULL
+	[Zip] nvarchar(255) NULL,
+	[LinkToOrganization] bit NULL DEFAULT 0,
+	[ScheduledMaintenance] datetime NULL,
+	[ScheduledMaintenanceNotes] nvarchar(max) NULL
 )
 GO
 
@@ -2337,7 +2340,31 @@ CREATE TABLE [dbo].[tbl_VCRMContact] (
 	[ToBeDeleted] bit NULL DEFAULT 0,
 	[Username] nvarchar(255) NULL,
 	[KnownAs] nvarchar(255) NULL,
-	[Salutation] nvarchar(255) NULL
+	[Salutation] nvarchar(255) NULL,
+	[Postnominals] nvarchar(255) NULL,
+	[Password] nvarchar(255) NULL,
+	[ContactTypeID] int NULL,
+	[GenderID] int NULL,
+	[MaritalID] int NULL,
+	[RatingID] int NULL,
+	[ContactMethodID] int NULL,
+	[Birthday] datetime NULL,
+	[Anniversary] datetime NULL,
+	[SpousesName] nvarchar(255) NULL,
+	[Notes] nvarchar(max) NULL,
+	[DoNotEMail] bit NULL DEFAULT 0,
+	[DoNotMail] bit NULL DEFAULT 0,
+	[DoNotPhone] bit NULL DEFAULT 0,
+	[DoNotFax] bit NULL DEFAULT 0,
+	[CanLogon] bit NULL DEFAULT 0,
+	[CanManageProfile] bit NULL DEFAULT 0,
+	[Culture] nvarchar(255) NULL,
+	[Timezone] nvarchar(255) NULL,
+	[SupportEmail] nvarchar(255) NULL,
+	[SupportSubject] nvarchar(255) NULL,
+	[TrackJob] bit NULL DEFAULT 0,
+	[TrackName] bit NULL DEFAULT 0,
+	[DateEntered] datetime NULL
 )
 GO
 
@@ -2362,7 +2389,7 @@ CREATE TABLE [dbo].[tbl_VCRMContactOrganization] (
 	[AssistantPhone] nvarchar(255) NULL,
 	[CreatedBy] int NULL,
 	[DateEntered] datetime NULL,
-	[EmployeeID] int NULL,
+	[EmployeeID] nvarchar(255) NULL,
 	[IsPrimaryOrganization] bit NULL DEFAULT 0,
 	[JobTitle] nvarchar(255) NULL,
 	[LastUpdated] datetime NULL,
@@ -2713,7 +2740,19 @@ CREATE TABLE [dbo].[tbl_VCRMOrganization] (
 	[RecordLockedBy] int NULL,
 	[ScheduledMaintenance] datetime NULL,
 	[ScheduledMaintenanceNotes] nvarchar(max) NULL,
-	[ToBeDeleted] bit NULL DEFAULT 0
+	[ToBeDeleted] bit NULL DEFAULT 0,
+	[Description] nvarchar(max) NULL,
+	[AccountManagerID] int NULL,
+	[LeadSourceID] int NULL,
+	[OrganizationTypeID] int NULL,
+	[IndustryID] int NULL,
+	[ContactMethodID] int NULL,
+	[RatingID] int NULL,
+	[DoNotEMail] bit NULL DEFAULT 0,
+	[DoNotMail] bit NULL DEFAULT 0,
+	[DoNotPhone] bit NULL DEFAULT 0,
+	[DoNotFax] bit NULL DEFAULT 0,
+	[DateEntered] datetime NULL
 )
 GO
 
