@@ -88,6 +88,8 @@ create table if not exists tds_sys.names (lname text primary key, name text not 
 create table if not exists tds_sys.procedures (db text not null, name text not null, params text not null, body text not null,
   source text not null, created timestamp not null default localtimestamp(3), id serial, primary key (db, name))
 ;;
+create table if not exists tds_sys.users (db text not null, name text not null, login text, primary key (db, name))
+;;
 insert into tds_sys.databases(name) values ('master') on conflict do nothing
 ;;
 create schema if not exists master
@@ -285,6 +287,16 @@ create or replace view tds_sys.syslogins as
     'us_english'::citext as language, case when rolsuper or rolname = 'sa' then 1 else 0 end as sysadmin,
     0 as isntname, 0 as isntgroup, 0 as isntuser, localtimestamp(3) as createdate
   from pg_roles where rolcanlogin
+;;
+create or replace view tds_sys.sysusers as
+  select u.name::citext as name, (row_number() over (order by u.name) + 4)::smallint as uid, 1 as islogin, 1 as issqluser, 0 as isntuser,
+    localtimestamp(3) as createdate
+  from tds_sys.users u where u.db = current_schema()
+  union all select 'dbo'::citext, 1::smallint, 1, 1, 0, localtimestamp(3)
+  union all select 'guest'::citext, 2::smallint, 0, 1, 0, localtimestamp(3)
+;;
+create or replace view tds_sys.sys_database_principals as
+  select name, uid::int as principal_id, 'S'::citext as type, 'SQL_USER'::citext as type_desc from tds_sys.sysusers
 ;;
 create or replace view tds_sys.sys_server_principals as
   select rolname::citext as name, oid::int as principal_id, 'S'::citext as type, 'SQL_LOGIN'::citext as type_desc, false as is_disabled

@@ -125,7 +125,7 @@ Public Module Ddl
             ElseIf t.IsWord("WITH") AndAlso i + 1 < e AndAlso toks(i + 1).IsWord("CHECK", "NOCHECK") Then
                 i += 2
             ElseIf t.IsWord("ON") AndAlso i + 1 < e AndAlso Not toks(i + 1).IsWord("DELETE", "UPDATE") AndAlso (toks(i + 1).Kind = TokKind.QIdent OrElse toks(i + 1).Kind = TokKind.Ident) AndAlso
-                   (i + 2 >= e OrElse Not toks(i + 2).IsOp("(")) Then
+                   (i + 2 >= e OrElse toks(i + 2).IsWord("TEXTIMAGE_ON", "FILESTREAM_ON", "WITH") OrElse toks(i + 2).IsOp(";")) Then
                 i += 2
             ElseIf t.IsWord("TEXTIMAGE_ON", "FILESTREAM_ON") Then
                 i += 2
@@ -279,8 +279,7 @@ Public Module Ddl
         For Each t In toks
             If t.Kind = TokKind.Ident OrElse t.Kind = TokKind.QIdent Then Catalog.RememberName(t.Text)
         Next
-        Dim body = Clean(toks, asAt + 1, toks.Count, True)
-        ' ORDER BY in a view needs TOP in SQL Server and means nothing; drop TOP 100 PERCENT with it
+        Dim body = toks.GetRange(asAt + 1, toks.Count - asAt - 1)
         Dim head = Translator.Translate(toks, j, asAt, ctx)
         If replace Then ex.RunDdl("DROP VIEW IF EXISTS " & Translator.Translate(toks, j, j + 1 + If(j + 2 < asAt AndAlso toks(j + 1).IsOp("."), 2, 0), ctx))
         ex.RunDdl("CREATE VIEW " & head & " AS " & Translator.Translate(body, ctx))

@@ -102,12 +102,14 @@ Public Class Executor
     End Sub
 
     Public Sub Run(sql As String)
+        LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
             cmd.ExecuteNonQuery()
         End Using
     End Sub
 
     Private Function Scalar(sql As String) As Object
+        LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
             Using rdr = cmd.ExecuteReader()
                 If rdr.Read() Then Return ReadValue(rdr, 0)
@@ -136,8 +138,11 @@ Public Class Executor
         _s.WriteDone(tok, status Or TdsSession.DoneMore, curCmd, count)
     End Sub
 
+    Public LastSql As String
+
     Private Sub WriteFailure(ex As Exception, Optional proc As String = "")
         Dim te = ToTSql(ex)
+        If TypeOf ex Is PostgresException Then Console.Error.WriteLine("PostgreSQL: " & ex.Message & vbLf & "  in: " & LastSql)
         _s.WriteError(te.Number, te.State, te.Severity, te.Message, proc)
     End Sub
 
@@ -412,6 +417,7 @@ Public Class Executor
     Private Sub RunQuery(toks As List(Of Token), sc As Scope, curCmd As Integer)
         sc.Seen.Clear()
         Dim sql = Translator.Translate(toks, sc)
+        LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
             cmd.CommandTimeout = 0
             Using rdr = cmd.ExecuteReader()
@@ -579,6 +585,7 @@ Public Class Executor
         Next
         Dim sql = "SELECT " & String.Join(", ", exprs) & " " & Translator.Translate(toks, listEnd, toks.Count, sc)
         Dim count = 0
+        LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
             Using rdr = cmd.ExecuteReader()
                 While rdr.Read()
@@ -723,6 +730,8 @@ Public Class Executor
             Next
             Return 0
         End If
+        Dim sys = SystemProcedure(procName, args)
+        If sys.HasValue Then Return sys.Value
         Dim row As Object() = Nothing
         Using cmd As New NpgsqlCommand("select params, body from tds_sys.procedures where db = @d and name = @n union all " &
                                        "select params, body from tds_sys.procedures where db = 'master' and name = @n and @n like 'sp\_%' limit 1", Pg)
@@ -781,6 +790,35 @@ Public Class Executor
             End If
         Next
         Return rv
+    End Function
+
+    ''' <summary>The system procedures the install scripts call: logins are PostgreSQL roles, database users a table.</summary>
+    Private Function SystemProcedure(name As String, args As List(Of ProcArg)) As Integer?
+        Dim arg = Function(k As Integer) If(k < args.Count, ToStr(args(k).Value), "")
+        Dim role = Function(n As String) Translator.QuoteIdent(n)
+        Dim roleExists = Function(n As String) Not TypeOf Scalar("select 1 from pg_roles where rolname = " & Translator.Literal(n.ToLowerInvariant())) Is DBNull
+        Select Case name.ToLowerInvariant()
+            Case "sp_addlogin"
+                If roleExists(arg(0)) Then Throw New TSqlException(15025, "The server principal '" & arg(0) & "' already exists.")
+                Run("CREATE ROLE " & role(arg(0)) & " LOGIN PASSWORD " & Translator.Literal(arg(1)))
+            Case "sp_grantlogin"
+                If Not roleExists(arg(0)) Then Run("CREATE ROLE " & role(arg(0)) & " LOGIN")
+            Case "sp_droplogin", "sp_revokelogin"
+                Run("DROP ROLE IF EXISTS " & role(arg(0)))
+            Case "sp_password"
+                Run("ALTER ROLE " & role(If(arg(2) = "", _s.Login, arg(2))) & " PASSWORD " & Translator.Literal(arg(1)))
+            Case "sp_grantdbaccess", "sp_adduser"
+                Dim user = If(arg(1) = "", arg(0), arg(1))
+                If TypeOf Scalar("insert into tds_sys.users(db, name, login) values (current_schema(), " & Translator.Literal(user) & ", " & Translator.Literal(arg(0)) &
+                                 ") on conflict do nothing returning 1") Is DBNull Then Throw New TSqlException(15023, "User, group, or role '" & user & "' already exists in the current database.")
+            Case "sp_revokedbaccess", "sp_dropuser"
+                Scalar("delete from tds_sys.users where db = current_schema() and lower(name) = lower(" & Translator.Literal(arg(0)) & ") returning 1")
+            Case "sp_addrolemember", "sp_droprolemember", "sp_defaultdb", "sp_changedbowner", "sp_addsrvrolemember", "sp_dropsrvrolemember"
+                ' roles and owners: the stand-in keeps no permissions
+            Case Else
+                Return Nothing
+        End Select
+        Return 0
     End Function
 
     Private Shared Function ToStr(v As Object) As String

@@ -376,7 +376,7 @@ Public Module Translator
                     ctx.SeeName(t.Text)
                     If PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
                         out.Add(QuoteIdent(t.Text))
-                    ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" Then
+                    ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" OrElse t.Upper = "SYSUSERS" Then
                         out.Add("tds_sys." & t.Text.ToLowerInvariant())
                     Else
                         out.Add(t.Text)
@@ -427,7 +427,7 @@ Public Module Translator
             If lastLower = "server_principals" OrElse lastLower = "sql_logins" Then Return "tds_sys.sys_server_principals"
             Return "tds_sys.sys_" & lastLower
         End If
-        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
+        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
         If n >= 3 AndAlso (schema = "dbo" OrElse schema = "") Then Return QuoteIdent(names(n - 3)) & "." & q(last)
         If n = 2 AndAlso schema = "dbo" Then Return q(last)
         Return String.Join(".", names.Select(Function(x) q(x)))
