@@ -1,0 +1,250 @@
+' Tests of the SQL Server stand-in through System.Data.SqlClient: tables, parameters, types, stored
+' procedures, errors and a sample of the suite's own statements (survey db.md).
+Public Class StandInTests
+    Implements IClassFixture(Of StandInFixture)
+
+    Private ReadOnly _f As StandInFixture
+
+    Public Sub New(f As StandInFixture)
+        _f = f
+    End Sub
+
+    Private Shared Function Scalar(c As SqlConnection, sql As String, ParamArray ps As SqlParameter()) As Object
+        Using cmd As New SqlCommand(sql, c)
+            cmd.Parameters.AddRange(ps)
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub CreatesTableInsertsWithParametersAndReadsTypesBack()
+        Using c = _f.Open()
+            StandInFixture.Run(c, "CREATE TABLE [dbo].[tbl_Types] ([ID] [int] IDENTITY(1,1) NOT NULL, [Name] [nvarchar](50) NULL, [Flag] [bit] NOT NULL DEFAULT ((0)), " &
+                               "[Entered] [datetime] NULL, [Price] [money] NULL, [Rate] [decimal](18, 2) NULL, [Ratio] [float] NULL, [Big] [bigint] NULL, " &
+                               "[Small] [tinyint] NULL, [Key] [uniqueidentifier] NULL, [Data] [varbinary](max) NULL, [Notes] [ntext] NULL, " &
+                               "CONSTRAINT [PK_tbl_Types] PRIMARY KEY CLUSTERED ([ID] ASC) ON [PRIMARY]) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]")
+            Dim key = Guid.NewGuid()
+            Dim newId As Object
+            Using cmd As New SqlCommand("INSERT INTO tbl_Types (Name, Flag, Entered, Price, Rate, Ratio, Big, Small, [Key], Data, Notes) " &
+                                        "VALUES (@Name, @Flag, @Entered, @Price, @Rate, @Ratio, @Big, @Small, @Key, @Data, @Notes); SELECT ID FROM tbl_Types WHERE ID = @@IDENTITY", c)
+                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 50).Value = "O'Brien"
+                cmd.Parameters.Add("@Flag", SqlDbType.Bit).Value = True
+                cmd.Parameters.Add("@Entered", SqlDbType.DateTime).Value = New Date(2024, 3, 4, 9, 10, 11)
+                cmd.Parameters.Add("@Price", SqlDbType.Money).Value = 12.5D
+                cmd.Parameters.Add("@Rate", SqlDbType.Decimal).Value = 3.25D
+                cmd.Parameters.Add("@Ratio", SqlDbType.Float).Value = 0.125
+                cmd.Parameters.Add("@Big", SqlDbType.BigInt).Value = 5000000000L
+                cmd.Parameters.Add("@Small", SqlDbType.TinyInt).Value = CByte(7)
+                cmd.Parameters.Add("@Key", SqlDbType.UniqueIdentifier).Value = key
+                cmd.Parameters.Add("@Data", SqlDbType.VarBinary, -1).Value = New Byte() {1, 2, 255}
+                cmd.Parameters.AddWithValue("@Notes", New String("x"c, 5000))
+                newId = cmd.ExecuteScalar()
+            End Using
+            Assert.Equal(1, CInt(newId))
+            Using cmd As New SqlCommand("SELECT * FROM tbl_Types WHERE Name = @Name", c)
+                cmd.Parameters.AddWithValue("@Name", "o'brien")
+                Using r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.Equal("O'Brien", r.GetString(r.GetOrdinal("Name")))
+                    Assert.Equal("Name", r.GetName(1))
+                    Assert.True(r.GetBoolean(r.GetOrdinal("Flag")))
+                    Assert.Equal(New Date(2024, 3, 4, 9, 10, 11), r.GetDateTime(r.GetOrdinal("Entered")))
+                    Assert.Equal(12.5D, r.GetDecimal(r.GetOrdinal("Price")))
+                    Assert.Equal(3.25D, r.GetDecimal(r.GetOrdinal("Rate")))
+                    Assert.Equal(0.125, r.GetDouble(r.GetOrdinal("Ratio")))
+                    Assert.Equal(5000000000L, r.GetInt64(r.GetOrdinal("Big")))
+                    Assert.Equal(7, CInt(r("Small")))
+                    Assert.Equal(key, r.GetGuid(r.GetOrdinal("Key")))
+                    Assert.Equal(New Byte() {1, 2, 255}, DirectCast(r("Data"), Byte()))
+                    Assert.Equal(5000, r.GetString(r.GetOrdinal("Notes")).Length)
+                    Assert.False(r.Read())
+                End Using
+            End Using
+            Using cmd As New SqlCommand("UPDATE tbl_Types SET Name = @Name WHERE ID = @ID", c)
+                cmd.Parameters.AddWithValue("@Name", DBNull.Value)
+                cmd.Parameters.AddWithValue("@ID", 1)
+                Assert.Equal(1, cmd.ExecuteNonQuery())
+            End Using
+            Assert.IsType(Of DBNull)(Scalar(c, "SELECT Name FROM tbl_Types WHERE ID = 1"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CallsStoredProcedureWithOutputParameterAndReturnValue()
+        Using c = _f.Open()
+            StandInFixture.Run(c, "CREATE TABLE tbl_Queue (QueueID int IDENTITY(1,1) PRIMARY KEY, QueueName nvarchar(50), QueueStatus bit DEFAULT 1)")
+            StandInFixture.Run(c, "INSERT INTO tbl_Queue (QueueName) VALUES (N'First'); INSERT INTO tbl_Queue (QueueName, QueueStatus) VALUES (N'Second', 0); INSERT INTO tbl_Queue (QueueName) VALUES (N'Third')")
+            StandInFixture.Run(c, "CREATE PROCEDURE [dbo].[sp_Get_Queues_By_Page]" & vbCrLf &
+                "    @Filter nvarchar(100) = N'', @CurrentPage int, @PageSize int," & vbCrLf &
+                "    @TotalRecords int OUTPUT" & vbCrLf &
+                "AS" & vbCrLf &
+                "BEGIN" & vbCrLf &
+                "    SET NOCOUNT ON" & vbCrLf &
+                "    DECLARE @First int, @SQL nvarchar(max)" & vbCrLf &
+                "    SELECT @TotalRecords = COUNT(*) FROM tbl_Queue WHERE QueueStatus = 1" & vbCrLf &
+                "    IF @TotalRecords = 0" & vbCrLf &
+                "        RETURN 1" & vbCrLf &
+                "    ELSE" & vbCrLf &
+                "    BEGIN" & vbCrLf &
+                "        SET @First = (@CurrentPage - 1) * @PageSize" & vbCrLf &
+                "        SET @SQL = N'SELECT QueueID, QueueName FROM tbl_Queue WHERE QueueStatus = 1' + @Filter + N' ORDER BY QueueID OFFSET ' + CAST(@First AS nvarchar(10)) + N' ROWS FETCH NEXT ' + CAST(@PageSize AS nvarchar(10)) + N' ROWS ONLY'" & vbCrLf &
+                "        EXEC (@SQL)" & vbCrLf &
+                "    END" & vbCrLf &
+                "    RETURN 0" & vbCrLf &
+                "END")
+            Using cmd As New SqlCommand("sp_Get_Queues_By_Page", c)
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.Parameters.Add("@CurrentPage", SqlDbType.Int).Value = 2
+                cmd.Parameters.Add("@PageSize", SqlDbType.Int).Value = 1
+                cmd.Parameters.Add("@TotalRecords", SqlDbType.Int).Direction = ParameterDirection.Output
+                cmd.Parameters.Add("@Return", SqlDbType.Int).Direction = ParameterDirection.ReturnValue
+                Dim t As New DataTable()
+                Using da As New SqlDataAdapter(cmd)
+                    da.Fill(t)
+                End Using
+                Assert.Equal(2, CInt(cmd.Parameters("@TotalRecords").Value))
+                Assert.Equal(0, CInt(cmd.Parameters("@Return").Value))
+                Assert.Equal(1, t.Rows.Count)
+                Assert.Equal("Third", t.Rows(0)("QueueName"))
+            End Using
+            StandInFixture.Run(c, "UPDATE tbl_Queue SET QueueStatus = 0")
+            Using cmd As New SqlCommand("sp_Get_Queues_By_Page", c)
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.Parameters.AddWithValue("@CurrentPage", 1)
+                cmd.Parameters.AddWithValue("@PageSize", 10)
+                cmd.Parameters.Add("@TotalRecords", SqlDbType.Int).Direction = ParameterDirection.Output
+                cmd.Parameters.Add("@Return", SqlDbType.Int).Direction = ParameterDirection.ReturnValue
+                cmd.ExecuteNonQuery()
+                Assert.Equal(0, CInt(cmd.Parameters("@TotalRecords").Value))
+                Assert.Equal(1, CInt(cmd.Parameters("@Return").Value))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub BadStatementsComeBackAsSqlException()
+        Using c = _f.Open()
+            Dim ex = Assert.Throws(Of SqlException)(Sub() Scalar(c, "SELEC 1"))
+            Assert.NotEmpty(ex.Message)
+            Assert.Equal(208, Assert.Throws(Of SqlException)(Sub() Scalar(c, "SELECT * FROM tbl_NoSuchTable")).Number)
+            Assert.Equal(2812, Assert.Throws(Of SqlException)(Sub() Scalar(c, "EXEC sp_NoSuchProcedure 1")).Number)
+            Assert.Equal(137, Assert.Throws(Of SqlException)(Sub() Scalar(c, "SELECT @Undeclared")).Number)
+            ' the connection is still usable after an error
+            Assert.Equal(2, CInt(Scalar(c, "SELECT 1 + 1")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordIsRefused()
+        Using c As New SqlConnection(StandInFixture.ConnectionString(_f.Database, "wrong"))
+            Dim ex = Assert.Throws(Of SqlException)(Sub() c.Open())
+            Assert.Equal(18456, ex.Number)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TransactionRollbackUndoesInsert()
+        Using c = _f.Open()
+            StandInFixture.Run(c, "CREATE TABLE tbl_Tx (ID int)")
+            Using tx = c.BeginTransaction()
+                Using cmd As New SqlCommand("INSERT INTO tbl_Tx (ID) VALUES (1)", c, tx)
+                    cmd.ExecuteNonQuery()
+                End Using
+                tx.Rollback()
+            End Using
+            Using tx = c.BeginTransaction()
+                Using cmd As New SqlCommand("INSERT INTO tbl_Tx (ID) VALUES (2)", c, tx)
+                    cmd.ExecuteNonQuery()
+                End Using
+                tx.Commit()
+            End Using
+            Assert.Equal(2, CInt(Scalar(c, "SELECT SUM(ID) FROM tbl_Tx")))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CatalogQueriesOfTheConsoleAndUpdater()
+        Using c = StandInFixture.Open("master")
+            Assert.Matches("^\d+\.\d+\.", CStr(Scalar(c, "SELECT  SERVERPROPERTY('productversion') As SQLVersion")))
+            Using cmd As New SqlCommand("Select * from dbo.sysdatabases where name = @DatabaseName", c)
+                cmd.Parameters.AddWithValue("@DatabaseName", _f.Database.ToUpperInvariant())
+                Using r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.Equal(_f.Database, r("name"))
+                End Using
+            End Using
+            Using cmd As New SqlCommand("SELECT * FROM [master].[dbo].[syslogins] WHERE loginname = @LoginName", c)
+                cmd.Parameters.AddWithValue("@LoginName", "sa")
+                Assert.NotNull(cmd.ExecuteScalar())
+            End Using
+            StandInFixture.Run(c, "USE [" & _f.Database & "]")
+            Assert.Equal(_f.Database, c.Database)
+            StandInFixture.Run(c, "CREATE TABLE tbl_CurrentVersion (CurrentVersion nvarchar(50))")
+            Using cmd As New SqlCommand("SELECT TOP 1 * from INFORMATION_SCHEMA.COLUMNS WHERE TABLE_CATALOG = @catalog", c)
+                cmd.Parameters.AddWithValue("@catalog", _f.Database)
+                Using r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.Equal(_f.Database, r("TABLE_CATALOG"))
+                End Using
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SuiteStatementsRunAgainstASmallSchema()
+        Using c = _f.Open()
+            StandInFixture.Run(c, "CREATE TABLE [dbo].[tbl_Users] ([UserID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [Username] nvarchar(255) NULL, [FirstName] nvarchar(255) NULL, " &
+                               "[LastName] nvarchar(255) NULL, [LogonStatus] bit NULL DEFAULT 0, [Archived] bit NULL, [LoggedIn] bit NULL DEFAULT 0, " &
+                               "[AuthenticationToken] nvarchar(255) NULL, [LastLogon] datetime NULL, [UserType] int NULL)")
+            StandInFixture.Run(c, "CREATE TABLE [dbo].[tbl_CallStatus] ([CallStatusID] int NOT NULL PRIMARY KEY, [CallStatusTitle] nvarchar(255) NULL)")
+            StandInFixture.Run(c, "CREATE TABLE [dbo].[tbl_Calls] ([CallID] int IDENTITY(1,1) NOT NULL PRIMARY KEY, [UserID] int NULL, [CallStatusID] int NULL, " &
+                               "[Subject] nvarchar(255) NULL, [DateEntered] datetime NULL DEFAULT (getdate()))")
+            StandInFixture.Run(c, "INSERT INTO tbl_CallStatus (CallStatusID, CallStatusTitle) VALUES (1, N'Open')")
+            StandInFixture.Run(c, "INSERT INTO tbl_Users (Username, FirstName, LastName, LogonStatus, Archived, UserType) VALUES (N'jsmith', N'John', N'Smith', 1, 0, 1)")
+
+            ' identity of a new row through @@IDENTITY, dates written as 'yyyy/MM/dd HH:mm:ss'
+            Dim callId = CInt(Scalar(c, "INSERT INTO tbl_Calls (UserID, CallStatusID, Subject, DateEntered) VALUES (1, 1, N'Printer jam', '" &
+                                     New Date(2024, 3, 4, 9, 10, 11).ToString("yyyy/MM/dd HH:mm:ss") & "'); SELECT CallID FROM tbl_Calls WHERE CallID = @@IDENTITY"))
+            Assert.Equal(1, callId)
+            StandInFixture.Run(c, "INSERT INTO tbl_Calls (UserID, CallStatusID, Subject) VALUES (1, 1, N'Mail down')")
+
+            ' login lookup (case-insensitive, bit columns compared with 1/0)
+            Using cmd As New SqlCommand("SELECT UserID, Username, LogonStatus, Archived FROM tbl_Users WITH (NOLOCK) WHERE Username = @Username AND LogonStatus = 1 AND (Archived IS NULL OR Archived = 0)", c)
+                cmd.Parameters.Add("@Username", SqlDbType.NVarChar).Value = "JSMITH"
+                Using r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.True(CBool(r("LogonStatus")))
+                End Using
+            End Using
+            Assert.Equal(1, StandInFixture.Run(c, "UPDATE tbl_Users SET AuthenticationToken = N'abc', LastLogon = '" & Date.Now.ToString("yyyy/MM/dd HH:mm:ss") & "', LoggedIn = 1 WHERE UserID = 1"))
+            Assert.Equal(1, CInt(Scalar(c, "SELECT Count(UserID) As NumUsers FROM tbl_Users WHERE LoggedIn = 'True'")))
+
+            ' joins, +, TOP, CONVERT with style 111, DATEDIFF, GETDATE
+            Using cmd As New SqlCommand("SELECT TOP 1 tbl_Calls.CallID, tbl_Users.FirstName + ' ' + tbl_Users.LastName AS FullName, tbl_CallStatus.CallStatusTitle " &
+                                        "FROM tbl_Calls INNER JOIN tbl_Users ON tbl_Users.UserID = tbl_Calls.UserID " &
+                                        "LEFT OUTER JOIN tbl_CallStatus ON tbl_CallStatus.CallStatusID = tbl_Calls.CallStatusID " &
+                                        "WHERE CONVERT(nvarchar(10), tbl_Calls.DateEntered, 111) = @DateEntered AND DATEDIFF(DAY, tbl_Calls.DateEntered, GETDATE()) > 14 ORDER BY tbl_Calls.CallID DESC", c)
+                cmd.Parameters.AddWithValue("@DateEntered", "2024/03/04")
+                Using r = cmd.ExecuteReader()
+                    Assert.True(r.Read())
+                    Assert.Equal(1, r.GetInt32(0))
+                    Assert.Equal("John Smith", r("FullName"))
+                    Assert.Equal("Open", r("CallStatusTitle"))
+                    Assert.False(r.Read())
+                End Using
+            End Using
+            Assert.Equal(1, CInt(Scalar(c, "SELECT COUNT(*) AS NumRec FROM tbl_Calls WHERE DATEDIFF(minute, DateEntered, GETDATE()) < 5")))
+            Assert.Equal("Printer jam", Scalar(c, "SELECT Subject FROM tbl_Calls WHERE Subject LIKE 'PRINTER%'"))
+            Assert.Equal("jam", Scalar(c, "SELECT RIGHT(Subject, 3) FROM tbl_Calls WHERE CallID = 1"))
+
+            ' several result sets in one batch, read into a DataSet
+            Dim ds As New DataSet()
+            Using da As New SqlDataAdapter("SELECT CallID FROM tbl_Calls ORDER BY CallID; SELECT (SELECT TOP 1 FirstName FROM tbl_Users WHERE UserID = 1) As First", c)
+                da.Fill(ds)
+            End Using
+            Assert.Equal(2, ds.Tables.Count)
+            Assert.Equal(2, ds.Tables(0).Rows.Count)
+            Assert.Equal("John", ds.Tables(1).Rows(0)("First"))
+        End Using
+    End Sub
+End Class
