@@ -216,7 +216,7 @@ Public Class kbview
         Dim xlNodes As XmlNodeList
         Dim xlNodeItem As XmlNode
         Try
-            Dim xml_doc As New Xml.XmlDocument
+            Dim xml_doc As New XmlDocument
             ' With no resolver, external references in the settings file are not fetched.
             xml_doc.XmlResolver = Nothing
             Dim strFilePath As String
@@ -224,7 +224,7 @@ Public Class kbview
             strRequestPath = Request.PhysicalApplicationPath
             ' PhysicalApplicationPath ends in a backslash, so Left keeps the whole path and the
             ' file name is appended after it, e.g. "C:\site\" gives "C:\site\\kbsettings.xml".
-            strFilePath = Left(strRequestPath, InStrRev(strRequestPath, "\")) & "\kbsettings.xml"
+            strFilePath = Left(strRequestPath, InStrRev(strRequestPath, "\")) & "kbsettings.xml"
             xml_doc.Load(strFilePath)
             ' Every Settings element is read, so a later element overwrites values from an earlier
             ' one. Names match case-sensitively, and InnerXml keeps entity escapes as written.

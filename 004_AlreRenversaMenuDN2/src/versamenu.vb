@@ -1,7 +1,7 @@
 Imports System.Web
 Imports System.Xml
 
-Imports AlreRen.versaMenuDN2.utils1
+Imports AlreRen.belroLor.Library.utils1
 
 ''' <summary>
 ''' Builds menu HTML from XML. Counters and MenuHTML are never reset, so a second BuildMenu call
@@ -82,7 +82,7 @@ Public Class versamenu
 
         Try
             If strLicenseKey <> "" Then
-                Dim oversaMenuUtils As New versaMenuDN2.utils1
+                Dim oversaMenuUtils As New belroLor.Library.utils1
                 ' The parameter hides the field of the same name, so this reassignment leaves
                 ' the stored LicenseKey unchanged.
                 strLicenseKey = oversaMenuUtils.SimpleEncryptDecrypt(strLicenseKey, 15, 2)

@@ -111,7 +111,7 @@ Public Class AssetsWebService
     <WebMethod()> _
     Public Function Get_NewIxvadorAsset() As Integer
         Dim VA As New IxvadorAssets
-        Return VA.Get_NewIxvadorAsset()
+        Return VA.Get_NewVersaAsset()
     End Function
 
 #End Region

@@ -6,7 +6,7 @@ Imports System.Data
 <System.Web.Services.WebService(Namespace:="http://tempuri.org/")> _
 <WebServiceBinding(ConformsTo:=WsiProfiles.BasicProfile1_1)> _
 <ToolboxItem(False)> _
-Public Class VersaAssets
+Public Class IxvadorAssets
     Inherits System.Web.Services.WebService
 
     Private connectionString As String = System.Configuration.ConfigurationManager.ConnectionStrings("ConnectionString").ToString

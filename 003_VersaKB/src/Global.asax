@@ -1,0 +1,1 @@
+<%@ Application Codebehind="global.asax.vb" Inherits="VersaKB.Global" Language="vb" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="AssetsWebService.asmx.vb" Class="obdeZo.AssetsWebService" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="service.asmx.vb" Class="obdeZo.IxvadorAssets" %>
