@@ -11,7 +11,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 ''' ContactID, so the host must set them before Load for them to take effect.
 ''' </summary>
 Public Class CustomContact2
-    Inherits jalleVan.ModuleControl
+    Inherits ModuleControl
 
     ''' <summary>
     ''' These WithEvents fields bind by name to the server controls in the .ascx markup, so each

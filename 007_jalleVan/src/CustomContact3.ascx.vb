@@ -12,7 +12,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 ''' a caller invokes LoadControlData or SaveControlData.
 ''' </summary>
 Public Class CustomContact3
-    Inherits jalleVan.ModuleControl
+    Inherits ModuleControl
 
     Protected WithEvents txtEcoLicense As System.Web.UI.HtmlControls.HtmlInputText
     Protected WithEvents txtMembershipID As System.Web.UI.HtmlControls.HtmlInputText
