@@ -26,6 +26,7 @@ Partial Class frmMain
         Me.Label2 = New System.Windows.Forms.Label()
         Me.txtApplicationDirectory = New System.Windows.Forms.TextBox()
         Me.btnCheckUpdate = New System.Windows.Forms.Button()
+        Me.btnRollBack = New System.Windows.Forms.Button()
         Me.Label6 = New System.Windows.Forms.Label()
         Me.txtStatus = New System.Windows.Forms.TextBox()
         Me.FolderBrowserDialog1 = New System.Windows.Forms.FolderBrowserDialog()
@@ -82,6 +83,16 @@ Partial Class frmMain
         Me.btnCheckUpdate.Text = "Check for Updates"
         Me.btnCheckUpdate.UseVisualStyleBackColor = True
         '
+        'btnRollBack
+        '
+        Me.btnRollBack.Location = New System.Drawing.Point(387, 41)
+        Me.btnRollBack.Margin = New System.Windows.Forms.Padding(2)
+        Me.btnRollBack.Name = "btnRollBack"
+        Me.btnRollBack.Size = New System.Drawing.Size(109, 25)
+        Me.btnRollBack.TabIndex = 22
+        Me.btnRollBack.Text = "Roll Back"
+        Me.btnRollBack.UseVisualStyleBackColor = True
+        '
         'Label6
         '
         Me.Label6.AutoSize = True
@@ -125,6 +136,7 @@ Partial Class frmMain
         Me.Panel1.Controls.Add(Me.btnFolderBrowser)
         Me.Panel1.Controls.Add(Me.txtApplicationDirectory)
         Me.Panel1.Controls.Add(Me.btnCheckUpdate)
+        Me.Panel1.Controls.Add(Me.btnRollBack)
         Me.Panel1.Controls.Add(Me.Label6)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Top
         Me.Panel1.Location = New System.Drawing.Point(2, 2)
@@ -295,6 +307,7 @@ Partial Class frmMain
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents txtApplicationDirectory As System.Windows.Forms.TextBox
     Friend WithEvents btnCheckUpdate As System.Windows.Forms.Button
+    Friend WithEvents btnRollBack As System.Windows.Forms.Button
 
     Friend WithEvents Label6 As System.Windows.Forms.Label
     Friend WithEvents txtStatus As System.Windows.Forms.TextBox

@@ -477,7 +477,7 @@ Public Class frmMain
         txtApplicationDirectory.Text = FolderBrowserDialog1.SelectedPath
     End Sub
 
-    Private Sub btnRollBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnRollBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRollBack.Click
         logWriter = File.AppendText(logFile)
 
         txtStatus.Text = txtStatus.Text & Environment.NewLine
