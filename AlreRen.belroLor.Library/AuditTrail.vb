@@ -118,4 +118,28 @@ Friend Module AuditTrail
         Return True
     End Function
 
+    ''' <summary>
+    ''' The changes between two copies of a record, one line per property that differs
+    ''' ("Name changed from A to B"), over the public properties both share. ConnectionString and the
+    ''' names in arrSkip are left out.
+    ''' </summary>
+    Friend Function DescribeChanges(ByVal oOld As Object, ByVal oNew As Object, ByVal ParamArray arrSkip() As String) As String
+        Dim strChanges As String = String.Empty
+        If oOld Is Nothing OrElse oNew Is Nothing Then Return strChanges
+        For Each oProperty As System.Reflection.PropertyInfo In oNew.GetType().GetProperties()
+            If oProperty.GetIndexParameters().Length > 0 OrElse Not oProperty.CanRead Then Continue For
+            If oProperty.Name = "ConnectionString" OrElse Array.IndexOf(arrSkip, oProperty.Name) >= 0 Then Continue For
+            Dim oType As Type = oProperty.PropertyType
+            If Not (oType.IsPrimitive OrElse oType Is GetType(String) OrElse oType Is GetType(Date) OrElse oType Is GetType(Decimal)) Then Continue For
+            Dim objOld As Object = oProperty.GetValue(oOld, Nothing)
+            Dim objNew As Object = oProperty.GetValue(oNew, Nothing)
+            Dim strOld As String = IIf(objOld Is Nothing, "", Convert.ToString(objOld))
+            Dim strNew As String = IIf(objNew Is Nothing, "", Convert.ToString(objNew))
+            If strOld <> strNew Then
+                strChanges &= oProperty.Name & " changed from " & strOld & " to " & strNew & vbCrLf
+            End If
+        Next
+        Return strChanges
+    End Function
+
 End Module

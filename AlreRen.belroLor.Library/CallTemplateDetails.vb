@@ -7,7 +7,7 @@ Partial Public Class CallTemplateDetails
 
     Private Const TableName As String = "tbl_CallTemplates"
     Private Const KeyColumn As String = "TemplateID"
-    Private Const ColumnAliases As String = "Subject=Problem;ReceivedBy=ReceivedByID;CallType=CallTypeID"
+    Private Const ColumnAliases As String = "Subject=Problem;ReceivedBy=ReceivedByID;CallType=CallTypeID;GroupID=SkillGroupID"
 
     Public Property ConnectionString As String = String.Empty
     Public Property CallStatus As String = String.Empty
@@ -90,7 +90,9 @@ Partial Public Class CallTemplateDetails
 
     ''' <summary>Loads the row named by TemplateID. False when there is no such row.</summary>
     Public Function GetCallTemplateDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TemplateID, ColumnAliases)
+        If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TemplateID, ColumnAliases) Then Return False
+        CallNames.Fill(ConnectionString, Me)
+        Return True
     End Function
 
     ''' <summary>Writes the values to the row named by TemplateID, inserting it when it is new. Returns the TemplateID.</summary>

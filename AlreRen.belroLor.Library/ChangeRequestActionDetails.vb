@@ -13,7 +13,7 @@ Public Class ChangeRequestActionDetails
     Public Property ActionID As Integer
     Public Property ChangeRequestID As Integer
     Public Property Description As String = String.Empty
-    Public Property Flag As String = String.Empty
+    Public Property Flag As Integer
     Public Property IsForReview As Integer
     Public Property IsUnread As Integer
     Public Property LinkID As Integer

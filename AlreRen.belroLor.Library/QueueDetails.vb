@@ -165,12 +165,15 @@ Partial Public Class QueueDetails
 
     ''' <summary>Loads the row named by QueueID. False when there is no such row.</summary>
     Public Function GetQueueDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, QueueID, ColumnAliases)
+        If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, QueueID, ColumnAliases) Then Return False
+        LoadQueueLists()
+        Return True
     End Function
 
     ''' <summary>Writes the values to the row named by QueueID, inserting it when it is new.</summary>
     Public Sub SetQueueDetails()
         QueueID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, QueueID, True, ColumnAliases)
+        If QueueID <> 0 Then SaveQueueLists()
     End Sub
 
 End Class

@@ -333,4 +333,16 @@ Friend Module RecordStore
         Return New SqlParameter(strName, objValue)
     End Function
 
+    ''' <summary>
+    ''' Sets every writable, non-indexed property of a record back to its empty value, except the
+    ''' connection string.
+    ''' </summary>
+    Friend Sub ClearRecord(ByVal oRecord As Object)
+        For Each oProperty As PropertyInfo In oRecord.GetType().GetProperties(BindingFlags.Public Or BindingFlags.Instance)
+            If oProperty.CanWrite AndAlso oProperty.GetIndexParameters().Length = 0 AndAlso oProperty.Name <> "ConnectionString" Then
+                oProperty.SetValue(oRecord, FromDB(Nothing, oProperty.PropertyType), Nothing)
+            End If
+        Next
+    End Sub
+
 End Module

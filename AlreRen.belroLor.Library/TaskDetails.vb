@@ -76,7 +76,9 @@ Partial Public Class TaskDetails
 
     ''' <summary>Loads the row named by TaskID. False when there is no such row.</summary>
     Public Function GetTaskDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TaskID, ColumnAliases)
+        If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TaskID, ColumnAliases) Then Return False
+        ActionStatus = RecordStore.LookupText(ConnectionString, "tbl_ActionStatus", "ActionStatus", "ActionStatusID", ActionStatusID)
+        Return True
     End Function
 
     ''' <summary>Writes the values to the row named by TaskID, inserting it when it is new. True when saved.</summary>

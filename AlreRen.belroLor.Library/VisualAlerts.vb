@@ -37,4 +37,9 @@ Partial Public Class VisualAlerts
         Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, QueueID, ColumnAliases)
     End Function
 
+    ''' <summary>Writes the alerts of QueueID, inserting its row when it is new.</summary>
+    Public Sub SetVisualAlerts()
+        RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, QueueID, False, ColumnAliases)
+    End Sub
+
 End Class
