@@ -1,0 +1,158 @@
+Imports System.Windows.Forms
+Imports Ionic.Zip
+
+''' <summary>
+''' soldeRa (015) driven through its own form as a user drives it: connect, Check for Updates, Apply Update,
+''' Roll Back; against the SQL Server stand-in (scripts/db-up.sh), the patch web service stand-in and a download
+''' site holding a patch zip the test makes. Folders and ports are the ones in this project's App.config.
+''' </summary>
+Public Class SoldeRaTests
+    Implements IClassFixture(Of Screen), IDisposable
+
+    Private Const Master As String = "Server=127.0.0.1;Database=master;User ID=sa;Password=StandIn#1433;Pooling=false"
+    Private Const Database As String = "solderatest"
+    Private Const Work As String = "/tmp/soldeRa-tests"
+    Private ReadOnly siteDir As String = Path.Combine(Work, "site")
+    Private ReadOnly appDir As String = Path.Combine(Work, "app")
+    Private ReadOnly screen As Screen
+    Private ReadOnly site As FileSite
+    Private ReadOnly patchService As PatchService.PatchHost
+    Private ReadOnly startDirectory As String = Environment.CurrentDirectory
+
+    Public Sub New(ByVal screen As Screen)
+        Me.screen = screen
+        If Directory.Exists(Work) Then Directory.Delete(Work, True)
+        Directory.CreateDirectory(Path.Combine(siteDir, "downloads", "belroLor"))
+        Directory.CreateDirectory(Path.Combine(appDir, "bin"))
+        File.WriteAllText(Path.Combine(appDir, "default.aspx"), "old page")
+        File.WriteAllText(Path.Combine(appDir, "bin", "belroLor.dll"), "old library")
+
+        Execute(Master, "IF EXISTS (SELECT name FROM master.dbo.sysdatabases WHERE name = N'" & Database & "') DROP DATABASE [" & Database & "]")
+        Execute(Master, "CREATE DATABASE [" & Database & "]")
+        Execute(DatabaseConnection, "CREATE TABLE tbl_CurrentVersion (CurrentVersion nvarchar(255) NULL)")
+        Execute(DatabaseConnection, "INSERT INTO tbl_CurrentVersion (CurrentVersion) VALUES (N'1.0.0')")
+
+        site = New FileSite("http://127.0.0.1:18710/", siteDir)
+        patchService = New PatchService.PatchHost("http://127.0.0.1:18711/", Path.Combine(siteDir, "downloads"), "belroLor")
+    End Sub
+
+    Private ReadOnly Property DatabaseConnection As String
+        Get
+            Return "Server=127.0.0.1;Database=" & Database & ";User ID=sa;Password=StandIn#1433;Pooling=false"
+        End Get
+    End Property
+
+    Private Shared Function Execute(ByVal connection As String, ByVal sql As String) As Object
+        Using con As New SqlConnection(connection)
+            con.Open()
+            Using cmd As New SqlCommand(sql, con)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Writes belroLor_&lt;version&gt;.zip into the download folder: two files for the application folder, a script
+    ''' that makes a table, and belroLor_&lt;version&gt;.xml naming them.
+    ''' </summary>
+    Private Sub MakePatch(ByVal version As String)
+        Using zip As New ZipFile
+            zip.AddEntry("belroLor_" & version & ".xml",
+                "<Patch><PatchInformation><ReleaseNotes>Test patch " & version & "</ReleaseNotes></PatchInformation>" &
+                "<Files><File>default.aspx</File><File>bin\belroLor.dll</File></Files>" &
+                "<Scripts><Script>belroLor_" & version & ".sql</Script></Scripts></Patch>")
+            zip.AddEntry("default.aspx", "new page " & version)
+            zip.AddEntry("belroLor.dll", "new library " & version)
+            zip.AddEntry("belroLor_" & version & ".sql",
+                "CREATE TABLE tbl_PatchTest (PatchVersion nvarchar(20) NULL)" & vbCrLf & "GO" & vbCrLf &
+                "INSERT INTO tbl_PatchTest (PatchVersion) VALUES (N'" & version & "')" & vbCrLf & "GO" & vbCrLf)
+            zip.Save(Path.Combine(siteDir, "downloads", "belroLor", "belroLor_" & version & ".zip"))
+        End Using
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal form As Form, ByVal name As String) As T
+        Return CType(form.Controls.Find(name, True).Single, T)
+    End Function
+
+    ''' <summary>Opens the form, agreeing to the disclaimer; its connection tab loads the settings.</summary>
+    Private Function Open() As Form
+        screen.AnswerDialogs()
+        Dim main As New soldeRa.frmMain
+        main.Show()
+        For i As Integer = 1 To 50
+            Application.DoEvents()
+            If Find(Of TextBox)(main, "txtDatabase").Text <> "" Then Exit For
+            Threading.Thread.Sleep(20)
+        Next
+        Return main
+    End Function
+
+    ''' <summary>Opens the form (agreeing to the disclaimer) and connects with the settings it loads.</summary>
+    Private Function OpenAndConnect() As Form
+        screen.AnswerDialogs()
+        Dim main As Form = Open()
+        Assert.Equal("127.0.0.1", Find(Of TextBox)(main, "txtServerName").Text)
+        Find(Of Button)(main, "btnConnect").PerformClick()
+        Assert.True(soldeRa.frmMain.blnConnectSuccess, String.Join("; ", screen.Messages))
+        Find(Of TabControl)(main, "TabControl1").SelectedIndex = 1
+        Find(Of TextBox)(main, "txtApplicationDirectory").Text = appDir
+        Return main
+    End Function
+
+    <Fact>
+    Public Sub CheckApplyAndRollBackPatch()
+        MakePatch("1.0.1")
+        Dim main As Form = OpenAndConnect()
+        Dim check As Button = Find(Of Button)(main, "btnCheckUpdate")
+        Dim status As TextBox = Find(Of TextBox)(main, "txtStatus")
+
+        check.PerformClick()
+        Assert.Contains("version: 1.0.1 is available", status.Text)
+        Assert.Equal("Apply Update", check.Text)
+
+        check.PerformClick()
+        Assert.Contains("Installation is complete.", status.Text)
+        Assert.Equal("new page 1.0.1", File.ReadAllText(Path.Combine(appDir, "default.aspx")))
+        Assert.Equal("new library 1.0.1", File.ReadAllText(Path.Combine(appDir, "bin", "belroLor.dll")))
+        Assert.Equal("old page", File.ReadAllText(Path.Combine(Work, "Backup", "belroLor_1_0_0", "default.aspx")))
+        Assert.Equal("1.0.1", Execute(DatabaseConnection, "SELECT CurrentVersion FROM tbl_CurrentVersion"))
+        Assert.Equal("1.0.1", Execute(DatabaseConnection, "SELECT PatchVersion FROM tbl_PatchTest"))
+
+        Find(Of Button)(main, "btnRollBack").PerformClick()
+        Assert.Contains("Restoring completed.", status.Text)
+        Assert.Equal("old page", File.ReadAllText(Path.Combine(appDir, "default.aspx")))
+        Assert.Equal("old library", File.ReadAllText(Path.Combine(appDir, "bin", "belroLor.dll")))
+        Assert.Equal("1.0.0", Execute(DatabaseConnection, "SELECT CurrentVersion FROM tbl_CurrentVersion"))
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CheckWithNoNewerPatchShowsNone()
+        MakePatch("0.9.0")
+        Dim main As Form = OpenAndConnect()
+        Dim check As Button = Find(Of Button)(main, "btnCheckUpdate")
+
+        check.PerformClick()
+
+        Assert.Contains("No updates available for this version.", Find(Of TextBox)(main, "txtStatus").Text)
+        Assert.Equal("Check for Updates", check.Text)
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub WrongPasswordFailsToConnect()
+        Dim main As Form = Open()
+        Find(Of TextBox)(main, "txtPassword").Text = "wrong"
+        Find(Of Button)(main, "btnConnect").PerformClick()
+
+        Assert.False(soldeRa.frmMain.blnConnectSuccess)
+        Find(Of TabControl)(main, "TabControl1").SelectedIndex = 1
+        main.Close()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = startDirectory
+        site.Dispose()
+        patchService.Stop()
+    End Sub
+End Class
