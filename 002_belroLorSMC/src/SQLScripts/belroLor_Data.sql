@@ -355,8 +355,8 @@ GO
 -- The first queue, group and security profiles.
 INSERT INTO tbl_Queues (QueueName, QueueDesc, QueueStatus, PriorityStart, StartHour, StartMin, EndHour, EndMin, OnlyWeekdays, DefaultGroupID, DefaultUserID) VALUES (N'Service Desk', N'Service Desk', 1, 2, 8, 0, 17, 0, 1, 1, 0)
 INSERT INTO tbl_Groups (GroupName, GroupDesc, GroupStatus) VALUES (N'Support', N'Support', 1)
-INSERT INTO tbl_SecurityProfiles (ProfileName, ProfileDesc, ManageEvents, ManageHotNews, ManageKnowledgeBase, UnlockCalls) VALUES (N'Administrator', N'Full access', 1, 1, 1, 1)
-INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, ProfileDesc, CanViewRecords, CanEditRecords, CanViewPrivate, CanEditPrivate, CanEditNotes, CanViewContracts, CanEditContracts, CanManageDocuments) VALUES (N'Administrator', N'Full access', 1, 1, 1, 1, 1, 1, 1, 1)
+INSERT INTO tbl_SecurityProfiles (ProfileName, ProfileDesc, ManageCalls, ManageProblems, ManageChangeRequests, ManageEvents, ManageHotNews, ManageKnowledgeBase, UnlockCalls) VALUES (N'Administrator', N'Full access', 1, 1, 1, 1, 1, 1, 1)
+INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, ProfileDesc, CanViewRecords, CanEditRecords, CanViewPrivate, CanEditPrivate, CanEditNotes, CanViewContracts, CanEditContracts, CanManageDocuments, CanManageFunctions, CanViewCorrespondence) VALUES (N'Administrator', N'Full access', 1, 1, 1, 1, 1, 1, 1, 1, 1, 1)
 GO
 -- The administrator (UserType 1). UNPWDEncryption is 0, so logon reads the password as stored.
 -- Log on as admin / admin and change the password first.

@@ -1793,6 +1793,7 @@ CREATE TABLE [dbo].[tbl_RecordLinks] (
 GO
 
 CREATE TABLE [dbo].[tbl_RecordReview] (
+	[RecordID] int NULL,
 	[RecordTypeID] int NULL,
 	[IsForReview] bit NULL DEFAULT 0,
 	[SeqNum] int NULL
@@ -1961,9 +1962,12 @@ GO
 
 CREATE TABLE [dbo].[tbl_SecurityProfiles] (
 	[SecProfileID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[ManageCalls] int NULL,
+	[ManageChangeRequests] int NULL,
 	[ManageEvents] int NULL,
 	[ManageHotNews] int NULL,
 	[ManageKnowledgeBase] int NULL,
+	[ManageProblems] int NULL,
 	[ProfileDesc] nvarchar(255) NULL,
 	[ProfileName] nvarchar(255) NULL,
 	[UnlockCalls] int NULL
@@ -2903,9 +2907,11 @@ CREATE TABLE [dbo].[tbl_VCRMSecurityProfiles] (
 	[CanEditPrivate] bit NULL DEFAULT 0,
 	[CanEditRecords] bit NULL DEFAULT 0,
 	[CanManageDocuments] bit NULL DEFAULT 0,
+	[CanManageFunctions] bit NULL DEFAULT 0,
 	[CantEditPrivate] nvarchar(255) NULL,
 	[CantViewPrivate] nvarchar(255) NULL,
 	[CanViewContracts] bit NULL DEFAULT 0,
+	[CanViewCorrespondence] bit NULL DEFAULT 0,
 	[CanViewPrivate] bit NULL DEFAULT 0,
 	[CanViewRecords] bit NULL DEFAULT 0,
 	[ProfileDesc] nvarchar(255) NULL,
