@@ -11,12 +11,17 @@ PGPORT=${SQLSTANDIN_PGPORT:-54329}
 SAPW=${SQLSTANDIN_SA_PASSWORD:-StandIn#1433}
 PGBIN=$(ls -d /usr/lib/postgresql/*/bin 2>/dev/null | sort -V | tail -1)
 PGDIR=$RUN/pg
+mkdir -p "$RUN"
+# the postgres user must reach the data folder; when the work tree sits where it cannot, keep it in /tmp
+if [ "$(id -u)" = 0 ] && ! runuser -u postgres -- test -x "$RUN"; then
+  PGDIR=/tmp/sqlstandin-pg-$(echo "$ROOT" | md5sum | cut -c1-8)
+fi
 PGDATA=$PGDIR/data
 
 port_open() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
 
 as_pg() {
-  if [ "$(id -u)" = 0 ]; then runuser -u postgres -- "$@"; else "$@"; fi
+  if [ "$(id -u)" = 0 ]; then (cd / && runuser -u postgres -- "$@"); else "$@"; fi
 }
 
 mkdir -p "$PGDIR"

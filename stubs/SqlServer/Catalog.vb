@@ -234,6 +234,56 @@ create or replace function public.tds_ts_add(timestamp, numeric) returns timesta
 ;;
 create or replace function public.tds_ts_sub(timestamp, numeric) returns timestamp language sql immutable as $$ select $1 - $2 * interval '1 day' $$
 ;;
+create or replace function public.tds_str_eq_num(citext, numeric) returns boolean language sql immutable as $$ select $1::text::numeric = $2 $$
+;;
+create or replace function public.tds_num_eq_str(numeric, citext) returns boolean language sql immutable as $$ select $1 = $2::text::numeric $$
+;;
+create or replace function public.tds_str_ne_num(citext, numeric) returns boolean language sql immutable as $$ select $1::text::numeric <> $2 $$
+;;
+create or replace function public.tds_num_ne_str(numeric, citext) returns boolean language sql immutable as $$ select $1 <> $2::text::numeric $$
+;;
+create or replace function public.tds_uuid_eq_str(uuid, citext) returns boolean language sql immutable as $$ select $1::text = lower($2::text) $$
+;;
+create or replace function public.tds_str_eq_uuid(citext, uuid) returns boolean language sql immutable as $$ select lower($1::text) = $2::text $$
+;;
+create or replace function public.tds_like_int(integer, text) returns boolean language sql immutable as $$ select $1::text ilike $2 $$
+;;
+create or replace function public.tds_notlike_int(integer, text) returns boolean language sql immutable as $$ select $1::text not ilike $2 $$
+;;
+create or replace function public.tds_like_bigint(bigint, text) returns boolean language sql immutable as $$ select $1::text ilike $2 $$
+;;
+create or replace function public.tds_notlike_bigint(bigint, text) returns boolean language sql immutable as $$ select $1::text not ilike $2 $$
+;;
+create or replace function public.tds_like_num(numeric, text) returns boolean language sql immutable as $$ select $1::text ilike $2 $$
+;;
+create or replace function public.tds_notlike_num(numeric, text) returns boolean language sql immutable as $$ select $1::text not ilike $2 $$
+;;
+create or replace function public.tds_like_uuid(uuid, text) returns boolean language sql immutable as $$ select $1::text ilike $2 $$
+;;
+create or replace function public.tds_notlike_uuid(uuid, text) returns boolean language sql immutable as $$ select $1::text not ilike $2 $$
+;;
+do $$ begin
+  create operator public.~~* (leftarg = integer, rightarg = text, function = public.tds_like_int);
+  create operator public.!~~* (leftarg = integer, rightarg = text, function = public.tds_notlike_int);
+  create operator public.~~* (leftarg = bigint, rightarg = text, function = public.tds_like_bigint);
+  create operator public.!~~* (leftarg = bigint, rightarg = text, function = public.tds_notlike_bigint);
+  create operator public.~~* (leftarg = numeric, rightarg = text, function = public.tds_like_num);
+  create operator public.!~~* (leftarg = numeric, rightarg = text, function = public.tds_notlike_num);
+  create operator public.~~* (leftarg = uuid, rightarg = text, function = public.tds_like_uuid);
+  create operator public.!~~* (leftarg = uuid, rightarg = text, function = public.tds_notlike_uuid);
+exception when duplicate_function or duplicate_object then null;
+end $$
+;;
+do $$ begin
+  create operator public.= (leftarg = citext, rightarg = numeric, function = public.tds_str_eq_num, commutator = =);
+  create operator public.= (leftarg = numeric, rightarg = citext, function = public.tds_num_eq_str, commutator = =);
+  create operator public.<> (leftarg = citext, rightarg = numeric, function = public.tds_str_ne_num, commutator = <>);
+  create operator public.<> (leftarg = numeric, rightarg = citext, function = public.tds_num_ne_str, commutator = <>);
+  create operator public.= (leftarg = uuid, rightarg = citext, function = public.tds_uuid_eq_str, commutator = =);
+  create operator public.= (leftarg = citext, rightarg = uuid, function = public.tds_str_eq_uuid, commutator = =);
+exception when duplicate_function or duplicate_object then null;
+end $$
+;;
 do $$ begin
   create operator public.+ (leftarg = text, rightarg = text, function = public.tds_concat);
   create operator public.+ (leftarg = citext, rightarg = citext, function = public.tds_concat);

@@ -57,7 +57,8 @@ Public Class Executor
             Dim v As VarInfo = Nothing
             If Not Vars.TryGetValue(name, v) Then Throw New TSqlException(137, "Must declare the scalar variable """ & name & """.", 15)
             Dim lit = Translator.ValueLiteral(v.Value)
-            If (v.Value Is Nothing OrElse TypeOf v.Value Is DBNull) AndAlso v.Type IsNot Nothing Then Return "CAST(NULL AS " & v.Type.PgType & ")"
+            ' a NULL string stays untyped, as a string value does, so it fits any column; other NULLs keep their type
+            If (v.Value Is Nothing OrElse TypeOf v.Value Is DBNull) AndAlso v.Type IsNot Nothing AndAlso Not v.Type.IsString Then Return "CAST(NULL AS " & v.Type.PgType & ")"
             Return lit
         End Function
 

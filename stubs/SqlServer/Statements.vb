@@ -141,7 +141,9 @@ Public Module Statements
                             If first = "WITH" AndAlso Not cteBodySeen Then belongs = True : cteBodySeen = True
                             If first = "GRANT" OrElse first = "DENY" OrElse first = "REVOKE" Then belongs = True
                         Case "INSERT", "UPDATE", "DELETE"
-                            If prev.IsWord("ON", "FOR", "OF") OrElse prev.IsOp(",") Then belongs = True
+                            ' ON DELETE CASCADE / ON UPDATE SET NULL of a foreign key, FOR UPDATE OF of a cursor
+                            If prev.IsWord("ON") AndAlso k + 1 < toks.Count AndAlso toks(k + 1).IsWord("CASCADE", "SET", "NO", "RESTRICT") Then belongs = True
+                            If prev.IsWord("FOR", "OF") Then belongs = True
                             If first = "WITH" AndAlso Not cteBodySeen Then belongs = True : cteBodySeen = True
                             If first = "GRANT" OrElse first = "DENY" OrElse first = "REVOKE" Then belongs = True
                         Case "SET"

@@ -306,7 +306,75 @@ Public Module Translator
         Return Translate(toks, 0, toks.Count, ctx)
     End Function
 
+    ''' <summary>(SELECT expr FROM ... [ORDER BY ...] FOR XML PATH('')) - the concatenation idiom - as string_agg.</summary>
+    Private Function RewriteForXmlPath(toks As IList(Of Token), ByRef s As Integer, ByRef e As Integer) As IList(Of Token)
+        Dim at = -1
+        For k = s To e - 4
+            If toks(k).IsWord("FOR") AndAlso toks(k + 1).IsWord("XML") AndAlso toks(k + 2).IsWord("PATH") Then
+                at = k
+                Exit For
+            End If
+        Next
+        If at < 0 Then Return toks
+        ' the SELECT of this query: walk back to the unmatched "(" (or the start)
+        Dim depth = 0, selAt = -1
+        For k = at - 1 To s Step -1
+            If toks(k).IsOp(")") Then depth += 1
+            If toks(k).IsOp("(") Then
+                If depth = 0 Then Exit For
+                depth -= 1
+            End If
+            If depth = 0 AndAlso toks(k).IsWord("SELECT") Then selAt = k
+        Next
+        If selAt < 0 Then Return toks
+        Dim pathEnd = at + 3
+        If pathEnd < e AndAlso toks(pathEnd).IsOp("(") Then pathEnd = MatchParen(toks, pathEnd, e) + 1
+        ' select list and ORDER BY of that query
+        Dim fromAt = -1, orderAt = -1
+        depth = 0
+        For k = selAt + 1 To at - 1
+            If toks(k).IsOp("(") Then depth += 1
+            If toks(k).IsOp(")") Then depth -= 1
+            If depth = 0 AndAlso fromAt < 0 AndAlso toks(k).IsWord("FROM") Then fromAt = k
+            If depth = 0 AndAlso toks(k).IsWord("ORDER") AndAlso k + 1 < at AndAlso toks(k + 1).IsWord("BY") Then orderAt = k
+        Next
+        If fromAt < 0 Then Return toks
+        Dim listEnd = fromAt
+        If listEnd - 2 > selAt AndAlso toks(listEnd - 2).IsWord("AS") Then listEnd -= 2
+        Dim res As New List(Of Token)
+        For k = 0 To selAt
+            res.Add(toks(k))
+        Next
+        res.Add(New Token(TokKind.Ident, "string_agg", 0))
+        res.Add(New Token(TokKind.Op, "(", 0))
+        res.Add(New Token(TokKind.Op, "(", 0))
+        For k = selAt + 1 To listEnd - 1
+            res.Add(toks(k))
+        Next
+        res.Add(New Token(TokKind.Op, ")", 0))
+        res.Add(New Token(TokKind.Op, "::", 0))
+        res.Add(New Token(TokKind.Ident, "text", 0))
+        res.Add(New Token(TokKind.Op, ",", 0))
+        res.Add(New Token(TokKind.Str, "", 0))
+        If orderAt > 0 Then
+            For k = orderAt To at - 1
+                res.Add(toks(k))
+            Next
+        End If
+        res.Add(New Token(TokKind.Op, ")", 0))
+        For k = fromAt To If(orderAt > 0, orderAt, at) - 1
+            res.Add(toks(k))
+        Next
+        Dim removed = pathEnd - (res.Count - (selAt + 1)) - (selAt + 1)
+        For k = pathEnd To toks.Count - 1
+            res.Add(toks(k))
+        Next
+        e -= (toks.Count - res.Count)
+        Return RewriteForXmlPath(res, s, e)
+    End Function
+
     Public Function Translate(toks As IList(Of Token), s As Integer, e As Integer, ctx As ITranslateContext) As String
+        toks = RewriteForXmlPath(toks, s, e)
         Dim out As New List(Of String)
         Dim limits As New Dictionary(Of Integer, String)
         Dim depth = 0
@@ -374,7 +442,11 @@ Public Module Translator
                         Continue While
                     End If
                     ctx.SeeName(t.Text)
-                    If PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
+                    If t.Text.StartsWith("#") Then
+                        ' temporary table: SELECT ... INTO #t makes a temporary table in PostgreSQL too
+                        If i > s AndAlso toks(i - 1).IsWord("INTO") AndAlso Not (i - 2 >= s AndAlso toks(i - 2).IsWord("INSERT")) Then out.Add("TEMP")
+                        out.Add(QuoteIdent(t.Text))
+                    ElseIf PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
                         out.Add(QuoteIdent(t.Text))
                     ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" OrElse t.Upper = "SYSUSERS" Then
                         out.Add("tds_sys." & t.Text.ToLowerInvariant())
@@ -428,8 +500,13 @@ Public Module Translator
             Return "tds_sys.sys_" & lastLower
         End If
         If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
-        If n >= 3 AndAlso (schema = "dbo" OrElse schema = "") Then Return QuoteIdent(names(n - 3)) & "." & q(last)
-        If n = 2 AndAlso schema = "dbo" Then Return q(last)
+        ' drop the dbo schema (db.dbo.t, db..t, dbo.t, dbo.t.col); a database name before it is the PostgreSQL schema
+        Dim dboAt = names.FindIndex(Function(x) x = "" OrElse x.Equals("dbo", StringComparison.OrdinalIgnoreCase))
+        If dboAt >= 0 AndAlso dboAt < n - 1 Then
+            Dim restSql = String.Join(".", names.Skip(dboAt + 1).Select(Function(x) q(x)))
+            If dboAt > 0 Then Return QuoteIdent(names(dboAt - 1)) & "." & restSql
+            Return restSql
+        End If
         Return String.Join(".", names.Select(Function(x) q(x)))
     End Function
 
