@@ -2,7 +2,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Web.UI.WebControls
 
 ''' <summary>
-''' The knowledge base search (search.aspx): finds the articles whose number, title or sections
+''' The knowledge base search (search.aspx): finds the articles whose title or sections
 ''' hold the text typed, and lists them with links to kbview.aspx. With KBPublicAccessOnly=1 only
 ''' public articles are listed, as kbview shows only those.
 ''' </summary>
@@ -13,14 +13,6 @@ Public Class KnowledgeBaseControl
     Protected WithEvents btnSearch As Button
     Protected WithEvents lblResults As Label
     Protected WithEvents dgResults As DataGrid
-
-    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        ' A link such as search.aspx?q=printer runs the search on the first request.
-        If Not Page.IsPostBack AndAlso Request.QueryString("q") <> "" Then
-            txtSearch.Text = Request.QueryString("q")
-            Show_Results(txtSearch.Text.Trim)
-        End If
-    End Sub
 
     Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
         Show_Results(txtSearch.Text.Trim)
@@ -45,7 +37,7 @@ Public Class KnowledgeBaseControl
         oSql = New SqlDatabase(System.Web.Configuration.WebConfigurationManager.ConnectionStrings("KBDSN").ConnectionString)
 
         strSQL = "SELECT ArticleID, ArticleNum, ArticleTitle, ArticleUpdate FROM tbl_kbarticles " & _
-                 "WHERE (ArticleNum LIKE @Search OR ArticleTitle LIKE @Search OR Section1 LIKE @Search OR Section2 LIKE @Search " & _
+                 "WHERE (ArticleTitle LIKE @Search OR Section1 LIKE @Search OR Section2 LIKE @Search " & _
                  "OR Section3 LIKE @Search OR Section4 LIKE @Search OR Section5 LIKE @Search OR Section6 LIKE @Search OR Section7 LIKE @Search)"
         If System.Configuration.ConfigurationManager.AppSettings("KBPublicAccessOnly") = "1" Then
             strSQL = strSQL & " AND EnablePublicAccess = 1"
