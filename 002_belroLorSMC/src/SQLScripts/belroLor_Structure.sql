@@ -1492,7 +1492,7 @@ CREATE TABLE [dbo].[tbl_IxvadorAssets_Computer_System_Data] (
 	[NumberOfProcessors] nvarchar(255) NULL,
 	[OSName] nvarchar(255) NULL,
 	[Roles] nvarchar(255) NULL,
-	[SystemType] int NULL,
+	[SystemType] nvarchar(255) NULL,
 	[UserName] nvarchar(255) NULL
 )
 GO
