@@ -20,6 +20,9 @@ PGDATA=$PGDIR/data
 
 port_open() { (exec 3<>/dev/tcp/127.0.0.1/$1) 2>/dev/null; }
 
+# a stand-in already answers (this tree's or another's): nothing to do
+if port_open "$PORT"; then exit 0; fi
+
 as_pg() {
   if [ "$(id -u)" = 0 ]; then (cd / && runuser -u postgres -- "$@"); else "$@"; fi
 }
@@ -34,7 +37,11 @@ if [ ! -f "$PGDATA/PG_VERSION" ]; then
     --auth-local=trust --auth-host=scram-sha-256 >"$PGDIR/initdb.log" 2>&1
 fi
 
-if ! as_pg "$PGBIN/pg_ctl" -D "$PGDATA" status >/dev/null 2>&1; then
+if as_pg "$PGBIN/pg_ctl" -D "$PGDATA" status >/dev/null 2>&1; then
+  PGPORT=$(sed -n 4p "$PGDATA/postmaster.pid")
+else
+  # another cluster may hold the port: take the next free one
+  while port_open "$PGPORT"; do PGPORT=$((PGPORT + 1)); done
   as_pg "$PGBIN/pg_ctl" -D "$PGDATA" -l "$PGDIR/postgres.log" -w -t 60 \
     -o "-p $PGPORT -k $PGDIR -c listen_addresses=127.0.0.1" start >/dev/null
 fi
@@ -46,8 +53,6 @@ fi
 as_pg $PSQL -d postgres -v pw="$SAPW" <<'SQL'
 select format('create role sa login password %L', :'pw') where not exists (select 1 from pg_roles where rolname = 'sa') \gexec
 SQL
-
-if port_open "$PORT"; then exit 0; fi
 
 PROJ=$ROOT/stubs/SqlServer
 EXE=$PROJ/bin/Debug/SqlServerStandIn.exe

@@ -68,6 +68,8 @@ Public Module Catalog
                     cmd.ExecuteNonQuery()
                 End Using
             Next
+            ' citext may have just been created: let Npgsql learn the types again
+            c.ReloadTypes()
             Using cmd As New NpgsqlCommand("select lname, name from tds_sys.names", c), rdr = cmd.ExecuteReader()
                 While rdr.Read()
                     Names(rdr.GetString(0)) = rdr.GetString(1)

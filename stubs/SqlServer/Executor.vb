@@ -460,7 +460,7 @@ Public Class Executor
             If clr Is GetType(DateTimeOffset) Then clr = GetType(Date)
             If clr IsNot GetType(Integer) AndAlso clr IsNot GetType(Long) AndAlso clr IsNot GetType(Short) AndAlso clr IsNot GetType(Boolean) AndAlso
                clr IsNot GetType(Double) AndAlso clr IsNot GetType(Single) AndAlso clr IsNot GetType(Decimal) AndAlso clr IsNot GetType(Date) AndAlso
-               clr IsNot GetType(Guid) AndAlso clr IsNot GetType(Byte()) Then
+               clr IsNot GetType(Guid) AndAlso clr IsNot GetType(Byte()) AndAlso clr IsNot GetType(TimeSpan) Then
                 clr = GetType(String)
                 For Each r In rows
                     If Not TypeOf r(i) Is DBNull Then r(i) = TdsType.ToText(r(i))

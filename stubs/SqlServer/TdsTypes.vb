@@ -421,9 +421,10 @@ Public Class TdsType
         If clr Is GetType(Double) Then Return New TdsType(FltN, 8)
         If clr Is GetType(Single) Then Return New TdsType(FltN, 4)
         If clr Is GetType(Decimal) Then Return New TdsType(DecimalN, 17) With {.Precision = 38, .Scale = CByte(Math.Min(scale, 20))}
-        If clr Is GetType(Date) OrElse clr Is GetType(DateTimeOffset) Then Return New TdsType(DateTimeN, 8)
+        If clr Is GetType(Date) OrElse clr Is GetType(DateTimeOffset) Then Return New TdsType(DateTime2N, 8) With {.Scale = 7}
         If clr Is GetType(System.Guid) Then Return New TdsType(Guid, 16)
         If clr Is GetType(Byte()) Then Return New TdsType(BigVarBinary, &HFFFF)
+        If clr Is GetType(TimeSpan) Then Return New TdsType(TimeN, 5) With {.Scale = 7}
         Return New TdsType(NVarChar, &HFFFF)
     End Function
 End Class

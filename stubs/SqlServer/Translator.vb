@@ -205,7 +205,7 @@ Public Module Translator
         End If
         If TypeOf v Is Date Then Return "timestamp '" & DirectCast(v, Date).ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
         If TypeOf v Is DateTimeOffset Then Return "timestamp '" & DirectCast(v, DateTimeOffset).DateTime.ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
-        If TypeOf v Is Guid Then Return "'" & DirectCast(v, Guid).ToString().ToUpperInvariant() & "'"
+        If TypeOf v Is Guid Then Return "'" & DirectCast(v, Guid).ToString() & "'::uuid"
         If TypeOf v Is TimeSpan Then Return "time '" & DirectCast(v, TimeSpan).ToString() & "'"
         If TypeOf v Is Byte() Then Return "'\x" & BitConverter.ToString(DirectCast(v, Byte())).Replace("-", "") & "'::bytea"
         Return Literal(Convert.ToString(v, inv))

@@ -247,4 +247,58 @@ Public Class StandInTests
             Assert.Equal("John", ds.Tables(1).Rows(0)("First"))
         End Using
     End Sub
+    <Fact>
+    Public Sub ParametersOfEachTypeComeBackUnchanged()
+        Dim key = Guid.NewGuid()
+        Dim cases As New List(Of Tuple(Of SqlDbType, Object)) From {
+            Tuple.Create(SqlDbType.Int, CObj(-42)), Tuple.Create(SqlDbType.BigInt, CObj(9000000000L)), Tuple.Create(SqlDbType.SmallInt, CObj(CShort(-7))),
+            Tuple.Create(SqlDbType.TinyInt, CObj(CByte(200))), Tuple.Create(SqlDbType.Bit, CObj(True)), Tuple.Create(SqlDbType.Decimal, CObj(-1234.5678D)),
+            Tuple.Create(SqlDbType.Money, CObj(99.99D)), Tuple.Create(SqlDbType.SmallMoney, CObj(1.5D)), Tuple.Create(SqlDbType.Float, CObj(1.0E+20)),
+            Tuple.Create(SqlDbType.Real, CObj(CSng(2.5))), Tuple.Create(SqlDbType.DateTime, CObj(New Date(1999, 12, 31, 23, 59, 58, 997))),
+            Tuple.Create(SqlDbType.SmallDateTime, CObj(New Date(2020, 2, 29, 12, 30, 0))), Tuple.Create(SqlDbType.Date, CObj(New Date(2021, 7, 4))),
+            Tuple.Create(SqlDbType.DateTime2, CObj(New Date(2022, 1, 2, 3, 4, 5, 678))), Tuple.Create(SqlDbType.Time, CObj(New TimeSpan(0, 13, 14, 15))),
+            Tuple.Create(SqlDbType.NVarChar, CObj("Grüße ''quoted'' ✓")), Tuple.Create(SqlDbType.VarChar, CObj("plain text")),
+            Tuple.Create(SqlDbType.NChar, CObj("fixed")), Tuple.Create(SqlDbType.NText, CObj(New String("n"c, 9000))),
+            Tuple.Create(SqlDbType.Text, CObj("old text")), Tuple.Create(SqlDbType.UniqueIdentifier, CObj(key)),
+            Tuple.Create(SqlDbType.VarBinary, CObj(New Byte() {0, 1, 2, 254})), Tuple.Create(SqlDbType.Image, CObj(New Byte() {9, 8, 7})),
+            Tuple.Create(SqlDbType.Xml, CObj("<a b=""1"">x</a>")), Tuple.Create(SqlDbType.Variant, CObj("variant value"))}
+        Using c = _f.Open()
+            For Each cs In cases
+                Using cmd As New SqlCommand("SELECT @p AS Value", c)
+                    cmd.Parameters.Add("@p", cs.Item1).Value = cs.Item2
+                    Dim back = cmd.ExecuteScalar()
+                    If TypeOf cs.Item2 Is Byte() Then
+                        Assert.Equal(DirectCast(cs.Item2, Byte()), DirectCast(back, Byte()))
+                    ElseIf TypeOf cs.Item2 Is Date Then
+                        Assert.Equal(DirectCast(cs.Item2, Date), CDate(back))
+                    ElseIf TypeOf cs.Item2 Is Double OrElse TypeOf cs.Item2 Is Single Then
+                        Assert.Equal(CDbl(cs.Item2), CDbl(back))
+                    ElseIf TypeOf cs.Item2 Is Guid OrElse TypeOf cs.Item2 Is TimeSpan OrElse TypeOf cs.Item2 Is Boolean OrElse TypeOf cs.Item2 Is String OrElse TypeOf cs.Item2 Is Decimal Then
+                        Assert.Equal(cs.Item2, back)
+                    Else
+                        Assert.Equal(Convert.ToInt64(cs.Item2), Convert.ToInt64(back))
+                    End If
+                End Using
+            Next
+            ' output parameters of several types through sp_executesql
+            Using cmd As New SqlCommand("SELECT @Name = N'Ann' + @Suffix, @When = DATEADD(day, 1, '2024/01/31'), @Amount = 10.25 * 2, @Flag = CAST(1 AS bit), @Id = @Key", c)
+                cmd.Parameters.Add("@Suffix", SqlDbType.NVarChar, 10).Value = "ette"
+                cmd.Parameters.Add("@Key", SqlDbType.UniqueIdentifier).Value = key
+                cmd.Parameters.Add("@Name", SqlDbType.NVarChar, 50).Direction = ParameterDirection.Output
+                cmd.Parameters.Add("@When", SqlDbType.DateTime).Direction = ParameterDirection.Output
+                Dim amount = cmd.Parameters.Add("@Amount", SqlDbType.Decimal)
+                amount.Direction = ParameterDirection.Output
+                amount.Precision = 18
+                amount.Scale = 2
+                cmd.Parameters.Add("@Flag", SqlDbType.Bit).Direction = ParameterDirection.Output
+                cmd.Parameters.Add("@Id", SqlDbType.UniqueIdentifier).Direction = ParameterDirection.Output
+                cmd.ExecuteNonQuery()
+                Assert.Equal("Annette", cmd.Parameters("@Name").Value)
+                Assert.Equal(New Date(2024, 2, 1), cmd.Parameters("@When").Value)
+                Assert.Equal(20.5D, CDec(cmd.Parameters("@Amount").Value))
+                Assert.Equal(True, cmd.Parameters("@Flag").Value)
+                Assert.Equal(key, cmd.Parameters("@Id").Value)
+            End Using
+        End Using
+    End Sub
 End Class
