@@ -3172,7 +3172,7 @@ CREATE TABLE [dbo].[tbl_VCRMFunction] (
 	[FunctionDate] datetime NULL,
 	[FunctionName] nvarchar(255) NULL,
 	[ToBeDeleted] bit NULL DEFAULT 0,
-	[VenueID] int NULL,
+	[VenueID] uniqueidentifier NULL,
 	[DateEntered] datetime NULL,
 	[LastUpdated] datetime NULL
 )
@@ -5028,12 +5028,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMAddresses' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN AddressNumber END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN AddressNumber END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN AddressName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN AddressName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN Address1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN Address1 END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN Telephone1 END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN Telephone1 END DESC, CASE WHEN @SortBy = 5 AND @SortOrder = 0 THEN EmailAddress1 END, CASE WHEN @SortBy = 5 AND @SortOrder <> 0 THEN EmailAddress1 END DESC, CASE WHEN @SortOrder <> 0 THEN AddressNumber END DESC, AddressNumber) AS RowNum, AddressID, ParentID, ParentTypeID, AddressNumber, AddressName, AddressTypeID, Address1, City, EmailAddress1, Telephone1, IsPrivate FROM tbl_VCRMAddresses' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5054,12 +5054,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@UserID int, @Search bit, @AllowDistGroup bit, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@UserID int, @Search bit, @AllowDistGroup bit, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMContact LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMContact.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.ContactID = tbl_VCRMContact.ContactID AND tbl_VCRMContactOrganization.IsPrimaryOrganization = 1 LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMContactOrganization.OrganizationID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMContact.ContactID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMContact.LastName END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMContact.LastName END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMContact.FirstName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMContact.FirstName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMOrganization.Name1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_VCRMAddresses.Telephone1 END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.Telephone1 END DESC, CASE WHEN @SortBy = 5 AND @SortOrder = 0 THEN tbl_VCRMAddresses.EmailAddress1 END, CASE WHEN @SortBy = 5 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.EmailAddress1 END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMContact.LastName END DESC, tbl_VCRMContact.LastName) AS RowNum, tbl_VCRMContact.ContactID, tbl_VCRMContact.FirstName + '' '' + tbl_VCRMContact.LastName AS FullName, tbl_VCRMContact.RecordLockedBy, tbl_VCRMContact.ToBeDeleted, L.FirstName AS LOCKFN, L.LastName AS LOCKLN, tbl_VCRMContactOrganization.OrganizationID, tbl_VCRMOrganization.Name1 AS PName1, tbl_VCRMOrganization.Name1, tbl_VCRMAddresses.AddressNumber, tbl_VCRMAddresses.EmailAddress1, tbl_VCRMAddresses.Telephone1, 0 AS DistributionGroupID, (SELECT COUNT(*) FROM tbl_VCRMNotes N WHERE N.ParentID = tbl_VCRMContact.ContactID) AS NoteCount, (SELECT COUNT(*) FROM tbl_VCRMCorrespondence X WHERE X.ContactID = tbl_VCRMContact.ContactID AND X.ActionID = 1) AS UnreadEmail FROM tbl_VCRMContact LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMContact.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.ContactID = tbl_VCRMContact.ContactID AND tbl_VCRMContactOrganization.IsPrimaryOrganization = 1 LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMContactOrganization.OrganizationID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMContact.ContactID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5078,12 +5078,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMOrganization LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMOrganization.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContact PC ON PC.ContactID = tbl_VCRMOrganization.PrimaryContactID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMOrganization.OrganizationID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMOrganization.Name1 END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMAddresses.Telephone1 END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.Telephone1 END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMAddresses.EmailAddress1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.EmailAddress1 END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, tbl_VCRMOrganization.Name1) AS RowNum, tbl_VCRMOrganization.OrganizationID, tbl_VCRMOrganization.Name1, tbl_VCRMOrganization.RecordLockedBy, tbl_VCRMOrganization.ToBeDeleted, L.FirstName AS LOCKFN, L.LastName AS LOCKLN, tbl_VCRMOrganization.PrimaryContactID, PC.FirstName + '' '' + PC.LastName AS PrimaryContact, tbl_VCRMAddresses.AddressNumber, tbl_VCRMAddresses.EmailAddress1, tbl_VCRMAddresses.Telephone1, tbl_VCRMAddresses.Fax1, tbl_VCRMAddresses.IsPrivate, tbl_VCRMAddresses.WebsiteURL AS WebSiteURL, (SELECT COUNT(*) FROM tbl_VCRMNotes N WHERE N.ParentID = tbl_VCRMOrganization.OrganizationID) AS NoteCount, (SELECT COUNT(*) FROM tbl_VCRMCorrespondence X WHERE X.OrganizationID = tbl_VCRMOrganization.OrganizationID AND X.ActionID = 1) AS UnreadEmail FROM tbl_VCRMOrganization LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMOrganization.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContact PC ON PC.ContactID = tbl_VCRMOrganization.PrimaryContactID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMOrganization.OrganizationID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5101,12 +5101,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMNotes' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN Subject END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN Subject END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN DateEntered END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN DateEntered END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN LastUpdated END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN DateEntered END DESC, DateEntered) AS RowNum, NoteID, ParentID, ParentTypeID, Subject, DateEntered, LastUpdated FROM tbl_VCRMNotes' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5124,12 +5124,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VFCTForms' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN FormName END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN FormName END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN DateEntered END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN DateEntered END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN LastUpdated END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN FormName END DESC, FormName) AS RowNum, FormID, FormName, FormDescription, Publish, DateEntered, LastUpdated FROM tbl_VFCTForms' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5147,12 +5147,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMFunction LEFT OUTER JOIN tbl_VCRMVenue ON tbl_VCRMVenue.VenueID = tbl_VCRMFunction.VenueID' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMFunction.FunctionName END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMFunction.FunctionName END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMFunction.FunctionDate END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMFunction.FunctionDate END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMVenue.VenueName1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMVenue.VenueName1 END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMFunction.FunctionDate END DESC, tbl_VCRMFunction.FunctionDate) AS RowNum, tbl_VCRMFunction.FunctionID, tbl_VCRMFunction.FunctionName, tbl_VCRMFunction.FunctionDate, tbl_VCRMFunction.ToBeDeleted, tbl_VCRMFunction.DateEntered, tbl_VCRMFunction.LastUpdated, tbl_VCRMVenue.VenueName1 AS VenueName FROM tbl_VCRMFunction LEFT OUTER JOIN tbl_VCRMVenue ON tbl_VCRMVenue.VenueID = tbl_VCRMFunction.VenueID' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5170,12 +5170,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMVenue' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN VenueName1 END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN VenueName1 END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN VenueLocation1 END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN VenueLocation1 END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN LastUpdated END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN VenueName1 END DESC, VenueName1) AS RowNum, VenueID, VenueName1, VenueName2, VenueLocation1, LastUpdated FROM tbl_VCRMVenue' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5195,12 +5195,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@StatusIDs varchar(4000), @UserID int, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@StatusIDs varchar(4000), @UserID int, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMContracts LEFT OUTER JOIN tbl_VCRMContractStatus ON tbl_VCRMContractStatus.ContractStatusID = tbl_VCRMContracts.ContractStatusID' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @StatusIDs, @UserID, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMContracts.ContractNum END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMContracts.ContractNum END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMContracts.ContractTitle END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMContracts.ContractTitle END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMContractStatus.ContractStatus END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMContractStatus.ContractStatus END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_VCRMContracts.StartDate END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_VCRMContracts.StartDate END DESC, CASE WHEN @SortBy = 5 AND @SortOrder = 0 THEN tbl_VCRMContracts.EndDate END, CASE WHEN @SortBy = 5 AND @SortOrder <> 0 THEN tbl_VCRMContracts.EndDate END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMContracts.ContractNum END DESC, tbl_VCRMContracts.ContractNum) AS RowNum, tbl_VCRMContracts.ContractID, tbl_VCRMContracts.ContractNum, tbl_VCRMContracts.ContractTitle, tbl_VCRMContractStatus.ContractStatus, tbl_VCRMContracts.StartDate, tbl_VCRMContracts.EndDate, tbl_VCRMContracts.LastUpdated FROM tbl_VCRMContracts LEFT OUTER JOIN tbl_VCRMContractStatus ON tbl_VCRMContractStatus.ContractStatusID = tbl_VCRMContracts.ContractStatusID' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @StatusIDs, @UserID, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @StatusIDs, @UserID, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5218,12 +5218,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMContractFinancials' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN TransactionDate END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN TransactionDate END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN TransactionName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN TransactionName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN AccountCode END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN AccountCode END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN Debit END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN Debit END DESC, CASE WHEN @SortBy = 5 AND @SortOrder = 0 THEN Credit END, CASE WHEN @SortBy = 5 AND @SortOrder <> 0 THEN Credit END DESC, CASE WHEN @SortOrder <> 0 THEN TransactionDate END DESC, TransactionDate) AS RowNum, TransactionID, ContractID, TransactionDate, TransactionName, AccountCode, Debit, Credit FROM tbl_VCRMContractFinancials' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5242,12 +5242,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMCorrespondence LEFT OUTER JOIN tbl_VCRMContact ON tbl_VCRMContact.ContactID = tbl_VCRMCorrespondence.ContactID LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMCorrespondence.OrganizationID LEFT OUTER JOIN tbl_VCRMCorrespondenceCategory ON tbl_VCRMCorrespondenceCategory.CategoryID = tbl_VCRMCorrespondence.CorrespondenceCategoryID' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMCorrespondence.DateEntered END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMCorrespondence.DateEntered END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMCorrespondence.Subject END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMCorrespondence.Subject END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMCorrespondence.MailFrom END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMCorrespondence.MailFrom END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMCorrespondence.DateEntered END DESC, tbl_VCRMCorrespondence.DateEntered) AS RowNum, tbl_VCRMCorrespondence.CorrespondenceID, tbl_VCRMCorrespondence.ActionID, tbl_VCRMCorrespondence.Subject, tbl_VCRMCorrespondence.MailFrom, tbl_VCRMCorrespondence.MailTo, tbl_VCRMCorrespondence.SendMail, tbl_VCRMCorrespondence.DateEntered, tbl_VCRMCorrespondence.DateEntered AS LastUpdated, 0 AS Flag, CASE WHEN tbl_VCRMCorrespondence.ActionID = 1 THEN 1 ELSE 0 END AS IsUnread, '''' AS ActionName, tbl_VCRMCorrespondenceCategory.CategoryName AS CorrespondenceCategory, tbl_VCRMContact.FirstName + '' '' + tbl_VCRMContact.LastName AS FullName, tbl_VCRMOrganization.Name1 AS OrgName, (SELECT COUNT(*) FROM tbl_VCRMCorrespondenceAttachments X WHERE X.CorrespondenceID = tbl_VCRMCorrespondence.CorrespondenceID) AS NumAttachments FROM tbl_VCRMCorrespondence LEFT OUTER JOIN tbl_VCRMContact ON tbl_VCRMContact.ContactID = tbl_VCRMCorrespondence.ContactID LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMCorrespondence.OrganizationID LEFT OUTER JOIN tbl_VCRMCorrespondenceCategory ON tbl_VCRMCorrespondenceCategory.CategoryID = tbl_VCRMCorrespondence.CorrespondenceCategoryID' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5265,12 +5265,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @CurrentPage int, @PageSize int, @SortBy int, @SortOrder int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @CurrentPage int, @PageSize int, @SortBy int, @SortOrder int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM (SELECT OrganizationID AS ParentID, 1 AS ParentTypeID, Name1 AS Title, ScheduledMaintenance AS ScheduledDate FROM tbl_VCRMOrganization WHERE ScheduledMaintenance IS NOT NULL UNION ALL SELECT ContactID, 2, FirstName + '' '' + LastName, ScheduledMaintenance FROM tbl_VCRMContact WHERE ScheduledMaintenance IS NOT NULL) AS Maintenance' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @CurrentPage, @PageSize, @SortBy, @SortOrder, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN ScheduledDate END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN ScheduledDate END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN Title END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN Title END DESC, CASE WHEN @SortOrder <> 0 THEN ScheduledDate END DESC, ScheduledDate) AS RowNum, ParentID, ParentTypeID, Title, ScheduledDate FROM (SELECT OrganizationID AS ParentID, 1 AS ParentTypeID, Name1 AS Title, ScheduledMaintenance AS ScheduledDate FROM tbl_VCRMOrganization WHERE ScheduledMaintenance IS NOT NULL UNION ALL SELECT ContactID, 2, FirstName + '' '' + LastName, ScheduledMaintenance FROM tbl_VCRMContact WHERE ScheduledMaintenance IS NOT NULL) AS Maintenance' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @CurrentPage, @PageSize, @SortBy, @SortOrder
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @CurrentPage, @PageSize, @SortBy, @SortOrder, @Total = @Total OUTPUT
 END
 GO
 
@@ -5289,12 +5289,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@GUIDResponses bit, @ReqCriterias nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@GUIDResponses bit, @ReqCriterias nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VFCTFormStatus' + N' ' + ISNULL(@ReqCriterias, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @GUIDResponses, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN DateEntered END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN DateEntered END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN LastUpdated END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN DateEntered END DESC, DateEntered) AS RowNum, ResponseID, FormID, InstanceID, DateEntered, LastUpdated FROM tbl_VFCTFormStatus' + N' ' + ISNULL(@ReqCriterias, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @GUIDResponses, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @GUIDResponses, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5312,12 +5312,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriterias nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriterias nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VSCTFormStatus' + N' ' + ISNULL(@ReqCriterias, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN DateEntered END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN DateEntered END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN LastUpdated END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN DateEntered END DESC, DateEntered) AS RowNum, ResponseID, FormID, InstanceID, ResponseGUID, DateEntered, LastUpdated FROM tbl_VSCTFormStatus' + N' ' + ISNULL(@ReqCriterias, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriterias, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5764,12 +5764,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@Filter varchar(4000), @ReqStatusID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@Filter varchar(4000), @ReqStatusID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_Assets.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_Assets.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_Assets.AssetTypeID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_Assets.AssetTypeID END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_Assets.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_Assets.Model END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_Assets.SerialNumber END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_Assets.SerialNumber END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_Assets.AssetID END DESC, tbl_Assets.AssetID) AS RowNum, tbl_Assets.AssetID, tbl_Assets.AssetDisplayID, tbl_Assets.AssetTypeID, tbl_Assets.AssetStatusID, tbl_Assets.Model, tbl_Assets.SerialNumber, tbl_Assets.LastUpdated FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5789,12 +5789,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@Filter nvarchar(4000), @ReqStatusID int, @ReqAssetTypeID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@Filter nvarchar(4000), @ReqStatusID int, @ReqAssetTypeID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VersaAssets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_VersaAssets.AssetStatusID = @ReqStatusID) AND (ISNULL(@ReqAssetTypeID, 0) = 0 OR tbl_VersaAssets.AssetTypeID = @ReqAssetTypeID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @ReqAssetTypeID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VersaAssets.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VersaAssets.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VersaAssets.AssetTypeID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VersaAssets.AssetTypeID END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VersaAssets.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VersaAssets.Model END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_VersaAssets.SerialNumber END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_VersaAssets.SerialNumber END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VersaAssets.AssetID END DESC, tbl_VersaAssets.AssetID) AS RowNum, tbl_VersaAssets.AssetID, tbl_VersaAssets.AssetPID, tbl_VersaAssets.AssetDisplayID, tbl_VersaAssets.AssetTypeID, tbl_VersaAssets.AssetStatusID, tbl_VersaAssets.Model, tbl_VersaAssets.SerialNumber, tbl_VersaAssets.LastUpdated, (SELECT COUNT(*) FROM tbl_VersaAssets X WHERE X.AssetPID = tbl_VersaAssets.AssetID) AS NumChildAssets FROM tbl_VersaAssets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_VersaAssets.AssetStatusID = @ReqStatusID) AND (ISNULL(@ReqAssetTypeID, 0) = 0 OR tbl_VersaAssets.AssetTypeID = @ReqAssetTypeID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @ReqAssetTypeID, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @ReqAssetTypeID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5812,12 +5812,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@Filter nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@Filter nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_SLAMapping' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN SLA END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN SLA END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN Company END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN Company END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN Site END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN Site END DESC, CASE WHEN @SortOrder <> 0 THEN SLA END DESC, SLA) AS RowNum, UID, SLA, Company, Site, BDivision, BDepartment, CostCentre FROM tbl_SLAMapping' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -5835,12 +5835,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@Filter nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@Filter nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VersaAsset_SMS_Software_Noise' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END DESC, tbl_VersaAsset_SMS_Software_Noise.NoiseFilter) AS RowNum, tbl_VersaAsset_SMS_Software_Noise.NoiseFilterID, tbl_VersaAsset_SMS_Software_Noise.AssetID, tbl_VersaAsset_SMS_Software_Noise.NoiseFilter FROM tbl_VersaAsset_SMS_Software_Noise' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -6200,12 +6200,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@Filter nvarchar(4000), @ReqStatusID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @DateMode int, @StartDate varchar(4000), @EndDate varchar(4000)'
+	SET @Params = N'@Filter nvarchar(4000), @ReqStatusID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @DateMode int, @StartDate varchar(4000), @EndDate varchar(4000), @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips T LEFT OUTER JOIN tbl_Calls C ON C.CallID = T.RecordID LEFT OUTER JOIN tbl_Actions A ON A.RecordTypeID = 1 AND A.RecordID = T.RecordID LEFT OUTER JOIN tbl_ST_Locations DL ON DL.LocationID = T.DepartureLocationID LEFT OUTER JOIN tbl_ST_Locations AL ON AL.LocationID = T.DestinationLocationID' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR A.ActionStatusID = @ReqStatusID) AND (ISNULL(@DateMode, 0) = 0 OR (T.DepartureTime >= CAST(NULLIF(@StartDate, '''') AS datetime) AND T.DepartureTime <= CAST(NULLIF(@EndDate, '''') AS datetime)))' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @DateMode, @StartDate, @EndDate, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN T.DepartureTime END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN T.DepartureTime END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN T.RecordID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN T.RecordID END DESC, CASE WHEN @SortOrder <> 0 THEN T.TripID END DESC, T.TripID) AS RowNum, T.TripID, T.RecordID, T.DepartureTime, T.DestinationTime, DL.Location AS DepartureLocation, AL.Location AS DestinationLocation, A.ActionStatusID, C.DateEntered, C.DueDate FROM tbl_ST_JourneyManagementRecordTrips T LEFT OUTER JOIN tbl_Calls C ON C.CallID = T.RecordID LEFT OUTER JOIN tbl_Actions A ON A.RecordTypeID = 1 AND A.RecordID = T.RecordID LEFT OUTER JOIN tbl_ST_Locations DL ON DL.LocationID = T.DepartureLocationID LEFT OUTER JOIN tbl_ST_Locations AL ON AL.LocationID = T.DestinationLocationID' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR A.ActionStatusID = @ReqStatusID) AND (ISNULL(@DateMode, 0) = 0 OR (T.DepartureTime >= CAST(NULLIF(@StartDate, '''') AS datetime) AND T.DepartureTime <= CAST(NULLIF(@EndDate, '''') AS datetime)))' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @DateMode, @StartDate, @EndDate
+	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @DateMode, @StartDate, @EndDate, @Total = @Total OUTPUT
 END
 GO
 
@@ -6226,12 +6226,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@UserID int, @Search bit, @AllowDistGroup bit, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@UserID int, @Search bit, @AllowDistGroup bit, @ReqCriteria nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMContact LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMContact.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.ContactID = tbl_VCRMContact.ContactID AND tbl_VCRMContactOrganization.IsPrimaryOrganization = 1 LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMContactOrganization.OrganizationID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMContact.ContactID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMContact.LastName END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMContact.LastName END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMContact.FirstName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMContact.FirstName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMOrganization.Name1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_VCRMAddresses.Telephone1 END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.Telephone1 END DESC, CASE WHEN @SortBy = 5 AND @SortOrder = 0 THEN tbl_VCRMAddresses.EmailAddress1 END, CASE WHEN @SortBy = 5 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.EmailAddress1 END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMContact.LastName END DESC, tbl_VCRMContact.LastName) AS RowNum, tbl_VCRMContact.ContactID, tbl_VCRMContact.FirstName + '' '' + tbl_VCRMContact.LastName AS FullName, tbl_VCRMContact.RecordLockedBy, tbl_VCRMContact.ToBeDeleted, L.FirstName AS LOCKFN, L.LastName AS LOCKLN, tbl_VCRMContactOrganization.OrganizationID, tbl_VCRMOrganization.Name1 AS PName1, tbl_VCRMOrganization.Name1, tbl_VCRMAddresses.AddressNumber, tbl_VCRMAddresses.EmailAddress1, tbl_VCRMAddresses.Telephone1, 0 AS DistributionGroupID, (SELECT COUNT(*) FROM tbl_VCRMNotes N WHERE N.ParentID = tbl_VCRMContact.ContactID) AS NoteCount, (SELECT COUNT(*) FROM tbl_VCRMCorrespondence X WHERE X.ContactID = tbl_VCRMContact.ContactID AND X.ActionID = 1) AS UnreadEmail FROM tbl_VCRMContact LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMContact.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.ContactID = tbl_VCRMContact.ContactID AND tbl_VCRMContactOrganization.IsPrimaryOrganization = 1 LEFT OUTER JOIN tbl_VCRMOrganization ON tbl_VCRMOrganization.OrganizationID = tbl_VCRMContactOrganization.OrganizationID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMContact.ContactID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @UserID, @Search, @AllowDistGroup, @ReqCriteria, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
@@ -6250,12 +6250,12 @@ BEGIN
 	DECLARE @SQL nvarchar(max)
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
-	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int'
+	SET @Params = N'@ReqCriteria nvarchar(4000), @UserID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
 	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VCRMOrganization LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMOrganization.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContact PC ON PC.ContactID = tbl_VCRMOrganization.PrimaryContactID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMOrganization.OrganizationID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'')
-	EXEC sp_executesql @SQL, N'@Total int OUTPUT', @Total = @Total OUTPUT
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
 	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VCRMOrganization.Name1 END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VCRMAddresses.Telephone1 END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.Telephone1 END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_VCRMAddresses.EmailAddress1 END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_VCRMAddresses.EmailAddress1 END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VCRMOrganization.Name1 END DESC, tbl_VCRMOrganization.Name1) AS RowNum, tbl_VCRMOrganization.OrganizationID, tbl_VCRMOrganization.Name1, tbl_VCRMOrganization.RecordLockedBy, tbl_VCRMOrganization.ToBeDeleted, L.FirstName AS LOCKFN, L.LastName AS LOCKLN, tbl_VCRMOrganization.PrimaryContactID, PC.FirstName + '' '' + PC.LastName AS PrimaryContact, tbl_VCRMAddresses.AddressNumber, tbl_VCRMAddresses.EmailAddress1, tbl_VCRMAddresses.Telephone1, tbl_VCRMAddresses.Fax1, tbl_VCRMAddresses.IsPrivate, tbl_VCRMAddresses.WebsiteURL AS WebSiteURL, (SELECT COUNT(*) FROM tbl_VCRMNotes N WHERE N.ParentID = tbl_VCRMOrganization.OrganizationID) AS NoteCount, (SELECT COUNT(*) FROM tbl_VCRMCorrespondence X WHERE X.OrganizationID = tbl_VCRMOrganization.OrganizationID AND X.ActionID = 1) AS UnreadEmail FROM tbl_VCRMOrganization LEFT OUTER JOIN tbl_Users L ON L.UserID = tbl_VCRMOrganization.RecordLockedBy LEFT OUTER JOIN tbl_VCRMContact PC ON PC.ContactID = tbl_VCRMOrganization.PrimaryContactID LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMOrganization.OrganizationID AND tbl_VCRMAddresses.AddressNumber = 1' + N' ' + ISNULL(@ReqCriteria, N'') + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
-	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize
+	EXEC sp_executesql @SQL, @Params, @ReqCriteria, @UserID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
 
