@@ -367,7 +367,24 @@ create or replace view tds_sys.sysobjects as
 create or replace view tds_sys.sys_objects as
   select name, id as object_id, 1 as schema_id, type, crdate as create_date from tds_sys.sysobjects
 ;;
-create or replace view tds_sys.sys_tables as select name, object_id, schema_id, create_date from tds_sys.sys_objects where type = 'U'
+create or replace view tds_sys.sys_tables as select name, object_id, schema_id, create_date, false as is_ms_shipped, type
+  from tds_sys.sys_objects where type = 'U'
+;;
+create or replace view tds_sys.sys_indexes as
+  select c.oid::int as object_id, 1 as index_id, coalesce(nm.name, c.relname)::citext as name, 1::smallint as type
+  from pg_class c join pg_namespace s on s.oid = c.relnamespace left join tds_sys.names nm on nm.lname = c.relname
+  where s.nspname = current_schema() and c.relkind = 'r'
+;;
+create or replace view tds_sys.sys_partitions as
+  select c.oid::bigint as partition_id, c.oid::int as object_id, 1 as index_id, 1 as partition_number,
+    greatest(c.reltuples, 0)::bigint as rows
+  from pg_class c join pg_namespace s on s.oid = c.relnamespace where s.nspname = current_schema() and c.relkind = 'r'
+;;
+create or replace view tds_sys.sys_allocation_units as
+  select c.oid::bigint as allocation_unit_id, c.oid::bigint as container_id, 1::smallint as type,
+    (pg_total_relation_size(c.oid) / 8192)::bigint as total_pages, (pg_total_relation_size(c.oid) / 8192)::bigint as used_pages,
+    (pg_relation_size(c.oid) / 8192)::bigint as data_pages
+  from pg_class c join pg_namespace s on s.oid = c.relnamespace where s.nspname = current_schema() and c.relkind = 'r'
 ;;
 create or replace view tds_sys.sys_views as select name, object_id, schema_id, create_date from tds_sys.sys_objects where type = 'V'
 ;;
