@@ -225,6 +225,17 @@ INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Val
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Value2, Value3, Value4, Status) SELECT 216, N'VersaSurveyDSN', N'', 6, 1, N'127.0.0.1', DB_NAME(), N'SSPI', N'SSPI', 1
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Value2, Value3, Value4, Status) SELECT 217, N'IxvadorSurveyDSN', N'', 6, 1, N'127.0.0.1', DB_NAME(), N'SSPI', N'SSPI', 1
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Value2, Value3, Value4, Status) SELECT 218, N'ContactLookupDSN', N'', 6, 1, N'127.0.0.1', DB_NAME(), N'SSPI', N'SSPI', 1
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (219, N'CorporateLogo1', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (220, N'Refresh1', N'', 1, 1, N'0', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (221, N'MenuButton1', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (222, N'MenuButton2', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (223, N'MenuButton3', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (224, N'MenuButtonLink1', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (225, N'MenuButtonLink2', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (226, N'MenuButtonLink3', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (227, N'MenuButtonToolTip1', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (228, N'MenuButtonToolTip2', N'', 2, 1, N'', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (229, N'MenuButtonToolTip3', N'', 2, 1, N'', 1)
 GO
 -- Portal settings: row ID 3 is the title of portal instance 1.
 INSERT INTO tbl_PortalSettings (ID, Name, Description, TypeID, GroupID, InstanceID, Value1, Status) VALUES (3, N'AppTitle', N'', 2, 1, 1, N'belroLor Portal', 1)
