@@ -43,7 +43,7 @@ else
   # another cluster may hold the port: take the next free one
   while port_open "$PGPORT"; do PGPORT=$((PGPORT + 1)); done
   as_pg "$PGBIN/pg_ctl" -D "$PGDATA" -l "$PGDIR/postgres.log" -w -t 60 \
-    -o "-p $PGPORT -k $PGDIR -c listen_addresses=127.0.0.1" start >/dev/null
+    -o "-p $PGPORT -k $PGDIR -c listen_addresses=127.0.0.1 -c max_connections=300" start >/dev/null
 fi
 
 PSQL="$PGBIN/psql -h $PGDIR -p $PGPORT -U postgres -X -q -v ON_ERROR_STOP=1"

@@ -9,6 +9,8 @@ Public Module Catalog
     Public ConnectionString As String
     ''' <summary>Lower-case name -> the spelling used when the table, view or column was created.</summary>
     Public ReadOnly Names As New ConcurrentDictionary(Of String, String)()
+    ''' <summary>The PostgreSQL connection of the session this thread serves.</summary>
+    <ThreadStatic> Public CurrentPg As NpgsqlConnection
 
     Public Function OpenConnection() As NpgsqlConnection
         Dim c As New NpgsqlConnection(ConnectionString)
@@ -52,11 +54,16 @@ Public Module Catalog
         Dim key = name.ToLowerInvariant()
         If key = name Then Return
         If Names.TryAdd(key, name) Then
-            Using c = OpenConnection(), cmd As New NpgsqlCommand("insert into tds_sys.names(lname, name) values (@l, @n) on conflict do nothing", c)
-                cmd.Parameters.AddWithValue("l", key)
-                cmd.Parameters.AddWithValue("n", name)
-                cmd.ExecuteNonQuery()
-            End Using
+            Dim c = If(CurrentPg, OpenConnection())
+            Try
+                Using cmd As New NpgsqlCommand("insert into tds_sys.names(lname, name) values (@l, @n) on conflict do nothing", c)
+                    cmd.Parameters.AddWithValue("l", key)
+                    cmd.Parameters.AddWithValue("n", name)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Finally
+                If c IsNot CurrentPg Then c.Dispose()
+            End Try
         End If
     End Sub
 

@@ -219,6 +219,7 @@ Public Class TdsSession
     End Sub
 
     Private Sub HandleRequest(type As Byte, body As Byte())
+        Catalog.CurrentPg = Pg
         Dim r As New TdsReader(body)
         ' ALL_HEADERS
         Dim total = r.ReadInt32()
