@@ -69,7 +69,7 @@ Public Module Program
     ''' Runs one script batch by batch, as Console.ExecuteSQLScriptFile does: "GO" followed by a
     ''' carriage return ends a batch, and the first failing batch stops the run.
     ''' </summary>
-    Sub RunScript(ByVal strConnect As String, ByVal strName As String, ByVal strContent As String)
+    Public Sub RunScript(ByVal strConnect As String, ByVal strName As String, ByVal strContent As String)
         Dim aryBatches() As String = Replace(strContent, "GO" & vbCr, "~").Split("~"c)
         Using oConnection As New SqlConnection(strConnect)
             oConnection.Open()

@@ -255,3 +255,36 @@ Public Class ScriptSetTests
         Next
     End Sub
 End Class
+
+<Collection("Database")>
+Public Class UpgradeTests
+    Private ReadOnly _db As DatabaseFixture
+
+    Public Sub New(db As DatabaseFixture)
+        _db = db
+    End Sub
+
+    ''' <summary>
+    ''' The console's Upgrade runs dbupgrade.xml's scripts and then the dictionary again on the
+    ''' connected database; labels a site has changed keep their text.
+    ''' </summary>
+    <Fact>
+    Public Sub UpgradeSetRunsOnAnInstalledDatabaseAndKeepsCustomLabels()
+        Dim strConnect = "Data Source=" & DatabaseFixture.Server & ";Initial Catalog=" & DatabaseFixture.Database & ";User ID=" & DatabaseFixture.Login & ";Password=" & _db.Password
+        Dim intLabels = CInt(_db.Scalar("SELECT COUNT(*) FROM tbl_SystemLabels"))
+        Using c = _db.Open(), cmd As New SqlCommand("UPDATE tbl_SystemLabels SET CustomLabel = N'Ticket' WHERE SystemLabel = N'SysLabel1'", c)
+            cmd.ExecuteNonQuery()
+        End Using
+
+        Dim xmlDoc As New Xml.XmlDocument
+        xmlDoc.Load(Path.Combine(_db.ScriptFolder, "dbupgrade.xml"))
+        For Each xmlNode As Xml.XmlNode In xmlDoc.GetElementsByTagName("SetupScripts")(0).ChildNodes
+            DbCreate.Program.RunScript(strConnect, xmlNode.InnerText, File.ReadAllText(Path.Combine(_db.ScriptFolder, xmlNode.InnerText)))
+        Next
+        DbCreate.Program.RunScript(strConnect, "belroLor_Dictionary.sql", File.ReadAllText(Path.Combine(_db.ScriptFolder, "belroLor_Dictionary.sql")))
+
+        Assert.Equal(intLabels, CInt(_db.Scalar("SELECT COUNT(*) FROM tbl_SystemLabels")))
+        Assert.Equal("Ticket", CStr(_db.Scalar("SELECT CustomLabel FROM tbl_SystemLabels WHERE SystemLabel = N'SysLabel1'")))
+        Assert.Equal(1, CInt(_db.Scalar("SELECT COUNT(*) FROM tbl_CurrentVersion")))
+    End Sub
+End Class
