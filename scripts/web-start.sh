@@ -4,7 +4,7 @@
 # and nginx in front of it, configured from scripts/web/. Starting a part that runs restarts it.
 #   usage: bash scripts/web-start.sh <part> [port]
 #   part: 003 | 004 | 006 | 014 (or the folder name); default port 8000 + the part's number.
-# VB markup compiles through scripts/web/bin/vbnc (the SDK's Roslyn VB compiler).
+# VB markup compiles through scripts/web/vb/vbnc (the SDK's Roslyn VB compiler).
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 PART=${1:?usage: web-start.sh <part> [port]}
@@ -46,7 +46,7 @@ sed -e "s#@RUN@#$RUN#g" -e "s#@SITE@#$SITE#g" -e "s#@SOCK@#$SOCK#g" -e "s#@PORT@
 # fastcgi-mono-server4 runs in the site folder (the parts resolve some files against it) and finds
 # vbnc on its PATH.
 rm -f "$SOCK"
-(cd "$SITE" && PATH="$ROOT/scripts/web/bin:$PATH" exec nohup fastcgi-mono-server4 \
+(cd "$SITE" && PATH="$ROOT/scripts/web/vb:$PATH" exec nohup fastcgi-mono-server4 \
    --applications=/:"$SITE" --socket=unix --filename="$SOCK" --name="$NAME" \
    > "$RUN/fastcgi.log" 2>&1 < /dev/null) &
 echo $! > "$RUN/fastcgi.pid"
