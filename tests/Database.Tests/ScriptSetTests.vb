@@ -128,7 +128,8 @@ Public Class ScriptSetTests
     End Sub
 
     Private Function NewCall(c As SqlConnection, intQueueID As Integer, intStatusID As Integer, strSubject As String) As Integer
-        Using cmd As New SqlCommand("INSERT INTO tbl_Calls (QueueID, GroupID, UserID, CallStatusID, PriorityID, Subject, DateEntered, DueDate) VALUES (@QueueID, 1, 0, @StatusID, 2, @Subject, GETDATE(), GETDATE()); SELECT CallID FROM tbl_Calls WHERE CallID = @@IDENTITY", c)
+        ' Call numbers are handed out by the library (SystemTools: one above the highest), not by the table.
+        Using cmd As New SqlCommand("INSERT INTO tbl_Calls (CallID, QueueID, GroupID, UserID, CallStatusID, PriorityID, Subject, DateEntered, DueDate) SELECT ISNULL(MAX(CallID), 0) + 1, @QueueID, 1, 0, @StatusID, 2, @Subject, GETDATE(), GETDATE() FROM tbl_Calls; SELECT MAX(CallID) FROM tbl_Calls", c)
             cmd.Parameters.AddWithValue("@QueueID", intQueueID)
             cmd.Parameters.AddWithValue("@StatusID", intStatusID)
             cmd.Parameters.AddWithValue("@Subject", strSubject)

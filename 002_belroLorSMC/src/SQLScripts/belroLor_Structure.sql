@@ -133,7 +133,7 @@ CREATE TABLE [dbo].[tbl_ActionRisk] (
 GO
 
 CREATE TABLE [dbo].[tbl_Actions] (
-	[TaskID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[TaskID] int NOT NULL PRIMARY KEY,
 	[ActionDescription] nvarchar(max) NULL,
 	[ActionStatusID] int NULL,
 	[ActionTitle] nvarchar(255) NULL,
@@ -478,7 +478,7 @@ CREATE TABLE [dbo].[tbl_CallEscalations] (
 GO
 
 CREATE TABLE [dbo].[tbl_Calls] (
-	[CallID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[CallID] int NOT NULL PRIMARY KEY,
 	[ArchiveID] int NULL,
 	[CallLocked] int NULL,
 	[CallPID] int NULL,
@@ -807,7 +807,7 @@ CREATE TABLE [dbo].[tbl_ChangeRequestPolicyApprovers] (
 GO
 
 CREATE TABLE [dbo].[tbl_ChangeRequests] (
-	[ChangeRequestID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[ChangeRequestID] int NOT NULL PRIMARY KEY,
 	[ApprovalStatusID] int NULL,
 	[ArchiveID] int NULL,
 	[CallID] int NULL,
@@ -1829,7 +1829,7 @@ CREATE TABLE [dbo].[tbl_ProblemEscalations] (
 GO
 
 CREATE TABLE [dbo].[tbl_Problems] (
-	[ProblemID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[ProblemID] int NOT NULL PRIMARY KEY,
 	[ArchiveID] int NULL,
 	[CauseCodeID] int NULL,
 	[Closed] datetime NULL,
