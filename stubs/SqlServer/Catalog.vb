@@ -142,6 +142,9 @@ create or replace function public.isnumeric(text) returns int language sql immut
 ;;
 create or replace function public.isnumeric(numeric) returns int language sql immutable as $$ select 1 $$
 ;;
+create or replace function public.tds_ts(text) returns timestamp language plpgsql stable as $$
+begin return $1::timestamp; exception when others then return ('1900-01-01 ' || $1)::timestamp; end $$
+;;
 create or replace function public.tds_part(text) returns text language sql immutable as $$
   select case lower($1) when 'yy' then 'year' when 'yyyy' then 'year' when 'qq' then 'quarter' when 'q' then 'quarter'
     when 'mm' then 'month' when 'm' then 'month' when 'dy' then 'dayofyear' when 'y' then 'dayofyear' when 'dd' then 'day' when 'd' then 'day'
@@ -302,6 +305,48 @@ do $$ begin
   create operator public.<> (leftarg = int, rightarg = boolean, function = public.tds_int_ne_bool, commutator = <>);
   create operator public.+ (leftarg = timestamp, rightarg = numeric, function = public.tds_ts_add);
   create operator public.- (leftarg = timestamp, rightarg = numeric, function = public.tds_ts_sub);
+exception when duplicate_function or duplicate_object then null;
+end $$
+;;
+create or replace function public.tds_ts_eq_str(timestamp, citext) returns boolean language sql stable as $$ select $1 = tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_eq_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) = $2 $$
+;;
+create or replace function public.tds_ts_ne_str(timestamp, citext) returns boolean language sql stable as $$ select $1 <> tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_ne_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) <> $2 $$
+;;
+create or replace function public.tds_ts_lt_str(timestamp, citext) returns boolean language sql stable as $$ select $1 < tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_lt_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) < $2 $$
+;;
+create or replace function public.tds_ts_le_str(timestamp, citext) returns boolean language sql stable as $$ select $1 <= tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_le_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) <= $2 $$
+;;
+create or replace function public.tds_ts_gt_str(timestamp, citext) returns boolean language sql stable as $$ select $1 > tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_gt_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) > $2 $$
+;;
+create or replace function public.tds_ts_ge_str(timestamp, citext) returns boolean language sql stable as $$ select $1 >= tds_ts($2::text) $$
+;;
+create or replace function public.tds_str_ge_ts(citext, timestamp) returns boolean language sql stable as $$ select tds_ts($1::text) >= $2 $$
+;;
+create or replace function public.tds_fmt(bytea, int) returns citext language sql immutable as $$ select convert_from($1, 'LATIN1')::citext $$
+;;
+do $$ begin
+  create operator public.= (leftarg = timestamp, rightarg = citext, function = public.tds_ts_eq_str);
+  create operator public.= (leftarg = citext, rightarg = timestamp, function = public.tds_str_eq_ts);
+  create operator public.<> (leftarg = timestamp, rightarg = citext, function = public.tds_ts_ne_str);
+  create operator public.<> (leftarg = citext, rightarg = timestamp, function = public.tds_str_ne_ts);
+  create operator public.< (leftarg = timestamp, rightarg = citext, function = public.tds_ts_lt_str);
+  create operator public.< (leftarg = citext, rightarg = timestamp, function = public.tds_str_lt_ts);
+  create operator public.<= (leftarg = timestamp, rightarg = citext, function = public.tds_ts_le_str);
+  create operator public.<= (leftarg = citext, rightarg = timestamp, function = public.tds_str_le_ts);
+  create operator public.> (leftarg = timestamp, rightarg = citext, function = public.tds_ts_gt_str);
+  create operator public.> (leftarg = citext, rightarg = timestamp, function = public.tds_str_gt_ts);
+  create operator public.>= (leftarg = timestamp, rightarg = citext, function = public.tds_ts_ge_str);
+  create operator public.>= (leftarg = citext, rightarg = timestamp, function = public.tds_str_ge_ts);
 exception when duplicate_function or duplicate_object then null;
 end $$
 ;;

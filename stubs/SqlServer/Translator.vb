@@ -384,7 +384,13 @@ Public Module Translator
             Dim nextTok = If(i + 1 < e, toks(i + 1), Nothing)
             Select Case t.Kind
                 Case TokKind.Str
-                    out.Add(Literal(t.Text))
+                    If i > s AndAlso toks(i - 1).IsWord("AS") Then
+                        ' SELECT x AS 'Name': a string as column alias
+                        ctx.SeeName(t.Text)
+                        out.Add(QuoteIdent(t.Text))
+                    Else
+                        out.Add(Literal(t.Text))
+                    End If
                 Case TokKind.Num
                     out.Add(t.Text)
                 Case TokKind.Hex
@@ -564,7 +570,12 @@ Public Module Translator
                     Dim args = SplitTop(toks, i + 3, close)
                     Dim sb As New StringBuilder(t.Text.ToLowerInvariant() & "(" & Literal(toks(i + 2).Text))
                     For Each a In args.Skip(1)
-                        sb.Append(", (" & Translate(toks, a.Item1, a.Item2, ctx) & ")")
+                        If a.Item2 - a.Item1 = 1 AndAlso toks(a.Item1).Kind = TokKind.Str Then
+                            ' a date written as a string: SQL Server also takes a time alone ('00:00.00') as on 1900-01-01
+                            sb.Append(", tds_ts(" & Literal(toks(a.Item1).Text) & ")")
+                        Else
+                            sb.Append(", (" & Translate(toks, a.Item1, a.Item2, ctx) & ")")
+                        End If
                     Next
                     sb.Append(")")
                     out.Add(sb.ToString())
