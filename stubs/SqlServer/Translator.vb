@@ -501,6 +501,7 @@ Public Module Translator
         Dim schema = If(n >= 2, names(n - 2).ToLowerInvariant(), "")
         Dim q = Function(x As String) If(x = "*", "*", QuoteIdent(x))
         If n >= 2 AndAlso schema = "information_schema" Then Return "tds_sys.is_" & lastLower
+        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers") AndAlso schema = "sys" Then Return "tds_sys." & lastLower
         If n >= 2 AndAlso schema = "sys" Then
             If lastLower = "server_principals" OrElse lastLower = "sql_logins" Then Return "tds_sys.sys_server_principals"
             Return "tds_sys.sys_" & lastLower

@@ -301,4 +301,38 @@ Public Class StandInTests
             End Using
         End Using
     End Sub
+    <Fact>
+    Public Sub ImplicitConversionsAndIdiomsOfTheSuite()
+        Using c = _f.Open()
+            StandInFixture.Run(c, "CREATE TABLE tbl_Risk (RiskID int NOT NULL, Risk nvarchar(50), Code nvarchar(10), Active bit, Logged datetime)")
+            StandInFixture.Run(c, "INSERT INTO tbl_Risk VALUES (1, N'Low', N'5', 1, GETDATE()); INSERT INTO tbl_Risk VALUES (2, N'High', N'7', 0, '2001/02/03 04:05:06'); INSERT INTO tbl_Risk VALUES (12, N'Medium', N'9', 1, GETDATE())")
+            ' a time alone as a date, formatted by style 108
+            Assert.Equal("01:02:05", Scalar(c, "SELECT CONVERT(varchar(20), DATEADD(second, 3725, '00:00.00'), 108)"))
+            ' a string compared with a date, a number with a string, a number with LIKE, a bit with 'True'
+            Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE Logged BETWEEN CONVERT(nvarchar(10), GETDATE(), 111) AND GETDATE()")))
+            Assert.Equal("Low", Scalar(c, "SELECT Risk FROM tbl_Risk WHERE Code = 5"))
+            Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE RiskID LIKE '%2%'")))
+            Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE Active = 'True'")))
+            ' string column alias, LEN without trailing spaces, ISNULL, CASE, CHARINDEX
+            Using r = New SqlCommand("SELECT LEN('ab  ') As 'Length', ISNULL(NULL, N'none') AS Fallback, CASE WHEN CHARINDEX('IG', Risk) > 0 THEN 'yes' ELSE 'no' END AS Found FROM tbl_Risk WHERE RiskID = 2", c).ExecuteReader()
+                Assert.True(r.Read())
+                Assert.Equal("Length", r.GetName(0))
+                Assert.Equal(2, r.GetInt32(0))
+                Assert.Equal("none", r("Fallback"))
+                Assert.Equal("yes", r("Found"))
+            End Using
+            ' a list concatenated with FOR XML PATH('')
+            Assert.Equal("High,Low,Medium", Scalar(c, "SELECT SUBSTRING((SELECT ',' + Risk AS [text()] FROM tbl_Risk ORDER BY Risk FOR XML PATH('')), 2, 1000)"))
+            ' key/value lists with UNION, a temporary table
+            Dim t As New DataTable()
+            Using da As New SqlDataAdapter("SELECT RiskID AS [Key], Risk AS [Value] FROM tbl_Risk UNION SELECT 0 As [Key], '{ Any }' As [Value] ORDER BY [Value]", c)
+                da.Fill(t)
+            End Using
+            Assert.Equal("Key", t.Columns(0).ColumnName)
+            Assert.Equal(New String() {"High", "Low", "Medium", "{ Any }"}, t.Rows.Cast(Of DataRow)().Select(Function(row) CStr(row("Value"))).ToArray())
+            Assert.Equal(2, CInt(Scalar(c, "SELECT RiskID INTO #Active FROM tbl_Risk WHERE Active = 1; SELECT COUNT(*) FROM #Active")))
+            ' the console's login check on later server versions
+            Assert.NotNull(Scalar(c, "SELECT * FROM [master].[sys].[syslogins] WHERE loginname = 'sa'"))
+        End Using
+    End Sub
 End Class
