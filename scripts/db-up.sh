@@ -61,7 +61,7 @@ if [ ! -f "$EXE" ] || [ -n "$(find "$PROJ" -maxdepth 1 \( -name '*.vb' -o -name 
 fi
 
 PGCONN="Host=127.0.0.1;Port=$PGPORT;Username=postgres;Password=$(cat "$PGDIR/admin.pw");Database=sqlserver;Pooling=false"
-SQLSTANDIN_PG="$PGCONN" nohup mono "$EXE" --port "$PORT" >"$RUN/sqlserver.log" 2>&1 &
+SQLSTANDIN_PG="$PGCONN" nohup mono "$EXE" --port "$PORT" >>"$RUN/sqlserver.log" 2>&1 &
 echo $! > "$RUN/sqlserver.pid"
 for i in $(seq 1 120); do
   if port_open "$PORT"; then exit 0; fi

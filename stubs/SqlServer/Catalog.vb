@@ -369,6 +369,14 @@ create or replace function public.object_id(text) returns int language sql stabl
       where s.nspname = current_schema() and c.relname = n.nm and c.relkind in ('r', 'v', 'i')),
     (select -p.id from tds_sys.procedures p, n where p.db = current_schema() and p.name = n.nm)) $$
 ;;
+create or replace function public.objectproperty(int, text) returns int language sql stable as $$
+  select case lower($2)
+    when 'isusertable' then (select case when c.relkind = 'r' then 1 else 0 end from pg_class c where c.oid = $1::oid and $1 > 0)
+    when 'isview' then (select case when c.relkind = 'v' then 1 else 0 end from pg_class c where c.oid = $1::oid and $1 > 0)
+    when 'istable' then (select case when c.relkind = 'r' then 1 else 0 end from pg_class c where c.oid = $1::oid and $1 > 0)
+    when 'isprocedure' then (select 1 from tds_sys.procedures p where -p.id = $1)
+    else null end $$
+;;
 create or replace function public.object_id(text, text) returns int language sql stable as $$ select object_id($1) $$
 ;;
 create or replace function public.serverproperty(text) returns citext language sql stable as $$

@@ -320,7 +320,19 @@ Public Class Executor
                     ExecList(st.CatchBody, sc)
                 End Try
             Case Else
-                ExecSimple(st, sc, firstInBatch)
+                If _tranCount > 0 AndAlso Not st.Toks(0).IsWord("BEGIN", "COMMIT", "ROLLBACK", "SAVE") Then
+                    ' inside a transaction a failing statement is undone alone, as in SQL Server, and the transaction goes on
+                    Run("SAVEPOINT tds_statement")
+                    Try
+                        ExecSimple(st, sc, firstInBatch)
+                    Catch ex As PostgresException
+                        If _tranCount > 0 Then Run("ROLLBACK TO SAVEPOINT tds_statement")
+                        Throw
+                    End Try
+                    If _tranCount > 0 Then Run("RELEASE SAVEPOINT tds_statement")
+                Else
+                    ExecSimple(st, sc, firstInBatch)
+                End If
         End Select
     End Sub
 

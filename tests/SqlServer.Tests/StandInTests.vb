@@ -159,6 +159,18 @@ Public Class StandInTests
                 tx.Commit()
             End Using
             Assert.Equal(2, CInt(Scalar(c, "SELECT SUM(ID) FROM tbl_Tx")))
+            ' a failing statement inside a transaction is undone alone; the transaction goes on
+            StandInFixture.Run(c, "CREATE TABLE tbl_TxKey (ID int PRIMARY KEY)")
+            Using tx = c.BeginTransaction()
+                Using cmd As New SqlCommand("INSERT INTO tbl_TxKey (ID) VALUES (1)", c, tx)
+                    cmd.ExecuteNonQuery()
+                    Assert.Equal(2627, Assert.Throws(Of SqlException)(Sub() cmd.ExecuteNonQuery()).Number)
+                    cmd.CommandText = "INSERT INTO tbl_TxKey (ID) VALUES (2)"
+                    cmd.ExecuteNonQuery()
+                End Using
+                tx.Commit()
+            End Using
+            Assert.Equal(3, CInt(Scalar(c, "SELECT SUM(ID) FROM tbl_TxKey")))
         End Using
     End Sub
 
