@@ -354,7 +354,7 @@ Public Class Executor
         Dim w1 = If(toks.Count > 1, toks(1).Upper, "")
         Select Case w
             Case "SELECT"
-                If toks.Count > 2 AndAlso toks(1).Kind = TokKind.Var AndAlso (toks(2).IsOp("=") OrElse toks(2).IsOp("+=")) Then
+                If IsAssignSelect(toks) Then
                     AssignSelect(toks, sc)
                 Else
                     RunQuery(toks, sc, &HC1)
@@ -573,6 +573,15 @@ Public Class Executor
         Run("select setval(pg_get_serial_sequence(" & Translator.Literal(qt) & ", " & Translator.Literal(CStr(col)) & "), coalesce((select max(" & qc & ") from " & qt & "), 0) + 1, false)")
     End Sub
 
+    Private Shared Function IsAssignSelect(toks As List(Of Token)) As Boolean
+        Dim k = 1
+        If k < toks.Count AndAlso toks(k).IsWord("DISTINCT", "ALL") Then k += 1
+        If k < toks.Count AndAlso toks(k).IsWord("TOP") Then
+            If k + 1 < toks.Count AndAlso toks(k + 1).IsOp("(") Then k = Translator.MatchParen(toks, k + 1) + 1 Else k += 2
+        End If
+        Return k + 1 < toks.Count AndAlso toks(k).Kind = TokKind.Var AndAlso (toks(k + 1).IsOp("=") OrElse toks(k + 1).IsOp("+="))
+    End Function
+
     Private Sub AssignSelect(toks As List(Of Token), sc As Scope)
         ' SELECT @a = expr, @b = expr FROM ...
         Dim listEnd = toks.Count, depth = 0
@@ -587,7 +596,25 @@ Public Class Executor
         Dim targets As New List(Of Tuple(Of VarInfo, String))
         Dim exprs As New List(Of String)
         sc.Seen.Clear()
-        For Each r In Translator.SplitTop(toks, 1, listEnd)
+        ' SELECT [DISTINCT] [TOP n] @a = ...
+        Dim first = 1
+        Dim head = "SELECT "
+        Dim limitSql As String = Nothing
+        If toks(first).IsWord("DISTINCT", "ALL") Then
+            head &= toks(first).Text & " "
+            first += 1
+        End If
+        If toks(first).IsWord("TOP") Then
+            If toks(first + 1).IsOp("(") Then
+                Dim close = Translator.MatchParen(toks, first + 1)
+                limitSql = Translator.Translate(toks, first + 2, close, sc)
+                first = close + 1
+            Else
+                limitSql = Translator.Translate(toks, first + 1, first + 2, sc)
+                first += 2
+            End If
+        End If
+        For Each r In Translator.SplitTop(toks, first, listEnd)
             Dim v = GetVar(sc, toks(r.Item1).Text)
             Dim op = toks(r.Item1 + 1).Text
             Dim e = Translator.Translate(toks, r.Item1 + 2, r.Item2, sc)
@@ -596,7 +623,7 @@ Public Class Executor
             exprs.Add(e)
             targets.Add(Tuple.Create(v, op))
         Next
-        Dim sql = "SELECT " & String.Join(", ", exprs) & " " & Translator.Translate(toks, listEnd, toks.Count, sc)
+        Dim sql = head & String.Join(", ", exprs) & " " & Translator.Translate(toks, listEnd, toks.Count, sc) & If(limitSql Is Nothing, "", " LIMIT " & limitSql)
         Dim count = 0
         LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
