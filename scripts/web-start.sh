@@ -40,6 +40,17 @@ rm -rf "$SITE"; mkdir -p "$SITE/bin"
 while read -r f; do mkdir -p "$SITE/$(dirname "$f")"; cp "$SRC/$f" "$SITE/$f"; done
 cp -r "$(dirname "$OUT")"/. "$SITE/bin/"
 
+# The database settings of scripts/db-create.sh, when given, replace those of the part's web.config.
+if [ -n "$BELROLOR_DB_SERVER$BELROLOR_DB_NAME$BELROLOR_DB_LOGIN$BELROLOR_DB_PASSWORD" ]; then
+  CS="Data Source=${BELROLOR_DB_SERVER:-127.0.0.1};Initial Catalog=${BELROLOR_DB_NAME:-belroLor};User ID=${BELROLOR_DB_LOGIN:-sa};Password=${BELROLOR_DB_PASSWORD:-${SQLSTANDIN_SA_PASSWORD:-StandIn#1433}}"
+  CSX=$(printf '%s' "$CS" | sed -e 's/&/\&amp;/g' -e 's/</\&lt;/g' -e 's/"/\&quot;/g')
+  for f in "$SITE"/[Ww]eb.config; do
+    CSX=$CSX awk '{ if (match($0, /connectionString="Data Source=[^"]*"/))
+      $0 = substr($0, 1, RSTART - 1) "connectionString=\"" ENVIRON["CSX"] "\"" substr($0, RSTART + RLENGTH); print }' "$f" > "$f.new"
+    mv "$f.new" "$f"
+  done
+fi
+
 sed -e "s#@RUN@#$RUN#g" -e "s#@SITE@#$SITE#g" -e "s#@SOCK@#$SOCK#g" -e "s#@PORT@#$PORT#g" \
   "$ROOT/scripts/web/nginx.conf.template" > "$RUN/nginx.conf"
 
