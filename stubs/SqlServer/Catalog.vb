@@ -128,6 +128,20 @@ create or replace function public.charindex(text, text) returns int language sql
 create or replace function public.charindex(text, text, int) returns int language sql immutable as $$
   select case when strpos(lower(substr($2, greatest($3, 1))), lower($1)) = 0 then 0 else strpos(lower(substr($2, greatest($3, 1))), lower($1)) + greatest($3, 1) - 1 end $$
 ;;
+create or replace function public.left(citext, int) returns citext language sql immutable as $$ select pg_catalog.left($1::text, $2)::citext $$
+;;
+create or replace function public.right(citext, int) returns citext language sql immutable as $$ select pg_catalog.right($1::text, $2)::citext $$
+;;
+create or replace function public.substr(citext, int, int) returns citext language sql immutable as $$ select pg_catalog.substr($1::text, $2, $3)::citext $$
+;;
+create or replace function public.ltrim(citext) returns citext language sql immutable as $$ select pg_catalog.ltrim($1::text)::citext $$
+;;
+create or replace function public.rtrim(citext) returns citext language sql immutable as $$ select pg_catalog.rtrim($1::text)::citext $$
+;;
+create or replace function public.upper(citext) returns citext language sql immutable as $$ select pg_catalog.upper($1::text)::citext $$
+;;
+create or replace function public.lower(citext) returns citext language sql immutable as $$ select pg_catalog.lower($1::text)::citext $$
+;;
 create or replace function public.space(int) returns text language sql immutable as $$ select repeat(' ', $1) $$
 ;;
 create or replace function public.replicate(text, int) returns text language sql immutable as $$ select repeat($1, $2) $$
