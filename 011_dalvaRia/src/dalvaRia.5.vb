@@ -5,7 +5,7 @@ Imports System.Net.Mail
 Imports Microsoft
 Imports Microsoft.SqlServer
 Imports Microsoft.SqlServer.DataAccessLayer
-Imports Microsoft.SqlServer.Server
+'Imports Microsoft.SqlServer.Server
 Imports Microsoft.Practices.EnterpriseLibrary
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Common
