@@ -364,6 +364,14 @@ do $$ begin
 exception when duplicate_function or duplicate_object then null;
 end $$
 ;;
+do $$ begin
+  create aggregate public.tds_sum(integer) (sfunc = int4pl, stype = integer);
+  create aggregate public.tds_sum(bigint) (sfunc = int8pl, stype = bigint);
+  create aggregate public.tds_sum(numeric) (sfunc = numeric_add, stype = numeric);
+  create aggregate public.tds_sum(double precision) (sfunc = float8pl, stype = double precision);
+exception when duplicate_function or duplicate_object then null;
+end $$
+;;
 create or replace function public.tds_identity() returns numeric language plpgsql volatile as $$
 begin return lastval(); exception when others then return null; end $$
 ;;

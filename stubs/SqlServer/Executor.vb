@@ -33,6 +33,7 @@ Public Class Executor
     Private _tranCount As Integer
     Private _rowCount As Long
     Private ReadOnly _identityInsert As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly _savepoints As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private Shared ReadOnly ParsedBodies As New ConcurrentDictionary(Of String, List(Of Stmt))()
 
     Public Sub New(session As TdsSession)
@@ -242,7 +243,7 @@ Public Class Executor
         Return True
     End Function
 
-    Public Sub TransactionRequest(req As Integer)
+    Public Sub TransactionRequest(req As Integer, name As String)
         Dim desc = BitConverter.GetBytes(CLng(1))
         Try
             Select Case req
@@ -253,9 +254,14 @@ Public Class Executor
                     CommitTran()
                     _s.WriteEnvChangeBytes(9, New Byte() {}, desc)
                 Case 8
-                    RollbackTran()
-                    _s.WriteEnvChangeBytes(10, New Byte() {}, desc)
+                    If name <> "" AndAlso _tranCount > 0 Then
+                        Run("ROLLBACK TO SAVEPOINT " & Translator.QuoteIdent("tds_" & name))
+                    Else
+                        RollbackTran()
+                        _s.WriteEnvChangeBytes(10, New Byte() {}, desc)
+                    End If
                 Case 9
+                    If _tranCount > 0 Then Run("SAVEPOINT " & Translator.QuoteIdent("tds_" & name))
             End Select
             _s.WriteDone(TdsSession.TokDone, 0, 0, 0)
         Catch ex As Exception
@@ -278,6 +284,7 @@ Public Class Executor
     Private Sub RollbackTran()
         If _tranCount = 0 Then Throw New TSqlException(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.")
         _tranCount = 0
+        _savepoints.Clear()
         Run("ROLLBACK")
     End Sub
 
@@ -402,8 +409,18 @@ Public Class Executor
             Case "COMMIT"
                 CommitTran()
             Case "ROLLBACK"
-                RollbackTran()
-            Case "SAVE", "GRANT", "DENY", "REVOKE", "GOTO", "DBCC", "CHECKPOINT"
+                Dim spName = If(toks.Count > 2, toks(2).Text, "")
+                If spName <> "" AndAlso _savepoints.Contains(spName) AndAlso _tranCount > 0 Then
+                    Run("ROLLBACK TO SAVEPOINT " & Translator.QuoteIdent("tds_" & spName))
+                Else
+                    RollbackTran()
+                End If
+            Case "SAVE"
+                If _tranCount > 0 AndAlso toks.Count > 2 Then
+                    _savepoints.Add(toks(2).Text)
+                    Run("SAVEPOINT " & Translator.QuoteIdent("tds_" & toks(2).Text))
+                End If
+            Case "GRANT", "DENY", "REVOKE", "GOTO", "DBCC", "CHECKPOINT"
                 ' no permissions, save points or maintenance in the stand-in
             Case "CREATE", "ALTER", "DROP"
                 Ddl.Execute(Me, st, sc)

@@ -39,7 +39,7 @@ Public Class TdsSession
                     Case PktLogin7 : If Not HandleLogin(body) Then Exit Do
                     Case PktSqlBatch, PktRpc, PktTransMgr
                         If Pg Is Nothing Then Exit Do
-                        If (status And 8) <> 0 Then ResetConnection()
+                        If (status And &H18) <> 0 Then ResetConnection()
                         HandleRequest(type, body)
                     Case PktAttention
                         Out.Clear()
@@ -240,7 +240,13 @@ Public Class TdsSession
                 End While
             Case PktTransMgr
                 Dim req = r.ReadUInt16()
-                Executor.TransactionRequest(req)
+                Dim name = ""
+                Try
+                    If req = 5 Then r.ReadByte()
+                    If req >= 5 AndAlso Not r.AtEnd Then name = r.ReadBVarchar()
+                Catch ex As IndexOutOfRangeException
+                End Try
+                Executor.TransactionRequest(req, name)
         End Select
         Flush()
     End Sub

@@ -623,6 +623,12 @@ Public Module Translator
                             " ELSE " & Translate(toks, args(2).Item1, args(2).Item2, ctx) & " END)")
                     Return close + 1
                 End If
+            Case "SUM"
+                ' SUM keeps the type of what it adds, as in SQL Server (PostgreSQL widens int to bigint)
+                If callOpen Then
+                    out.Add("tds_sum")
+                    Return i + 1
+                End If
             Case "CHAR", "NCHAR"
                 If callOpen Then
                     out.Add("chr")
