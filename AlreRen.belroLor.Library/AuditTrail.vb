@@ -8,6 +8,8 @@ Imports System.Data.SqlClient
 ''' </summary>
 Friend Module AuditTrail
 
+    Private ReadOnly objActionCountLock As New Object
+
     ''' <summary>
     ''' Appends an audit row and returns its ActionCount (0 when nothing was written). The record is
     ''' named by colRecord (column, value); only the columns the table has are written.
@@ -58,9 +60,17 @@ Friend Module AuditTrail
             End If
         Next
 
-        Dim objNew As Object = RecordStore.Scalar(strConnect, "INSERT INTO " & strTable & " (" & strColumns & ") VALUES (" & strValues & "); SELECT CAST(SCOPE_IDENTITY() AS int)", colParameters.ToArray)
-        If objNew Is Nothing Then Return 0
-        Return CInt(objNew)
+        ' ActionCount is the next number of the table (as SystemTools.Get_NewActionCount hands out).
+        SyncLock objActionCountLock
+            Dim objMax As Object = RecordStore.Scalar(strConnect, "SELECT MAX(ActionCount) FROM " & strTable)
+            Dim intActionCount As Integer = 1
+            If objMax IsNot Nothing Then intActionCount = CInt(objMax) + 1
+            colParameters.Add(New SqlParameter("@ActionCount", intActionCount))
+            If RecordStore.Execute(strConnect, "INSERT INTO " & strTable & " (ActionCount, " & strColumns & ") VALUES (@ActionCount, " & strValues & ")", colParameters.ToArray) > 0 Then
+                Return intActionCount
+            End If
+            Return 0
+        End SyncLock
     End Function
 
     ''' <summary>

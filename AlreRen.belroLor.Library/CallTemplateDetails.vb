@@ -91,7 +91,7 @@ Partial Public Class CallTemplateDetails
     ''' <summary>Loads the row named by TemplateID. False when there is no such row.</summary>
     Public Function GetCallTemplateDetails() As Boolean
         If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TemplateID, ColumnAliases) Then Return False
-        CallNames.Fill(ConnectionString, Me)
+        CallNames.FillRecord(ConnectionString, Me)
         Return True
     End Function
 

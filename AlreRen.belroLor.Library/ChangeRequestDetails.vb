@@ -7,7 +7,7 @@ Partial Public Class ChangeRequestDetails
 
     Private Const TableName As String = "tbl_ChangeRequests"
     Private Const KeyColumn As String = "ChangeRequestID"
-    Private Const ColumnAliases As String = ""
+    Private Const ColumnAliases As String = "Subject=ChangeRequest;GroupID=SkillGroupID;MinNumApprovers=MinNumberApprovers"
 
     Public Property ConnectionString As String = String.Empty
     Public Property ActualCost As String = String.Empty
@@ -21,7 +21,6 @@ Partial Public Class ChangeRequestDetails
     Public Property CauseCode As String = String.Empty
     Public Property CauseCodeID As Integer
     Public Property ChangeRequest As String = String.Empty
-    Public Property ChangeRequestApprovers As String = String.Empty
     Public Property ChangeRequestID As Integer
     Public Property ChangeRequestPID As Integer
     Public Property ChangeRequestStatus As String = String.Empty
@@ -126,7 +125,11 @@ Partial Public Class ChangeRequestDetails
 
     ''' <summary>Loads the row named by ChangeRequestID. False when there is no such row.</summary>
     Public Function GetChangeRequestDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, ChangeRequestID, ColumnAliases)
+        If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, ChangeRequestID, ColumnAliases) Then Return False
+        CallNames.FillRecord(ConnectionString, Me)
+        ChangeRequestStatus = RecordStore.LookupText(ConnectionString, "tbl_ChangeRequestStatus", "ChangeRequestStatusTitle", "ChangeRequestStatusID", ChangeRequestStatusID)
+        LoadChangeRequestApprovers()
+        Return True
     End Function
 
     ''' <summary>Writes the values to the row named by ChangeRequestID, inserting it when it is new.</summary>

@@ -1,13 +1,16 @@
+Imports System.Data.SqlClient
+
 ''' <summary>
-''' The custom free-text data of one record (RecordID and RecordTypeID) in tbl_CustomFreeText.
-''' Values set before a save are written to the columns of the same name (or the column named in
-''' ColumnAliases); values read after a load come from the row.
+''' The custom free-text data of one record (RecordID with RecordTypeID: 1 call, 4 problem, 8 change
+''' request) in tbl_CustomFreeText. CustomData is what the form sets; CustomDataXml is the data as
+''' stored, read back after a load or a save.
 ''' </summary>
-Partial Public Class CustomFreeTextDetails
+Public Class CustomFreeTextDetails
 
     Private Const TableName As String = "tbl_CustomFreeText"
-    Private Const KeyColumn As String = "RecordID"
-    Private Const ColumnAliases As String = ""
+
+    ' The audit event written when a record's custom data changes.
+    Private Const AuditCustomDataChanged As Integer = 23
 
     Public Property ConnectionString As String = String.Empty
     Public Property CustomData As String = String.Empty
@@ -16,14 +19,43 @@ Partial Public Class CustomFreeTextDetails
     Public Property RecordTypeID As Integer
     Public Property SiteID As Integer
 
-    ''' <summary>Loads the row named by RecordID. False when there is no such row.</summary>
+    ''' <summary>Loads the data of RecordID / RecordTypeID. False when the record has none.</summary>
     Public Function GetCustomFreeTextDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, RecordID, ColumnAliases)
+        Dim oTable As DataTable = RecordStore.GetTable(ConnectionString, "SELECT * FROM " & TableName & " WHERE RecordID = @RecordID AND RecordTypeID = @RecordTypeID",
+                                                       New SqlParameter("@RecordID", RecordID), New SqlParameter("@RecordTypeID", RecordTypeID))
+        If oTable.Rows.Count = 0 Then Return False
+        RecordStore.FillFromRow(Me, oTable.Rows(0), "")
+        Return True
     End Function
 
-    ''' <summary>Writes the values to the row named by RecordID, inserting it when it is new.</summary>
+    ''' <summary>Writes CustomData as the data of RecordID / RecordTypeID.</summary>
     Public Sub SetCustomFreeTextDetails()
-        RecordID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, RecordID, False, ColumnAliases)
+        CustomDataXml = CustomData
+        If RecordStore.Execute(ConnectionString, "UPDATE " & TableName & " SET CustomData = @CustomData, CustomDataXml = @CustomData, SiteID = @SiteID WHERE RecordID = @RecordID AND RecordTypeID = @RecordTypeID",
+                               New SqlParameter("@CustomData", CustomData), New SqlParameter("@SiteID", SiteID), New SqlParameter("@RecordID", RecordID), New SqlParameter("@RecordTypeID", RecordTypeID)) = 0 Then
+            RecordStore.Execute(ConnectionString, "INSERT INTO " & TableName & " (RecordID, RecordTypeID, CustomData, CustomDataXml, SiteID) VALUES (@RecordID, @RecordTypeID, @CustomData, @CustomData, @SiteID)",
+                                New SqlParameter("@RecordID", RecordID), New SqlParameter("@RecordTypeID", RecordTypeID), New SqlParameter("@CustomData", CustomData), New SqlParameter("@SiteID", SiteID))
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Writes an entry to the record's audit trail when its custom data changed from strOldXml to
+    ''' strNewXml.
+    ''' </summary>
+    Public Sub GenerateAuditLogs(ByVal intUserID As Integer, ByVal strRecordTitle As String, ByVal strOldXml As String, ByVal strNewXml As String, ByVal oGlobalSettings As GlobalSettings, ByVal strGeoLocation As String)
+        If strOldXml = strNewXml Then Return
+        Dim strNote As String = "Custom fields of " & strRecordTitle & " changed"
+        Select Case RecordTypeID
+            Case 1
+                Dim oAudit As New ActionDetails With {.ConnectionString = ConnectionString}
+                oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
+            Case 4
+                Dim oAudit As New ProblemActionDetails With {.ConnectionString = ConnectionString}
+                oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
+            Case 8
+                Dim oAudit As New ChangeRequestActionDetails With {.ConnectionString = ConnectionString}
+                oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
+        End Select
     End Sub
 
 End Class

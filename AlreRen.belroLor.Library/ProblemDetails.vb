@@ -7,7 +7,7 @@ Partial Public Class ProblemDetails
 
     Private Const TableName As String = "tbl_Problems"
     Private Const KeyColumn As String = "ProblemID"
-    Private Const ColumnAliases As String = ""
+    Private Const ColumnAliases As String = "Subject=Problem;GroupID=SkillGroupID"
 
     Public Property ConnectionString As String = String.Empty
     Public Property BusinessImpactAnalysis As String = String.Empty
@@ -123,7 +123,10 @@ Partial Public Class ProblemDetails
 
     ''' <summary>Loads the row named by ProblemID. False when there is no such row.</summary>
     Public Function GetProblemDetails() As Boolean
-        Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, ProblemID, ColumnAliases)
+        If Not RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, ProblemID, ColumnAliases) Then Return False
+        CallNames.FillRecord(ConnectionString, Me)
+        ProblemStatus = RecordStore.LookupText(ConnectionString, "tbl_ProblemStatus", "ProblemStatusTitle", "ProblemStatusID", ProblemStatusID)
+        Return True
     End Function
 
     ''' <summary>Writes the values to the row named by ProblemID, inserting it when it is new.</summary>

@@ -56,7 +56,6 @@ Partial Public Class ProblemTemplateDetails
     Public Property ReqUsername As String = String.Empty
     Public Property RiskID As Integer
     Public Property ServiceAreaID As Integer
-    Public Property SetProblemTemplateDetails As Integer
     Public Property SkillGroupID As Integer
     Public Property Solution As String = String.Empty
     Public Property SolutionTypeID As Integer
@@ -71,6 +70,12 @@ Partial Public Class ProblemTemplateDetails
     ''' <summary>Loads the row named by TemplateID. False when there is no such row.</summary>
     Public Function GetProblemTemplateDetails() As Boolean
         Return RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, TemplateID, ColumnAliases)
+    End Function
+
+    ''' <summary>Writes the values to the row named by TemplateID, inserting it when it is new. Returns the TemplateID.</summary>
+    Public Function SetProblemTemplateDetails() As Integer
+        TemplateID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, TemplateID, True, ColumnAliases)
+        Return TemplateID
     End Function
 
 End Class
