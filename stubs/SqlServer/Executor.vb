@@ -333,7 +333,9 @@ Public Class Executor
                     Try
                         ExecSimple(st, sc, firstInBatch)
                     Catch ex As PostgresException
+                        Dim failed = LastSql
                         If _tranCount > 0 Then Run("ROLLBACK TO SAVEPOINT tds_statement")
+                        LastSql = failed
                         Throw
                     End Try
                     If _tranCount > 0 Then Run("RELEASE SAVEPOINT tds_statement")

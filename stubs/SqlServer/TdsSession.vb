@@ -158,6 +158,7 @@ Public Class TdsSession
         If requested >= 512 AndAlso requested <= 32767 Then _packetSize = requested Else _packetSize = 4096
 
         If user = "" OrElse Not Catalog.CheckLogin(user, password) Then
+            Console.Error.WriteLine("login refused: " & If(user = "", "no SQL login (integrated security is not offered)", "user '" & user & "', wrong password or no such login"))
             WriteError(18456, 1, 14, "Login failed for user '" & user & "'.")
             WriteDone(TokDone, DoneError, 0, 0)
             Flush()
@@ -169,6 +170,7 @@ Public Class TdsSession
             Dim db = If(database = "", "master", database)
             Dim real = Catalog.DatabaseName(Pg, db)
             If real Is Nothing Then
+                Console.Error.WriteLine("login refused: user '" & user & "', no database '" & db & "'")
                 WriteError(4060, 1, 11, "Cannot open database """ & db & """ requested by the login. The login failed.")
                 WriteError(18456, 1, 14, "Login failed for user '" & user & "'.")
                 WriteDone(TokDone, DoneError, 0, 0)
