@@ -55,9 +55,10 @@ sed -e "s#@RUN@#$RUN#g" -e "s#@SITE@#$SITE#g" -e "s#@SOCK@#$SOCK#g" -e "s#@PORT@
   "$ROOT/scripts/web/nginx.conf.template" > "$RUN/nginx.conf"
 
 # fastcgi-mono-server4 runs in the site folder (the parts resolve some files against it) and finds
-# vbnc on its PATH.
+# vbnc on its PATH. It watches no files (the site is a copy, remade at each start): Mono's watchers
+# each take an inotify instance, of which a user has only 128.
 rm -f "$SOCK"
-(cd "$SITE" && PATH="$ROOT/scripts/web/vb:$PATH" exec nohup fastcgi-mono-server4 \
+(cd "$SITE" && PATH="$ROOT/scripts/web/vb:$PATH" MONO_MANAGED_WATCHER=disabled exec nohup fastcgi-mono-server4 \
    --applications=/:"$SITE" --socket=unix --filename="$SOCK" --name="$NAME" \
    > "$RUN/fastcgi.log" 2>&1 < /dev/null) &
 echo $! > "$RUN/fastcgi.pid"
