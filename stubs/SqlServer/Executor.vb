@@ -100,7 +100,10 @@ Public Class Executor
             End Try
             _tranCount = 0
         End If
-        Run("SET datestyle TO ISO, MDY")
+        _identityInsert.Clear()
+        _savepoints.Clear()
+        ' a pooled connection starts afresh: temporary tables go, as SQL Server's reset drops them
+        Run("SET datestyle TO ISO, MDY; DISCARD TEMP")
     End Sub
 
     Public Sub Run(sql As String)

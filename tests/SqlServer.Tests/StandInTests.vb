@@ -347,4 +347,15 @@ Public Class StandInTests
             Assert.NotNull(Scalar(c, "SELECT * FROM [master].[sys].[syslogins] WHERE loginname = 'sa'"))
         End Using
     End Sub
+    <Fact>
+    Public Sub PooledConnectionStartsAfresh()
+        For round = 1 To 2
+            Using c = _f.Open()
+                Assert.Equal(_f.Database, c.Database)
+                StandInFixture.Run(c, "CREATE TABLE #Work (ID int); INSERT INTO #Work (ID) VALUES (1)")
+                StandInFixture.Run(c, "USE master")
+                Assert.Equal("master", c.Database)
+            End Using
+        Next
+    End Sub
 End Class
