@@ -65,7 +65,8 @@ Public Module Translator
     Private ReadOnly PgReserved As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "limit", "analyse", "analyze", "array", "asymmetric", "both", "do", "leading", "trailing", "only", "placing", "returning",
         "symmetric", "variadic", "window", "lateral", "freeze", "verbose", "ilike", "notnull", "concurrently", "collation",
-        "tablesample", "order", "group"}
+        "tablesample", "order", "group", "deferrable", "initially", "localtime", "localtimestamp", "overlaps", "similar",
+        "current_catalog", "current_role", "current_schema"}
 
     Private ReadOnly TableHints As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOLOCK", "READUNCOMMITTED", "UPDLOCK", "ROWLOCK", "HOLDLOCK", "NOWAIT", "READPAST", "TABLOCK", "TABLOCKX", "PAGLOCK",
@@ -182,9 +183,10 @@ Public Module Translator
         Return "'" & s.Replace("'", "''") & "'"
     End Function
 
+    ''' <summary>A name as PostgreSQL sees it: lower case (names are case-insensitive), always quoted so that
+    ''' no word reserved only in PostgreSQL (user, offset, analyse, ...) gets in the way.</summary>
     Public Function QuoteIdent(name As String) As String
         Dim l = name.ToLowerInvariant()
-        If l.Length > 0 AndAlso (Char.IsLetter(l(0)) OrElse l(0) = "_"c) AndAlso l.All(Function(ch) Char.IsLetterOrDigit(ch) OrElse ch = "_"c) AndAlso Not PgReserved.Contains(l) Then Return l
         Return """" & l.Replace("""", """""") & """"
     End Function
 
