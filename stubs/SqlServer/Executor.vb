@@ -372,7 +372,7 @@ Public Class Executor
                     RunQuery(toks, sc, &HC1)
                 End If
             Case "INSERT"
-                RunQuery(toks, sc, &HC3)
+                RunQuery(WithColumnList(toks), sc, &HC3)
                 Dim target = toks.Skip(1).FirstOrDefault(Function(x) Not x.IsWord("INTO"))
                 If target IsNot Nothing AndAlso _identityInsert.Count > 0 Then
                     For Each tname In _identityInsert.ToList()
@@ -380,7 +380,13 @@ Public Class Executor
                     Next
                 End If
             Case "UPDATE" : RunQuery(toks, sc, &HC5)
-            Case "DELETE" : RunQuery(toks, sc, &HC4)
+            Case "DELETE"
+                ' DELETE t WHERE ... and DELETE t FROM t WHERE ...: FROM is optional in T-SQL
+                If toks.Count > 2 AndAlso Not toks(1).IsWord("FROM", "TOP") Then
+                    toks = New List(Of Token)(toks)
+                    If toks(2).IsWord("FROM") Then toks.RemoveAt(1) Else toks.Insert(1, New Token(TokKind.Ident, "FROM", 0))
+                End If
+                RunQuery(toks, sc, &HC4)
             Case "WITH", "MERGE" : RunQuery(toks, sc, &HC1)
             Case "TRUNCATE" : RunQuery(toks, sc, 0)
             Case "DECLARE" : DeclareVars(toks, sc)
@@ -594,6 +600,48 @@ Public Class Executor
         Dim qt = Translator.QuoteIdent(t), qc = Translator.QuoteIdent(CStr(col))
         Run("select setval(pg_get_serial_sequence(" & Translator.Literal(qt) & ", " & Translator.Literal(CStr(col)) & "), coalesce((select max(" & qc & ") from " & qt & "), 0) + 1, false)")
     End Sub
+
+    ''' <summary>INSERT INTO t VALUES (...) without a column list leaves out the identity column in SQL Server:
+    ''' name the other columns, as PostgreSQL would otherwise fill the identity column first.</summary>
+    Private Function WithColumnList(toks As List(Of Token)) As List(Of Token)
+        If toks.Count > 1 AndAlso Not toks(1).IsWord("INTO") Then
+            ' INSERT t ... : INTO is optional in T-SQL
+            toks = New List(Of Token)(toks)
+            toks.Insert(1, New Token(TokKind.Ident, "INTO", 0))
+        End If
+        Dim k = 1
+        If k < toks.Count AndAlso toks(k).IsWord("INTO") Then k += 1
+        Dim nameStart = k
+        While k < toks.Count AndAlso (toks(k).Kind = TokKind.Ident OrElse toks(k).Kind = TokKind.QIdent) AndAlso Not toks(k).IsWord("VALUES", "SELECT", "EXEC", "EXECUTE", "DEFAULT")
+            k += 1
+            If k < toks.Count AndAlso toks(k).IsOp(".") Then k += 1 Else Exit While
+        End While
+        If k >= toks.Count OrElse k = nameStart OrElse Not toks(k).IsWord("VALUES", "SELECT") Then Return toks
+        Dim table = toks(k - 1).Text.ToLowerInvariant()
+        If table.StartsWith("#") Then Return toks
+        Dim cols As New List(Of String)
+        Dim hasIdentity = False
+        Using cmd As New NpgsqlCommand("select a.attname::text, a.attidentity <> '' or a.attgenerated <> '' from pg_attribute a join pg_class c on c.oid = a.attrelid " &
+                                       "join pg_namespace n on n.oid = c.relnamespace where n.nspname = current_schema() and c.relname = @t " &
+                                       "and a.attnum > 0 and not a.attisdropped order by a.attnum", Pg)
+            cmd.Parameters.AddWithValue("t", table)
+            Using rdr = cmd.ExecuteReader()
+                While rdr.Read()
+                    If rdr.GetBoolean(1) Then hasIdentity = True Else cols.Add(rdr.GetString(0))
+                End While
+            End Using
+        End Using
+        If Not hasIdentity OrElse _identityInsert.Contains(toks(k - 1).Text) Then Return toks
+        Dim res = toks.GetRange(0, k)
+        res.Add(New Token(TokKind.Op, "(", 0))
+        For q = 0 To cols.Count - 1
+            If q > 0 Then res.Add(New Token(TokKind.Op, ",", 0))
+            res.Add(New Token(TokKind.QIdent, cols(q), 0))
+        Next
+        res.Add(New Token(TokKind.Op, ")", 0))
+        res.AddRange(toks.Skip(k))
+        Return res
+    End Function
 
     Private Shared Function IsAssignSelect(toks As List(Of Token)) As Boolean
         Dim k = 1
