@@ -14,6 +14,8 @@ Public Class WebHostFixture
     Public Shared ReadOnly Parts As String() = {"003", "004", "006", "014"}
     Public ReadOnly Root As String
     Public ReadOnly StartErrors As New Dictionary(Of String, String)
+    ''' <summary>Free local ports picked for this run, so the tests do not meet a copy already running.</summary>
+    Private Shared ReadOnly Ports As New Dictionary(Of String, Integer)
 
     Public Sub New()
         Root = AppDomain.CurrentDomain.BaseDirectory
@@ -29,13 +31,17 @@ Public Class WebHostFixture
             End Using
         End Using
         For Each part In Parts
+            Dim listener As New TcpListener(IPAddress.Loopback, 0)
+            listener.Start()
+            Ports(part) = CType(listener.LocalEndpoint, IPEndPoint).Port
+            listener.Stop()
             Dim output As String = ""
-            If Bash("web-start.sh", part, output) <> 0 Then StartErrors(part) = output
+            If Bash("web-start.sh", part & " " & Ports(part).ToString, output) <> 0 Then StartErrors(part) = output
         Next
     End Sub
 
     Public Shared Function Url(part As String, page As String) As String
-        Return "http://127.0.0.1:" & (8000 + CInt(part)).ToString & "/" & page
+        Return "http://127.0.0.1:" & Ports(part).ToString & "/" & page
     End Function
 
     Private Shared Function PortOpen(port As Integer) As Boolean
