@@ -452,6 +452,22 @@ create or replace view tds_sys.sys_objects as
 create or replace view tds_sys.sys_tables as select name, object_id, schema_id, create_date, false as is_ms_shipped, type
   from tds_sys.sys_objects where type = 'U'
 ;;
+create or replace function tds_sys.mssql_type(regtype) returns text language sql immutable as $$
+  select case $1::text when 'integer' then 'int' when 'bigint' then 'bigint' when 'smallint' then 'smallint' when 'boolean' then 'bit'
+    when 'citext' then 'nvarchar' when 'text' then 'nvarchar' when 'character varying' then 'nvarchar'
+    when 'timestamp without time zone' then 'datetime' when 'date' then 'date' when 'uuid' then 'uniqueidentifier' when 'bytea' then 'varbinary'
+    when 'numeric' then 'decimal' when 'double precision' then 'float' when 'real' then 'real' else $1::text end $$
+;;
+create or replace view tds_sys.sys_columns as
+  select c.oid::int as object_id, coalesce(na.name, a.attname)::citext as name, a.attnum::int as column_id,
+    not a.attnotnull as is_nullable, a.attidentity <> '' as is_identity, tds_sys.mssql_type(a.atttypid::regtype)::citext as type_name
+  from pg_attribute a join pg_class c on c.oid = a.attrelid join pg_namespace s on s.oid = c.relnamespace
+    left join tds_sys.names na on na.lname = a.attname
+  where s.nspname = current_schema() and c.relkind in ('r', 'v') and a.attnum > 0 and not a.attisdropped
+;;
+create or replace view tds_sys.syscolumns as
+  select object_id as id, name, column_id::smallint as colid, 0::smallint as xtype from tds_sys.sys_columns
+;;
 create or replace view tds_sys.sys_indexes as
   select c.oid::int as object_id, 1 as index_id, coalesce(nm.name, c.relname)::citext as name, 1::smallint as type
   from pg_class c join pg_namespace s on s.oid = c.relnamespace left join tds_sys.names nm on nm.lname = c.relname
@@ -471,12 +487,6 @@ create or replace view tds_sys.sys_allocation_units as
 create or replace view tds_sys.sys_views as select name, object_id, schema_id, create_date from tds_sys.sys_objects where type = 'V'
 ;;
 create or replace view tds_sys.sys_procedures as select name, object_id, schema_id, create_date from tds_sys.sys_objects where type = 'P'
-;;
-create or replace function tds_sys.mssql_type(regtype) returns text language sql immutable as $$
-  select case $1::text when 'integer' then 'int' when 'bigint' then 'bigint' when 'smallint' then 'smallint' when 'boolean' then 'bit'
-    when 'citext' then 'nvarchar' when 'text' then 'nvarchar' when 'character varying' then 'nvarchar'
-    when 'timestamp without time zone' then 'datetime' when 'date' then 'date' when 'uuid' then 'uniqueidentifier' when 'bytea' then 'varbinary'
-    when 'numeric' then 'decimal' when 'double precision' then 'float' when 'real' then 'real' else $1::text end $$
 ;;
 create or replace view tds_sys.is_columns as
   select db_name() as table_catalog, 'dbo'::citext as table_schema, coalesce(nt.name, c.relname)::citext as table_name,

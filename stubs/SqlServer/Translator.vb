@@ -456,7 +456,7 @@ Public Module Translator
                         out.Add(QuoteIdent(t.Text))
                     ElseIf PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
                         out.Add(QuoteIdent(t.Text))
-                    ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" OrElse t.Upper = "SYSUSERS" Then
+                    ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" OrElse t.Upper = "SYSUSERS" OrElse t.Upper = "SYSCOLUMNS" Then
                         out.Add("tds_sys." & t.Text.ToLowerInvariant())
                     Else
                         out.Add(t.Text)
@@ -503,12 +503,12 @@ Public Module Translator
         Dim schema = If(n >= 2, names(n - 2).ToLowerInvariant(), "")
         Dim q = Function(x As String) If(x = "*", "*", QuoteIdent(x))
         If n >= 2 AndAlso schema = "information_schema" Then Return "tds_sys.is_" & lastLower
-        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers") AndAlso schema = "sys" Then Return "tds_sys." & lastLower
+        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers" OrElse lastLower = "syscolumns") AndAlso schema = "sys" Then Return "tds_sys." & lastLower
         If n >= 2 AndAlso schema = "sys" Then
             If lastLower = "server_principals" OrElse lastLower = "sql_logins" Then Return "tds_sys.sys_server_principals"
             Return "tds_sys.sys_" & lastLower
         End If
-        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
+        If (lastLower = "sysdatabases" OrElse lastLower = "syslogins" OrElse lastLower = "sysobjects" OrElse lastLower = "sysusers" OrElse lastLower = "syscolumns") AndAlso (n = 1 OrElse schema = "dbo" OrElse schema = "") Then Return "tds_sys." & lastLower
         ' drop the dbo schema (db.dbo.t, db..t, dbo.t, dbo.t.col); a database name before it is the PostgreSQL schema
         Dim dboAt = names.FindIndex(Function(x) x = "" OrElse x.Equals("dbo", StringComparison.OrdinalIgnoreCase))
         If dboAt >= 0 AndAlso dboAt < n - 1 Then
