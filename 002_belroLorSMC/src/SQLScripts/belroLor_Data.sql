@@ -288,12 +288,16 @@ INSERT INTO tbl_ChangeRequestStatus (ChangeRequestStatusTitle) VALUES (N'Reopene
 INSERT INTO tbl_ChangeRequestStatus (ChangeRequestStatusTitle) VALUES (N'Logged')
 INSERT INTO tbl_ChangeRequestStatus (ChangeRequestStatusTitle) VALUES (N'Archived')
 GO
--- Task statuses.
-INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Open')
-INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'In Progress')
+-- Task statuses: 1 completed, 8 archived and 9 logged for later (BelroLorScheduler opens it as 3) are the ones the code tests for.
 INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Completed')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'In Progress')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Open')
 INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'On Hold')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Reopened')
 INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Cancelled')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Removed From Service')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Archived')
+INSERT INTO tbl_ActionStatus (ActionStatus) VALUES (N'Logged')
 GO
 -- Priorities.
 INSERT INTO tbl_Priority (PriorityDesc) VALUES (N'Low')
