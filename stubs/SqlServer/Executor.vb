@@ -585,7 +585,8 @@ Public Class Executor
                 Run("SET datestyle TO ISO, " & If(f.StartsWith("D"), "DMY", If(f.StartsWith("Y"), "YMD", "MDY")))
             Case "ROWCOUNT", "TEXTSIZE", "ANSI_NULLS", "QUOTED_IDENTIFIER", "XACT_ABORT", "TRANSACTION", "LANGUAGE", "DATEFIRST", "LOCK_TIMEOUT",
                  "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "ANSI_WARNINGS", "ANSI_PADDING", "DEADLOCK_PRIORITY", "NUMERIC_ROUNDABORT",
-                 "IMPLICIT_TRANSACTIONS", "FMTONLY", "STATISTICS", "ANSI_NULL_DFLT_ON", "ANSI_DEFAULTS", "CURSOR_CLOSE_ON_COMMIT", "NOEXEC"
+                 "IMPLICIT_TRANSACTIONS", "FMTONLY", "STATISTICS", "ANSI_NULL_DFLT_ON", "ANSI_DEFAULTS", "CURSOR_CLOSE_ON_COMMIT", "NOEXEC",
+                 "NO_BROWSETABLE", "ANSI_NULL_DFLT_OFF", "FORCEPLAN", "SHOWPLAN_TEXT", "SHOWPLAN_ALL", "SHOWPLAN_XML", "CONTEXT_INFO", "QUERY_GOVERNOR_COST_LIMIT"
                 ' session options PostgreSQL has no counterpart for (or already behaves so)
             Case Else
                 Throw New TSqlException(195, "'" & toks(1).Text & "' is not a recognized SET option.", 15)

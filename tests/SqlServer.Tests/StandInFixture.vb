@@ -5,6 +5,8 @@ Imports System.Net.Sockets
 
 Public Class StandInFixture
     Public Const Password As String = "StandIn#1433"
+    ''' <summary>The stand-in's port: 1433 unless SQLSTANDIN_PORT says otherwise (as for scripts/db-up.sh).</summary>
+    Public Shared ReadOnly Port As Integer = If(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT") Is Nothing, 1433, CInt(Environment.GetEnvironmentVariable("SQLSTANDIN_PORT")))
     Public ReadOnly Database As String = "StandInTests"
 
     Public Sub New()
@@ -24,7 +26,7 @@ Public Class StandInFixture
 
     Private Shared Function PortOpen() As Boolean
         Try
-            Using t As New TcpClient("127.0.0.1", 1433)
+            Using t As New TcpClient("127.0.0.1", Port)
                 Return True
             End Using
         Catch ex As SocketException
@@ -33,7 +35,7 @@ Public Class StandInFixture
     End Function
 
     Public Shared Function ConnectionString(db As String, Optional password As String = Password) As String
-        Return "Data Source=127.0.0.1;Initial Catalog=" & db & ";User ID=sa;Password=" & password
+        Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & db & ";User ID=sa;Password=" & password
     End Function
 
     Public Shared Function Open(db As String) As SqlConnection
