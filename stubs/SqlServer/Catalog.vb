@@ -142,6 +142,10 @@ create or replace function public.upper(citext) returns citext language sql immu
 ;;
 create or replace function public.lower(citext) returns citext language sql immutable as $$ select pg_catalog.lower($1::text)::citext $$
 ;;
+create or replace function public.tds_isnull(anycompatible, anycompatible) returns anycompatible language sql immutable as $$ select coalesce($1, $2) $$
+;;
+create or replace function public.tds_isnull(boolean, integer) returns boolean language sql immutable as $$ select coalesce($1, $2 <> 0) $$
+;;
 create or replace function public.space(int) returns text language sql immutable as $$ select repeat(' ', $1) $$
 ;;
 create or replace function public.replicate(text, int) returns text language sql immutable as $$ select repeat($1, $2) $$

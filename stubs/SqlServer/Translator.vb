@@ -563,8 +563,12 @@ Public Module Translator
             Case "COLLATE"
                 Return i + 2
             Case "ISNULL"
+                ' ISNULL(bitcol, 0) must work too: with 0 or 1 as fallback a function that also takes a bit
                 If callOpen Then
-                    out.Add("coalesce")
+                    Dim close = MatchParen(toks, i + 1, e)
+                    Dim args = SplitTop(toks, i + 2, close)
+                    Dim zeroOne = args.Count = 2 AndAlso args(1).Item2 - args(1).Item1 = 1 AndAlso (toks(args(1).Item1).Text = "0" OrElse toks(args(1).Item1).Text = "1")
+                    out.Add(If(zeroOne, "tds_isnull", "coalesce"))
                     Return i + 1
                 End If
             Case "DATEDIFF", "DATEADD", "DATEPART", "DATENAME"

@@ -325,6 +325,7 @@ Public Class StandInTests
             Assert.Equal("Low", Scalar(c, "SELECT Risk FROM tbl_Risk WHERE Code = 5"))
             Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE RiskID LIKE '%2%'")))
             Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE Active = 'True'")))
+            Assert.Equal(1, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE ISNULL(Active, 0) = 0")))
             ' string column alias, LEN without trailing spaces, ISNULL, CASE, CHARINDEX
             Using r = New SqlCommand("SELECT LEN('ab  ') As 'Length', ISNULL(NULL, N'none') AS Fallback, CASE WHEN CHARINDEX('IG', Risk) > 0 THEN 'yes' ELSE 'no' END AS Found FROM tbl_Risk WHERE RiskID = 2", c).ExecuteReader()
                 Assert.True(r.Read())
