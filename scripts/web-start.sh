@@ -19,19 +19,13 @@ RUN=$ROOT/.run/web/$NUM
 SITE=$RUN/site
 SOCK=$RUN/fastcgi.sock
 
-bash "$ROOT/scripts/web-stop.sh" "$NUM" >/dev/null 2>&1 || true
 mkdir -p "$RUN/tmp"
 
-# Build when the output is missing or a source of the part or of a project it references is newer.
+# Build (dotnet build does only what is out of date in the part and the projects it references).
+dotnet build "$PROJ" -nologo -v q -clp:ErrorsOnly > "$RUN/build.log" 2>&1 || { cat "$RUN/build.log"; exit 1; }
 OUT=$(dotnet msbuild "$PROJ" -nologo -getProperty:TargetPath 2>/dev/null | tail -1)
-DEPS="$SRC"
-for r in $(grep -o 'ProjectReference Include="[^"]*"' "$PROJ" | sed 's/.*Include="//;s/"$//;s#\\#/#g'); do
-  DEPS="$DEPS $(dirname "$(cd "$SRC" && readlink -f "$r")")"
-done
-if [ ! -f "$OUT" ] || [ -n "$(find $DEPS \( -name bin -o -name obj \) -prune -o -type f \( -name '*.vb' -o -name '*.cs' -o -name '*proj' \) -newer "$OUT" -print -quit)" ]; then
-  dotnet build "$PROJ" -nologo -v q -clp:ErrorsOnly > "$RUN/build.log" 2>&1 || { cat "$RUN/build.log"; exit 1; }
-  OUT=$(dotnet msbuild "$PROJ" -nologo -getProperty:TargetPath 2>/dev/null | tail -1)
-fi
+
+bash "$ROOT/scripts/web-stop.sh" "$NUM" >/dev/null 2>&1 || true
 
 # The site: the part's markup, config and content files, and bin (the build output).
 rm -rf "$SITE"; mkdir -p "$SITE/bin"
