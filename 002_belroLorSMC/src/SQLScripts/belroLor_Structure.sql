@@ -2017,7 +2017,7 @@ GO
 
 CREATE TABLE [dbo].[tbl_QueueDueDates] (
 	[AbsoluteMins] bit NULL DEFAULT 0,
-	[DisplayLabel] bit NULL DEFAULT 0,
+	[DisplayLabel] nvarchar(255) NULL,
 	[NumMins] int NULL,
 	[PriorityID] int NULL,
 	[QueueID] int NULL
