@@ -788,6 +788,13 @@ Public Class Executor
         If value Is Nothing OrElse TypeOf value Is DBNull OrElse ty Is Nothing Then Return If(value, DBNull.Value)
         If ty.IsString AndAlso TypeOf value Is String Then Return value
         If ty.PgType = "integer" AndAlso (TypeOf value Is Integer) Then Return value
+        If ty.PgType = "boolean" AndAlso TypeOf value Is Boolean Then Return value
+        If ty.PgType = "bigint" AndAlso (TypeOf value Is Long OrElse TypeOf value Is Integer) Then Return Convert.ToInt64(value)
+        If ty.PgType = "smallint" AndAlso (TypeOf value Is Short OrElse TypeOf value Is Integer) AndAlso Math.Abs(Convert.ToInt32(value)) < 32768 Then Return value
+        If ty.PgType.StartsWith("timestamp") AndAlso TypeOf value Is Date Then Return value
+        If ty.PgType = "uuid" AndAlso TypeOf value Is Guid Then Return value
+        If ty.PgType = "double precision" AndAlso TypeOf value Is Double Then Return value
+        If ty.PgType = "bytea" AndAlso TypeOf value Is Byte() Then Return value
         ' let PostgreSQL convert, as SQL Server would
         Return Scalar("SELECT CAST(" & Translator.ValueLiteral(value) & " AS " & ty.PgType & ")")
     End Function
