@@ -454,7 +454,7 @@ Public Module Translator
                         ' temporary table: SELECT ... INTO #t makes a temporary table in PostgreSQL too
                         If i > s AndAlso toks(i - 1).IsWord("INTO") AndAlso Not (i - 2 >= s AndAlso toks(i - 2).IsWord("INSERT")) Then out.Add("TEMP")
                         out.Add(QuoteIdent(t.Text))
-                    ElseIf PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e) Then
+                    ElseIf t.Text.IndexOf("#"c) > 0 OrElse t.Text.IndexOf("$"c) > 0 OrElse (PgReserved.Contains(t.Text) AndAlso Not IsKeywordUse(toks, i, e)) Then
                         out.Add(QuoteIdent(t.Text))
                     ElseIf t.Upper = "SYSDATABASES" OrElse t.Upper = "SYSLOGINS" OrElse t.Upper = "SYSOBJECTS" OrElse t.Upper = "SYSUSERS" OrElse t.Upper = "SYSCOLUMNS" Then
                         out.Add("tds_sys." & t.Text.ToLowerInvariant())
