@@ -249,6 +249,16 @@ Public Class StandInTests
             Assert.Equal("Printer jam", Scalar(c, "SELECT Subject FROM tbl_Calls WHERE Subject LIKE 'PRINTER%'"))
             Assert.Equal("jam", Scalar(c, "SELECT RIGHT(Subject, 3) FROM tbl_Calls WHERE CallID = 1"))
 
+            ' a reader loaded into a DataTable (schema from the column metadata)
+            Dim users As New DataTable()
+            Using r = New SqlCommand("SELECT * FROM tbl_Users", c).ExecuteReader()
+                users.Load(r)
+            End Using
+            Assert.Equal(GetType(Integer), users.Columns("UserID").DataType)
+            Assert.Equal(GetType(Boolean), users.Columns("LogonStatus").DataType)
+            Assert.Equal(GetType(Date), users.Columns("LastLogon").DataType)
+            Assert.Equal("jsmith", users.Rows(0)("Username"))
+
             ' several result sets in one batch, read into a DataSet
             Dim ds As New DataSet()
             Using da As New SqlDataAdapter("SELECT CallID FROM tbl_Calls ORDER BY CallID; SELECT (SELECT TOP 1 FirstName FROM tbl_Users WHERE UserID = 1) As First", c)
@@ -363,5 +373,27 @@ Public Class StandInTests
                 Assert.Equal("master", c.Database)
             End Using
         Next
+    End Sub
+    <Fact>
+    Public Sub ProceduralBatchRunsStatementByStatement()
+        Using c = _f.Open()
+            Dim batch = "DECLARE @i int = 0, @s nvarchar(100) = N''" & vbCrLf &
+                        "WHILE @i < 3" & vbCrLf &
+                        "BEGIN" & vbCrLf &
+                        "    SET @i = @i + 1" & vbCrLf &
+                        "    SET @s = @s + CAST(@i AS nvarchar(10))" & vbCrLf &
+                        "END" & vbCrLf &
+                        "BEGIN TRY" & vbCrLf &
+                        "    SELECT 1 / 0" & vbCrLf &
+                        "END TRY" & vbCrLf &
+                        "BEGIN CATCH" & vbCrLf &
+                        "    SET @s = @s + N'!'" & vbCrLf &
+                        "END CATCH" & vbCrLf &
+                        "SELECT @s AS Result"
+            Assert.Equal("123!", Scalar(c, batch))
+            Dim ex = Assert.Throws(Of SqlException)(Sub() Scalar(c, "RAISERROR('Queue %s is closed', 16, 1, 'Support')"))
+            Assert.Equal("Queue Support is closed", ex.Errors(0).Message)
+            Assert.Equal(16, CInt(ex.Class))
+        End Using
     End Sub
 End Class
