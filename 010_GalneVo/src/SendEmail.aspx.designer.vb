@@ -46,7 +46,7 @@ Partial Public Class sendemail
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MB1_ As Global.AlreRen.ixvadorMenuDN2.ixvadorMenuControl
+    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN2.versaMenuControl
 
     '''<summary>
     '''divButtonSend control.

@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="getattachment.aspx.vb" Inherits="GalneVo.getattachment" %>
