@@ -34,6 +34,7 @@ Public Class Executor
     Private _rowCount As Long
     Private ReadOnly _identityInsert As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
     Private ReadOnly _savepoints As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly _prepared As New Dictionary(Of Integer, Tuple(Of String, String))
     Private Shared ReadOnly ParsedBodies As New ConcurrentDictionary(Of String, List(Of Stmt))()
 
     Public Sub New(session As TdsSession)
@@ -200,6 +201,10 @@ Public Class Executor
         If c.ProcName Is Nothing Then
             Select Case c.ProcId
                 Case 10 : name = "sp_executesql"
+                Case 11 : name = "sp_prepare"
+                Case 12 : name = "sp_execute"
+                Case 13 : name = "sp_prepexec"
+                Case 15 : name = "sp_unprepare"
                 Case Else : name = "sp_procid" & c.ProcId
             End Select
         End If
@@ -221,6 +226,37 @@ Public Class Executor
                 For k = first To c.Params.Count - 1
                     If c.Params(k).IsOutput Then outputs.Add(Tuple.Create(k, c.Params(k), args(k - first).Value))
                 Next
+            ElseIf shortName = "sp_prepare" OrElse shortName = "sp_prepexec" OrElse shortName = "sp_execute" OrElse shortName = "sp_unprepare" Then
+                ' SqlCommand.Prepare(): the statement is kept under a handle and run by sp_execute
+                Dim handle As Integer
+                Dim first As Integer
+                If shortName = "sp_unprepare" Then
+                    _prepared.Remove(Convert.ToInt32(c.Params(0).Value))
+                    first = c.Params.Count
+                ElseIf shortName = "sp_execute" Then
+                    handle = Convert.ToInt32(c.Params(0).Value)
+                    If Not _prepared.ContainsKey(handle) Then Throw New TSqlException(8179, "Could not find prepared statement with handle " & handle & ".")
+                    first = 1
+                Else
+                    handle = _prepared.Count + 1
+                    While _prepared.ContainsKey(handle)
+                        handle += 1
+                    End While
+                    _prepared(handle) = Tuple.Create(ToStr(c.Params(2).Value), ToStr(c.Params(1).Value))
+                    outputs.Add(Tuple.Create(0, c.Params(0), CObj(handle)))
+                    first = If(shortName = "sp_prepare", c.Params.Count, 3)
+                End If
+                If first < c.Params.Count OrElse shortName = "sp_execute" OrElse shortName = "sp_prepexec" Then
+                    Dim stmt = _prepared(handle)
+                    Dim args As New List(Of ProcArg)
+                    For k = first To c.Params.Count - 1
+                        args.Add(New ProcArg With {.Name = c.Params(k).Name, .Value = c.Params(k).Value, .IsOutput = c.Params(k).IsOutput})
+                    Next
+                    ExecuteSql(stmt.Item1, stmt.Item2, args)
+                    For k = first To c.Params.Count - 1
+                        If c.Params(k).IsOutput Then outputs.Add(Tuple.Create(k, c.Params(k), args(k - first).Value))
+                    Next
+                End If
             Else
                 Dim args As New List(Of ProcArg)
                 For Each p In c.Params

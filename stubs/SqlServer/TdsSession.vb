@@ -21,6 +21,8 @@ Public Class TdsSession
     Private _loginDatabase As String
     Public Executor As Executor
     Public Shared ServerVersion As Version = New Version(11, 0, 7001, 0)
+    ''' <summary>SQLSTANDIN_TRACE=1 logs every batch and RPC call.</summary>
+    Public Shared ReadOnly Trace As Boolean = Environment.GetEnvironmentVariable("SQLSTANDIN_TRACE") = "1"
 
     Public Sub New(client As TcpClient)
         _client = client
@@ -229,11 +231,13 @@ Public Class TdsSession
         Select Case type
             Case PktSqlBatch
                 Dim sql = Encoding.Unicode.GetString(body, r.Pos, body.Length - r.Pos)
+                If Trace Then Console.Error.WriteLine("batch: " & sql)
                 Executor.ExecuteBatchRequest(sql)
             Case PktRpc
                 Dim more = True
                 While more AndAlso Not r.AtEnd
                     Dim call1 = ReadRpc(r)
+                    If Trace Then Console.Error.WriteLine("rpc: " & If(call1.ProcName, "#" & call1.ProcId) & " " & String.Join(", ", call1.Params.Select(Function(p) p.Name & "=" & TdsType.ToText(p.Value))))
                     more = Executor.ExecuteRpcRequest(call1, Not r.AtEnd)
                     If Not r.AtEnd Then
                         Dim sep = r.Data(r.Pos)

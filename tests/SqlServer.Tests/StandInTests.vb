@@ -259,6 +259,15 @@ Public Class StandInTests
             Assert.Equal(GetType(Date), users.Columns("LastLogon").DataType)
             Assert.Equal("jsmith", users.Rows(0)("Username"))
 
+            ' a prepared command run twice with other values
+            Using cmd As New SqlCommand("SELECT Subject FROM tbl_Calls WHERE CallID = @CallID", c)
+                cmd.Parameters.Add("@CallID", SqlDbType.Int).Value = 1
+                cmd.Prepare()
+                Assert.Equal("Printer jam", cmd.ExecuteScalar())
+                cmd.Parameters("@CallID").Value = 2
+                Assert.Equal("Mail down", cmd.ExecuteScalar())
+            End Using
+
             ' several result sets in one batch, read into a DataSet
             Dim ds As New DataSet()
             Using da As New SqlDataAdapter("SELECT CallID FROM tbl_Calls ORDER BY CallID; SELECT (SELECT TOP 1 FirstName FROM tbl_Users WHERE UserID = 1) As First", c)
