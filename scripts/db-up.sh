@@ -65,7 +65,7 @@ SQLSTANDIN_PG="$PGCONN" nohup mono "$EXE" --port "$PORT" >>"$RUN/sqlserver.log" 
 echo $! > "$RUN/sqlserver.pid"
 for i in $(seq 1 120); do
   if port_open "$PORT"; then exit 0; fi
-  if ! kill -0 "$(cat "$RUN/sqlserver.pid")" 2>/dev/null; then cat "$RUN/sqlserver.log"; exit 1; fi
+  if ! kill -0 "$(cat "$RUN/sqlserver.pid")" 2>/dev/null; then tail -40 "$RUN/sqlserver.log"; exit 1; fi
   sleep 0.5
 done
-echo "SQL Server stand-in did not answer on port $PORT" >&2; cat "$RUN/sqlserver.log"; exit 1
+echo "SQL Server stand-in did not answer on port $PORT" >&2; tail -40 "$RUN/sqlserver.log"; exit 1
