@@ -399,7 +399,6 @@ Public Class Executor
         Dim toks = st.Toks
         If toks.Count = 0 Then Return
         Dim w = toks(0).Upper
-        Dim w1 = If(toks.Count > 1, toks(1).Upper, "")
         Select Case w
             Case "SELECT"
                 If IsAssignSelect(toks) Then
@@ -939,7 +938,8 @@ Public Class Executor
         End Try
         For k = 0 To args.Count - 1
             If args(k).IsOutput Then
-                Dim d = If(String.IsNullOrEmpty(args(k).Name), decls(k), decls.First(Function(x) x.Name.Equals(args(k).Name, StringComparison.OrdinalIgnoreCase)))
+                Dim argName = args(k).Name
+                Dim d = If(String.IsNullOrEmpty(argName), decls(k), decls.First(Function(x) x.Name.Equals(argName, StringComparison.OrdinalIgnoreCase)))
                 args(k).Value = sc.Vars(d.Name).Value
             End If
         Next

@@ -367,7 +367,6 @@ Public Module Translator
         For k = fromAt To If(orderAt > 0, orderAt, at) - 1
             res.Add(toks(k))
         Next
-        Dim removed = pathEnd - (res.Count - (selAt + 1)) - (selAt + 1)
         For k = pathEnd To toks.Count - 1
             res.Add(toks(k))
         Next
