@@ -639,6 +639,7 @@ Public Class briteLio
 
         blnCriticalError = False
         MailOut.LogFile = strDebugLogFileName
+        MailOut.SettingCodes = MailOutSettingCodes.CRM
         dsAttachments.Clear()
         Dim sql As String = ""
         ' Rows are processed oldest first by DateEntered. Only rows still flagged SendMail = 1

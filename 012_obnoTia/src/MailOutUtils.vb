@@ -5,7 +5,7 @@ Imports Quiksoft.EasyMail
 ''' Sends prepared EasyMail messages through one SMTP server per call and records each step in
 ''' LogFile. SendMailErrorMessage holds the text of the last failure.
 ''' </summary>
-Public Class MailOutUtils
+Partial Public Class MailOutUtils
 
     Private strLogFile As String
     Private strSendMailErrorMessage As String
@@ -262,6 +262,7 @@ Public Class MailOutUtils
             '\\If StartTLS option therefore must set option here
             objSSL.StartTLS = blnFAXSMTPStartTLS
         End If
+        ApplySettingCodes(objSMTP.SMTPServers(0), objSSL, intFaxSMTPAuthentication, intFAXSMTPSSLTLS)
 
         ' Cleared at the start of each send so that a non-empty value always belongs to this
         ' call.
@@ -465,6 +466,7 @@ Public Class MailOutUtils
             '\\If StartTLS option therefore must set option here
             objSSL.StartTLS = blnSMTPStartTLS
         End If
+        ApplySettingCodes(objSMTP.SMTPServers(0), objSSL, intSMTPAuthenticationMode, intSMTPSSLTLS)
 
         strSendMailErrorMessage = ""
 
