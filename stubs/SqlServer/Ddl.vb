@@ -276,8 +276,12 @@ Public Module Ddl
     Private Sub CreateView(ex As Executor, st As Stmt, j As Integer, ctx As ITranslateContext, replace As Boolean)
         Dim toks = st.Toks
         Dim asAt = toks.FindIndex(j, Function(t) t.IsWord("AS"))
-        For Each t In toks
-            If t.Kind = TokKind.Ident OrElse t.Kind = TokKind.QIdent Then Catalog.RememberName(t.Text)
+        ' the spelling of the view's columns: qualified names, aliases and plain names in the select list
+        For q = j To toks.Count - 1
+            Dim t = toks(q)
+            If t.Kind <> TokKind.Ident AndAlso t.Kind <> TokKind.QIdent Then Continue For
+            If q = j OrElse toks(q - 1).IsOp(".") OrElse toks(q - 1).IsWord("AS") OrElse
+               (q + 1 < toks.Count AndAlso (toks(q + 1).IsOp(",") OrElse toks(q + 1).IsWord("FROM"))) Then Catalog.RememberName(t.Text)
         Next
         Dim body = toks.GetRange(asAt + 1, toks.Count - asAt - 1)
         Dim head = Translator.Translate(toks, j, asAt, ctx)
