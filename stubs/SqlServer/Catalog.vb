@@ -146,6 +146,10 @@ create or replace function public.tds_isnull(anycompatible, anycompatible) retur
 ;;
 create or replace function public.tds_isnull(boolean, integer) returns boolean language sql immutable as $$ select coalesce($1, $2 <> 0) $$
 ;;
+create or replace function public.round(double precision, int) returns double precision language sql immutable as $$ select round($1::numeric, $2)::double precision $$
+;;
+create or replace function public.round(numeric, int, int) returns numeric language sql immutable as $$ select case when $3 = 0 then round($1, $2) else trunc($1, $2) end $$
+;;
 create or replace function public.space(int) returns text language sql immutable as $$ select repeat(' ', $1) $$
 ;;
 create or replace function public.replicate(text, int) returns text language sql immutable as $$ select repeat($1, $2) $$
