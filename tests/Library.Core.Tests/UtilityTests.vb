@@ -97,3 +97,26 @@ Public Class UtilityTests
     End Sub
 
 End Class
+
+<Collection("LibraryDatabase")>
+Public Class DateFormatToolsTests
+
+    <Fact>
+    Public Sub DateFormatTools_OutsideAWebRequest_TakesRegionAndDatabaseTimezoneFromTheSettings()
+        Dim oGlobalSettings As New GlobalSettings
+        oGlobalSettings.ConnectionString = LibraryDatabase.ConnectionString
+        oGlobalSettings.LoadGlobalSettings()
+        Dim savedCulture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        Try
+            Dim oDateFormatTools As New DateFormatTools
+            Assert.Equal(-1, oDateFormatTools.Region)
+            Assert.Equal("UTC", oDateFormatTools.DatabaseTimezone)
+            Assert.Equal("03/05/2026 14:07:09", oDateFormatTools.DisplayFormat(New Date(2026, 3, 5, 14, 7, 9)))
+            Assert.Equal("", New CRMDateFormatTools().DisplayFormat(DBNull.Value))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = savedCulture
+        End Try
+    End Sub
+
+End Class
