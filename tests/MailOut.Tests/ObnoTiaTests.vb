@@ -1,0 +1,104 @@
+' The jobs of 012 obnoTia: rows put into the database, one timer tick of the service, then the mails the local SMTP
+' server took and the rows the service changed. Each test switches the EasyMail stand-in to licensed itself.
+<Collection("MailOut")>
+Public Class ObnoTiaTests
+
+    Private ReadOnly _svc As ObnoTiaService
+
+    Public Sub New(host As MailOutHost)
+        _svc = host.ObnoTia
+    End Sub
+
+    Private Shared Function Unique(strText As String) As String
+        Return strText & " " & Guid.NewGuid().ToString("N").Substring(0, 8)
+    End Function
+
+    Private Sub TickLicensed()
+        MailOutHost.Licensed(True)
+        _svc.Tick()
+    End Sub
+
+    ''' <summary>A call in the tests' queue, requested by requestor@localhost.</summary>
+    Private Shared Function NewCall(strSubject As String, Optional dueDate As Object = Nothing) As Integer
+        Dim intCallID = CInt(MailOutHost.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
+        MailOutHost.Run("INSERT INTO tbl_Calls (CallID, QueueID, SiteID, CallStatusID, Subject, Description, Email, FirstName, LastName, DateEntered, DueDate, UserID, GroupID, PriorityID) " &
+            "VALUES (@id, @q, 1, 1, @s, 'Description', @e, 'Rita', 'Requestor', GETDATE(), @d, 0, 1, 2)",
+            New SqlParameter("@id", intCallID), New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@s", strSubject),
+            New SqlParameter("@e", MailOutHost.Address("requestor")), New SqlParameter("@d", If(dueDate, DateTime.Now.AddDays(2))))
+        Return intCallID
+    End Function
+
+    ''' <summary>An audit row of a record waiting for the mailer (SendMail = 1); returns its ActionCount.</summary>
+    Private Shared Function NewAudit(strTable As String, strIDColumn As String, intID As Integer, intActionID As Integer, strSubject As String, strNotes As String, Optional strMailCc As String = "") As Integer
+        Dim intCount = CInt(MailOutHost.Scalar("SELECT ISNULL(MAX(ActionCount), 0) + 1 FROM " & strTable))
+        MailOutHost.Run("INSERT INTO " & strTable & " (ActionCount, " & strIDColumn & ", ActionID, ActionDate, PerformedOn, UserID, Description, Subject, Notes, MailCc, SendMail, SiteID) " &
+            "VALUES (@n, @id, @a, GETDATE(), GETDATE(), 0, 'Test', @s, @t, @cc, 1, 1)",
+            New SqlParameter("@n", intCount), New SqlParameter("@id", intID), New SqlParameter("@a", intActionID),
+            New SqlParameter("@s", strSubject), New SqlParameter("@t", strNotes), New SqlParameter("@cc", strMailCc))
+        Return intCount
+    End Function
+
+    Private Shared Function SendMailFlag(strTable As String, intActionCount As Integer) As Integer
+        Return CInt(MailOutHost.Scalar("SELECT SendMail FROM " & strTable & " WHERE ActionCount = @n", New SqlParameter("@n", intActionCount)))
+    End Function
+
+    <Fact>
+    Public Sub CallAuditRow_IsMailedToTheRequestorAndTheCallWatchers_AndItsFlagCleared()
+        Dim strSubject = Unique("Your call is logged")
+        Dim intCallID = NewCall(strSubject)
+        MailOutHost.Run("INSERT INTO tbl_CallWatchers (CallID, Email) VALUES (@c, @e)", New SqlParameter("@c", intCallID), New SqlParameter("@e", MailOutHost.Address("watcher")))
+        MailOutHost.Run("DELETE FROM tbl_SystemActions WHERE ActionID = 21; INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (21, 'Open Confirmation', 1)")
+        MailOutHost.Run("UPDATE tbl_Queues SET CWSubject = 'Watched call updated', CWMessage = 'A call you watch was updated.' WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
+        Dim intCount = NewAudit("tbl_CallAudit", "CallID", intCallID, 21, strSubject, "We have logged your request.")
+
+        TickLicensed()
+
+        Dim mails = MailOutHost.Mails("requestor", strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Equal(MailOutHost.QueueAddress, mails(0).From.Mailboxes.First().Address)
+        Assert.Contains("We have logged your request.", mails(0).HtmlBody)
+        Assert.Equal(1, MailOutHost.Mails("watcher", "Watched call updated").Count)
+        Assert.Equal(0, SendMailFlag("tbl_CallAudit", intCount))
+    End Sub
+
+    <Fact>
+    Public Sub CallAuditRow_WhoseDeliveryFails_WritesTheMailDeliveryErrorRow()
+        Dim strSubject = Unique("Undeliverable update")
+        Dim intCallID = NewCall(strSubject)
+        ' the local SMTP server refuses this mailbox
+        Dim intCount = NewAudit("tbl_CallAudit", "CallID", intCallID, 21, strSubject, "Update text.", "nobody-here@localhost")
+
+        Dim strLog = _svc.LogDuring(AddressOf TickLicensed)
+
+        Assert.Contains("About To Log Mail Delivery Failure For Action Count: " & intCount, strLog)
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 19", New SqlParameter("@c", intCallID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(strSubject, dt.Rows(0)("Subject"))
+        Assert.Contains("Update text.", CStr(dt.Rows(0)("Notes")))
+        Assert.Equal(0, MailOutHost.Mails("requestor", strSubject).Count)
+    End Sub
+
+    <Fact>
+    Public Sub WithoutTheEasyMailLicence_NothingIsSent_AndTheFailureIsLogged()
+        Dim strSubject = Unique("Unlicensed")
+        Dim intCallID = NewCall(strSubject)
+        Dim intCount = NewAudit("tbl_CallAudit", "CallID", intCallID, 21, strSubject, "Some notes.")
+        MailOutHost.Licensed(False)
+
+        Dim strLog = _svc.LogDuring(AddressOf _svc.Tick)
+
+        Assert.Contains("EasyMail SMTP: the license key is not valid.", strLog)
+        Assert.Equal(0, MailOutHost.Mails("requestor", strSubject).Count)
+        MailOutHost.Run("UPDATE tbl_CallAudit SET SendMail = 0 WHERE CallID = @c", New SqlParameter("@c", intCallID))
+    End Sub
+
+    <Fact>
+    Public Sub EachTick_WritesTheHeartbeat()
+        MailOutHost.Run("UPDATE tbl_ServiceState SET ObnoTia = NULL WHERE RecID = 1")
+        TickLicensed()
+        Dim stamp = MailOutHost.Scalar("SELECT ObnoTia FROM tbl_ServiceState WHERE RecID = 1")
+        Assert.IsType(Of DateTime)(stamp)
+        Assert.True(Math.Abs((CDate(stamp) - DateTime.Now).TotalMinutes) < 2)
+    End Sub
+
+End Class
