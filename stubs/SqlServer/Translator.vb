@@ -571,7 +571,7 @@ Public Module Translator
                     Return i + 1
                 End If
             Case "DATEDIFF", "DATEADD", "DATEPART", "DATENAME"
-                If callOpen AndAlso i + 2 < e AndAlso (toks(i + 2).Kind = TokKind.Ident OrElse toks(i + 2).Kind = TokKind.Str) Then
+                If callOpen AndAlso i + 2 < e AndAlso (toks(i + 2).Kind = TokKind.Ident OrElse toks(i + 2).Kind = TokKind.QIdent OrElse toks(i + 2).Kind = TokKind.Str) Then
                     Dim close = MatchParen(toks, i + 1, e)
                     Dim args = SplitTop(toks, i + 3, close)
                     Dim sb As New StringBuilder(t.Text.ToLowerInvariant() & "(" & Literal(toks(i + 2).Text))

@@ -339,6 +339,7 @@ Public Class StandInTests
             StandInFixture.Run(c, "INSERT INTO tbl_Risk VALUES (1, N'Low', N'5', 1, GETDATE()); INSERT INTO tbl_Risk VALUES (2, N'High', N'7', 0, '2001/02/03 04:05:06'); INSERT INTO tbl_Risk VALUES (12, N'Medium', N'9', 1, GETDATE())")
             ' a time alone as a date, formatted by style 108
             Assert.Equal("01:02:05", Scalar(c, "SELECT CONVERT(varchar(20), DATEADD(second, 3725, '00:00.00'), 108)"))
+            Assert.Equal(90, CInt(Scalar(c, "SELECT DATEDIFF([Minute], '2024-01-01 10:00:00', '2024-01-01 11:30:59')")))
             ' a string compared with a date, a number with a string, a number with LIKE, a bit with 'True'
             Assert.Equal(2, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Risk WHERE Logged BETWEEN CONVERT(nvarchar(10), GETDATE(), 111) AND GETDATE()")))
             Assert.Equal("Low", Scalar(c, "SELECT Risk FROM tbl_Risk WHERE Code = 5"))
