@@ -407,14 +407,14 @@ Public Class Executor
                     RunQuery(toks, sc, &HC1)
                 End If
             Case "INSERT"
-                RunQuery(WithColumnList(toks), sc, &HC3)
+                RunQuery(EmptyStringsAsZero(WithColumnList(toks)), sc, &HC3)
                 Dim target = toks.Skip(1).FirstOrDefault(Function(x) Not x.IsWord("INTO"))
                 If target IsNot Nothing AndAlso _identityInsert.Count > 0 Then
                     For Each tname In _identityInsert.ToList()
                         Reseed(tname)
                     Next
                 End If
-            Case "UPDATE" : RunQuery(toks, sc, &HC5)
+            Case "UPDATE" : RunQuery(EmptyStringsAsZero(toks), sc, &HC5)
             Case "DELETE"
                 ' DELETE t WHERE ... and DELETE t FROM t WHERE ...: FROM is optional in T-SQL
                 If toks.Count > 2 AndAlso Not toks(1).IsWord("FROM", "TOP") Then
@@ -676,6 +676,69 @@ Public Class Executor
         Next
         res.Add(New Token(TokKind.Op, ")", 0))
         res.AddRange(toks.Skip(k))
+        Return res
+    End Function
+
+    ''' <summary>SQL Server stores '' given for a number or bit column as 0 (and for a date as 1900-01-01):
+    ''' in INSERT ... VALUES and UPDATE ... SET the empty strings meant for such columns are written so.</summary>
+    Private Function EmptyStringsAsZero(toks As List(Of Token)) As List(Of Token)
+        If Not toks.Any(Function(t) t.Kind = TokKind.Str AndAlso t.Text = "") Then Return toks
+        Dim isInsert = toks(0).IsWord("INSERT")
+        Dim k = 1
+        If k < toks.Count AndAlso toks(k).IsWord("INTO") Then k += 1
+        While k + 1 < toks.Count AndAlso toks(k + 1).IsOp(".")
+            k += 2
+        End While
+        If k >= toks.Count OrElse (toks(k).Kind <> TokKind.Ident AndAlso toks(k).Kind <> TokKind.QIdent) Then Return toks
+        Dim table = toks(k).Text.ToLowerInvariant()
+        Dim types As New Dictionary(Of String, String)
+        Using cmd As New NpgsqlCommand("select a.attname::text, format_type(a.atttypid, null) from pg_attribute a join pg_class c on c.oid = a.attrelid " &
+                                       "join pg_namespace n on n.oid = c.relnamespace where c.relname = @t and a.attnum > 0 and not a.attisdropped " &
+                                       "and (n.nspname = current_schema() or n.oid = pg_my_temp_schema())", Pg)
+            cmd.Parameters.AddWithValue("t", table)
+            Using rdr = cmd.ExecuteReader()
+                While rdr.Read()
+                    types(rdr.GetString(0)) = rdr.GetString(1)
+                End While
+            End Using
+        End Using
+        Dim res = New List(Of Token)(toks)
+        Dim fill = Sub(idx As Integer, col As String)
+                       Dim ty As String = Nothing
+                       If Not types.TryGetValue(col.ToLowerInvariant(), ty) Then Return
+                       If ty.StartsWith("timestamp") OrElse ty = "date" Then
+                           res(idx) = New Token(TokKind.Str, "1900-01-01", 0)
+                       ElseIf ty = "integer" OrElse ty = "bigint" OrElse ty = "smallint" OrElse ty = "boolean" OrElse ty = "real" OrElse ty = "double precision" Then
+                           res(idx) = New Token(TokKind.Num, "0", 0)
+                       End If
+                   End Sub
+        If isInsert Then
+            If k + 1 >= toks.Count OrElse Not toks(k + 1).IsOp("(") Then Return toks
+            Dim close = Translator.MatchParen(toks, k + 1)
+            Dim cols = Translator.SplitTop(toks, k + 2, close).Select(Function(r) toks(r.Item1).Text).ToList()
+            Dim q = close + 1
+            If q >= toks.Count OrElse Not toks(q).IsWord("VALUES") Then Return toks
+            q += 1
+            While q < toks.Count AndAlso toks(q).IsOp("(")
+                Dim rowEnd = Translator.MatchParen(toks, q)
+                Dim vals = Translator.SplitTop(toks, q + 1, rowEnd)
+                For v = 0 To Math.Min(vals.Count, cols.Count) - 1
+                    If vals(v).Item2 - vals(v).Item1 = 1 AndAlso toks(vals(v).Item1).Kind = TokKind.Str AndAlso toks(vals(v).Item1).Text = "" Then fill(vals(v).Item1, cols(v))
+                Next
+                q = rowEnd + 1
+                If q < toks.Count AndAlso toks(q).IsOp(",") Then q += 1 Else Exit While
+            End While
+        Else
+            Dim depth = 0
+            For q = k + 1 To toks.Count - 3
+                If toks(q).IsOp("(") Then depth += 1
+                If toks(q).IsOp(")") Then depth -= 1
+                If depth = 0 AndAlso toks(q + 1).IsOp("=") AndAlso toks(q + 2).Kind = TokKind.Str AndAlso toks(q + 2).Text = "" AndAlso
+                   (toks(q).Kind = TokKind.Ident OrElse toks(q).Kind = TokKind.QIdent) AndAlso (q + 3 >= toks.Count OrElse Not toks(q + 3).IsOp(".")) Then
+                    fill(q + 2, toks(q).Text)
+                End If
+            Next
+        End If
         Return res
     End Function
 

@@ -369,6 +369,15 @@ Public Class StandInTests
             StandInFixture.Run(c, "INSERT tbl_Notes VALUES (N'first'); INSERT INTO tbl_Notes VALUES (N'second'); DELETE tbl_Notes WHERE NoteID = 1")
             Assert.Equal("second", Scalar(c, "SELECT Note FROM tbl_Notes WHERE NoteID = 2"))
             Assert.Equal(1, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Notes")))
+            ' '' given for a number, a bit or a date is stored as 0, false, 1900-01-01
+            StandInFixture.Run(c, "INSERT INTO tbl_Risk (RiskID, Risk, Code, Active, Logged) VALUES (20, '', '', '', '')")
+            StandInFixture.Run(c, "UPDATE tbl_Risk SET RiskID = '' WHERE RiskID = 20")
+            Using r = New SqlCommand("SELECT RiskID, Risk, Active, Logged FROM tbl_Risk WHERE Risk = ''", c).ExecuteReader()
+                Assert.True(r.Read())
+                Assert.Equal(0, r.GetInt32(0))
+                Assert.False(r.GetBoolean(2))
+                Assert.Equal(New Date(1900, 1, 1), r.GetDateTime(3))
+            End Using
             ' the console's login check on later server versions
             Assert.NotNull(Scalar(c, "SELECT * FROM [master].[sys].[syslogins] WHERE loginname = 'sa'"))
         End Using
