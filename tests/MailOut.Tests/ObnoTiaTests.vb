@@ -29,13 +29,20 @@ Public Class ObnoTiaTests
     End Function
 
     ''' <summary>An audit row of a record waiting for the mailer (SendMail = 1); returns its ActionCount.</summary>
-    Private Shared Function NewAudit(strTable As String, strIDColumn As String, intID As Integer, intActionID As Integer, strSubject As String, strNotes As String, Optional strMailCc As String = "") As Integer
+    Private Shared Function NewAudit(strTable As String, strIDColumn As String, intID As Integer, intActionID As Integer, strSubject As String, strNotes As String,
+                                     Optional strMailCc As String = "", Optional strMailTo As String = "", Optional intRecordTypeID As Integer = 0, Optional intRecordID As Integer = 0) As Integer
         Dim intCount = CInt(MailOutHost.Scalar("SELECT ISNULL(MAX(ActionCount), 0) + 1 FROM " & strTable))
-        MailOutHost.Run("INSERT INTO " & strTable & " (ActionCount, " & strIDColumn & ", ActionID, ActionDate, PerformedOn, UserID, Description, Subject, Notes, MailCc, SendMail, SiteID) " &
-            "VALUES (@n, @id, @a, GETDATE(), GETDATE(), 0, 'Test', @s, @t, @cc, 1, 1)",
+        MailOutHost.Run("INSERT INTO " & strTable & " (ActionCount, " & strIDColumn & ", ActionID, ActionDate, PerformedOn, UserID, Description, Subject, Notes, MailTo, MailCc, SendMail" &
+            If(intRecordTypeID <> 0, ", RecordTypeID, RecordID", "") & ") VALUES (@n, @id, @a, GETDATE(), GETDATE(), 0, 'Test', @s, @t, @to, @cc, 1" &
+            If(intRecordTypeID <> 0, ", @rt, @r", "") & ")",
             New SqlParameter("@n", intCount), New SqlParameter("@id", intID), New SqlParameter("@a", intActionID),
-            New SqlParameter("@s", strSubject), New SqlParameter("@t", strNotes), New SqlParameter("@cc", strMailCc))
+            New SqlParameter("@s", strSubject), New SqlParameter("@t", strNotes), New SqlParameter("@to", strMailTo), New SqlParameter("@cc", strMailCc),
+            New SqlParameter("@rt", intRecordTypeID), New SqlParameter("@r", intRecordID))
         Return intCount
+    End Function
+
+    Private Shared Function NextID(strTable As String, strIDColumn As String) As Integer
+        Return CInt(MailOutHost.Scalar("SELECT ISNULL(MAX(" & strIDColumn & "), 0) + 1 FROM " & strTable))
     End Function
 
     Private Shared Function SendMailFlag(strTable As String, intActionCount As Integer) As Integer
@@ -90,6 +97,55 @@ Public Class ObnoTiaTests
         Assert.Contains("EasyMail SMTP: the license key is not valid.", strLog)
         Assert.Equal(0, MailOutHost.Mails("requestor", strSubject).Count)
         MailOutHost.Run("UPDATE tbl_CallAudit SET SendMail = 0 WHERE CallID = @c", New SqlParameter("@c", intCallID))
+    End Sub
+
+    <Fact>
+    Public Sub TaskAuditRow_IsMailedToItsAddressee_AndItsFlagCleared()
+        Dim strSubject = Unique("Task assigned")
+        Dim intCallID = NewCall(strSubject)
+        Dim intTaskID = NextID("tbl_Actions", "TaskID")
+        MailOutHost.Run("INSERT INTO tbl_Actions (TaskID, CallID, RecordID, RecordTypeID, ActionTitle, ActionStatusID, AssignedToEmail, SiteID, DateEntered) VALUES (@t, @c, @c, 1, @s, 1, @e, 1, GETDATE())",
+                        New SqlParameter("@t", intTaskID), New SqlParameter("@c", intCallID), New SqlParameter("@s", strSubject), New SqlParameter("@e", MailOutHost.Address("manager")))
+        Dim intCount = NewAudit("tbl_ActionAudit", "TaskID", intTaskID, 86, strSubject, "Please do this task.", strMailTo:=MailOutHost.Address("manager"), intRecordTypeID:=1, intRecordID:=intCallID)
+
+        TickLicensed()
+
+        Dim mails = MailOutHost.Mails("manager", strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Contains("Please do this task.", mails(0).HtmlBody)
+        Assert.Equal(0, SendMailFlag("tbl_ActionAudit", intCount))
+    End Sub
+
+    <Fact>
+    Public Sub ProblemAuditRow_IsMailedToTheRequestor_AndItsFlagCleared()
+        Dim strSubject = Unique("Problem logged")
+        Dim intProblemID = NextID("tbl_Problems", "ProblemID")
+        MailOutHost.Run("INSERT INTO tbl_Problems (ProblemID, QueueID, ProblemStatusID, Subject, Email, FirstName, LastName, DateEntered, UserID, GroupID) VALUES (@p, @q, 1, @s, @e, 'Rita', 'Requestor', GETDATE(), 0, 1)",
+                        New SqlParameter("@p", intProblemID), New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@s", strSubject), New SqlParameter("@e", MailOutHost.Address("requestor")))
+        Dim intCount = NewAudit("tbl_ProblemAudit", "ProblemID", intProblemID, 128, strSubject, "Your problem record is open.")
+
+        TickLicensed()
+
+        Dim mails = MailOutHost.Mails("requestor", strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Contains("Your problem record is open.", mails(0).HtmlBody)
+        Assert.Equal(0, SendMailFlag("tbl_ProblemAudit", intCount))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeRequestAuditRow_IsMailedToTheRequestor_AndItsFlagCleared()
+        Dim strSubject = Unique("Change request logged")
+        Dim intChangeRequestID = NextID("tbl_ChangeRequests", "ChangeRequestID")
+        MailOutHost.Run("INSERT INTO tbl_ChangeRequests (ChangeRequestID, QueueID, ChangeRequestStatusID, ApprovalStatusID, Subject, Email, FirstName, LastName, DateEntered, UserID, GroupID) VALUES (@r, @q, 1, 0, @s, @e, 'Rita', 'Requestor', GETDATE(), 0, 1)",
+                        New SqlParameter("@r", intChangeRequestID), New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@s", strSubject), New SqlParameter("@e", MailOutHost.Address("requestor")))
+        Dim intCount = NewAudit("tbl_ChangeRequestAudit", "ChangeRequestID", intChangeRequestID, 237, strSubject, "Your change request is open.")
+
+        TickLicensed()
+
+        Dim mails = MailOutHost.Mails("requestor", strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Contains("Your change request is open.", mails(0).HtmlBody)
+        Assert.Equal(0, SendMailFlag("tbl_ChangeRequestAudit", intCount))
     End Sub
 
     <Fact>
