@@ -11,19 +11,19 @@ Partial Public Class ActionTemplateDetails
 
     Public Property ConnectionString As String = String.Empty
     Public Property ActionCheck1 As Boolean
-    Public Property ActionCustom1ID As String = String.Empty
-    Public Property ActionCustom2ID As String = String.Empty
-    Public Property ActionCustom3ID As String = String.Empty
+    Public Property ActionCustom1ID As Integer
+    Public Property ActionCustom2ID As Integer
+    Public Property ActionCustom3ID As Integer
     Public Property ActionDescription As String = String.Empty
-    Public Property ActionStatusID As String = String.Empty
+    Public Property ActionStatusID As Integer
     Public Property ActionTitle As String = String.Empty
-    Public Property ActionTypeID As String = String.Empty
+    Public Property ActionTypeID As Integer
     Public Property AssignedToCompanyID As Integer
-    Public Property AssignedToCompanyIDGUID As String = String.Empty
+    Public Property AssignedToCompanyIDGUID As Integer
     Public Property AssignedToCompanyName As String = String.Empty
     Public Property AssignedToComputer As String = String.Empty
     Public Property AssignedToContactID As Integer
-    Public Property AssignedToContactIDGUID As String = String.Empty
+    Public Property AssignedToContactIDGUID As Integer
     Public Property AssignedToDepartment As String = String.Empty
     Public Property AssignedToDivision As String = String.Empty
     Public Property AssignedToEmail As String = String.Empty
@@ -33,14 +33,14 @@ Partial Public Class ActionTemplateDetails
     Public Property AssignedToLocation As String = String.Empty
     Public Property AssignedToPhone As String = String.Empty
     Public Property AssignedToUsername As String = String.Empty
-    Public Property DistributionGroupID As String = String.Empty
+    Public Property DistributionGroupID As Integer
     Public Property DueDate As Date
     Public Property HDUserID As Integer
     Public Property IncludeAttachments As Boolean
     Public Property Notes As String = String.Empty
-    Public Property PercentComplete As String = String.Empty
+    Public Property PercentComplete As Integer
     Public Property Resolution As String = String.Empty
-    Public Property RiskID As String = String.Empty
+    Public Property RiskID As Integer
     Public Property SendNotification As Boolean
     Public Property TemplateID As Integer
     Public Property TemplateName As String = String.Empty

@@ -13,15 +13,15 @@ Partial Public Class CallTemplateDetails
     Public Property CallStatus As String = String.Empty
     Public Property CallStatusID As Integer
     Public Property CallType As String = String.Empty
-    Public Property CallTypeID As String = String.Empty
+    Public Property CallTypeID As Integer
     Public Property CauseCode As String = String.Empty
-    Public Property CauseCodeID As String = String.Empty
+    Public Property CauseCodeID As Integer
     Public Property CompanyID As Integer
-    Public Property CompanyIDGUID As String = String.Empty
+    Public Property CompanyIDGUID As Integer
     Public Property CompanyName As String = String.Empty
     Public Property Computer As String = String.Empty
     Public Property ContactID As Integer
-    Public Property ContactIDGUID As String = String.Empty
+    Public Property ContactIDGUID As Integer
     Public Property Department As String = String.Empty
     Public Property Description As String = String.Empty
     Public Property Division As String = String.Empty
@@ -32,7 +32,7 @@ Partial Public Class CallTemplateDetails
     Public Property HDUserID As Integer
     Public Property HDUserLastName As String = String.Empty
     Public Property Impact As String = String.Empty
-    Public Property ImpactID As String = String.Empty
+    Public Property ImpactID As Integer
     Public Property JobTitle As String = String.Empty
     Public Property Key1 As Integer
     Public Property Key1Text As String = String.Empty
@@ -42,22 +42,22 @@ Partial Public Class CallTemplateDetails
     Public Property LastName As String = String.Empty
     Public Property Location As String = String.Empty
     Public Property Phone As String = String.Empty
-    Public Property PriorityID As String = String.Empty
+    Public Property PriorityID As Integer
     Public Property Problem As String = String.Empty
     Public Property Product As String = String.Empty
-    Public Property ProductID As String = String.Empty
+    Public Property ProductID As Integer
     Public Property ProductType As String = String.Empty
-    Public Property ProductTypeID As String = String.Empty
-    Public Property QueueID As String = String.Empty
+    Public Property ProductTypeID As Integer
+    Public Property QueueID As Integer
     Public Property QueueName As String = String.Empty
     Public Property ReceivedBy As String = String.Empty
-    Public Property ReceivedByID As String = String.Empty
+    Public Property ReceivedByID As Integer
     Public Property ReqCompanyID As Integer
-    Public Property ReqCompanyIDGUID As String = String.Empty
+    Public Property ReqCompanyIDGUID As Integer
     Public Property ReqCompanyName As String = String.Empty
     Public Property ReqComputer As String = String.Empty
     Public Property ReqContactID As Integer
-    Public Property ReqContactIDGUID As String = String.Empty
+    Public Property ReqContactIDGUID As Integer
     Public Property ReqDepartment As String = String.Empty
     Public Property ReqDivision As String = String.Empty
     Public Property ReqEmail As String = String.Empty
@@ -68,20 +68,20 @@ Partial Public Class CallTemplateDetails
     Public Property ReqPhone As String = String.Empty
     Public Property ReqUsername As String = String.Empty
     Public Property Risk As String = String.Empty
-    Public Property RiskID As String = String.Empty
+    Public Property RiskID As Integer
     Public Property ServiceArea As String = String.Empty
-    Public Property ServiceAreaID As String = String.Empty
+    Public Property ServiceAreaID As Integer
     Public Property SkillGroupID As Integer
     Public Property SkillGroupName As String = String.Empty
     Public Property Solution As String = String.Empty
     Public Property SolutionType As String = String.Empty
     Public Property SolutionTypeID As Integer
     Public Property SymptomCode As String = String.Empty
-    Public Property SymptomCodeID As String = String.Empty
+    Public Property SymptomCodeID As Integer
     Public Property TemplateID As Integer
     Public Property TemplateName As String = String.Empty
     Public Property Urgency As String = String.Empty
-    Public Property UrgencyID As String = String.Empty
+    Public Property UrgencyID As Integer
     Public Property UserFirstName As String = String.Empty
     Public Property UserFullName As String = String.Empty
     Public Property UserID As Integer

@@ -25,10 +25,10 @@ Partial Public Class QueueDetails
     Public Property CAAMessage As String = String.Empty
     Public Property CAASMS As String = String.Empty
     Public Property CAASubject As String = String.Empty
-    Public Property CallCloseTemplateID As String = String.Empty
-    Public Property CallForwardTemplateID As String = String.Empty
-    Public Property CallReplyTemplateID As String = String.Empty
-    Public Property CallUpdateTemplateID As String = String.Empty
+    Public Property CallCloseTemplateID As Integer
+    Public Property CallForwardTemplateID As Integer
+    Public Property CallReplyTemplateID As Integer
+    Public Property CallUpdateTemplateID As Integer
     Public Property ChangeRequestApproverNotificationMessage As String = String.Empty
     Public Property ChangeRequestApproverNotificationSMS As String = String.Empty
     Public Property ChangeRequestApproverNotificationSubject As String = String.Empty
