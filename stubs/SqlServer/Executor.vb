@@ -407,14 +407,14 @@ Public Class Executor
                     RunQuery(toks, sc, &HC1)
                 End If
             Case "INSERT"
-                RunQuery(EmptyStringsAsZero(WithColumnList(toks)), sc, &HC3)
+                RunQuery(EmptyStringsAsZero(WithColumnList(toks), sc), sc, &HC3)
                 Dim target = toks.Skip(1).FirstOrDefault(Function(x) Not x.IsWord("INTO"))
                 If target IsNot Nothing AndAlso _identityInsert.Count > 0 Then
                     For Each tname In _identityInsert.ToList()
                         Reseed(tname)
                     Next
                 End If
-            Case "UPDATE" : RunQuery(EmptyStringsAsZero(toks), sc, &HC5)
+            Case "UPDATE" : RunQuery(EmptyStringsAsZero(toks, sc), sc, &HC5)
             Case "DELETE"
                 ' DELETE t WHERE ... and DELETE t FROM t WHERE ...: FROM is optional in T-SQL
                 If toks.Count > 2 AndAlso Not toks(1).IsWord("FROM", "TOP") Then
@@ -681,8 +681,13 @@ Public Class Executor
 
     ''' <summary>SQL Server stores '' given for a number or bit column as 0 (and for a date as 1900-01-01):
     ''' in INSERT ... VALUES and UPDATE ... SET the empty strings meant for such columns are written so.</summary>
-    Private Function EmptyStringsAsZero(toks As List(Of Token)) As List(Of Token)
-        If Not toks.Any(Function(t) t.Kind = TokKind.Str AndAlso t.Text = "") Then Return toks
+    Private Function EmptyStringsAsZero(toks As List(Of Token), sc As Scope) As List(Of Token)
+        Dim isEmpty = Function(t As Token) As Boolean
+                          If t.Kind = TokKind.Str Then Return t.Text = ""
+                          Dim v As VarInfo = Nothing
+                          Return t.Kind = TokKind.Var AndAlso sc.Vars.TryGetValue(t.Text, v) AndAlso TypeOf v.Value Is String AndAlso CStr(v.Value) = ""
+                      End Function
+        If Not toks.Any(isEmpty) Then Return toks
         Dim isInsert = toks(0).IsWord("INSERT")
         Dim k = 1
         If k < toks.Count AndAlso toks(k).IsWord("INTO") Then k += 1
@@ -723,7 +728,7 @@ Public Class Executor
                 Dim rowEnd = Translator.MatchParen(toks, q)
                 Dim vals = Translator.SplitTop(toks, q + 1, rowEnd)
                 For v = 0 To Math.Min(vals.Count, cols.Count) - 1
-                    If vals(v).Item2 - vals(v).Item1 = 1 AndAlso toks(vals(v).Item1).Kind = TokKind.Str AndAlso toks(vals(v).Item1).Text = "" Then fill(vals(v).Item1, cols(v))
+                    If vals(v).Item2 - vals(v).Item1 = 1 AndAlso isEmpty(toks(vals(v).Item1)) Then fill(vals(v).Item1, cols(v))
                 Next
                 q = rowEnd + 1
                 If q < toks.Count AndAlso toks(q).IsOp(",") Then q += 1 Else Exit While
@@ -733,7 +738,7 @@ Public Class Executor
             For q = k + 1 To toks.Count - 3
                 If toks(q).IsOp("(") Then depth += 1
                 If toks(q).IsOp(")") Then depth -= 1
-                If depth = 0 AndAlso toks(q + 1).IsOp("=") AndAlso toks(q + 2).Kind = TokKind.Str AndAlso toks(q + 2).Text = "" AndAlso
+                If depth = 0 AndAlso toks(q + 1).IsOp("=") AndAlso isEmpty(toks(q + 2)) AndAlso
                    (toks(q).Kind = TokKind.Ident OrElse toks(q).Kind = TokKind.QIdent) AndAlso (q + 3 >= toks.Count OrElse Not toks(q + 3).IsOp(".")) Then
                     fill(q + 2, toks(q).Text)
                 End If

@@ -371,7 +371,10 @@ Public Class StandInTests
             Assert.Equal(1, CInt(Scalar(c, "SELECT COUNT(*) FROM tbl_Notes")))
             ' '' given for a number, a bit or a date is stored as 0, false, 1900-01-01
             StandInFixture.Run(c, "INSERT INTO tbl_Risk (RiskID, Risk, Code, Active, Logged) VALUES (20, '', '', '', '')")
-            StandInFixture.Run(c, "UPDATE tbl_Risk SET RiskID = '' WHERE RiskID = 20")
+            Using cmd As New SqlCommand("UPDATE tbl_Risk SET RiskID = @ID WHERE RiskID = 20", c)
+                cmd.Parameters.AddWithValue("@ID", "")
+                cmd.ExecuteNonQuery()
+            End Using
             Using r = New SqlCommand("SELECT RiskID, Risk, Active, Logged FROM tbl_Risk WHERE Risk = ''", c).ExecuteReader()
                 Assert.True(r.Read())
                 Assert.Equal(0, r.GetInt32(0))
