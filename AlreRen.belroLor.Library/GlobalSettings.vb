@@ -50,6 +50,8 @@ Public Class GlobalSettings
                     _strConnectionString = value
                     _blnLoaded = False
                     _blnLabelsLoaded = False
+                    _datNextTry = Date.MinValue
+                    _datNextLabelsTry = Date.MinValue
                 End If
             End SyncLock
         End Set
@@ -166,25 +168,28 @@ Public Class GlobalSettings
         Return htStatus
     End Function
 
-    ' A setting read before any load loads them once through the known connection string; a failure
-    ' there leaves the defaults, as a failed start of the web application does.
+    ' A setting read before any load loads them through the known connection string; after a failure
+    ' there the defaults hold and the next try is made half a minute later.
+    Private Shared _datNextTry As Date = Date.MinValue
+    Private Shared _datNextLabelsTry As Date = Date.MinValue
+
     Private Sub EnsureLoaded()
-        If Not _blnLoaded Then
+        If Not _blnLoaded AndAlso Now >= _datNextTry Then
             Try
                 LoadSysSettings()
             Catch ex As Exception
+                _datNextTry = Now.AddSeconds(30)
             End Try
-            _blnLoaded = True
         End If
     End Sub
 
     Private Sub EnsureLabelsLoaded()
-        If Not _blnLabelsLoaded Then
+        If Not _blnLabelsLoaded AndAlso Now >= _datNextLabelsTry Then
             Try
                 LoadSysLabels()
             Catch ex As Exception
+                _datNextLabelsTry = Now.AddSeconds(30)
             End Try
-            _blnLabelsLoaded = True
         End If
     End Sub
 

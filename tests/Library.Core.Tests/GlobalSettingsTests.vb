@@ -36,6 +36,15 @@ Public Class GlobalSettingsTests
     End Sub
 
     <Fact>
+    Public Sub SettingReadBeforeAnyLoad_LoadsThroughTheConnectionString()
+        Dim oGlobalSettings As New GlobalSettings
+        oGlobalSettings.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=none;User ID=sa;Password=x;Connect Timeout=2"
+        oGlobalSettings.ConnectionString = LibraryDatabase.ConnectionString
+        Assert.Equal(-1, New GlobalSettings().Region)
+        Assert.Equal("Call", CStr(New GlobalSettings().SysLabels("SysLabel1")))
+    End Sub
+
+    <Fact>
     Public Sub InactiveRowsAreNotLoaded_AndBooleansAreReadFromZeroOne()
         LibraryDatabase.Run("UPDATE tbl_ApplicationSettings SET Status = 0 WHERE Name = N'VIPTag'")
         LibraryDatabase.Run("UPDATE tbl_ApplicationSettings SET Value1 = N'1' WHERE Name = N'EnableCustomViews'")
