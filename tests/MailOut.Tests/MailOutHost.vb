@@ -26,6 +26,7 @@ Public Class MailOutHost
     Private Shared _root As String
 
     Public ReadOnly ObnoTia As ObnoTiaService
+    Public ReadOnly BriteLio As BriteLioService
 
     Public Sub New()
         _root = AppDomain.CurrentDomain.BaseDirectory
@@ -54,6 +55,7 @@ Public Class MailOutHost
             New SqlParameter("@a", QueueAddress)))
 
         ObnoTia = New ObnoTiaService()
+        BriteLio = New BriteLioService()
     End Sub
 
     Public Shared Function Address(strUser As String) As String
@@ -86,6 +88,7 @@ Public Class MailOutHost
 
     Public Sub Dispose() Implements IDisposable.Dispose
         ObnoTia.Dispose()
+        BriteLio.Dispose()
         RunScript("mail-up.sh", "stop")
     End Sub
 

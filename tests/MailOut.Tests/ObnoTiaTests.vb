@@ -148,6 +148,55 @@ Public Class ObnoTiaTests
         Assert.Equal(0, SendMailFlag("tbl_ChangeRequestAudit", intCount))
     End Sub
 
+    Private Shared Function NewChangeRequestForApproval(strSubject As String, ParamArray approvers() As Integer) As Integer
+        Dim intChangeRequestID = NextID("tbl_ChangeRequests", "ChangeRequestID")
+        MailOutHost.Run("INSERT INTO tbl_ChangeRequests (ChangeRequestID, QueueID, ChangeRequestStatusID, ApprovalStatusID, PolicyID, PolicyType, MinNumApprovers, Subject, Email, DateEntered, UserID, GroupID) " &
+                        "VALUES (@r, @q, 1, 2, 1, 1, '0', @s, @e, GETDATE(), 0, 1)",
+                        New SqlParameter("@r", intChangeRequestID), New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@s", strSubject), New SqlParameter("@e", MailOutHost.Address("requestor")))
+        For i = 0 To approvers.Length - 1
+            MailOutHost.Run("INSERT INTO tbl_ChangeRequestApprovalLog (ApprovalLogID, ChangeRequestID, SeqNum, FirstName, LastName, Email, IsMandatory, ApprovalStatusID, DateEntered) " &
+                            "VALUES (@id, @r, @n, 'Ann', 'Approver', @e, 1, @st, GETDATE())",
+                            New SqlParameter("@id", NextID("tbl_ChangeRequestApprovalLog", "ApprovalLogID")), New SqlParameter("@r", intChangeRequestID), New SqlParameter("@n", i + 1),
+                            New SqlParameter("@e", MailOutHost.Address("approver")), New SqlParameter("@st", approvers(i)))
+        Next
+        Return intChangeRequestID
+    End Function
+
+    Private Shared Function ChangeRequestRow(intChangeRequestID As Integer) As DataRow
+        Return MailOutHost.Rows("SELECT * FROM tbl_ChangeRequests WHERE ChangeRequestID = @r", New SqlParameter("@r", intChangeRequestID)).Rows(0)
+    End Function
+
+    <Fact>
+    Public Sub ChangeRequest_WhoseApproversAllApproved_IsSetApproved()
+        Dim intChangeRequestID = NewChangeRequestForApproval(Unique("Upgrade the switch"), 1, 1)
+
+        TickLicensed()
+
+        Dim r = ChangeRequestRow(intChangeRequestID)
+        Assert.Equal(1, CInt(r("ApprovalStatusID")))
+        Assert.False(IsDBNull(r("PolicyDecisionCompletedDate")))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeRequest_WithARejection_IsSetRejected()
+        Dim intChangeRequestID = NewChangeRequestForApproval(Unique("Replace the firewall"), 1, 3)
+
+        TickLicensed()
+
+        Assert.Equal(3, CInt(ChangeRequestRow(intChangeRequestID)("ApprovalStatusID")))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeRequest_StillWaitingForAnApprover_StaysPending()
+        Dim intChangeRequestID = NewChangeRequestForApproval(Unique("Move the server room"), 1, 0)
+
+        TickLicensed()
+
+        Dim r = ChangeRequestRow(intChangeRequestID)
+        Assert.Equal(2, CInt(r("ApprovalStatusID")))
+        Assert.True(IsDBNull(r("PolicyDecisionCompletedDate")))
+    End Sub
+
     <Fact>
     Public Sub EachTick_WritesTheHeartbeat()
         MailOutHost.Run("UPDATE tbl_ServiceState SET ObnoTia = NULL WHERE RecID = 1")
