@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="SendEmail.aspx.vb" Inherits="GalneVo.sendemail" %>
+<%@ Page Language="vb" AutoEventWireup="false" ValidateRequest="false" CodeBehind="SendEmail.aspx.vb" Inherits="GalneVo.sendemail" %>
 <%@ Register TagPrefix="vm" TagName="versaMenu" Src="~/versaMenuControl.ascx" %>
 <!DOCTYPE html>
 <html>

@@ -140,6 +140,16 @@ Public Class PortalSession
         End Using
     End Function
 
+    ''' <summary>Follows a reply's redirects (up to five) and gives the last reply with the page it came from.</summary>
+    Public Function Follow(r As Reply, ByRef page As String) As Reply
+        For i = 1 To 5
+            If r.Status <> 302 Then Exit For
+            page = New Uri(New Uri(Url(page)), r.Location).AbsolutePath.TrimStart("/"c)
+            r = [Get](page)
+        Next
+        Return r
+    End Function
+
     ''' <summary>Posts a page's form back: its hidden fields (view state and the page's own) plus the given fields.</summary>
     Public Function PostBack(page As String, html As String, fields As Dictionary(Of String, String)) As Reply
         Dim form As New Dictionary(Of String, String)

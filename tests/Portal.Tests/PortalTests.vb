@@ -42,8 +42,11 @@ Public Class PortalTests
 
         Dim r = LogOn(s, "anna" & _tag, "pw-" & _tag)
         Assert.Equal(302, r.Status)
-        Assert.EndsWith("main.aspx", r.Location)
-        Assert.Equal(200, s.Get("main.aspx").Status)
+        Dim strPage As String = "logon1.aspx"
+        Dim main = s.Follow(r, strPage)
+        Assert.Equal("main.aspx", strPage)
+        Assert.Equal(200, main.Status)
+        Assert.Contains("frmCalls", main.Body)
 
         Dim calls = s.Get("calls.aspx")
         Assert.Equal(200, calls.Status)
