@@ -34,6 +34,8 @@ Public Class MailInHost
     ''' System.Web.UI.Page) Mono answers appSettings from the web configuration, as in the real service process.
     ''' </summary>
     Public ReadOnly Service As MailInService
+    ''' <summary>A second instance, made with MailboxProtocol 2: it reads the same mailbox over IMAP.</summary>
+    Public ReadOnly ImapService As MailInService
 
     Public Sub New()
         _root = AppDomain.CurrentDomain.BaseDirectory
@@ -74,6 +76,9 @@ Public Class MailInHost
         Run("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (@r, 3, 'invoice, receipt')", New SqlParameter("@r", intRuleID))
 
         Service = New MailInService()
+        SetSetting("MailboxProtocol", "2")
+        SetSetting("MailboxPort", ImapPort.ToString)
+        ImapService = New MailInService()
     End Sub
 
     Private Function AddQueue(strName As String, strAddress As String, strOpenSubject As String) As Integer
@@ -102,6 +107,7 @@ Public Class MailInHost
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Service.Dispose()
+        ImapService.Dispose()
         RunScript("mail-up.sh", "stop")
     End Sub
 

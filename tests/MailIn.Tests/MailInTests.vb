@@ -6,9 +6,11 @@ Imports MimeKit
 Public Class MailInTests
 
     Private ReadOnly _svc As MailInService
+    Private ReadOnly _imap As MailInService
 
     Public Sub New(host As MailInHost)
         _svc = host.Service
+        _imap = host.ImapService
     End Sub
 
     Private Shared Function Unique(strText As String) As String
@@ -170,6 +172,61 @@ Public Class MailInTests
         Assert.Equal("notes.txt", dt.Rows(0)("FileName"))
         Assert.Equal(bytes.Length, CInt(dt.Rows(0)("FileSize")))
         Assert.Equal(bytes, CType(dt.Rows(0)("FileObject"), Byte()))
+    End Sub
+
+    <Fact>
+    Public Sub OverImap_NewMail_BecomesACall_AndIsRemovedFromTheMailbox()
+        Dim strSubject = Unique("Read over IMAP")
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, strSubject, "Hello over IMAP."))
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, strSubject & " (2)", "Second one."))
+
+        MailInService.Licensed(True)
+        _imap.Tick()
+
+        Assert.Equal(MailInHost.SupportQueueID, CInt(CallBySubject(strSubject)("QueueID")))
+        CallBySubject(strSubject & " (2)")
+        Assert.Equal(0, MailInHost.Waiting())
+    End Sub
+
+    <Fact>
+    Public Sub ReplyToAnArchivedCall_IsLoggedAsANewCall()
+        Dim intCallID = 80010
+        MailInHost.Run("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@c, 1, 1, 9, 2, 'Archived call', GETDATE(), GETDATE())",
+                       New SqlParameter("@c", intCallID))
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, "RE: old issue [CALL:" & intCallID & "]", "Still broken."))
+
+        TickLicensed()
+
+        Dim rCall = CallBySubject("RE: old issue [CALL: Archived" & intCallID & "]")
+        Assert.NotEqual(intCallID, CInt(rCall("CallID")))
+        Assert.Equal(0, CallAudit(intCallID, 19).Rows.Count)
+        Assert.Equal(9, CInt(MailInHost.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @c", New SqlParameter("@c", intCallID))))
+    End Sub
+
+    <Fact>
+    Public Sub AddressOfTwoQueues_GoesToTheDefaultQueue_WithoutOpenConfirmation()
+        MailInHost.Run("INSERT INTO tbl_Queues (QueueName, QueueStatus, PriorityStart, PrimaryAddress) VALUES ('Shared A', 1, 2, 'Shared <shared@mailin.example>')")
+        MailInHost.Run("INSERT INTO tbl_Queues (QueueName, QueueStatus, PriorityStart, PrimaryAddress) VALUES ('Shared B', 1, 2, 'shared@mailin.example')")
+        Dim strSubject = Unique("To both queues")
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", "shared@mailin.example", strSubject, "Which queue?"))
+
+        TickLicensed()
+
+        Dim rCall = CallBySubject(strSubject)
+        ' DefaultQueue is 1, the Service Desk of a new database; its OpenConfirmationOnAutoLog is not set
+        Assert.Equal(1, CInt(rCall("QueueID")))
+        Assert.Equal(0, CInt(CallAudit(CInt(rCall("CallID")), 21).Rows(0)("SendMail")))
+    End Sub
+
+    <Fact>
+    Public Sub BounceWithoutACallTag_IsDroppedAsJunk()
+        Dim strSubject = Unique("Undeliverable: your message")
+        MailInHost.Deliver(MailInHost.NewMessage("Mail System", "postmaster@mailin.example", MailInHost.SupportAddress, strSubject, "Delivery failed."))
+
+        TickLicensed()
+
+        Assert.Equal(0, MailInHost.Rows("SELECT CallID FROM tbl_Calls WHERE Subject = @p", New SqlParameter("@p", strSubject)).Rows.Count)
+        Assert.Equal(0, MailInHost.Waiting())
     End Sub
 
     <Fact>
