@@ -492,6 +492,7 @@ Public Class Executor
     ''' <summary>Runs one translated statement in PostgreSQL and sends its rows or rowcount.</summary>
     Private Sub RunQuery(toks As List(Of Token), sc As Scope, curCmd As Integer)
         sc.Seen.Clear()
+        If toks.Any(Function(t) t.IsWord("UNION")) Then toks = BitLiteralsInUnion(toks)
         Dim sql = Translator.Translate(toks, sc)
         LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
@@ -744,6 +745,27 @@ Public Class Executor
                 End If
             Next
         End If
+        Return res
+    End Function
+
+    ''' <summary>SELECT 1 AS Flag UNION SELECT BitColumn ...: SQL Server unites int and bit, PostgreSQL not int and boolean.
+    ''' A 0 or 1 named like a bit column of this database becomes false or true.</summary>
+    Private Function BitLiteralsInUnion(toks As List(Of Token)) As List(Of Token)
+        Dim res As List(Of Token) = toks
+        For q = 0 To toks.Count - 3
+            If toks(q).Kind = TokKind.Num AndAlso (toks(q).Text = "0" OrElse toks(q).Text = "1") AndAlso toks(q + 1).IsWord("AS") AndAlso
+               (toks(q + 2).Kind = TokKind.Ident OrElse toks(q + 2).Kind = TokKind.QIdent OrElse toks(q + 2).Kind = TokKind.Str) AndAlso
+               q > 0 AndAlso (toks(q - 1).IsOp(",") OrElse toks(q - 1).IsWord("SELECT")) Then
+                Using cmd As New NpgsqlCommand("select 1 from pg_attribute a join pg_class c on c.oid = a.attrelid join pg_namespace n on n.oid = c.relnamespace " &
+                                               "where n.nspname = current_schema() and a.attname = @a and a.atttypid = 'boolean'::regtype limit 1", Pg)
+                    cmd.Parameters.AddWithValue("a", toks(q + 2).Text.ToLowerInvariant())
+                    If cmd.ExecuteScalar() IsNot Nothing Then
+                        If res Is toks Then res = New List(Of Token)(toks)
+                        res(q) = New Token(TokKind.Ident, If(toks(q).Text = "1", "true", "false"), toks(q).Pos)
+                    End If
+                End Using
+            End If
+        Next
         Return res
     End Function
 
