@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports System.Reflection.Emit
 Imports System.Windows.Forms
 
 ''' <summary>
@@ -13,19 +15,32 @@ Public Class Screen
     Public ReadOnly Messages As New List(Of String)
 
     Public Sub New()
+        BecomeProgram()
         If String.IsNullOrEmpty(Environment.GetEnvironmentVariable("DISPLAY")) Then
-            For number As Integer = 91 To 99
-                If Not File.Exists("/tmp/.X11-unix/X" & number) AndAlso Not File.Exists("/tmp/.X" & number & "-lock") Then
-                    xvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & number & " -screen 0 1024x768x24 -nolisten tcp") With {.UseShellExecute = False})
-                    For i As Integer = 1 To 100
-                        If File.Exists("/tmp/.X11-unix/X" & number) Then Exit For
-                        Threading.Thread.Sleep(100)
-                    Next
-                    Environment.SetEnvironmentVariable("DISPLAY", ":" & number)
-                    Exit For
-                End If
-            Next
+            'Xvfb picks a free display itself and writes its number
+            xvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim)
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Gives the test domain an entry assembly, as a program has: Mono's settings provider (My.Settings) reads
+    ''' &lt;entry assembly&gt;.config, and without one it reads System.dll's and loses the appSettings. So a program
+    ''' that does nothing is written beside the tests, with this project's config, and run once in this domain.
+    ''' </summary>
+    Private Shared Sub BecomeProgram()
+        If Assembly.GetEntryAssembly() IsNot Nothing Then Exit Sub
+        Dim folder As String = Path.GetDirectoryName(GetType(Screen).Assembly.Location)
+        Dim program As String = Path.Combine(folder, "UpdateTestsHost.exe")
+        Dim builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("UpdateTestsHost"), AssemblyBuilderAccess.Save, folder)
+        Dim hostType As TypeBuilder = builder.DefineDynamicModule("UpdateTestsHost", "UpdateTestsHost.exe").DefineType("Host", TypeAttributes.Public)
+        Dim main As MethodBuilder = hostType.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, GetType(Void), New Type() {GetType(String())})
+        main.GetILGenerator().Emit(OpCodes.Ret)
+        hostType.CreateType()
+        builder.SetEntryPoint(main, PEFileKinds.ConsoleApplication)
+        builder.Save("UpdateTestsHost.exe")
+        File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, program & ".config", True)
+        AppDomain.CurrentDomain.ExecuteAssembly(program)
     End Sub
 
     ''' <summary>Starts answering dialogs on the calling (user interface) thread.</summary>
@@ -51,7 +66,8 @@ Public Class Screen
     Public Sub Dispose() Implements IDisposable.Dispose
         If dismisser IsNot Nothing Then dismisser.Dispose()
         If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then
-            xvfb.Kill()
+            'ended with SIGTERM, so that it removes its lock file
+            Process.Start("kill", xvfb.Id.ToString).WaitForExit()
             xvfb.WaitForExit(5000)
         End If
     End Sub
