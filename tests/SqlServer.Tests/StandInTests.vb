@@ -364,7 +364,7 @@ Public Class StandInTests
             Assert.Equal("Key", t.Columns(0).ColumnName)
             Assert.Equal(New String() {"High", "Low", "Medium", "{ Any }"}, t.Rows.Cast(Of DataRow)().Select(Function(row) CStr(row("Value"))).ToArray())
             Assert.Equal(2, CInt(Scalar(c, "SELECT RiskID INTO #Active FROM tbl_Risk WHERE Active = 1; SELECT COUNT(*) FROM #Active")))
-            Assert.Equal(True, Scalar(c, "SELECT -1 AS RiskID, 1 AS Active UNION SELECT RiskID, Active FROM tbl_Risk ORDER BY RiskID"))
+            Assert.Equal(True, Scalar(c, "SELECT 1 AS Active, -1 AS RiskID UNION SELECT Active, RiskID FROM tbl_Risk ORDER BY RiskID"))
             ' INSERT without a column list leaves out the identity column; INTO and FROM are optional
             StandInFixture.Run(c, "CREATE TABLE tbl_Notes (NoteID int IDENTITY(1,1) NOT NULL, Note nvarchar(50))")
             StandInFixture.Run(c, "INSERT tbl_Notes VALUES (N'first'); INSERT INTO tbl_Notes VALUES (N'second'); DELETE tbl_Notes WHERE NoteID = 1")
