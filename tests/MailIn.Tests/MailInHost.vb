@@ -36,6 +36,8 @@ Public Class MailInHost
     Public ReadOnly Service As MailInService
     ''' <summary>A second instance, made with MailboxProtocol 2: it reads the same mailbox over IMAP.</summary>
     Public ReadOnly ImapService As MailInService
+    ''' <summary>A third, made with MultiMailbox on: it polls each mailbox of tbl_MailBoxes (here the same one, POP3, tied to the Billing queue).</summary>
+    Public ReadOnly MultiMailboxService As MailInService
 
     Public Sub New()
         _root = AppDomain.CurrentDomain.BaseDirectory
@@ -79,6 +81,12 @@ Public Class MailInHost
         SetSetting("MailboxProtocol", "2")
         SetSetting("MailboxPort", ImapPort.ToString)
         ImapService = New MailInService()
+        SetSetting("MailboxProtocol", "1")
+        SetSetting("MultiMailbox", "1")
+        Run("INSERT INTO tbl_MailBoxes (MailServer, MailServerTimeout, MailboxProfile, MailboxPassword, MailboxPort, MailboxSSL, MailboxAuthMode, MailboxQueueID, Status) " &
+            "VALUES ('127.0.0.1', 30, @u, @p, @port, 0, 2, @q, 1)", New SqlParameter("@u", Mailbox), New SqlParameter("@p", MailboxPassword),
+            New SqlParameter("@port", Pop3Port), New SqlParameter("@q", BillingQueueID))
+        MultiMailboxService = New MailInService()
     End Sub
 
     Private Function AddQueue(strName As String, strAddress As String, strOpenSubject As String) As Integer
@@ -108,6 +116,7 @@ Public Class MailInHost
     Public Sub Dispose() Implements IDisposable.Dispose
         Service.Dispose()
         ImapService.Dispose()
+        MultiMailboxService.Dispose()
         RunScript("mail-up.sh", "stop")
     End Sub
 

@@ -7,10 +7,12 @@ Public Class MailInTests
 
     Private ReadOnly _svc As MailInService
     Private ReadOnly _imap As MailInService
+    Private ReadOnly _multi As MailInService
 
     Public Sub New(host As MailInHost)
         _svc = host.Service
         _imap = host.ImapService
+        _multi = host.MultiMailboxService
     End Sub
 
     Private Shared Function Unique(strText As String) As String
@@ -185,6 +187,18 @@ Public Class MailInTests
 
         Assert.Equal(MailInHost.SupportQueueID, CInt(CallBySubject(strSubject)("QueueID")))
         CallBySubject(strSubject & " (2)")
+        Assert.Equal(0, MailInHost.Waiting())
+    End Sub
+
+    <Fact>
+    Public Sub WithSeveralMailboxes_NewMailGoesToTheQueueOfItsMailbox()
+        Dim strSubject = Unique("Mailbox of the billing team")
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, strSubject, "Hello billing."))
+
+        MailInService.Licensed(True)
+        _multi.Tick()
+
+        Assert.Equal(MailInHost.BillingQueueID, CInt(CallBySubject(strSubject)("QueueID")))
         Assert.Equal(0, MailInHost.Waiting())
     End Sub
 
