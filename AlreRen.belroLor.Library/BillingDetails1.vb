@@ -36,4 +36,13 @@ Partial Public Class BillingDetails1
         CallID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, CallID, False, ColumnAliases)
     End Sub
 
+    ''' <summary>
+    ''' Records the time billed with an update on that update's audit entry (its TimeWorked).
+    ''' </summary>
+    Public Sub GenerateAuditLogs(ByVal intActionCount As Integer, ByVal intAuditTime As Integer)
+        RecordStore.Execute(ConnectionString, "UPDATE tbl_CallAudit SET TimeWorked = @TimeWorked WHERE ActionCount = @ActionCount AND CallID = @RecordID",
+                            New SqlParameter("@TimeWorked", intAuditTime), New SqlParameter("@ActionCount", intActionCount),
+                            New SqlParameter("@RecordID", CallID))
+    End Sub
+
 End Class

@@ -36,4 +36,13 @@ Partial Public Class ChangeRequestBillingDetails
         ChangeRequestID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, ChangeRequestID, False, ColumnAliases)
     End Sub
 
+    ''' <summary>
+    ''' Records the time billed with an update on that update's audit entry (its TimeWorked).
+    ''' </summary>
+    Public Sub GenerateAuditLogs(ByVal intActionCount As Integer, ByVal intAuditTime As Integer)
+        RecordStore.Execute(ConnectionString, "UPDATE tbl_ChangeRequestAudit SET TimeWorked = @TimeWorked WHERE ActionCount = @ActionCount AND ChangeRequestID = @RecordID",
+                            New SqlParameter("@TimeWorked", intAuditTime), New SqlParameter("@ActionCount", intActionCount),
+                            New SqlParameter("@RecordID", ChangeRequestID))
+    End Sub
+
 End Class

@@ -1,9 +1,10 @@
 Imports System.Data.SqlClient
+Imports System.Xml
 
 ''' <summary>
 ''' The custom free-text data of one record (RecordID with RecordTypeID: 1 call, 4 problem, 8 change
-''' request) in tbl_CustomFreeText. CustomData is what the form sets; CustomDataXml is the data as
-''' stored, read back after a load or a save.
+''' request) in tbl_CustomFreeText. CustomData is the XML text the form sets; CustomDataXml is that
+''' data as an XML document after a load or a save (Nothing when there is none or it is not XML).
 ''' </summary>
 Public Class CustomFreeTextDetails
 
@@ -14,7 +15,7 @@ Public Class CustomFreeTextDetails
 
     Public Property ConnectionString As String = String.Empty
     Public Property CustomData As String = String.Empty
-    Public Property CustomDataXml As String = String.Empty
+    Public Property CustomDataXml As XmlDocument
     Public Property RecordID As Integer
     Public Property RecordTypeID As Integer
     Public Property SiteID As Integer
@@ -24,13 +25,15 @@ Public Class CustomFreeTextDetails
         Dim oTable As DataTable = RecordStore.GetTable(ConnectionString, "SELECT * FROM " & TableName & " WHERE RecordID = @RecordID AND RecordTypeID = @RecordTypeID",
                                                        New SqlParameter("@RecordID", RecordID), New SqlParameter("@RecordTypeID", RecordTypeID))
         If oTable.Rows.Count = 0 Then Return False
-        RecordStore.FillFromRow(Me, oTable.Rows(0), "")
+        CustomData = RecordStore.FromDB(oTable.Rows(0)("CustomData"), GetType(String))
+        SiteID = RecordStore.FromDB(oTable.Rows(0)("SiteID"), GetType(Integer))
+        CustomDataXml = ParseXml(CustomData)
         Return True
     End Function
 
     ''' <summary>Writes CustomData as the data of RecordID / RecordTypeID.</summary>
     Public Sub SetCustomFreeTextDetails()
-        CustomDataXml = CustomData
+        CustomDataXml = ParseXml(CustomData)
         If RecordStore.Execute(ConnectionString, "UPDATE " & TableName & " SET CustomData = @CustomData, CustomDataXml = @CustomData, SiteID = @SiteID WHERE RecordID = @RecordID AND RecordTypeID = @RecordTypeID",
                                New SqlParameter("@CustomData", CustomData), New SqlParameter("@SiteID", SiteID), New SqlParameter("@RecordID", RecordID), New SqlParameter("@RecordTypeID", RecordTypeID)) = 0 Then
             RecordStore.Execute(ConnectionString, "INSERT INTO " & TableName & " (RecordID, RecordTypeID, CustomData, CustomDataXml, SiteID) VALUES (@RecordID, @RecordTypeID, @CustomData, @CustomData, @SiteID)",
@@ -38,11 +41,25 @@ Public Class CustomFreeTextDetails
         End If
     End Sub
 
+    Private Shared Function ParseXml(ByVal strData As String) As XmlDocument
+        If strData = "" Then Return Nothing
+        Dim xmlData As New XmlDocument
+        xmlData.XmlResolver = Nothing
+        Try
+            xmlData.LoadXml(strData)
+        Catch ex As XmlException
+            Return Nothing
+        End Try
+        Return xmlData
+    End Function
+
     ''' <summary>
-    ''' Writes an entry to the record's audit trail when its custom data changed from strOldXml to
-    ''' strNewXml.
+    ''' Writes an entry to the record's audit trail when its custom data changed from xmlOld to
+    ''' xmlNew.
     ''' </summary>
-    Public Sub GenerateAuditLogs(ByVal intUserID As Integer, ByVal strRecordTitle As String, ByVal strOldXml As String, ByVal strNewXml As String, ByVal oGlobalSettings As GlobalSettings, ByVal strGeoLocation As String)
+    Public Sub GenerateAuditLogs(ByVal intUserID As Integer, ByVal strRecordTitle As String, ByVal xmlOld As XmlDocument, ByVal xmlNew As XmlDocument, ByVal oGlobalSettings As GlobalSettings, ByVal strGeoLocation As String)
+        Dim strOldXml As String = IIf(xmlOld Is Nothing, "", xmlOld.OuterXml)
+        Dim strNewXml As String = IIf(xmlNew Is Nothing, "", xmlNew.OuterXml)
         If strOldXml = strNewXml Then Return
         Dim strNote As String = "Custom fields of " & strRecordTitle & " changed"
         Select Case RecordTypeID

@@ -36,4 +36,13 @@ Partial Public Class ProblemBillingDetails
         ProblemID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, ProblemID, False, ColumnAliases)
     End Sub
 
+    ''' <summary>
+    ''' Records the time billed with an update on that update's audit entry (its TimeWorked).
+    ''' </summary>
+    Public Sub GenerateAuditLogs(ByVal intActionCount As Integer, ByVal intAuditTime As Integer)
+        RecordStore.Execute(ConnectionString, "UPDATE tbl_ProblemAudit SET TimeWorked = @TimeWorked WHERE ActionCount = @ActionCount AND ProblemID = @RecordID",
+                            New SqlParameter("@TimeWorked", intAuditTime), New SqlParameter("@ActionCount", intActionCount),
+                            New SqlParameter("@RecordID", ProblemID))
+    End Sub
+
 End Class
