@@ -378,6 +378,14 @@ Public Module Translator
         toks = RewriteForXmlPath(toks, s, e)
         Dim out As New List(Of String)
         Dim limits As New Dictionary(Of Integer, String)
+        ' ORDER BY items open per depth (True when the item is DESC): SQL Server sorts NULL first, PostgreSQL last
+        Dim orderBy As New Dictionary(Of Integer, Boolean)
+        Dim closeOrder = Sub(d As Integer)
+                             If orderBy.ContainsKey(d) Then
+                                 out.Add(If(orderBy(d), "NULLS LAST", "NULLS FIRST"))
+                                 orderBy.Remove(d)
+                             End If
+                         End Sub
         Dim depth = 0
         Dim i = s
         While i < e
@@ -411,17 +419,38 @@ Public Module Translator
                             depth += 1
                             out.Add("(")
                         Case ")"
+                            closeOrder(depth)
                             If limits.ContainsKey(depth) Then
                                 out.Add("LIMIT " & limits(depth))
                                 limits.Remove(depth)
                             End If
                             depth -= 1
                             out.Add(")")
+                        Case ","
+                            If orderBy.ContainsKey(depth) Then
+                                closeOrder(depth)
+                                orderBy(depth) = False
+                            End If
+                            out.Add(",")
                         Case "!<" : out.Add(">=")
                         Case "!>" : out.Add("<=")
                         Case Else : out.Add(t.Text)
                     End Select
                 Case TokKind.Ident, TokKind.QIdent
+                    If t.Kind = TokKind.Ident Then
+                        If t.IsWord("ORDER") AndAlso nextTok IsNot Nothing AndAlso nextTok.IsWord("BY") Then
+                            closeOrder(depth)
+                            out.Add("ORDER BY")
+                            orderBy(depth) = False
+                            i += 2
+                            Continue While
+                        End If
+                        If orderBy.ContainsKey(depth) Then
+                            If t.IsWord("DESC") Then orderBy(depth) = True
+                            If t.IsWord("ASC") Then orderBy(depth) = False
+                            If t.IsWord("OFFSET", "FETCH", "FOR", "UNION", "EXCEPT", "INTERSECT", "OPTION", "LIMIT") Then closeOrder(depth)
+                        End If
+                    End If
                     ' a (multi-part) name?
                     Dim parts As New List(Of Token) From {t}
                     Dim j = i + 1
@@ -463,6 +492,9 @@ Public Module Translator
             End Select
             i += 1
         End While
+        For Each d In orderBy.Keys.OrderByDescending(Function(x) x).ToList()
+            closeOrder(d)
+        Next
         For Each kv In limits.OrderByDescending(Function(x) x.Key)
             out.Add("LIMIT " & kv.Value)
         Next

@@ -382,6 +382,9 @@ Public Class StandInTests
                 Assert.False(r.GetBoolean(2))
                 Assert.Equal(New Date(1900, 1, 1), r.GetDateTime(3))
             End Using
+            ' NULL sorts first ascending and last descending, as in SQL Server
+            Assert.Equal(2, CInt(Scalar(c, "SELECT TOP 1 RiskID FROM tbl_Risk WHERE RiskID IN (0, 2) ORDER BY NULLIF(RiskID, 2)")))
+            Assert.Equal(0, CInt(Scalar(c, "SELECT TOP 1 RiskID FROM tbl_Risk WHERE RiskID IN (0, 2) ORDER BY NULLIF(RiskID, 2) DESC")))
             ' the console's login check on later server versions
             Assert.NotNull(Scalar(c, "SELECT * FROM [master].[sys].[syslogins] WHERE loginname = 'sa'"))
         End Using
