@@ -184,6 +184,11 @@ Public Module Ddl
     End Function
 
     Private Sub CreateTable(ex As Executor, toks As List(Of Token), j As Integer, ctx As ITranslateContext)
+        ex.RunDdl(CreateTableSql(toks, j, ctx))
+    End Sub
+
+    ''' <summary>CREATE TABLE name (...) from the tokens of the name at j on.</summary>
+    Public Function CreateTableSql(toks As List(Of Token), j As Integer, ctx As ITranslateContext) As String
         Dim open = j
         While Not toks(open).IsOp("(")
             open += 1
@@ -202,8 +207,8 @@ Public Module Ddl
                 items.Add(ColumnDef(toks, r.Item1, r.Item2, ctx))
             End If
         Next
-        ex.RunDdl("CREATE " & If(temp, "TEMP ", "") & "TABLE " & nameSql & " (" & String.Join(", ", items) & ")")
-    End Sub
+        Return "CREATE " & If(temp, "TEMP ", "") & "TABLE " & nameSql & " (" & String.Join(", ", items) & ")"
+    End Function
 
     Private Sub AlterTable(ex As Executor, toks As List(Of Token), j As Integer, ctx As ITranslateContext)
         Dim nameEnd = j + 1

@@ -8,6 +8,8 @@ Imports Npgsql
 Public Class VarInfo
     Public Type As Translator.SqlTypeInfo
     Public Value As Object = DBNull.Value
+    ''' <summary>A table variable: the temporary table that holds it.</summary>
+    Public TableName As String
 End Class
 
 Public Class ReturnSignal
@@ -52,12 +54,14 @@ Public Class Executor
     Private Class Scope
         Implements ITranslateContext
         Public Vars As New Dictionary(Of String, VarInfo)(StringComparer.OrdinalIgnoreCase)
+        Public TableVars As New List(Of String)
         Public Seen As New Dictionary(Of String, String)(StringComparer.Ordinal)
         Public Owner As Executor
 
         Public Function RenderVariable(name As String) As String Implements ITranslateContext.RenderVariable
             Dim v As VarInfo = Nothing
             If Not Vars.TryGetValue(name, v) Then Throw New TSqlException(137, "Must declare the scalar variable """ & name & """.", 15)
+            If v.TableName IsNot Nothing Then Return Translator.QuoteIdent(v.TableName)
             Dim lit = Translator.ValueLiteral(v.Value)
             ' a NULL string stays untyped, as a string value does, so it fits any column; other NULLs keep their type
             If (v.Value Is Nothing OrElse TypeOf v.Value Is DBNull) AndAlso v.Type IsNot Nothing AndAlso Not v.Type.IsString Then Return "CAST(NULL AS " & v.Type.PgType & ")"
@@ -185,6 +189,8 @@ Public Class Executor
                 Try
                     ExecList(stmts, sc, True)
                 Catch r As ReturnSignal
+                Finally
+                    DropTableVars(sc)
                 End Try
             Next
         Catch ex As Exception
@@ -575,13 +581,40 @@ Public Class Executor
             Dim name = toks(i).Text
             i += 1
             If i < r.Item2 AndAlso toks(i).IsWord("AS") Then i += 1
-            If i < r.Item2 AndAlso toks(i).IsWord("CURSOR", "TABLE") Then Throw New TSqlException(50000, "DECLARE " & toks(i).Text & " is not supported by the SQL Server stand-in.")
+            If i < r.Item2 AndAlso toks(i).IsWord("TABLE") Then
+                ' a table variable lives in a temporary table until its batch or procedure ends
+                _tableVarCount += 1
+                Dim tname = "#tv" & _tableVarCount & "_" & name.TrimStart("@"c)
+                Dim ct As New List(Of Token) From {New Token(TokKind.Ident, "CREATE", 0), New Token(TokKind.Ident, "TABLE", 0), New Token(TokKind.Ident, tname, 0)}
+                ct.AddRange(toks.GetRange(i + 1, r.Item2 - i - 1))
+                Run(CreateTempTableSql(ct, sc))
+                sc.Vars(name) = New VarInfo With {.TableName = tname}
+                sc.TableVars.Add(tname)
+                Continue For
+            End If
+            If i < r.Item2 AndAlso toks(i).IsWord("CURSOR") Then Throw New TSqlException(50000, "DECLARE CURSOR is not supported by the SQL Server stand-in.")
             Dim ty = Translator.MapType(toks, i)
             i += ty.TokenCount
             Dim vi As New VarInfo With {.Type = ty}
             sc.Vars(name) = vi
             If i < r.Item2 AndAlso toks(i).IsOp("=") Then vi.Value = Eval(toks, i + 1, r.Item2, sc, ty)
         Next
+    End Sub
+
+    Private _tableVarCount As Integer
+
+    Private Function CreateTempTableSql(toks As List(Of Token), sc As Scope) As String
+        Return Ddl.CreateTableSql(toks, 2, sc)
+    End Function
+
+    Private Sub DropTableVars(sc As Scope)
+        For Each t In sc.TableVars
+            Try
+                Run("DROP TABLE IF EXISTS " & Translator.QuoteIdent(t))
+            Catch ex As PostgresException
+            End Try
+        Next
+        sc.TableVars.Clear()
     End Sub
 
     Private Function GetVar(sc As Scope, name As String) As VarInfo
@@ -950,6 +983,7 @@ Public Class Executor
         Catch r As ReturnSignal
         Finally
             _procDepth -= 1
+            DropTableVars(sc)
         End Try
         For k = 0 To args.Count - 1
             If args(k).IsOutput Then
@@ -1025,6 +1059,7 @@ Public Class Executor
         Finally
             _procDepth -= 1
             _noCount = savedNoCount
+            DropTableVars(sc)
         End Try
         For k = 0 To args.Count - 1
             If args(k).IsOutput Then

@@ -417,6 +417,9 @@ Public Class StandInTests
                         "END CATCH" & vbCrLf &
                         "SELECT @s AS Result"
             Assert.Equal("123!", Scalar(c, batch))
+            ' a table variable
+            Assert.Equal(2, CInt(Scalar(c, "DECLARE @Picked TABLE (ID int, Name nvarchar(20)); INSERT INTO @Picked (ID, Name) VALUES (1, N'a'); " &
+                                       "INSERT INTO @Picked (ID, Name) VALUES (2, N'b'); SELECT MAX(p.ID) FROM @Picked p WHERE p.Name LIKE 'B'")))
             Dim ex = Assert.Throws(Of SqlException)(Sub() Scalar(c, "RAISERROR('Queue %s is closed', 16, 1, 'Support')"))
             Assert.Equal("Queue Support is closed", ex.Errors(0).Message)
             Assert.Equal(16, CInt(ex.Class))
