@@ -375,10 +375,15 @@ INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, ProfileDesc, CanViewRecords, 
 GO
 -- The administrator (UserType 1). UNPWDEncryption is 0, so logon reads the password as stored.
 -- Log on as admin / admin and change the password first.
-INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) VALUES (N'admin', N'admin', N'', N'System', N'Administrator', N'administrator@localhost', 1, 1, 0, 0, 1, 1, 1, 1, 1, 0, 1, 0, 1, N'UTC', N'-1', GETDATE())
+INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) VALUES (N'admin', N'admin', N'', N'System', N'Administrator', N'administrator@localhost', 1, 1, 0, 0, 1, 1, 1, 1, 1, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())
 GO
 INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) SELECT 1, UserID, 1 FROM tbl_Users WHERE Username = N'admin'
 INSERT INTO tbl_QueueGroups (QueueID, GroupID) VALUES (1, 1)
 INSERT INTO tbl_QueueGroupUsers (QueueID, GroupID, UserID) SELECT 1, 1, UserID FROM tbl_Users WHERE Username = N'admin'
 INSERT INTO tbl_VCRMUserSecurityProfiles (UserID, SecProfileID) SELECT UserID, 1 FROM tbl_Users WHERE Username = N'admin'
+GO
+-- Routing rule types the mail-in service matches on: 1 To address, 2 From address, 3 Subject
+INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1)
+INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1)
+INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1)
 GO
