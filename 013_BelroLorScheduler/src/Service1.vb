@@ -134,7 +134,7 @@ Public Class Service1
         End If
 
         ' Get a reference to the debug log file
-        strDebugLogFileName = strTempFolder & "BelroLorScheduler.txt"
+        strDebugLogFileName = strTempFolder & "belroLorSchedulerLog.txt"
 
         ' Remove any existing backup copy of the log file
         If IO.File.Exists(strDebugLogFileName) Then
