@@ -1223,7 +1223,10 @@ CREATE TABLE [dbo].[tbl_Events] (
 	[EventItem] nvarchar(255) NULL,
 	[EventStartDate] datetime NULL,
 	[EventTitle] nvarchar(255) NULL,
-	[QueueID] int NULL
+	[QueueID] int NULL,
+	[EventPublish] bit NULL DEFAULT 0,
+	[DateEntered] datetime NULL,
+	[LastUpdated] datetime NULL
 )
 GO
 
@@ -2942,12 +2945,21 @@ CREATE TABLE [dbo].[tbl_VCRMContractFinancials] (
 	[TransactionName] nvarchar(255) NULL,
 	[AccountCode] nvarchar(255) NULL,
 	[Debit] money NULL,
-	[Credit] money NULL
+	[Credit] money NULL,
+	[Description] nvarchar(max) NULL,
+	[Notes] nvarchar(max) NULL,
+	[AccountCodeID] int NULL,
+	[TaxCodeID] int NULL,
+	[Hours] float NULL,
+	[CreatedBy] int NULL,
+	[DateEntered] datetime NULL,
+	[LastUpdatedBy] int NULL,
+	[LastUpdated] datetime NULL
 )
 GO
 
 CREATE TABLE [dbo].[tbl_VCRMContracts] (
-	[ContractID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[ContractID] int NOT NULL PRIMARY KEY,
 	[Confidentiality] nvarchar(255) NULL,
 	[ContactID] uniqueidentifier NULL,
 	[ContractAmount] float NULL,
@@ -3014,7 +3026,15 @@ CREATE TABLE [dbo].[tbl_VCRMCorrespondence] (
 	[Message] nvarchar(max) NULL,
 	[OrganizationID] uniqueidentifier NULL,
 	[SendMail] bit NULL DEFAULT 0,
-	[Subject] nvarchar(255) NULL
+	[Subject] nvarchar(255) NULL,
+	[PerformedOn] datetime NULL,
+	[Duration] int NULL,
+	[Flag] int NULL,
+	[IsUnread] bit NULL DEFAULT 0,
+	[UpdateGUID] nvarchar(255) NULL,
+	[CreatedBy] int NULL,
+	[LastUpdatedBy] int NULL,
+	[LastUpdated] datetime NULL
 )
 GO
 
@@ -3056,7 +3076,9 @@ CREATE TABLE [dbo].[tbl_VCRMCorrespondenceTemplates] (
 	[Message] nvarchar(max) NULL,
 	[Subject] nvarchar(255) NULL,
 	[TemplateID] int NULL,
-	[TemplateName] nvarchar(255) NULL
+	[TemplateName] nvarchar(255) NULL,
+	[CreatedBy] int NULL,
+	[LastUpdatedBy] int NULL
 )
 GO
 
@@ -3174,7 +3196,9 @@ CREATE TABLE [dbo].[tbl_VCRMFunction] (
 	[ToBeDeleted] bit NULL DEFAULT 0,
 	[VenueID] uniqueidentifier NULL,
 	[DateEntered] datetime NULL,
-	[LastUpdated] datetime NULL
+	[LastUpdated] datetime NULL,
+	[CreatedBy] int NULL,
+	[LastUpdatedBy] int NULL
 )
 GO
 
@@ -3217,7 +3241,8 @@ CREATE TABLE [dbo].[tbl_VCRMNotes] (
 	[LastUpdatedBy] int NULL,
 	[ParentID] uniqueidentifier NULL,
 	[ParentTypeID] int NULL,
-	[Subject] nvarchar(255) NULL
+	[Subject] nvarchar(255) NULL,
+	[IsDisabled] bit NULL DEFAULT 0
 )
 GO
 
@@ -3250,7 +3275,13 @@ CREATE TABLE [dbo].[tbl_VCRMOrganization] (
 	[DoNotMail] bit NULL DEFAULT 0,
 	[DoNotPhone] bit NULL DEFAULT 0,
 	[DoNotFax] bit NULL DEFAULT 0,
-	[DateEntered] datetime NULL
+	[DateEntered] datetime NULL,
+	[BusinessNumber] nvarchar(255) NULL,
+	[AccountStatusID] int NULL,
+	[CreditTermID] int NULL,
+	[CreditLimit] float NULL,
+	[Discount] int NULL,
+	[TaxCodeID] int NULL
 )
 GO
 
@@ -3482,7 +3513,15 @@ CREATE TABLE [dbo].[tbl_VCRMVenue] (
 	[VenueName1] nvarchar(255) NULL,
 	[VenueName2] nvarchar(255) NULL,
 	[VenueLocation1] nvarchar(255) NULL,
-	[LastUpdated] datetime NULL
+	[LastUpdated] datetime NULL,
+	[VenueLocation2] nvarchar(255) NULL,
+	[VenueLocation3] nvarchar(255) NULL,
+	[VenueLocation4] nvarchar(255) NULL,
+	[ScheduledMaintenance] datetime NULL,
+	[ScheduledMaintenanceNotes] nvarchar(max) NULL,
+	[CreatedBy] int NULL,
+	[DateEntered] datetime NULL,
+	[LastUpdatedBy] int NULL
 )
 GO
 
