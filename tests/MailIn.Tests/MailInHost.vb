@@ -73,7 +73,6 @@ Public Class MailInHost
         ' Rule: From contains "@billing.example" and the subject holds the word "invoice" -> Billing queue, priority 4.
         Dim intRuleID = CInt(Scalar("INSERT INTO tbl_RoutingRules (RuleName, RuleOrder, QueueID, GroupID, UserID, Key1, Key2, Key3, CallTypeID, PriorityID, OpenConfirmation, Status) " &
             "VALUES ('Invoices', 1, @q, 1, 0, 0, 0, 0, 2, 4, 1, 1); SELECT SCOPE_IDENTITY()", New SqlParameter("@q", BillingQueueID)))
-        Run("INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1); INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1); INSERT INTO tbl_RoutingRuleTypes (Status) VALUES (1)")
         Run("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (@r, 2, '@billing.example')", New SqlParameter("@r", intRuleID))
         Run("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (@r, 3, 'invoice, receipt')", New SqlParameter("@r", intRuleID))
 
