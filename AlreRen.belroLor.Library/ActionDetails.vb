@@ -61,13 +61,6 @@ Public Class ActionDetails
     End Sub
 
     ''' <summary>
-    ''' Flags the entry to be mailed (again) by obnoTia.
-    ''' </summary>
-    Public Sub MarkForResend(ByVal intActionCount As Integer, ByVal intSiteID As Integer)
-        AuditTrail.MarkForResend(ConnectionString, TableName, intActionCount, intSiteID)
-    End Sub
-
-    ''' <summary>
     ''' Attaches the files uploaded under strGUID to the entry; intCallID -1 leaves their record as it is.
     ''' </summary>
     Public Sub CommitAttachments(ByVal strGUID As String, ByVal intActionCount As Integer, ByVal intCallID As Integer)

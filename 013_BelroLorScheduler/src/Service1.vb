@@ -2688,7 +2688,7 @@ Public Class Service1
     Public Function CreateTaskNotification(ByVal oTaskDetails1 As TaskDetails, ByVal intHDUserID As Integer, ByVal blnIncludeAttachments As Boolean) As Integer
         Dim oActionE As New CallDetails
         Dim oQueueE As New QueueDetails
-        Dim oActionDetailsE As New ActionDetails
+        Dim oActionDetailsE As New TaskActionDetails
         Dim oUtils1 As New utils1
         Dim oMailUtilE As New MailUtil
         Dim strSubject As String = String.Empty

@@ -100,18 +100,15 @@ Public Class CallsTests
     End Sub
 
     <Fact>
-    Public Sub Action_MarkedForResendIsMailedAgainAndMarkAsReadClearsUnread()
+    Public Sub Action_MarkedAsReadIsTheLastCorrespondence()
         Dim intCallID = NewCallID()
         SaveCall(intCallID, "Laptop slow")
         Dim oAction As New ActionDetails With {.ConnectionString = db.ConnectionString}
         Dim intActionCount = oAction.Update_AuditLog(intCallID, 0, 0, 19, 1, "Email update", "ann.smith@example.com", "", "", "", "Re: Laptop slow", "Still slow.", "", 0, 0, 0, 1)
 
-        oAction.MarkForResend(intActionCount, 0)
         oAction.MarkAsRead(intActionCount, 0)
 
-        Dim oRow = db.Table("SELECT SendMail, IsUnRead FROM tbl_CallAudit WHERE ActionCount = @a", New SqlParameter("@a", intActionCount)).Rows(0)
-        Assert.Equal(1, CInt(oRow("SendMail")))
-        Assert.False(CBool(oRow("IsUnRead")))
+        Assert.False(CBool(db.Scalar("SELECT IsUnRead FROM tbl_CallAudit WHERE ActionCount = @a", New SqlParameter("@a", intActionCount))))
         Assert.True(oAction.Get_LastCorrespondence(intCallID, 1))
         Assert.Equal(intActionCount, oAction.ActionCount)
     End Sub

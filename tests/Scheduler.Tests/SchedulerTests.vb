@@ -83,6 +83,16 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub DormantTaskWithNotification_IsMailedToItsAssigneeOnce()
+        Assert.Equal(3, CInt(tick.Scalar("SELECT ActionStatusID FROM tbl_Actions WHERE TaskID = @id", New SqlParameter("@id", tick.NotifiedTaskID))))
+        Dim oAudit = tick.Table("SELECT MailTo, SendMail FROM tbl_ActionAudit WHERE TaskID = @id AND ActionID = 74", New SqlParameter("@id", tick.NotifiedTaskID))
+        Assert.Equal(1, oAudit.Rows.Count)
+        Assert.Equal("tech@example.com", oAudit.Rows(0)("MailTo"))
+        Assert.True(CBool(oAudit.Rows(0)("SendMail")))
+        Assert.False(CBool(tick.Scalar("SELECT NotificationWhenLogged FROM tbl_Actions WHERE TaskID = @id", New SqlParameter("@id", tick.NotifiedTaskID))))
+    End Sub
+
+    <Fact>
     Public Sub Tick_WritesTheHeartbeatAndTheLog()
         Dim objStamp = tick.Scalar("SELECT BelroLorScheduler FROM tbl_ServiceState WHERE RecID = 1")
         Assert.False(IsDBNull(objStamp))

@@ -14,7 +14,7 @@ Public Class SchedulerTick
     Public ReadOnly Due As Date = Date.Today.AddHours(Date.Now.Hour).AddMinutes(Date.Now.Minute).AddMinutes(-10)
     Public TemplateID As Integer
     Public DailyID, WeeklyID, MonthlyID, LastRepeatID, FutureID As Integer
-    Public DormantCallID, DormantTaskID As Integer
+    Public DormantCallID, DormantTaskID, NotifiedTaskID As Integer
     Public CallsBefore As Integer
 
     Public Sub New()
@@ -85,6 +85,18 @@ Public Class SchedulerTick
         oTask.ActionStatusID = 9
         oTask.DateEntered = Due.AddMinutes(-5)
         oTask.SetTaskDetails()
+
+        ' One that asks for a notification to its assignee when it becomes active.
+        NotifiedTaskID = oSystemTools.Get_NewTask(False)
+        Dim oNotified As New TaskDetails With {.ConnectionString = ConnectionString, .TaskID = NotifiedTaskID}
+        oNotified.RecordID = DormantCallID
+        oNotified.RecordTypeID = 1
+        oNotified.ActionTitle = "Install the certificate"
+        oNotified.ActionStatusID = 9
+        oNotified.AssignedToEmail = "tech@example.com"
+        oNotified.DateEntered = Due.AddMinutes(-5)
+        oNotified.SetTaskDetails()
+        Run("UPDATE tbl_Actions SET NotificationWhenLogged = 1 WHERE TaskID = @id", New SqlParameter("@id", NotifiedTaskID))
     End Sub
 
     Private Function AddSchedule(name As String, frequency As Integer, every As Integer, nextDate As Date, endDateStatus As Integer, repeat As Integer, repeatCount As Integer, weekdays() As Integer, dayNum As Integer) As Integer
