@@ -173,7 +173,7 @@ Public Class ManageVenue
         objXMLDoc.Load(Left(currentPage, InStrRev(currentPage, "\")) & "menus\" & "general_Menu.xml")
 
         Dim objNodeList As XmlNodeList = objXMLDoc.GetElementsByTagName("MenuItem")
-        CType(VelveRexMenu, AlreRen.versaMenuDN4.versaMenuControl).xmlDoc = objXMLDoc.OuterXml
+        CType(VelveRexMenu, AlreRen.versaMenuDN2.versaMenuControl).xmlDoc = objXMLDoc.OuterXml
         VelveRexMenu.Visible = True
         plc1.Controls.Add(VelveRexMenu)
     End Sub

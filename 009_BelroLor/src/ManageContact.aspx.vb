@@ -387,7 +387,7 @@ Partial Public Class ManageContact
         xmlDoc.Load(Left(gstrXMLFile, InStrRev(gstrXMLFile, "\")) & "menus\general_Menu.xml")
         Dim nList As XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
 
-        DirectCast(Menu, AlreRen.versaMenuDN4.versaMenuControl).xmlDoc = xmlDoc.OuterXml
+        DirectCast(Menu, AlreRen.versaMenuDN2.versaMenuControl).xmlDoc = xmlDoc.OuterXml
         Menu.Visible = True
         plc1.Controls.Add(Menu)
     End Sub

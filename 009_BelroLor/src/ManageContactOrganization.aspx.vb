@@ -125,9 +125,9 @@ Public Class ManageContactOrganization
         'so that menu items link with the appropriate Record ID
 
         Dim strFilePath As String = Request.PhysicalPath
-        Dim doc As New Xml.XmlDocument
+        Dim doc As New System.Xml.XmlDocument
         doc.Load(Left(strFilePath, InStrRev(strFilePath, "\")) & "menus\" & "general_Menu.xml")
-        Dim itemElemN As Xml.XmlNodeList = doc.GetElementsByTagName("MenuItem")
+        Dim itemElemN As System.Xml.XmlNodeList = doc.GetElementsByTagName("MenuItem")
 
         'Pass the xmlDoc to the ixvadorMenu control
         CType(vMenu, ixvadorMenuControl).xmlDoc = doc.OuterXml

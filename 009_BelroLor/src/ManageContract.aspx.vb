@@ -98,7 +98,7 @@ Public Class ManageContract
     End Sub
 
     Sub BuildMenu()
-        Dim menuControl4 As AlreRen.ixvadorMenuDN4.ixvadorMenuControl = LoadControl("~/Controls/ixvadorMenu/IxvadorMenuControl.ascx")
+        Dim menuControl4 As AlreRen.versaMenuDN2.versaMenuControl = LoadControl("~/Controls/ixvadorMenu/IxvadorMenuControl.ascx")
 
         menuControl4.ID = "VCRMGM1"
 
@@ -106,7 +106,7 @@ Public Class ManageContract
         ' With XML Document get list the menu
         Dim xMenuDoc As New System.Xml.XmlDocument
         xMenuDoc.Load(Left(strPhysicalPath, InStrRev(strPhysicalPath, "\")) & "menus\general_Menu.xml")
-        Dim mnuElemList As Xml.XmlNodeList = xMenuDoc.GetElementsByTagName("MenuItem")
+        Dim mnuElemList As System.Xml.XmlNodeList = xMenuDoc.GetElementsByTagName("MenuItem")
         ' END XML MENU
 
         menuControl4.xmlDoc = xMenuDoc.OuterXml

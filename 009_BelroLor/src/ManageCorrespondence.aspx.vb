@@ -184,7 +184,7 @@ Partial Class ManageCorrespondence
     Sub BuildMenu()
 
         'Setup VersaMenuControl
-        Dim ctrlVersaMenu As AlreRen.versaMenuDN4.versaMenuControl = Me.LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx")
+        Dim ctrlVersaMenu As AlreRen.versaMenuDN2.versaMenuControl = Me.LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx")
         ' The menu is created and added on every request, postbacks included, because dynamically
         ' added controls are not recreated by the framework. The fixed ID keeps the control's
         ' identity the same between requests.

@@ -92,7 +92,7 @@ Public Class ManageDistributionGroup
             End If
         Next
 
-        CType(objMenu, AlreRen.versaMenuDN4.versaMenuControl).xmlDoc = doc.OuterXml
+        CType(objMenu, AlreRen.versaMenuDN2.versaMenuControl).xmlDoc = doc.OuterXml
         objMenu.Visible = True
         plc1.Controls.Add(objMenu)
     End Sub

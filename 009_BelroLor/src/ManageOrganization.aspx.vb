@@ -8,7 +8,7 @@ Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
 Imports System.Web.UI.HtmlControls
-Imports AlreRen.VersaMenuDN4
+Imports AlreRen.VersaMenuDN2
 Imports System.Xml
 
 Public Class ManageOrganization

@@ -149,10 +149,10 @@ Partial Class versaCAT_Search
         Dim intMenuNumber As Integer = 0
 
         Try
-            Dim node As Xml.XmlNode
-            Dim subNode As Xml.XmlNode
-            Dim nodes As Xml.XmlNodeList
-            Dim attr As Xml.XmlAttribute
+            Dim node As System.Xml.XmlNode
+            Dim subNode As System.Xml.XmlNode
+            Dim nodes As System.Xml.XmlNodeList
+            Dim attr As System.Xml.XmlAttribute
             Dim xmlDoc As XmlDocument = New XmlDocument
             Dim strPath, sPath, sChecked As String
             Dim sMenuItem As Integer

@@ -145,11 +145,11 @@ Partial Public Class ManageAddress
         xmlDoc = New System.Xml.XmlDocument
         xmlDoc.Load(Left(strPhysicalPath, InStrRev(strPhysicalPath, "\")) & "menus\general_Menu.xml")
 
-        Dim itemNodes As Xml.XmlNodeList
+        Dim itemNodes As System.Xml.XmlNodeList
         itemNodes = xmlDoc.GetElementsByTagName("MenuItem")
 
-        Dim testCtrl As AlreRen.ixvadorMenuDN4.ixvadorMenuControl
-        testCtrl = CType(vCtrl, AlreRen.ixvadorMenuDN4.ixvadorMenuControl)
+        Dim testCtrl As AlreRen.versaMenuDN2.versaMenuControl
+        testCtrl = CType(vCtrl, AlreRen.versaMenuDN2.versaMenuControl)
         testCtrl.xmlDoc = xmlDoc.OuterXml
 
         vCtrl.Visible = True

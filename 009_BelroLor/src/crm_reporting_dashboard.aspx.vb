@@ -363,7 +363,7 @@ Partial Public Class crm_reporting_dashboard
         Dim blnTotals As Boolean = False
         Dim blnCustomColumns As Boolean = False
         Dim blnAggregateQueries As Boolean = False
-        Dim xmldoc As New Xml.XmlDocument
+        Dim xmldoc As New System.Xml.XmlDocument
         Dim strTemp As String = ""
         Dim objQueryParameters As New DataSet
         Dim hshQueries As New Hashtable

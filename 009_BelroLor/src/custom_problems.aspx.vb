@@ -94,7 +94,7 @@ Partial Class custom_problems
         intDirection = 0
         intUnlockProblemID = 0
         intMarkAsReadID = 0
-        Dim xmlCOLDoc As New Xml.XmlDocument
+        Dim xmlCOLDoc As New System.Xml.XmlDocument
         xmlCOLDoc.Load(Server.MapPath("custom_problems.xml"))
         intOrderByID = xmlCOLDoc.GetElementsByTagName("Columns").Item(0).Attributes("defaultsort").InnerText
         If IsNothing(Session("HD_GEOLOCATION")) = False Then strGeoLocation = Session("HD_GEOLOCATION")
@@ -285,11 +285,11 @@ Partial Class custom_problems
         'Get ticket records
         oDS = oDB.ExecuteDataSet(myCommand)
         intTotalRecords = oDB.GetParameterValue(myCommand, "TotalRecords")
-        Dim xmlCOLDoc As New Xml.XmlDocument
+        Dim xmlCOLDoc As New System.Xml.XmlDocument
         xmlCOLDoc.Load(Server.MapPath("custom_problems.xml"))
 
-        Dim nodeList As Xml.XmlNodeList = xmlCOLDoc.GetElementsByTagName("Column")
-        Dim nodeHeader As Xml.XmlNode
+        Dim nodeList As System.Xml.XmlNodeList = xmlCOLDoc.GetElementsByTagName("Column")
+        Dim nodeHeader As System.Xml.XmlNode
         Dim bndColumn As BoundField
         Dim bndTemplateColumn As TemplateField
         Dim intColumnCount As Integer = 6

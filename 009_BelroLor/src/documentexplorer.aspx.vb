@@ -42,7 +42,7 @@ Partial Public Class DocumentExplorer
     Dim intDirection As Integer = 0
 
     Dim oUtils1 As New utils1
-    Dim oSecurityCheck As New BelroLor.SecurityCheck
+    Dim oSecurityCheck As New SecurityCheck
     Public oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
 
 #Region " Web Form Designer Generated Code "

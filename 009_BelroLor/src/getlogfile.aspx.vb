@@ -19,7 +19,7 @@ Public Class getlogfile
     ''' </summary>
     Public oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
     Dim strConnect As String = oGlobalSettings.ConnectionString
-    Dim oSecurityCheck As New BelroLor.SecurityCheck
+    Dim oSecurityCheck As New SecurityCheck
     ''' <summary>
     ''' Row shape for every log table. TableEntity maps stored properties to public properties
     ''' by name, so LogMessage and LogDate must match the names the services write, and the

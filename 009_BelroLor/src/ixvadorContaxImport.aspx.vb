@@ -272,16 +272,16 @@ Partial Public Class ixvadorContaxImport
         Try
             Dim doc As New System.Xml.XmlDocument
             doc.Load(Server.MapPath("") & "\" & xmlFileName)
-            Dim docNodesToProcess As Xml.XmlNodeList = doc.GetElementsByTagName("DataMappings")
-            Dim docNodeToProcess As Xml.XmlNode
-            Dim docChildNodes As Xml.XmlNodeList
-            Dim docFieldNodes As Xml.XmlNodeList
-            Dim docAttributes As Xml.XmlAttributeCollection
-            Dim docAttribute As Xml.XmlAttribute
+            Dim docNodesToProcess As System.Xml.XmlNodeList = doc.GetElementsByTagName("DataMappings")
+            Dim docNodeToProcess As System.Xml.XmlNode
+            Dim docChildNodes As System.Xml.XmlNodeList
+            Dim docFieldNodes As System.Xml.XmlNodeList
+            Dim docAttributes As System.Xml.XmlAttributeCollection
+            Dim docAttribute As System.Xml.XmlAttribute
             Dim j As Integer = 1
             For Each docNodeToProcess In docNodesToProcess
                 docChildNodes = docNodeToProcess.ChildNodes
-                For Each docNodeChild As Xml.XmlNode In docChildNodes
+                For Each docNodeChild As System.Xml.XmlNode In docChildNodes
                     docFieldNodes = docNodeChild.ChildNodes()
                     docAttributes = docNodeChild.Attributes()
                     If String.Compare(docNodeChild.Name, "Column") = 0 Then

@@ -356,9 +356,9 @@ Public Class ixvadorReportBuilder
         Dim tXmlMnuFile As String = Request.PhysicalPath
 
         ' Read in the menu document
-        Dim xmlDoc As New Xml.XmlDocument()
+        Dim xmlDoc As New System.Xml.XmlDocument()
         xmlDoc.Load(Left(tXmlMnuFile, InStrRev(tXmlMnuFile, "\")) + "menu.xml")
-        Dim xnMenuItems As Xml.XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
+        Dim xnMenuItems As System.Xml.XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
 
         ' Add necessary doc
         oIxvadorMenuControl.xmlDoc = xmlDoc.OuterXml

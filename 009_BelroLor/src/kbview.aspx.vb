@@ -238,22 +238,22 @@ Public Class kbview : Inherits System.Web.UI.Page
         ' A missing or malformed file is ignored. The fields keep their previous values, empty
         ' unless set through the properties, and the function always returns True.
         Try
-            Dim doc As New Xml.XmlDocument
+            Dim doc As New System.Xml.XmlDocument
             strAppPath = Request.PhysicalApplicationPath
             ' The settings file is read from modules\helpdesk_kb under the application's physical
             ' path.
             strFullPath = Left(strAppPath, InStrRev(strAppPath, "\")) & "\modules\helpdesk_kb\kbsettings.xml"
             doc.Load(strFullPath)
 
-            Dim nodes As Xml.XmlNodeList
-            Dim node As Xml.XmlNode
+            Dim nodes As System.Xml.XmlNodeList
+            Dim node As System.Xml.XmlNode
 
             ' Every Settings element is walked, so a later element's values overwrite an earlier
             ' one's.
             nodes = doc.GetElementsByTagName("Settings")
             For Each node In nodes
-                Dim ChildNodes As Xml.XmlNodeList
-                Dim ChildNode As Xml.XmlNode
+                Dim ChildNodes As System.Xml.XmlNodeList
+                Dim ChildNode As System.Xml.XmlNode
                 ChildNodes = node.ChildNodes
                 For Each ChildNode In ChildNodes
                     If String.Compare(ChildNode.Name, "Title") = 0 Then

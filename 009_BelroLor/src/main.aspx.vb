@@ -7,7 +7,7 @@ Imports System.Text.RegularExpressions
 Imports System.Web.UI
 Imports System.Web.UI.HtmlControls
 Imports AlreRen.belroLor.Library
-Imports AlreRen.versaMenuDN4
+Imports AlreRen.versaMenuDN2
 Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports System.Xml
 

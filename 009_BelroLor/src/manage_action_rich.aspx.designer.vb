@@ -58,7 +58,7 @@ Partial Public Class manage_action_rich
     '''<summary>
     '''MB1_ control.
     '''</summary>
-    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN4.versaMenuControl
+    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN2.versaMenuControl
 
     '''<summary>
     '''divGotoCallButton control.

@@ -47,7 +47,7 @@ Partial Public Class manage_article
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN4.versaMenuControl
+    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN2.versaMenuControl
 
     '''<summary>
     '''txtArticleID control.

@@ -36,7 +36,7 @@ Partial Public Class manage_call_rich
     Protected WithEvents hdnShowKBKeySets As Global.System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnCRMModuleID As Global.System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnDisplayMode As Global.System.Web.UI.HtmlControls.HtmlInputHidden
-    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN4.versaMenuControl
+    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN2.versaMenuControl
     Protected WithEvents divChildCall As Global.System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divLinkToChild As Global.System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divCalTask As Global.System.Web.UI.HtmlControls.HtmlGenericControl

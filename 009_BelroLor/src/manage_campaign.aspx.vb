@@ -98,7 +98,7 @@ Partial Class manage_campaign
         Dim xmlDoc As New XmlDocument
         xmlDoc.Load(Left(strPath, InStrRev(strPath, "\")) & "modules\ixvadorReportBuilder\menu.xml")
         Dim myNodeList As XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
-        CType(ctlMenu, AlreRen.ixvadorMenuDN4.ixvadorMenuControl).xmlDoc = xmlDoc.OuterXml
+        CType(ctlMenu, AlreRen.versaMenuDN2.versaMenuControl).xmlDoc = xmlDoc.OuterXml
         ctlMenu.Visible = True
 
         plc1.Controls.Add(ctlMenu)

@@ -1,6 +1,6 @@
 Imports AlreRen.belroLor.Library
 Imports System.IO
-Imports AlreRen.versaMenuDN4
+Imports AlreRen.versaMenuDN2
 Imports EvoPdf
 Imports System.Linq
 Imports System.Web.UI

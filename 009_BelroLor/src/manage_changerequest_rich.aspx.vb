@@ -10,7 +10,7 @@ Imports System.Data.Common
 Imports AlreRen.belroLor.Library
 Imports System.Net.Mail
 Imports MailBee.Global
-Imports AlreRen.versaMenuDN4
+Imports AlreRen.versaMenuDN2
 Imports System.Web.HttpApplication
 Partial Class manage_changerequest_rich
     Inherits System.Web.UI.Page
@@ -59,7 +59,7 @@ Partial Class manage_changerequest_rich
     Protected WithEvents hdnFormsModule As System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnCRMModuleID As System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnDisplayMode As System.Web.UI.HtmlControls.HtmlInputHidden
-    Protected WithEvents MB1_ As AlreRen.versaMenuDN4.versaMenuControl
+    Protected WithEvents MB1_ As AlreRen.versaMenuDN2.versaMenuControl
     Protected WithEvents divChildChangeRequest As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divLinkToChild As System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divAttachmentSpacer As System.Web.UI.HtmlControls.HtmlGenericControl

@@ -107,7 +107,7 @@ Partial Public Class manage_problem_rich
     Protected WithEvents hdnFormsModule As Global.System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnCRMModuleID As Global.System.Web.UI.HtmlControls.HtmlInputHidden
     Protected WithEvents hdnDisplayMode As Global.System.Web.UI.HtmlControls.HtmlInputHidden
-    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN4.versaMenuControl
+    Protected WithEvents MB1_ As Global.AlreRen.versaMenuDN2.versaMenuControl
     Protected WithEvents divChildProblem As Global.System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divLinkToChild As Global.System.Web.UI.HtmlControls.HtmlGenericControl
     Protected WithEvents divCalTask As Global.System.Web.UI.HtmlControls.HtmlGenericControl

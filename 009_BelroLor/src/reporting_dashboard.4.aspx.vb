@@ -11,12 +11,12 @@ Partial Public Class reporting_dashboard
     Inherits System.Web.UI.Page
 
     '    Returns value from XML.
-    Public Function GetValue(ByVal xmlDoc As Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String, ByVal PropertyTypeID As Integer) As String
+    Public Function GetValue(ByVal xmlDoc As System.Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String, ByVal PropertyTypeID As Integer) As String
         ' This starts empty rather than Nothing, so the ToUpper calls below cannot throw after a
         ' failed lookup.
         Dim strResult As String = String.Empty
         Dim strReturn As String = String.Empty
-        Dim xmlNode As Xml.XmlNode
+        Dim xmlNode As System.Xml.XmlNode
 
         Try
             ' InStr returns the match position, so any name containing "/" is treated as an XPath
@@ -330,10 +330,10 @@ Partial Public Class reporting_dashboard
     End Function
 
     '   Return Boolean value from XML node.
-    Public Function GetBoolean(ByVal xmlDoc As Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As Boolean
+    Public Function GetBoolean(ByVal xmlDoc As System.Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As Boolean
         Dim blnResult As Boolean = False
         Dim strReturn As String = String.Empty
-        Dim xmlNode As Xml.XmlNode
+        Dim xmlNode As System.Xml.XmlNode
 
         Try
             If InStr(xmlNodeName, "/", CompareMethod.Text) Then
@@ -361,10 +361,10 @@ Partial Public Class reporting_dashboard
     End Function
 
     '   Return Color value from XML node.
-    Public Function GetColour(ByVal xmlDoc As Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As System.Drawing.Color
+    Public Function GetColour(ByVal xmlDoc As System.Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As System.Drawing.Color
         Dim objResult As New System.Drawing.Color
         Dim strResult As String = String.Empty
-        Dim xmlNode As Xml.XmlNode
+        Dim xmlNode As System.Xml.XmlNode
 
         ' White is the result whenever the attribute is absent or cannot be parsed.
         objResult = ColorTranslator.FromHtml("#ffffff")
@@ -395,10 +395,10 @@ Partial Public Class reporting_dashboard
     End Function
 
     '   Return Font value from XML node.
-    Public Function GetFont(ByVal xmlDoc As Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As System.Drawing.Font
+    Public Function GetFont(ByVal xmlDoc As System.Xml.XmlDocument, ByVal xmlNodeName As String, ByVal xmlAttributeName As String) As System.Drawing.Font
         Dim objResult As System.Drawing.Font
         Dim strResult As String = String.Empty
-        Dim xmlNode As Xml.XmlNode
+        Dim xmlNode As System.Xml.XmlNode
 
         objResult = New System.Drawing.Font("Arial", 10, FontStyle.Bold)
         Try

@@ -45,8 +45,8 @@ Public Class versaSheetMain
         If Page.IsPostBack = False Then
             Dim oVM As UserControl = CType(LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx"), UserControl)
 
-            CType(oVM, AlreRen.versaMenuDN4.versaMenuControl).xmlsrc = "menus\versaSheet_Menu.xml"
-            CType(oVM, AlreRen.versaMenuDN4.versaMenuControl).role = ""
+            CType(oVM, AlreRen.versaMenuDN2.versaMenuControl).xmlsrc = "menus\versaSheet_Menu.xml"
+            CType(oVM, AlreRen.versaMenuDN2.versaMenuControl).role = ""
             oVM.ID = "VM1"
             oVM.Visible = True
             plc1.Controls.Add(oVM)

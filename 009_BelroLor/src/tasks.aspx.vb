@@ -11,7 +11,7 @@ Public Class Tasks
     Dim strConnect As String = AppConfiguration.ConnectionStringSettings.ConnectionString
     Dim intRegion As Integer = 0
     Dim intSiteID As Integer = 0
-    Dim oSecurityCheck As New BelroLor.SecurityCheck
+    Dim oSecurityCheck As New SecurityCheck
     Public oGlobalSettings As New GlobalSettings
 
 #Region " Web Form Designer Generated Code "

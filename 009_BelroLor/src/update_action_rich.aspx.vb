@@ -136,8 +136,8 @@ Public Class update_action_rich
             Dim roleslist As String = ""
 
             Dim selectedMenu As UserControl = LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx")
-            CType(selectedMenu, AlreRen.versaMenuDN4.versaMenuControl).xmlsrc = "menus\update_action_rich_Menu.xml"
-            CType(selectedMenu, AlreRen.versaMenuDN4.versaMenuControl).role = roleslist
+            CType(selectedMenu, AlreRen.versaMenuDN2.versaMenuControl).xmlsrc = "menus\update_action_rich_Menu.xml"
+            CType(selectedMenu, AlreRen.versaMenuDN2.versaMenuControl).role = roleslist
             selectedMenu.ID = "VM1"
             selectedMenu.Visible = True
             plc1.Controls.Add(selectedMenu)

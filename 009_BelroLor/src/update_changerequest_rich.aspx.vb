@@ -238,7 +238,7 @@ Public Class update_changerequest_rich
 
             ' add the VersaMenu
             Dim strRole As String = ""
-            Dim vm1 As AlreRen.versaMenuDN4.versaMenuControl = CType(LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx"), AlreRen.versaMenuDN4.versaMenuControl)
+            Dim vm1 As AlreRen.versaMenuDN2.versaMenuControl = CType(LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx"), AlreRen.versaMenuDN2.versaMenuControl)
             vm1.xmlsrc = "menus\update_changerequest_rich_Menu.xml"
             vm1.role = strRole
             vm1.ID = "VM1"

@@ -164,8 +164,8 @@ Public Class update_problem_rich
             ' set menu 
             Dim strRole As String = String.Empty
             Dim vMenu As UserControl = CType(LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx"), UserControl)
-            CType(vMenu, AlreRen.versaMenuDN4.versaMenuControl).xmlsrc = "menus\update_problem_rich_Menu.xml"
-            CType(vMenu, AlreRen.versaMenuDN4.versaMenuControl).role = strRole
+            CType(vMenu, AlreRen.versaMenuDN2.versaMenuControl).xmlsrc = "menus\update_problem_rich_Menu.xml"
+            CType(vMenu, AlreRen.versaMenuDN2.versaMenuControl).role = strRole
             vMenu.ID = "VM1"
             vMenu.Visible = True
             plc1.Controls.Add(vMenu)

@@ -277,7 +277,7 @@ Partial Public Class versaBoard
         dtrReader = Nothing
 
         If Not String.IsNullOrEmpty(strReport) Then
-            Dim xmlDoc = New Xml.XmlDocument()
+            Dim xmlDoc = New System.Xml.XmlDocument()
             xmlDoc.XmlResolver = Nothing
             xmlDoc.LoadXml(strReport)
 
@@ -368,7 +368,7 @@ Partial Public Class versaBoard
                     versaBoard.Controls.Add(objDiv)
 
                     Dim objNode As System.Xml.XmlNode
-                    Dim objChildNodes As Xml.XmlNodeList = objPage.ChildNodes
+                    Dim objChildNodes As System.Xml.XmlNodeList = objPage.ChildNodes
                     If objChildNodes.Count = 0 Then
                         objDiv = New HtmlGenericControl()
                         objDiv.TagName = "DIV"
@@ -522,11 +522,11 @@ Partial Public Class versaBoard
                                     If strChartType = "" Then
                                         Try
                                             Dim strReportXML As String = oReportDetails.Report
-                                            Dim xmlReportDoc = New Xml.XmlDocument()
+                                            Dim xmlReportDoc = New System.Xml.XmlDocument()
                                             xmlReportDoc.XmlResolver = Nothing
                                             xmlReportDoc.LoadXml(strReportXML)
                                             Dim nodList As System.Xml.XmlElement = Nothing
-                                            Dim nodLists As Xml.XmlNodeList = xmlReportDoc.GetElementsByTagName("ChartData")
+                                            Dim nodLists As System.Xml.XmlNodeList = xmlReportDoc.GetElementsByTagName("ChartData")
                                             For Each nodList In nodLists
                                                 If nodList.InnerText.ToUpper = "TRUE" Then
                                                     If nodList.HasAttribute("engine") Then

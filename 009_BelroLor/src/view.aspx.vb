@@ -94,7 +94,7 @@ Partial Public Class ViewCorrespondence
         xmlFile.Load(Left$(path, InStrRev(path, "\")) + "menus\" + "general_Menu.xml")
         Dim nl As Xml.XmlNodeList = xmlFile.GetElementsByTagName("MenuItem")
 
-        CType(menu1, AlreRen.versaMenuDN4.versaMenuControl).xmlDoc = xmlFile.OuterXml
+        CType(menu1, AlreRen.versaMenuDN2.versaMenuControl).xmlDoc = xmlFile.OuterXml
         menu1.Visible = True
         plc1.Controls.Add(menu1)
 

@@ -30,8 +30,8 @@ Namespace Controllers
         ''' <param name="SecurityToken"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        <HttpPost()> _
-        <ActionName("FileUploadService")> _
+        <Http.HttpPost()> _
+        <Http.ActionName("FileUploadService")> _
         Public Function FileUploadService(ByVal SecurityToken As String) As System.Web.Http.IHttpActionResult
             ' The form fields RecordTypeID, RecordID, ActionCount and UpdateGUID apply to every
             ' file in the request, so all files in one upload go to the same record.
@@ -93,8 +93,8 @@ Namespace Controllers
         ''' Same flow as FileUploadService, but every file goes to correspondence storage chosen by
         ''' the TemplateID form field.
         ''' </summary>
-        <HttpPost()> _
-        <ActionName("CorrespondenceFileUploadService")> _
+        <Http.HttpPost()> _
+        <Http.ActionName("CorrespondenceFileUploadService")> _
         Public Function CorrespondenceFileUploadService(ByVal SecurityToken As String) As System.Web.Http.IHttpActionResult
             Dim response As New List(Of String)
             Dim request As System.Web.HttpRequest = HttpContext.Current.Request
