@@ -50,6 +50,8 @@ Public Class PortalFixture
     Private Shared Function Bash(script As String, arg As String, Optional ByRef output As String = "") As Integer
         Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(Root, "scripts", script) & """ " & arg) With {
             .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        ' The portal builds Windows paths (UploadPath\<guid>_<call>\); Mono maps them with MONO_IOMAP.
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
             output = p.StandardOutput.ReadToEnd()

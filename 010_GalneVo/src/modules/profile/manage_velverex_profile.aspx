@@ -1,4 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="manage_velverex_profile.aspx.vb" Inherits="GalneVo.managevelveRexProfile" %>
+<%@ Register TagPrefix="portal" Namespace="GalneVo" Assembly="GalneVo" %>
 <!DOCTYPE html>
 <html>
 <head>
@@ -33,9 +34,9 @@
             <tr><td>Business street 2</td><td><input type="text" id="txtBStreet2" runat="server" /></td></tr>
             <tr><td>Business street 3</td><td><input type="text" id="txtBStreet3" runat="server" /></td></tr>
             <tr><td>Business city</td><td><input type="text" id="txtBCity" runat="server" /></td></tr>
-            <tr><td>Business state</td><td><select id="selBStates" name="selBStates" runat="server"></select></td></tr>
+            <tr><td>Business state</td><td><portal:PortalSelect id="selBStates" runat="server"></portal:PortalSelect></td></tr>
             <tr><td>Business post code</td><td><input type="text" id="txtBPCode" runat="server" /></td></tr>
-            <tr><td>Business country</td><td><select id="selBCountries" runat="server"></select></td></tr>
+            <tr><td>Business country</td><td><portal:PortalSelect id="selBCountries" runat="server"></portal:PortalSelect></td></tr>
             <tr><td>Business phone 1</td><td><input type="text" id="txtBPhone1" runat="server" /></td></tr>
             <tr><td>Business phone 2</td><td><input type="text" id="txtBPhone2" runat="server" /></td></tr>
             <tr><td>Business phone 3</td><td><input type="text" id="txtBPhone3" runat="server" /></td></tr>
@@ -49,9 +50,9 @@
             <tr><td>Home street 2</td><td><input type="text" id="txtHStreet2" runat="server" /></td></tr>
             <tr><td>Home street 3</td><td><input type="text" id="txtHStreet3" runat="server" /></td></tr>
             <tr><td>Home city</td><td><input type="text" id="txtHCity" runat="server" /></td></tr>
-            <tr><td>Home state</td><td><select id="selHStates" name="selHStates" runat="server"></select></td></tr>
+            <tr><td>Home state</td><td><portal:PortalSelect id="selHStates" runat="server"></portal:PortalSelect></td></tr>
             <tr><td>Home post code</td><td><input type="text" id="txtHPCode" runat="server" /></td></tr>
-            <tr><td>Home country</td><td><select id="selHCountries" runat="server"></select></td></tr>
+            <tr><td>Home country</td><td><portal:PortalSelect id="selHCountries" runat="server"></portal:PortalSelect></td></tr>
             <tr><td>Home phone 1</td><td><input type="text" id="txtHPhone1" runat="server" /></td></tr>
             <tr><td>Home phone 2</td><td><input type="text" id="txtHPhone2" runat="server" /></td></tr>
             <tr><td>Home phone 3</td><td><input type="text" id="txtHPhone3" runat="server" /></td></tr>
