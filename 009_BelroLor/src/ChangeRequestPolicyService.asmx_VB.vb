@@ -33,7 +33,7 @@ Public Class ChangeRequestPolicyService
 
         Dim xDoc As New XmlDocument
         Dim output As String = String.Empty
-        Dim oPolicy As New BelroLor.ChangeRequestPolicy
+        Dim oPolicy As New ChangeRequestPolicy
 
         oPolicy.ConnectionString = strConnect
         oPolicy.ChangeRequestTypeID = ChangeRequestTypeID

@@ -353,7 +353,7 @@ Public Class ContactsImport
 
                         Try
 
-                            _objDBContact.Set_ContactDetails(False)
+                            _objDBContact.Set_ContactDetails()
 
                             If intImportCount Then
                                 Logging.WriteToLogFile(_strDebugLogFileName, Now() & " >> " & strFirstName & " " & strSurname & " updated successfully!")

@@ -58,11 +58,11 @@ Public Class QuoteItems
 
         ' Stored Procedure Connection and SQL Execute
         Dim sStore As Microsoft.Practices.EnterpriseLibrary.Data.Database = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
-        Dim sDs As New Data.DataSet
+        Dim sDs As New DataSet
         sDs = sStore.ExecuteDataSet(CommandType.Text, strSQL)
 
         ' creating a DataView object from the ds variable, which holds a populated DataSet object
-        Dim sdv As New Data.DataView
+        Dim sdv As New DataView
         sdv = sDs.Tables(0).DefaultView
 
         ' setting the DataView's sort property

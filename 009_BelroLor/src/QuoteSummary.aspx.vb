@@ -52,7 +52,7 @@ Public Class QuoteSummary
     Dim strConnect As String = AlreRen.belroLor.Library.AppConfiguration.ConnectionStringSettings.ConnectionString
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim SecuuroFnex As SecurityCheck = New BelroLor.SecurityCheck
+        Dim SecuuroFnex As SecurityCheck = New SecurityCheck
         SecuuroFnex.ConnectionString = strConnect
 
         If Not SecuuroFnex.RunCheck Then

@@ -1,3 +1,4 @@
+Imports DateFormat = Microsoft.VisualBasic.DateFormat
 Imports System.Configuration.ConfigurationManager
 Imports BelroLor.SecurityCheck
 Imports AlreRen.belroLor.Library

@@ -633,7 +633,7 @@ Partial Public Class custom_changerequests
 
             If intChangeRequestPID = 0 Then
 
-                Dim oDateFormatTools As New BelroLor.DateFormatTools(strConnect)
+                Dim oDateFormatTools As New DateFormatTools(strConnect)
                 oDateFormatTools.Region = oGlobalSettings.Region
                 Dim oChangeRequestActionDetails As New AlreRen.belroLor.Library.ChangeRequestActionDetails
                 oChangeRequestActionDetails.ConnectionString = strConnect
@@ -763,7 +763,7 @@ Partial Public Class custom_changerequests
 
             If intChangeRequestPID = 0 Then
 
-                Dim oDateFormatTools As New BelroLor.DateFormatTools(strConnect)
+                Dim oDateFormatTools As New DateFormatTools(strConnect)
                 oDateFormatTools.Region = oGlobalSettings.Region
                 Dim oChangeRequestActionDetails As New AlreRen.belroLor.Library.ChangeRequestActionDetails
                 oChangeRequestActionDetails.ConnectionString = strConnect

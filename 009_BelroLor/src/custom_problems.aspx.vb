@@ -516,7 +516,7 @@ Partial Class custom_problems
             End If
             strSubject = reader.Item("Subject")
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
-            If intPID = 0 And InStr(strCheckRIDs, intBulkDead.ToString, 1) = 0 Then
+            If intPID = 0 And InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Dead
                 strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysRep.ToString & ", ProblemStatusID = 6, PerformedOn = '" & strAction & "' " & _
                 "WHERE ProblemID = " & intBulkDead.ToString
@@ -528,8 +528,8 @@ Partial Class custom_problems
                 oProblemActionDetails.Update_AuditLog(intBulkDead, 0, intSysReplication, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
                 hdnBulkDead.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkDead.ToString & "<br />" & "Status: " & strStatus & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
             Else
-                If InStr(strCheckRIDs, intBulkDead.ToString, 1) = 0 And intBulkDead > 0 Then strCheckRIDs &= intBulkDead.ToString & ";"
-                If InStr(strCheckRIDs, intPID.ToString, 1) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
+                If InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 And intBulkDead > 0 Then strCheckRIDs &= intBulkDead.ToString & ";"
+                If InStr(strCheckRIDs, intPID.ToString, CompareMethod.Text) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
             End If
         End While
         reader.Close()
@@ -613,7 +613,7 @@ Partial Class custom_problems
             strSubject = reader.Item("Subject")
             strDescription = reader.Item("Description")
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
-            If intPID = 0 And InStr(strCheckRIDs, intSysReplication.ToString, 1) = 0 Then
+            If intPID = 0 And InStr(strCheckRIDs, intSysReplication.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Closure
                 strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysRep.ToString & ", ProblemStatusID = 3, Closed = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', PerformedOn = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', ResUserID = " & oSecurityCheck.UserID & "" & _
                 "WHERE ProblemID = " & intSysReplication.ToString
@@ -647,8 +647,8 @@ Partial Class custom_problems
 
             Else
 
-                If InStr(strCheckRIDs, intSysReplication.ToString, 1) = 0 And intSysReplication > 0 Then strCheckRIDs &= intSysReplication.ToString & ";"
-                If InStr(strCheckRIDs, intPID.ToString, 1) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
+                If InStr(strCheckRIDs, intSysReplication.ToString, CompareMethod.Text) = 0 And intSysReplication > 0 Then strCheckRIDs &= intSysReplication.ToString & ";"
+                If InStr(strCheckRIDs, intPID.ToString, CompareMethod.Text) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
             End If
         End While
         reader.Close()
@@ -670,7 +670,7 @@ Partial Class custom_problems
             Dim strStatus As String = String.Empty
             Dim intAlert As Integer = 0
             Dim intCount As Integer = 0
-            Dim intMinute As Integer = Microsoft.VisualBasic.DateInterval.Minute
+            Dim intMinute As DateInterval = Microsoft.VisualBasic.DateInterval.Minute
             Dim intQueueID As Integer = 0
             Dim intActiveActions As Integer = 0
             objArgs.Row.Attributes("onclick") = "cmdRecordClick(this, '" & objArgs.Row.DataItem("ProblemID") & "');"

@@ -12,7 +12,7 @@ Partial Public Class keysets_main
     ''' SQL text run in this request.
     ''' </summary>
     Dim strSQL As String
-    Dim strConnect as string = BelroLor.AppConfiguration.ConnectionStringSettings.ConnectionString
+    Dim strConnect as string = AppConfiguration.ConnectionStringSettings.ConnectionString
     Dim oSecurityCheck As New SecurityCheck
     public oGlobalSettings as new AlreRen.belroLor.Library.GlobalSettings
     Private _intQueueID as integer

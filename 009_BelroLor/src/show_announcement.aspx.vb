@@ -149,7 +149,7 @@ Public Class show_announcement
         End If
 
         If CInt(hdnNextDisplay.Value) > 0 Then
-            Dim td As DateTime = CType(Format(Now, "yyyy/MM/dd"), Date)
+            Dim td As DateTime = CType(Strings.Format(Now, "yyyy/MM/dd"), Date)
 
             '*--- set next display to not exactly minus one day
             '*--- but to take account of how many minutes remaining in day

@@ -5,7 +5,6 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data
 Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Imports System.Data.SqlDbType
 Imports BelroLor.AppSecurity
 Imports System.Configuration
 Imports System.Web

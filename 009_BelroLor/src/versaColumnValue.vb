@@ -41,4 +41,12 @@ Public Class versaColumnValue
 		End Set
 	End Property
 
+	' The same list under the name the report controller adds to; serialised once, as ColumnValues.
+	<Newtonsoft.Json.JsonIgnore()> _
+	Public ReadOnly Property aw() As List(Of ColumnValue)
+		Get
+			Return m_ColumnValue
+		End Get
+	End Property
+
 End Class

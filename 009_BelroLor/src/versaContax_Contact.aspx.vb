@@ -122,7 +122,7 @@ Partial Public Class versaContax_Contact
             oSRSContacts.Zip = txtPostcode.Text
             oSRSContacts.Country = txtCountry.Text
 
-            recnum = oSRSContacts.Set_ContactDetails(False)
+            recnum = oSRSContacts.Set_ContactDetails()
             Response.Redirect("close.htm")
         End If
 

@@ -1,5 +1,5 @@
 Imports System.Web.Http
-Imports BelroLor.Controllers.AppConfiguration
+Imports AlreRen.belroLor.Library.AppConfiguration
 Imports System.Xml
 Imports AlreRen.belroLor.Library
 
