@@ -102,6 +102,25 @@ Public Class PortalTests
     End Sub
 
     <Fact>
+    Public Sub ReplyToOwnCall_IsMailedWithTheCallTag_AndAnotherClientsCallIsDenied()
+        NewClient("ivy" & _tag, "pw-" & _tag, "ivy" & _tag & "@portal.example")
+        Dim intOwn = NewCall("ivy" & _tag & "@portal.example", "VPN drops " & _tag, "every hour")
+        Dim intOther = NewCall("not-ivy" & _tag & "@portal.example", "Other VPN " & _tag, "x")
+        Dim s As New PortalSession
+        Assert.Equal(302, LogOn(s, "ivy" & _tag, "pw-" & _tag).Status)
+
+        Assert.Contains("Access denied", s.Get("SendEmail.aspx?callid=" & intOther).Body)
+        Dim page = s.Get("SendEmail.aspx?callid=" & intOwn)
+        Assert.Contains("Reply To An Existing", page.Body)
+        Dim r = s.PostBack("SendEmail.aspx?callid=" & intOwn, page.Body, New Dictionary(Of String, String) From {{"txtHTMLDocument", "Still dropping " & _tag}})
+        Assert.Equal(302, r.Status)
+
+        Dim mails = PortalFixture.MailsContaining("mailtest", "Still dropping " & _tag)
+        Assert.Single(mails)
+        Assert.Matches("Subject: RE: VPN drops " & _tag & " \S*" & intOwn, mails(0))
+    End Sub
+
+    <Fact>
     Public Sub PasswordReminder_IsMailedToTheClient()
         PortalFixture.Scalar("UPDATE tbl_ClientAccess SET Status = 0 WHERE BEmail = @p0", "mailtest2@localhost")
         NewClient("erin" & _tag, "pw-" & _tag, "mailtest2@localhost")
