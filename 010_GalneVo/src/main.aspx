@@ -4,6 +4,8 @@
 <html>
 <head>
     <title><asp:Literal ID="ltPageTitle" runat="server" /></title>
+    <link rel="stylesheet" type="text/css" href="versamenu.css" />
+    <script type="text/javascript" src="versamenu.js"></script>
     <script type="text/javascript">
         function val(id) { return document.getElementById(id).value; }
         function cmdNewCall() {
