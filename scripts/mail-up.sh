@@ -6,7 +6,8 @@
 #   POP3  (MAIL_POP3_PORT, 1110) and IMAP (MAIL_IMAP_PORT, 1143): Debian's dovecot (dovecot-pop3d, dovecot-imapd)
 #         reading the same Maildirs; plain text, USER/PASS, LOGIN, PLAIN, CRAM-MD5 and APOP.
 # Users (MAIL_USERS, "user:password ..."): mailtest:mailtest-pw and mailtest2:mailtest2-pw.
-# Every start stops the previous instance and empties the mailboxes. "mail-up.sh stop" only stops.
+# Every start stops this tree's previous instance and empties the mailboxes; when another tree's instance
+# already serves the ports, that one is used. "mail-up.sh stop" only stops.
 # Files under MAIL_RUN (<repo>/.run/mail). Needs root (dovecot). Installs the packages when missing.
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
@@ -39,6 +40,9 @@ fi
 
 mkdir -p "$RUN"
 stop_all
+if port_open "$SMTP_PORT" && port_open "$POP3_PORT" && port_open "$IMAP_PORT"; then
+  echo "mail-up: the ports are served by another instance (another work tree); using it"; exit 0
+fi
 rm -rf "$RUN/mail" "$RUN/base"
 mkdir -p "$RUN/mail" "$RUN/base"
 
@@ -90,7 +94,7 @@ service pop3-login {
   }
 }
 EOF
-dovecot -c "$RUN/dovecot.conf"
+dovecot -c "$RUN/dovecot.conf" </dev/null >>"$RUN/dovecot-start.log" 2>&1 || { cat "$RUN/dovecot-start.log"; exit 1; }
 
 cat > "$RUN/smtp.py" <<'EOF'
 # Local SMTP server for the tests: delivers into the users' Maildirs (see scripts/mail-up.sh).
@@ -141,7 +145,7 @@ ctl.start()
 signal.sigwait({signal.SIGTERM, signal.SIGINT})
 ctl.stop()
 EOF
-nohup $PY "$RUN/smtp.py" "$RUN" "$SMTP_PORT" >"$RUN/smtp.log" 2>&1 &
+nohup $PY "$RUN/smtp.py" "$RUN" "$SMTP_PORT" </dev/null >"$RUN/smtp.log" 2>&1 &
 echo $! > "$RUN/smtp.pid"
 
 for i in $(seq 1 80); do
