@@ -84,7 +84,7 @@ Partial Class manage_versaTutorial
             End If
             If IsNumeric(Request.QueryString("slideid")) Then
                 intSlideID = CType(Request.QueryString("slideid"), Integer)
-                Dim oversaTutorialSlideDetails As New versaTutorialDetails.versaTutorialSlideDetails
+                Dim oversaTutorialSlideDetails As New versaTutorialDetails.ixvadorTutorialSlideDetails
 
                 oversaTutorialSlideDetails.ConnectionString = strConnect
                 ' The slide is looked up under intTutorialID, which is 0 if tutorialid was missing

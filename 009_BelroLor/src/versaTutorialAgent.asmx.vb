@@ -23,7 +23,7 @@ Public Class versaTutorial
     <WebMethod()> _
     Public Function GetTutorialSlides(ByVal tutorialid As Integer, ByVal slideid As Integer) As XmlDocument
         Dim xmlDoc As New XmlDocument
-        Dim sData As New versaTutorialDetails.versaTutorialSlideDetails
+        Dim sData As New versaTutorialDetails.ixvadorTutorialSlideDetails
         sData.ConnectionString = strConnect
         Dim sXMLData As String = String.Empty
         If slideid > 0 Then
