@@ -35,6 +35,25 @@ Public Class RecordsOfAnOrganisationTests
         Assert.Equal(2, oReloaded.Flag)
         Assert.Equal(gOrg, oReloaded.OrganizationID)
         Assert.Equal(New Date(2026, 3, 1, 9, 30, 0), oReloaded.PerformedOn)
+
+        ' 009's correspondence list shows the same read state and flag.
+        Using cn As New SqlConnection(CRMDatabase.ConnectionString)
+            cn.Open()
+            Using cmd As New SqlCommand("sp_Get_Correspondences_By_Page", cn) With {.CommandType = CommandType.StoredProcedure}
+                cmd.Parameters.AddWithValue("@ReqCriteria", "WHERE tbl_VCRMCorrespondence.CorrespondenceID = '" & oCorrespondence.CorrespondenceID.ToString & "'")
+                cmd.Parameters.AddWithValue("@UserID", 1)
+                cmd.Parameters.AddWithValue("@SortBy", 1)
+                cmd.Parameters.AddWithValue("@SortOrder", 0)
+                cmd.Parameters.AddWithValue("@CurrentPage", 1)
+                cmd.Parameters.AddWithValue("@PageSize", 10)
+                cmd.Parameters.Add("@TotalRecords", SqlDbType.Int).Direction = ParameterDirection.Output
+                Using dr = cmd.ExecuteReader()
+                    Assert.True(dr.Read())
+                    Assert.Equal(2, CInt(dr("Flag")))
+                    Assert.False(CBool(dr("IsUnread")))
+                End Using
+            End Using
+        End Using
     End Sub
 
     <Fact>
