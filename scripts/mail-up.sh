@@ -5,6 +5,11 @@
 #         AUTH PLAIN, LOGIN and CRAM-MD5 are offered (not required) and checked against the users below.
 #   POP3  (MAIL_POP3_PORT, 1110) and IMAP (MAIL_IMAP_PORT, 1143): Debian's dovecot (dovecot-pop3d, dovecot-imapd)
 #         reading the same Maildirs; plain text, USER/PASS, LOGIN, PLAIN, CRAM-MD5 and APOP.
+#   TLS:  STARTTLS on those three ports, and TLS from the first byte on MAIL_SMTPS_PORT, MAIL_POP3S_PORT and
+#         MAIL_IMAPS_PORT (each by default the plain port + 1: 2526, 1111, 1144), with a certificate for
+#         localhost/127.0.0.1 made here once (tls/) and added to the user's Mono trust store (cert-sync --user),
+#         so Mono programs run by this user trust it.
+#         Mono checks the host name, so TLS clients connect to "localhost".
 # Users (MAIL_USERS, "user:password ..."): mailtest:mailtest-pw and mailtest2:mailtest2-pw.
 # Every start stops this tree's previous instance and empties the mailboxes; when another tree's instance
 # already serves the ports, that one is used. "mail-up.sh stop" only stops.
@@ -15,6 +20,9 @@ RUN=${MAIL_RUN:-$ROOT/.run/mail}
 SMTP_PORT=${MAIL_SMTP_PORT:-2525}
 POP3_PORT=${MAIL_POP3_PORT:-1110}
 IMAP_PORT=${MAIL_IMAP_PORT:-1143}
+SMTPS_PORT=${MAIL_SMTPS_PORT:-$((SMTP_PORT + 1))}
+POP3S_PORT=${MAIL_POP3S_PORT:-$((POP3_PORT + 1))}
+IMAPS_PORT=${MAIL_IMAPS_PORT:-$((IMAP_PORT + 1))}
 USERS=${MAIL_USERS:-"mailtest:mailtest-pw mailtest2:mailtest2-pw"}
 PY=/usr/bin/python3
 
@@ -26,7 +34,7 @@ stop_all() {
     dovecot -c "$RUN/dovecot.conf" stop 2>/dev/null || true
   fi
   for i in $(seq 1 40); do
-    if ! port_open "$SMTP_PORT" && ! port_open "$POP3_PORT" && ! port_open "$IMAP_PORT"; then return 0; fi
+    if ! port_open "$SMTP_PORT" && ! port_open "$POP3_PORT" && ! port_open "$IMAP_PORT" && ! port_open "$SMTPS_PORT"; then return 0; fi
     sleep 0.25
   done
 }
@@ -55,13 +63,25 @@ done
 chown -R mail:mail "$RUN/mail"
 chmod 640 "$RUN/users"; chown root:dovecot "$RUN/users"
 
+TLS=$RUN/tls
+if [ ! -f "$TLS/cert.pem" ] || [ ! -f "$TLS/key.pem" ]; then
+  mkdir -p "$TLS"
+  openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" -keyout "$TLS/key.pem" -out "$TLS/cert.pem" \
+    -addext "subjectAltName=DNS:localhost,IP:127.0.0.1" -addext "basicConstraints=critical,CA:TRUE" \
+    -addext "keyUsage=digitalSignature,keyEncipherment,keyCertSign" -addext "extendedKeyUsage=serverAuth" 2>/dev/null
+  chmod 600 "$TLS/key.pem"
+fi
+cert-sync --user "$TLS/cert.pem" >/dev/null 2>&1 || true
+
 cat > "$RUN/dovecot.conf" <<EOF
 protocols = pop3 imap
 listen = 127.0.0.1
 base_dir = $RUN/base
 instance_name = belrolor-mail
 log_path = $RUN/dovecot.log
-ssl = no
+ssl = yes
+ssl_cert = <$TLS/cert.pem
+ssl_key = <$TLS/key.pem
 disable_plaintext_auth = no
 auth_mechanisms = plain login cram-md5 apop
 first_valid_uid = 8
@@ -81,7 +101,9 @@ service imap-login {
     port = $IMAP_PORT
   }
   inet_listener imaps {
-    port = 0
+    address = 127.0.0.1
+    port = $IMAPS_PORT
+    ssl = yes
   }
 }
 service pop3-login {
@@ -90,7 +112,9 @@ service pop3-login {
     port = $POP3_PORT
   }
   inet_listener pop3s {
-    port = 0
+    address = 127.0.0.1
+    port = $POP3S_PORT
+    ssl = yes
   }
 }
 EOF
@@ -98,11 +122,13 @@ dovecot -c "$RUN/dovecot.conf" </dev/null >>"$RUN/dovecot-start.log" 2>&1 || { c
 
 cat > "$RUN/smtp.py" <<'EOF'
 # Local SMTP server for the tests: delivers into the users' Maildirs (see scripts/mail-up.sh).
-import asyncio, hmac, os, pwd, secrets, sys, mailbox, signal
+import asyncio, hmac, os, pwd, secrets, sys, mailbox, signal, ssl
 from aiosmtpd.controller import Controller
 from aiosmtpd.smtp import AuthResult, LoginPassword
 
-run, port = sys.argv[1], int(sys.argv[2])
+run, port, tls_port = sys.argv[1], int(sys.argv[2]), int(sys.argv[3])
+tls = ssl.create_default_context(ssl.Purpose.CLIENT_AUTH)
+tls.load_cert_chain(os.path.join(run, "tls", "cert.pem"), os.path.join(run, "tls", "key.pem"))
 users = {}
 for line in open(os.path.join(run, "users")):
     u, p = line.rstrip("\n").split(":", 1)
@@ -139,17 +165,21 @@ class Handler:
             hmac.new(pw.encode(), challenge.encode(), "md5").hexdigest(), digest)
         return AuthResult(success=ok, handled=False, auth_data=LoginPassword(user.encode(), b""))
 
-ctl = Controller(Handler(), hostname="127.0.0.1", port=port, authenticator=authenticator,
-                 auth_required=False, auth_require_tls=False, server_hostname="localhost")
-ctl.start()
+common = dict(authenticator=authenticator, auth_required=False, auth_require_tls=False, server_hostname="localhost")
+ctls = [Controller(Handler(), hostname="127.0.0.1", port=port, tls_context=tls, require_starttls=False, **common),
+        Controller(Handler(), hostname="127.0.0.1", port=tls_port, ssl_context=tls, **common)]
+for c in ctls:
+    c.start()
 signal.sigwait({signal.SIGTERM, signal.SIGINT})
-ctl.stop()
+for c in ctls:
+    c.stop()
 EOF
-nohup $PY "$RUN/smtp.py" "$RUN" "$SMTP_PORT" </dev/null >"$RUN/smtp.log" 2>&1 &
+nohup $PY "$RUN/smtp.py" "$RUN" "$SMTP_PORT" "$SMTPS_PORT" </dev/null >"$RUN/smtp.log" 2>&1 &
 echo $! > "$RUN/smtp.pid"
 
 for i in $(seq 1 80); do
-  if port_open "$SMTP_PORT" && port_open "$POP3_PORT" && port_open "$IMAP_PORT"; then exit 0; fi
+  if port_open "$SMTP_PORT" && port_open "$POP3_PORT" && port_open "$IMAP_PORT" && port_open "$SMTPS_PORT" && \
+     port_open "$POP3S_PORT" && port_open "$IMAPS_PORT"; then exit 0; fi
   if ! kill -0 "$(cat "$RUN/smtp.pid")" 2>/dev/null; then cat "$RUN/smtp.log"; exit 1; fi
   sleep 0.25
 done

@@ -152,6 +152,54 @@ Public Class EasyMailTests
     End Sub
 
     <Fact>
+    Public Sub SslAndStartTls_SendAndReadBack()
+        ' as 008 and 012 set them: StartTLS on the SMTP port, or TLS from the first byte. The host is named as in
+        ' the certificate (Mono checks the name, not the IP address).
+        Dim objSSL As New SSL.SSL
+        objSSL.SecureProtocol = SSL.SecureProtocol.TLS1
+        objSSL.StartTLS = True
+        Dim objSMTP As SMTP.SMTP = NewSmtp(PopUser, PopPassword, SMTP.SMTPAuthMode.Plain)
+        objSMTP.SMTPServers(0).Name = "localhost"
+        objSMTP.Connect(objSSL.GetInterface())
+        objSMTP.Send(NewMessage(PopUser & "@localhost", "over STARTTLS", "<p>x</p>"))
+        objSMTP.Disconnect()
+
+        objSSL.SecureProtocol = CType(252, SSL.SecureProtocol)
+        objSSL.StartTLS = False
+        objSMTP = NewSmtp(PopUser, PopPassword, SMTP.SMTPAuthMode.Login)
+        objSMTP.SMTPServers(0).Name = "localhost"
+        objSMTP.SMTPServers(0).Port = MailHostFixture.SmtpsPort
+        objSMTP.Connect(objSSL.GetInterface())
+        objSMTP.Send(NewMessage(PopUser & "@localhost", "over TLS", "<p>x</p>"))
+        objSMTP.Disconnect()
+
+        ' 011: POP3 over TLS, IMAP4 with STARTTLS
+        Dim inBoundMail As New POP3.POP3
+        inBoundMail.Connect("localhost", MailHostFixture.Pop3sPort, objSSL.GetInterface())
+        inBoundMail.Login(PopUser, PopPassword, POP3.AuthMode.Standard)
+        Dim subjects As New List(Of String)
+        For i As Integer = 1 To inBoundMail.GetMessageCount()
+            Dim ms As New MemoryStream
+            inBoundMail.DownloadMessage(i, ms)
+            ms.Position = 0
+            subjects.Add(New Parse.EmailMessage(ms).Subject)
+        Next
+        inBoundMail.Disconnect()
+        subjects.Sort()
+        Assert.Equal(New List(Of String) From {"over STARTTLS", "over TLS"}, subjects)
+
+        Dim imapSSL As New SSL.SSL
+        imapSSL.SecureProtocol = CType(3, SSL.SecureProtocol)
+        imapSSL.StartTLS = True
+        Dim imap As New IMAP4.IMAP4
+        imap.Connect("localhost", MailHostFixture.ImapPort, imapSSL.GetInterface())
+        imap.Login(PopUser, PopPassword, IMAP4.IMAP4AuthMode.Auto)
+        imap.SelectMailbox("Inbox")
+        Assert.Equal(2, imap.MessageCount)
+        imap.Logout()
+    End Sub
+
+    <Fact>
     Public Sub Unlicensed_ComponentsRefuseWhateverKeyIsSet()
         SetLicensed(False)
         SMTP.License.Key = "YOUR-EASYMAIL-SMTP-LICENSE-KEY"

@@ -61,8 +61,12 @@ Public Class MailHostFixture
     Public Shared ReadOnly SmtpPort As Integer = EnvPort("MAIL_SMTP_PORT", 2525)
     Public Shared ReadOnly Pop3Port As Integer = EnvPort("MAIL_POP3_PORT", 1110)
     Public Shared ReadOnly ImapPort As Integer = EnvPort("MAIL_IMAP_PORT", 1143)
+    Public Shared ReadOnly SmtpsPort As Integer = EnvPort("MAIL_SMTPS_PORT", SmtpPort + 1)
+    Public Shared ReadOnly Pop3sPort As Integer = EnvPort("MAIL_POP3S_PORT", Pop3Port + 1)
+    Public Shared ReadOnly ImapsPort As Integer = EnvPort("MAIL_IMAPS_PORT", ImapPort + 1)
 
     Public Sub New()
-        If Not (PortOpen(SmtpPort) AndAlso PortOpen(Pop3Port) AndAlso PortOpen(ImapPort)) Then RunScript("mail-up.sh")
+        If Not (PortOpen(SmtpPort) AndAlso PortOpen(Pop3Port) AndAlso PortOpen(ImapPort) AndAlso PortOpen(SmtpsPort) AndAlso
+                PortOpen(Pop3sPort) AndAlso PortOpen(ImapsPort)) Then RunScript("mail-up.sh")
     End Sub
 End Class
