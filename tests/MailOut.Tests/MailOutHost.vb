@@ -33,8 +33,16 @@ Public Class MailOutHost
         While _root IsNot Nothing AndAlso Not File.Exists(Path.Combine(_root, "scripts", "db-create.sh"))
             _root = Path.GetDirectoryName(_root.TrimEnd(Path.DirectorySeparatorChar))
         End While
-        If Not PortOpen(1433) Then RunScript("db-up.sh")
-        RunScript("db-create.sh")
+        ' the stand-in may be restarting (another part's tests): wait for it and try again
+        For intTry = 1 To 3
+            Try
+                If Not PortOpen(1433) Then RunScript("db-up.sh")
+                RunScript("db-create.sh")
+                Exit For
+            Catch ex As InvalidOperationException When intTry < 3
+                Threading.Thread.Sleep(10000)
+            End Try
+        Next
         RunScript("mail-up.sh")
         Directory.CreateDirectory(TempFolder)
 

@@ -198,6 +198,48 @@ Public Class ObnoTiaTests
     End Sub
 
     <Fact>
+    Public Sub CallPastItsSLA_IsEscalated()
+        ' level 1 of the queue's escalations: calls due within 30 minutes or overdue, to the manager
+        MailOutHost.Run("DELETE FROM tbl_QueueEscalations WHERE QueueID = @q; INSERT INTO tbl_QueueEscalations (QueueID, AlertTime, EscalationLevel, Recipients) VALUES (@q, '30', 1, @r)",
+                        New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@r", MailOutHost.Address("manager")))
+        Dim strSubject = Unique("Overdue call")
+        Dim intCallID = NewCall(strSubject, DateTime.Now.AddHours(-3))
+        Dim intLaterCallID = NewCall(Unique("Call due next week"), DateTime.Now.AddDays(7))
+        MailOutHost.Run("INSERT INTO tbl_CallEscalations (CallID, Trigger1, Trigger2) VALUES (@c, 0, 0); INSERT INTO tbl_CallEscalations (CallID, Trigger1, Trigger2) VALUES (@l, 0, 0)",
+                        New SqlParameter("@c", intCallID), New SqlParameter("@l", intLaterCallID))
+
+        Dim strLog = _svc.LogDuring(AddressOf TickLicensed)
+
+        Assert.Contains("Checking Calls for Escalation Alerts - Enabled", strLog)
+        Assert.Equal(1, CInt(MailOutHost.Scalar("SELECT Trigger1 FROM tbl_CallEscalations WHERE CallID = @c", New SqlParameter("@c", intCallID))))
+        Assert.Equal(0, CInt(MailOutHost.Scalar("SELECT Trigger1 FROM tbl_CallEscalations WHERE CallID = @c", New SqlParameter("@c", intLaterCallID))))
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 200", New SqlParameter("@c", intCallID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(MailOutHost.Address("manager"), dt.Rows(0)("MailTo"))
+        Assert.Equal("This call has passed its SLA.", dt.Rows(0)("Notes"))
+
+        ' the next tick does not escalate it again
+        TickLicensed()
+        Assert.Equal(1, MailOutHost.Rows("SELECT ActionCount FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 200", New SqlParameter("@c", intCallID)).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub CallPastItsDueDate_RaisesTheDueDateAlert_MailedToTheQueuesSecondaryAddress()
+        MailOutHost.Run("UPDATE tbl_Queues SET SecondaryAddress = @a, DDSubject = 'Due date passed', DDMessage = 'A call in your queue is past its due date.' WHERE QueueID = @q",
+                        New SqlParameter("@a", MailOutHost.Address("queuewatch")), New SqlParameter("@q", MailOutHost.QueueID))
+        Dim intCallID = NewCall(Unique("Late call"), DateTime.Now.AddMinutes(-10))
+        Dim intBefore = MailOutHost.Mails("queuewatch", "Due date passed").Count
+
+        TickLicensed()
+
+        Assert.Equal(1, CInt(MailOutHost.Scalar("SELECT DueDateNotification FROM tbl_Calls WHERE CallID = @c", New SqlParameter("@c", intCallID))))
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 23", New SqlParameter("@c", intCallID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(0, CInt(dt.Rows(0)("SendMail")))
+        Assert.True(MailOutHost.Mails("queuewatch", "Due date passed").Count > intBefore)
+    End Sub
+
+    <Fact>
     Public Sub EachTick_WritesTheHeartbeat()
         MailOutHost.Run("UPDATE tbl_ServiceState SET ObnoTia = NULL WHERE RecID = 1")
         TickLicensed()
