@@ -188,7 +188,7 @@ Namespace System.Web.UI.DataVisualization.Charting
             End If
             Using font As Font = CloneFont(legend.Font, 8, FontStyle.Regular), brush As New SolidBrush(legend.ForeColor)
                 Dim intLine As Integer = CInt(Math.Ceiling(font.GetHeight(g))) + 2
-                Dim intWidth As Integer = Math.Min(area.Width \ 3, CInt(entries.Select(Function(e) g.MeasureString(e.Key, font).Width).DefaultIfEmpty(0).Max()) + intLine + 12)
+                Dim intWidth As Integer = Math.Min(area.Width \ 3, CInt(Math.Max(entries.Select(Function(e) g.MeasureString(e.Key, font).Width).DefaultIfEmpty(0).Max() + intLine, g.MeasureString(legend.Title, font).Width)) + 12)
                 Dim intHeight As Integer = intLine * (entries.Count + If(legend.Title <> "", 1, 0)) + 6
                 Dim box As Rectangle
                 Select Case legend.Docking
@@ -293,7 +293,8 @@ Namespace System.Web.UI.DataVisualization.Charting
                 Dim plot As Rectangle = area
                 Dim intLeft As Integer = If(blnBars, Math.Min(intCatW, area.Width \ 3), intValueW) + If(chartArea.AxisY.Title <> "", intLabelH, 0)
                 Dim intBottom As Integer = intLabelH + If(chartArea.AxisX.Title <> "", intLabelH, 0)
-                plot = New Rectangle(area.X + intLeft, area.Y + 4, Math.Max(area.Width - intLeft - 8, 10), Math.Max(area.Height - intBottom - 8, 10))
+                Dim intTop As Integer = If(Series.Any(Function(x) x.IsValueShownAsLabel), intLabelH + 4, 4)
+                plot = New Rectangle(area.X + intLeft, area.Y + intTop, Math.Max(area.Width - intLeft - 8, 10), Math.Max(area.Height - intBottom - intTop - 4, 10))
 
                 Dim toPos = Function(v As Double) As Single
                                 Dim f As Double = (v - dblMin) / (dblMax - dblMin)
