@@ -198,6 +198,24 @@ Public Class ObnoTiaTests
     End Sub
 
     <Fact>
+    Public Sub ChangeRequest_WithAnApproverToNotify_WritesTheApproverNotification_AndMarksTheApproverNotified()
+        MailOutHost.Run("UPDATE tbl_Queues SET ChangeRequestApproverNotificationSubject = 'Approval needed', ChangeRequestApproverNotificationMessage = 'Dear [APPROVERFIRSTNAME], please decide.' WHERE QueueID = @q",
+                        New SqlParameter("@q", MailOutHost.QueueID))
+        ' status 4: this approver is still to be notified
+        Dim intChangeRequestID = NewChangeRequestForApproval(Unique("New printer fleet"), 1, 4)
+
+        TickLicensed()
+
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_ChangeRequestAudit WHERE ChangeRequestID = @r AND ActionID = 259", New SqlParameter("@r", intChangeRequestID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(MailOutHost.Address("approver"), dt.Rows(0)("MailTo"))
+        Assert.Equal("Approval needed", dt.Rows(0)("Subject"))
+        Assert.Equal("Dear Ann, please decide.", dt.Rows(0)("Notes"))
+        Assert.Equal(2, CInt(MailOutHost.Scalar("SELECT ApprovalStatusID FROM tbl_ChangeRequestApprovalLog WHERE ChangeRequestID = @r AND SeqNum = 2", New SqlParameter("@r", intChangeRequestID))))
+        Assert.Equal(2, CInt(ChangeRequestRow(intChangeRequestID)("ApprovalStatusID")))
+    End Sub
+
+    <Fact>
     Public Sub CallPastItsSLA_IsEscalated()
         ' level 1 of the queue's escalations: calls due within 30 minutes or overdue, to the manager
         MailOutHost.Run("DELETE FROM tbl_QueueEscalations WHERE QueueID = @q; INSERT INTO tbl_QueueEscalations (QueueID, AlertTime, EscalationLevel, Recipients) VALUES (@q, '30', 1, @r)",
