@@ -54,6 +54,7 @@ Public Class MailOutHost
         SetSetting("SMTPSSLTLS", "0")
         SetSetting("EmailRequestors", "1")
         SetSetting("CallEscalation", "1")
+        SetSetting("TaskEscalation", "1")
         SetSetting("CRMMailServer", "127.0.0.1")
         SetSetting("CRMSMTPServerPort", SmtpPort.ToString)
         SetSetting("CRMSMTPRetries", "1")

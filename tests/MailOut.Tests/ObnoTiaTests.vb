@@ -242,6 +242,29 @@ Public Class ObnoTiaTests
     End Sub
 
     <Fact>
+    Public Sub TaskPastItsEscalationTime_IsEscalated()
+        MailOutHost.Run("UPDATE tbl_Queues SET AENSubject = 'Task overdue', AENMessage = 'A task has reached its escalation time.' WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
+        Dim intCallID = NewCall(Unique("Call with a late task"))
+        Dim intTaskID = NextID("tbl_Actions", "TaskID")
+        MailOutHost.Run("INSERT INTO tbl_Actions (TaskID, CallID, RecordID, RecordTypeID, ActionTitle, ActionStatusID, SiteID, DateEntered) VALUES (@t, @c, @c, 1, 'Late task', 2, 1, GETDATE())",
+                        New SqlParameter("@t", intTaskID), New SqlParameter("@c", intCallID))
+        MailOutHost.Run("INSERT INTO tbl_ActionEscalations (TaskID, Trigger1, Recipients1, TriggerStatus1, Trigger2, Recipients2, TriggerStatus2) VALUES (@t, @d1, @r, 0, @d2, @r, 0)",
+                        New SqlParameter("@t", intTaskID), New SqlParameter("@d1", DateTime.Now.AddHours(-1)), New SqlParameter("@d2", DateTime.Now.AddDays(1)),
+                        New SqlParameter("@r", MailOutHost.Address("manager")))
+
+        Dim strLog = _svc.LogDuring(AddressOf TickLicensed)
+
+        Assert.Contains("Checking Tasks for Escalation Alerts - Enabled", strLog)
+        Dim r = MailOutHost.Rows("SELECT TriggerStatus1, TriggerStatus2 FROM tbl_ActionEscalations WHERE TaskID = @t", New SqlParameter("@t", intTaskID)).Rows(0)
+        Assert.Equal(1, CInt(r("TriggerStatus1")))
+        Assert.Equal(0, CInt(r("TriggerStatus2")))
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_ActionAudit WHERE TaskID = @t AND ActionID = 201", New SqlParameter("@t", intTaskID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(MailOutHost.Address("manager"), dt.Rows(0)("MailTo"))
+        Assert.Equal("Task overdue", dt.Rows(0)("Subject"))
+    End Sub
+
+    <Fact>
     Public Sub CallPastItsDueDate_RaisesTheDueDateAlert_MailedToTheQueuesSecondaryAddress()
         MailOutHost.Run("UPDATE tbl_Queues SET SecondaryAddress = @a, DDSubject = 'Due date passed', DDMessage = 'A call in your queue is past its due date.' WHERE QueueID = @q",
                         New SqlParameter("@a", MailOutHost.Address("queuewatch")), New SqlParameter("@q", MailOutHost.QueueID))
