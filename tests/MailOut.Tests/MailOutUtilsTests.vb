@@ -10,7 +10,8 @@ Public Class MailOutUtilsTests
     End Sub
 
     ''' <summary>Sends one message with the given authentication code and returns the SMTP conversation.</summary>
-    Private Shared Function SendWithCode(utils As Object, intAuthCode As Integer, strSubject As String) As String
+    Private Shared Function SendWithCode(utils As Object, intAuthCode As Integer, strSubject As String,
+                                         Optional intSSLTLSCode As Integer = 0) As String
         Dim strLog = Path.Combine(MailOutHost.TempFolder, Guid.NewGuid().ToString("N") & ".smtp.txt")
         Dim msg As New Quiksoft.EasyMail.SMTP.EmailMessage()
         msg.From.Email = MailOutHost.QueueAddress
@@ -18,8 +19,9 @@ Public Class MailOutUtilsTests
         msg.BodyParts.Add("Body", Quiksoft.EasyMail.SMTP.BodyPartFormat.Plain)
         utils.AddRecipients(msg, MailOutHost.Address("requestor"), "", "")
         MailOutHost.Licensed(True)
-        Dim blnSent As Boolean = utils.SendEmailObject(msg, New String() {"", "127.0.0.1", ""}, MailOutHost.SmtpPort, intAuthCode, "requestor", "requestor-pw",
-                                                       0, False, True, strLog, "", "", 1, True)
+        ' TLS is checked against the mail host's certificate, made for "localhost"
+        Dim blnSent As Boolean = utils.SendEmailObject(msg, New String() {"", "localhost", ""}, MailOutHost.SmtpPort, intAuthCode, "requestor", "requestor-pw",
+                                                       intSSLTLSCode, True, True, strLog, "", "", 1, True)
         Assert.True(blnSent, CStr(utils.SendMailErrorMessage))
         Return File.ReadAllText(strLog)
     End Function
@@ -41,6 +43,17 @@ Public Class MailOutUtilsTests
         Dim strNone = SendWithCode(utils, 0, "CRM code 0")
         Assert.DoesNotContain("C: AUTH", strNone)
         Assert.Equal(3, MailOutHost.Mails("requestor", "CRM code").Count)
+    End Sub
+
+    <Fact>
+    Public Sub TLSCodes_CRM3AndObnoTia5_SendOverSTARTTLS()
+        ' both name TLS 1 (the CRM table's 3, obnoTia's 5); the mail host offers STARTTLS
+        Dim crm As New briteLio.MailOutUtils() With {.LogFile = Path.Combine(MailOutHost.TempFolder, "MailOutUtilsTests.txt"), .SettingCodes = briteLio.MailOutSettingCodes.CRM}
+        Assert.Contains("C: STARTTLS", SendWithCode(crm, 0, "CRM TLS code 3", 3))
+        Dim obno As New obnoTia.MailOutUtils() With {.LogFile = Path.Combine(MailOutHost.TempFolder, "MailOutUtilsTests.txt")}
+        Assert.Contains("C: STARTTLS", SendWithCode(obno, 0, "obnoTia TLS code 5", 5))
+        Assert.Equal(1, MailOutHost.Mails("requestor", "CRM TLS code 3").Count)
+        Assert.Equal(1, MailOutHost.Mails("requestor", "obnoTia TLS code 5").Count)
     End Sub
 
 End Class
