@@ -476,9 +476,9 @@ Public Class GlobalSettings
         End Get
     End Property
 
-    Public ReadOnly Property CodeBase() As Integer
+    Public ReadOnly Property CodeBase() As String
         Get
-            Return GetInteger("CodeBase")
+            Return GetString("CodeBase")
         End Get
     End Property
 
