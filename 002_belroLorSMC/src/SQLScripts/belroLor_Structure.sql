@@ -4,7 +4,7 @@
 -- Management Console splits on "GO" followed by CR). Keep the tilde character out of this file: the
 -- console also splits on it. Text columns whose length the code does not show are nvarchar(255), or
 -- nvarchar(max) for bodies, notes and settings values; flags are bit with default 0.
--- Tables Contact, CouncilStructure and Software* stand for the outside directories and the SMS
+-- Tables Contact, CouncilStructure, Software* and *_DATA stand for the outside directories and the SMS
 -- inventory that some pages read through their own connection settings.
 -- ---------------------------------------------------------------------------------------------
 -- Tables
@@ -42,6 +42,73 @@ CREATE TABLE [dbo].[SoftwareProduct] (
 	[ProductId] int NULL,
 	[ProductName] nvarchar(255) NULL,
 	[ProductVersion] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [dbo].[Computer_System_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[Name0] nvarchar(255) NULL,
+	[UserName0] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [dbo].[Disk_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[DeviceID0] nvarchar(255) NULL,
+	[InterfaceType0] nvarchar(255) NULL,
+	[Model0] nvarchar(255) NULL,
+	[Size0] int NULL
+)
+GO
+
+CREATE TABLE [dbo].[Network_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[DefaultIPGateway0] nvarchar(255) NULL,
+	[DHCPEnabled0] int NULL,
+	[DHCPServer0] nvarchar(255) NULL,
+	[IPAddress0] nvarchar(255) NULL,
+	[IPSubnet0] nvarchar(255) NULL,
+	[MACAddress0] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [dbo].[PC_Memory_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[TotalPhysicalMemory0] int NULL
+)
+GO
+
+CREATE TABLE [dbo].[Processor_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[CurrentClockSpeed0] int NULL,
+	[DeviceID0] nvarchar(255) NULL,
+	[Manufacturer0] nvarchar(255) NULL,
+	[Name0] nvarchar(255) NULL,
+	[Version0] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [dbo].[Sound_Devices_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[ProductName0] nvarchar(255) NULL
+)
+GO
+
+CREATE TABLE [dbo].[Video_Controller_DATA] (
+	[MachineID] int NULL,
+	[GroupID] int NULL,
+	[AdapterRAM0] int NULL,
+	[CurrentHorizontalResolution0] int NULL,
+	[CurrentRefreshRate0] int NULL,
+	[CurrentVerticalResolution0] int NULL,
+	[Description0] nvarchar(255) NULL,
+	[VideoModeDescription0] nvarchar(255) NULL
 )
 GO
 
