@@ -1,0 +1,1 @@
+<%@ Control Language="vb" AutoEventWireup="false" CodeBehind="../../versaCaptcha/Captcha.ascx.vb" Inherits="versaCaptcha.Captcha" %>

@@ -1,0 +1,1 @@
+<%@ Application Codebehind="Global.asax.vb" Inherits="BelroLor.MvcApplication" Language="VB" %>

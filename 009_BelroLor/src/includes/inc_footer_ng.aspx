@@ -1,0 +1,1 @@
+    <!-- End of the body: nothing more to load. -->

@@ -1,0 +1,2 @@
+        <!-- Page footer. -->
+        <footer id="footer"><p class="pad-lft">belroLor</p></footer>

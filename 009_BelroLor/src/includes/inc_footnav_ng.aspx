@@ -1,0 +1,2 @@
+            <!-- Footer navigation (inside the form). -->
+            <nav id="mainnav-container"></nav>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="user_service.asmx.vb" Class="BelroLor.user_service" %>
