@@ -63,7 +63,7 @@ done
 chown -R mail:mail "$RUN/mail"
 chmod 640 "$RUN/users"; chown root:dovecot "$RUN/users"
 
-TLS=$RUN/tls
+TLS=$ROOT/.run/mail-tls   # one certificate for every instance of this checkout: the trust store keeps one per name
 if [ ! -f "$TLS/cert.pem" ] || [ ! -f "$TLS/key.pem" ]; then
   mkdir -p "$TLS"
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" -keyout "$TLS/key.pem" -out "$TLS/cert.pem" \
