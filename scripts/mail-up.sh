@@ -7,7 +7,7 @@
 #         reading the same Maildirs; plain text, USER/PASS, LOGIN, PLAIN, CRAM-MD5 and APOP.
 #   TLS:  STARTTLS on those three ports, and TLS from the first byte on MAIL_SMTPS_PORT, MAIL_POP3S_PORT and
 #         MAIL_IMAPS_PORT (each by default the plain port + 1: 2526, 1111, 1144), with a certificate for
-#         localhost/127.0.0.1 made here once (tls/) and added to the user's Mono trust store (cert-sync --user),
+#         localhost/127.0.0.1 made once in .run/mail-tls and added to the user's Mono trust store (cert-sync --user),
 #         so Mono programs run by this user trust it.
 #         Mono checks the host name, so TLS clients connect to "localhost".
 # Users (MAIL_USERS, "user:password ..."): mailtest:mailtest-pw and mailtest2:mailtest2-pw.
