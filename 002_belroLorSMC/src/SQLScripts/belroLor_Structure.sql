@@ -479,6 +479,14 @@ CREATE TABLE [dbo].[tbl_AssetWarrantyTypes] (
 )
 GO
 
+CREATE TABLE [dbo].[tbl_ChatAvailableUsers] (
+	[UserID] int NOT NULL PRIMARY KEY,
+	[MaxChatRooms] int NULL,
+	[CurrentChatCount] int NULL,
+	[DateRegistered] datetime NULL
+)
+GO
+
 CREATE TABLE [dbo].[tbl_CallAssets] (
 	[AssetID] int NULL,
 	[CallID] int NULL,
