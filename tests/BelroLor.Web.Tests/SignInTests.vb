@@ -124,4 +124,24 @@ Public Class SignInTests
             BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", strUser)
         End Try
     End Sub
+    <Fact>
+    Public Sub Logon_OlderForm_SignsInWithoutCaptcha()
+        Dim s As New BelroLorSession
+        Dim page = s.Get("Logon.aspx")
+        Assert.Equal(200, page.Status)
+
+        Dim r = s.PostBack(page, New Dictionary(Of String, String) From {{"txtUsername", "admin"}, {"txtPassword", "wrong"}, {"btnLogon", "Sign in"}})
+        Assert.Contains("Invalid credentials, please re-enter.", r.Body)
+
+        r = s.PostBack(page, New Dictionary(Of String, String) From {{"txtUsername", "admin"}, {"txtPassword", "admin"}, {"btnLogon", "Sign in"}})
+        Assert.Equal(302, r.Status)
+        Assert.Equal("License.aspx?error=1", s.Follow(r).Page)
+    End Sub
+
+    <Fact>
+    Public Sub NtAutoLogon_WithoutWindowsOrAzureSignIn_SendsToLogonPage()
+        Dim r = New BelroLorSession().Get("ntautologon.aspx")
+        Assert.Equal(302, r.Status)
+        Assert.Equal("/logon2.aspx", r.Location)
+    End Sub
 End Class
