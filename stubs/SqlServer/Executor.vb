@@ -174,7 +174,17 @@ Public Class Executor
                 Case "22012" : num = 8134
                 Case "22001" : num = 8152
             End Select
-            Return New TSqlException(num, pe.MessageText & If(pe.Detail IsNot Nothing, " " & pe.Detail, ""))
+            ' SQL Server's wording for the errors the code meets most
+            Dim quoted = System.Text.RegularExpressions.Regex.Match(pe.MessageText, """([^""]+)""")
+            Dim nm = If(quoted.Success, quoted.Groups(1).Value, "")
+            Dim text = pe.MessageText
+            Select Case pe.SqlState
+                Case "42P01" : If pe.MessageText.StartsWith("relation") Then text = "Invalid object name '" & nm & "'."
+                Case "42703" : If pe.MessageText.StartsWith("column") AndAlso Not pe.MessageText.Contains(" of relation ") Then text = "Invalid column name '" & nm & "'."
+                Case "23505" : text = "Violation of PRIMARY KEY or UNIQUE KEY constraint '" & If(pe.ConstraintName, nm) & "'. Cannot insert duplicate key in object '" & If(pe.TableName, "") & "'."
+                Case "23502" : text = "Cannot insert the value NULL into column '" & If(pe.ColumnName, nm) & "', table '" & If(pe.TableName, "") & "'; column does not allow nulls."
+            End Select
+            Return New TSqlException(num, text & If(pe.Detail IsNot Nothing, " " & pe.Detail, ""))
         End If
         Return New TSqlException(50000, ex.Message)
     End Function
