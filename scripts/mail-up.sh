@@ -72,6 +72,7 @@ if [ ! -f "$TLS/cert.pem" ] || [ ! -f "$TLS/key.pem" ]; then
   chmod 600 "$TLS/key.pem"
 fi
 cert-sync --user "$TLS/cert.pem" >/dev/null 2>&1 || true
+rm -rf "$RUN/tls"; ln -s "$TLS" "$RUN/tls"
 
 cat > "$RUN/dovecot.conf" <<EOF
 protocols = pop3 imap
