@@ -2371,7 +2371,8 @@ CREATE TABLE [dbo].[tbl_RecordSheets] (
 	[RecordID] int NULL,
 	[RecordTypeID] int NULL,
 	[SheetID] int NULL,
-	[SheetName] nvarchar(255) NULL
+	[SheetName] nvarchar(255) NULL,
+	[SheetXML] nvarchar(max) NULL
 )
 GO
 
@@ -3531,14 +3532,15 @@ GO
 
 CREATE TABLE [dbo].[tbl_VCRMSheets] (
 	[SheetID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-	[ContactID] int NULL,
+	[ContactID] nvarchar(255) NULL,
 	[DateEntered] datetime NULL,
 	[InstanceID] int NULL,
 	[LastUpdated] datetime NULL,
-	[OrganizationID] int NULL,
+	[OrganizationID] nvarchar(255) NULL,
 	[RecordID] int NULL,
 	[RecordTypeID] int NULL,
-	[SheetName] nvarchar(255) NULL
+	[SheetName] nvarchar(255) NULL,
+	[SheetXML] nvarchar(max) NULL
 )
 GO
 
@@ -3830,7 +3832,8 @@ GO
 CREATE TABLE [dbo].[tbl_versaSheetTemplates] (
 	[SheetTemplateID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
 	[LastUpdated] datetime NULL,
-	[SheetTemplateName] nvarchar(255) NULL
+	[SheetTemplateName] nvarchar(255) NULL,
+	[SheetXML] nvarchar(max) NULL
 )
 GO
 
