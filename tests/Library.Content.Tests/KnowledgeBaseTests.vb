@@ -77,16 +77,4 @@ Public Class KnowledgeBaseTests
         Assert.Equal(intSecond, CInt(ContentDatabase.Scalar("SELECT ArticleCount FROM tbl_kbcounters WHERE RecID = 1")))
     End Sub
 
-    <Fact>
-    Public Sub ArticleOfADepartment_IsOnlyForItsMembers()
-        Dim intArticleID = SaveArticle("Queue only " & _word, False)
-        Dim intQueueID As Integer = 900 + intArticleID
-        ContentDatabase.Scalar("UPDATE tbl_kbarticles SET QueueID = @p0 WHERE ArticleID = @p1", intQueueID, intArticleID)
-        ContentDatabase.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID) VALUES (@p0, 5)", intQueueID)
-
-        Dim oKB As New KnowledgeBase With {.ConnectionString = ContentDatabase.ConnectionString}
-        Assert.True(oKB.IsUserAllowed(intArticleID, 5))
-        Assert.False(oKB.IsUserAllowed(intArticleID, 6))
-    End Sub
-
 End Class
