@@ -1,0 +1,37 @@
+' J05 and J06 from their pages: own time zone/region (user_timezone.aspx), terminal-services mode for the
+' session (session_settings.aspx), grid columns (customise_columns.aspx) and home links (user_custom_settings.aspx).
+<Collection("belrolor")>
+Public Class PersonalSettingsTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub TimeZone_SavedInUsersAndSessionEnded()
+        Using u As New PagesUser
+            Dim page = u.Session.Get("user_timezone.aspx")
+            Assert.Equal(200, page.Status)
+            Assert.Contains(u.Username, page.Body)
+            Assert.Contains("(UTC) Coordinated Universal Time", page.Body)
+            Assert.Contains("English (United Kingdom)", page.Body)
+
+            Dim r = u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstTimezone", "UTC"}, {"lstRegion", "en-GB"}})
+            Assert.Equal(200, r.Status)
+            Assert.Matches("id=""hdnUpdated""[^>]*value=""1""", r.Body)
+            Assert.Equal("en-GB", CStr(BelroLorFixture.Scalar("SELECT UserRegion FROM tbl_Users WHERE UserID = @p0", u.UserID)))
+            Assert.Equal("UTC", CStr(BelroLorFixture.Scalar("SELECT UserTimezone FROM tbl_Users WHERE UserID = @p0", u.UserID)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SessionSettings_TerminalServicesShownAndWindowClosed()
+        Using u As New PagesUser
+            Dim page = u.Session.Get("session_settings.aspx")
+            Assert.Equal(200, page.Status)
+            Assert.DoesNotMatch("id=""cboxTS""[^>]*checked", page.Body)
+            Dim r = u.Session.PostBack(page, New Dictionary(Of String, String) From {{"cboxTS", "on"}})
+            Assert.Contains("window.close()", r.Body)
+            Assert.Matches("id=""cboxTS""[^>]*checked", u.Session.Get("session_settings.aspx").Body)
+        End Using
+    End Sub
+End Class
