@@ -58,8 +58,8 @@ Public Class CustomFreeTextDetails
     ''' xmlNew.
     ''' </summary>
     Public Sub GenerateAuditLogs(ByVal intUserID As Integer, ByVal strRecordTitle As String, ByVal xmlOld As XmlDocument, ByVal xmlNew As XmlDocument, ByVal oGlobalSettings As GlobalSettings, ByVal strGeoLocation As String)
-        Dim strOldXml As String = IIf(xmlOld Is Nothing, "", xmlOld.OuterXml)
-        Dim strNewXml As String = IIf(xmlNew Is Nothing, "", xmlNew.OuterXml)
+        Dim strOldXml As String = If(xmlOld Is Nothing, "", xmlOld.OuterXml)
+        Dim strNewXml As String = If(xmlNew Is Nothing, "", xmlNew.OuterXml)
         If strOldXml = strNewXml Then Return
         Dim strNote As String = "Custom fields of " & strRecordTitle & " changed"
         Select Case RecordTypeID

@@ -335,6 +335,11 @@ INSERT INTO tbl_ClosureType (ClosureType) VALUES (N'Resolved')
 INSERT INTO tbl_ClosureType (ClosureType) VALUES (N'Workaround')
 INSERT INTO tbl_ClosureType (ClosureType) VALUES (N'No Fault Found')
 GO
+-- Solution types of a call (3 closed on call: the call is logged closed; 1 is what the mail-in service gives).
+INSERT INTO tbl_SolutionTypes (SolutionTypeText) VALUES (N'Unresolved')
+INSERT INTO tbl_SolutionTypes (SolutionTypeText) VALUES (N'Resolved')
+INSERT INTO tbl_SolutionTypes (SolutionTypeText) VALUES (N'Closed On Call')
+GO
 -- Problem types.
 INSERT INTO tbl_ProblemType (ProblemTypeTitle) VALUES (N'Problem')
 INSERT INTO tbl_ProblemType (ProblemTypeTitle) VALUES (N'Known Error')

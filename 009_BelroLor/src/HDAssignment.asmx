@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="HDAssignment.asmx.vb" Class="BelroLor.HDAssignment" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="HDKeys.asmx.vb" Class="BelroLor.HDKeys" %>

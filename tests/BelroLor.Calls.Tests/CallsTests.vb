@@ -1,0 +1,92 @@
+' 009's call pages over HTTP, signed in as the administrator from the data script. The main frame's licence
+' check sends a signed-in user to License.aspx (no key); the call pages are opened directly, as the frame's
+' content frame opens them.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class CallsTests
+    Private ReadOnly _fx As BelroLorFixture
+    Private ReadOnly _intAdminID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        _fx = fx
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
+    End Sub
+
+    ' A session signed in as the administrator.
+    Private Function SignedIn() As BelroLorSession
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
+    ' selected option (else its first), each text area; then the given fields.
+    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    ' Logs a call on manage_call_rich.aspx as the form posts it (save and stay); gives the call's ID.
+    Private Function LogCall(s As BelroLorSession, strSubject As String) As Integer
+        Dim r = s.Get("manage_call_rich.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Dim intCallID = CInt(Field(r, "hdnCallID"))
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"hdnSaveMode", "1"}, {"txtProblem", strSubject}, {"txtDetails", "Printer on floor 2 shows error 50."},
+            {"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"},
+            {"lstCallType", "1"}, {"lstReceivedBy", "1"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"},
+            {"txtFirstName", "Ann"}, {"txtLastName", "Lee"}, {"txtEmail", "ann.lee@example.com"}, {"txtPhone", "555 0100"}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Contains("Details [ " & intCallID.ToString & " - ", saved.Body)
+        Return intCallID
+    End Function
+
+    <Fact>
+    Public Sub LogCall_NewCallForm_SavedToCalls()
+        Dim s = SignedIn()
+        Dim strSubject = "Printer jam " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intCallID = LogCall(s, strSubject)
+
+        Assert.Equal(strSubject, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal("ann.lee@example.com", CStr(BelroLorFixture.Scalar("SELECT Email FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT QueueID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal(_intAdminID, CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        ' "call logged" in its history
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
+    End Sub
+End Class
