@@ -18,6 +18,12 @@ Public Class PagesUser
         Assert.True(r.Status = 302, "sign-in refused: " & r.Body)
     End Sub
 
+    ''' <summary>Asserts a reply is a page (200), showing the error page's text otherwise.</summary>
+    Public Shared Function Ok(r As BelroLorSession.Reply) As BelroLorSession.Reply
+        Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & ": " & Text.RegularExpressions.Regex.Replace(Text.RegularExpressions.Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " ").Trim)
+        Return r
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", UserID)
         BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", UserID)

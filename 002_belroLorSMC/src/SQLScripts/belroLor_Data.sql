@@ -367,6 +367,11 @@ INSERT INTO tbl_VCRMOrganizationType (OrganizationType) VALUES (N'Customer')
 INSERT INTO tbl_VCRMOrganizationType (OrganizationType) VALUES (N'Supplier')
 INSERT INTO tbl_VCRMOrganizationType (OrganizationType) VALUES (N'Partner')
 GO
+-- CRM preferred contact methods (organisation and contact pages).
+INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'E-mail')
+INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'Telephone')
+INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'Mail')
+GO
 -- Timezone and culture lists.
 INSERT INTO tbl_Timezone (TimezoneLabel, TimezoneName, TimezoneOffsetMinutes) VALUES (N'(UTC) Coordinated Universal Time', N'UTC', 0)
 INSERT INTO tbl_CultureInfo (Name, DisplayName) VALUES (N'en-US', N'English (United States)')

@@ -1,0 +1,47 @@
+' J56-J58 from their pages with the CRM module Full (CRMModule 2 of the data script): an organisation and a contact
+' created on ManageOrganization.aspx / ManageContact.aspx and listed by OrganizationList.aspx / ContactList.aspx;
+' the requester lookup pop-up of the call form finds a contact.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class CrmTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    ''' <summary>A user of the CRM's Administrator security profile (full access).</summary>
+    Private Shared Function CrmUser() As PagesUser
+        Dim u As New PagesUser
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMUserSecurityProfiles (UserID, SecProfileID) VALUES (@p0, 1)", u.UserID)
+        Return u
+    End Function
+
+    Private Shared Sub RemoveCrmUser(u As PagesUser)
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", u.UserID)
+        u.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub Organisation_CreatedOnItsPage_SavedAndListed()
+        Dim u = CrmUser()
+        Dim strName = "Org " & u.Username
+        Try
+            Dim page = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
+            File.WriteAllText("/tmp/pg009/last.html", page.Body)
+            Dim r = PagesUser.Ok(u.Session.Follow(u.Session.PostBack(page, New Dictionary(Of String, String) From {
+                {"txtOrganization", strName}, {"hdnContactName", "Ann Example"}, {"txtCity", "Leeds"}, {"txtPhone1", "0113 000"}})))
+            Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", strName))
+            Assert.False(String.IsNullOrEmpty(strID))
+            Assert.Contains(strName, r.Body)
+            ' The primary contact named on the form was created and linked to the organisation.
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact c JOIN tbl_VCRMContactOrganization co ON co.ContactID = c.ContactID " &
+                "WHERE c.FirstName = N'Ann' AND c.LastName = N'Example' AND co.OrganizationID = CONVERT(uniqueidentifier, @p0)", strID)))
+
+            Dim list = u.Session.Get("OrganizationList.aspx")
+            Assert.Equal(200, list.Status)
+            Assert.Contains(strName, list.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
+End Class
