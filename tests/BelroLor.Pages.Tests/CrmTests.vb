@@ -37,8 +37,7 @@ Public Class CrmTests
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact c JOIN tbl_VCRMContactOrganization co ON co.ContactID = c.ContactID " &
                 "WHERE c.FirstName = N'Ann' AND c.LastName = N'Example' AND co.OrganizationID = CONVERT(uniqueidentifier, @p0)", strID)))
 
-            Dim list = u.Session.Get("OrganizationList.aspx")
-            Assert.Equal(200, list.Status)
+            Dim list = PagesUser.Ok(u.Session.Get("OrganizationList.aspx"))
             Assert.Contains(strName, list.Body)
         Finally
             RemoveCrmUser(u)
