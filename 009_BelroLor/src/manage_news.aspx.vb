@@ -480,7 +480,7 @@ Partial Public Class manage_news
                 ' ***********************************************************************
                 ' Create the Years
                 ' ***********************************************************************
-                For intIndex = 2000 To 2020
+                For intIndex = 2000 To 2040
                     varDate = intIndex.ToString
 
                     field4.Items.Add(New System.Web.UI.WebControls.ListItem(varDate, varDate))
@@ -539,7 +539,7 @@ Partial Public Class manage_news
                 ' ***********************************************************************
                 ' Create the Years
                 ' ***********************************************************************
-                For intIndex = 2000 To 2020
+                For intIndex = 2000 To 2040
                     varDate = intIndex.ToString
 
                     field7.Items.Add(New System.Web.UI.WebControls.ListItem(varDate, varDate))
