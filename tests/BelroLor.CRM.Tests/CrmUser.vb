@@ -1,0 +1,40 @@
+' A user of its own for each test (signed in through logon2.aspx) in the CRM's Administrator security profile,
+' with a contact of its own; both removed afterwards with what the tests left under them.
+Imports System.Text.RegularExpressions
+
+Public Class CrmUser
+    Implements IDisposable
+    Public ReadOnly Username As String = "crm" & Guid.NewGuid.ToString("N").Substring(0, 10)
+    Public ReadOnly UserID As Integer
+    Public ReadOnly ContactID As Guid = Guid.NewGuid
+    Public ReadOnly Session As New BelroLorSession
+
+    Public Sub New()
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
+            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
+            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
+            "VALUES (@p0, @p1, N'', N'Crm', N'Tester', @p2, 1, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
+            Username, "pw-" & Username, Username & "@localhost")
+        UserID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", Username))
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMUserSecurityProfiles (UserID, SecProfileID) VALUES (@p0, 1)", UserID)
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) " &
+            "VALUES (@p0, @p1, N'Cora', @p2, 0, 0)", ContactID, UserID, Username)
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (2, @p0, 1)", ContactID)
+        Dim r = Session.SignIn(Username, "pw-" & Username)
+        Assert.True(r.Status = 302, "sign-in refused: " & r.Body)
+    End Sub
+
+    ''' <summary>Asserts a reply is a page (200), showing the error page's text otherwise.</summary>
+    Public Shared Function Ok(r As BelroLorSession.Reply) As BelroLorSession.Reply
+        Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & " " & r.Location & ": " & Regex.Replace(Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " ").Trim)
+        Return r
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", ContactID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", ContactID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", UserID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", UserID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", UserID)
+    End Sub
+End Class
