@@ -89,4 +89,35 @@ Public Class CallsTests
         ' "call logged" in its history
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
     End Sub
+
+    <Fact>
+    Public Sub WorkQueue_QueueShowsNewCall_SortedAndFiltered()
+        Dim s = SignedIn()
+        Dim strSubject = "Queue list " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intCallID = LogCall(s, strSubject)
+
+        ' The queue selector's "My calls" page: the user's queues and their skill groups, and the list it opens.
+        Dim nav = s.Get("queue_navbar.aspx?queueid=-1&recordtypeid=1")
+        Assert.True(nav.Status = 200, nav.Body)
+        Assert.Matches("cat1 = new Category\('1', '[^']*', '1', (true|false)\);", nav.Body)
+        Assert.Matches("cat1\.addSubCategory\('[^']*', '1'\);", nav.Body)
+        Assert.Contains("calls.aspx", nav.Body)
+
+        ' Newest first (sort 10 = call number, negative = descending): the call is on the first page.
+        Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10")
+        Assert.True(list.Status = 200, list.Body)
+        Assert.Contains(strSubject, list.Body)
+        Assert.Contains("cmdRecordDblClick(this, &#39;" & intCallID.ToString & "&#39;)", list.Body)
+
+        ' Filtered to closed calls (the status list posts txtCallStatusID): the open call is not there.
+        Dim closed = Submit(s, list, New Dictionary(Of String, String) From {{"txtCallStatusID", "3"}})
+        Assert.True(closed.Status = 200, closed.Body)
+        Assert.DoesNotContain(strSubject, closed.Body)
+
+        ' Back to current calls, oldest first: the list still counts it, on its last page.
+        Dim current = Submit(s, closed, New Dictionary(Of String, String) From {{"txtCallStatusID", "0"}, {"txtOrderByID", "10"}})
+        Dim intPages = CInt(Regex.Match(current.Body, "id=""lblNumPages"">(\d+)<").Groups(1).Value)
+        Dim last = Submit(s, current, New Dictionary(Of String, String) From {{"lstPageNum", intPages.ToString}})
+        Assert.Contains(strSubject, last.Body)
+    End Sub
 End Class

@@ -28,3 +28,11 @@ function fillSelect(lst, strUrl, oParams, strItem) {
     };
     req.send(body.join("&"));
 }
+
+// fillSelect, then selects the given value.
+function fillSelectValue(lst, strUrl, oParams, strItem, strValue) {
+    lst.options.length = 0;
+    lst.options[0] = new Option("", strValue);
+    lst.value = strValue;
+    fillSelect(lst, strUrl, oParams, strItem);
+}
