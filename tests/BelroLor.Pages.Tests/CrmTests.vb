@@ -43,4 +43,29 @@ Public Class CrmTests
             RemoveCrmUser(u)
         End Try
     End Sub
+    <Fact>
+    Public Sub Contact_CreatedOnItsPage_SavedWithOrganisationAndListed()
+        Dim u = CrmUser()
+        Dim strLast = "Contact" & u.Username
+        Try
+            ' An organisation first (its page), then a contact of it.
+            Dim org = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
+            PagesUser.Ok(u.Session.Follow(Submit(u.Session, org, New Dictionary(Of String, String) From {{"txtOrganization", "Org " & u.Username}})))
+            Dim strOrgID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", "Org " & u.Username))
+
+            Dim page = PagesUser.Ok(u.Session.Get("ManageContact.aspx?OrganizationID=" & strOrgID))
+            Dim r = PagesUser.Ok(u.Session.Follow(Submit(u.Session, page, New Dictionary(Of String, String) From {
+                {"txtFirstName", "Bea"}, {"txtLastName", strLast}, {"txtJobTitle", "Buyer"}, {"txtBEmail1", strLast & "@example.org"}, {"txtBPhone1", "0113 111"}})))
+            Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), ContactID) FROM tbl_VCRMContact WHERE LastName = @p0", strLast))
+            Assert.False(String.IsNullOrEmpty(strID))
+            Assert.Contains(strLast, r.Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContactOrganization WHERE ContactID = CONVERT(uniqueidentifier, @p0) AND OrganizationID = CONVERT(uniqueidentifier, @p1)", strID, strOrgID)))
+            Assert.Equal(strLast & "@example.org", CStr(BelroLorFixture.Scalar("SELECT EmailAddress1 FROM tbl_VCRMAddresses WHERE ParentID = CONVERT(uniqueidentifier, @p0) AND ParentTypeID = 2", strID)))
+
+            Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx"))
+            Assert.Contains(strLast, list.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
 End Class
