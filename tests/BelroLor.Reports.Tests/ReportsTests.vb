@@ -81,4 +81,59 @@ Public Class ReportsTests
         Assert.Contains("Mail is moved to the new server on Saturday.", news.Body)
         Assert.Contains("#ffeb9c", news.Body)
     End Sub
+
+    ' The site's folder: BELROLOR_TEST_SITE, else where scripts/web-start.sh copies it.
+    Private Shared Function SiteFolder() As String
+        Dim strSite = Environment.GetEnvironmentVariable("BELROLOR_TEST_SITE")
+        Return If(String.IsNullOrEmpty(strSite), Path.Combine(BelroLorFixture.Root, ".run", "web", "009", "site"), strSite)
+    End Function
+
+    ' A call template for the in/out board on a new category of that name: queue 1, skill group 1, the administrator.
+    Private Function NewInOutTemplate(strName As String) As Integer
+        Dim intKeyID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_PrimaryKeys (PrimaryKey) VALUES (@p0); SELECT CAST(SCOPE_IDENTITY() AS int)", strName))
+        Return CInt(BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, Subject, Description, QueueID, GroupID, UserID, PriorityID, CallType, ReceivedBy, Key1, Key2, Key3) " &
+            "VALUES (@p0, @p0, @p0, 1, 1, @p1, 2, '1', '1', @p2, 0, 0); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, _intAdminID, intKeyID))
+    End Function
+
+    <Fact>
+    Public Sub InOut_StatusChanged_ShowsOnBoard()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intInID = NewInOutTemplate("In office " & strTag), intOutID = NewInOutTemplate("At lunch " & strTag)
+        ' The templates on the board, as inout_settings.aspx adds them.
+        Dim strXml = Path.Combine(SiteFolder(), "inout_settings.xml")
+        Dim doc As New Xml.XmlDocument
+        doc.Load(strXml)
+        For Each t In {New Integer() {intInID, 1}, New Integer() {intOutID, 2}}
+            Dim el = doc.CreateElement("Template")
+            el.SetAttribute("id", t(0).ToString)
+            el.SetAttribute("typeid", t(1).ToString)
+            doc.GetElementsByTagName("Templates")(0).AppendChild(el)
+        Next
+        doc.Save(strXml)
+
+        Dim s = SignedIn()
+        Dim r = s.Get("inout.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("In office " & strTag, r.Body)
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstActionFor", "0"}, {"lstReason", intInID.ToString}, {"lstTime", ""}, {"txtNotes", "Back at my desk"}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Equal("1", Field(saved, "hdnClose"))
+        Assert.Equal("Available", Field(saved, "hdnCurrentStatus"))
+
+        ' The status is a call logged from the template for the user.
+        r = s.Get("inout.aspx")
+        Assert.Contains(">Available<", r.Body)
+        Dim intCallID = CInt(Field(r, "hdnRecordID"))
+        Assert.Equal("In office " & strTag, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0 AND UserID = @p1", intCallID, _intAdminID)))
+        saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstActionFor", "0"}, {"lstReason", intOutID.ToString}, {"lstTime", "60"}, {"txtNotes", "Lunch"}})
+        Assert.Equal("Away", Field(saved, "hdnCurrentStatus"))
+        Assert.Contains(">Away<", s.Get("inout.aspx").Body)
+        Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_UserAvailability WHERE RecordID = @p0 AND RecordTypeID = 1 AND TemplateID IN (@p1, @p2)", intCallID, intInID, intOutID)))
+
+        ' The board: the user has a status, and today's report lists the change.
+        Dim board = s.Get("inout_status.aspx")
+        Assert.True(board.Status = 200, board.Body)
+        Assert.Matches("id=""inoutStatus""[^>]*class=""status(Available|Away|AllAway)""", board.Body)
+        Assert.Contains("At lunch " & strTag, board.Body)
+    End Sub
 End Class
