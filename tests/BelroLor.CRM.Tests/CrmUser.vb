@@ -30,6 +30,28 @@ Public Class CrmUser
         Return r
     End Function
 
+    ''' <summary>Posts a page's form back as a browser does: its inputs (text, hidden, checked boxes) and each select's
+    ''' chosen option, plus the given fields.</summary>
+    Public Function Post(r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            Dim strType = Regex.Match(m.Value, "type=""([^""]*)""").Groups(1).Value.ToLower
+            If strName = "" OrElse strType = "button" OrElse strType = "submit" OrElse strType = "file" Then Continue For
+            If (strType = "checkbox" OrElse strType = "radio") AndAlso Not m.Value.Contains("checked") Then Continue For
+            form(strName) = Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "(?s)<select[^>]*name=""([^""]*)""[^>]*>(.*?)</select>")
+            Dim o = Regex.Match(m.Groups(2).Value, "<option[^>]*selected[^>]*value=""([^""]*)""|<option[^>]*value=""([^""]*)""[^>]*selected")
+            If Not o.Success Then o = Regex.Match(m.Groups(2).Value, "<option[^>]*value=""([^""]*)""()")
+            If o.Success Then form(m.Groups(1).Value) = Net.WebUtility.HtmlDecode(o.Groups(1).Value & o.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return Session.Send(r.Page, form)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", ContactID)
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", ContactID)

@@ -372,6 +372,15 @@ INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'E-mail')
 INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'Telephone')
 INSERT INTO tbl_VCRMContactMethods (ContactMethod) VALUES (N'Mail')
 GO
+-- CRM correspondence types (ManageCorrespondence: 3, 4 and 5 are sent by 008 briteLio, 4 as an e-mail).
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Note')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Logged e-mail')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Send')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'E-mail')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Send and log')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Telephone call')
+INSERT INTO tbl_VCRMCorrespondenceType (CorrespondenceType) VALUES (N'Meeting')
+GO
 -- Timezone and culture lists.
 INSERT INTO tbl_Timezone (TimezoneLabel, TimezoneName, TimezoneOffsetMinutes) VALUES (N'(UTC) Coordinated Universal Time', N'UTC', 0)
 INSERT INTO tbl_CultureInfo (Name, DisplayName) VALUES (N'en-US', N'English (United States)')
