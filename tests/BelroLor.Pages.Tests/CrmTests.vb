@@ -27,7 +27,6 @@ Public Class CrmTests
         Dim strName = "Org " & u.Username
         Try
             Dim page = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
-            File.WriteAllText("/tmp/pg009/last.html", page.Body)
             Dim r = PagesUser.Ok(u.Session.Follow(u.Session.PostBack(page, New Dictionary(Of String, String) From {
                 {"txtOrganization", strName}, {"hdnContactName", "Ann Example"}, {"txtCity", "Leeds"}, {"txtPhone1", "0113 000"}})))
             Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", strName))
@@ -64,6 +63,35 @@ Public Class CrmTests
 
             Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx"))
             Assert.Contains(strLast, list.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub RequesterLookup_FindsContactByName_AndHandsItsIdsToTheCallForm()
+        Dim u = CrmUser()
+        Dim strLast = "Req" & u.Username
+        Try
+            Dim page = PagesUser.Ok(u.Session.Get("ManageContact.aspx"))
+            PagesUser.Ok(u.Session.Follow(Submit(u.Session, page, New Dictionary(Of String, String) From {
+                {"txtFirstName", "Cy"}, {"txtLastName", strLast}, {"txtBEmail1", strLast & "@example.org"}})))
+            Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), ContactID) FROM tbl_VCRMContact WHERE LastName = @p0", strLast))
+
+            ' The lookup pop-up of the call form (mode 1 = requester): its search areas come from its settings file.
+            Dim lookup = PagesUser.Ok(u.Session.Get("CRM_Search.aspx?mode=1&rec=0"))
+            Assert.Contains("Last name", lookup.Body)
+            Assert.Matches("id=""txtMode""[^>]*value=""1""", lookup.Body)
+
+            ' Its search form posts to the results panel: last name (area 3), any word.
+            Dim results = PagesUser.Ok(u.Session.Send("CRM_Search_Panel1.aspx", New Dictionary(Of String, String) From {
+                {"txtFRM2Mode", "1"}, {"txtFRM2Rec", "0"}, {"txtFRM2KeyWords", strLast}, {"txtFRM2SearchAreas", "2,3"}, {"txtFRM2SearchUsing", "1"}}))
+            Assert.Contains(strLast & " Cy", results.Body)
+            Assert.Contains(("cmdSelect(this, '', '" & strID & "'").ToLower, Net.WebUtility.HtmlDecode(results.Body).ToLower)
+            Assert.Contains(strLast.ToLower & "@example.org", Net.WebUtility.HtmlDecode(results.Body).ToLower)
+
+            ' The first-letter list (no post) finds it too.
+            Dim alpha = PagesUser.Ok(u.Session.Get("CRM_Search_Panel1.aspx?alpha=" & strLast.Substring(0, 3) & "&mode=1&rec=0"))
+            Assert.Contains(strLast & " Cy", alpha.Body)
         Finally
             RemoveCrmUser(u)
         End Try
