@@ -136,4 +136,54 @@ Public Class ReportsTests
         Assert.Matches("id=""inoutStatus""[^>]*class=""status(Available|Away|AllAway)""", board.Body)
         Assert.Contains("At lunch " & strTag, board.Body)
     End Sub
+
+    ' Logs a call on manage_call_rich.aspx as its form posts it (save and stay); gives the call's ID.
+    Private Function LogCall(s As BelroLorSession, strSubject As String, strDetails As String) As Integer
+        Dim r = s.Get("manage_call_rich.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Dim intCallID = CInt(Field(r, "hdnCallID"))
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"hdnSaveMode", "1"}, {"txtProblem", strSubject}, {"txtDetails", strDetails},
+            {"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"},
+            {"lstCallType", "1"}, {"lstReceivedBy", "1"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"},
+            {"txtFirstName", "Ann"}, {"txtLastName", "Lee"}, {"txtEmail", "ann.lee@example.com"}, {"txtPhone", "555 0100"}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Return intCallID
+    End Function
+
+    ' Posts a page's content to report_download.aspx as the pages' "PDF" buttons do; gives the reply's bytes.
+    Private Shared Function DownloadPdf(s As BelroLorSession, strFileName As String, strHtml As String) As Byte()
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("report_download.aspx")), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        req.Method = "POST"
+        req.ContentType = "application/x-www-form-urlencoded"
+        Dim data = Text.Encoding.UTF8.GetBytes("Extension=pdf&FileName=" & Uri.EscapeDataString(strFileName) & "&HtmlContent=" & Uri.EscapeDataString(strHtml))
+        Using st = req.GetRequestStream()
+            st.Write(data, 0, data.Length)
+        End Using
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), ms As New MemoryStream
+            Assert.Equal("application/pdf", resp.ContentType)
+            resp.GetResponseStream().CopyTo(ms)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub PrintCall_ExportedAsPdf_HoldsCallText()
+        Dim s = SignedIn()
+        Dim strSubject = "Scanner jams " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, strSubject, "The scanner in room 12 jams on every page.")
+        Dim r = s.Get("printcall.aspx?printall=1&callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains(strSubject, r.Body)
+        Dim strPrint = Regex.Match(r.Body, "<div id=""divPrint"">(.*)</div>\s*</form>", RegexOptions.Singleline).Groups(1).Value
+        Assert.Contains("room 12", strPrint)
+        Dim pdf = DownloadPdf(s, "Call " & intCallID.ToString, strPrint)
+        Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(pdf, 0, 4))
+        Dim strText = New Global.EvoPdf.PdfToText.PdfToTextConverter().ConvertToText(pdf)
+        Assert.Contains(strSubject, strText)
+        Assert.Contains("The scanner in room 12 jams on every page.", strText)
+        ' No licence key: the stand-in marks the PDF as made in evaluation mode, as the real converter does.
+        Assert.Contains("EVALUATION", strText)
+    End Sub
 End Class
