@@ -47,7 +47,7 @@
             }
         }
 
-        function cmdUpdateCall() { window.location = "updaterich.aspx?callid=" + document.Form1.hdnCallID.value; }
+        function cmdUpdateCall() { window.location = "updaterich.aspx?nounlock=1&callid=" + document.Form1.hdnCallID.value; }
         function cmdChildCall() { window.location = "manage_call_rich.aspx?mode=3&callid=" + document.Form1.hdnCallID.value; }
         function cmdHistory() { window.open("action_log.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value, "_blank"); }
         function cmdAttachments() { window.open("attachmentmgr.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value + "&updateguid=" + document.Form1.txtUpdateGuid.value, "_blank"); }

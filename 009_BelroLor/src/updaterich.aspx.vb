@@ -181,7 +181,7 @@ Partial Public Class updaterich
             End If
 
             Dim uc1 As UserControl = LoadControl("~/Controls/versaMenu/VersaMenuControl.ascx")
-            CType(uc1, AlreRen.versaMenuDN2.versaMenuControl).xmlsrc = "menus\update_rich_Menu.xml"
+            CType(uc1, AlreRen.versaMenuDN2.versaMenuControl).xmlsrc = "menus/update_rich_Menu.xml"
             CType(uc1, AlreRen.versaMenuDN2.versaMenuControl).role = strUserRole
             uc1.ID = "VM1"
             uc1.Visible = True

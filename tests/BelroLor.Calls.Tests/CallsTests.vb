@@ -60,18 +60,23 @@ Public Class CallsTests
         Return s.Send(r.Page, form)
     End Function
 
-    ' Logs a call on manage_call_rich.aspx as the form posts it (save and stay); gives the call's ID.
-    Private Function LogCall(s As BelroLorSession, strSubject As String) As Integer
+    ' Logs a call on manage_call_rich.aspx as the form posts it (save mode 2: save and close, which leaves it
+    ' unlocked; 1: save and stay, the form reloads with the call locked to the user); gives the call's ID.
+    Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2) As Integer
         Dim r = s.Get("manage_call_rich.aspx")
         Assert.True(r.Status = 200, r.Body)
         Dim intCallID = CInt(Field(r, "hdnCallID"))
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
-            {"hdnSaveMode", "1"}, {"txtProblem", strSubject}, {"txtDetails", "Printer on floor 2 shows error 50."},
+            {"hdnSaveMode", intSaveMode.ToString}, {"txtProblem", strSubject}, {"txtDetails", "Printer on floor 2 shows error 50."},
             {"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"},
             {"lstCallType", "1"}, {"lstReceivedBy", "1"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"},
             {"txtFirstName", "Ann"}, {"txtLastName", "Lee"}, {"txtEmail", "ann.lee@example.com"}, {"txtPhone", "555 0100"}})
-        Assert.True(saved.Status = 200, saved.Body)
-        Assert.Contains("Details [ " & intCallID.ToString & " - ", saved.Body)
+        If intSaveMode = 1 Then
+            Assert.True(saved.Status = 200, saved.Body)
+            Assert.Contains("Details [ " & intCallID.ToString & " - ", saved.Body)
+        Else
+            Assert.True(saved.Status = 302 AndAlso saved.Location.EndsWith("close.htm"), saved.Body)
+        End If
         Return intCallID
     End Function
 
@@ -79,7 +84,7 @@ Public Class CallsTests
     Public Sub LogCall_NewCallForm_SavedToCalls()
         Dim s = SignedIn()
         Dim strSubject = "Printer jam " & Guid.NewGuid.ToString("N").Substring(0, 8)
-        Dim intCallID = LogCall(s, strSubject)
+        Dim intCallID = LogCall(s, strSubject, 1)
 
         Assert.Equal(strSubject, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intCallID)))
         Assert.Equal("ann.lee@example.com", CStr(BelroLorFixture.Scalar("SELECT Email FROM tbl_Calls WHERE CallID = @p0", intCallID)))
@@ -119,5 +124,54 @@ Public Class CallsTests
         Dim intPages = CInt(Regex.Match(current.Body, "id=""lblNumPages"">(\d+)<").Groups(1).Value)
         Dim last = Submit(s, current, New Dictionary(Of String, String) From {{"lstPageNum", intPages.ToString}})
         Assert.Contains(strSubject, last.Body)
+    End Sub
+
+    ' Opens the call's update form and sends an update of the given type with the given text.
+    Private Function SendUpdate(s As BelroLorSession, intCallID As Integer, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form = s.Get("updaterich.aspx?callid=" & intCallID.ToString)
+        Assert.True(form.Status = 200, form.Body)
+        Assert.Equal(intCallID.ToString, Field(form, "hdnCallID"))
+        ' Opening the form locks the call to this user.
+        Assert.Equal(_intAdminID, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Return Submit(s, form, fields)
+    End Function
+
+    <Fact>
+    Public Sub UpdateCall_SendEmail_AuditRowQueuedForMail()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Update " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim intBefore = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intCallID))
+
+        Dim r = SendUpdate(s, intCallID, New Dictionary(Of String, String) From {
+            {"lstUpdateType", "4"}, {"lstStatus", "2"}, {"txtTo", "ann.lee@example.com"}, {"txtSubject", "Your printer"},
+            {"txtHTMLDocument", "We have ordered a new fuser unit."}})
+        Assert.True(r.Status = 200 OrElse r.Status = 302, r.Body)
+
+        ' Audit 26 (e-mail), addressed, its subject tagged with the call, marked for 012's mail-out.
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 26 AND SendMail = 1 AND MailTo = 'ann.lee@example.com' AND Subject LIKE '%Your printer%CALL:" & intCallID.ToString & "%' AND Notes LIKE '%new fuser unit%'", intCallID)))
+        Assert.True(CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intCallID)) > intBefore)
+        ' The status moved to In Progress and the call is unlocked again.
+        Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+    End Sub
+
+    <Fact>
+    Public Sub CloseCall_ResolveAndClose_StatusClosedWithClosureType()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Close " & Guid.NewGuid.ToString("N").Substring(0, 8))
+
+        Dim r = SendUpdate(s, intCallID, New Dictionary(Of String, String) From {
+            {"lstUpdateType", "3"}, {"lstStatus", "3"}, {"lstClosureType", "1"}, {"lstResolvedBy", _intAdminID.ToString},
+            {"txtHTMLDocument", "Fuser unit replaced; test page printed."}})
+        Assert.True(r.Status = 200 OrElse r.Status = 302, r.Body)
+
+        Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.Equal(_intAdminID, CInt(BelroLorFixture.Scalar("SELECT ResUserID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        ' Audit 16 (resolve and close) with the comments.
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 16 AND Notes LIKE '%Fuser unit replaced%'", intCallID)))
+
+        ' The closed call leaves the queue's current list and shows under "Closed".
+        Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10&callstatusid=3")
+        Assert.Contains("cmdRecordDblClick(this, &#39;" & intCallID.ToString & "&#39;)", list.Body)
     End Sub
 End Class
