@@ -29,17 +29,11 @@ Public Class CrmTests
     <Fact>
     Public Sub J60_Correspondence_EmailToAContact_LeftForBriteLio()
         Using u As New CrmUser
-            ' The contact works for an organisation; its first address holds the e-mail address.
-            Dim guidOrg = Guid.NewGuid, guidAddress = Guid.NewGuid
-            Dim strEmail = u.Username & "@example.org"
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMOrganization (OrganizationID, Name1, PrimaryContactID, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, @p2, 0, 0)", guidOrg, "Org " & u.Username, u.ContactID)
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, EmailAddress1) VALUES (@p0, @p1, 2, 1, 1, @p2)", guidAddress, u.ContactID, strEmail)
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationID, AddressID, IsPrimaryOrganization, OrganizationNumber) VALUES (@p0, @p1, @p2, 1, 1)", u.ContactID, guidOrg, guidAddress)
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
-                Assert.Contains(strEmail, page.Body)
+                Assert.Contains(u.Email, page.Body)
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
-                    {"hdnSave", "1"}, {"selType", "4"}, {"selCategory", "0"}, {"lstHours", "00"}, {"lstMins", "05"}, {"lstSec", "00"},
+                    {"hdnSave", "1"}, {"selType", "4"}, {"lstMins", "05"}, {"hdnTo", u.Email},
                     {"txtSubject", "Your order, [FIRSTNAME]"}, {"txtHTMLDocument", "<p>Dear [FIRSTNAME], it has shipped.</p>"}}))
                 Using c As New SqlConnection(BelroLorFixture.ConnectionString)
                     c.Open()
@@ -50,7 +44,7 @@ Public Class CrmTests
                             ' 008 briteLio mails rows with SendMail = 1 and ActionID 1.
                             Assert.True(CBool(r("SendMail")))
                             Assert.Equal(1, CInt(r("ActionID")))
-                            Assert.Equal(strEmail, CStr(r("MailTo")))
+                            Assert.Equal(u.Email, CStr(r("MailTo")))
                             Assert.Equal("Your order, Cora", CStr(r("Subject")))
                             Assert.Equal("<p>Dear Cora, it has shipped.</p>", CStr(r("Message")))
                             Assert.Equal(5, CInt(r("Duration")))
@@ -59,9 +53,25 @@ Public Class CrmTests
                 End Using
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
-                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactOrganization WHERE ContactID = @p0", u.ContactID)
-                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE AddressID = @p0", guidAddress)
-                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMOrganization WHERE OrganizationID = @p0", guidOrg)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J61_Contract_SavedOnItsPage()
+        Using u As New CrmUser
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageContract.aspx?ParentTypeID=2&ContactID=" & u.ContactID.ToString))
+                Dim intID = CInt(CrmUser.Field(page, "hdnContractID"))
+                Dim r = u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "2"}, {"txtContractTitle", "Support " & u.Username}, {"selContact", u.ContactID.ToString},
+                    {"selOrganization", u.OrganizationID.ToString}, {"txtContractAmount", "$1,200.50"}, {"txtMonthlyCost", "100"}, {"txtPONumber", "PO-7"}})
+                Assert.Equal(302, r.Status)
+                Assert.EndsWith("close.htm", r.Location)
+                Assert.Equal("PO-7", CStr(BelroLorFixture.Scalar("SELECT PONumber FROM tbl_VCRMContracts WHERE ContractID = @p0 AND ContactID = @p1 AND OrganizationID = @p2", intID, u.ContactID, u.OrganizationID)))
+                Assert.Equal(1200.5D, CDec(BelroLorFixture.Scalar("SELECT ContractAmount FROM tbl_VCRMContracts WHERE ContractID = @p0", intID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
             End Try
         End Using
     End Sub

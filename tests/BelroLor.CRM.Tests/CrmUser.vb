@@ -8,6 +8,9 @@ Public Class CrmUser
     Public ReadOnly UserID As Integer
     Public ReadOnly ContactID As Guid = Guid.NewGuid
     Public ReadOnly Session As New BelroLorSession
+    Public ReadOnly OrganizationID As Guid = Guid.NewGuid
+    Public ReadOnly AddressID As Guid = Guid.NewGuid
+    Public ReadOnly Email As String
 
     Public Sub New()
         BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
@@ -20,6 +23,11 @@ Public Class CrmUser
         BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) " &
             "VALUES (@p0, @p1, N'Cora', @p2, 0, 0)", ContactID, UserID, Username)
         BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (2, @p0, 1)", ContactID)
+        ' The contact works for an organisation; its first address holds its e-mail address.
+        Email = Username & "@example.org"
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMOrganization (OrganizationID, Name1, PrimaryContactID, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, @p2, 0, 0)", OrganizationID, "Org " & Username, ContactID)
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, EmailAddress1) VALUES (@p0, @p1, 2, 1, 1, @p2)", AddressID, ContactID, Email)
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationID, AddressID, IsPrimaryOrganization, OrganizationNumber) VALUES (@p0, @p1, @p2, 1, 1)", ContactID, OrganizationID, AddressID)
         Dim r = Session.SignIn(Username, "pw-" & Username)
         Assert.True(r.Status = 302, "sign-in refused: " & r.Body)
     End Sub
@@ -28,6 +36,12 @@ Public Class CrmUser
     Public Shared Function Ok(r As BelroLorSession.Reply) As BelroLorSession.Reply
         Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & " " & r.Location & ": " & Regex.Replace(Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " ").Trim)
         Return r
+    End Function
+
+    ''' <summary>The value of a page's input named strName.</summary>
+    Public Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
     End Function
 
     ''' <summary>Posts a page's form back as a browser does: its inputs (text, hidden, checked boxes) and each select's
@@ -53,6 +67,9 @@ Public Class CrmUser
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactOrganization WHERE ContactID = @p0", ContactID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p0", ContactID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMOrganization WHERE OrganizationID = @p0", OrganizationID)
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", ContactID)
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", ContactID)
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", UserID)
