@@ -70,7 +70,15 @@ Public Class CrmTests
                 Assert.EndsWith("close.htm", r.Location)
                 Assert.Equal("PO-7", CStr(BelroLorFixture.Scalar("SELECT PONumber FROM tbl_VCRMContracts WHERE ContractID = @p0 AND ContactID = @p1 AND OrganizationID = @p2", intID, u.ContactID, u.OrganizationID)))
                 Assert.Equal(1200.5D, CDec(BelroLorFixture.Scalar("SELECT ContractAmount FROM tbl_VCRMContracts WHERE ContractID = @p0", intID)))
+
+                ' Its money: a transaction saved on the contract's transactions page is listed there.
+                page = CrmUser.Ok(u.Session.Get("ManageTransaction.aspx?ContractID=" & intID.ToString))
+                r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"txtTransName", "First instalment"}, {"txtCredit", "$250.00"}, {"txtHours", "1.5"}}))
+                Assert.Equal(250.0, CDbl(BelroLorFixture.Scalar("SELECT Credit FROM tbl_VCRMContractFinancials WHERE ContractID = @p0 AND TransactionName = N'First instalment'", intID)))
+                Assert.Contains("First instalment", r.Body)
             Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContractFinancials WHERE ContractID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
             End Try
         End Using
