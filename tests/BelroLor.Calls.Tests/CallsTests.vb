@@ -174,4 +174,55 @@ Public Class CallsTests
         Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10&callstatusid=3")
         Assert.Contains("cmdRecordDblClick(this, &#39;" & intCallID.ToString & "&#39;)", list.Body)
     End Sub
+
+    <Fact>
+    Public Sub OpenCall_ShowsItsDetails_EditSavedWithAudit()
+        Dim s = SignedIn()
+        Dim strSubject = "Open " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intCallID = LogCall(s, strSubject)
+
+        Dim r = s.Get("manage_call_rich.aspx?callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("Details [ " & intCallID.ToString & " - Open ]", r.Body)
+        Assert.Equal(strSubject, Field(r, "txtProblem"))
+        Assert.Equal("ann.lee@example.com", Field(r, "txtEmail"))
+        Assert.Equal("1", Field(r, "hdnUpdate"))
+
+        ' Edited and saved and closed: the call holds the new subject, its history the change, and it is unlocked.
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"hdnSaveMode", "2"}, {"txtProblem", strSubject & " (edited)"}})
+        Assert.True(saved.Status = 302, saved.Body)
+        Assert.Equal(strSubject & " (edited)", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Assert.True(CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID <> 20 AND ActionID <> 23", intCallID)) > 0)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+
+        ' A call locked by someone else is refused.
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallLocked = 999 WHERE CallID = @p0", intCallID)
+        Dim locked = s.Get("manage_call_rich.aspx?callid=" & intCallID.ToString)
+        Assert.Equal(302, locked.Status)
+        Assert.Equal("/SystemMsg.aspx?msgmode=1&callid=" & intCallID.ToString, locked.Location)
+        Assert.Contains("is locked by another user", s.Follow(locked).Body)
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallLocked = 0 WHERE CallID = @p0", intCallID)
+    End Sub
+
+    <Fact>
+    Public Sub CallHistory_ListsTheUpdate_FlagMarksIt()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "History " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        SendUpdate(s, intCallID, New Dictionary(Of String, String) From {
+            {"lstUpdateType", "4"}, {"lstStatus", "2"}, {"txtTo", "ann.lee@example.com"}, {"txtSubject", "Toner on its way"},
+            {"txtHTMLDocument", "A toner cartridge was sent."}})
+        Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 26", intCallID))
+
+        Dim r = s.Get("action_log.aspx?recordtypeid=1&recordid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("Toner on its way", r.Body)
+        Assert.Contains("cmdRecordDblClick(this, &#39;" & intActionCount.ToString & "&#39;)", r.Body)
+        Assert.Equal(CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intCallID)).ToString,
+                     Regex.Match(r.Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
+
+        ' The row's menu flags the entry (mark 1).
+        Dim flagged = Submit(s, r, New Dictionary(Of String, String) From {{"hdnActionCount", intActionCount.ToString}, {"hdnMarkAs", "1"}})
+        Assert.True(flagged.Status = 200, flagged.Body)
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT Flag FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
+    End Sub
 End Class
