@@ -83,4 +83,26 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J63_Venue_SavedOnItsPage()
+        Using u As New CrmUser
+            Dim strName = "Hall " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("CRM_ManageVenue.aspx"))
+                Dim r = u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"txtVenueName1", strName}, {"txtLocation1", "Main hall"}, {"txtStreet1", "2 Park Row"}, {"txtCity", "York"}})
+                CrmUser.Ok(r)
+                Dim strVenueID = CrmUser.Field(r, "hdnVenueID")
+                Assert.Equal(strName, CStr(BelroLorFixture.Scalar("SELECT VenueName1 FROM tbl_VCRMVenue WHERE VenueID = @p0", New Guid(strVenueID))))
+                ' Its one address, and its owning security group.
+                Assert.Equal("York", CStr(BelroLorFixture.Scalar("SELECT City FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID = @p0", New Guid(strVenueID))))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID = @p0", New Guid(strVenueID))))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMVenue WHERE VenueName1 = @p0", strName)
+            End Try
+        End Using
+    End Sub
 End Class
