@@ -41,7 +41,7 @@ Partial Public Class QueueDetails
     Public Property ChangeRequestCRWMessage As String = String.Empty
     Public Property ChangeRequestCRWSMS As String = String.Empty
     Public Property ChangeRequestCRWSubject As String = String.Empty
-    Public Property ChangeRequestDDAlert As String = String.Empty
+    Public Property ChangeRequestDDAlert As Integer
     Public Property ChangeRequestDDMessage As String = String.Empty
     Public Property ChangeRequestDDNMessage As String = String.Empty
     Public Property ChangeRequestDDNSMS As String = String.Empty
@@ -49,7 +49,7 @@ Partial Public Class QueueDetails
     Public Property ChangeRequestDDSMS As String = String.Empty
     Public Property ChangeRequestDDSubject As String = String.Empty
     Public Property ChangeRequestEMessage As String = String.Empty
-    Public Property ChangeRequestESDAlert As String = String.Empty
+    Public Property ChangeRequestESDAlert As Integer
     Public Property ChangeRequestESDMessage As String = String.Empty
     Public Property ChangeRequestESDSMS As String = String.Empty
     Public Property ChangeRequestESDSubject As String = String.Empty
@@ -70,7 +70,7 @@ Partial Public Class QueueDetails
     Public Property CWMessage As String = String.Empty
     Public Property CWSMS As String = String.Empty
     Public Property CWSubject As String = String.Empty
-    Public Property DDAlert As String = String.Empty
+    Public Property DDAlert As Integer
     Public Property DDMessage As String = String.Empty
     Public Property DDNMessage As String = String.Empty
     Public Property DDNSMS As String = String.Empty
@@ -81,9 +81,9 @@ Partial Public Class QueueDetails
     Public Property DefaultUserID As Integer
     Public Property EMessage As String = String.Empty
     Public Property EnableClientAccess As Boolean
-    Public Property EndHour As String = String.Empty
-    Public Property EndMin As String = String.Empty
-    Public Property ESDAlert As String = String.Empty
+    Public Property EndHour As Integer
+    Public Property EndMin As Integer
+    Public Property ESDAlert As Integer
     Public Property ESDMessage As String = String.Empty
     Public Property ESDSMS As String = String.Empty
     Public Property ESDSubject As String = String.Empty
@@ -99,11 +99,11 @@ Partial Public Class QueueDetails
     Public Property OpenSubject As String = String.Empty
     Public Property PrimaryAddress As String = String.Empty
     Public Property PrimaryDisplayName As String = String.Empty
-    Public Property PriorityStart As String = String.Empty
+    Public Property PriorityStart As Integer
     Public Property ProblemClosedMessage As String = String.Empty
     Public Property ProblemClosedSMS As String = String.Empty
     Public Property ProblemClosedSubject As String = String.Empty
-    Public Property ProblemDDAlert As String = String.Empty
+    Public Property ProblemDDAlert As Integer
     Public Property ProblemDDMessage As String = String.Empty
     Public Property ProblemDDNMessage As String = String.Empty
     Public Property ProblemDDNSMS As String = String.Empty
@@ -111,7 +111,7 @@ Partial Public Class QueueDetails
     Public Property ProblemDDSMS As String = String.Empty
     Public Property ProblemDDSubject As String = String.Empty
     Public Property ProblemEMessage As String = String.Empty
-    Public Property ProblemESDAlert As String = String.Empty
+    Public Property ProblemESDAlert As Integer
     Public Property ProblemESDMessage As String = String.Empty
     Public Property ProblemESDSMS As String = String.Empty
     Public Property ProblemESDSubject As String = String.Empty
@@ -153,8 +153,8 @@ Partial Public Class QueueDetails
     Public Property SMTPSSLTLS As String = String.Empty
     Public Property SMTPStartTLS As Boolean
     Public Property SMTPStatus As Boolean
-    Public Property StartHour As String = String.Empty
-    Public Property StartMin As String = String.Empty
+    Public Property StartHour As Integer
+    Public Property StartMin As Integer
     Public Property TertiaryAddress As String = String.Empty
     Public Property TertiaryDisplayName As String = String.Empty
     Public Property TimeShift As String = String.Empty

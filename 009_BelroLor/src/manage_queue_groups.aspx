@@ -123,7 +123,7 @@
                                                     <td  class="hidden-xs hidden-sm">
                                                         <div class="row">
                                                             <div class="col-lg-4">
-                                                                <select name="lstAvailable"  id="lstAvailable" size="10" class="form-control"  title="Available Groups must be moved to the "Current" list"
+                                                                <select name="lstAvailable"  id="lstAvailable" size="10" class="form-control"  title="Available Groups must be moved to the 'Current' list"
                                                                     onclick="MoveItem('lstAvailable', 'lstCurrent')" runat="server">
                                                                 </select>
                                                             </div>
@@ -131,7 +131,7 @@
                                                                 <i class="fa fa-arrow-left fa-lg text-primary" title="Available Groups must be moved to the "Current" list " />                                                        
                                                             </div>
                                                             <div class="col-lg-7">
-                                                                <select  name="lstCurrent" id="lstCurrent" size="10" Class="Textbox"  class="form-control" runat="server" />
+                                                                <select  name="lstCurrent" id="lstCurrent" size="10"  class="form-control" runat="server" />
                                                             </div>
                                                         </div>
 

@@ -1,0 +1,72 @@
+' Helpers of the administration tests: a session signed in as the administrator from the data script, and
+' a form posted back as a browser posts it.
+Imports System.Text.RegularExpressions
+
+Public Module AdminPage
+
+    ''' <summary>A session signed in as the administrator (failed tries of other tests cleared first).</summary>
+    Public Function SignedIn() As BelroLorSession
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", "admin")
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    ''' <summary>Opens a page, asserting it answers 200 (the error page's text otherwise).</summary>
+    Public Function Open(s As BelroLorSession, strPage As String) As BelroLorSession.Reply
+        Return Ok(s.Get(strPage))
+    End Function
+
+    Public Function Ok(r As BelroLorSession.Reply) As BelroLorSession.Reply
+        Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & ": " & Regex.Replace(Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " ").Trim)
+        Return r
+    End Function
+
+    ''' <summary>The value of a page's input of that name.</summary>
+    Public Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & Regex.Escape(strName) & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ''' <summary>Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each
+    ''' select's selected option (else its first), each text area; then the given fields (Nothing removes one).</summary>
+    Public Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>", RegexOptions.IgnoreCase)
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If Regex.IsMatch(m.Value, "\schecked", RegexOptions.IgnoreCase) Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>", RegexOptions.IgnoreCase)
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value).TrimStart(ChrW(13), ChrW(10))
+        Next
+        For Each kv In fields
+            If kv.Value Is Nothing Then form.Remove(kv.Key) Else form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    Public Function Int(sql As String, ParamArray values As Object()) As Integer
+        Return CInt(BelroLorFixture.Scalar(sql, values))
+    End Function
+
+    Public Function Str(sql As String, ParamArray values As Object()) As String
+        Dim o = BelroLorFixture.Scalar(sql, values)
+        Return If(o Is Nothing OrElse IsDBNull(o), Nothing, CStr(o))
+    End Function
+End Module

@@ -1,0 +1,72 @@
+' J70 queues: a queue's details, its skill groups; a new queue refused by the licence (no key).
+
+<Collection("belrolor")>
+Public Class QueuesTests
+    Implements IDisposable
+    Private ReadOnly _strName As String = "q" & Guid.NewGuid.ToString("N").Substring(0, 10)
+    Private _intQueueID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    ' A queue of this test's own, as the data script adds one.
+    Private Function NewQueue() As Integer
+        BelroLorFixture.Scalar("INSERT INTO tbl_Queues (QueueName, QueueDesc, QueueStatus, PriorityStart, StartHour, StartMin, EndHour, EndMin, OnlyWeekdays, DefaultGroupID, DefaultUserID) " &
+            "VALUES (@p0, N'Test queue', 1, 2, 8, 0, 17, 0, 1, 0, 0)", _strName)
+        _intQueueID = Int("SELECT QueueID FROM tbl_Queues WHERE QueueName = @p0", _strName)
+        Return _intQueueID
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If _intQueueID = 0 Then Exit Sub
+        BelroLorFixture.Scalar("DELETE FROM tbl_SystemActionTemplates WHERE QueueID = @p0", _intQueueID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueGroups WHERE QueueID = @p0", _intQueueID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_Queues WHERE QueueID = @p0", _intQueueID)
+    End Sub
+
+    <Fact>
+    Public Sub EditQueue_DetailsSaved()
+        Dim intQueueID = NewQueue()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_queue.aspx?queueid=" & intQueueID.ToString)
+        Assert.Equal(intQueueID.ToString, Field(r, "txtQueueID"))
+        Assert.Equal(_strName, Field(r, "txtQueueName"))
+        Dim saved = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+            {"txtQueueDesc", "Second line support"}, {"txtPrimaryDisplayName", "Support"}, {"txtPrimaryAdd", "support@example.com"},
+            {"lstEndHour", "18"}, {"txtDisplayLabel1", "Critical"}, {"txtNumMins1", "60"}}))
+        ' saved: the page closes itself
+        Assert.Contains("<script>top.window.close();</script>", saved.Body)
+        Assert.Equal("Second line support", Str("SELECT QueueDescription FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
+        Assert.Equal("support@example.com", Str("SELECT PrimaryAddress FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
+        Assert.Equal(18, Int("SELECT EndHour FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
+        Assert.Equal(_strName, Str("SELECT QueueName FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
+        ' the form shows what was stored
+        r = Open(s, "manage_queue.aspx?queueid=" & intQueueID.ToString)
+        Assert.Equal("Critical", Field(r, "txtDisplayLabel1"))
+        Assert.Equal("60", Field(r, "txtNumMins1"))
+    End Sub
+
+    <Fact>
+    Public Sub NewQueue_RefusedWithoutLicence()
+        Dim intBefore = Int("SELECT COUNT(*) FROM tbl_Queues")
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_queue.aspx")
+        Assert.Equal("0", Field(r, "txtQueueID"))
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtQueueName", _strName}}))
+        Assert.Equal("1", Field(r, "errorcode"))
+        Assert.Equal(intBefore, Int("SELECT COUNT(*) FROM tbl_Queues"))
+    End Sub
+
+    <Fact>
+    Public Sub QueueSkillGroups_Saved()
+        Dim intQueueID = NewQueue()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_queue_groups.aspx?queueid=" & intQueueID.ToString)
+        Assert.Contains("<option value=""1"">", r.Body)
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"memlist", "1"}})
+        Assert.Equal(302, saved.Status)
+        Assert.EndsWith("close.htm", saved.Location)
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueGroups WHERE QueueID = @p0 AND GroupID = 1", intQueueID))
+    End Sub
+End Class
