@@ -186,4 +186,47 @@ Public Class ReportsTests
         ' No licence key: the stand-in marks the PDF as made in evaluation mode, as the real converter does.
         Assert.Contains("EVALUATION", strText)
     End Sub
+
+    ' A stored report (user security, active): the calls of the given subjects counted, a table and a column chart.
+    Private Shared Function NewCountReport(strName As String, strSubjectLike As String) As Integer
+        Dim strReport = "<Report><Title>" & strName & "</Title>" &
+            "<Query>SELECT Subject, COUNT(*) AS NumCalls FROM tbl_Calls WHERE Subject LIKE '" & strSubjectLike & "' GROUP BY Subject ORDER BY Subject</Query>" &
+            "<Table position=""BELOW"">TRUE</Table>" &
+            "<ChartData type=""COLUMN"" xcol=""0"" ycol=""1"" width=""420"" height=""300"" xaxislabel=""Subject"" yaxislabel=""Calls"">TRUE</ChartData></Report>"
+        Return CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, strReport))
+    End Function
+
+    <Fact>
+    Public Sub RunReport_ListedAndRun_ShowsInsertedRowsAndChart()
+        Dim s = SignedIn()
+        Dim strTag = "RPT" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        For Each strSubject In {strTag & " disk full", strTag & " disk full", strTag & " login fails"}
+            Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
+            BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, UserID, DateEntered) VALUES (@p0, @p1, 1, 1, @p2, GETDATE())", intCallID, strSubject, _intAdminID)
+        Next
+        Dim strName = "Calls by subject " & strTag
+        Dim intReportID = NewCountReport(strName, strTag & "%")
+
+        ' The report list (all letters) offers it.
+        Dim list = s.Get("report_list.aspx?alpha=27")
+        Assert.True(list.Status = 200, list.Body)
+        Assert.Contains("cmdSelect(this, '" & intReportID.ToString & "', '" & strName & "');", Net.WebUtility.HtmlDecode(list.Body))
+
+        ' Run: the counted rows in a table and the chart as an image drawn by the chart control.
+        Dim r = s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Dim strBody = Regex.Replace(r.Body, "\s+", " ")
+        Assert.True(Regex.IsMatch(strBody, strTag & " disk full\s*</td>\s*<td[^>]*>\s*2\s*</td>"), strBody)
+        Assert.Matches(strTag & " login fails\s*</td>\s*<td[^>]*>\s*1\s*</td>", strBody)
+        Dim strSrc = Regex.Match(r.Body, "<img[^>]*class=""imgReportChart""[^>]*>").Value
+        Assert.True(strSrc <> "", strBody)
+        Dim strUrl = Regex.Match(strSrc, "src=""/?([^""]+)""").Groups(1).Value
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strUrl)), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), img = Drawing.Image.FromStream(resp.GetResponseStream())
+            Assert.Equal(420, img.Width)
+            Assert.Equal(300, img.Height)
+        End Using
+    End Sub
 End Class

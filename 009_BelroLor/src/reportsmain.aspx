@@ -1,0 +1,72 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="reportsmain.aspx.vb" Inherits="BelroLor.reportsmain" %>
+<%@ Register TagPrefix="bl" Namespace="System.Web.UI.HtmlControls" Assembly="BelroLor" %>
+<%-- Reports: the list (report_list.aspx) in a frame; Run opens the selected report in the report viewer. --%>
+<!DOCTYPE html>
+<html lang="en">
+<head runat="server">
+    <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
+    <title>belroLor - Reports</title>
+
+    <script type="text/javascript">
+
+        // The list frame keeps the selected report in gReportID (cmdSelect).
+        function SelectedReportID() {
+            var w = document.getElementById("SysReportFrame").contentWindow;
+            return (w && w.gReportID) ? w.gReportID : "";
+        }
+
+        function cmdRunReport() {
+            var id = SelectedReportID();
+            if (id != "") window.open("reporting_dashboard.aspx?reportid=" + id, "report" + id);
+        }
+
+        function cmdAdd() {
+            window.open("manage_report.aspx", "manage_report");
+        }
+
+        function cmdEdit() {
+            var id = SelectedReportID();
+            if (id != "") window.open("manage_report.aspx?reportid=" + id, "manage_report");
+        }
+
+        function cmdRemove() {
+            var id = SelectedReportID();
+            if (id != "" && confirm("Remove the selected report?"))
+                document.getElementById("SysReportFrame").src = "report_list.aspx?del=1&reportid=" + id + "&alpha=27&dmode=" + document.Form1.txtDMode.value;
+        }
+
+        function cmdRefresh() {
+            document.getElementById("SysReportFrame").contentWindow.location.reload();
+        }
+
+        // Dashboard mode: the selected report goes back to the opener.
+        function cmdApply() {
+            var id = SelectedReportID();
+            try { window.opener.cmdSetReport(id); } catch (err) { }
+            window.close();
+        }
+
+    </script>
+</head>
+<body>
+    <form id="Form1" runat="server">
+        <input type="hidden" id="txtDMode" runat="server" value="0" />
+        <input type="hidden" id="txtRMode" runat="server" value="0" />
+        <table width="100%" style="height: 95%">
+            <tr>
+                <td id="cellIFRAME" runat="server" style="height: 100%">
+                    <bl:HtmlIframe runat="server" id="SysReportFrame" frameborder="0" style="width: 100%; height: 500px" />
+                </td>
+                <td id="cellButtons" runat="server" valign="top" style="width: 110px">
+                    <input type="button" value="Run" onclick="cmdRunReport();" /><br />
+                    <input type="button" id="btnAdd" runat="server" value="Add" onclick="cmdAdd();" /><br />
+                    <input type="button" id="btnEdit" runat="server" value="Edit" onclick="cmdEdit();" /><br />
+                    <input type="button" id="btnRemove" runat="server" value="Remove" onclick="cmdRemove();" /><br />
+                    <input type="button" id="btnRefresh" runat="server" value="Refresh" onclick="cmdRefresh();" />
+                </td>
+            </tr>
+        </table>
+        <input type="button" id="btnApply" runat="server" value="Apply" onclick="cmdApply();" />
+    </form>
+</body>
+</html>
