@@ -105,4 +105,35 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J64_QuoteItem_AddedTotalledAndPrinted()
+        Using u As New CrmUser
+            ' No page of the tree creates a quote's header row: the quote is the contact's own here.
+            Dim intQuoteID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuotes (Name, QuoteStatusID, ContactID, LastUpdated) VALUES (N'Quote', 1, @p0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", u.ContactID))
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageItemCatalog.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"btnUpdate", "Save"}, {"txtQuantity", "3"}, {"txtCode", "W-1"}, {"txtDescription", "Widget"},
+                    {"txtUnitCost", "10"}, {"txtPriceModifier", "20"}, {"txtTaxRate", "10"}, {"txtUnitPrice", "12"}}))
+                Assert.Equal("Widget", CStr(BelroLorFixture.Scalar("SELECT Description FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0 AND Code = N'W-1'", intQuoteID)))
+
+                ' The items page lists it and totals the quote (with the shipping cost given).
+                Dim items = CrmUser.Ok(u.Session.Get("QuoteItems.aspx?quoteID=" & intQuoteID.ToString & "&shipping=4"))
+                Assert.Contains("Widget", items.Body)
+                Assert.Equal("3.60", CrmUser.Field(items, "hdnTax"))
+                Assert.Equal("40.00", CrmUser.Field(items, "hdnTotal"))
+                Assert.Equal(36.0, CDbl(BelroLorFixture.Scalar("SELECT QuoteTotal FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
+
+                ' Printed through EvoPdf (the stand-in, unlicensed: a PDF in evaluation mode).
+                Dim pdf = u.Session.Send("QuoteToPDF.aspx", New Dictionary(Of String, String) From {
+                    {"QuoteID", intQuoteID.ToString}, {"RenderTypeID", "-1"}, {"HtmlDoc", "<html><body><p>Quote: Widget x 3</p></body></html>"}})
+                Assert.Equal(200, pdf.Status)
+                Assert.StartsWith("%PDF", pdf.Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)
+            End Try
+        End Using
+    End Sub
 End Class
