@@ -229,4 +229,28 @@ Public Class ReportsTests
             Assert.Equal(300, img.Height)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub Announcement_ShownToQueueMember_DisplayLogged()
+        Dim s = SignedIn()
+        Dim strTitle = "Maintenance window " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intMessageID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(MessageID), 0) + 1 FROM tbl_Announcements"))
+        BelroLorFixture.Scalar("INSERT INTO tbl_Announcements (MessageID, Title, Message, Active, DefaultReminder, ScheduleStart, ScheduleEnd, NotifyStart, NotifyEnd) " &
+            "VALUES (@p0, @p1, @p2, 1, 1, DATEADD(hour, -1, GETDATE()), DATEADD(day, 1, GETDATE()), 1, 0)", intMessageID, strTitle, "<p>The mail server restarts at 22:00.</p>")
+        ' Published to every user of queue 1.
+        BelroLorFixture.Scalar("INSERT INTO tbl_AnnouncementQueueUsers (MessageID, QueueID, UserID) VALUES (@p0, 1, 0)", intMessageID)
+
+        Dim r = s.Get("show_announcement.aspx?mode=1&sysmsgid=" & intMessageID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Equal(strTitle, Field(r, "hdnMessageTitle"))
+        Assert.Contains("The mail server restarts at 22:00.<br />", r.Body)
+        Assert.Equal("1", Field(r, "hdnNextDisplay"))
+
+        ' Closed with "remind me tomorrow": the display is logged with the minutes until then.
+        Dim closed = Submit(s, r, New Dictionary(Of String, String) From {{"hdnNextDisplay", "1"}})
+        Assert.True(closed.Status = 200, closed.Body)
+        Assert.NotEqual("0", Field(closed, "hdnAnnouncementCount"))
+        Dim intMinutes = CInt(BelroLorFixture.Scalar("SELECT NextMinutesDisplay FROM tbl_AnnouncementLog WHERE MessageID = @p0 AND UserID = @p1", intMessageID, _intAdminID))
+        Assert.InRange(intMinutes, 1, 24 * 60)
+    End Sub
 End Class

@@ -340,7 +340,7 @@ CREATE TABLE [dbo].[tbl_ActionWorkflows] (
 GO
 
 CREATE TABLE [dbo].[tbl_AnnouncementLog] (
-	[AnnouncementCount] int NULL,
+	[AnnouncementCount] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
 	[MessageID] int NULL,
 	[NextMinutesDisplay] int NULL,
 	[PerformedOn] datetime NULL,
