@@ -161,9 +161,10 @@ Public Class UserDetails
         End Get
     End Property
 
+    ''' <summary>The API token as the pages hand it to their scripts: SecurityCheck.CheckSecurityToken shifts it back (18) to the stored one.</summary>
     Public ReadOnly Property AuthenticationToken() As String
         Get
-            Return _strAuthenticationToken
+            Return New utils1().SimpleEncryptDecrypt(_strAuthenticationToken, 18, 1)
         End Get
     End Property
 

@@ -225,4 +225,76 @@ Public Class CallsTests
         Assert.True(flagged.Status = 200, flagged.Body)
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT Flag FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
     End Sub
+
+    ' A request of the session whose answer is read as bytes (a file download); multipart when a file is given.
+    Private Shared Function Bytes(s As BelroLorSession, strPage As String, Optional fields As Dictionary(Of String, String) = Nothing,
+                                  Optional strFileName As String = Nothing, Optional bytFile As Byte() = Nothing) As Byte()
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strPage)), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        req.AllowAutoRedirect = False
+        If fields IsNot Nothing Then
+            Dim strBoundary = "----calls" & Guid.NewGuid.ToString("N")
+            req.Method = "POST"
+            req.ContentType = "multipart/form-data; boundary=" & strBoundary
+            Using body As New MemoryStream
+                Dim w = Sub(t As String)
+                            Dim b = Text.Encoding.UTF8.GetBytes(t)
+                            body.Write(b, 0, b.Length)
+                        End Sub
+                For Each kv In fields
+                    w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+                Next
+                If bytFile IsNot Nothing Then
+                    w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""file0""; filename=""" & strFileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+                    body.Write(bytFile, 0, bytFile.Length)
+                    w(vbCrLf)
+                End If
+                w("--" & strBoundary & "--" & vbCrLf)
+                Using rs = req.GetRequestStream()
+                    body.WriteTo(rs)
+                End Using
+            End Using
+        End If
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), ms As New MemoryStream
+            resp.GetResponseStream().CopyTo(ms)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub AttachFile_UploadedWithUpdate_DownloadsByteForByte()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Attach " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim bytFile(4999) As Byte
+        Dim rnd As New Random(intCallID)
+        rnd.NextBytes(bytFile)
+        bytFile(0) = 0 : bytFile(1) = 13 : bytFile(2) = 10
+
+        ' The update form's attachment key, and the upload page it opens for it (with the user's API token).
+        Dim form = s.Get("updaterich.aspx?callid=" & intCallID.ToString)
+        Dim strGuid = Field(form, "updateguid")
+        Assert.NotEqual("", strGuid)
+        Dim mgr = s.Get("attachmentmgr.aspx?recordtypeid=1&recordid=" & intCallID.ToString & "&attactioncount=0&updateguid=" & strGuid)
+        Assert.True(mgr.Status = 200, mgr.Body)
+        Dim strToken = Regex.Match(mgr.Body, "var AuthToken = ""([^""]*)""").Groups(1).Value
+        Assert.NotEqual("", strToken)
+
+        ' The page's script posts the file to the upload service.
+        Dim strReply = Text.Encoding.UTF8.GetString(Bytes(s, "api/versaUploadAttachment/FileUploadService/" & Uri.EscapeDataString(strToken),
+            New Dictionary(Of String, String) From {{"RecordTypeID", "1"}, {"RecordID", intCallID.ToString}, {"ActionCount", "0"}, {"UpdateGUID", strGuid}, {"TemplateID", "0"}},
+            "error-log.bin", bytFile))
+        Assert.Contains("Success: 1", strReply)
+        Assert.Contains("error-log.bin", s.Get("attachments.aspx?pagemode=1&recordtypeid=1&actioncount=0&recordid=" & intCallID.ToString & "&updateguid=" & strGuid).Body)
+
+        ' Sending the update binds the file to its history entry.
+        Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "Log attached."}})
+        Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, "error-log.bin"))
+        Assert.Equal(14, CInt(BelroLorFixture.Scalar("SELECT ActionID FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
+
+        ' The call's file list links it; the link streams the same bytes.
+        Dim list = s.Get("attachments.aspx?pagemode=0&recordtypeid=1&recordid=" & intCallID.ToString)
+        Dim strLink = Net.WebUtility.HtmlDecode(Regex.Match(list.Body, "href=""(getattachment\.aspx\?[^""]*)""[^>]*>error-log\.bin<").Groups(1).Value)
+        Assert.NotEqual("", strLink)
+        Assert.Equal(bytFile, Bytes(s, strLink))
+    End Sub
 End Class

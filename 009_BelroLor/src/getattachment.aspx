@@ -1,0 +1,1 @@
+<%-- Streams one attached file (?siteid&recordtypeid&actioncount&seqnum[&saveas=1]) to a user who may open its record; nothing else is written. --%><%@ Page Language="vb" AutoEventWireup="false" CodeBehind="getattachment.aspx.vb" Inherits="BelroLor.getattachment" %>
