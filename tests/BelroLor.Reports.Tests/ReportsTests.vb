@@ -253,4 +253,28 @@ Public Class ReportsTests
         Dim intMinutes = CInt(BelroLorFixture.Scalar("SELECT NextMinutesDisplay FROM tbl_AnnouncementLog WHERE MessageID = @p0 AND UserID = @p1", intMessageID, _intAdminID))
         Assert.InRange(intMinutes, 1, 24 * 60)
     End Sub
+
+    <Fact>
+    Public Sub Calendar_PickerAndOutlookExport_ShowTheRecordsDates()
+        Dim s = SignedIn()
+        ' The date picker opens on the field's date (the administrator's region is en-US: month first).
+        Dim r = s.Get("calendar.aspx?field=txtDueDate&calmode=1&currdate=" & Uri.EscapeDataString("03/14/2026 09:30 AM"))
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("var gField = ""txtDueDate"";", r.Body)
+        Assert.Contains("var gDay = 14, gMonth = 3, gYear = 2026;", r.Body)
+        Assert.Contains("var gRegion = 1;", r.Body)
+        Assert.DoesNotContain("id=""hours""", r.Body)
+
+        ' A call as a calendar item for Outlook: logged now, due in two days.
+        Dim strSubject = "Replace toner " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, strSubject, "Toner of printer P4 is empty.")
+        Dim datDue = CDate(BelroLorFixture.Scalar("UPDATE tbl_Calls SET DueDate = DATEADD(day, 2, DateEntered) WHERE CallID = @p0; SELECT DueDate FROM tbl_Calls WHERE CallID = @p0", intCallID))
+        Dim vcal = s.Get("getvcal.aspx?recordtypeid=1&recordid=" & intCallID.ToString)
+        Assert.Equal(200, vcal.Status)
+        Assert.StartsWith("BEGIN:VCALENDAR", vcal.Body)
+        Assert.Contains("SUMMARY;ENCODING=QUOTED-PRINTABLE:" & strSubject, vcal.Body)
+        Assert.Contains("DESCRIPTION;ENCODING=QUOTED-PRINTABLE:Toner of printer P4 is empty.", vcal.Body)
+        Assert.Contains("DTEND:" & datDue.ToString("yyyyMMdd\THHmmss"), vcal.Body)
+        Assert.EndsWith("END:VCALENDAR", vcal.Body)
+    End Sub
 End Class

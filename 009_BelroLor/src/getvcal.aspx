@@ -1,0 +1,1 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="getvcal.aspx.vb" Inherits="BelroLor.getvcal" %>
