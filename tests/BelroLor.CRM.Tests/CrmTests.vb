@@ -136,4 +136,33 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J65_CallsOfAContact_ListedForAMemberOfTheirQueue()
+        Using u As New CrmUser
+            Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
+            BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, ContactIDGUID, FirstName, LastName, DateEntered, DueDate) " &
+                "VALUES (@p0, @p1, 1, 1, 1, 0, 2, @p2, N'Cora', @p3, GETDATE(), GETDATE())", intCallID, "Printer " & u.Username, u.ContactID.ToString, u.Username)
+            Try
+                ' Not a member of the call's queue: the contact's calls list shows nothing.
+                Dim page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
+                Assert.DoesNotContain("Printer " & u.Username, page.Body)
+                Assert.Contains("No Records To Display", page.Body)
+
+                BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) VALUES (1, @p0, 1)", u.UserID)
+                page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
+                Assert.Contains("Printer " & u.Username, page.Body)
+                Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
+
+                ' Closed calls are not "current" (the list's first choice); the status list's closed entry shows them.
+                BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 3 WHERE CallID = @p0", intCallID)
+                Assert.DoesNotContain("Printer " & u.Username, CrmUser.Ok(u.Post(page, New Dictionary(Of String, String))).Body)
+                page = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtCallStatusID", "3"}}))
+                Assert.Contains("Printer " & u.Username, page.Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
+            End Try
+        End Using
+    End Sub
 End Class
