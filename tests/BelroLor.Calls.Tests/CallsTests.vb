@@ -91,6 +91,16 @@ Public Class CallsTests
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT QueueID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
         Assert.Equal(_intAdminID, CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        ' The form's cascading lists as its script fills them: the queue's skill groups, then the group's users.
+        Dim groups = s.Send("HDAssignment.asmx/Assignment", New Dictionary(Of String, String) From {{"intAssignmentLevel", "2"}, {"intParent1ID", "1"}, {"intParent2ID", "0"}})
+        Assert.True(groups.Status = 200, groups.Body)
+        Assert.Contains("<value>1</value>", groups.Body)
+        Dim users = s.Send("HDAssignment.asmx/Assignment", New Dictionary(Of String, String) From {{"intAssignmentLevel", "3"}, {"intParent1ID", "1"}, {"intParent2ID", "1"}})
+        Assert.Contains("<value>" & _intAdminID.ToString & "</value>", users.Body)
+        Dim keys = s.Send("HDKeys.asmx/Keys", New Dictionary(Of String, String) From {{"intKeyLevel", "1"}, {"intParent1ID", "0"}, {"intParent2ID", "0"}, {"intQueueID", "1"}})
+        Assert.True(keys.Status = 200, keys.Body)
+        Assert.Matches("<keydata>\s*<text>{ Select Below }</text>\s*<value>0</value>\s*</keydata>", keys.Body)
+
         ' "call logged" in its history
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
     End Sub
@@ -219,6 +229,13 @@ Public Class CallsTests
         Assert.Contains("cmdRecordDblClick(this, &#39;" & intActionCount.ToString & "&#39;)", r.Body)
         Assert.Equal(CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intCallID)).ToString,
                      Regex.Match(r.Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
+
+        ' The entry opened (a double click): its message and address, and it is marked read.
+        Dim details = s.Get("action_details.aspx?callid=" & intCallID.ToString & "&actioncount=" & intActionCount.ToString)
+        Assert.True(details.Status = 200, details.Body)
+        Assert.Contains("A toner cartridge was sent.", Field(details, "hdnMessage"))
+        Assert.Equal("ann.lee@example.com", Field(details, "txtTo"))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT IsUnread FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
 
         ' The row's menu flags the entry (mark 1).
         Dim flagged = Submit(s, r, New Dictionary(Of String, String) From {{"hdnActionCount", intActionCount.ToString}, {"hdnMarkAs", "1"}})
