@@ -165,4 +165,21 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CrmPages_RefuseAUserOutsideTheCrmSecurityProfiles()
+        Using u As New CrmUser
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", u.UserID)
+            For Each strPage In {"ManageNote.aspx?ParentTypeID=2&ParentID=" & u.ContactID.ToString,
+                                 "ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString,
+                                 "ManageContract.aspx?ParentTypeID=2&ContactID=" & u.ContactID.ToString, "CRM_ManageVenue.aspx"}
+                Dim r = u.Session.Get(strPage)
+                Assert.Equal(302, r.Status)
+                Assert.Contains("crm_denied.aspx?errorid=1002", r.Location)
+            Next
+            Dim denied = CrmUser.Ok(u.Session.Follow(u.Session.Get("CRM_ManageVenue.aspx")))
+            Assert.Contains("security profile does not allow", denied.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID)))
+        End Using
+    End Sub
 End Class
