@@ -14,6 +14,13 @@ Public Class CrmTests
             CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
                 {"hdnSave", "1"}, {"txtSubject", "Rang back"}, {"txtMessage", "Wants a quote."}}))
             Assert.Equal("Wants a quote.", CStr(BelroLorFixture.Scalar("SELECT Body FROM tbl_VCRMNotes WHERE ParentTypeID = 2 AND ParentID = @p0 AND Subject = N'Rang back'", u.ContactID)))
+            ' Listed on the contact's notes page, and deleted from there.
+            Dim notes = CrmUser.Ok(u.Session.Get("Notes.aspx?" & strQuery))
+            Assert.Contains("Rang back", notes.Body)
+            Dim strNoteID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), NoteID) FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID))
+            notes = CrmUser.Ok(u.Post(notes, New Dictionary(Of String, String) From {{"hdnDeleteNoteID", strNoteID}}))
+            Assert.DoesNotContain("Rang back", notes.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID)))
 
             page = CrmUser.Ok(u.Session.Get("crm_Address_Manage.aspx?" & strQuery))
             Dim strType = Text.RegularExpressions.Regex.Match(page.Body, "<option value=""([1-9][0-9]*)""").Groups(1).Value
