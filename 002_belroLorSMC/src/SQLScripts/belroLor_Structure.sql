@@ -2668,7 +2668,7 @@ CREATE TABLE [dbo].[tbl_SystemTables] (
 	[IsIdentity] bit NULL DEFAULT 0,
 	[Length] int NULL,
 	[Status] int NULL,
-	[TableID] int NULL,
+	[TableID] nvarchar(255) NULL,
 	[TableName] nvarchar(255) NULL
 )
 GO
