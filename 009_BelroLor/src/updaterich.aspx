@@ -14,9 +14,9 @@
         var AuthToken = "<%= AuthToken %>";
         var gUserID = "<asp:Literal ID="HDUserID" runat="server" />";
         var gBillingPrompt = "<asp:Literal ID="ltBillingPrompt" runat="server" />";
-        var gBillingPromptMsg = "<asp:Literal ID="ltBillingPromptMsg" runat="server" />";
+        var gBillingPromptMsg = '<asp:Literal ID="ltBillingPromptMsg" runat="server" />';
         var gNotifyOnClose = "<asp:Literal ID="ltNotifyOnClose" runat="server" />";
-        var gDependenciesMsg = "<asp:Literal ID="ltDependenciesMsg" runat="server" />";
+        var gDependenciesMsg = '<asp:Literal ID="ltDependenciesMsg" runat="server" />';
 
         function isClosing() {
             var f = document.editor;
