@@ -277,4 +277,28 @@ Public Class ReportsTests
         Assert.Contains("DTEND:" & datDue.ToString("yyyyMMdd\THHmmss"), vcal.Body)
         Assert.EndsWith("END:VCALENDAR", vcal.Body)
     End Sub
+
+    <Fact>
+    Public Sub Dashboard_MyHome_ShowsMyCallsAndLoadCounts()
+        Dim s = SignedIn()
+        Dim strSubject = "Dashboard check " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, strSubject, "VPN drops every hour.")
+
+        ' My summary: the user's open calls, this one among them.
+        Dim r = s.Get("Dashboard.aspx?pagemode=1&recordtypeid=1&sortbyid=-10")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains(">My Summary<", r.Body)
+        Assert.True(Net.WebUtility.HtmlDecode(r.Body).Contains("cmdGotoRecord('" & intCallID.ToString & "', '1');"), r.Body)
+        Assert.Contains(strSubject, r.Body)
+
+        ' The page hands its counters script the user's API token.
+        Dim strToken = CStr(BelroLorFixture.Scalar("SELECT AuthenticationToken FROM tbl_Users WHERE UserID = @p0", _intAdminID))
+        Assert.Contains("var UserSecurityToken = """ & strToken & """;", r.Body)
+
+        ' Global summary: the open calls per assignee of every queue.
+        Dim g = s.Get("Dashboard.aspx?pagemode=2&recordtypeid=1")
+        Assert.True(g.Status = 200, g.Body)
+        Dim intLoad = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 5, 7)", _intAdminID))
+        Assert.Matches("<td>System Administrator</td>\s*<td>" & intLoad.ToString & "</td>", g.Body)
+    End Sub
 End Class
