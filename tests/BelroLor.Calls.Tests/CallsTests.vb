@@ -314,4 +314,24 @@ Public Class CallsTests
         Assert.NotEqual("", strLink)
         Assert.Equal(bytFile, Bytes(s, strLink))
     End Sub
+
+    <Fact>
+    Public Sub WorkQueue_UnlockIcon_FreesOnlyOwnLock()
+        Dim s = SignedIn()
+        Dim intMine = LogCall(s, "Lock mine " & Guid.NewGuid.ToString("N").Substring(0, 8), 1)
+        Dim intTheirs = LogCall(s, "Lock theirs " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallLocked = 999 WHERE CallID = @p0", intTheirs)
+        Try
+            Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10")
+            Assert.Contains("cmdUnlockCall(&#39;" & intMine.ToString & "&#39;)", list.Body)
+
+            ' The lock icon posts txtUnlockCallID: the user's own lock is cleared, another user's stays.
+            list = Submit(s, list, New Dictionary(Of String, String) From {{"txtUnlockCallID", intMine.ToString}})
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intMine)))
+            Submit(s, list, New Dictionary(Of String, String) From {{"txtUnlockCallID", intTheirs.ToString}})
+            Assert.Equal(999, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intTheirs)))
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallLocked = 0 WHERE CallID = @p0", intTheirs)
+        End Try
+    End Sub
 End Class
