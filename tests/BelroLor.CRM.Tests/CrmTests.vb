@@ -28,6 +28,22 @@ Public Class CrmTests
                 {"hdnSave", "1"}, {"selAddressType", strType}, {"selCountries", "0"}, {"selStates", "0"},
                 {"txtAddressName", "Head office"}, {"txtStreet1", "1 Mill Lane"}, {"txtCity", "Leeds"}, {"txtEmail1", "cora@example.org"}}))
             Assert.Equal("Leeds", CStr(BelroLorFixture.Scalar("SELECT City FROM tbl_VCRMAddresses WHERE ParentTypeID = 2 AND ParentID = @p0 AND Address1 = N'1 Mill Lane'", u.ContactID)))
+            ' A further address (after the business and home ones) is listed among the contact's more addresses,
+            ' and deleted from there when ticked.
+            ' (moreaddresses' "New address" opens the page with the number after the highest listed: 3 for a contact)
+            page = CrmUser.Ok(u.Session.Get("crm_Address_Manage.aspx?AddressNum=3&" & strQuery))
+            CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                {"hdnSave", "1"}, {"selAddressType", strType}, {"txtAddressName", "Depot"}, {"txtStreet1", "9 Mill Lane"}, {"txtCity", "Leeds"}}))
+            Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT AddressNumber FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND Address1 = N'9 Mill Lane'", u.ContactID)))
+            Dim list = CrmUser.Ok(u.Session.Get("moreaddresses.aspx?" & strQuery))
+            Assert.Contains("9 Mill Lane", list.Body)
+            Assert.DoesNotContain("1 Mill Lane", list.Body)
+            Dim strBox = Text.RegularExpressions.Regex.Match(list.Body, "name=""(gvAddresses[^""]*chkDelete)""[^>]*/>\s*<input[^>]*value=""" & CStr(BelroLorFixture.Scalar(
+                "SELECT CONVERT(nvarchar(36), AddressID) FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND Address1 = N'9 Mill Lane'", u.ContactID)) & """", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
+            Assert.NotEqual("", strBox)
+            list = CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {strBox, "on"}}))
+            Assert.DoesNotContain("9 Mill Lane", list.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND Address1 = N'9 Mill Lane'", u.ContactID)))
             BelroLorFixture.Scalar("DELETE FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID)
             BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p0", u.ContactID)
         End Using
