@@ -34,4 +34,23 @@ Public Class PersonalSettingsTests
             Assert.Matches("id=""cboxTS""[^>]*checked", u.Session.Get("session_settings.aspx").Body)
         End Using
     End Sub
+    ' The page's report list orders a UNION by a column of its first query (ORDER BY ReportName, the column named
+    ' Text there), which SQL Server allows and the SQL Server stand-in does not yet: the page does not open here.
+    <Fact(Skip:="SQL Server stand-in: ORDER BY of a UNION by a first-query column name (user_custom_settings Set_Reports)")>
+    Public Sub HomeLink_AddedThenRemoved_InUsersCustomisation()
+        Using u As New PagesUser
+            Dim page = PagesUser.Ok(u.Session.Get("user_custom_settings.aspx"))
+            Dim r = PagesUser.Ok(Submit(u.Session, page, New Dictionary(Of String, String) From {
+                {"txtTitle", "Intranet"}, {"txtURL", "http://intranet.example.org/"}, {"lstTarget", "_self"}}))
+            Assert.Contains("http://intranet.example.org/", r.Body)
+            Dim link = XDocument.Parse(CStr(BelroLorFixture.Scalar("SELECT Customisation FROM tbl_Users WHERE UserID = @p0", u.UserID))).Descendants("Link").Single()
+            Assert.Equal("Intranet", link.Attribute("title").Value)
+            Assert.Equal("_self", link.Attribute("target").Value)
+            Assert.Equal("http://intranet.example.org/", link.Value)
+
+            r = PagesUser.Ok(Submit(u.Session, r, New Dictionary(Of String, String) From {{"hdnRemLink", "0"}}))
+            Assert.Empty(XDocument.Parse(CStr(BelroLorFixture.Scalar("SELECT Customisation FROM tbl_Users WHERE UserID = @p0", u.UserID))).Descendants("Link"))
+            Assert.DoesNotContain("http://intranet.example.org/", r.Body)
+        End Using
+    End Sub
 End Class
