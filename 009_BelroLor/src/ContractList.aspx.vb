@@ -400,7 +400,7 @@ Partial Class ContractList
             End If
         End If
 
-        Dim Db As Database = New SqlDatabase(strConnect)
+        Dim Db As SqlDatabase = New SqlDatabase(strConnect)
         Dim dbCommandWrapper As Common.DbCommand
         Dim dsContracts As DataSet
 

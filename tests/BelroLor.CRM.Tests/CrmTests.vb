@@ -93,6 +93,7 @@ Public Class CrmTests
                 Assert.EndsWith("close.htm", r.Location)
                 Assert.Equal("PO-7", CStr(BelroLorFixture.Scalar("SELECT PONumber FROM tbl_VCRMContracts WHERE ContractID = @p0 AND ContactID = @p1 AND OrganizationID = @p2", intID, u.ContactID, u.OrganizationID)))
                 Assert.Equal(1200.5D, CDec(BelroLorFixture.Scalar("SELECT ContractAmount FROM tbl_VCRMContracts WHERE ContractID = @p0", intID)))
+                Assert.Contains("Support " & u.Username, CrmUser.Ok(u.Session.Get("ContractList.aspx?ContactID=" & u.ContactID.ToString)).Body)
 
                 ' Its money: a transaction saved on the contract's transactions page is listed there.
                 page = CrmUser.Ok(u.Session.Get("ManageTransaction.aspx?ContractID=" & intID.ToString))

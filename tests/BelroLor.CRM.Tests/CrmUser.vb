@@ -34,7 +34,7 @@ Public Class CrmUser
 
     ''' <summary>Asserts a reply is a page (200), showing the error page's text otherwise.</summary>
     Public Shared Function Ok(r As BelroLorSession.Reply) As BelroLorSession.Reply
-        Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & " " & r.Location & ": " & Regex.Replace(Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " ").Trim)
+        Assert.True(r.Status = 200, r.Page & " " & r.Status.ToString & " " & r.Location & ": " & Regex.Replace(Regex.Replace(Regex.Replace(If(r.Body, ""), "(?s)^.*?</style>|<[^>]*>", " "), "\s+", " "), " at (Mono|System)\.[^)]*\) \[[^\]]*\] in &lt;[0-9a-f]+&gt;:0", "").Trim)
         Return r
     End Function
 
