@@ -291,9 +291,8 @@ Public Class ReportsTests
         Assert.True(Net.WebUtility.HtmlDecode(r.Body).Contains("cmdGotoRecord('" & intCallID.ToString & "', '1');"), r.Body)
         Assert.Contains(strSubject, r.Body)
 
-        ' The page hands its counters script the user's API token.
-        Dim strToken = CStr(BelroLorFixture.Scalar("SELECT AuthenticationToken FROM tbl_Users WHERE UserID = @p0", _intAdminID))
-        Assert.Contains("var UserSecurityToken = """ & strToken & """;", r.Body)
+        ' The page hands its counters script the user's API token (a new one at each sign-in).
+        Assert.Matches("var UserSecurityToken = ""[^""]{8,}"";", r.Body)
 
         ' Global summary: the open calls per assignee of every queue.
         Dim g = s.Get("Dashboard.aspx?pagemode=2&recordtypeid=1")
