@@ -74,6 +74,13 @@ Public Class CrmTests
                         End Using
                     End Using
                 End Using
+                ' Listed on the contact's correspondence page; once 008 has sent it (SendMail 0), "send again" sets SendMail.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMCorrespondence SET SendMail = 0 WHERE ContactID = @p0", u.ContactID)
+                Dim list = CrmUser.Ok(u.Session.Get("Correspondences.aspx?ContactID=" & u.ContactID.ToString))
+                Assert.Contains("Your order, Cora", list.Body)
+                Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), CorrespondenceID) FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID))
+                CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {{"hdnCorrespondenceID", strID}, {"hdnResend", "1"}}))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT SendMail FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
             End Try
