@@ -299,5 +299,21 @@ Public Class ReportsTests
         Assert.True(g.Status = 200, g.Body)
         Dim intLoad = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 5, 7)", _intAdminID))
         Assert.Matches("<td>System Administrator</td>\s*<td>" & intLoad.ToString & "</td>", g.Body)
+
+        ' The global summary chart's data (dashboardchart.asmx, JSON): the current calls of the active queues.
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("dashboardchart.asmx/GlobalSummaryCount")), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        req.Method = "POST"
+        req.ContentType = "application/json; charset=utf-8"
+        Dim body = Text.Encoding.UTF8.GetBytes("{}")
+        Using st = req.GetRequestStream()
+            st.Write(body, 0, body.Length)
+        End Using
+        Dim strJson As String
+        Using resp = req.GetResponse(), sr As New StreamReader(resp.GetResponseStream())
+            strJson = sr.ReadToEnd()
+        End Using
+        Dim intCurrent = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls C INNER JOIN tbl_Queues Q ON Q.QueueID = C.QueueID AND Q.QueueStatus = 1 WHERE C.CallStatusID IN (1, 2, 7, 4)"))
+        Assert.Matches("""RecordTypeID"":1,[^}]*""Current"":" & intCurrent.ToString & "\b", strJson)
     End Sub
 End Class

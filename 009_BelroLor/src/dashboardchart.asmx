@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="dashboardchart.asmx.vb" Class="BelroLor.dashboardchart" %>
