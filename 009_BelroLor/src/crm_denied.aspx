@@ -8,9 +8,11 @@
 </head>
 <body>
     <form id="Form1" runat="server">
-        <h3><%# strTitle %></h3>
-        <p><%# strMessage %></p>
-        <p>Administrator: <asp:HyperLink ID="hlkAdminEmail" runat="server" /></p>
+        <div class="panel">
+            <p class="headingText"><%# strTitle %></p>
+            <p class="errortext"><%# strMessage %></p>
+            <p class="systemtext">Administrator: <asp:HyperLink ID="hlkAdminEmail" runat="server" /></p>
+        </div>
     </form>
 </body>
 </html>

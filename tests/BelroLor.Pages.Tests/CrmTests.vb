@@ -16,8 +16,16 @@ Public Class CrmTests
         Return u
     End Function
 
+    ''' <summary>Removes the user with the organisations and contacts it made (with their addresses and links).</summary>
     Private Shared Sub RemoveCrmUser(u As PagesUser)
-        BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", u.UserID)
+        For Each strSql In {"DELETE FROM tbl_VCRMAddresses WHERE ParentID IN (SELECT ContactID FROM tbl_VCRMContact WHERE CreatedBy = @p0) OR ParentID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE CreatedBy = @p0)",
+                            "DELETE FROM tbl_VCRMContactOrganization WHERE ContactID IN (SELECT ContactID FROM tbl_VCRMContact WHERE CreatedBy = @p0) OR OrganizationID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE CreatedBy = @p0)",
+                            "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID IN (SELECT ContactID FROM tbl_VCRMContact WHERE CreatedBy = @p0) OR ParentID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE CreatedBy = @p0)",
+                            "DELETE FROM tbl_VCRMContact WHERE CreatedBy = @p0",
+                            "DELETE FROM tbl_VCRMOrganization WHERE CreatedBy = @p0",
+                            "DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0"}
+            BelroLorFixture.Scalar(strSql, u.UserID)
+        Next
         u.Dispose()
     End Sub
 
@@ -36,7 +44,7 @@ Public Class CrmTests
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact c JOIN tbl_VCRMContactOrganization co ON co.ContactID = c.ContactID " &
                 "WHERE c.FirstName = N'Ann' AND c.LastName = N'Example' AND co.OrganizationID = CONVERT(uniqueidentifier, @p0)", strID)))
 
-            Dim list = PagesUser.Ok(u.Session.Get("OrganizationList.aspx"))
+            Dim list = PagesUser.Ok(u.Session.Get("OrganizationList.aspx?afilter=O"))
             Assert.Contains(strName, list.Body)
         Finally
             RemoveCrmUser(u)
@@ -61,7 +69,7 @@ Public Class CrmTests
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContactOrganization WHERE ContactID = CONVERT(uniqueidentifier, @p0) AND OrganizationID = CONVERT(uniqueidentifier, @p1)", strID, strOrgID)))
             Assert.Equal(strLast & "@example.org", CStr(BelroLorFixture.Scalar("SELECT EmailAddress1 FROM tbl_VCRMAddresses WHERE ParentID = CONVERT(uniqueidentifier, @p0) AND ParentTypeID = 2", strID)))
 
-            Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx"))
+            Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx?OrganizationID=" & strOrgID))
             Assert.Contains(strLast, list.Body)
         Finally
             RemoveCrmUser(u)
@@ -92,6 +100,41 @@ Public Class CrmTests
             ' The first-letter list (no post) finds it too.
             Dim alpha = PagesUser.Ok(u.Session.Get("CRM_Search_Panel1.aspx?alpha=" & strLast.Substring(0, 3) & "&mode=1&rec=0"))
             Assert.Contains(strLast & " Cy", alpha.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub NewOrganisation_RefusedWithoutACrmSecurityProfile()
+        Using u As New PagesUser
+            Dim r = u.Session.Get("ManageOrganization.aspx")
+            Assert.Equal(302, r.Status)
+            Assert.Equal("crm_denied.aspx?errorid=1002", r.Location.TrimStart("/"c))
+            Dim denied = PagesUser.Ok(u.Session.Follow(r))
+            Assert.Contains("Your velveRex security profile does not allow to view this section!", denied.Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OrganisationList_ArchivesCheckedRows()
+        Dim u = CrmUser()
+        Dim strName = "Arch " & u.Username
+        Try
+            Dim org = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
+            PagesUser.Ok(u.Session.Follow(Submit(u.Session, org, New Dictionary(Of String, String) From {{"txtOrganization", strName}})))
+
+            ' The list filtered by the first letters of the new organisation's name (afilter); "show archived" shows the archive boxes and button.
+            Dim list = PagesUser.Ok(u.Session.Get("OrganizationList.aspx?afilter=" & Uri.EscapeDataString(strName)))
+            Assert.Contains(strName, list.Body)
+            list = PagesUser.Ok(Submit(u.Session, list, New Dictionary(Of String, String) From {{"chkShowArchive", "on"}}))
+            Dim strRow = Text.RegularExpressions.Regex.Matches(list.Body, "(?s)<tr.*?</tr>").Cast(Of Text.RegularExpressions.Match)().First(Function(m) m.Value.Contains(strName)).Value
+            Dim strBox = Text.RegularExpressions.Regex.Match(strRow, "name=""(gvOrganizations[^""]*chkDelete)""").Groups(1).Value
+            Assert.NotEqual("", strBox)
+            Dim r = PagesUser.Ok(Submit(u.Session, list, New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}}))
+            Assert.True(CBool(BelroLorFixture.Scalar("SELECT ToBeDeleted FROM tbl_VCRMOrganization WHERE Name1 = @p0", strName)))
+            Assert.Contains(strName, r.Body)
+            ' Archived rows leave the list once "show archived" is off.
+            Assert.DoesNotContain(">" & strName & "<", PagesUser.Ok(Submit(u.Session, r, New Dictionary(Of String, String) From {{"chkShowArchive", Nothing}})).Body)
         Finally
             RemoveCrmUser(u)
         End Try
