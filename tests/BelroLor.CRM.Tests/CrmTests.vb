@@ -213,4 +213,29 @@ Public Class CrmTests
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID)))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J60_DistributionGroup_SavedAndEmailedThrough()
+        Using u As New CrmUser
+            Dim strGroup = "Group " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageDistributionGroup.aspx"))
+                page = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"txtName", strGroup}, {"hdnMemberList", u.ContactID.ToString}}))
+                Dim intGroupID = CInt(CrmUser.Field(page, "hdnDistGroupID"))
+                Assert.Equal(strGroup, CStr(BelroLorFixture.Scalar("SELECT DistributionGroup FROM tbl_VCRMDistributionGroups WHERE DistributionGroupID = @p0", intGroupID)))
+                Assert.Contains(u.Email, page.Body)
+
+                ' An e-mail to the group ("Name [id]") is one correspondence row per member, left for 008.
+                Dim mail = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx"))
+                CrmUser.Ok(u.Post(mail, New Dictionary(Of String, String) From {
+                    {"selType", "4"}, {"hdnTo", strGroup & " [" & intGroupID.ToString & "]"}, {"txtSubject", "News"}, {"txtHTMLDocument", "<p>News</p>"}}))
+                Assert.Equal(u.Email, CStr(BelroLorFixture.Scalar("SELECT MailTo FROM tbl_VCRMCorrespondence WHERE ContactID = @p0 AND SendMail = 1 AND ActionID = 1", u.ContactID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDistributionGroupMembers WHERE ContactID = @p0", u.ContactID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDistributionGroups WHERE DistributionGroup = @p0", strGroup)
+            End Try
+        End Using
+    End Sub
 End Class
