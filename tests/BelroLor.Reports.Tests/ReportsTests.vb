@@ -168,6 +168,22 @@ Public Class ReportsTests
         End Using
     End Function
 
+
+    <Fact>
+    Public Sub PrintTask_PrintableView_HoldsTaskText()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Desk move " & Guid.NewGuid.ToString("N").Substring(0, 6), "Move desk 4 to room 9.")
+        Dim strTitle = "Unplug monitors " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intTaskID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(TaskID), 0) + 1 FROM tbl_Actions"))
+        BelroLorFixture.Scalar("INSERT INTO tbl_Actions (TaskID, RecordID, RecordTypeID, ActionTitle, ActionDescription, ActionStatusID, DateEntered, DueDate, AssignedToFirstName, AssignedToLastName) " &
+            "VALUES (@p0, @p1, 1, @p2, @p3, 1, GETDATE(), DATEADD(day, 1, GETDATE()), 'Ann', 'Lee')", intTaskID, intCallID, strTitle, "Both screens, then the dock.")
+        Dim r = s.Get("printaction.aspx?printall=1&taskid=" & intTaskID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains(strTitle, r.Body)
+        Assert.Contains("Both screens, then the dock.", r.Body)
+        Assert.Matches("<td>" & intCallID.ToString & "</td>", r.Body)
+        Assert.DoesNotContain("id=""btnSubmit""", r.Body)
+    End Sub
     <Fact>
     Public Sub PrintCall_ExportedAsPdf_HoldsCallText()
         Dim s = SignedIn()
