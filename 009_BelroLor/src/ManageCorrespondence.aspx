@@ -12,13 +12,13 @@
         function CmdSave(intMode) {
             var f = document.editor;
             if (f.hdnReadonly.value == "1") return;
+            f.hdnTo.value = document.getElementById("edtTo").value;
+            f.hdnCc.value = document.getElementById("edtCc").value;
+            f.hdnBcc.value = document.getElementById("edtBcc").value;
             if (f.hdnTemplateID.value == "") {
                 if (f.selType.selectedIndex < 1) { alert("Please select a type."); return; }
-                f.hdnTo.value = document.getElementById("edtTo").value;
-                f.hdnCc.value = document.getElementById("edtCc").value;
-                f.hdnBcc.value = document.getElementById("edtBcc").value;
                 if (f.hdnTo.value == "") { alert("Please enter a recipient."); return; }
-            }
+            } else if (f.txtTemplateName.value == "") { alert("Please enter a template name."); return; }
             f.txtHTMLDocument.value = document.getElementById("edtBody").value;
             f.hdnSave.value = intMode;
             f.submit();

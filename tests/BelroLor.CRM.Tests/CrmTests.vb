@@ -238,4 +238,23 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J60_CorrespondenceTemplate_SavedAndListed()
+        Using u As New CrmUser
+            Dim strName = "Welcome " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?TemplateID=-99"))
+                page = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"selType", "4"}, {"txtTemplateName", strName}, {"txtSubject", "Welcome, [FIRSTNAME]"}, {"txtHTMLDocument", "<p>Hello</p>"}}))
+                Dim intID = CInt(CrmUser.Field(page, "hdnTemplateID"))
+                Assert.Equal("Welcome, [FIRSTNAME]", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0 AND TemplateName = @p1", intID, strName)))
+                Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?alpha=23")).Body)
+                CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?del=1&alpha=27&templateid=" & intID.ToString))
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0", intID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateName = @p0", strName)
+            End Try
+        End Using
+    End Sub
 End Class
