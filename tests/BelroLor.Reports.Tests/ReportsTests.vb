@@ -63,22 +63,37 @@ Public Class ReportsTests
     <Fact>
     Public Sub HotNews_ItemSaved_ShowsOnHotNewsPage()
         Dim s = SignedIn()
-        Dim strTitle = "Mail server move " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
+
+        ' A category, as the administrator saves it on hotnews_category.aspx.
+        Dim c = s.Get("hotnews_category.aspx")
+        Assert.True(c.Status = 200, c.Body)
+        Dim strCategory = "Outages " & strTag
+        Dim cs = Submit(s, c, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txtTitle", strCategory}, {"txtDescription", "Planned outages"}})
+        Assert.True(cs.Status = 200, cs.Body)
+        Dim intCategoryID = CInt(BelroLorFixture.Scalar("SELECT CategoryID FROM tbl_HotNewsCategories WHERE CategoryTitle = @p0", strCategory))
+        Assert.Equal(intCategoryID.ToString, Field(cs, "hdnCategoryID"))
+        Assert.Contains("CmdRowSelected(" & intCategoryID.ToString & ");", cs.Body)
+
+        ' A news item in it, published to queue 1 from today for a week.
+        Dim strTitle = "Mail server move " & strTag
         Dim r = s.Get("manage_news.aspx")
         Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("<option value=""" & intCategoryID.ToString & """>" & strCategory & "</option>", r.Body)
         Dim strToday = Date.Today.ToString("yyyy-MM-dd")
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
             {"txtTitle", strTitle}, {"txtNewsItem", "Mail is moved to the new server on Saturday."}, {"lstQueue", "1"},
-            {"lstNewsColour", "2"}, {"cboxPublish", "on"}, {"hdnMemlist", "1"},
+            {"lstCategory", intCategoryID.ToString}, {"lstNewsColour", "2"}, {"cboxPublish", "on"}, {"hdnMemlist", "1"},
             {"startDate", strToday}, {"endDate", Date.Today.AddDays(7).ToString("yyyy-MM-dd")}})
         Assert.True(saved.Status = 200, saved.Body)
         Assert.Contains("window.close", saved.Body)
         Dim intNewsID = CInt(BelroLorFixture.Scalar("SELECT NewsID FROM tbl_HotNews WHERE NewsTitle = @p0", strTitle))
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_HotNewsQueuePublishing WHERE NewsID = @p0 AND QueueID = 1", intNewsID)))
+
+        ' The hot-news page of the queue lists it, in its category and colour.
         Dim news = s.Get("hotnews.aspx?queueid=1")
         Assert.True(news.Status = 200, news.Body)
-        Assert.Contains(strTitle, news.Body)
-        Assert.Contains("Mail is moved to the new server on Saturday.", news.Body)
+        Assert.Matches(strTitle & "</td><td>" & strCategory & "</td><td>Mail is moved to the new server on Saturday.</td>", news.Body)
         Assert.Contains("#ffeb9c", news.Body)
     End Sub
 
