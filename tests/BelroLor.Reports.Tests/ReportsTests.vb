@@ -346,5 +346,11 @@ Public Class ReportsTests
         End Using
         Dim intCurrent = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls C INNER JOIN tbl_Queues Q ON Q.QueueID = C.QueueID AND Q.QueueStatus = 1 WHERE C.CallStatusID IN (1, 2, 7, 4)"))
         Assert.Matches("""RecordTypeID"":1,[^}]*""Current"":" & intCurrent.ToString & "\b", strJson)
+
+        ' The call load page: the open calls (new, open, pending, reopened) of each user.
+        Dim cl = s.Get("call_load.aspx")
+        Assert.True(cl.Status = 200, cl.Body)
+        Dim intUserLoad = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 7)", _intAdminID))
+        Assert.Matches("<td>System Administrator</td>\s*<td>" & intUserLoad.ToString & "</td>", cl.Body)
     End Sub
 End Class
