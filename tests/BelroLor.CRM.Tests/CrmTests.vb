@@ -257,4 +257,23 @@ Public Class CrmTests
             End Try
         End Using
     End Sub
+
+    <Fact>
+    Public Sub J59_Categories_AddedListedAndRemoved()
+        Using u As New CrmUser
+            For Each strKind In {"Primary", "Secondary"}
+                Dim strName = strKind & " " & u.Username
+                Try
+                    Dim page = CrmUser.Ok(u.Session.Get("Manage" & strKind & "Category.aspx?ParentTypeID=2"))
+                    CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txt" & strKind & "Category", strName}}))
+                    Dim intID = CInt(BelroLorFixture.Scalar("SELECT " & strKind & "CategoryID FROM tbl_VCRMContact" & strKind & "Category WHERE " & strKind & "Category = @p0", strName))
+                    Assert.Contains(strName, CrmUser.Ok(u.Session.Get(strKind & "CategoryList.aspx?ParentTypeID=2")).Body)
+                    CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdn" & strKind & "CategoryID", intID.ToString}}))
+                    Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact" & strKind & "Category WHERE " & strKind & "Category = @p0", strName)))
+                Finally
+                    BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact" & strKind & "Category WHERE " & strKind & "Category = @p0", strName)
+                End Try
+            Next
+        End Using
+    End Sub
 End Class

@@ -1,0 +1,23 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="PrimaryCategoryList.aspx.vb" Inherits="BelroLor.PrimaryCategoryList" %>
+
+<!DOCTYPE html>
+<html lang="en">
+<head runat="server">
+    <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
+    <title>Primary categories</title>
+    <script type="text/javascript">
+        // The primary categories of organisations or contacts, shown in ManagePrimaryCategory: a click hands
+        // the picked category to the page around it.
+        var objRow = null;
+        function CmdRecordClick(o) { if (objRow) objRow.style.backgroundColor = ""; objRow = o; o.style.backgroundColor = "#ddeeff"; }
+        function CmdSelectRecord(strID, strName) { if (parent && parent.CmdSelectCategory) parent.CmdSelectCategory(strID, strName); }
+    </script>
+</head>
+<body>
+    <form id="Form1" runat="server">
+        <asp:GridView ID="gvPrimaryCategory" runat="server" AutoGenerateColumns="false" GridLines="None" ShowHeader="false">
+            <Columns><asp:BoundField DataField="PrimaryCategory" /></Columns>
+        </asp:GridView>
+    </form>
+</body>
+</html>
