@@ -445,12 +445,6 @@ Public Module Translator
                             i += 2
                             Continue While
                         End If
-                        ' UNION SELECT DISTINCT: the UNION drops duplicates anyway, and DISTINCT would make PostgreSQL type a
-                        ' bare NULL of that branch as text before the union matches it with the other branch's column
-                        If t.IsWord("DISTINCT") AndAlso i - 2 >= s AndAlso toks(i - 1).IsWord("SELECT") AndAlso toks(i - 2).IsWord("UNION") Then
-                            i += 1
-                            Continue While
-                        End If
                         If orderBy.ContainsKey(depth) Then
                             If t.IsWord("DESC") Then orderBy(depth) = True
                             If t.IsWord("ASC") Then orderBy(depth) = False
@@ -566,7 +560,10 @@ Public Module Translator
                 out.Add("SELECT")
                 Dim j = i + 1
                 If j < e AndAlso toks(j).IsWord("DISTINCT", "ALL") Then
-                    out.Add(toks(j).Text) : j += 1
+                    ' UNION SELECT DISTINCT: the UNION drops duplicates anyway, and DISTINCT would make PostgreSQL type
+                    ' a bare NULL of that branch as text before the union matches it with the other branch's column
+                    If Not (toks(j).IsWord("DISTINCT") AndAlso i > 0 AndAlso toks(i - 1).IsWord("UNION")) Then out.Add(toks(j).Text)
+                    j += 1
                 End If
                 If j < e AndAlso toks(j).IsWord("TOP") Then
                     Dim limitSql As String
