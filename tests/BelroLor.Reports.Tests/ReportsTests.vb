@@ -183,7 +183,6 @@ Public Class ReportsTests
         End Using
     End Function
 
-
     <Fact>
     Public Sub PrintTask_PrintableView_HoldsTaskText()
         Dim s = SignedIn()
@@ -233,8 +232,7 @@ Public Class ReportsTests
         Dim s = SignedIn()
         Dim strTag = "RPT" & Guid.NewGuid.ToString("N").Substring(0, 6)
         For Each strSubject In {strTag & " disk full", strTag & " disk full", strTag & " login fails"}
-            Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
-            BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, UserID, DateEntered) VALUES (@p0, @p1, 1, 1, @p2, GETDATE())", intCallID, strSubject, _intAdminID)
+            LogCall(s, strSubject, "Logged for the report.")
         Next
         Dim strName = "Calls by subject " & strTag
         Dim intReportID = NewCountReport(strName, strTag & "%")
