@@ -129,6 +129,12 @@ Public Class CrmTests
                 ' Its one address, and its owning security group.
                 Assert.Equal("York", CStr(BelroLorFixture.Scalar("SELECT City FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID = @p0", New Guid(strVenueID))))
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID = @p0", New Guid(strVenueID))))
+
+                ' Listed among the venues; MainVenues marks it to be deleted.
+                Assert.Contains(strName, CrmUser.Ok(u.Session.Get("VenueList.aspx")).Body)
+                Dim main = CrmUser.Ok(u.Session.Get("MainVenues.aspx"))
+                Assert.Equal(302, u.Post(main, New Dictionary(Of String, String) From {{"hdnVenueID", strVenueID}, {"hdnDelete", "1"}}).Status)
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT ToBeDeleted FROM tbl_VCRMVenue WHERE VenueID = @p0", New Guid(strVenueID))))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
