@@ -74,6 +74,7 @@
         <input type="hidden" name="txtFRM2SearchAreas" />
         <input type="hidden" name="txtFRM2SearchUsing" />
     </form>
-    <iframe name="frmResults" id="frmResults" src="CRM_Search_Panel1.aspx?mode=<%= txtMode.Value %>&amp;rec=<%= txtRec.Value %>" style="width:100%;height:320px;border:0"></iframe>
+    <iframe name="frmResults" id="frmResults" src="CRM_Search_Panel1.aspx?mode=<%= txtMode.Value %>&amp;rec=<%= txtRec.Value %>" style="width:100%;height:260px;border:0"></iframe>
+    <iframe name="frmDetails" id="frmDetails" src="about:blank" style="width:100%;height:220px;border:0"></iframe>
 </body>
 </html>

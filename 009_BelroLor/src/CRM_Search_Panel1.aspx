@@ -8,22 +8,14 @@
 
     <script type="text/javascript">
 
-        // Hands the chosen contact to the form that opened the lookup (its cmdSetContact when it has one,
-        // else its requester fields by name), then closes the lookup.
+        // Shows the chosen contact with its commands (CRM_Search_Panel2.aspx) in the lookup's details frame; on its
+        // own (no such frame) the results panel opens it in its place.
         function cmdSelect(objRow, strCompanyID, strContactID, strOrgNumber, strEmail) {
-            var w = window.top.opener;
             var f = document.Form1;
-            if (w && !w.closed) {
-                if (typeof w.cmdSetContact == "function") {
-                    w.cmdSetContact(f.txtMode.value, f.txtRec.value, strCompanyID, strContactID, strOrgNumber, strEmail);
-                } else {
-                    var of = w.document.forms[0], p = f.txtMode.value == "2" ? "txt" : "txtReq";
-                    if (of[p + "CompanyID"]) of[p + "CompanyID"].value = strCompanyID;
-                    if (of[p + "ContactID"]) of[p + "ContactID"].value = strContactID;
-                    if (of[p + "Email"]) of[p + "Email"].value = strEmail;
-                }
-                window.top.close();
-            }
+            var strUrl = "CRM_Search_Panel2.aspx?mode=" + f.txtMode.value + "&rec=" + f.txtRec.value + "&companyid=" + encodeURIComponent(strCompanyID) +
+                "&contactid=" + encodeURIComponent(strContactID) + "&companynum=" + encodeURIComponent(strOrgNumber);
+            var d = window.parent != window ? window.parent.frames["frmDetails"] : null;
+            if (d) d.location = strUrl; else window.location = strUrl;
         }
 
     </script>

@@ -97,6 +97,14 @@ Public Class CrmTests
             Assert.Contains(("cmdSelect(this, '', '" & strID & "'").ToLower, Net.WebUtility.HtmlDecode(results.Body).ToLower)
             Assert.Contains(strLast.ToLower & "@example.org", Net.WebUtility.HtmlDecode(results.Body).ToLower)
 
+            ' Chosen, it shows in the details panel with the requester commands of mode 1 (no e-mail recipients).
+            Dim details = PagesUser.Ok(u.Session.Get("CRM_Search_Panel2.aspx?mode=1&rec=0&companyid=&contactid=" & strID & "&companynum=1"))
+            Assert.Contains("Cy " & strLast, details.Body)
+            Assert.Contains(strLast & "@example.org", details.Body)
+            Assert.Contains("id=""btnAddPrimary""", details.Body)
+            Assert.Contains("id=""btnAddToBoth""", details.Body)
+            Assert.DoesNotContain("id=""btnAddCc""", details.Body)
+
             ' The first-letter list (no post) finds it too.
             Dim alpha = PagesUser.Ok(u.Session.Get("CRM_Search_Panel1.aspx?alpha=" & strLast.Substring(0, 3) & "&mode=1&rec=0"))
             Assert.Contains(strLast & " Cy", alpha.Body)
