@@ -147,4 +147,31 @@ Public Class CrmTests
             RemoveCrmUser(u)
         End Try
     End Sub
+    <Fact>
+    Public Sub ContactList_OfAnOrganisation_RemovesCheckedContactFromIt()
+        Dim u = CrmUser()
+        Dim strLast = "Rem" & u.Username
+        Try
+            ' Saved and closed: the organisation is not left locked (a locked one keeps its contacts).
+            Dim org = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
+            PagesUser.Ok(u.Session.Follow(Submit(u.Session, org, New Dictionary(Of String, String) From {{"txtOrganization", "Org " & u.Username}, {"hdnClose", "1"}})))
+            Dim strOrgID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", "Org " & u.Username))
+            Dim page = PagesUser.Ok(u.Session.Get("ManageContact.aspx?OrganizationID=" & strOrgID))
+            PagesUser.Ok(u.Session.Follow(Submit(u.Session, page, New Dictionary(Of String, String) From {{"txtFirstName", "Di"}, {"txtLastName", strLast}})))
+            Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), ContactID) FROM tbl_VCRMContact WHERE LastName = @p0", strLast))
+            Dim strCount = "SELECT COUNT(*) FROM tbl_VCRMContactOrganization WHERE ContactID = CONVERT(uniqueidentifier, @p0) AND OrganizationID = CONVERT(uniqueidentifier, @p1)"
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar(strCount, strID, strOrgID)))
+
+            Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx?OrganizationID=" & strOrgID))
+            Assert.Contains("value=""Remove""", list.Body)
+            Dim strRow = Text.RegularExpressions.Regex.Matches(list.Body, "(?s)<tr.*?</tr>").Cast(Of Text.RegularExpressions.Match)().First(Function(m) m.Value.Contains(strLast)).Value
+            Dim strBox = Text.RegularExpressions.Regex.Match(strRow, "name=""(gvContacts[^""]*chkDelete)""").Groups(1).Value
+            Assert.NotEqual("", strBox)
+            Dim r = PagesUser.Ok(Submit(u.Session, list, New Dictionary(Of String, String) From {{strBox, "on"}, {"hdnDelete", "1"}}))
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar(strCount, strID, strOrgID)))
+            Assert.DoesNotContain(strLast, r.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
 End Class
