@@ -4,8 +4,8 @@ Imports System.Windows.Forms
 
 ''' <summary>
 ''' Runs the Windows Forms code under the tests on an X display: the one in DISPLAY, or an Xvfb the fixture starts
-''' (and stops). Answers the program's modal dialogs as a user would: "I Agree" on the disclaimer, OK on a
-''' message box, whose text it records.
+''' (and stops). Answers the program's modal dialogs as a user would: "I Agree" on the disclaimer, Yes (or OK) on
+''' a message box, whose text it records, and Cancel on any other dialog (a file dialog: the path is typed in).
 ''' </summary>
 Public Class Screen
     Implements IDisposable
@@ -20,6 +20,8 @@ Public Class Screen
             'Xvfb picks a free display itself and writes its number
             xvfb = Process.Start(New ProcessStartInfo("Xvfb", "-displayfd 1 -screen 0 1024x768x24 -nolisten tcp") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Environment.SetEnvironmentVariable("DISPLAY", ":" & xvfb.StandardOutput.ReadLine().Trim)
+            'also when the fixture is not disposed (a fixture that failed, a run that was stopped)
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() StopXvfb()
         End If
     End Sub
 
@@ -31,14 +33,14 @@ Public Class Screen
     Private Shared Sub BecomeProgram()
         If Assembly.GetEntryAssembly() IsNot Nothing Then Exit Sub
         Dim folder As String = Path.GetDirectoryName(GetType(Screen).Assembly.Location)
-        Dim program As String = Path.Combine(folder, "UpdateTestsHost.exe")
-        Dim builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("UpdateTestsHost"), AssemblyBuilderAccess.Save, folder)
-        Dim hostType As TypeBuilder = builder.DefineDynamicModule("UpdateTestsHost", "UpdateTestsHost.exe").DefineType("Host", TypeAttributes.Public)
+        Dim program As String = Path.Combine(folder, "TestsHost.exe")
+        Dim builder As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("TestsHost"), AssemblyBuilderAccess.Save, folder)
+        Dim hostType As TypeBuilder = builder.DefineDynamicModule("TestsHost", "TestsHost.exe").DefineType("Host", TypeAttributes.Public)
         Dim main As MethodBuilder = hostType.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, GetType(Void), New Type() {GetType(String())})
         main.GetILGenerator().Emit(OpCodes.Ret)
         hostType.CreateType()
         builder.SetEntryPoint(main, PEFileKinds.ConsoleApplication)
-        builder.Save("UpdateTestsHost.exe")
+        builder.Save("TestsHost.exe")
         File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, program & ".config", True)
         AppDomain.CurrentDomain.ExecuteAssembly(program)
     End Sub
@@ -56,15 +58,23 @@ Public Class Screen
             If form.GetType.Name = "Disclaimer" Then
                 form.AcceptButton.PerformClick()
             ElseIf form.Modal AndAlso form.GetType.Name = "MessageBoxForm" Then
-                Dim text As Reflection.FieldInfo = form.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                Messages.Add(If(text Is Nothing, form.Text, CStr(text.GetValue(form))))
-                form.DialogResult = DialogResult.OK
+                Dim text As FieldInfo = form.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                SyncLock Messages
+                    Messages.Add(If(text Is Nothing, form.Text, CStr(text.GetValue(form))))
+                End SyncLock
+                form.DialogResult = DialogResult.Yes
+            ElseIf form.Modal Then
+                form.DialogResult = DialogResult.Cancel
             End If
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If dismisser IsNot Nothing Then dismisser.Dispose()
+        StopXvfb()
+    End Sub
+
+    Private Sub StopXvfb()
         If xvfb IsNot Nothing AndAlso Not xvfb.HasExited Then
             'ended with SIGTERM, so that it removes its lock file
             Process.Start("kill", xvfb.Id.ToString).WaitForExit()
