@@ -135,9 +135,18 @@ Public Class CrmTests
                 Dim main = CrmUser.Ok(u.Session.Get("MainVenues.aspx"))
                 Assert.Equal(302, u.Post(main, New Dictionary(Of String, String) From {{"hdnVenueID", strVenueID}, {"hdnDelete", "1"}}).Status)
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT ToBeDeleted FROM tbl_VCRMVenue WHERE VenueID = @p0", New Guid(strVenueID))))
+
+                ' A function held at the venue is listed among the functions (no page of the tree creates one).
+                Dim guidFunction = Guid.NewGuid
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMFunction (FunctionID, FunctionName, FunctionDate, VenueID, ToBeDeleted, DateEntered, LastUpdated) " &
+                    "VALUES (@p0, @p1, GETDATE(), @p2, 0, GETDATE(), GETDATE())", guidFunction, "Gala " & u.Username, New Guid(strVenueID))
+                Dim functions = CrmUser.Ok(u.Session.Get("FunctionList.aspx?AFilter=Gala"))
+                Assert.Contains("Gala " & u.Username, functions.Body)
+                Assert.Contains(strName, functions.Body)
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMFunction WHERE VenueID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMVenue WHERE VenueName1 = @p0", strName)
             End Try
         End Using
