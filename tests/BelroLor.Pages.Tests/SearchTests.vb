@@ -25,4 +25,14 @@ Public Class SearchTests
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ApplicationSettings WHERE Name = N'LicenseKey' AND ISNULL(Value1, N'') <> N''")))
         End Using
     End Sub
+    <Fact>
+    Public Sub FullTextSearchPage_TakesKeywordsFromTheAddress_WithNoRecordTypeWithoutALicence()
+        Using u As New PagesUser
+            Dim page = PagesUser.Ok(u.Session.Get("full_text_search.aspx?recordtypeid=1&keywords=" & Uri.EscapeDataString("call:""disk full""")))
+            ' "call:" picks the record type, the quotes an exact phrase (search using 2).
+            Assert.Matches("<input[^>]*value=""disk full""[^>]*name=""txtKeywords""", page.Body)
+            Assert.Matches("<option selected=""selected"" value=""2"">Exact Phrase</option>", page.Body)
+            Assert.Matches("(?s)<select name=""lstRecordType""[^>]*>\s*</select>", page.Body)
+        End Using
+    End Sub
 End Class
