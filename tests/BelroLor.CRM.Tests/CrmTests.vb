@@ -176,6 +176,13 @@ Public Class CrmTests
                     {"QuoteID", intQuoteID.ToString}, {"RenderTypeID", "-1"}, {"HtmlDoc", "<html><body><p>Quote: Widget x 3</p></body></html>"}})
                 Assert.Equal(200, pdf.Status)
                 Assert.StartsWith("%PDF", pdf.Body)
+
+                ' The contact's quotes list shows it; removing it there deletes the quote and its items.
+                Dim main = CrmUser.Ok(u.Session.Get("quotemain.aspx?ContactIDGUID=" & u.ContactID.ToString))
+                Assert.Contains("36.00", main.Body)
+                CrmUser.Ok(u.Post(main, New Dictionary(Of String, String) From {{"hdnQuoteID", intQuoteID.ToString}, {"hdnRemoveCheck", "True"}}))
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)))
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)
