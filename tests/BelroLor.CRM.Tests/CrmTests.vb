@@ -171,6 +171,11 @@ Public Class CrmTests
                 Assert.Equal("40.00", CrmUser.Field(items, "hdnTotal"))
                 Assert.Equal(36.0, CDbl(BelroLorFixture.Scalar("SELECT QuoteTotal FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
 
+                ' The quote's page opens with the contact's address to quote to.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'4 Quay St', City = N'Hull' WHERE AddressID = @p0", u.AddressID)
+                Dim quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
+                Assert.Contains("4 Quay St", quote.Body)
+
                 ' Printed through EvoPdf (the stand-in, unlicensed: a PDF in evaluation mode).
                 Dim pdf = u.Session.Send("QuoteToPDF.aspx", New Dictionary(Of String, String) From {
                     {"QuoteID", intQuoteID.ToString}, {"RenderTypeID", "-1"}, {"HtmlDoc", "<html><body><p>Quote: Widget x 3</p></body></html>"}})
