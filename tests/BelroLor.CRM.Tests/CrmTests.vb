@@ -212,6 +212,15 @@ Public Class CrmTests
                 Assert.Contains("Printer " & u.Username, page.Body)
                 Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
 
+                ' Their history: the e-mail sent on the call is listed, and "send again" sets SendMail for 012.
+                Dim intCount = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(ActionCount), 0) + 1 FROM tbl_CallAudit"))
+                BelroLorFixture.Scalar("INSERT INTO tbl_CallAudit (ActionCount, CallID, ActionID, ActionDate, Subject, SendMail, IsUnRead, Flag) VALUES (@p0, @p1, 19, GETDATE(), @p2, 0, 0, 0)",
+                    intCount, intCallID, "Reply " & u.Username)
+                Dim log = CrmUser.Ok(u.Session.Get("velverex_action_log.aspx?contactidguid=" & u.ContactID.ToString))
+                Assert.Contains("Reply " & u.Username, log.Body)
+                CrmUser.Ok(u.Post(log, New Dictionary(Of String, String) From {{"hdnCallID", intCallID.ToString}, {"hdnActionCount", intCount.ToString}, {"hdnMarkAs", "10"}}))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT SendMail FROM tbl_CallAudit WHERE ActionCount = @p0", intCount)))
+
                 ' Closed calls are not "current" (the list's first choice); the status list's closed entry shows them.
                 BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 3 WHERE CallID = @p0", intCallID)
                 Assert.DoesNotContain("Printer " & u.Username, CrmUser.Ok(u.Post(page, New Dictionary(Of String, String))).Body)
@@ -219,6 +228,7 @@ Public Class CrmTests
                 Assert.Contains("Printer " & u.Username, page.Body)
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intCallID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
             End Try
         End Using
