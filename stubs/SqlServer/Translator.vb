@@ -374,8 +374,48 @@ Public Module Translator
         Return RewriteForXmlPath(res, s, e)
     End Function
 
+    ''' <summary>... UNION ... ORDER BY col: SQL Server also takes a column that the first query's select list
+    ''' names under an alias (SELECT ReportName AS Text ... ORDER BY ReportName); PostgreSQL only takes the alias,
+    ''' so such an item becomes the column's position.</summary>
+    Private Function RewriteUnionOrderBy(toks As IList(Of Token), s As Integer, e As Integer) As IList(Of Token)
+        Dim depth = 0, selAt = -1, fromAt = -1, unionAt = -1, orderAt = -1
+        For k = s To e - 1
+            If toks(k).IsOp("(") Then depth += 1
+            If toks(k).IsOp(")") Then depth -= 1
+            If depth <> 0 Then Continue For
+            If selAt < 0 AndAlso toks(k).IsWord("SELECT") Then selAt = k
+            If unionAt < 0 AndAlso fromAt < 0 AndAlso selAt >= 0 AndAlso toks(k).IsWord("FROM") Then fromAt = k
+            If unionAt < 0 AndAlso toks(k).IsWord("UNION") Then unionAt = k
+            If unionAt >= 0 AndAlso toks(k).IsWord("ORDER") AndAlso k + 1 < e AndAlso toks(k + 1).IsWord("BY") Then orderAt = k
+        Next
+        If selAt < 0 OrElse unionAt < 0 OrElse orderAt < 0 Then Return toks
+        ' the first query's select list: item position -> (column, alias)
+        Dim items As New List(Of List(Of Token)) From {New List(Of Token)}
+        depth = 0
+        For k = selAt + 1 To If(fromAt > 0, fromAt, unionAt) - 1
+            If toks(k).IsOp("(") Then depth += 1
+            If toks(k).IsOp(")") Then depth -= 1
+            If depth = 0 AndAlso toks(k).IsOp(",") Then items.Add(New List(Of Token)) Else items(items.Count - 1).Add(toks(k))
+        Next
+        Dim res As New List(Of Token)(toks)
+        For k = orderAt + 2 To e - 1
+            Dim t = toks(k)
+            If (t.Kind <> TokKind.Ident AndAlso t.Kind <> TokKind.QIdent) OrElse t.IsWord("ASC", "DESC") Then Continue For
+            If Not (toks(k - 1).IsOp(",") OrElse toks(k - 1).IsWord("BY")) Then Continue For
+            If k + 1 < e AndAlso Not (toks(k + 1).IsOp(",") OrElse toks(k + 1).IsWord("ASC", "DESC")) Then Continue For
+            For n = 0 To items.Count - 1
+                Dim it = items(n)
+                If it.Count = 3 AndAlso it(1).IsWord("AS") AndAlso String.Equals(it(0).Text, t.Text, StringComparison.OrdinalIgnoreCase) _
+                   AndAlso Not String.Equals(it(2).Text, t.Text, StringComparison.OrdinalIgnoreCase) Then
+                    res(k) = New Token(TokKind.Num, CStr(n + 1), t.Pos)
+                End If
+            Next
+        Next
+        Return res
+    End Function
+
     Public Function Translate(toks As IList(Of Token), s As Integer, e As Integer, ctx As ITranslateContext) As String
-        toks = RewriteForXmlPath(toks, s, e)
+        toks = RewriteUnionOrderBy(RewriteForXmlPath(toks, s, e), s, e)
         Dim out As New List(Of String)
         Dim limits As New Dictionary(Of Integer, String)
         ' ORDER BY items open per depth (True when the item is DESC): SQL Server sorts NULL first, PostgreSQL last
