@@ -29,10 +29,17 @@
             f.submit();
         }
 
-        function cmdRemoveLink(intRow) {
-            document.Form1.hdnRemLink.value = intRow;
-            document.Form1.submit();
+        // The rows' Remove buttons (the code behind sets their onclick): intType 1 = a link, 2 = a report.
+        function cmdRemoveItem(intRow, intType) {
+            var f = document.Form1;
+            (intType == "1" ? f.hdnRemLink : f.hdnRemReport).value = intRow;
+            f.submit();
         }
+
+        // The row tooltips and row click the code behind sets.
+        function Tip(strText) { window.status = strText; }
+        function UnTip() { window.status = ""; }
+        function CmdRecordClick(objRow) { }
 
         // A report with its date range (months before/after today) and free text as its parameters.
         function cmdAddReport() {
@@ -47,11 +54,6 @@
                 "&freetext=" + encodeURIComponent(f.txtFreeText.value);
             if (f.txtReportTitle.value == "") f.txtReportTitle.value = f.hdnReportName.value;
             f.submit();
-        }
-
-        function cmdRemoveReport(intRow) {
-            document.Form1.hdnRemReport.value = intRow;
-            document.Form1.submit();
         }
 
         function init() {
@@ -81,7 +83,7 @@
                 <Columns>
                     <asp:TemplateField HeaderText="Title"><ItemTemplate><%# Server.HtmlEncode(Eval("Title").ToString) %></ItemTemplate></asp:TemplateField>
                     <asp:TemplateField HeaderText="Address"><ItemTemplate><%# Server.HtmlEncode(Eval("URL").ToString) %></ItemTemplate></asp:TemplateField>
-                    <asp:TemplateField><ItemTemplate><a href="javascript:cmdRemoveLink(<%# Container.DataItemIndex %>);">Remove</a></ItemTemplate></asp:TemplateField>
+                    <asp:TemplateField><ItemTemplate><input type="button" id="btnRemoveLink" runat="server" value="Remove" /></ItemTemplate></asp:TemplateField>
                 </Columns>
             </asp:GridView>
         </div>
@@ -102,7 +104,7 @@
                 <Columns>
                     <asp:TemplateField HeaderText="Report"><ItemTemplate><%# Server.HtmlEncode(Eval("Name").ToString) %></ItemTemplate></asp:TemplateField>
                     <asp:TemplateField HeaderText="Parameters"><ItemTemplate><%# Server.HtmlEncode(Eval("Parameters").ToString) %></ItemTemplate></asp:TemplateField>
-                    <asp:TemplateField><ItemTemplate><a href="javascript:cmdRemoveReport(<%# Container.DataItemIndex %>);">Remove</a></ItemTemplate></asp:TemplateField>
+                    <asp:TemplateField><ItemTemplate><input type="button" id="btnRemoveReport" runat="server" value="Remove" /></ItemTemplate></asp:TemplateField>
                 </Columns>
             </asp:GridView>
         </div>

@@ -34,9 +34,7 @@ Public Class PersonalSettingsTests
             Assert.Matches("id=""cboxTS""[^>]*checked", u.Session.Get("session_settings.aspx").Body)
         End Using
     End Sub
-    ' The page's report list orders a UNION by a column of its first query (ORDER BY ReportName, the column named
-    ' Text there), which SQL Server allows and the SQL Server stand-in does not yet: the page does not open here.
-    <Fact(Skip:="SQL Server stand-in: ORDER BY of a UNION by a first-query column name (user_custom_settings Set_Reports)")>
+    <Fact>
     Public Sub HomeLink_AddedThenRemoved_InUsersCustomisation()
         Using u As New PagesUser
             Dim page = PagesUser.Ok(u.Session.Get("user_custom_settings.aspx"))
