@@ -266,8 +266,8 @@ Public Class CRM_Search
             ' DTDs and external entities in settings.xml are not fetched.
             xmlDoc.XmlResolver = Nothing
             strPath = Request.PhysicalApplicationPath
-            ' The file is read under the application root at modules\CRM_Contacts\settings.xml.
-            strFp = Left(strPath, InStrRev(strPath, "\")) + "\modules\CRM_Contacts\settings.xml"
+            ' The file is read under the application root at modules/CRM_Contacts/settings.xml.
+            strFp = strPath + "modules/CRM_Contacts/settings.xml"
             xmlDoc.Load(strFp)
             nodeList = xmlDoc.GetElementsByTagName("CheckBoxes")
 
