@@ -108,7 +108,16 @@ Public Class CrmTests
                     {"hdnSave", "1"}, {"txtTransName", "First instalment"}, {"txtCredit", "$250.00"}, {"txtHours", "1.5"}}))
                 Assert.Equal(250.0, CDbl(BelroLorFixture.Scalar("SELECT Credit FROM tbl_VCRMContractFinancials WHERE ContractID = @p0 AND TransactionName = N'First instalment'", intID)))
                 Assert.Contains("First instalment", r.Body)
+
+                ' Its documents: a file uploaded for the contract is listed and opened from there.
+                page = CrmUser.Ok(u.Session.Get("ContractDocumentMgr.aspx?RecordID=" & intID.ToString))
+                CrmUser.Ok(u.PostFile(page, "txtFilename", "terms.txt", Text.Encoding.ASCII.GetBytes("Terms and conditions")))
+                Dim docs = CrmUser.Ok(u.Session.Get("ContractDocumentList.aspx?RecordID=" & intID.ToString))
+                Assert.Contains("terms.txt", docs.Body)
+                Dim doc = u.Session.Get("ContractDocumentView.aspx?RecordID=" & intID.ToString & "&SeqNum=1")
+                Assert.StartsWith("Terms and conditions", doc.Body)
             Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAttachments WHERE RecordID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContractFinancials WHERE ContractID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
             End Try

@@ -66,6 +66,48 @@ Public Class CrmUser
         Return Session.Send(r.Page, form)
     End Function
 
+    ''' <summary>Posts a page's form back as multipart/form-data (as a form with a file box does), with one file.</summary>
+    Public Function PostFile(r As BelroLorSession.Reply, strFileField As String, strFileName As String, bytFile As Byte()) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*type=""hidden""[^>]*>")
+            Dim strName = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If strName <> "" Then form(strName) = Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        Dim strBoundary = "----crm" & Guid.NewGuid.ToString("N")
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(r.Page)), Net.HttpWebRequest)
+        req.AllowAutoRedirect = False
+        req.CookieContainer = Session.Cookies
+        req.Method = "POST"
+        req.ContentType = "multipart/form-data; boundary=" & strBoundary
+        Using ms As New MemoryStream
+            Dim enc = Text.Encoding.UTF8
+            For Each kv In form
+                Dim b = enc.GetBytes("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+                ms.Write(b, 0, b.Length)
+            Next
+            Dim h = enc.GetBytes("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & strFileField & """; filename=""" & strFileName & """" & vbCrLf &
+                "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+            ms.Write(h, 0, h.Length)
+            ms.Write(bytFile, 0, bytFile.Length)
+            Dim t = enc.GetBytes(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
+            ms.Write(t, 0, t.Length)
+            Using st = req.GetRequestStream()
+                ms.WriteTo(st)
+            End Using
+        End Using
+        Dim resp As Net.HttpWebResponse
+        Try
+            resp = CType(req.GetResponse(), Net.HttpWebResponse)
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            resp = CType(ex.Response, Net.HttpWebResponse)
+        End Try
+        Using resp
+            Using sr As New StreamReader(resp.GetResponseStream())
+                Return New BelroLorSession.Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = r.Page}
+            End Using
+        End Using
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactOrganization WHERE ContactID = @p0", ContactID)
         BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p0", ContactID)
