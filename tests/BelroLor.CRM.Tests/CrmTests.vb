@@ -81,6 +81,10 @@ Public Class CrmTests
                 Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), CorrespondenceID) FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID))
                 CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {{"hdnCorrespondenceID", strID}, {"hdnResend", "1"}}))
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT SendMail FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
+                ' Read on its own page (the reading pane marks it read).
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMCorrespondence SET IsUnread = 1 WHERE ContactID = @p0", u.ContactID)
+                Assert.Contains("Your order, Cora", CrmUser.Ok(u.Session.Get("view.aspx?mode=1&CorrespondenceID=" & strID)).Body)
+                Assert.False(CBool(BelroLorFixture.Scalar("SELECT IsUnread FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
             End Try
