@@ -168,8 +168,12 @@ Public Class CrmTests
     <Fact>
     Public Sub J64_QuoteItem_AddedTotalledAndPrinted()
         Using u As New CrmUser
-            ' No page of the tree creates a quote's header row: the quote is the contact's own here.
+            ' No page of the tree creates a quote's header and address rows: the quote is the contact's own here.
             Dim intQuoteID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuotes (Name, QuoteStatusID, ContactID, LastUpdated) VALUES (N'Quote', 1, @p0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", u.ContactID))
+            For intCategory = 1 To 2
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuoteAddresses (QuoteID, AddressCategory, AddressTypeID, AddressName, Name, Address, Address2, City, StateName, CountryName, Zip) " &
+                    "VALUES (@p0, @p1, 1, N'Main', @p2, N'1 Dock Rd', N'', N'Hull', N'', N'', N'HU1')", intQuoteID, intCategory, If(intCategory = 1, "Sales", "Cora"))
+            Next
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("ManageItemCatalog.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
@@ -189,6 +193,13 @@ Public Class CrmTests
                 Dim quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
                 Assert.Contains("4 Quay St", quote.Body)
 
+                ' Its printable summary lists the item; a header image stored for the quote is served to it.
+                Assert.Contains("Widget", CrmUser.Ok(u.Session.Get("QuoteSummary.aspx?QuoteID=" & intQuoteID.ToString)).Body)
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuoteAttachments (QuoteID, TypeID, FileName, ContentType, FileSize, FileObject) VALUES (@p0, 3, N'head.png', N'image/png', 4, @p1)", intQuoteID, New Byte() {137, 80, 78, 71})
+                Dim img = u.Session.Get("ixvadorQuoteImageHandler.ashx?TypeID=3&QuoteID=" & intQuoteID.ToString)
+                Assert.Equal(200, img.Status)
+                Assert.EndsWith("PNG", img.Body)
+
                 ' Printed through EvoPdf (the stand-in, unlicensed: a PDF in evaluation mode).
                 Dim pdf = u.Session.Send("QuoteToPDF.aspx", New Dictionary(Of String, String) From {
                     {"QuoteID", intQuoteID.ToString}, {"RenderTypeID", "-1"}, {"HtmlDoc", "<html><body><p>Quote: Widget x 3</p></body></html>"}})
@@ -203,6 +214,8 @@ Public Class CrmTests
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteAttachments WHERE QuoteID = @p0", intQuoteID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteAddresses WHERE QuoteID = @p0", intQuoteID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)
             End Try
         End Using

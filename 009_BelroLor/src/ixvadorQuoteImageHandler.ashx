@@ -1,0 +1,1 @@
+<%@ WebHandler Language="VB" CodeBehind="ixvadorQuoteImageHandler.ashx.vb" Class="BelroLor.ixvadorQuoteImageHandler" %>
