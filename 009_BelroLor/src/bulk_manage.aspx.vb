@@ -492,7 +492,7 @@ Partial Public Class bulk_manage
         gDefaultKeyLabel = "{ Select " & oGlobalSettings.SysLabels("SysLabel8") & " }"
 
         ' Binding runs last so binding expressions see gDefaultKeyLabel and the filled controls.
-        Me.DataBind()
+        LiteralTitle.DataBind()
     End Sub
 
     ''' <summary>

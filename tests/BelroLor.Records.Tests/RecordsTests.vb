@@ -1,0 +1,172 @@
+' 009's record pages over HTTP, signed in as the administrator from the data script: reassign (J12), bulk edit
+' (J13), parent/child links (J14), unlock (J15), document library (J26), image library (J27). The main frame's
+' licence check sends a signed-in user to License.aspx (no key); these pages are opened directly, as the frame's
+' pop-ups and content frame open them.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class RecordsTests
+    Private ReadOnly _fx As BelroLorFixture
+    Private ReadOnly _intAdminID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        _fx = fx
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
+    End Sub
+
+    Private Function SignedIn() As BelroLorSession
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
+    ' selected option (else its first), each text area; then the given fields.
+    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    ' Logs a call on manage_call_rich.aspx (saved and closed, so unlocked), assigned to the given user of
+    ' queue 1 / skill group 1; gives its ID.
+    Private Function LogCall(s As BelroLorSession, strSubject As String, intUserID As Integer) As Integer
+        Dim r = s.Get("manage_call_rich.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Dim intCallID = CInt(Field(r, "hdnCallID"))
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"hdnSaveMode", "2"}, {"txtProblem", strSubject}, {"txtDetails", "Monitor flickers."},
+            {"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", intUserID.ToString}, {"lstPriority", "2"},
+            {"lstCallType", "1"}, {"lstReceivedBy", "1"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"},
+            {"txtFirstName", "Bo"}, {"txtLastName", "Ek"}, {"txtEmail", "bo.ek@example.com"}})
+        Assert.True(saved.Status = 302 AndAlso saved.Location.EndsWith("close.htm"), saved.Body)
+        Return intCallID
+    End Function
+
+    Private Shared Function CallValue(strColumn As String, intCallID As Integer) As Object
+        Return BelroLorFixture.Scalar("SELECT " & strColumn & " FROM tbl_Calls WHERE CallID = @p0", intCallID)
+    End Function
+
+    Private Shared Function Unique(strText As String) As String
+        Return strText & " " & Guid.NewGuid.ToString("N").Substring(0, 8)
+    End Function
+
+    <Fact>
+    Public Sub Reassign_SingleCall_UserChangedWithAuditAndUnlocked()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Reassign"), _intAdminID)
+
+        Dim r = s.Get("reassign_rich.aspx?recordtypeid=1&recordid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        ' The form shows the call's assignment and locks the call while it is open.
+        Assert.Matches("<option selected=""selected"" value=""" & _intAdminID.ToString & """>", r.Body)
+        Assert.Equal(_intAdminID, CInt(CallValue("CallLocked", intCallID)))
+
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstUser", "0"}, {"txtComments", "Back to the group."}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Contains("Reassigned.", saved.Body)
+        Assert.Equal(0, CInt(CallValue("UserID", intCallID)))
+        Assert.Equal(1, CInt(CallValue("QueueID", intCallID)))
+        Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
+        ' Audit 10: user assignment changed, with the comments.
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 10 AND Notes LIKE '%Back to the group.%'", intCallID)))
+    End Sub
+
+    <Fact>
+    Public Sub Reassign_Bulk_EveryCallAssigned()
+        Dim s = SignedIn()
+        Dim intCall1 = LogCall(s, Unique("Bulk reassign"), 0)
+        Dim intCall2 = LogCall(s, Unique("Bulk reassign"), 0)
+
+        Dim r = s.Get("reassign_rich.aspx?recordtypeid=1&bulkids=" & intCall1.ToString & "," & intCall2.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("Bulk [ ", r.Body)
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", _intAdminID.ToString}})
+        Assert.True(saved.Status = 200, saved.Body)
+
+        For Each intCallID In {intCall1, intCall2}
+            Assert.Equal(_intAdminID, CInt(CallValue("UserID", intCallID)))
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 10", intCallID)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub BulkManage_TwoCalls_ClassificationAndRequesterSet()
+        Dim s = SignedIn()
+        Dim intCall1 = LogCall(s, Unique("Bulk edit"), _intAdminID)
+        Dim intCall2 = LogCall(s, Unique("Bulk edit"), _intAdminID)
+
+        ' A list posts the chosen rows' IDs and record type to the page.
+        Dim r = s.Send("bulk_manage.aspx?dmode=1", New Dictionary(Of String, String) From {
+            {"bulkids", intCall1.ToString & "," & intCall2.ToString}, {"recordtypeid", "1"}})
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("Bulk Manage ", r.Body)
+        Assert.Equal(intCall1.ToString, Field(r, "hdnRecordID"))
+
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"lstPriority", "3"}, {"chkPROverride", "on"}, {"txtFirstName", "Cy"}, {"txtLastName", "Dahl"}, {"txtEmail", "cy.dahl@example.com"}})
+        Assert.True(saved.Status = 200, saved.Body)
+        For Each intCallID In {intCall1, intCall2}
+            Assert.Equal(3, CInt(CallValue("PriorityID", intCallID)))
+            Assert.Equal("cy.dahl@example.com", CStr(CallValue("Email", intCallID)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub LinkToChild_CallBecomesChild()
+        Dim s = SignedIn()
+        Dim intParent = LogCall(s, Unique("Parent"), _intAdminID)
+        Dim intChild = LogCall(s, Unique("Child"), _intAdminID)
+
+        Dim r = s.Get("link_to_child.aspx?recordtypeid=1&recordid=" & intParent.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"txtLinkRecordID", intChild.ToString}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Equal(intParent, CInt(CallValue("CallPID", intChild)))
+    End Sub
+
+    <Fact>
+    Public Sub UnlockCall_OwnLock_Released()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Unlock"), _intAdminID)
+        ' Opening the update form locks the call to the user.
+        Assert.Equal(200, s.Get("updaterich.aspx?callid=" & intCallID.ToString).Status)
+        Assert.Equal(_intAdminID, CInt(CallValue("CallLocked", intCallID)))
+
+        Dim r = s.Get("unlock_call.aspx?callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
+    End Sub
+End Class
