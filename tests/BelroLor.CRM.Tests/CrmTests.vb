@@ -247,6 +247,10 @@ Public Class CrmTests
                 CrmUser.Ok(u.Post(log, New Dictionary(Of String, String) From {{"hdnCallID", intCallID.ToString}, {"hdnActionCount", intCount.ToString}, {"hdnMarkAs", "10"}}))
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT SendMail FROM tbl_CallAudit WHERE ActionCount = @p0", intCount)))
 
+                ' Maintenance due for the contact next week is listed among the scheduled maintenance.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = DATEADD(d, 7, GETDATE()) WHERE ContactID = @p0", u.ContactID)
+                Assert.Contains("Cora " & u.Username, CrmUser.Ok(u.Session.Get("crm_scheduledmaintenance.aspx?SortBy=-2")).Body)
+
                 ' Closed calls are not "current" (the list's first choice); the status list's closed entry shows them.
                 BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 3 WHERE CallID = @p0", intCallID)
                 Assert.DoesNotContain("Printer " & u.Username, CrmUser.Ok(u.Post(page, New Dictionary(Of String, String))).Body)
