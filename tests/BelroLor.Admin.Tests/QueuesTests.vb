@@ -35,8 +35,8 @@ Public Class QueuesTests
         Dim saved = Ok(Submit(s, r, New Dictionary(Of String, String) From {
             {"txtQueueDesc", "Second line support"}, {"txtPrimaryDisplayName", "Support"}, {"txtPrimaryAdd", "support@example.com"},
             {"lstEndHour", "18"}, {"txtDisplayLabel1", "Critical"}, {"txtNumMins1", "60"}}))
-        ' saved: the page closes itself
-        Assert.Contains("<script>top.window.close();</script>", saved.Body)
+        ' saved: the page answers with a script that closes it
+        Assert.Matches("^<script>[^<]*window\.close\(\);", saved.Body)
         Assert.Equal("Second line support", Str("SELECT QueueDescription FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
         Assert.Equal("support@example.com", Str("SELECT PrimaryAddress FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
         Assert.Equal(18, Int("SELECT EndHour FROM tbl_Queues WHERE QueueID = @p0", intQueueID))

@@ -1,0 +1,81 @@
+' J72 watchers, J73 SLAs, J74 record and update templates.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class NotificationsTests
+    Implements IDisposable
+    Private ReadOnly _strName As String = "n" & Guid.NewGuid.ToString("N").Substring(0, 10)
+
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueWatchers WHERE Email LIKE @p0", _strName & "%")
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueGroupWatchers WHERE Email LIKE @p0", _strName & "%")
+        BelroLorFixture.Scalar("DELETE FROM tbl_SLAMapping WHERE SLA LIKE @p0", _strName & "%")
+        BelroLorFixture.Scalar("DELETE FROM tbl_CallTemplates WHERE TemplateName LIKE @p0", _strName & "%")
+        BelroLorFixture.Scalar("DELETE FROM tbl_CallUpdateTemplates WHERE TemplateName LIKE @p0", _strName & "%")
+    End Sub
+
+    <Fact>
+    Public Sub QueueWatcher_AddedListedRemoved()
+        Dim strEmail = _strName & "@example.com"
+        Dim s = SignedIn()
+        Dim r = Open(s, "watchers.aspx?watchertype=1&queueid=1")
+        Assert.Contains("Watchers", r.Body)
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtEmailAddress", strEmail}}))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueWatchers WHERE QueueID = 1 AND Email = @p0", strEmail))
+        ' the same address again stays one watcher
+        Submit(s, r, New Dictionary(Of String, String) From {{"txtEmailAddress", strEmail}})
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueWatchers WHERE QueueID = 1 AND Email = @p0", strEmail))
+
+        Dim list = Open(s, "watcherlist.aspx?watchertype=1&queueid=1")
+        Assert.Contains(strEmail, list.Body)
+        Ok(Submit(s, list, New Dictionary(Of String, String) From {{"email", strEmail}}))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueWatchers WHERE QueueID = 1 AND Email = @p0", strEmail))
+    End Sub
+
+    <Fact>
+    Public Sub SkillGroupWatcher_Added()
+        Dim strEmail = _strName & ".group@example.com"
+        Dim s = SignedIn()
+        Dim r = Open(s, "watchers.aspx?watchertype=2&queueid=1&groupid=1")
+        Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtEmailAddress", strEmail}}))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueGroupWatchers WHERE QueueID = 1 AND GroupID = 1 AND Email = @p0", strEmail))
+    End Sub
+
+    <Fact>
+    Public Sub Sla_Added()
+        Dim s = SignedIn()
+        Dim r = Open(s, "sla.aspx")
+        Dim saved = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtSLA", _strName & " Gold"}}))
+        Assert.Matches("^<script>[^<]*window\.close\(\);", saved.Body)
+        Assert.Equal("<Unassigned>", Str("SELECT Company FROM tbl_SLAMapping WHERE SLA = @p0", _strName & " Gold"))
+    End Sub
+
+    <Fact>
+    Public Sub CallTemplate_ListedAndRemoved()
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, LastUpdated) VALUES (@p0, GETDATE())", _strName & " Password reset")
+        Dim intID = Int("SELECT TemplateID FROM tbl_CallTemplates WHERE TemplateName = @p0", _strName & " Password reset")
+        Dim s = SignedIn()
+        Assert.Contains("template-list.aspx?recordtypeid=1", Open(s, "templatemain.aspx?recordtypeid=1").Body)
+        Dim r = Open(s, "template-list.aspx?recordtypeid=1&alpha=27")
+        Assert.Contains("cmdSelect(this, '" & intID.ToString & "', '" & _strName & " Password reset');", Net.WebUtility.HtmlDecode(r.Body))
+        Open(s, "template-list.aspx?recordtypeid=1&alpha=27&del=1&templateid=" & intID.ToString)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_CallTemplates WHERE TemplateID = @p0", intID))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateTemplate_ListedByLetterAndRemoved()
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallUpdateTemplates (TemplateName, LastUpdated) VALUES (@p0, GETDATE())", _strName & " Closing note")
+        Dim intID = Int("SELECT TemplateID FROM tbl_CallUpdateTemplates WHERE TemplateName = @p0", _strName & " Closing note")
+        Dim s = SignedIn()
+        Assert.Contains("updatetemplate_list.aspx", Open(s, "updatetemplatemain.aspx").Body)
+        ' the letter N lists it; A does not
+        Assert.Contains(_strName & " Closing note", Open(s, "updatetemplate_list.aspx?alpha=14").Body)
+        Assert.DoesNotContain(_strName & " Closing note", Open(s, "updatetemplate_list.aspx?alpha=1").Body)
+        Open(s, "updatetemplate_list.aspx?alpha=14&del=1&templateid=" & intID.ToString)
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_CallUpdateTemplates WHERE TemplateID = @p0", intID))
+    End Sub
+End Class
