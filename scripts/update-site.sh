@@ -4,8 +4,9 @@
 #     (python3 -m http.server) on 127.0.0.1:8710
 #       installer/version.txt, installer/soldeRa.exe, installer/soldeRa.exe.config.xml   (read by 001)
 #       downloads/belroLor/belroLor_<version>.zip                                        (read by 015)
-#   - the patch web service stand-in (stubs/PatchService) on 127.0.0.1:8711, answering NextSRSVersion from
-#     the patches in downloads/.
+#   - the patch web service stand-in (stubs/PatchService, PatchWebService.asmx) on 127.0.0.1:8711 through the suite's
+#     web host (scripts/web-start.sh: nginx + fastcgi-mono-server4), answering NextSRSVersion from the patches in
+#     downloads/; when the web host cannot start, the stand-in's own HttpListener host serves the same call.
 # The installer folder gets the soldeRa.exe built in 015_soldeRa/src/bin/Debug and its config; the version it
 # publishes is that executable's, or PUBLISH_VERSION when set (a different one makes 001 replace soldeRa.exe).
 # Does nothing for a server already up. Stop both with scripts/update-stop.sh.
@@ -35,13 +36,15 @@ if ! port_open "$SITE_PORT"; then
 fi
 
 if ! port_open "$SERVICE_PORT"; then
-  SVC=$ROOT/stubs/PatchService
-  if [ ! -f "$SVC/bin/PatchService.exe" ]; then
-    dotnet build "$SVC/PatchService.vbproj" -nologo -v q -clp:ErrorsOnly
+  if ! PATCH_DOWNLOAD_FOLDER="$SITE/downloads" bash "$ROOT/scripts/web-start.sh" stubs/PatchService "$SERVICE_PORT" >"$RUN/patch-service.log" 2>&1; then
+    SVC=$ROOT/stubs/PatchService/src
+    if [ ! -f "$SVC/bin/PatchService.exe" ]; then
+      dotnet build "$SVC/PatchService.vbproj" -nologo -v q -clp:ErrorsOnly
+    fi
+    nohup mono "$SVC/bin/PatchService.exe" --port "$SERVICE_PORT" --folder "$SITE/downloads" --application "$APP" \
+      >>"$RUN/patch-service.log" 2>&1 &
+    echo $! > "$RUN/patch-service.pid"
   fi
-  nohup mono "$SVC/bin/PatchService.exe" --port "$SERVICE_PORT" --folder "$SITE/downloads" --application "$APP" \
-    >"$RUN/patch-service.log" 2>&1 &
-  echo $! > "$RUN/patch-service.pid"
 fi
 
 for i in $(seq 1 40); do

@@ -1,5 +1,6 @@
-' Stand-in host for PatchWebService: the suite's web host (nginx + fastcgi-mono-server4) was not there when
-' this was written, so this small HttpListener server answers the SOAP 1.1 call NextSRSVersion by itself.
+' Stand-in host for PatchWebService without the suite's web host (nginx + fastcgi-mono-server4, which serves the
+' .asmx: scripts/update-site.sh): this small HttpListener server answers the SOAP 1.1 call NextSRSVersion by itself.
+' The tests run it in their own process; update-site.sh falls back to it when the web host cannot start.
 '   mono PatchService.exe [--port 8711] [--folder <download folder>] [--application belroLor]
 Imports System.Net
 Imports System.Text

@@ -9,8 +9,9 @@ Imports System.Web.Services
 Public Class PatchWebService
     Inherits System.Web.Services.WebService
 
-    'the folder the download site serves, and the application whose patches are offered
-    Public Shared DownloadFolder As String = ConfigurationManager.AppSettings("PatchDownloadFolder")
+    'the folder the download site serves (PATCH_DOWNLOAD_FOLDER when set, as scripts/update-site.sh does), and the
+    'application whose patches are offered
+    Public Shared DownloadFolder As String = If(Environment.GetEnvironmentVariable("PATCH_DOWNLOAD_FOLDER"), ConfigurationManager.AppSettings("PatchDownloadFolder"))
     Public Shared ApplicationName As String = ConfigurationManager.AppSettings("UpdateApplication")
 
     ''' <summary>
