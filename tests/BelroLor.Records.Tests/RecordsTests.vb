@@ -169,4 +169,83 @@ Public Class RecordsTests
         Assert.True(r.Status = 200, r.Body)
         Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
     End Sub
+
+    ' Posts a form with one file as multipart/form-data (the upload pages), with the session's cookies.
+    Private Shared Function SendFile(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String), strFileField As String, strFileName As String, bytes As Byte()) As BelroLorSession.Reply
+        Dim strBoundary = "----rec" & Guid.NewGuid.ToString("N")
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(r.Page)), Net.HttpWebRequest)
+        req.Method = "POST"
+        req.AllowAutoRedirect = False
+        req.CookieContainer = s.Cookies
+        req.ContentType = "multipart/form-data; boundary=" & strBoundary
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*type=""hidden""[^>]*>")
+            Dim strName = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If strName <> "" Then form(strName) = Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Using ms As New MemoryStream
+            Dim write = Sub(t As String)
+                            Dim b = Text.Encoding.UTF8.GetBytes(t)
+                            ms.Write(b, 0, b.Length)
+                        End Sub
+            For Each kv In form
+                write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+            Next
+            write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & strFileField & """; filename=""" & strFileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+            ms.Write(bytes, 0, bytes.Length)
+            write(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
+            Using st = req.GetRequestStream()
+                ms.WriteTo(st)
+            End Using
+        End Using
+        Dim resp As Net.HttpWebResponse
+        Try
+            resp = CType(req.GetResponse(), Net.HttpWebResponse)
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            resp = CType(ex.Response, Net.HttpWebResponse)
+        End Try
+        Using resp
+            Using sr As New StreamReader(resp.GetResponseStream())
+                Return New BelroLorSession.Reply With {.Status = CInt(resp.StatusCode), .Body = sr.ReadToEnd(), .Page = r.Page}
+            End Using
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub DocumentLibrary_FolderAndUpload_ListedAndStreamed()
+        Dim s = SignedIn()
+        Dim strFolder = Unique("Manuals")
+        Dim nf = s.Get("NewFolder.aspx?parentid=0")
+        Assert.True(nf.Status = 200, nf.Body)
+        Assert.True(Submit(s, nf, New Dictionary(Of String, String) From {{"txtFolderName", strFolder}}).Status = 200)
+        Dim intFolderID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_Documents WHERE Filename = @p0 AND TypeID = 1 AND ParentID = 0", strFolder))
+
+        Dim up = s.Get("UploadDocument.aspx?parentid=" & intFolderID.ToString)
+        Assert.True(up.Status = 200, up.Body)
+        Dim bytes = Text.Encoding.ASCII.GetBytes("Printer set-up guide, page 1.")
+        Dim saved = SendFile(s, up, New Dictionary(Of String, String), "txtFilename", "C:\Users\ann\guide.txt", bytes)
+        Assert.True(saved.Status = 200, saved.Body)
+        Dim intDocID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_Documents WHERE ParentID = @p0 AND TypeID = 2 AND Filename = 'guide.txt'", intFolderID))
+
+        ' The library lists the folder at the top and the file inside it.
+        Dim top = s.Get("documentexplorer.aspx?orderbyid=-3")
+        Assert.True(top.Status = 200, top.Body)
+        Assert.Contains(strFolder, top.Body)
+        Dim inside = Submit(s, top, New Dictionary(Of String, String) From {{"txtParentID", intFolderID.ToString}, {"lstPageNum", "1"}})
+        Assert.True(inside.Status = 200, inside.Body)
+        Assert.Contains("cmdRecordDblClick(this, &#39;" & intDocID.ToString & "&#39;, &#39;2&#39;)", inside.Body.Replace("'", "&#39;"))
+        Assert.Equal(intFolderID.ToString, Field(inside, "txtParentID"))
+
+        Dim doc = s.Get("GetDocument.aspx?documentid=" & intDocID.ToString)
+        Assert.Equal(200, doc.Status)
+        Assert.StartsWith("Printer set-up guide, page 1.", doc.Body)
+
+        ' Deleted from the folder's list.
+        Dim del = Submit(s, inside, New Dictionary(Of String, String) From {{"txtDocumentID", intDocID.ToString}})
+        Assert.True(del.Status = 200, del.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Documents WHERE DocumentID = @p0", intDocID)))
+    End Sub
 End Class
