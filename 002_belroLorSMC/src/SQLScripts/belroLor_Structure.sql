@@ -2599,7 +2599,7 @@ CREATE TABLE [dbo].[tbl_SolutionTypes] (
 GO
 
 CREATE TABLE [dbo].[tbl_ST_JourneyManagementRecords] (
-	[RecordID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[RecordID] int NOT NULL PRIMARY KEY,
 	[Company] nvarchar(255) NULL,
 	[CompanyIDGUID] nvarchar(255) NULL,
 	[ContactIDGUID] nvarchar(255) NULL,
@@ -2612,7 +2612,7 @@ CREATE TABLE [dbo].[tbl_ST_JourneyManagementRecords] (
 GO
 
 CREATE TABLE [dbo].[tbl_ST_JourneyManagementRecordTrips] (
-	[TripID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
+	[TripID] int NOT NULL PRIMARY KEY,
 	[DepartureLocationID] int NULL,
 	[DepartureTime] datetime NULL,
 	[DestinationLocationID] int NULL,

@@ -1,0 +1,45 @@
+' J54 journey management: a journey record (numbered as a call) with the traveller and vehicle, and its trip legs
+' (each numbered as a task) between locations of tbl_ST_Locations.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class JourneyTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub Journey_SavedWithTripBetweenLocations()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intFrom = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(LocationID), 0) + 1 FROM tbl_ST_Locations"))
+        BelroLorFixture.Scalar("INSERT INTO tbl_ST_Locations (LocationID, Location) VALUES (@p0, @p1), (@p2, @p3)", intFrom, "Depot " & strTag, intFrom + 1, "Mine " & strTag)
+        Dim intRecordID As Integer = 0
+        Try
+            Using u As New PagesUser
+                Dim page = PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx"))
+                intRecordID = CInt(Regex.Match(page.Body, "id=""hdnRecordID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*id=""hdnRecordID""").Value.Split(""""c).First(Function(s) IsNumeric(s)))
+                Assert.Contains("Depot " & strTag, page.Body)
+
+                Dim r = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {
+                    {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
+                    {"txtVehicleRego", "1ABC234"}, {"txtUnitNumber", "U7"}, {"txtDepartureTime", ""}, {"txtArrivalTime", ""},
+                    {"lstDepartureLocation", "0"}, {"lstDestinationLocation", "0"}, {"btnSave", "Save"}}))
+                Assert.Equal("1ABC234", CStr(BelroLorFixture.Scalar("SELECT VehicleRego FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)))
+                Assert.Equal("Acme " & strTag, CStr(BelroLorFixture.Scalar("SELECT Company FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)))
+
+                r = PagesUser.Ok(u.Session.PostBack(r, New Dictionary(Of String, String) From {
+                    {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
+                    {"txtVehicleRego", "1ABC234"}, {"txtUnitNumber", "U7"},
+                    {"lstDepartureLocation", intFrom.ToString}, {"lstDestinationLocation", (intFrom + 1).ToString},
+                    {"txtDepartureTime", "12/20/2026 08:00"}, {"txtArrivalTime", "12/20/2026 10:30"}, {"btnTripSave", "Save"}}))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND DepartureLocationID = @p1 AND DestinationLocationID = @p2 AND SeqNum = 1", intRecordID, intFrom, intFrom + 1)))
+                Assert.Equal(150, CInt(BelroLorFixture.Scalar("SELECT TripDuration FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)))
+                Assert.Matches("Mine " & strTag & "[\s\S]*2 hrs 30 mins", r.Body)
+            End Using
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
+        End Try
+    End Sub
+End Class
