@@ -9,7 +9,8 @@
 #     downloads/; when the web host cannot start, the stand-in's own HttpListener host serves the same call.
 # The installer folder gets the soldeRa.exe built in 015_soldeRa/src/bin/Debug and its config; the version it
 # publishes is that executable's, or PUBLISH_VERSION when set (a different one makes 001 replace soldeRa.exe).
-# Does nothing for a server already up. Stop both with scripts/update-stop.sh.
+# SAMPLE_PATCH=<version> also puts a small patch of that version in downloads/ (a page for the application folder,
+# a script that makes the table tbl_SamplePatch). Does nothing for a server already up. Stop with scripts/update-stop.sh.
 set -e
 ROOT=$(cd "$(dirname "$0")/.." && pwd)
 RUN=$ROOT/.run
@@ -29,6 +30,17 @@ cp "$BUILD/soldeRa.exe" "$SITE/installer/soldeRa.exe"
 cp "$BUILD/soldeRa.exe.config" "$SITE/installer/soldeRa.exe.config.xml"
 VERSION=${PUBLISH_VERSION:-$(monodis --assembly "$BUILD/soldeRa.exe" | sed -n 's/^Version: *//p')}
 printf '%s' "$VERSION" > "$SITE/installer/version.txt"
+if [ -n "$SAMPLE_PATCH" ]; then
+  python3 - "$SITE/downloads/$APP/${APP}_$SAMPLE_PATCH" "$APP" "$SAMPLE_PATCH" <<'PY'
+import sys, zipfile
+base, app, ver = sys.argv[1:]
+with zipfile.ZipFile(base + ".zip", "w") as z:
+    z.writestr(app + "_" + ver + ".xml", "<Patch><PatchInformation><ReleaseNotes>Sample patch " + ver + "</ReleaseNotes></PatchInformation>"
+               "<Files><File>samplepatch.htm</File></Files><Scripts><Script>" + app + "_" + ver + ".sql</Script></Scripts></Patch>")
+    z.writestr("samplepatch.htm", "<html><body>Sample patch " + ver + "</body></html>")
+    z.writestr(app + "_" + ver + ".sql", "CREATE TABLE tbl_SamplePatch (PatchVersion nvarchar(20) NULL)\r\nGO\r\n")
+PY
+fi
 
 if ! port_open "$SITE_PORT"; then
   nohup python3 -m http.server "$SITE_PORT" --bind 127.0.0.1 --directory "$SITE" >"$RUN/update-site.log" 2>&1 &
