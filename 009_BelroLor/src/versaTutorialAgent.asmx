@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="versaTutorialAgent.asmx.vb" Class="BelroLor.versaTutorial" %>

@@ -1,0 +1,42 @@
+' J34 tutorials / guided tours: an administrator adds a tutorial on manage_versaTutorial.aspx; published, it is
+' listed by versaTutorialAgent.asmx for the tour client, and versaTutorial.aspx offers the list to edit.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class TutorialTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub Tutorial_AddedPublished_Listed()
+        Dim strTitle = "Tour " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Try
+            Using u As New PagesUser
+                PagesUser.Ok(u.Session.Get("versaTutorial.aspx"))
+                Dim page = PagesUser.Ok(u.Session.Get("manage_versaTutorial.aspx?tutorialid=0"))
+                Dim r = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {
+                    {"txtTitle", strTitle}, {"cboxPublish", "on"}, {"hdnSaveMode", "2"}, {"txtSlideTitle", ""}, {"txtSlideBody", ""}}))
+                Dim intTutorialID = CInt(BelroLorFixture.Scalar("SELECT TutorialID FROM tbl_ixvadorTutorials WHERE TutorialTitle = @p0 AND IsPublished = 1 AND EnablePublicAccess = 0", strTitle))
+                Assert.Matches("id=""hdnTutorialID""[^>]*value=""" & intTutorialID.ToString & """|value=""" & intTutorialID.ToString & """[^>]*id=""hdnTutorialID""", r.Body)
+
+                Dim list = u.Session.Send("versaTutorialAgent.asmx/GetTutorialList", New Dictionary(Of String, String) From {{"mode", "0"}})
+                Assert.Equal(200, list.Status)
+                Assert.Contains("<TutorialID>" & intTutorialID.ToString & "</TutorialID>", list.Body)
+                Assert.Contains(strTitle, list.Body)
+                Assert.DoesNotContain(strTitle, u.Session.Send("versaTutorialAgent.asmx/GetTutorialList", New Dictionary(Of String, String) From {{"mode", "1"}}).Body)
+            End Using
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorTutorials WHERE TutorialTitle = @p0", strTitle)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ManageTutorial_NotForNonAdministrators()
+        Using u As New PagesUser(2)
+            Dim r = u.Session.Get("manage_versaTutorial.aspx")
+            Assert.Equal(302, r.Status)
+            Assert.Contains("denied.aspx", r.Location)
+        End Using
+    End Sub
+End Class
