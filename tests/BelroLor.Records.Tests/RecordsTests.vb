@@ -248,4 +248,44 @@ Public Class RecordsTests
         Assert.True(del.Status = 200, del.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Documents WHERE DocumentID = @p0", intDocID)))
     End Sub
+
+    <Fact>
+    Public Sub ImageLibrary_FolderOpened_ImageSizedAndDeleted()
+        Dim s = SignedIn()
+        ' A folder at the top level and a 40 x 20 PNG inside it, as the library stores them.
+        Dim intLevelID = New Random().Next(100000, 999999)
+        Dim strFolder = Unique("Logos")
+        Dim strImage = Unique("banner") & ".png"
+        Dim png As Byte()
+        Using bmp As New Drawing.Bitmap(40, 20), ms As New MemoryStream
+            bmp.Save(ms, Drawing.Imaging.ImageFormat.Png)
+            png = ms.ToArray()
+        End Using
+        BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, Title, Publish, DateEntered, LastUpdated) VALUES (0, @p0, 0, @p1, 1, GETDATE(), GETDATE())", intLevelID, strFolder)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, Title, ImageName, ImageSize, ImageWidth, ImageHeight, ImageFile, Publish, DateEntered, LastUpdated) VALUES (1, 0, @p0, @p1, @p1, @p2, 40, 20, @p3, 1, GETDATE(), GETDATE())", intLevelID, strImage, png.Length, png)
+        Dim intImageID = CInt(BelroLorFixture.Scalar("SELECT ImageID FROM tbl_Images WHERE ImageName = @p0", strImage))
+
+        Dim top = s.Get("imagelisting.aspx?vmode=1")
+        Assert.True(top.Status = 200, top.Body)
+        Assert.Contains("CmdChangeFolder(" & intLevelID.ToString & ", 0, &quot;" & strFolder & "&quot;)", top.Body)
+        ' Opening the folder (a double-click) lists its image.
+        Dim inside = Submit(s, top, New Dictionary(Of String, String) From {{"hdnLevelID", intLevelID.ToString}, {"hdnPrevList", ",\"}, {"hdnLinkList", ",0"}})
+        Assert.True(inside.Status = 200, inside.Body)
+        Assert.Contains("cmdSelectedImage(this, 1, " & intImageID.ToString & ", &quot;" & strImage & "&quot;)", inside.Body)
+
+        ' The preview reads the picture; Resize keeps the size it is inserted at.
+        Dim pv = s.Get("ImagePreview.aspx?ImageID=" & intImageID.ToString)
+        Assert.True(pv.Status = 200, pv.Body)
+        Assert.Contains(strImage, pv.Body)
+        Assert.Equal("40", Field(pv, "txtOWidth"))
+        Dim resized = Submit(s, pv, New Dictionary(Of String, String) From {{"txtWidth", "30"}, {"txtHeight", "15"}})
+        Assert.True(resized.Status = 200, resized.Body)
+        Assert.Equal("30", CStr(BelroLorFixture.Scalar("SELECT LastWidth FROM tbl_Images WHERE ImageID = @p0", intImageID)))
+
+        ' Deleted with the Delete key.
+        Dim del = Submit(s, inside, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnImageID", intImageID.ToString}})
+        Assert.True(del.Status = 200, del.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0", intImageID)))
+        BelroLorFixture.Scalar("DELETE FROM tbl_Images WHERE LevelID = @p0 AND TypeID = 0", intLevelID)
+    End Sub
 End Class

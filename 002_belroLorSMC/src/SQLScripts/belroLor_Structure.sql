@@ -1365,7 +1365,7 @@ CREATE TABLE [dbo].[tbl_Images] (
 	[ImageID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
 	[ContentType] int NULL,
 	[DateEntered] datetime NULL,
-	[ImageFile] nvarchar(255) NULL,
+	[ImageFile] varbinary(max) NULL,
 	[ImageHeight] int NULL,
 	[ImageName] nvarchar(255) NULL,
 	[ImageSize] int NULL,
