@@ -58,7 +58,33 @@ Public Module AdminPage
         For Each kv In fields
             If kv.Value Is Nothing Then form.Remove(kv.Key) Else form(kv.Key) = kv.Value
         Next
-        Return s.Send(r.Page, form)
+        Return Post(s, r.Page, form)
+    End Function
+
+    ''' <summary>Posts fields to a page in the session as BelroLorSession.Send does, for forms of any size
+    ''' (Uri.EscapeDataString refuses long values such as a big view state).</summary>
+    Public Function Post(s As BelroLorSession, strPage As String, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strPage)), Net.HttpWebRequest)
+        req.AllowAutoRedirect = False
+        req.CookieContainer = s.Cookies
+        req.Timeout = 180000
+        req.Method = "POST"
+        req.ContentType = "application/x-www-form-urlencoded"
+        Dim data = Text.Encoding.UTF8.GetBytes(String.Join("&", fields.Select(Function(kv) Net.WebUtility.UrlEncode(kv.Key) & "=" & Net.WebUtility.UrlEncode(kv.Value))))
+        Using st = req.GetRequestStream()
+            st.Write(data, 0, data.Length)
+        End Using
+        Dim resp As Net.HttpWebResponse
+        Try
+            resp = CType(req.GetResponse(), Net.HttpWebResponse)
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            resp = CType(ex.Response, Net.HttpWebResponse)
+        End Try
+        Using resp
+            Using sr As New StreamReader(resp.GetResponseStream(), Text.Encoding.UTF8)
+                Return New BelroLorSession.Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = strPage}
+            End Using
+        End Using
     End Function
 
     Public Function Int(sql As String, ParamArray values As Object()) As Integer

@@ -1,0 +1,50 @@
+' J76 system settings: manage_global_settings.aspx lists the settings GlobalSettings.xml describes and
+' writes the rows marked changed.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class SettingsTests
+    Implements IDisposable
+    Private ReadOnly _strOld As String
+
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _strOld = Str("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = @p0", "VIPTag")
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = @p1", _strOld, "VIPTag")
+    End Sub
+
+    ' The name prefix of the grid row whose hdnPropertyName is strName.
+    Private Shared Function RowPrefix(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "name=""([^""]*)hdnPropertyName""[^>]*value=""" & strName & """|value=""" & strName & """[^>]*name=""([^""]*)hdnPropertyName""")
+        Assert.True(m.Success, strName & " not listed")
+        Return m.Groups(1).Value & m.Groups(2).Value
+    End Function
+
+    <Fact>
+    Public Sub Setting_ChangedAndSaved()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_global_settings.aspx?typeid=1")
+        Assert.Contains("V I P Tag", r.Body.Replace("VIP Tag", "V I P Tag"))
+        Dim strRow = RowPrefix(r, "VIPTag"), strOther = RowPrefix(r, "VIPColor")
+        Dim strColour = Str("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = @p0", "VIPColor")
+        ' the page's script copies the edited value and marks the row changed; VIPColor is posted
+        ' with another value but not marked, so it stays
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+            {strRow & "hdnPropertyValue1", "Key account"}, {strRow & "hdnPropertyChanged", "1"},
+            {strOther & "hdnPropertyValue1", "#00FF00"}}))
+        Assert.Equal("Key account", Str("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = @p0", "VIPTag"))
+        Assert.Equal(strColour, Str("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = @p0", "VIPColor"))
+        ' the page shows the stored value again
+        Assert.Equal("Key account", Field(r, RowPrefix(r, "VIPTag") & "hdnPropertyValue1"))
+    End Sub
+
+    <Fact>
+    Public Sub YesNoSetting_OffersItsChoices()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_global_settings.aspx?typeid=1")
+        Assert.Contains("data-choiceid='1|0|' data-choicetext='Yes|No|'", r.Body)
+    End Sub
+End Class
