@@ -35,6 +35,10 @@ Public Class JourneyTests
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND DepartureLocationID = @p1 AND DestinationLocationID = @p2 AND SeqNum = 1", intRecordID, intFrom, intFrom + 1)))
                 Assert.Equal(150, CInt(BelroLorFixture.Scalar("SELECT TripDuration FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)))
                 Assert.Matches("Mine " & strTag & "[\s\S]*2 hrs 30 mins", r.Body)
+
+                ' The journey is listed among the current ones with its traveller and vehicle.
+                Dim list = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx"))
+                Assert.Matches("cmdRecordDblClick\(this, &#39;" & intRecordID.ToString & "&#39;\)[\s\S]*?Acme " & strTag & "[\s\S]*?Jo Driver[\s\S]*?1ABC234", list.Body)
             End Using
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)
