@@ -288,4 +288,27 @@ Public Class RecordsTests
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0", intImageID)))
         BelroLorFixture.Scalar("DELETE FROM tbl_Images WHERE LevelID = @p0 AND TypeID = 0", intLevelID)
     End Sub
+
+    <Fact>
+    Public Sub RecordLinks_AddAndRemove_BothDirections()
+        Dim s = SignedIn()
+        Dim intCallA = LogCall(s, Unique("Link A"), _intAdminID)
+        Dim intCallB = LogCall(s, Unique("Link B"), _intAdminID)
+        Dim strCount = "SELECT COUNT(*) FROM tbl_RecordLinks WHERE (RecordID = @p0 AND RecordLinkID = @p1 OR RecordID = @p1 AND RecordLinkID = @p0) AND RecordTypeID = 1 AND RecordLinkTypeID = 1"
+
+        Dim r = s.Get("RecordLinks.aspx?recordtypeid=1&recordid=" & intCallA.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Dim added = Submit(s, r, New Dictionary(Of String, String) From {{"lstRecordType", "1"}, {"txtRecordNumber", intCallB.ToString}, {"btnAdd", "Add"}})
+        Assert.True(added.Status = 200, added.Body)
+        Assert.Equal(2, CInt(BelroLorFixture.Scalar(strCount, intCallA, intCallB)))
+
+        ' The other call lists the link back; its Remove button unlinks both ways.
+        Dim other = s.Get("RecordLinks.aspx?recordtypeid=1&recordid=" & intCallB.ToString)
+        Assert.Contains("cmdRecordDblClick(this, " & intCallA.ToString & ", 1);", other.Body)
+        Dim strButton = Regex.Match(other.Body, "<input type=""submit"" name=""([^""]+)"" value=""Remove""").Groups(1).Value
+        Assert.NotEqual("", strButton)
+        Dim removed = Submit(s, other, New Dictionary(Of String, String) From {{strButton, "Remove"}})
+        Assert.True(removed.Status = 200, removed.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar(strCount, intCallA, intCallB)))
+    End Sub
 End Class
