@@ -145,7 +145,7 @@ Public Class RecordsTests
     End Sub
 
     <Fact>
-    Public Sub LinkToChild_CallBecomesChild()
+    Public Sub LinkToChild_CallBecomesChild_LinkBrokenOnDependencies()
         Dim s = SignedIn()
         Dim intParent = LogCall(s, Unique("Parent"), _intAdminID)
         Dim intChild = LogCall(s, Unique("Child"), _intAdminID)
@@ -155,6 +155,14 @@ Public Class RecordsTests
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"txtLinkRecordID", intChild.ToString}})
         Assert.True(saved.Status = 200, saved.Body)
         Assert.Equal(intParent, CInt(CallValue("CallPID", intChild)))
+
+        ' The parent's dependency chart shows the child with its break-link icon, which clears the link.
+        Dim chart = s.Get("call_dependencies.aspx?callid=" & intParent.ToString)
+        Assert.True(chart.Status = 200, chart.Body)
+        Assert.Contains("cmdBreakLink('" & intChild.ToString & "')", chart.Body)
+        Dim broken = Submit(s, chart, New Dictionary(Of String, String) From {{"hdnBreakLinkCallID", intChild.ToString}})
+        Assert.True(broken.Status = 200, broken.Body)
+        Assert.Equal(0, CInt(CallValue("CallPID", intChild)))
     End Sub
 
     <Fact>
@@ -310,5 +318,28 @@ Public Class RecordsTests
         Dim removed = Submit(s, other, New Dictionary(Of String, String) From {{strButton, "Remove"}})
         Assert.True(removed.Status = 200, removed.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar(strCount, intCallA, intCallB)))
+    End Sub
+
+    <Theory>
+    <InlineData("tbl_Problems", "Problem", "problem_dependencies.aspx?problemid=", "hdnBreakLinkProblemID")>
+    <InlineData("tbl_ChangeRequests", "ChangeRequest", "changerequest_dependencies.aspx?changerequestid=", "hdnBreakLinkChangeRequestID")>
+    Public Sub Dependencies_ProblemOrChangeRequest_ChildLinkBroken(strTable As String, strName As String, strPage As String, strField As String)
+        Dim s = SignedIn()
+        ' A parent and a child record of queue 1 (their pages need a licensed module to log them).
+        Dim intParent = New Random().Next(700000000, 800000000)
+        Dim intChild = intParent + 1
+        Dim strInsert = "INSERT INTO " & strTable & " (" & strName & "ID, " & strName & "PID, " & strName & "StatusID, QueueID, GroupID, UserID, Subject, DateEntered, DueDate, " & strName & "Locked) VALUES (@p0, @p1, 1, 1, 1, @p2, @p3, GETDATE(), GETDATE() + 1, 0)"
+        BelroLorFixture.Scalar(strInsert, intParent, 0, _intAdminID, Unique("Parent"))
+        BelroLorFixture.Scalar(strInsert, intChild, intParent, _intAdminID, Unique("Child"))
+        Try
+            Dim chart = s.Get(strPage & intParent.ToString)
+            Assert.True(chart.Status = 200, chart.Body)
+            Assert.Contains("cmdBreakLink('" & intChild.ToString & "')", chart.Body)
+            Dim broken = Submit(s, chart, New Dictionary(Of String, String) From {{strField, intChild.ToString}})
+            Assert.True(broken.Status = 200, broken.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT " & strName & "PID FROM " & strTable & " WHERE " & strName & "ID = @p0", intChild)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM " & strTable & " WHERE " & strName & "ID IN (@p0, @p1)", intParent, intChild)
+        End Try
     End Sub
 End Class
