@@ -19,9 +19,12 @@ Public Class QueuesTests
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        BelroLorFixture.Scalar("DELETE FROM tbl_Groups WHERE GroupName = @p0", _strName)
         If _intQueueID = 0 Then Exit Sub
         BelroLorFixture.Scalar("DELETE FROM tbl_SystemActionTemplates WHERE QueueID = @p0", _intQueueID)
         BelroLorFixture.Scalar("DELETE FROM tbl_QueueGroups WHERE QueueID = @p0", _intQueueID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueGroupUsers WHERE QueueID = @p0", _intQueueID)
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE QueueID = @p0", _intQueueID)
         BelroLorFixture.Scalar("DELETE FROM tbl_Queues WHERE QueueID = @p0", _intQueueID)
     End Sub
 
@@ -68,5 +71,42 @@ Public Class QueuesTests
         Assert.Equal(302, saved.Status)
         Assert.EndsWith("close.htm", saved.Location)
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueGroups WHERE QueueID = @p0 AND GroupID = 1", intQueueID))
+    End Sub
+
+    <Fact>
+    Public Sub QueueMember_SkillGroupAndSecurityProfileSet()
+        Dim intQueueID = NewQueue()
+        Dim intAdminID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin")
+        BelroLorFixture.Scalar("INSERT INTO tbl_Groups (GroupName, GroupDesc, GroupStatus) VALUES (@p0, N'', 1)", _strName)
+        Dim strGroupID = Int("SELECT GroupID FROM tbl_Groups WHERE GroupName = @p0", _strName).ToString
+        Dim s = SignedIn()
+        ' members: the administrator joins the queue
+        Dim r = Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString)
+        Assert.Contains("<option value=""" & intAdminID.ToString & """>", r.Body)
+        Ok(Submit(s, r, New Dictionary(Of String, String) From {{"memlist", intAdminID.ToString}}))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
+        ' the queue's skill group
+        Submit(s, Open(s, "manage_queue_groups.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", strGroupID}})
+
+        ' the member's skill group and security profile: choose the user, then OK
+        r = Open(s, "manage_queue_user_groups.aspx?queueid=" & intQueueID.ToString)
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"lstUsers", intAdminID.ToString}, {"__EVENTTARGET", "lstUsers"}, {"__EVENTARGUMENT", ""}}))
+        Assert.Contains("<option value=""" & strGroupID & """>" & _strName & "</option>", r.Body)
+        Dim intProfileID = Int("SELECT MIN(SecProfileID) FROM tbl_SecurityProfiles")
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"lstSecProfiles", intProfileID.ToString}, {"memlist", strGroupID}, {"hdnMode", "0"}, {"__EVENTTARGET", "btnOK"}, {"__EVENTARGUMENT", ""}})
+        Assert.Equal(302, saved.Status)
+        Assert.EndsWith("close.htm", saved.Location)
+        Assert.Equal(intProfileID, Int("SELECT SecProfileID FROM tbl_QueueUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
+        Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueGroupUsers WHERE QueueID = @p0 AND UserID = @p1 AND GroupID = @p2", intQueueID, intAdminID, CInt(strGroupID)))
+
+        ' leaving the queue: with other members kept, hdnRemove=2 also takes the leaver out of the queue's
+        ' skill groups (an emptied list only removes the members)
+        Dim intOtherID = Int("SELECT MIN(UserID) FROM tbl_Users WHERE UserID <> @p0", intAdminID)
+        Ok(Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", intOtherID.ToString}, {"hdnRemove", "2"}}))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueGroupUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
+        Ok(Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", ""}}))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0", intQueueID))
     End Sub
 End Class
