@@ -342,4 +342,24 @@ Public Class RecordsTests
             BelroLorFixture.Scalar("DELETE FROM " & strTable & " WHERE " & strName & "ID IN (@p0, @p1)", intParent, intChild)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub LockedRecord_UnlockButton_ApiReleasesLock()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Locked"), _intAdminID)
+        Assert.Equal(200, s.Get("updaterich.aspx?callid=" & intCallID.ToString).Status)
+        Assert.Equal(_intAdminID, CInt(CallValue("CallLocked", intCallID)))
+
+        Dim r = s.Get("locked_record.aspx?recordtypeid=1&recordid=" & intCallID.ToString & "&lockedby=System%20Administrator")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("locked by <b>System Administrator</b>", r.Body)
+        Assert.Contains("id=""btnUnlock""", r.Body)
+        ' The Unlock button's post, with the token the page gives its script.
+        Dim strToken = Regex.Match(r.Body, "var gToken = ""([^""]*)"";").Groups(1).Value
+        Assert.NotEqual("", strToken)
+        Dim reply = s.Send("api/System/UnlockRecord/" & Uri.EscapeDataString(strToken), New Dictionary(Of String, String) From {{"RecordTypeID", "1"}, {"RecordID", intCallID.ToString}})
+        Assert.True(reply.Status = 200, reply.Body)
+        Assert.Contains("Unlock Success!", reply.Body)
+        Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
+    End Sub
 End Class
