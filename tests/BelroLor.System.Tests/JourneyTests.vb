@@ -46,4 +46,62 @@ Public Class JourneyTests
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
         End Try
     End Sub
+
+    ''' <summary>The site's folder: BELROLOR_TEST_SITE, else the one scripts/web-start.sh makes.</summary>
+    Private Shared Function SiteFolder() As String
+        Dim strSite = Environment.GetEnvironmentVariable("BELROLOR_TEST_SITE")
+        If strSite <> "" Then Return strSite
+        Return Path.Combine(BelroLorFixture.Root, ".run", "web", "009", "site")
+    End Function
+
+    <Fact>
+    Public Sub Journey_LoggedAsCall_TripTaskCompleted()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strConfig = Path.Combine(SiteFolder(), "modules", "Jalnotix", "JourneyManagementConfig.xml")
+        Dim strOldConfig = File.ReadAllText(strConfig)
+        Dim intCallTemplateID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, QueueID, PriorityID, Subject, CallStatusID) VALUES (@p0, 1, 2, @p1, 2); SELECT SCOPE_IDENTITY()", "Journey " & strTag, "Journey " & strTag))
+        Dim intTaskTemplateID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID) VALUES (@p0, @p1, 2); SELECT SCOPE_IDENTITY()", "Trip " & strTag, "Trip " & strTag))
+        BelroLorFixture.Scalar("INSERT INTO tbl_ActionTemplatesEscalations (TemplateID, Recipients1) VALUES (@p0, N'control@localhost')", intTaskTemplateID)
+        Dim intFrom = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(LocationID), 0) + 1 FROM tbl_ST_Locations"))
+        BelroLorFixture.Scalar("INSERT INTO tbl_ST_Locations (LocationID, Location) VALUES (@p0, @p1), (@p2, @p3)", intFrom, "Depot " & strTag, intFrom + 1, "Mine " & strTag)
+        Dim intRecordID As Integer = 0, intTripID As Integer = 0
+        Try
+            ' The administrator names the queue and templates of journeys in the module's settings file.
+            File.WriteAllText(strConfig, strOldConfig.Replace("<QueueID>0<", "<QueueID>1<").Replace("<CallTemplate>0<", "<CallTemplate>" & intCallTemplateID.ToString & "<").Replace("<TaskTemplate>0<", "<TaskTemplate>" & intTaskTemplateID.ToString & "<"))
+            Using u As New PagesUser
+                Dim page = PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx"))
+                intRecordID = CInt(Regex.Match(page.Body, "id=""hdnRecordID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*id=""hdnRecordID""").Value.Split(""""c).First(Function(x) IsNumeric(x)))
+                Dim r = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {
+                    {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
+                    {"txtVehicleRego", "2XYZ345"}, {"txtUnitNumber", "U8"}, {"txtDepartureTime", ""}, {"txtArrivalTime", ""},
+                    {"lstDepartureLocation", "0"}, {"lstDestinationLocation", "0"}, {"btnSave", "Save"}}))
+                Assert.True(1 = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallID = @p0 AND QueueID = 1 AND FirstName = N'Jo'", intRecordID)), Regex.Match(r.Body, "id=""lblErrorMsg""[^>]*>[^<]*").Value)
+
+                r = PagesUser.Ok(u.Session.PostBack(r, New Dictionary(Of String, String) From {
+                    {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
+                    {"txtVehicleRego", "2XYZ345"}, {"txtUnitNumber", "U8"},
+                    {"lstDepartureLocation", intFrom.ToString}, {"lstDestinationLocation", (intFrom + 1).ToString},
+                    {"txtDepartureTime", Now.AddHours(1).ToString("MM/dd/yyyy HH:mm")}, {"txtArrivalTime", Now.AddHours(3).ToString("MM/dd/yyyy HH:mm")}, {"btnTripSave", "Save"}}))
+                intTripID = CInt(BelroLorFixture.Scalar("SELECT TripID FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID))
+                Assert.True(1 = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Actions WHERE TaskID = @p0 AND RecordID = @p1", intTripID, intRecordID)), Regex.Match(r.Body, "id=""lblErrorMsg""[^>]*>[^<]*").Value & " " & CStr(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Actions WHERE TaskID = @p0", intTripID)))
+
+                ' The trip is marked completed from its page: its task is done and the journey closes.
+                Dim done = PagesUser.Ok(u.Session.Get("JourneyManagementTrip_Completed.aspx?recordid=" & intRecordID.ToString & "&tripid=" & intTripID.ToString))
+                PagesUser.Ok(u.Session.PostBack(done, New Dictionary(Of String, String)))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT ActionStatusID FROM tbl_Actions WHERE TaskID = @p0", intTripID)))
+                Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intRecordID)))
+            End Using
+        Finally
+            File.WriteAllText(strConfig, strOldConfig)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Actions WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
+            BelroLorFixture.Scalar("DELETE FROM tbl_CallTemplates WHERE TemplateID = @p0", intCallTemplateID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ActionTemplatesEscalations WHERE TemplateID = @p0", intTaskTemplateID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_ActionTemplates WHERE TemplateID = @p0", intTaskTemplateID)
+        End Try
+    End Sub
 End Class
