@@ -12,6 +12,7 @@ Public Class Screen
 
     Private xvfb As Process
     Private WithEvents dismisser As Timer
+    Private dismisserThread As Integer
     Public ReadOnly Messages As New List(Of String)
 
     Public Sub New()
@@ -47,8 +48,10 @@ Public Class Screen
 
     ''' <summary>Starts answering dialogs on the calling (user interface) thread.</summary>
     Public Sub AnswerDialogs()
-        If dismisser Is Nothing Then
+        'a timer ticks on the thread that made it, so each user interface thread gets its own
+        If dismisser Is Nothing OrElse dismisserThread <> Threading.Thread.CurrentThread.ManagedThreadId Then
             dismisser = New Timer With {.Interval = 100}
+            dismisserThread = Threading.Thread.CurrentThread.ManagedThreadId
             dismisser.Start()
         End If
     End Sub
