@@ -55,7 +55,7 @@ Public Class JourneyTests
     End Function
 
     <Fact>
-    Public Sub Journey_LoggedAsCall_TripTaskCompleted()
+    Public Sub Journey_LoggedAsCall_TripsInDuressAndCompleted()
         Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
         Dim strConfig = Path.Combine(SiteFolder(), "modules", "Jalnotix", "JourneyManagementConfig.xml")
         Dim strOldConfig = File.ReadAllText(strConfig)
@@ -82,8 +82,20 @@ Public Class JourneyTests
                     {"txtVehicleRego", "2XYZ345"}, {"txtUnitNumber", "U8"},
                     {"lstDepartureLocation", intFrom.ToString}, {"lstDestinationLocation", (intFrom + 1).ToString},
                     {"txtDepartureTime", Now.AddHours(1).ToString("MM/dd/yyyy HH:mm")}, {"txtArrivalTime", Now.AddHours(3).ToString("MM/dd/yyyy HH:mm")}, {"btnTripSave", "Save"}}))
-                intTripID = CInt(BelroLorFixture.Scalar("SELECT TripID FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID))
+                intTripID = CInt(BelroLorFixture.Scalar("SELECT TripID FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 1", intRecordID))
                 Assert.True(1 = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Actions WHERE TaskID = @p0 AND RecordID = @p1", intTripID, intRecordID)), Regex.Match(r.Body, "id=""lblErrorMsg""[^>]*>[^<]*").Value & " " & CStr(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Actions WHERE TaskID = @p0", intTripID)))
+
+                ' A second leg is recorded in duress: its task is marked so and the call gets the entry to be mailed.
+                r = PagesUser.Ok(u.Session.PostBack(r, New Dictionary(Of String, String) From {
+                    {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
+                    {"txtVehicleRego", "2XYZ345"}, {"txtUnitNumber", "U8"},
+                    {"lstDepartureLocation", (intFrom + 1).ToString}, {"lstDestinationLocation", intFrom.ToString},
+                    {"txtDepartureTime", Now.AddHours(4).ToString("MM/dd/yyyy HH:mm")}, {"txtArrivalTime", Now.AddHours(6).ToString("MM/dd/yyyy HH:mm")}, {"btnTripSave", "Save"}}))
+                Dim intTrip2ID = CInt(BelroLorFixture.Scalar("SELECT TripID FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 2", intRecordID))
+                Dim duress = PagesUser.Ok(u.Session.Get("JourneyManagementTrip_Duress.aspx?recordid=" & intRecordID.ToString & "&tripid=" & intTrip2ID.ToString))
+                PagesUser.Ok(u.Session.PostBack(duress, New Dictionary(Of String, String) From {{"txtDuressComments", "Flat tyre " & strTag}}))
+                Assert.Equal(6, CInt(BelroLorFixture.Scalar("SELECT ActionStatusID FROM tbl_Actions WHERE TaskID = @p0", intTrip2ID)))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND LinkID = @p1 AND ActionID = 84 AND SendMail = 1 AND Notes = @p2", intRecordID, intTrip2ID, "Flat tyre " & strTag)))
 
                 ' The trip is marked completed from its page: its task is done and the journey closes.
                 Dim done = PagesUser.Ok(u.Session.Get("JourneyManagementTrip_Completed.aspx?recordid=" & intRecordID.ToString & "&tripid=" & intTripID.ToString))
