@@ -362,4 +362,20 @@ Public Class RecordsTests
         Assert.Contains("Unlock Success!", reply.Body)
         Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
     End Sub
+
+    <Fact>
+    Public Sub UnlockRecords_SingleCallByNumber_Released()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Admin unlock"), _intAdminID)
+        Assert.Equal(200, s.Get("updaterich.aspx?callid=" & intCallID.ToString).Status)
+        Assert.Equal(_intAdminID, CInt(CallValue("CallLocked", intCallID)))
+
+        Dim r = s.Get("unlock_records.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        ' An administrator may also unlock every locked record.
+        Assert.Contains("<option value=""4"">All Locked Records</option>", r.Body)
+        Dim done = Submit(s, r, New Dictionary(Of String, String) From {{"lstRecordType", "1"}, {"lstUnlockRecordType", "1"}, {"txtRecordNumber", intCallID.ToString}})
+        Assert.True(done.Status = 200, done.Body)
+        Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
+    End Sub
 End Class
