@@ -78,4 +78,23 @@ Public Class NotificationsTests
         Open(s, "updatetemplate_list.aspx?alpha=14&del=1&templateid=" & intID.ToString)
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_CallUpdateTemplates WHERE TemplateID = @p0", intID))
     End Sub
+    <Fact>
+    Public Sub WatcherTriggers_Saved()
+        ' two system actions of this test's own (the data script has none)
+        BelroLorFixture.Scalar("INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (9901, @p0, 0)", _strName & " a")
+        BelroLorFixture.Scalar("INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (9902, @p0, 1)", _strName & " b")
+        Try
+            Dim s = SignedIn()
+            Dim r = Open(s, "watcher.triggers.aspx")
+            Dim boxes = Regex.Matches(r.Body, "<tr>\s*<td>(990[12])</td>.*?name=""([^""]*chkWatcher)""(?:[^>]*checked)?", RegexOptions.Singleline).Cast(Of Match).ToDictionary(Function(m) m.Groups(1).Value, Function(m) m.Groups(2).Value)
+            Assert.Equal(2, boxes.Count)
+            ' the first now notifies, the second no more
+            Dim fields As New Dictionary(Of String, String) From {{boxes("9901"), "on"}, {boxes("9902"), Nothing}}
+            Ok(Submit(s, r, fields))
+            Assert.Equal(1, Int("SELECT Watchers FROM tbl_SystemActions WHERE ActionID = 9901"))
+            Assert.Equal(0, Int("SELECT Watchers FROM tbl_SystemActions WHERE ActionID = 9902"))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_SystemActions WHERE ActionID IN (9901, 9902)")
+        End Try
+    End Sub
 End Class

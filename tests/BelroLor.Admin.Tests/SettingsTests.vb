@@ -47,4 +47,26 @@ Public Class SettingsTests
         Dim r = Open(s, "manage_global_settings.aspx?typeid=1")
         Assert.Contains("data-choiceid='1|0|' data-choicetext='Yes|No|'", r.Body)
     End Sub
+    <Fact>
+    Public Sub PortalInstance_AddedAndItsSettingSaved()
+        Dim intBefore = Int("SELECT COUNT(DISTINCT InstanceID) FROM tbl_PortalSettings WHERE ID = 3")
+        Dim intNew = intBefore + 1
+        Try
+            Dim s = SignedIn()
+            Dim r = Open(s, "globalsettings_main.aspx")
+            Assert.Contains("belroLor Portal", r.Body)
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnAddInstance", "1"}}))
+            Assert.Equal("SRSConnect " & intNew.ToString, Str("SELECT Value1 FROM tbl_PortalSettings WHERE ID = 3 AND InstanceID = @p0", intNew))
+            Assert.Contains("SRSConnect " & intNew.ToString, r.Body)
+
+            ' the new instance's title, on its own tab
+            Dim g = Open(s, "manage_global_settings.aspx?typeid=2&instanceid=" & intNew.ToString)
+            Dim strRow = RowPrefix(g, "AppTitle")
+            Ok(Submit(s, g, New Dictionary(Of String, String) From {{strRow & "hdnPropertyValue1", "Second portal"}, {strRow & "hdnPropertyChanged", "1"}}))
+            Assert.Equal("Second portal", Str("SELECT Value1 FROM tbl_PortalSettings WHERE ID = 3 AND InstanceID = @p0", intNew))
+            Assert.Equal("belroLor Portal", Str("SELECT Value1 FROM tbl_PortalSettings WHERE ID = 3 AND InstanceID = 1"))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_PortalSettings WHERE InstanceID = @p0", intNew)
+        End Try
+    End Sub
 End Class
