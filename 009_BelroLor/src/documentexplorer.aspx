@@ -16,13 +16,24 @@
         function cmdUpFolder() { cmdOpenFolder(document.Form1.txtUpParentID.value); }
         function cmdNewFolder() { window.open("NewFolder.aspx?parentid=" + document.Form1.txtParentID.value, "_blank", "width=400,height=200"); }
         function cmdUploadDoc() { window.open("UploadDocument.aspx?parentid=" + document.Form1.txtParentID.value, "_blank", "width=500,height=200"); }
-        function cmdRecordClick(row, strID, strTypeID) { }
+        var gSelID = "", gSelTypeID = "";
+        function cmdRecordClick(row, strID, strTypeID) { gSelID = strID; gSelTypeID = strTypeID; }
         function cmdRecordDblClick(row, strID, strTypeID) {
             if (strTypeID == "1") cmdOpenFolder(strID); else window.open("GetDocument.aspx?documentid=" + strID, "_blank");
         }
+        // Right-click: document_context.aspx as a menu at the pointer; its items call cmdContextMenu(1 open, 2 delete).
         function goContext(row, strID, strTypeID) {
-            if (confirm("Delete this " + (strTypeID == "1" ? "folder" : "document") + "?")) { document.Form1.txtDocumentID.value = strID; post(); }
+            cmdRecordClick(row, strID, strTypeID);
+            var e = window.event, m = document.getElementById("ifContext");
+            m.style.left = (e ? e.pageX : 0) + "px"; m.style.top = (e ? e.pageY : 0) + "px";
+            m.src = "document_context.aspx"; m.style.display = "block";
         }
+        function cmdContextMenu(n) {
+            document.getElementById("ifContext").style.display = "none";
+            if (n == 1) cmdRecordDblClick(null, gSelID, gSelTypeID);
+            else if (n == 2 && confirm("Delete this " + (gSelTypeID == "1" ? "folder" : "document") + "?")) { document.Form1.txtDocumentID.value = gSelID; post(); }
+        }
+        document.onclick = function () { var m = document.getElementById("ifContext"); if (m) m.style.display = "none"; };
         function cmdAddFromLibrary(strID, strTypeID) { document.Form1.txtAddDocumentID.value = strID; post(); }
     </script>
 </head>
@@ -60,6 +71,7 @@
             </Columns>
         </asp:DataGrid>
         <asp:Literal ID="ltSysMsg" runat="server" />
+        <iframe id="ifContext" style="display:none; position:absolute; width:120px; height:52px; border:1px solid #999; background:#fff;"></iframe>
     </form>
 </body>
 </html>

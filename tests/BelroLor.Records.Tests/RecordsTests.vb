@@ -251,7 +251,9 @@ Public Class RecordsTests
         Assert.Equal(200, doc.Status)
         Assert.StartsWith("Printer set-up guide, page 1.", doc.Body)
 
-        ' Deleted from the folder's list.
+        ' Deleted from the folder's list (the right-click menu's Delete, offered to a library manager).
+        Dim menu = s.Get("document_context.aspx")
+        Assert.Matches("<div id=""CM_item_2""[^>]*onclick=""parent.cmdContextMenu\(2\);""", menu.Body)
         Dim del = Submit(s, inside, New Dictionary(Of String, String) From {{"txtDocumentID", intDocID.ToString}})
         Assert.True(del.Status = 200, del.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Documents WHERE DocumentID = @p0", intDocID)))
