@@ -69,6 +69,8 @@ Public Class JourneyTests
             ' The administrator names the queue and templates of journeys in the module's settings file.
             File.WriteAllText(strConfig, strOldConfig.Replace("<QueueID>0<", "<QueueID>1<").Replace("<CallTemplate>0<", "<CallTemplate>" & intCallTemplateID.ToString & "<").Replace("<TaskTemplate>0<", "<TaskTemplate>" & intTaskTemplateID.ToString & "<"))
             Using u As New PagesUser
+                ' Journeys are for the members of the journeys' queue.
+                BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (1, 1, @p0)", u.UserID)
                 Dim page = PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx"))
                 intRecordID = CInt(Regex.Match(page.Body, "id=""hdnRecordID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*id=""hdnRecordID""").Value.Split(""""c).First(Function(x) IsNumeric(x)))
                 Dim r = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {
@@ -92,6 +94,10 @@ Public Class JourneyTests
                     {"lstDepartureLocation", (intFrom + 1).ToString}, {"lstDestinationLocation", intFrom.ToString},
                     {"txtDepartureTime", Now.AddHours(4).ToString("MM/dd/yyyy HH:mm")}, {"txtArrivalTime", Now.AddHours(6).ToString("MM/dd/yyyy HH:mm")}, {"btnTripSave", "Save"}}))
                 Dim intTrip2ID = CInt(BelroLorFixture.Scalar("SELECT TripID FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 2", intRecordID))
+                ' Both legs are under way in the trips list, each with its completed / duress commands.
+                Dim trips = PagesUser.Ok(u.Session.Get("IncomingTripApproval-New.aspx"))
+                Assert.Contains("cmdMarkAsDuress(&#39;" & intRecordID.ToString & "&#39;, &#39;" & intTrip2ID.ToString & "&#39;)", trips.Body)
+                Assert.Contains("cmdMarkAsCompleted(&#39;" & intRecordID.ToString & "&#39;, &#39;" & intTripID.ToString & "&#39;)", trips.Body)
                 Dim duress = PagesUser.Ok(u.Session.Get("JourneyManagementTrip_Duress.aspx?recordid=" & intRecordID.ToString & "&tripid=" & intTrip2ID.ToString))
                 PagesUser.Ok(u.Session.PostBack(duress, New Dictionary(Of String, String) From {{"txtDuressComments", "Flat tyre " & strTag}}))
                 Assert.Equal(6, CInt(BelroLorFixture.Scalar("SELECT ActionStatusID FROM tbl_Actions WHERE TaskID = @p0", intTrip2ID)))
@@ -102,6 +108,7 @@ Public Class JourneyTests
                 PagesUser.Ok(u.Session.PostBack(done, New Dictionary(Of String, String)))
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT ActionStatusID FROM tbl_Actions WHERE TaskID = @p0", intTripID)))
                 Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intRecordID)))
+                BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
             File.WriteAllText(strConfig, strOldConfig)
