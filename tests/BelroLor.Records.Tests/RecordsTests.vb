@@ -380,4 +380,30 @@ Public Class RecordsTests
         Assert.True(done.Status = 200, done.Body)
         Assert.Equal(0, CInt(CallValue("CallLocked", intCallID)))
     End Sub
+
+    <Fact>
+    Public Sub RecordsKnown_SameCategory_FoundAndLinked()
+        Dim s = SignedIn()
+        ' A category of queue 1 and two calls filed under it.
+        Dim strKey = Unique("Known")
+        BelroLorFixture.Scalar("INSERT INTO tbl_PrimaryKeys (PrimaryKey) VALUES (@p0)", strKey)
+        Dim intKey = CInt(BelroLorFixture.Scalar("SELECT PrimaryKeyID FROM tbl_PrimaryKeys WHERE PrimaryKey = @p0", strKey))
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueKeySets (QueueID, PrimaryKeyID, SecondaryKeyID, TertiaryKeyID) VALUES (1, @p0, 0, 0)", intKey)
+        Try
+            Dim intCallA = LogCall(s, Unique("Known A"), _intAdminID)
+            Dim intCallB = LogCall(s, Unique("Known B"), _intAdminID)
+            BelroLorFixture.Scalar("UPDATE tbl_Calls SET Key1 = @p0 WHERE CallID IN (@p1, @p2)", intKey, intCallA, intCallB)
+
+            Dim r = s.Get("RecordsKnown.aspx?sourcerecordtypeid=1&sourcerecordid=" & intCallA.ToString & "&queueid=1&key1=" & intKey.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Dim strButton = Regex.Match(r.Body, "<input type=""submit"" name=""([^""]+)""[^>]*data-recordid=""" & intCallB.ToString & """").Groups(1).Value
+            Assert.True(strButton <> "", r.Body)
+            Dim linked = Submit(s, r, New Dictionary(Of String, String) From {{strButton, "Link"}})
+            Assert.True(linked.Status = 200, linked.Body)
+            Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_RecordLinks WHERE (RecordID = @p0 AND RecordLinkID = @p1 OR RecordID = @p1 AND RecordLinkID = @p0) AND RecordTypeID = 1 AND RecordLinkTypeID = 1", intCallA, intCallB)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_QueueKeySets WHERE PrimaryKeyID = @p0", intKey)
+            BelroLorFixture.Scalar("DELETE FROM tbl_PrimaryKeys WHERE PrimaryKeyID = @p0", intKey)
+        End Try
+    End Sub
 End Class
