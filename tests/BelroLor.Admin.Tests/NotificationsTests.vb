@@ -14,6 +14,7 @@ Public Class NotificationsTests
         BelroLorFixture.Scalar("DELETE FROM tbl_QueueWatchers WHERE Email LIKE @p0", _strName & "%")
         BelroLorFixture.Scalar("DELETE FROM tbl_QueueGroupWatchers WHERE Email LIKE @p0", _strName & "%")
         BelroLorFixture.Scalar("DELETE FROM tbl_SLAMapping WHERE SLA LIKE @p0", _strName & "%")
+        BelroLorFixture.Scalar("DELETE FROM tbl_SLAMapping WHERE Company LIKE @p0", _strName & "%")
         BelroLorFixture.Scalar("DELETE FROM tbl_CallTemplates WHERE TemplateName LIKE @p0", _strName & "%")
         BelroLorFixture.Scalar("DELETE FROM tbl_CallUpdateTemplates WHERE TemplateName LIKE @p0", _strName & "%")
     End Sub
@@ -96,5 +97,21 @@ Public Class NotificationsTests
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_SystemActions WHERE ActionID IN (9901, 9902)")
         End Try
+    End Sub
+    <Fact>
+    Public Sub SlaSearch_FoundWithTheSlasOnOffer()
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (@p0, N'HQ', N'', N'', N'', @p1)", _strName & " Ltd", _strName & " Gold")
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (N'Other', N'', N'', N'', N'', @p0)", _strName & " Silver")
+        Dim intUID = Int("SELECT UID FROM tbl_SLAMapping WHERE Company = @p0", _strName & " Ltd")
+        Dim s = SignedIn()
+        Dim r = Open(s, "slasearch.aspx")
+        ' search the company field for the test's company
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtKeywords", _strName & " Ltd"}, {"lstSearchWithin", "1"}, {"txtUpdate", "0"}}))
+        Assert.Contains(_strName & " Ltd", r.Body)
+        Assert.DoesNotContain(">Other<", r.Body)
+        Assert.Equal("1", Regex.Match(r.Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
+
+        ' the row's list offers the SLAs in use
+        Assert.Contains("<option value=""" & _strName & " Silver"">", r.Body)
     End Sub
 End Class
