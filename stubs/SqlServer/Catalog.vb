@@ -427,7 +427,9 @@ create or replace view tds_sys.sys_databases as
 create or replace view tds_sys.syslogins as
   select rolname::citext as name, rolname::citext as loginname, oid::int as sid, 'master'::citext as dbname,
     'us_english'::citext as language, case when rolsuper or rolname = 'sa' then 1 else 0 end as sysadmin,
-    0 as isntname, 0 as isntgroup, 0 as isntuser, localtimestamp(3) as createdate
+    0 as isntname, 0 as isntgroup, 0 as isntuser, localtimestamp(3) as createdate, 1 as hasaccess,
+    case when rolsuper or rolname = 'sa' then 1 else 0 end as serveradmin,
+    case when rolsuper or rolcreatedb or rolname = 'sa' then 1 else 0 end as dbcreator
   from pg_roles where rolcanlogin
 ;;
 create or replace view tds_sys.sysusers as
