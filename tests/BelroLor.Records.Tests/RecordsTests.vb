@@ -406,4 +406,21 @@ Public Class RecordsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_PrimaryKeys WHERE PrimaryKeyID = @p0", intKey)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub LiteReassign_UserAndPriority_SavedWithAudit()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Lite reassign"), _intAdminID)
+
+        Dim r = s.Get("manage_call_lite10.aspx?callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Equal(_intAdminID.ToString, Field(r, "hdnUserID"))
+        ' Save copies the lists' choices into the hidden fields.
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"hdnUserID", "0"}, {"hdnPriorityID", "4"}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Equal(0, CInt(CallValue("UserID", intCallID)))
+        Assert.Equal(4, CInt(CallValue("PriorityID", intCallID)))
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 10", intCallID)))
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 3", intCallID)))
+    End Sub
 End Class
