@@ -277,7 +277,7 @@ Partial Public Class JourneyManagementSearch
                 If (intIndex <> -1) Then
                     field3.SelectedIndex = intIndex
                 End If
-                For intIndex = 2000 To 2020
+                For intIndex = 2000 To Year(Now) + 1
                     strlistvalue = intIndex.ToString
                     field4.Items.Add(New ListItem(strlistvalue, strlistvalue))
                 Next
@@ -314,7 +314,7 @@ Partial Public Class JourneyManagementSearch
                 If (intIndex <> -1) Then
                     field6.SelectedIndex = intIndex
                 End If
-                For intIndex = 2000 To 2020
+                For intIndex = 2000 To Year(Now) + 1
                     strlistvalue = intIndex.ToString
                     field7.Items.Add(New ListItem(strlistvalue, strlistvalue))
                 Next

@@ -36,6 +36,17 @@ Public Class JourneyTests
                 Assert.Equal(150, CInt(BelroLorFixture.Scalar("SELECT TripDuration FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)))
                 Assert.Matches("Mine " & strTag & "[\s\S]*2 hrs 30 mins", r.Body)
 
+                ' The trip is found by its vehicle within its departure dates.
+                Dim search = PagesUser.Ok(u.Session.Get("JourneyManagementSearch.aspx"))
+                Assert.Contains(">" & (Now.Year + 1).ToString & "</option>", search.Body)
+                Dim found = PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
+                    {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
+                    {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
+                Assert.Matches("Acme " & strTag & "[\s\S]*?Depot " & strTag & "[\s\S]*?Mine " & strTag, found.Body)
+                Assert.Contains("<b>No Records To Display</b>", u.Session.PostBack(search, New Dictionary(Of String, String) From {
+                    {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
+                    {"startDate", "2026-11-01 00:00:00"}, {"endDate", "2026-11-30 23:59:59"}, {"txtPageNum", "1"}}).Body)
+
                 ' The journey is listed among the current ones with its traveller and vehicle.
                 Dim list = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx"))
                 Assert.Matches("cmdRecordDblClick\(this, &#39;" & intRecordID.ToString & "&#39;\)[\s\S]*?Acme " & strTag & "[\s\S]*?Jo Driver[\s\S]*?1ABC234", list.Body)
