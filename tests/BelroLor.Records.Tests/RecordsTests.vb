@@ -423,4 +423,25 @@ Public Class RecordsTests
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 10", intCallID)))
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 3", intCallID)))
     End Sub
+
+    <Fact>
+    Public Sub UnlockCrmRecord_LockedContact_ListedAndReleased()
+        Dim s = SignedIn()
+        ' A contact held by another user.
+        Dim gContact = Guid.NewGuid
+        Dim strLast = Unique("Locked")
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, RecordLockedBy) VALUES (@p0, 'Eva', @p1, 999999)", gContact, strLast)
+        Try
+            Dim list = s.Get("unlock_crm_record.aspx")
+            Assert.True(list.Status = 200, list.Body)
+            Assert.Contains("Eva " & strLast, list.Body)
+            Assert.Matches("(?i)CmdUnlockRecord\('2', '" & gContact.ToString & "'\)", Net.WebUtility.HtmlDecode(list.Body))
+            ' Its lock icon: the administrator may release it.
+            Dim r = s.Get("unlock_crm_record.aspx?ParentTypeID=2&ParentID=" & gContact.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT RecordLockedBy FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
+        End Try
+    End Sub
 End Class
