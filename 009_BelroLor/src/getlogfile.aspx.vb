@@ -200,15 +200,15 @@ Public Class getlogfile
                     Else
                         ' The file branch reads the whole file at once, with no date filter
                         ' and no paging.
-                        If File.Exists(strTempFolder & "\dalvaRiaLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\dalvaRiaLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/DalvaRiaLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/DalvaRiaLog_Copy.txt"
 
                             ' The live log is read through a copy, so this page never opens
                             ' the log file itself. File.Copy without overwrite throws if the
                             ' _Copy file already exists, for example from two requests at once
                             ' or from a read that failed before the Delete. This branch has no
                             ' Catch.
-                            File.Copy(strTempFolder & "\dalvaRiaLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/DalvaRiaLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             ' ReadToEnd loads the whole file into memory. An empty file leaves
                             ' strLogFileContent empty, and the page then shows neither text
@@ -219,7 +219,7 @@ Public Class getlogfile
                             File.Delete(strFileCopy)
                         Else
                             ' A missing file is reported as page text, not as an error.
-                            strLogFileContent = strTempFolder & "\dalvaRiaLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/DalvaRiaLog.txt file does not exists!"
                         End If
                     End If
                 ' Cases 2 to 9 repeat case 1 with their own table and file names. The one
@@ -283,17 +283,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\obnoTiaLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\obnoTiaLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/ObnoTiaLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/ObnoTiaLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\obnoTiaLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/ObnoTiaLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\obnoTiaLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/ObnoTiaLog.txt file does not exists!"
                         End If
                     End If
                 Case 3
@@ -355,17 +355,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\belroLorSchedulerLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\belroLorSchedulerLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/belroLorSchedulerLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/belroLorSchedulerLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\belroLorSchedulerLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/belroLorSchedulerLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\belroLorScheduler.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/belroLorScheduler.txt file does not exists!"
                         End If
                     End If
                 Case 4
@@ -427,17 +427,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\belroLorWebServicesLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\belroLorWebServicesLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/belroLorWebServicesLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/belroLorWebServicesLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\belroLorWebServicesLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/belroLorWebServicesLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\belroLorWebServicesLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/belroLorWebServicesLog.txt file does not exists!"
                         End If
                     End If
                 Case 5
@@ -501,17 +501,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\velveRexMailInLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\velveRexMailInLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/velveRexMailInLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/velveRexMailInLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\velveRexMailInLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/velveRexMailInLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\velveRexMailInLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/velveRexMailInLog.txt file does not exists!"
                         End If
                     End If
                 Case 6
@@ -573,17 +573,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\briteLioLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\briteLioLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/briteLioLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/briteLioLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\briteLioLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/briteLioLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\briteLioLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/briteLioLog.txt file does not exists!"
                         End If
                     End If
                 Case 7
@@ -645,17 +645,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\obdeZoLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\obdeZoLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/obdeZoLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/obdeZoLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\obdeZoLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/obdeZoLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\obdeZoLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/obdeZoLog.txt file does not exists!"
                         End If
                     End If
                 Case 8
@@ -717,17 +717,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\versaAssetsAgentLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\versaAssetsAgentLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/versaAssetsAgentLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/versaAssetsAgentLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\versaAssetsAgentLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/versaAssetsAgentLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\versaAssetsAgentLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/versaAssetsAgentLog.txt file does not exists!"
                         End If
                     End If
                 Case 9
@@ -789,17 +789,17 @@ Public Class getlogfile
                         End Try
                         tableClient = Nothing
                     Else
-                        If File.Exists(strTempFolder & "\BelroLorServiceMonitorLog.txt") = True Then
-                            strFileCopy = strTempFolder & "\BelroLorServiceMonitorLog_Copy.txt"
+                        If File.Exists(strTempFolder & "/BelroLorServiceMonitorLog.txt") = True Then
+                            strFileCopy = strTempFolder & "/BelroLorServiceMonitorLog_Copy.txt"
 
-                            File.Copy(strTempFolder & "\BelroLorServiceMonitorLog.txt", strFileCopy)
+                            File.Copy(strTempFolder & "/BelroLorServiceMonitorLog.txt", strFileCopy)
                             Dim fileReader As StreamReader = New StreamReader(strFileCopy)
                             strLogFileContent = fileReader.ReadToEnd()
                             fileReader.Dispose()
 
                             File.Delete(strFileCopy)
                         Else
-                            strLogFileContent = strTempFolder & "\BelroLorServiceMonitorLog.txt file does not exists!"
+                            strLogFileContent = strTempFolder & "/BelroLorServiceMonitorLog.txt file does not exists!"
                         End If
                     End If
             End Select

@@ -1,5 +1,6 @@
 ' J78 operate the back-end services: sysinfo.aspx shows each service's last heartbeat (tbl_ServiceState) and
-' a Restart link that sets the service's restart flag; the licence facts read as unlicensed.
+' a Restart link that sets the service's restart flag; the licence facts read as unlicensed. getlogfile.aspx shows
+' a service's log from the temp folder.
 <Collection("belrolor")>
 Public Class ServicesTests
     Public Sub New(fx As BelroLorFixture)
@@ -35,5 +36,22 @@ Public Class ServicesTests
             Assert.Equal(302, r.Status)
             Assert.Contains("denied.aspx", r.Location)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ServiceLog_ReadFromTempFolder()
+        Dim strLog = Path.Combine(CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'TempFolder'")), "versaAssetsAgentLog.txt")
+        Dim strOld As String = If(File.Exists(strLog), File.ReadAllText(strLog), Nothing)
+        Dim strLine = "Agent check-in " & Guid.NewGuid.ToString("N")
+        File.WriteAllText(strLog, If(strOld, "") & strLine & vbCrLf)
+        Try
+            Using u As New PagesUser
+                Dim r = PagesUser.Ok(u.Session.Get("getlogfile.aspx?serviceid=8"))
+                Assert.Contains(strLine, r.Body)
+                Assert.False(File.Exists(Path.Combine(Path.GetDirectoryName(strLog), "versaAssetsAgentLog_Copy.txt")))
+            End Using
+        Finally
+            If strOld Is Nothing Then File.Delete(strLog) Else File.WriteAllText(strLog, strOld)
+        End Try
     End Sub
 End Class
