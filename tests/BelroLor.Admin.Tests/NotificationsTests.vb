@@ -114,4 +114,36 @@ Public Class NotificationsTests
         ' the row's list offers the SLAs in use
         Assert.Contains("<option value=""" & _strName & " Silver"">", r.Body)
     End Sub
+    <Fact>
+    Public Sub ServiceCatalogue_ServiceAddedNamedRemoved()
+        ' an icon whose name sorts after "{ Select Below }" in any collation (the list is ordered by name)
+        BelroLorFixture.Scalar("INSERT INTO tbl_ServiceCatalogueIcons (ServiceIconID, ServiceIcon) VALUES (9901, @p0)", "~" & _strName & " printer")
+        Try
+            Dim s = SignedIn()
+            Dim r = Open(s, "manage_service_catalogue.aspx")
+            Assert.Contains("cmdAddNew()", r.Body)
+            ' Add New: a new service, open for editing
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnAdd", "1"}}))
+            Dim intServiceID = Int("SELECT MAX(ServiceID) FROM tbl_ServiceCatalogue WHERE ServiceName = @p0", "*** New Service Name ***")
+            Dim strName = Regex.Match(r.Body, "name=""([^""]*txtServiceName)""").Groups(1).Value
+            Dim strIcon = Regex.Match(r.Body, "name=""([^""]*lstServiceIcon)""").Groups(1).Value
+            Dim strSave = Regex.Match(r.Body, "__doPostBack\(&#39;([^&]*btnUpdate)&#39;").Groups(1).Value
+            Assert.True(strSave <> "", "no Save link")
+            Assert.Contains("<option value=""9901"">~" & _strName & " printer</option>", r.Body)
+            ' Save with a name and an icon
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+                {strName, _strName & " New printer"}, {strIcon, "9901"}, {"__EVENTTARGET", strSave}, {"__EVENTARGUMENT", ""}}))
+            Assert.Equal(_strName & " New printer", Str("SELECT ServiceName FROM tbl_ServiceCatalogue WHERE ServiceID = @p0", intServiceID))
+            Assert.Equal(9901, Int("SELECT ServiceIconID FROM tbl_ServiceCatalogue WHERE ServiceID = @p0", intServiceID))
+
+            ' Remove (its row is listed by name)
+            Dim row = Regex.Matches(r.Body, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match).First(Function(m) m.Value.Contains(_strName & " New printer"))
+            Dim strRemove = Regex.Match(row.Value, "__doPostBack\(&#39;([^&]*btnDelete)&#39;").Groups(1).Value
+            Ok(Submit(s, r, New Dictionary(Of String, String) From {{"__EVENTTARGET", strRemove}, {"__EVENTARGUMENT", ""}}))
+            Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_ServiceCatalogue WHERE ServiceID = @p0", intServiceID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ServiceCatalogue WHERE ServiceIconID = 9901 OR ServiceName = N'*** New Service Name ***'")
+            BelroLorFixture.Scalar("DELETE FROM tbl_ServiceCatalogueIcons WHERE ServiceIconID = 9901")
+        End Try
+    End Sub
 End Class
