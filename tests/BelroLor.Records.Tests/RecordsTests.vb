@@ -283,6 +283,19 @@ Public Class RecordsTests
         Assert.True(inside.Status = 200, inside.Body)
         Assert.Contains("cmdSelectedImage(this, 1, " & intImageID.ToString & ", &quot;" & strImage & "&quot;)", inside.Body)
 
+        ' The list's thumbnail: the picture scaled down to the asked width.
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("getimagestream.aspx?ImageID=" & intImageID.ToString & "&iWidth=20")), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), ms As New MemoryStream
+            Assert.Equal("image/png", resp.ContentType)
+            resp.GetResponseStream().CopyTo(ms)
+            ms.Position = 0
+            Using thumb As New Drawing.Bitmap(ms)
+                Assert.Equal(20, thumb.Width)
+                Assert.Equal(10, thumb.Height)
+            End Using
+        End Using
+
         ' The preview reads the picture; Resize keeps the size it is inserted at.
         Dim pv = s.Get("ImagePreview.aspx?ImageID=" & intImageID.ToString)
         Assert.True(pv.Status = 200, pv.Body)
