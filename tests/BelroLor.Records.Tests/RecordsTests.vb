@@ -457,4 +457,26 @@ Public Class RecordsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
         End Try
     End Sub
+
+    <Theory>
+    <InlineData(4, "tbl_Problems", "Problem", 102)>
+    <InlineData(8, "tbl_ChangeRequests", "ChangeRequest", 208)>
+    Public Sub Reassign_ProblemOrChangeRequest_UserChangedWithAudit(intTypeID As Integer, strTable As String, strName As String, intActionID As Integer)
+        Dim s = SignedIn()
+        Dim intID = New Random().Next(800000000, 900000000)
+        BelroLorFixture.Scalar("INSERT INTO " & strTable & " (" & strName & "ID, " & strName & "PID, " & strName & "StatusID, QueueID, GroupID, UserID, Subject, DateEntered, DueDate, " & strName & "Locked) VALUES (@p0, 0, 1, 1, 1, @p1, @p2, GETDATE(), GETDATE() + 1, 0)", intID, _intAdminID, Unique("Reassign"))
+        Try
+            Dim r = s.Get("reassign_rich.aspx?recordtypeid=" & intTypeID.ToString & "&recordid=" & intID.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Equal(_intAdminID, CInt(BelroLorFixture.Scalar("SELECT " & strName & "Locked FROM " & strTable & " WHERE " & strName & "ID = @p0", intID)))
+            Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstUser", "0"}, {"txtComments", "Unassigned."}})
+            Assert.True(saved.Status = 200, saved.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT UserID FROM " & strTable & " WHERE " & strName & "ID = @p0", intID)))
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT " & strName & "Locked FROM " & strTable & " WHERE " & strName & "ID = @p0", intID)))
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_" & strName & "Audit WHERE " & strName & "ID = @p0 AND ActionID = @p1", intID, intActionID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_" & strName & "Audit WHERE " & strName & "ID = @p0", intID)
+            BelroLorFixture.Scalar("DELETE FROM " & strTable & " WHERE " & strName & "ID = @p0", intID)
+        End Try
+    End Sub
 End Class
