@@ -109,4 +109,42 @@ Public Class QueuesTests
         Ok(Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", ""}}))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0", intQueueID))
     End Sub
+    ' The value of a select's option at a position.
+    Private Shared Function OptionAt(r As BelroLorSession.Reply, strName As String, intIndex As Integer) As String
+        Dim lst = Text.RegularExpressions.Regex.Match(r.Body, "<select[^>]*name=""" & Text.RegularExpressions.Regex.Escape(strName) & """[^>]*>(.*?)</select>", Text.RegularExpressions.RegexOptions.Singleline)
+        Return Text.RegularExpressions.Regex.Matches(lst.Groups(1).Value, "value=""([^""]*)""")(intIndex).Groups(1).Value
+    End Function
+
+    <Fact>
+    Public Sub Mailbox_AddedSetForAQueueRemoved()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_multi_mailbox.aspx")
+        r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnAdd", "1"}}))
+        Dim intID = Int("SELECT MAX(MailboxID) FROM tbl_MailBoxes WHERE MailboxProfile = @p0", "*** New Mailbox Account ***")
+        Try
+            Dim name = Function(strID As String) Text.RegularExpressions.Regex.Match(r.Body, "name=""([^""]*\$" & strID & ")""").Groups(1).Value
+            Dim strSave = Text.RegularExpressions.Regex.Match(r.Body, "__doPostBack\(&#39;([^&]*btnUpdate)&#39;").Groups(1).Value
+            ' the list's second entries (the save wants a queue and a protocol past the first entry)
+            Dim strQueue = OptionAt(r, name("lstQueue"), 1), strProtocol = OptionAt(r, name("lstMailProtocol"), 1)
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+                {name("txtMailServer"), "127.0.0.1"}, {name("txtMailboxProfile"), "support@example.com"}, {name("txtMailboxPort"), "1110"},
+                {name("lstQueue"), strQueue}, {name("lstMailProtocol"), strProtocol}, {name("chkMailboxStatus"), "on"},
+                {name("txtMailboxPassword"), "secret"}, {"hdnPasswordChange", "1"}, {"__EVENTTARGET", strSave}, {"__EVENTARGUMENT", ""}}))
+            Assert.Equal("", Field(r, "hdnAlertMsg"))
+            Assert.Equal("support@example.com", Str("SELECT MailboxProfile FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+            Assert.Equal(CInt(strQueue), Int("SELECT MailboxQueueID FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+            Assert.Equal(CInt(strProtocol), Int("SELECT MailProtocol FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+            Assert.Equal(1110, Int("SELECT MailboxPort FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+            Assert.Equal("secret", Str("SELECT MailboxPassword FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+
+            ' Remove (the row whose ID cell is the mailbox's)
+            Dim row = Text.RegularExpressions.Regex.Matches(r.Body, "<tr[^>]*>(.*?)</tr>", Text.RegularExpressions.RegexOptions.Singleline).Cast(Of Text.RegularExpressions.Match).
+                First(Function(m) m.Value.Contains("<td>" & intID.ToString & "</td>"))
+            Dim strRemove = Text.RegularExpressions.Regex.Match(row.Value, "__doPostBack\(&#39;([^&]*btnDelete)&#39;").Groups(1).Value
+            Ok(Submit(s, r, New Dictionary(Of String, String) From {{"__EVENTTARGET", strRemove}, {"__EVENTARGUMENT", ""}}))
+            Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0", intID)
+        End Try
+    End Sub
 End Class
