@@ -479,4 +479,26 @@ Public Class RecordsTests
             BelroLorFixture.Scalar("DELETE FROM " & strTable & " WHERE " & strName & "ID = @p0", intID)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub DocumentLibrary_RecordMode_FileAddedToPendingAttachments()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Library file"), _intAdminID)
+        Dim strFile = Unique("policy").Replace(" ", "_") & ".txt"
+        Dim up = s.Get("UploadDocument.aspx?parentid=0")
+        Assert.True(SendFile(s, up, New Dictionary(Of String, String), "txtFilename", strFile, Text.Encoding.ASCII.GetBytes("Acceptable use policy.")).Status = 200)
+        Dim intDocID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_Documents WHERE Filename = @p0", strFile))
+        Try
+            ' Opened from an update form: the library offers "Add" on files, which copies one to the update's pending files.
+            Dim strGuid = Guid.NewGuid.ToString
+            Dim lib1 = s.Get("documentexplorer.aspx?pagemode=1&recordtypeid=1&recordid=" & intCallID.ToString & "&updateguid=" & strGuid & "&orderbyid=-3")
+            Assert.True(lib1.Status = 200, lib1.Body)
+            Assert.Contains("cmdAddFromLibrary('" & intDocID.ToString & "', '2');", Net.WebUtility.HtmlDecode(lib1.Body))
+            Dim added = Submit(s, lib1, New Dictionary(Of String, String) From {{"txtAddDocumentID", intDocID.ToString}})
+            Assert.True(added.Status = 200, added.Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAuditAttach WHERE CallID = @p0 AND UpdateGUID = @p1 AND FileName = @p2", intCallID, strGuid, strFile)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Documents WHERE DocumentID = @p0", intDocID)
+        End Try
+    End Sub
 End Class
