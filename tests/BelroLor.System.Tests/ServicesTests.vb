@@ -54,4 +54,14 @@ Public Class ServicesTests
             If strOld Is Nothing Then File.Delete(strLog) Else File.WriteAllText(strLog, strOld)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub SystemReportAndAbout_Shown()
+        Using u As New PagesUser
+            Dim r = PagesUser.Ok(u.Session.Get("system_report.aspx"))
+            Assert.Contains("Database Usage Report", r.Body)
+            Dim a = PagesUser.Ok(u.Session.Get("about.aspx"))
+            Assert.Matches("id=""lblBuild"">" & Text.RegularExpressions.Regex.Escape(CStr(BelroLorFixture.Scalar("SELECT CurrentVersion FROM tbl_CurrentVersion"))) & "<", a.Body)
+        End Using
+    End Sub
 End Class
