@@ -146,4 +146,23 @@ Public Class NotificationsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_ServiceCatalogueIcons WHERE ServiceIconID = 9901")
         End Try
     End Sub
+    <Fact>
+    Public Sub SlaSet_LookedUpThenSet()
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (@p0, N'HQ', N'', N'', N'', @p1)", _strName & " Ltd", _strName & " Gold")
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (N'Other', N'', N'', N'', N'', @p0)", _strName & " Silver")
+        Dim intUID = Int("SELECT UID FROM tbl_SLAMapping WHERE Company = @p0", _strName & " Ltd")
+        Dim keys As New Dictionary(Of String, String) From {
+            {"lstKey1", _strName & " Ltd"}, {"lstKey2", "HQ"}, {"lstKey3", "<EMPTY>"}, {"lstKey4", "<EMPTY>"}, {"lstKey5", "<EMPTY>"}}
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_sla_sets.aspx")
+        ' Lookup: the combination's SLA is chosen in the list
+        keys("txtMode") = "1"
+        r = Ok(Submit(s, r, keys))
+        Assert.Matches("<option selected=""selected"" value=""" & _strName & " Gold"">", r.Body)
+        ' Set: Silver for it
+        keys("txtMode") = "2"
+        keys("lstSLA") = _strName & " Silver"
+        Ok(Submit(s, r, keys))
+        Assert.Equal(_strName & " Silver", Str("SELECT SLA FROM tbl_SLAMapping WHERE UID = @p0", intUID))
+    End Sub
 End Class
