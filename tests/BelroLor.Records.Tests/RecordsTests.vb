@@ -501,4 +501,18 @@ Public Class RecordsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_Documents WHERE DocumentID = @p0", intDocID)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub UnlockChangeRequest_AdministratorReleasesAnotherUsersLock()
+        Dim s = SignedIn()
+        Dim intID = New Random().Next(900000000, 990000000)
+        BelroLorFixture.Scalar("INSERT INTO tbl_ChangeRequests (ChangeRequestID, ChangeRequestPID, ChangeRequestStatusID, QueueID, GroupID, UserID, Subject, DateEntered, ChangeRequestLocked) VALUES (@p0, 0, 1, 1, 1, @p1, @p2, GETDATE(), 999999)", intID, _intAdminID, Unique("Unlock CR"))
+        Try
+            Dim r = s.Get("unlock_changerequest.aspx?changerequestid=" & intID.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT ChangeRequestLocked FROM tbl_ChangeRequests WHERE ChangeRequestID = @p0", intID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ChangeRequests WHERE ChangeRequestID = @p0", intID)
+        End Try
+    End Sub
 End Class
