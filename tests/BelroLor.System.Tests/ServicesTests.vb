@@ -56,12 +56,15 @@ Public Class ServicesTests
     End Sub
 
     <Fact>
-    Public Sub SystemReportAndAbout_Shown()
+    Public Sub SplashAboutAndSystemReport_Shown()
         Using u As New PagesUser
             Dim r = PagesUser.Ok(u.Session.Get("system_report.aspx"))
             Assert.Contains("Database Usage Report", r.Body)
             Dim a = PagesUser.Ok(u.Session.Get("about.aspx"))
             Assert.Matches("id=""lblBuild"">" & Text.RegularExpressions.Regex.Escape(CStr(BelroLorFixture.Scalar("SELECT CurrentVersion FROM tbl_CurrentVersion"))) & "<", a.Body)
+            Dim sp = PagesUser.Ok(u.Session.Get("splash.aspx"))
+            Assert.Matches("id=""lblBuild"">" & Text.RegularExpressions.Regex.Escape(CStr(BelroLorFixture.Scalar("SELECT CurrentVersion FROM tbl_CurrentVersion"))) & "<", sp.Body)
+            Assert.Contains("<title>BelroLor</title>", sp.Body)
         End Using
     End Sub
 End Class
