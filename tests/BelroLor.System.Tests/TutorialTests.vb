@@ -25,8 +25,16 @@ Public Class TutorialTests
                 Assert.Contains("<TutorialID>" & intTutorialID.ToString & "</TutorialID>", list.Body)
                 Assert.Contains(strTitle, list.Body)
                 Assert.DoesNotContain(strTitle, u.Session.Send("versaTutorialAgent.asmx/GetTutorialList", New Dictionary(Of String, String) From {{"mode", "1"}}).Body)
+
+                ' A slide of the tutorial is shown on the slide tab and given to the tour client.
+                Dim intSlideID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_ixvadorTutorialSlides (TutorialID, SlideOrder, SlideTitle, SlideBody) VALUES (@p0, 1, @p1, N'Click the queue list.'); SELECT SCOPE_IDENTITY()", intTutorialID, "Step " & strTitle))
+                Dim slide = PagesUser.Ok(u.Session.Get("manage_versaTutorial.aspx?tutorialid=" & intTutorialID.ToString & "&slideid=" & intSlideID.ToString))
+                Assert.Matches("id=""txtSlideTitle""[^>]*value=""Step " & strTitle & """|value=""Step " & strTitle & """[^>]*id=""txtSlideTitle""", slide.Body)
+                Dim slides = u.Session.Send("versaTutorialAgent.asmx/GetTutorialSlides", New Dictionary(Of String, String) From {{"tutorialid", intTutorialID.ToString}, {"slideid", "0"}})
+                Assert.Contains("<SlideTitle>Step " & strTitle & "</SlideTitle>", slides.Body)
             End Using
         Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorTutorialSlides WHERE SlideTitle = @p0", "Step " & strTitle)
             BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorTutorials WHERE TutorialTitle = @p0", strTitle)
         End Try
     End Sub
