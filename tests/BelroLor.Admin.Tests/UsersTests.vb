@@ -100,4 +100,23 @@ Public Class UsersTests
         r = Open(s, saved.Location.TrimStart("/"c))
         Assert.Matches("name=radio0 checked value=""1""", r.Body)
     End Sub
+    <Fact>
+    Public Sub UserCrmSecurityProfile_Applied()
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived) VALUES (@p0, N'pw', N'', N'Crm', N'User', 2, 1, 0)", _strName)
+        Dim intUserID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName)
+        Dim intProfileID = Int("SELECT MIN(SecProfileID) FROM tbl_VCRMSecurityProfiles")
+        Try
+            Dim s = SignedIn()
+            Dim r = Open(s, "apply_security_profile.aspx?UserID=" & intUserID.ToString)
+            Assert.Contains("<option value=""" & intProfileID.ToString & """>", r.Body)
+            Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"memlist", intProfileID.ToString}})
+            Assert.Equal(302, saved.Status)
+            Assert.EndsWith("close.htm", saved.Location)
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0 AND SecProfileID = @p1", intUserID, intProfileID))
+            ' reopened, the profile is the user's
+            Assert.Matches("id=""lstCurrent""[^>]*>\s*<option value=""" & intProfileID.ToString & """>", Open(s, "apply_security_profile.aspx?UserID=" & intUserID.ToString).Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", intUserID)
+        End Try
+    End Sub
 End Class
