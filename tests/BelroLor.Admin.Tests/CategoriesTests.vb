@@ -101,4 +101,20 @@ Public Class CategoriesTests
         Assert.True(m2.Success, "no " & strText & " link in " & row.Value)
         Return m2.Groups(1).Value
     End Function
+    <Fact>
+    Public Sub Key_NotRemovedForANonAdministrator()
+        Dim intKey1 = NewKey(1, _strName & " Network")
+        ' a system user (UserType 2) of the test's own
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived, PasswordNeverExpires, MustChangePassword) " &
+            "VALUES (@p0, N'pw-agent', N'', N'Agent', N'User', 2, 1, 0, 1, 0)", _strName)
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(_strName, "pw-agent").Status)
+            Open(s, "keys.aspx?keylevel=1&del=1&keyid=" & intKey1.ToString)
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_PrimaryKeys WHERE PrimaryKeyID = @p0", intKey1))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", _strName)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", _strName)
+        End Try
+    End Sub
 End Class

@@ -130,7 +130,7 @@ Public Class QueuesTests
                 {name("txtMailServer"), "127.0.0.1"}, {name("txtMailboxProfile"), "support@example.com"}, {name("txtMailboxPort"), "1110"},
                 {name("lstQueue"), strQueue}, {name("lstMailProtocol"), strProtocol}, {name("chkMailboxStatus"), "on"},
                 {name("txtMailboxPassword"), "secret"}, {"hdnPasswordChange", "1"}, {"__EVENTTARGET", strSave}, {"__EVENTARGUMENT", ""}}))
-            Assert.Equal("", Field(r, "hdnAlertMsg"))
+            Assert.Equal("", Text.RegularExpressions.Regex.Match(r.Body, "name=""hdnAlertMsg""[^>]*?value=""([^""]*)""").Groups(1).Value)
             Assert.Equal("support@example.com", Str("SELECT MailboxProfile FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
             Assert.Equal(CInt(strQueue), Int("SELECT MailboxQueueID FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
             Assert.Equal(CInt(strProtocol), Int("SELECT MailProtocol FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
@@ -143,6 +143,24 @@ Public Class QueuesTests
             Dim strRemove = Text.RegularExpressions.Regex.Match(row.Value, "__doPostBack\(&#39;([^&]*btnDelete)&#39;").Groups(1).Value
             Ok(Submit(s, r, New Dictionary(Of String, String) From {{"__EVENTTARGET", strRemove}, {"__EVENTARGUMENT", ""}}))
             Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0", intID)
+        End Try
+    End Sub
+    <Fact>
+    Public Sub Mailbox_NotSavedWithoutAQueue()
+        Dim s = SignedIn()
+        Dim r = Ok(Submit(s, Open(s, "manage_multi_mailbox.aspx"), New Dictionary(Of String, String) From {{"hdnAdd", "1"}}))
+        Dim intID = Int("SELECT MAX(MailboxID) FROM tbl_MailBoxes WHERE MailboxProfile = @p0", "*** New Mailbox Account ***")
+        Try
+            Dim name = Function(strID As String) Text.RegularExpressions.Regex.Match(r.Body, "name=""([^""]*\$" & strID & ")""").Groups(1).Value
+            Dim strSave = Text.RegularExpressions.Regex.Match(r.Body, "__doPostBack\(&#39;([^&]*btnUpdate)&#39;").Groups(1).Value
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+                {name("txtMailServer"), "127.0.0.1"}, {name("txtMailboxProfile"), "nobody@example.com"}, {name("lstQueue"), "0"},
+                {name("lstMailProtocol"), OptionAt(r, name("lstMailProtocol"), 1)}, {"__EVENTTARGET", strSave}, {"__EVENTARGUMENT", ""}}))
+            ' (the message holds "<br />", so its input is read up to the value's closing quote)
+            Assert.StartsWith("The following fields must be completed", Text.RegularExpressions.Regex.Match(r.Body, "name=""hdnAlertMsg""[^>]*?value=""([^""]*)""").Groups(1).Value)
+            Assert.Equal("*** New Mailbox Account ***", Str("SELECT MailboxProfile FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0", intID)
         End Try
