@@ -54,4 +54,14 @@ Public Class ListsTests
         Dim intID = Int("SELECT MIN(SecProfileID) FROM tbl_SecurityProfiles")
         Assert.Contains("cmdHighlight(this, '" & intID.ToString & "');", Open(s, "secprofile_list.aspx").Body)
     End Sub
+    <Fact>
+    Public Sub AdminPages_WithoutSignIn_SentToSignIn()
+        ' pages whose code checks no user (the site's forms authentication covers them)
+        Dim s As New BelroLorSession
+        For Each strPage In {"keysets.aspx?queueid=1", "watchers.aspx?watchertype=1&queueid=1", "TableEditRecordList.aspx?systableid=1", "secprofile_settings.aspx?spid=1", "sla.aspx"}
+            Dim r = s.Get(strPage)
+            Assert.Equal(302, r.Status)
+            Assert.StartsWith("/logon2.aspx?ReturnUrl=", New Uri(New Uri(BelroLorSession.Url("")), r.Location).PathAndQuery)
+        Next
+    End Sub
 End Class
