@@ -481,6 +481,11 @@ Public Class Console
     ''' once so messages show while the form is busy.
     ''' </summary>
     Public Sub RecordConnectionLog(ByVal strMessage As String)
+        ' The script threads log here too: the text box is written on the form's own thread
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(Of String)(AddressOf RecordConnectionLog), strMessage)
+            Exit Sub
+        End If
         Dim objDateTime As New DateTime
         objDateTime = Now
         txtConnectLog.AppendText(objDateTime.ToShortDateString & " " & objDateTime.ToShortTimeString & vbTab & strMessage & vbNewLine)
