@@ -12,7 +12,8 @@ done
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 passed=0; failed=0; skipped=0; rc=0
 for dll in $(ls tests/*/bin/Debug/*.Tests.dll 2>/dev/null); do
-  out=$(mono "$runner" "$dll" -noshadow -parallel none 2>&1) || rc=1
+  # a test project that hangs fails after 15 minutes instead of holding up the run
+  out=$(timeout -s KILL 900 mono "$runner" "$dll" -noshadow -parallel none 2>&1) || rc=1
   echo "$out"
   line=$(echo "$out" | grep -E 'Total: [0-9]+' | tail -1)
   t=$(echo "$line" | sed -E 's/.*Total: ([0-9]+).*/\1/')
