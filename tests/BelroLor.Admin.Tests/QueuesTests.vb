@@ -102,7 +102,8 @@ Public Class QueuesTests
 
         ' leaving the queue: with other members kept, hdnRemove=2 also takes the leaver out of the queue's
         ' skill groups (an emptied list only removes the members)
-        Dim intOtherID = Int("SELECT MIN(UserID) FROM tbl_Users WHERE UserID <> @p0", intAdminID)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived) VALUES (@p0, N'x', N'', N'Quinn', @p0, 2, 1, 0)", _strName)
+        Dim intOtherID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName)
         Ok(Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", intOtherID.ToString}, {"hdnRemove", "2"}}))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueGroupUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, intAdminID))
