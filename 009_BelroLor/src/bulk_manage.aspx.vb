@@ -583,12 +583,14 @@ Partial Public Class bulk_manage
         ", ImpactID = " & oRecordDetails2.ImpactID.ToString & ", UrgencyID = " & oRecordDetails2.UrgencyID.ToString & ", ServiceAreaID = " & oRecordDetails2.ServiceAreaID.ToString &
         ", SymptomCodeID = " & oRecordDetails2.SymptomCodeID.ToString & ", CauseCodeID = " & oRecordDetails2.CauseCodeID.ToString & ", "
         If IsDate(oRecordDetails2.DueDate) Then
+            If oRecordDetails2.DueDate <> Nothing Then strDueDate = Format(oRecordDetails2.DueDate, "yyyy/MM/dd HH:mm:ss")
             strSQL += "DueDate = '" & strDueDate & "', "
         End If
         If bolDueDateNotification = True Then
             strSQL += "DueDateNotification = 0, "
         End If
         If IsDate(oRecordDetails2.EstSolDate) Then
+            If oRecordDetails2.EstSolDate <> Nothing Then strEstSolDate = Format(oRecordDetails2.EstSolDate, "yyyy/MM/dd HH:mm:ss")
             strSQL += "EstSolDate = '" & strEstSolDate & "', "
         End If
         If bolEstSolDateNotification = True Then

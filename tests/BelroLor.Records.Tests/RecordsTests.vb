@@ -136,10 +136,12 @@ Public Class RecordsTests
         Assert.Equal(intCall1.ToString, Field(r, "hdnRecordID"))
 
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
-            {"lstPriority", "3"}, {"chkPROverride", "on"}, {"txtFirstName", "Cy"}, {"txtLastName", "Dahl"}, {"txtEmail", "cy.dahl@example.com"}})
+            {"lstPriority", "3"}, {"chkPROverride", "on"}, {"txtFirstName", "Cy"}, {"txtLastName", "Dahl"}, {"txtEmail", "cy.dahl@example.com"},
+            {"txtDueDate", "2027-01-31 12:00"}})
         Assert.True(saved.Status = 200, saved.Body)
         For Each intCallID In {intCall1, intCall2}
             Assert.Equal(3, CInt(CallValue("PriorityID", intCallID)))
+            Assert.Equal(#1/31/2027 12:00:00 PM#, CDate(CallValue("DueDate", intCallID)))
             Assert.Equal("cy.dahl@example.com", CStr(CallValue("Email", intCallID)))
         Next
     End Sub
