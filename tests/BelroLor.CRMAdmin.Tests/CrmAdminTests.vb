@@ -1,0 +1,74 @@
+' J33, J62 and J66 from their pages with the CRM module Full, as a signed-in administrator in the CRM's
+' Administrator security profile (BelroLor.CRM.Tests' CrmUser).
+<Collection("belrolor")>
+Public Class CrmAdminTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub J33_EventCategory_SavedAndListed()
+        Using u As New CrmUser
+            Dim strTitle = "Open day " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("events_category.aspx"))
+                Assert.Equal("Auto", CrmUser.Field(page, "txtCategoryID"))
+                ' Every postback saves: a new category, whose ID the page then keeps so the next save updates it.
+                page = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"txtTitle", strTitle}, {"txtDescription", "Doors open at nine."},
+                    {"txtTwitterTo", "post@example.org"}, {"lstTwitterSubject", "1"}, {"lstFacebookBody", "1"}}))
+                Dim intID = CInt(BelroLorFixture.Scalar("SELECT CategoryID FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle))
+                Assert.Equal(intID.ToString, CrmUser.Field(page, "hdnCategoryID"))
+                Assert.Contains(strTitle, page.Body)
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT TwitterSubject FROM tbl_EventCategories WHERE CategoryID = @p0", intID)))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txtDescription", "Doors open at ten."}}))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle)))
+                Assert.Equal("Doors open at ten.", CStr(BelroLorFixture.Scalar("SELECT CategoryDesc FROM tbl_EventCategories WHERE CategoryID = @p0", intID)))
+                ' Opened again by its ID.
+                page = CrmUser.Ok(u.Session.Get("events_category.aspx?catid=" & intID.ToString))
+                Assert.Equal(strTitle, CrmUser.Field(page, "txtTitle"))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J62_Folder_CreatedAndRenamedForAContact()
+        Using u As New CrmUser
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("crm_ManageFolder.aspx?parentid=0&ContactID=" & u.ContactID.ToString))
+                page = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtFolderName", "Invoices"}}))
+                Assert.Equal("1", CrmUser.Field(page, "hdnClose"))
+                Dim intID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_VCRMDocuments WHERE ContactID = @p0 AND Title = N'Invoices' AND TypeID = 1 AND ParentID = 0", u.ContactID))
+                page = CrmUser.Ok(u.Session.Get("crm_ManageFolder.aspx?parentid=0&documentid=" & intID.ToString & "&ContactID=" & u.ContactID.ToString))
+                Assert.Contains("Invoices", page.Body)
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtFolderName", "Paid invoices"}}))
+                Assert.Equal("Paid invoices", CStr(BelroLorFixture.Scalar("SELECT Title FROM tbl_VCRMDocuments WHERE DocumentID = @p0", intID)))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMDocuments WHERE ContactID = @p0", u.ContactID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDocuments WHERE ContactID = @p0", u.ContactID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J66_SecurityProfile_AddedWithNoRights()
+        Using u As New CrmUser
+            Dim strName = "Profile " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("CRMSecProfile.aspx"))
+                Assert.Contains("New Profile", page.Body)
+                Dim r = u.Post(page, New Dictionary(Of String, String) From {
+                    {"lstSecProfiles", "0"}, {"txtProfileName", strName}, {"txtProfileDesc", "Reads only."}, {"btnUpdate", "Save"}})
+                Assert.True(r.Status = 302 AndAlso r.Location.EndsWith("close.htm"), r.Status.ToString & " " & r.Location & " " & r.Body)
+                Assert.Equal("Reads only.", CStr(BelroLorFixture.Scalar("SELECT ProfileDesc FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName)))
+                Assert.False(CBool(BelroLorFixture.Scalar("SELECT CanEditRecords FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName)))
+                ' Listed among the profiles when the page opens again.
+                Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CRMSecProfile.aspx")).Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName)
+            End Try
+        End Using
+    End Sub
+End Class
