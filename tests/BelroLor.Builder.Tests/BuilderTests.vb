@@ -1,0 +1,98 @@
+' 009's report design pages over HTTP, signed in as the administrator from the data script. The pages are opened
+' directly, as the report list opens them in their own windows.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class BuilderTests
+    Private ReadOnly _fx As BelroLorFixture
+    Private ReadOnly _intAdminID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        _fx = fx
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
+    End Sub
+
+    ' A session signed in as the administrator.
+    Private Function SignedIn() As BelroLorSession
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
+    ' selected option (else its first), each text area; then the given fields.
+    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    <Fact>
+    Public Sub DesignReport_SavedAndReopened_KeepsDefinition()
+        Dim s = SignedIn()
+        Dim strName = "Open calls " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strXml = "<Report><SQL>SELECT CallID FROM tbl_Calls</SQL></Report>"
+
+        ' A new report, as the administrator saves it on manage_report.aspx; the window closes after the save.
+        Dim r = s.Get("manage_report.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Equal("0", Field(r, "txtReportID"))
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"txtReportName", strName}, {"lstType", "1"}, {"lstSecurity", "2"}, {"cboxStatus", "on"},
+            {"txtDescription", "Calls still open"}, {"txtReport", strXml}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Assert.Contains("window.close", saved.Body)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("SELECT ReportID FROM tbl_Reports WHERE ReportName = @p0 AND ReportTypeID = 1 AND Security = 2 AND Status = 1", strName))
+
+        ' Reopened, the form holds what was saved; a negative id opens it read-only with OK switched off.
+        r = s.Get("manage_report.aspx?reportid=" & intReportID.ToString)
+        Assert.Equal(intReportID.ToString, Field(r, "txtReportID"))
+        Assert.Equal(strName, Field(r, "txtReportName"))
+        Assert.Contains(Net.WebUtility.HtmlEncode(strXml), r.Body)
+        Assert.Matches("<option selected=""selected"" value=""2"">User</option>", r.Body)
+        r = s.Get("manage_report.aspx?reportid=-" & intReportID.ToString)
+        Assert.Contains("Manage Report (READONLY)", r.Body)
+        Assert.Matches("<input[^>]*name=""btnOK""[^>]*disabled", r.Body)
+
+        ' The properties of a stored versaReport name it and its author.
+        Dim intVersaID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_versaReports (ReportName, CreatedBy, DateEntered, LastUpdatedBy, LastUpdated) VALUES (@p0, @p1, GETDATE(), @p1, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, _intAdminID))
+        Dim p = s.Get("ReportProperties.aspx?ReportID=" & intVersaID.ToString)
+        Assert.True(p.Status = 200, p.Body)
+        Assert.Contains(">" & strName & "<", p.Body)
+        Dim strAdmin = CStr(BelroLorFixture.Scalar("SELECT FirstName + ' ' + LastName FROM tbl_Users WHERE UserID = @p0", _intAdminID))
+        Assert.Contains(">" & strAdmin & "<", p.Body)
+    End Sub
+
+End Class
