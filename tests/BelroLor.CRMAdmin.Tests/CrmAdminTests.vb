@@ -34,6 +34,35 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
+    Public Sub J33_Event_SavedWithItsPublishingQueues()
+        Using u As New CrmUser
+            Dim strTitle = "Launch " & u.Username
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("manage-events.aspx"))
+                Dim intQueueID = CInt(BelroLorFixture.Scalar("SELECT MIN(QueueID) FROM tbl_Queues WHERE QueueID > 0"))
+                ' Saved with the start and end the page showed; the pop-up then closes.
+                Dim r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"txtEventID", "0"}, {"txtTitle", strTitle}, {"txtEventItem", "At the town hall."}, {"lstQueue", intQueueID.ToString},
+                    {"cboxPublish", "on"}, {"hdnMemlist", intQueueID.ToString}}))
+                Assert.Contains("window.close()", r.Body)
+                Dim intID = CInt(BelroLorFixture.Scalar("SELECT EventID FROM tbl_Events WHERE EventTitle = @p0", strTitle))
+                Assert.Equal(intQueueID, CInt(BelroLorFixture.Scalar("SELECT QueueID FROM tbl_EventQueuePublishing WHERE EventID = @p0", intID)))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT EventPublish FROM tbl_Events WHERE EventID = @p0", intID)))
+                ' An end before the start is refused and nothing is saved.
+                page = CrmUser.Ok(u.Session.Get("manage-events.aspx?eventid=" & intID.ToString))
+                Assert.Equal(strTitle, CrmUser.Field(page, "txtTitle"))
+                r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", intQueueID.ToString}}))
+                Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
+                Assert.Equal(strTitle, CStr(BelroLorFixture.Scalar("SELECT EventTitle FROM tbl_Events WHERE EventID = @p0", intID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_EventQueuePublishing WHERE EventID IN (SELECT EventID FROM tbl_Events WHERE EventTitle = @p0)", strTitle)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Events WHERE EventTitle = @p0", strTitle)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J62_Folder_CreatedAndRenamedForAContact()
         Using u As New CrmUser
             Try
