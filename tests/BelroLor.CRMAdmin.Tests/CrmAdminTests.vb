@@ -55,6 +55,11 @@ Public Class CrmAdminTests
                     {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", intQueueID.ToString}}))
                 Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
                 Assert.Equal(strTitle, CStr(BelroLorFixture.Scalar("SELECT EventTitle FROM tbl_Events WHERE EventID = @p0", intID)))
+                ' Listed (all letters) in the events frame, and removed from there.
+                Assert.Contains("list.aspx?queueid=0", CrmUser.Ok(u.Session.Get("eventsmain.aspx")).Body)
+                Assert.Contains(strTitle, CrmUser.Ok(u.Session.Get("list.aspx?alpha=27")).Body)
+                Assert.DoesNotContain(strTitle, CrmUser.Ok(u.Session.Get("list.aspx?alpha=27&del=1&eventid=" & intID.ToString)).Body)
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Events WHERE EventID = @p0", intID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_EventQueuePublishing WHERE EventID IN (SELECT EventID FROM tbl_Events WHERE EventTitle = @p0)", strTitle)
                 BelroLorFixture.Scalar("DELETE FROM tbl_Events WHERE EventTitle = @p0", strTitle)
