@@ -95,4 +95,35 @@ Public Class BuilderTests
         Assert.Contains(">" & strAdmin & "<", p.Body)
     End Sub
 
+    <Fact>
+    Public Sub Campaign_SavedAndRun_ListsTargets()
+        Dim s = SignedIn()
+        Dim strName = "Spring mailing " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim fields As New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "Username,tbl_Users.Username,Login,0;UserID,tbl_Users.UserID,Number,1"},
+            {"hdnAppliedFilters", "0,tbl_Users.UserID,1," & _intAdminID.ToString}, {"hdnDateField", "0"}}
+
+        ' Saved under a name, the campaign is listed with its target list definition.
+        Dim r = s.Get("manage_campaign.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Dim save As New Dictionary(Of String, String)(fields)
+        save("hdnSave") = "1"
+        save("hdnCampaignName") = strName
+        Dim saved = Submit(s, r, save)
+        Assert.True(saved.Status = 200, saved.Body)
+        Dim intCampaignID = CInt(BelroLorFixture.Scalar("SELECT CampaignID FROM tbl_ixvadorCampaigns WHERE CampaignName = @p0 AND CreatedBy = @p1", strName, _intAdminID))
+        Assert.Equal(intCampaignID.ToString, Field(saved, "hdnCampaignID"))
+        Assert.Contains("<Fields>" & fields("hdnReportFields") & "</Fields>", CStr(BelroLorFixture.Scalar("SELECT CampaignData FROM tbl_ixvadorCampaigns WHERE CampaignID = @p0", intCampaignID)))
+        Assert.Contains(">" & strName & "<", saved.Body)
+        Assert.Contains("CmdRowSelected(" & intCampaignID.ToString & ");", saved.Body)
+
+        ' Run, the list holds the users the filter keeps: the administrator alone.
+        Dim run As New Dictionary(Of String, String)(fields)
+        run("hdnSave") = "0"
+        Dim ran = Submit(s, saved, run)
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("<td>admin</td>\s*<td>" & _intAdminID.ToString & "</td>", ran.Body)
+        Assert.Equal("2", Field(ran, "hdnTabID"))
+    End Sub
+
 End Class

@@ -1609,7 +1609,7 @@ GO
 
 CREATE TABLE [dbo].[tbl_ixvadorCampaigns] (
 	[CampaignID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-	[CampaignData] nvarchar(255) NULL,
+	[CampaignData] nvarchar(max) NULL,
 	[CampaignName] nvarchar(255) NULL,
 	[CampaignTypeID] int NULL,
 	[CreatedBy] int NULL,
