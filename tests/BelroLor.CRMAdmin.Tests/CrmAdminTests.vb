@@ -55,6 +55,11 @@ Public Class CrmAdminTests
                     {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", intQueueID.ToString}}))
                 Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
                 Assert.Equal(strTitle, CStr(BelroLorFixture.Scalar("SELECT EventTitle FROM tbl_Events WHERE EventID = @p0", intID)))
+                ' Printable for a user of a queue it is published to.
+                BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (@p0, 1, @p1)", intQueueID, u.UserID)
+                Dim print = CrmUser.Ok(u.Session.Get("printevent.aspx?eventid=" & intID.ToString))
+                Assert.Contains(strTitle, print.Body)
+                Assert.Contains("At the town hall.", print.Body)
                 ' Listed (all letters) in the events frame, and removed from there.
                 Assert.Contains("list.aspx?queueid=0", CrmUser.Ok(u.Session.Get("eventsmain.aspx")).Body)
                 Assert.Contains(strTitle, CrmUser.Ok(u.Session.Get("list.aspx?alpha=27")).Body)
@@ -63,6 +68,7 @@ Public Class CrmAdminTests
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_EventQueuePublishing WHERE EventID IN (SELECT EventID FROM tbl_Events WHERE EventTitle = @p0)", strTitle)
                 BelroLorFixture.Scalar("DELETE FROM tbl_Events WHERE EventTitle = @p0", strTitle)
+                BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Try
         End Using
     End Sub
