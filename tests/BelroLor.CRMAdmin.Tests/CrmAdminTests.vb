@@ -55,6 +55,8 @@ Public Class CrmAdminTests
                     {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", intQueueID.ToString}}))
                 Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
                 Assert.Equal(strTitle, CStr(BelroLorFixture.Scalar("SELECT EventTitle FROM tbl_Events WHERE EventID = @p0", intID)))
+                ' On the month calendar (it starts now).
+                Assert.Contains(strTitle, CrmUser.Ok(u.Session.Get("eventCalendar.aspx")).Body)
                 ' Printable for a user of a queue it is published to.
                 BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (@p0, 1, @p1)", intQueueID, u.UserID)
                 Dim print = CrmUser.Ok(u.Session.Get("printevent.aspx?eventid=" & intID.ToString))
