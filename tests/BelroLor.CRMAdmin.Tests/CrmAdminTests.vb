@@ -76,7 +76,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J62_Folder_CreatedAndRenamedForAContact()
+    Public Sub J62_FolderAndDocument_OfAContact()
         Using u As New CrmUser
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("crm_ManageFolder.aspx?parentid=0&ContactID=" & u.ContactID.ToString))
@@ -87,7 +87,15 @@ Public Class CrmAdminTests
                 Assert.Contains("Invoices", page.Body)
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtFolderName", "Paid invoices"}}))
                 Assert.Equal("Paid invoices", CStr(BelroLorFixture.Scalar("SELECT Title FROM tbl_VCRMDocuments WHERE DocumentID = @p0", intID)))
-                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMDocuments WHERE ContactID = @p0", u.ContactID)))
+                ' A document uploaded into the folder, and given back as it was stored.
+                page = CrmUser.Ok(u.Session.Get("crm_UploadDocument.aspx?parentid=" & intID.ToString & "&ContactID=" & u.ContactID.ToString))
+                Dim bytFile = Text.Encoding.ASCII.GetBytes("Invoice 42: paid")
+                CrmUser.Ok(u.PostFile(WithField(page, "txtTitle", "March invoice"), "txtFilename", "march.txt", bytFile))
+                Dim intDocID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_VCRMDocuments WHERE ContactID = @p0 AND ParentID = @p1 AND Filename = N'march.txt'", u.ContactID, intID))
+                Assert.Equal(bytFile.Length, CInt(BelroLorFixture.Scalar("SELECT FileSize FROM tbl_VCRMDocuments WHERE DocumentID = @p0", intDocID)))
+                Dim doc = u.Session.Get("crm_GetDocument.aspx?documentid=" & intDocID.ToString)
+                Assert.Equal(200, doc.Status)
+                Assert.Equal("Invoice 42: paid", doc.Body)
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDocuments WHERE ContactID = @p0", u.ContactID)
             End Try
@@ -113,4 +121,10 @@ Public Class CrmAdminTests
             End Try
         End Using
     End Sub
+
+    ''' <summary>A page with one more field for CrmUser.PostFile (which posts the hidden inputs and the file).</summary>
+    Private Shared Function WithField(r As BelroLorSession.Reply, strName As String, strValue As String) As BelroLorSession.Reply
+        Return New BelroLorSession.Reply With {.Status = r.Status, .Location = r.Location, .Page = r.Page,
+            .Body = r.Body & "<input type=""hidden"" name=""" & strName & """ value=""" & Net.WebUtility.HtmlEncode(strValue) & """ />"}
+    End Function
 End Class
