@@ -96,6 +96,12 @@ Public Class CrmAdminTests
                 Dim doc = u.Session.Get("crm_GetDocument.aspx?documentid=" & intDocID.ToString)
                 Assert.Equal(200, doc.Status)
                 Assert.Equal("Invoice 42: paid", doc.Body)
+                ' Its properties, and the folder's.
+                Dim props = CrmUser.Ok(u.Session.Get("fileproperties.aspx?DocumentID=" & intDocID.ToString))
+                Assert.Contains("Document - March invoice", props.Body)
+                Assert.Contains("Crm Tester", props.Body)
+                Assert.Contains("Folder - Paid invoices", CrmUser.Ok(u.Session.Get("fileproperties.aspx?DocumentID=" & intID.ToString)).Body)
+                CrmUser.Ok(u.Session.Get("crm_document_context.aspx"))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDocuments WHERE ContactID = @p0", u.ContactID)
             End Try
