@@ -109,7 +109,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J66_SecurityProfile_AddedWithNoRights()
+    Public Sub J66_SecurityProfile_AddedGivenRightsAndRemoved()
         Using u As New CrmUser
             Dim strName = "Profile " & u.Username
             Try
@@ -122,6 +122,24 @@ Public Class CrmAdminTests
                 Assert.False(CBool(BelroLorFixture.Scalar("SELECT CanEditRecords FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName)))
                 ' Listed among the profiles when the page opens again.
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CRMSecProfile.aspx")).Body)
+                Assert.Contains(strName, CrmUser.Ok(u.Session.Get("crmsecprofile_list.aspx")).Body)
+                ' Its rights set on the settings page (a Yes/No radio pair per right).
+                Dim intSPID = CInt(BelroLorFixture.Scalar("SELECT SecProfileID FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName))
+                Dim settings = CrmUser.Ok(u.Session.Get("crmsecprofile_settings.aspx?spid=" & intSPID.ToString))
+                Assert.Contains("Can Manage Documents", settings.Body)
+                Dim rights As New Dictionary(Of String, String) From {{"spid", intSPID.ToString}}
+                For i = 0 To 9
+                    rights("radio" & i.ToString) = If(i = 0 OrElse i = 7, "1", "0")
+                Next
+                r = u.Post(settings, rights)
+                Assert.True(r.Status = 302, r.Status.ToString & " " & r.Body)
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT CanEditRecords FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT CanManageDocuments FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
+                Assert.False(CBool(BelroLorFixture.Scalar("SELECT CanEditNotes FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
+                ' Removed from the profiles page.
+                Dim main = CrmUser.Ok(u.Session.Get("crmsecprofilemain.aspx"))
+                CrmUser.Ok(u.Post(main, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnSPID", intSPID.ToString}}))
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName)
             End Try
