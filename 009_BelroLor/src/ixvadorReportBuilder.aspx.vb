@@ -357,7 +357,7 @@ Public Class ixvadorReportBuilder
 
         ' Read in the menu document
         Dim xmlDoc As New System.Xml.XmlDocument()
-        xmlDoc.Load(Left(tXmlMnuFile, InStrRev(tXmlMnuFile, "\")) + "menu.xml")
+        xmlDoc.Load(Left(tXmlMnuFile, InStrRev(tXmlMnuFile, Path.DirectorySeparatorChar)) + "menu.xml")
         Dim xnMenuItems As System.Xml.XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
 
         ' Add necessary doc

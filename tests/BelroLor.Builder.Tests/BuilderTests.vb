@@ -126,4 +126,48 @@ Public Class BuilderTests
         Assert.Equal("2", Field(ran, "hdnTabID"))
     End Sub
 
+    <Fact>
+    Public Sub ReportBuilder_SavedRunExportedDeleted()
+        Dim s = SignedIn()
+        Dim strName = "Users by login " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strPage = "modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"
+        Dim fields As New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "tbl_Users|tbl_Users.Username|Login|null||0;tbl_Users|tbl_Users.UserID|Number|null||0"},
+            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}}
+
+        ' Saved under a name, the report is listed with its definition.
+        Dim r = s.Get(strPage)
+        Assert.True(r.Status = 200, r.Body)
+        Dim save As New Dictionary(Of String, String)(fields)
+        save("hdnSave") = "1"
+        save("hdnReportName") = strName
+        Dim saved = Submit(s, r, save)
+        Assert.True(saved.Status = 200, saved.Body)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("SELECT ReportID FROM tbl_ixvadorReports WHERE ReportName = @p0 AND CreatedBy = @p1", strName, _intAdminID))
+        Assert.Equal(intReportID.ToString, Field(saved, "hdnReportID"))
+        Assert.Contains("<Fields>" & fields("hdnReportFields") & "</Fields>", CStr(BelroLorFixture.Scalar("SELECT ReportData FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)))
+        Assert.Contains("CmdDeleteReport(" & intReportID.ToString & ", '" & strName & "');", Net.WebUtility.HtmlDecode(saved.Body))
+
+        ' Run, the results hold the row the filter (a text value, sent as a parameter) keeps.
+        Dim run As New Dictionary(Of String, String)(fields)
+        run("hdnSave") = "0"
+        Dim ran = Submit(s, saved, run)
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("<td>admin</td>\s*<td>" & _intAdminID.ToString & "</td>", ran.Body)
+        Assert.Equal("2", Field(ran, "hdnTabID"))
+
+        ' Exported, the same rows come as an Excel download.
+        run("hdnExport") = "1"
+        Dim xls = Submit(s, ran, run)
+        Assert.True(xls.Status = 200, xls.Body)
+        Assert.Contains("admin", xls.Body)
+        Assert.DoesNotContain("hdnReportFields", xls.Body)
+
+        ' Deleted from the list, it is gone.
+        Dim del = Submit(s, ran, New Dictionary(Of String, String) From {{"hdnDelete", intReportID.ToString}, {"hdnExport", ""}})
+        Assert.True(del.Status = 200, del.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)))
+        Assert.DoesNotContain("CmdRowSelected(" & intReportID.ToString & ");", del.Body)
+    End Sub
+
 End Class
