@@ -109,6 +109,47 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
+    Public Sub J66_SystemLabel_CustomTextEditedInTheList()
+        Using u As New CrmUser
+            Dim intLabelID = 90000 + New Random().Next(9999)
+            Dim strSystem = "Label " & u.Username
+            Try
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMSystemLabels (LabelID, SystemLabel, DefaultLabel, CustomLabel) VALUES (@p0, @p1, N'Organisation', N'Organisation')", intLabelID, strSystem)
+                Assert.Contains("crmsystemlabels_list.aspx", CrmUser.Ok(u.Session.Get("crmsystemlabelsmain.aspx")).Body)
+                Dim list = CrmUser.Ok(u.Session.Get("crmsystemlabels_list.aspx"))
+                ' The row's Edit button, then its text box and Update button.
+                Dim strEdit = Text.RegularExpressions.Regex.Match(list.Body, "(?s)" & strSystem & ".*?<input[^>]*name=""([^""]*)""[^>]*value=""Edit""").Groups(1).Value
+                Assert.NotEqual("", strEdit)
+                list = CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {{strEdit, "Edit"}}))
+                Dim strBox = Text.RegularExpressions.Regex.Match(list.Body, "name=""([^""]*txtCustomLabel)""").Groups(1).Value
+                Dim strUpdate = Text.RegularExpressions.Regex.Match(list.Body, "<input[^>]*name=""([^""]*)""[^>]*value=""Update""").Groups(1).Value
+                Assert.NotEqual("", strBox)
+                list = CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {{strBox, "Company"}, {strUpdate, "Update"}}))
+                Assert.Equal("Company", CStr(BelroLorFixture.Scalar("SELECT CustomLabel FROM tbl_VCRMSystemLabels WHERE LabelID = @p0", intLabelID)))
+                Assert.Contains("Company", list.Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMSystemLabels WHERE LabelID = @p0", intLabelID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J66_SecurityGroupsPicker_SplitsTheRecordsProfiles()
+        Using u As New CrmUser
+            ' The contact is in profile 1 (CrmUser): listed as current, the others as available.
+            Dim page = CrmUser.Ok(u.Session.Get("crm_security_groups.aspx?updatefield=hdnGroupOwnerIDList&ParentTypeID=2&ParentID=" & u.ContactID.ToString))
+            Dim strCurrent = Text.RegularExpressions.Regex.Match(page.Body, "(?s)<select[^>]*name=""lstCurrentProfiles""[^>]*>(.*?)</select>").Groups(1).Value
+            Dim strAvailable = Text.RegularExpressions.Regex.Match(page.Body, "(?s)<select[^>]*name=""lstAvailableProfiles""[^>]*>(.*?)</select>").Groups(1).Value
+            Assert.Contains("value=""1""", strCurrent)
+            Assert.DoesNotContain("value=""1""", strAvailable)
+            Assert.Contains("""hdnGroupOwnerIDList""", page.Body)
+            ' An owner list given by the caller wins over the stored one.
+            page = CrmUser.Ok(u.Session.Get("crm_security_groups.aspx?updatefield=x&OwnerList=0"))
+            Assert.DoesNotContain("value=""1""", Text.RegularExpressions.Regex.Match(page.Body, "(?s)<select[^>]*name=""lstCurrentProfiles""[^>]*>(.*?)</select>").Groups(1).Value)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J66_SecurityProfile_AddedGivenRightsAndRemoved()
         Using u As New CrmUser
             Dim strName = "Profile " & u.Username
