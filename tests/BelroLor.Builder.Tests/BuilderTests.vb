@@ -170,4 +170,26 @@ Public Class BuilderTests
         Assert.DoesNotContain("CmdRowSelected(" & intReportID.ToString & ");", del.Body)
     End Sub
 
+    <Fact>
+    Public Sub CrmReport_SavedAndReopened_KeepsDefinition()
+        Dim s = SignedIn()
+        Dim strName = "Contacts by town " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strXml = "<Report><SQL>SELECT ContactID FROM tbl_VCRMContact</SQL></Report>"
+
+        ' A new CRM report, saved by the administrator; the page then closes its window.
+        Dim r = s.Get("crm_manage_report.aspx")
+        Assert.True(r.Status = 200, r.Body)
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
+            {"txtReportName", strName}, {"lstType", "1"}, {"cboxStatus", "on"}, {"txtDescription", "CRM contacts"}, {"txtReport", strXml}})
+        Assert.Equal(302, saved.Status)
+        Assert.EndsWith("close.htm", saved.Location)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("SELECT ReportID FROM tbl_Reports WHERE ReportName = @p0 AND Security = 1 AND Status = 1", strName))
+
+        ' Reopened, the form holds the report and its security level.
+        r = s.Get("crm_manage_report.aspx?reportid=" & intReportID.ToString)
+        Assert.Equal(intReportID.ToString, Field(r, "txtReportID"))
+        Assert.Contains(Net.WebUtility.HtmlEncode(strXml), r.Body)
+        Assert.Matches("<option selected=""selected"" value=""1"">Administrator</option>", r.Body)
+    End Sub
+
 End Class
