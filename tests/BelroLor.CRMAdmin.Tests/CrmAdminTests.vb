@@ -187,6 +187,23 @@ Public Class CrmAdminTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NonAdministrator_RefusedTheAdministratorsPages()
+        Using u As New CrmUser
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET UserType = 2 WHERE UserID = @p0", u.UserID)
+            For Each strPage In {"events_category.aspx", "manage-events.aspx", "list.aspx", "eventsmain.aspx"}
+                Dim r = u.Session.Get(strPage)
+                Assert.True(r.Status = 302 AndAlso r.Location.Contains("denied.aspx"), strPage & " " & r.Status.ToString & " " & r.Location)
+            Next
+            For Each strPage In {"crmsecprofile_list.aspx", "crmsecprofile_settings.aspx?spid=1"}
+                Dim r = u.Session.Get(strPage)
+                Assert.True(r.Status = 302 AndAlso r.Location.Contains("crm_denied.aspx"), strPage & " " & r.Status.ToString & " " & r.Location)
+            Next
+            ' The profile page shows, but its Save is disabled.
+            Assert.Matches("<input[^>]*name=""btnUpdate""[^>]*disabled", CrmUser.Ok(u.Session.Get("CRMSecProfile.aspx")).Body)
+        End Using
+    End Sub
+
     ''' <summary>A page with one more field for CrmUser.PostFile (which posts the hidden inputs and the file).</summary>
     Private Shared Function WithField(r As BelroLorSession.Reply, strName As String, strValue As String) As BelroLorSession.Reply
         Return New BelroLorSession.Reply With {.Status = r.Status, .Location = r.Location, .Page = r.Page,
