@@ -76,6 +76,40 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
+    Public Sub J33_EventTweet_LeftInTheAuditLogForObnoTia()
+        Using u As New CrmUser
+            Dim strTitle = "Tweeted " & u.Username
+            Try
+                BelroLorFixture.Scalar("INSERT INTO tbl_EventCategories (CategoryTitle, TwitterTo, TwitterSubject, TwitterBody) VALUES (@p0, N'tweets@example.org', 1, 1)", strTitle)
+                Dim intCatID = CInt(BelroLorFixture.Scalar("SELECT CategoryID FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle))
+                BelroLorFixture.Scalar("INSERT INTO tbl_Events (EventTitle, EventItem, EventStartDate, EventEndDate, CategoryID, QueueID, EventPublish) VALUES (@p0, N'Free entry.', GETDATE(), DATEADD(hour, 1, GETDATE()), @p1, 1, 0)", strTitle, intCatID)
+                Dim intID = CInt(BelroLorFixture.Scalar("SELECT EventID FROM tbl_Events WHERE EventTitle = @p0", strTitle))
+                ' Saved again with the tweet box ticked: an "Event Tweet" entry (action -50) to be sent.
+                Dim page = CrmUser.Ok(u.Session.Get("manage-events.aspx?eventid=" & intID.ToString))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"lstCategory", intCatID.ToString}, {"cboxTweet", "on"}}))
+                Using c As New SqlConnection(BelroLorFixture.ConnectionString)
+                    c.Open()
+                    Using cmd As New SqlCommand("SELECT MailTo, Subject, Notes, SendMail FROM tbl_CallAudit WHERE ActionID = -50 AND UserID = @p0", c)
+                        cmd.Parameters.AddWithValue("@p0", u.UserID)
+                        Using r = cmd.ExecuteReader()
+                            Assert.True(r.Read(), "no tweet entry")
+                            Assert.Equal("tweets@example.org", CStr(r("MailTo")))
+                            Assert.Equal(strTitle, CStr(r("Subject")))
+                            Assert.Equal("Free entry.", CStr(r("Notes")))
+                            Assert.Equal(1, CInt(r("SendMail")))
+                        End Using
+                    End Using
+                End Using
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE ActionID = -50 AND UserID = @p0", u.UserID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_EventQueuePublishing WHERE EventID IN (SELECT EventID FROM tbl_Events WHERE EventTitle = @p0)", strTitle)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Events WHERE EventTitle = @p0", strTitle)
+                BelroLorFixture.Scalar("DELETE FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J62_FolderAndDocument_OfAContact()
         Using u As New CrmUser
             Try
