@@ -1,7 +1,5 @@
 ''' <summary>
-''' A skill group in tbl_Groups.
-''' Values set before a save are written to the columns of the same name (or the column named in
-''' ColumnAliases); values read after a load come from the row.
+''' A skill group in tbl_Groups. The callers set GroupID and read GroupName for the record they log.
 ''' </summary>
 Partial Public Class GroupDetails
 
@@ -13,9 +11,10 @@ Partial Public Class GroupDetails
     Public Property GroupID As Integer
     Public Property GroupName As String = String.Empty
 
-    ''' <summary>Writes the values to the row named by GroupID, inserting it when it is new.</summary>
+    ''' <summary>Fills the values from the row named by GroupID; GroupName is "" when there is no such row.</summary>
     Public Sub SetGroupDetails()
-        GroupID = RecordStore.SaveRecord(Me, ConnectionString, TableName, KeyColumn, GroupID, True, ColumnAliases)
+        GroupName = String.Empty
+        RecordStore.LoadRecord(Me, ConnectionString, TableName, KeyColumn, GroupID, ColumnAliases)
     End Sub
 
 End Class

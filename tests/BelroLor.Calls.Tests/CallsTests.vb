@@ -62,13 +62,13 @@ Public Class CallsTests
 
     ' Logs a call on manage_call_rich.aspx as the form posts it (save mode 2: save and close, which leaves it
     ' unlocked; 1: save and stay, the form reloads with the call locked to the user); gives the call's ID.
-    Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2) As Integer
+    Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2, Optional strSkillGroup As String = "1") As Integer
         Dim r = s.Get("manage_call_rich.aspx")
         Assert.True(r.Status = 200, r.Body)
         Dim intCallID = CInt(Field(r, "hdnCallID"))
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
             {"hdnSaveMode", intSaveMode.ToString}, {"txtProblem", strSubject}, {"txtDetails", "Printer on floor 2 shows error 50."},
-            {"lstQueue", "1"}, {"lstSkillGroup", "1"}, {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"},
+            {"lstQueue", "1"}, {"lstSkillGroup", strSkillGroup}, {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"},
             {"lstCallType", "1"}, {"lstReceivedBy", "1"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"},
             {"txtFirstName", "Ann"}, {"txtLastName", "Lee"}, {"txtEmail", "ann.lee@example.com"}, {"txtPhone", "555 0100"}})
         If intSaveMode = 1 Then
@@ -103,6 +103,26 @@ Public Class CallsTests
 
         ' "call logged" in its history
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
+    End Sub
+
+    ' The skill groups as one text, to see that logging a call leaves them as they were.
+    Private Shared Function GroupRows() As String
+        Return CStr(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Groups")) & "|" &
+               CStr(BelroLorFixture.Scalar("SELECT ISNULL(GroupName, '') + '/' + ISNULL(GroupDesc, '') FROM tbl_Groups WHERE GroupID = 1"))
+    End Function
+
+    <Fact>
+    Public Sub LogCall_WithAndWithoutSkillGroup_GroupsUnchangedAndNameInHistory()
+        Dim s = SignedIn()
+        Dim strBefore = GroupRows()
+        Dim intWith = LogCall(s, "Group " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim intWithout = LogCall(s, "No group " & Guid.NewGuid.ToString("N").Substring(0, 8), 2, "0")
+
+        Assert.Equal(strBefore, GroupRows())
+        Assert.EndsWith("|Support/Support", strBefore)
+        ' The "call logged" entry names the call's skill group, or none.
+        Assert.Contains("Skill Group: Support<br>", CStr(BelroLorFixture.Scalar("SELECT Description FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intWith)))
+        Assert.Contains("Skill Group: <br>", CStr(BelroLorFixture.Scalar("SELECT Description FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intWithout)))
     End Sub
 
     <Fact>
