@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="ChangeRequestPolicyService.asmx_VB.vb" Class="BelroLor.ChangeRequestPolicyService" %>

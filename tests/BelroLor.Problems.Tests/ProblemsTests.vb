@@ -1,0 +1,113 @@
+' 009's problem, change request and approval policy pages over HTTP, signed in as the administrator from the data
+' script. The database has no licence key: the pages of modules 12 (Problems) and 13 (Change Requests) that check
+' their module send the user to LicenseRestriction.aspx, which shows the page compiled; the job's own code past
+' that gate is tested through the pages, services and procedures it uses.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class ProblemsTests
+    Private ReadOnly _intAdminID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
+    End Sub
+
+    Private Function SignedIn() As BelroLorSession
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
+    ' selected option (else its first), each text area; then the given fields.
+    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    ' A page of a module without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming the module.
+    Private Shared Sub AssertGate(s As BelroLorSession, strPage As String, strModule As String)
+        Dim r = s.Get(strPage)
+        Assert.True(r.Status = 302 AndAlso r.Location.Contains("LicenseRestriction.aspx"), strPage & ": " & r.Status & " " & r.Body)
+        Dim gate = s.Follow(r)
+        Assert.Equal(200, gate.Status)
+        Assert.Contains("The " & strModule & " module is not included", gate.Body)
+    End Sub
+
+    <Fact>
+    Public Sub ApprovalPolicies_AddEditCheckConflict_BehindTheChangeRequestGate()
+        Dim s = SignedIn()
+        AssertGate(s, "ChangeRequestPolicies.aspx", "Change Requests")
+        Dim strName = "Policy " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strContactID = Guid.NewGuid.ToString
+        Dim ids As New List(Of Integer)
+        For Each intQueueID In {1, 2}
+            Dim form = s.Get("changerequestpolicy.aspx")
+            Assert.True(form.Status = 200, form.Body)
+            Assert.Equal("0", Field(form, "hdnPolicyID"))
+            Dim saved = Submit(s, form, New Dictionary(Of String, String) From {
+                {"txtPolicyName", strName & " q" & intQueueID}, {"lstPolicyType", "2"}, {"cboxEnablePolicy", "on"}, {"lstQueue", intQueueID.ToString},
+                {"lstSkillGroup", "-2"}, {"lstKey1", "-2"}, {"lstKey2", "-2"}, {"lstKey3", "-2"}, {"lstHours", "3"}, {"lstDays", "2"}, {"lstWeeks", "1"},
+                {"lstMinApprovers", "1"}, {"hdnJSONApprovers", "[{""ContactID"":""" & strContactID & """,""FirstName"":""Ann"",""LastName"":""Lee"",""Email"":""ann.lee@example.com"",""IsMandatory"":true,""ProcessingOrder"":1}]"}})
+            Assert.True(saved.Status = 302 AndAlso saved.Location.EndsWith("close.htm"), saved.Body)
+            ids.Add(CInt(BelroLorFixture.Scalar("SELECT PolicyID FROM tbl_ChangeRequestPolicies WHERE PolicyName = @p0", strName & " q" & intQueueID)))
+        Next
+        Assert.Equal(219, CInt(BelroLorFixture.Scalar("SELECT RelativeDueDate FROM tbl_ChangeRequestPolicies WHERE PolicyID = @p0", ids(1))))
+        Assert.Equal("ann.lee@example.com", CStr(BelroLorFixture.Scalar("SELECT Email FROM tbl_ChangeRequestPolicyApprovers WHERE PolicyID = @p0 AND SeqNum = 1", ids(1))))
+
+        ' Edited: the form shows the policy and its approver, and saves the new name without the approver.
+        Dim edit = s.Get("changerequestpolicy.aspx?policyid=" & ids(0))
+        Assert.Equal(ids(0).ToString, Field(edit, "hdnPolicyID"))
+        Assert.Contains(strContactID, edit.Body)
+        Dim edited = Submit(s, edit, New Dictionary(Of String, String) From {{"txtPolicyName", strName & " edited"}, {"hdnJSONApprovers", "[]"}})
+        Assert.Equal(302, edited.Status)
+        Assert.Equal(strName & " edited", CStr(BelroLorFixture.Scalar("SELECT PolicyName FROM tbl_ChangeRequestPolicies WHERE PolicyID = @p0", ids(0))))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestPolicyApprovers WHERE PolicyID = @p0", ids(0))))
+
+        ' The save's conflict check names the policy with the same criteria.
+        Dim conflict = s.Send("ChangeRequestPolicyService.asmx/CheckForPolicyConflict", New Dictionary(Of String, String) From {
+            {"ChangeRequestTypeID", "-2"}, {"QueueID", "2"}, {"GroupID", "-2"}, {"PriorityID", "-2"}, {"Key1", "-2"}, {"key2", "-2"}, {"key3", "-2"},
+            {"ProductTypeID", "-2"}, {"ProductID", "-2"}, {"ServiceAreaID", "-2"}, {"SymptomCodeID", "-2"}})
+        Assert.True(conflict.Status = 200, conflict.Body)
+        Assert.Contains("<ConflictPolicyID>", conflict.Body)
+
+        ' A policy that is not there opens as a new one.
+        Assert.Equal("0", Field(s.Get("changerequestpolicy.aspx?policyid=999999"), "hdnPolicyID"))
+        ' The list and its delete stay behind the module's gate: the policy is still there.
+        AssertGate(s, "ChangeRequestPolicies_list.aspx?del=1&policyid=" & ids(1), "Change Requests")
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestPolicies WHERE PolicyID = @p0", ids(1))))
+    End Sub
+End Class
