@@ -71,13 +71,16 @@ Public Enum AuditType
     UserMaintenance = 102
 End Enum
 
-''' <summary>Audit event ids the services write into the audit log for escalations.</summary>
+''' <summary>
+''' Audit event ids the services write into the audit log for escalations: the ActionIDs 012's mail passes
+''' send to the row's MailTo (a call's 29 beside 26, a task's 75 "Task Escalation Notification").
+''' </summary>
 Public Enum EventType
-    CallEscalation = 200
+    CallEscalation = 29
 End Enum
 
 Public Enum AuditEvents
-    TaskEscalation = 201
+    TaskEscalation = 75
 End Enum
 
 ''' <summary>State of a mail queued in the audit log (0 waits for the mail-out service).</summary>
