@@ -346,8 +346,9 @@ Partial Public Class obnoTia
                     End If 'Send Primary?
 
                     'Change Request Emailed To Client
+                    'Change Request Approver Notification (259), Email Approver (260)
 
-                Case 248, 249
+                Case 248, 249, 259, 260
 
                     'Set the secondary email variables
                     If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("Subject")) Then
