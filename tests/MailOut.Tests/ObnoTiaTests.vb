@@ -203,6 +203,7 @@ Public Class ObnoTiaTests
                         New SqlParameter("@q", MailOutHost.QueueID))
         ' status 4: this approver is still to be notified
         Dim intChangeRequestID = NewChangeRequestForApproval(Unique("New printer fleet"), 1, 4)
+        Dim intMailed = MailOutHost.Mails("approver", "Approval needed").Count
 
         TickLicensed()
 
@@ -213,38 +214,53 @@ Public Class ObnoTiaTests
         Assert.Equal("Dear Ann, please decide.", dt.Rows(0)("Notes"))
         Assert.Equal(2, CInt(MailOutHost.Scalar("SELECT ApprovalStatusID FROM tbl_ChangeRequestApprovalLog WHERE ChangeRequestID = @r AND SeqNum = 2", New SqlParameter("@r", intChangeRequestID))))
         Assert.Equal(2, CInt(ChangeRequestRow(intChangeRequestID)("ApprovalStatusID")))
+
+        ' the mail pass of the next tick sends it to the approver and clears it
+        TickLicensed()
+        Assert.Equal(0, CInt(MailOutHost.Scalar("SELECT SendMail FROM tbl_ChangeRequestAudit WHERE ChangeRequestID = @r AND ActionID = 259", New SqlParameter("@r", intChangeRequestID))))
+        Dim mails = MailOutHost.Mails("approver", "Approval needed")
+        Assert.Equal(intMailed + 1, mails.Count)
+        Assert.Contains(mails, Function(m) m.HtmlBody.Contains("Dear Ann, please decide.") AndAlso m.From.Mailboxes.First().Address = MailOutHost.QueueAddress)
     End Sub
 
     <Fact>
-    Public Sub CallPastItsSLA_IsEscalated()
+    Public Sub CallPastItsSLA_IsEscalatedOnce_AndTheManagerIsMailed()
         ' level 1 of the queue's escalations: calls due within 30 minutes or overdue, to the manager
         MailOutHost.Run("DELETE FROM tbl_QueueEscalations WHERE QueueID = @q; INSERT INTO tbl_QueueEscalations (QueueID, AlertTime, EscalationLevel, Recipients) VALUES (@q, '30', 1, @r)",
                         New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@r", MailOutHost.Address("manager")))
+        MailOutHost.Run("UPDATE tbl_Queues SET ESubject = 'Escalation: [SUBJECT]' WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
+        ' both calls saved as the pages and services save a new call: by number and CallDetails
+        Dim oSystemTools As New SystemTools With {.ConnectionString = MailOutHost.ConnectionString}
         Dim strSubject = Unique("Overdue call")
-        Dim intCallID = NewCall(strSubject, DateTime.Now.AddHours(-3))
-        Dim intLaterCallID = NewCall(Unique("Call due next week"), DateTime.Now.AddDays(7))
-        MailOutHost.Run("INSERT INTO tbl_CallEscalations (CallID, Trigger1, Trigger2) VALUES (@c, 0, 0); INSERT INTO tbl_CallEscalations (CallID, Trigger1, Trigger2) VALUES (@l, 0, 0)",
-                        New SqlParameter("@c", intCallID), New SqlParameter("@l", intLaterCallID))
+        Dim intCallID = oSystemTools.Get_NewCall(False), intLaterCallID = oSystemTools.Get_NewCall(False)
+        For Each c In {New CallDetails With {.CallID = intCallID, .Problem = strSubject, .DueDate = DateTime.Now.AddHours(-3)},
+                       New CallDetails With {.CallID = intLaterCallID, .Problem = Unique("Call due next week"), .DueDate = DateTime.Now.AddDays(7)}}
+            c.ConnectionString = MailOutHost.ConnectionString
+            c.QueueID = MailOutHost.QueueID : c.SiteID = 1 : c.CallStatusID = 1 : c.DateEntered = DateTime.Now
+            Assert.True(c.SetCallDetails())
+        Next
 
         Dim strLog = _svc.LogDuring(AddressOf TickLicensed)
+        TickLicensed()
 
         Assert.Contains("Checking Calls for Escalation Alerts - Enabled", strLog)
         Assert.Equal(1, CInt(MailOutHost.Scalar("SELECT Trigger1 FROM tbl_CallEscalations WHERE CallID = @c", New SqlParameter("@c", intCallID))))
         Assert.Equal(0, CInt(MailOutHost.Scalar("SELECT Trigger1 FROM tbl_CallEscalations WHERE CallID = @c", New SqlParameter("@c", intLaterCallID))))
-        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 200", New SqlParameter("@c", intCallID))
+        ' one notice in the call's history (29, mailed to its MailTo), sent and in the manager's mailbox once
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 29", New SqlParameter("@c", intCallID))
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal(MailOutHost.Address("manager"), dt.Rows(0)("MailTo"))
-        Assert.Equal("This call has passed its SLA.", dt.Rows(0)("Notes"))
-
-        ' the next tick does not escalate it again
-        TickLicensed()
-        Assert.Equal(1, MailOutHost.Rows("SELECT ActionCount FROM tbl_CallAudit WHERE CallID = @c AND ActionID = 200", New SqlParameter("@c", intCallID)).Rows.Count)
+        Assert.Equal(0, CInt(dt.Rows(0)("SendMail")))
+        Dim mails = MailOutHost.Mails("manager", "Escalation: " & strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Contains("This call has passed its SLA.", mails(0).HtmlBody)
     End Sub
 
     <Fact>
-    Public Sub TaskPastItsEscalationTime_IsEscalated()
-        MailOutHost.Run("UPDATE tbl_Queues SET AENSubject = 'Task overdue', AENMessage = 'A task has reached its escalation time.' WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
-        Dim intCallID = NewCall(Unique("Call with a late task"))
+    Public Sub TaskPastItsEscalationTime_IsEscalated_AndTheManagerIsMailed()
+        MailOutHost.Run("UPDATE tbl_Queues SET AENSubject = 'Task overdue: [SUBJECT]', AENMessage = 'A task has reached its escalation time.' WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
+        Dim strSubject = Unique("Call with a late task")
+        Dim intCallID = NewCall(strSubject)
         Dim intTaskID = NextID("tbl_Actions", "TaskID")
         MailOutHost.Run("INSERT INTO tbl_Actions (TaskID, CallID, RecordID, RecordTypeID, ActionTitle, ActionStatusID, SiteID, DateEntered) VALUES (@t, @c, @c, 1, 'Late task', 2, 1, GETDATE())",
                         New SqlParameter("@t", intTaskID), New SqlParameter("@c", intCallID))
@@ -253,15 +269,20 @@ Public Class ObnoTiaTests
                         New SqlParameter("@r", MailOutHost.Address("manager")))
 
         Dim strLog = _svc.LogDuring(AddressOf TickLicensed)
+        TickLicensed()
 
         Assert.Contains("Checking Tasks for Escalation Alerts - Enabled", strLog)
         Dim r = MailOutHost.Rows("SELECT TriggerStatus1, TriggerStatus2 FROM tbl_ActionEscalations WHERE TaskID = @t", New SqlParameter("@t", intTaskID)).Rows(0)
         Assert.Equal(1, CInt(r("TriggerStatus1")))
         Assert.Equal(0, CInt(r("TriggerStatus2")))
-        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_ActionAudit WHERE TaskID = @t AND ActionID = 201", New SqlParameter("@t", intTaskID))
+        ' one notice (75, a task's escalation notification), sent and in the manager's mailbox
+        Dim dt = MailOutHost.Rows("SELECT * FROM tbl_ActionAudit WHERE TaskID = @t AND ActionID = 75", New SqlParameter("@t", intTaskID))
         Assert.Equal(1, dt.Rows.Count)
         Assert.Equal(MailOutHost.Address("manager"), dt.Rows(0)("MailTo"))
-        Assert.Equal("Task overdue", dt.Rows(0)("Subject"))
+        Assert.Equal(0, CInt(dt.Rows(0)("SendMail")))
+        Dim mails = MailOutHost.Mails("manager", "Task overdue: " & strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Contains("A task has reached its escalation time.", mails(0).HtmlBody)
     End Sub
 
     <Fact>
