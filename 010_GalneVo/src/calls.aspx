@@ -45,8 +45,8 @@
         <asp:DataGrid ID="dgCalls" runat="server" AutoGenerateColumns="False" OnItemDataBound="CheckCall" CellPadding="3">
             <Columns>
                 <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgAttachment" runat="server" /></ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="CallID" HeaderText="ID" />
-                <asp:TemplateColumn><ItemTemplate><asp:Label ID="callDesc" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn HeaderText="Subject"><ItemTemplate><asp:Label ID="callDesc" runat="server" /></ItemTemplate></asp:TemplateColumn>
+                <asp:BoundColumn DataField="CallID" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="callStatus" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn Visible="False" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="alert" runat="server" /></ItemTemplate></asp:TemplateColumn>

@@ -198,7 +198,8 @@ Public Class calls
                 intPageNum = 1
             End If
 
-            If intPageNum > intMaxPages Then
+            ' The page count of an empty list (0) does not hold the next list, e.g. after the status changes.
+            If intMaxPages > 0 And intPageNum > intMaxPages Then
                 intPageNum = intMaxPages
             End If
 
@@ -229,6 +230,10 @@ Public Class calls
             intPageNum = 0
             Me.ltSysMsg.Text = "<br>&nbsp;<b>No Records To Display</b>"
             Me.dgCalls.Visible = False
+        Else
+            ' The message and the hidden grid of an empty list are kept in view state: undo them.
+            Me.ltSysMsg.Text = ""
+            Me.dgCalls.Visible = True
         End If
 
         Me.txtEmailClient.Value = intClientEmailClient.ToString
