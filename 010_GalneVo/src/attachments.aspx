@@ -12,7 +12,8 @@
     </script>
 </head>
 <body id="pgBody" runat="server">
-    <form id="Form1" method="post" runat="server">
+    <form id="Form1" method="post" enctype="multipart/form-data" runat="server">
+        <input type="file" id="filAttachment" name="filAttachment" onchange="document.forms[0].submit();" />
         <input type="hidden" id="hdnPageMode" runat="server" />
         <input type="hidden" id="hdnDelFilename" runat="server" />
         <input type="hidden" name="callid" value="<%= _intCallID %>" />

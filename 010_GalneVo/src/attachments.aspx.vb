@@ -95,6 +95,9 @@ Public Class attachments
                 End If
                 hdnDelFilename.Value = ""
                 hdnPageMode.Value = 0
+            ElseIf Request.Files.Count > 0 AndAlso Request.Files(0).FileName <> "" Then
+                ' A file chosen in the page's file box is staged in the update folder.
+                Add_Attachment(_strUpdateGUID, _intCallID, Request.Files(0))
             End If
 
             Show_Attachments(_intCallID, _strUpdateGUID)
@@ -171,6 +174,15 @@ Public Class attachments
         Catch ex
         End Try
         ' Returns True even when the path check fails or the delete throws.
+        Return True
+    End Function
+
+    Public Function Add_Attachment(ByVal _strUpdateGUID As String, ByVal _intCallID As Integer, ByVal objFile As HttpPostedFile) As Boolean
+        Dim strFolderpath As String = strUploadPath & String.Concat(_strUpdateGUID, "_", _intCallID.ToString, "\")
+        If Not IsInsideUploadPath(strFolderpath) Then Return False
+        Directory.CreateDirectory(strFolderpath)
+        ' Some browsers send the client's full path: only its last segment is kept.
+        objFile.SaveAs(strFolderpath & Path.GetFileName(Replace(objFile.FileName, "\", "/")))
         Return True
     End Function
 
