@@ -14,6 +14,10 @@
         }
         function cmdSend() { el('txtHTMLDocument').value = el('IxvadorEditFrame').innerHTML; document.forms['editor'].submit(); }
         function cmdCheckEmail(box) { return true; }
+        // The menu's items (portal_menu.xml), as main.aspx has them: a new call opens in this window.
+        function cmdNewCall() { location.href = 'SendEmail.aspx'; }
+        function cmdHotNews() { window.open('HotNews.aspx', 'hotnews', 'width=800,height=600,resizable=yes,scrollbars=yes'); }
+        function cmdAttach() { var f = frames['frmAttachments'].document.getElementById('filAttachment'); if (f) f.click(); }
     </script>
 </head>
 <body onload="initialise();">
@@ -27,7 +31,7 @@
             <tr>
                 <td id="tdButtonSend" runat="server"><div id="divButtonSend" runat="server"><input type="button" id="btnSubmit" runat="server" value="Send" onclick="cmdSend();" /></div></td>
                 <td id="tdSpacer1" runat="server"><div id="divSpacer1" runat="server"></div></td>
-                <td><div id="divAttachment" runat="server"><img id="imgAttachment" runat="server" src="images/attachments.gif" alt="Attachments" /></div>
+                <td><div id="divAttachment" runat="server"><img id="imgAttachment" runat="server" src="images/attachments.gif" alt="Attachments" onclick="cmdAttach();" style="cursor:pointer" /></div>
                     <div id="divAttachmentSpacer" runat="server"><img id="imgAttachmentSpacer" runat="server" src="images/spacer.gif" alt="" /></div></td>
             </tr>
             <tr><td><button id="btnFrom" runat="server" type="button">From</button></td><td colspan="2"><asp:TextBox ID="txtFrom" runat="server" Columns="60" /></td></tr>
