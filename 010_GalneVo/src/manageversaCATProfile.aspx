@@ -14,14 +14,6 @@
         <input type="hidden" id="hdnPassword" runat="server" />
         <input type="hidden" id="pwdupdate" runat="server" />
         <input type="hidden" id="hdnCID" runat="server" />
-        <input type="hidden" id="hdnEmployeeNumber" runat="server" />
-        <input type="hidden" id="hdnOrgLevel1" runat="server" />
-        <input type="hidden" id="hdnOrgLevel2" runat="server" />
-        <input type="hidden" id="hdnOrgLevel3" runat="server" />
-        <input type="hidden" id="hdnOrgLevel4" runat="server" />
-        <input type="hidden" id="hdnSite" runat="server" />
-        <input type="hidden" id="hdnCostCentre" runat="server" />
-        <input type="hidden" id="hdnComputerNumber" runat="server" />
         <table>
             <tr><td>Username</td><td><asp:TextBox ID="txtUsername" runat="server" /></td></tr>
             <tr><td>Can log on</td><td><asp:CheckBox ID="cbLog" runat="server" /></td></tr>

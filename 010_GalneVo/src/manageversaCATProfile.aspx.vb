@@ -75,14 +75,14 @@ Public Class manageversaCATProfile
             txtJobTitle.Text = oIxvadorCATContacts.JobTitle
             txtCompany.Text = oIxvadorCATContacts.Company
 
-            hdnEmployeeNumber.Value = oIxvadorCATContacts.EmployeeNumber
-            hdnOrgLevel1.Value = oIxvadorCATContacts.BOrg1
-            hdnOrgLevel2.Value = oIxvadorCATContacts.BOrg2
-            hdnOrgLevel3.Value = oIxvadorCATContacts.BOrg3
-            hdnOrgLevel4.Value = oIxvadorCATContacts.BOrg4
-            hdnSite.Value = oIxvadorCATContacts.Site
-            hdnCostCentre.Value = oIxvadorCATContacts.CostCentre
-            hdnComputerNumber.Value = oIxvadorCATContacts.ComputerNum
+            txtEmployeeNumber.Value = oIxvadorCATContacts.EmployeeNumber
+            txtOrgLevel1.Value = oIxvadorCATContacts.BOrg1
+            txtOrgLevel2.Value = oIxvadorCATContacts.BOrg2
+            txtOrgLevel3.Value = oIxvadorCATContacts.BOrg3
+            txtOrgLevel4.Value = oIxvadorCATContacts.BOrg4
+            txtSite.Value = oIxvadorCATContacts.Site
+            txtCostCentre.Value = oIxvadorCATContacts.CostCentre
+            txtComputerNumber.Value = oIxvadorCATContacts.ComputerNum
 
             txtStreet.Text = oIxvadorCATContacts.Street
             txtCity.Text = oIxvadorCATContacts.City
@@ -129,14 +129,14 @@ Public Class manageversaCATProfile
         oIxvadorCATContacts.KnownAs = txtKnownAs.Text
         oIxvadorCATContacts.Company = txtCompany.Text
         oIxvadorCATContacts.JobTitle = txtJobTitle.Text
-        oIxvadorCATContacts.EmployeeNumber = hdnEmployeeNumber.Value
-        oIxvadorCATContacts.BOrg1 = hdnOrgLevel1.Value
-        oIxvadorCATContacts.BOrg2 = hdnOrgLevel2.Value
-        oIxvadorCATContacts.BOrg3 = hdnOrgLevel3.Value
-        oIxvadorCATContacts.BOrg4 = hdnOrgLevel4.Value
-        oIxvadorCATContacts.Site = hdnSite.Value
-        oIxvadorCATContacts.CostCentre = hdnCostCentre.Value
-        oIxvadorCATContacts.ComputerNum = hdnComputerNumber.Value
+        oIxvadorCATContacts.EmployeeNumber = txtEmployeeNumber.Value
+        oIxvadorCATContacts.BOrg1 = txtOrgLevel1.Value
+        oIxvadorCATContacts.BOrg2 = txtOrgLevel2.Value
+        oIxvadorCATContacts.BOrg3 = txtOrgLevel3.Value
+        oIxvadorCATContacts.BOrg4 = txtOrgLevel4.Value
+        oIxvadorCATContacts.Site = txtSite.Value
+        oIxvadorCATContacts.CostCentre = txtCostCentre.Value
+        oIxvadorCATContacts.ComputerNum = txtComputerNumber.Value
         oIxvadorCATContacts.Street = txtStreet.Text
         oIxvadorCATContacts.City = txtCity.Text
         oIxvadorCATContacts.State = txtState.Text
