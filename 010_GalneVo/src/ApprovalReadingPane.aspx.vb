@@ -85,7 +85,9 @@ Public Class ApprovalReadingPane
 
             oDateFormat.Region = intRegion
             strDateEntered = oDateFormat.DisplayFormat(oChangeRequestDetails.DateEntered)
-            strDueDate = oDateFormat.DisplayFormat(oChangeRequestDetails.DueDate)
+            If oChangeRequestDetails.DueDate <> #12:00:00 AM# Then
+                strDueDate = oDateFormat.DisplayFormat(oChangeRequestDetails.DueDate)
+            End If
             If oChangeRequestDetails.EstSolDate = #12:00:00 AM# Then
                 strEstSolDate = ""
             Else

@@ -233,7 +233,9 @@ Public Class ReadingPane
 
 				oDateFormat.Region = intRegion
 				strDateEntered = oDateFormat.DisplayFormat(oCallDetails.DateEntered)
-				strDueDate = oDateFormat.DisplayFormat(oCallDetails.DueDate)
+				If oCallDetails.DueDate <> CDate(Nothing) Then
+					strDueDate = oDateFormat.DisplayFormat(oCallDetails.DueDate)
+				End If
 				If oCallDetails.EstSolDate = CDate(Nothing) Then
 					strEstSolDate = ""
 				Else
