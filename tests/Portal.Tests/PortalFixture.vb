@@ -114,7 +114,8 @@ Public Class PortalSession
         Return Send(page, Nothing)
     End Function
 
-    Public Function Send(page As String, fields As Dictionary(Of String, String)) As Reply
+    ''' <summary>Posts the fields, with the file (field name, file name, text) as a form with a file box sends it when one is given.</summary>
+    Public Function Send(page As String, fields As Dictionary(Of String, String), Optional file As Tuple(Of String, String, String) = Nothing) As Reply
         Dim req = CType(WebRequest.Create(Url(page)), HttpWebRequest)
         req.AllowAutoRedirect = False
         req.CookieContainer = Cookies
@@ -123,6 +124,17 @@ Public Class PortalSession
             req.Method = "POST"
             req.ContentType = "application/x-www-form-urlencoded"
             Dim data = Encoding.UTF8.GetBytes(String.Join("&", fields.Select(Function(kv) Uri.EscapeDataString(kv.Key) & "=" & Uri.EscapeDataString(kv.Value))))
+            If file IsNot Nothing Then
+                Dim b = "portaltest" & Guid.NewGuid.ToString("N")
+                req.ContentType = "multipart/form-data; boundary=" & b
+                Dim body As New StringBuilder
+                For Each kv In fields
+                    body.Append("--" & b & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+                Next
+                body.Append("--" & b & vbCrLf & "Content-Disposition: form-data; name=""" & file.Item1 & """; filename=""" & file.Item2 & """" & vbCrLf &
+                            "Content-Type: text/plain" & vbCrLf & vbCrLf & file.Item3 & vbCrLf & "--" & b & "--" & vbCrLf)
+                data = Encoding.UTF8.GetBytes(body.ToString())
+            End If
             Using s = req.GetRequestStream()
                 s.Write(data, 0, data.Length)
             End Using
@@ -153,7 +165,7 @@ Public Class PortalSession
     End Function
 
     ''' <summary>Posts a page's form back: its hidden fields (view state and the page's own) plus the given fields.</summary>
-    Public Function PostBack(page As String, html As String, fields As Dictionary(Of String, String)) As Reply
+    Public Function PostBack(page As String, html As String, fields As Dictionary(Of String, String), Optional file As Tuple(Of String, String, String) = Nothing) As Reply
         Dim form As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(html, "<input[^>]*type=""hidden""[^>]*>")
             Dim name = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
@@ -162,7 +174,7 @@ Public Class PortalSession
         For Each kv In fields
             form(kv.Key) = kv.Value
         Next
-        Return Send(page, form)
+        Return Send(page, form, file)
     End Function
 End Class
 

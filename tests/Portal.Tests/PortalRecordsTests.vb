@@ -53,6 +53,46 @@ Public Class PortalRecordsTests
     End Sub
 
     <Fact>
+    Public Sub StatusFilter_ReturnsToCurrentCallsAfterAnEmptyStatus()
+        NewCall("Open call " & _tag, 1)
+        Dim s = LoggedOn()
+
+        Dim closed = s.PostBack("calls.aspx", s.Get("calls.aspx").Body, New Dictionary(Of String, String) From {{"txtCallStatusID", "3"}, {"txtPageNum", "1"}})
+        Assert.Contains("No Records To Display", closed.Body)
+        Dim current = s.PostBack("calls.aspx", closed.Body, New Dictionary(Of String, String) From {{"txtCallStatusID", "0"}, {"txtPageNum", "1"}})
+        Assert.Contains("Open call " & _tag, current.Body)
+        Assert.DoesNotContain("No Records To Display", current.Body)
+    End Sub
+
+    <Fact>
+    Public Sub CallList_SortsByCallNumberAndByLoggedDate()
+        Dim intLater = NewCall("Logged later " & _tag, 1)
+        Dim intEarlier = NewCall("Logged earlier " & _tag, 1)
+        PortalFixture.Scalar("UPDATE tbl_Calls SET DateEntered = @p0 WHERE CallID = @p1", Date.Now.AddDays(-3), intEarlier)
+        Dim s = LoggedOn()
+
+        Dim list = s.Get("calls.aspx")
+        Assert.Matches(">Logged later " & _tag & "</span></td><td>" & intLater & "</td>", list.Body)
+        Dim byLogged = s.PostBack("calls.aspx", list.Body, New Dictionary(Of String, String) From {{"txtOrderByID", "10"}})
+        Assert.True(byLogged.Body.IndexOf("Logged earlier " & _tag) < byLogged.Body.IndexOf("Logged later " & _tag))
+        Dim byNumber = s.PostBack("calls.aspx", byLogged.Body, New Dictionary(Of String, String) From {{"txtOrderByID", "-1"}})
+        Assert.True(byNumber.Body.IndexOf("Logged earlier " & _tag) < byNumber.Body.IndexOf("Logged later " & _tag))
+    End Sub
+
+    <Fact>
+    Public Sub ReadingPane_ShowsTheCallsQueuePriorityAndAssignee()
+        Dim intCall = NewCall("Assigned call " & _tag, 1)
+        PortalFixture.Scalar("UPDATE tbl_Calls SET UserID = 1, PriorityID = 3, DueDate = NULL WHERE CallID = @p0", intCall)
+        Dim strLabel = Function(n As Integer) CStr(PortalFixture.Scalar("SELECT CustomLabel FROM tbl_SystemLabels WHERE SystemLabel = @p0", "SysLabel" & n))
+
+        Dim pane = LoggedOn().Get("ReadingPane.aspx?callid=" & intCall).Body
+        Assert.Contains(">" & strLabel(8) & "</span></td><td>" & CStr(PortalFixture.Scalar("SELECT QueueName FROM tbl_Queues WHERE QueueID = 1")) & "</td>", pane)
+        Assert.Contains(">" & strLabel(11) & "</span></td><td>3</td>", pane)
+        Assert.Contains(">" & strLabel(10) & "</span></td><td>" & CStr(PortalFixture.Scalar("SELECT FirstName + N' ' + LastName FROM tbl_Users WHERE UserID = 1")) & "</td>", pane)
+        Assert.Contains("<td>Due</td><td></td>", pane)
+    End Sub
+
+    <Fact>
     Public Sub CallAttachment_IsListedAndDownloadedByItsOwnerOnly()
         Dim intCall = NewCall("With log file " & _tag, 1)
         Dim intAction = 900000 + intCall
@@ -91,6 +131,7 @@ Public Class PortalRecordsTests
         Dim pane = s.Get("ApprovalReadingPane.aspx?changerequestid=" & intCR)
         Assert.Equal(200, pane.Status)
         Assert.Contains("Replace the old printer", pane.Body)
+        Assert.Contains("<td>" & CStr(PortalFixture.Scalar("SELECT QueueName FROM tbl_Queues WHERE QueueID = 1")) & "</td>", pane.Body)
         Assert.Contains("Ordered " & _tag, pane.Body)
         Assert.Contains("Approved by finance " & _tag, pane.Body)
     End Sub
@@ -118,11 +159,12 @@ Public Class PortalRecordsTests
         Assert.NotEqual("", strGuid)
         Dim strFolder = "/tmp/galnevo-uploads/" & strGuid & "_0/"
         Directory.CreateDirectory(strFolder)
-        File.WriteAllText(strFolder & "keep-" & _tag & ".txt", "kept")
         File.WriteAllText(strFolder & "drop-" & _tag & ".txt", "dropped")
 
         Dim list = s.Get("attachments.aspx?callid=0&updateguid=" & strGuid)
+        list = s.PostBack("attachments.aspx", list.Body, New Dictionary(Of String, String), Tuple.Create("filAttachment", "keep-" & _tag & ".txt", "kept"))
         Assert.Contains("keep-" & _tag & ".txt", list.Body)
+        Assert.Equal("kept", File.ReadAllText(strFolder & "keep-" & _tag & ".txt"))
         Dim afterDelete = s.PostBack("attachments.aspx", list.Body, New Dictionary(Of String, String) From {
             {"hdnPageMode", "-1"}, {"hdnDelFilename", "drop-" & _tag & ".txt"}})
         Assert.DoesNotContain("drop-" & _tag & ".txt", afterDelete.Body)
@@ -139,15 +181,20 @@ Public Class PortalRecordsTests
 
     <Fact>
     Public Sub PortalProfile_SavesDetailsAndANewPassword()
+        PortalFixture.Scalar("UPDATE tbl_ClientAccess SET EmployeeNumber = N'E-77', BOrg2 = N'Finance' WHERE Username = @p0", _user)
         Dim s = LoggedOn()
         Dim page = s.Get("manageversaCATProfile.aspx")
         Assert.Equal(200, page.Status)
         Assert.Contains("value=""Clerk""", page.Body)
+        Assert.Matches("id=""txtEmployeeNumber""[^>]*value=""E-77""", page.Body)
+        Assert.Matches("id=""txtOrgLevel2""[^>]*value=""Finance""", page.Body)
 
         Dim r = s.PostBack("manageversaCATProfile.aspx", page.Body, New Dictionary(Of String, String) From {
             {"txtFirstName", "Gus"}, {"txtLastName", "Client"}, {"txtJobTitle", "Manager"}, {"txtCity", "York"},
-            {"txtNewPassword", "new-" & _tag}, {"txtConfirmPassword", "new-" & _tag}})
+            {"txtNewPassword", "new-" & _tag}, {"txtConfirmPassword", "new-" & _tag}, {"txtEmployeeNumber", "E-77"}, {"txtOrgLevel2", "Finance"}, {"txtCostCentre", "CC-9"}})
         Assert.Equal(302, r.Status)
+        Assert.Equal("CC-9", CStr(PortalFixture.Scalar("SELECT CostCentre FROM tbl_ClientAccess WHERE Username = @p0", _user)))
+        Assert.Equal("E-77", CStr(PortalFixture.Scalar("SELECT EmployeeNumber FROM tbl_ClientAccess WHERE Username = @p0", _user)))
         Assert.Equal("Manager", CStr(PortalFixture.Scalar("SELECT JobTitle FROM tbl_ClientAccess WHERE Username = @p0", _user)))
         Assert.Equal("York", CStr(PortalFixture.Scalar("SELECT BCity FROM tbl_ClientAccess WHERE Username = @p0", _user)))
         LoggedOn("new-" & _tag)

@@ -102,6 +102,22 @@ Public Class PortalTests
     End Sub
 
     <Fact>
+    Public Sub MenuItems_CallFunctionsOfThePageThatShowsThem()
+        NewClient("gil" & _tag, "pw-" & _tag, "gil" & _tag & "@portal.example")
+        Dim s As New PortalSession
+        Assert.Equal(302, LogOn(s, "gil" & _tag, "pw-" & _tag).Status)
+
+        For Each strPage In {"main.aspx", "SendEmail.aspx"}
+            Dim body = s.Get(strPage).Body
+            Dim items = Text.RegularExpressions.Regex.Matches(body, "onclick=""(cmd\w+)\(")
+            Assert.True(items.Count >= 2, strPage)
+            For Each m As Text.RegularExpressions.Match In items
+                Assert.Contains("function " & m.Groups(1).Value & "(", body)
+            Next
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ReplyToOwnCall_IsMailedWithTheCallTag_AndAnotherClientsCallIsDenied()
         NewClient("ivy" & _tag, "pw-" & _tag, "ivy" & _tag & "@portal.example")
         Dim intOwn = NewCall("ivy" & _tag & "@portal.example", "VPN drops " & _tag, "every hour")
