@@ -508,7 +508,7 @@ Public Class Executor
     ''' <summary>Runs one translated statement in PostgreSQL and sends its rows or rowcount.</summary>
     Private Sub RunQuery(toks As List(Of Token), sc As Scope, curCmd As Integer)
         sc.Seen.Clear()
-        If toks.Any(Function(t) t.IsWord("UNION")) Then toks = BitLiteralsInUnion(toks)
+        If toks.Any(Function(t) t.IsWord("UNION")) Then toks = SortedUnion(BitLiteralsInUnion(toks))
         Dim sql = Translator.Translate(toks, sc)
         LastSql = sql
         Using cmd As New NpgsqlCommand(sql, Pg)
@@ -788,6 +788,32 @@ Public Class Executor
                 End If
             Next
         End If
+        Return res
+    End Function
+
+    ''' <summary>SELECT ... UNION SELECT ... without ORDER BY: SQL Server removes the duplicates by sorting the
+    ''' rows, so they come out in the order of their columns; PostgreSQL hashes them and gives them in any order.
+    ''' Such a query is sorted by each column of its select list in turn.</summary>
+    Private Shared Function SortedUnion(toks As List(Of Token)) As List(Of Token)
+        If toks.Count = 0 OrElse Not toks(0).IsWord("SELECT") Then Return toks
+        Dim depth = 0, items = 1, listEnd = -1, dedup = False
+        For k = 1 To toks.Count - 1
+            If toks(k).IsOp("(") Then depth += 1
+            If toks(k).IsOp(")") Then depth -= 1
+            If depth <> 0 Then Continue For
+            If toks(k).IsWord("ORDER", "INTO", "TOP") OrElse toks(k).IsOp("*") AndAlso listEnd < 0 Then Return toks
+            If toks(k).IsWord("UNION") AndAlso Not (k + 1 < toks.Count AndAlso toks(k + 1).IsWord("ALL")) Then dedup = True
+            If listEnd < 0 AndAlso toks(k).IsWord("FROM", "UNION") Then listEnd = k
+            If listEnd < 0 AndAlso toks(k).IsOp(",") Then items += 1
+        Next
+        If Not dedup Then Return toks
+        Dim res As New List(Of Token)(toks)
+        res.Add(New Token(TokKind.Ident, "ORDER", 0))
+        res.Add(New Token(TokKind.Ident, "BY", 0))
+        For n = 1 To items
+            If n > 1 Then res.Add(New Token(TokKind.Op, ",", 0))
+            res.Add(New Token(TokKind.Num, CStr(n), 0))
+        Next
         Return res
     End Function
 
