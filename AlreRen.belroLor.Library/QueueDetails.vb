@@ -7,7 +7,7 @@ Partial Public Class QueueDetails
 
     Private Const TableName As String = "tbl_Queues"
     Private Const KeyColumn As String = "QueueID"
-    Private Const ColumnAliases As String = ""
+    Private Const ColumnAliases As String = "QueueDesc=QueueDescription"
 
     Public Property ConnectionString As String = String.Empty
     Public Property AENMessage As String = String.Empty

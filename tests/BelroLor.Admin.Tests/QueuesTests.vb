@@ -40,7 +40,7 @@ Public Class QueuesTests
             {"lstEndHour", "18"}, {"txtDisplayLabel1", "Critical"}, {"txtNumMins1", "60"}}))
         ' saved: the page answers with a script that closes it
         Assert.Matches("^<script>[^<]*window\.close\(\);", saved.Body)
-        Assert.Equal("Second line support", Str("SELECT QueueDescription FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
+        Assert.Equal("Second line support", Str("SELECT QueueDesc FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
         Assert.Equal("support@example.com", Str("SELECT PrimaryAddress FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
         Assert.Equal(18, Int("SELECT EndHour FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
         Assert.Equal(_strName, Str("SELECT QueueName FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
@@ -48,6 +48,16 @@ Public Class QueuesTests
         r = Open(s, "manage_queue.aspx?queueid=" & intQueueID.ToString)
         Assert.Equal("Critical", Field(r, "txtDisplayLabel1"))
         Assert.Equal("60", Field(r, "txtNumMins1"))
+    End Sub
+
+    <Fact>
+    Public Sub FirstQueue_SavedUnchanged_KeepsTimeShiftAndDescription()
+        Dim s = SignedIn()
+        Dim r = Open(s, "manage_queue.aspx?queueid=1")
+        Assert.Equal("Service Desk", Field(r, "txtQueueDesc"))
+        Assert.Matches("^<script>[^<]*window\.close\(\);", Ok(Submit(s, r, New Dictionary(Of String, String))).Body)
+        Assert.Equal("0", Str("SELECT TimeShift FROM tbl_Queues WHERE QueueID = 1"))
+        Assert.Equal("Service Desk", Str("SELECT QueueDesc FROM tbl_Queues WHERE QueueID = 1"))
     End Sub
 
     <Fact>
@@ -125,8 +135,8 @@ Public Class QueuesTests
         Try
             Dim name = Function(strID As String) Text.RegularExpressions.Regex.Match(r.Body, "name=""([^""]*\$" & strID & ")""").Groups(1).Value
             Dim strSave = Text.RegularExpressions.Regex.Match(r.Body, "__doPostBack\(&#39;([^&]*btnUpdate)&#39;").Groups(1).Value
-            ' the list's second entries (the save wants a queue and a protocol past the first entry)
-            Dim strQueue = OptionAt(r, name("lstQueue"), 1), strProtocol = OptionAt(r, name("lstMailProtocol"), 1)
+            ' the list's second queue (the first is "{ Select Below }"), and IMAP
+            Dim strQueue = OptionAt(r, name("lstQueue"), 1), strProtocol = "2"
             r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
                 {name("txtMailServer"), "127.0.0.1"}, {name("txtMailboxProfile"), "support@example.com"}, {name("txtMailboxPort"), "1110"},
                 {name("lstQueue"), strQueue}, {name("lstMailProtocol"), strProtocol}, {name("chkMailboxStatus"), "on"},

@@ -14,6 +14,10 @@ Public Class KnowledgeBaseTests
     Private Function SaveArticle(strTitle As String, blnPublic As Boolean) As Integer
         Dim oKB As New KnowledgeBase
         oKB.ConnectionString = ContentDatabase.ConnectionString
+        ' the article number's prefix of the delivered settings, as 009's manage_article gives it
+        Dim oSettings As New GlobalSettings With {.ConnectionString = ContentDatabase.ConnectionString}
+        oSettings.LoadGlobalSettings()
+        oKB.ArticlePrefix = oSettings.KBArticlePrefix
         oKB.ArticleTitle = strTitle
         oKB.Section1 = "The " & _word & " printer shows as offline."
         oKB.Section2 = "Restart the print spooler."
@@ -42,6 +46,7 @@ Public Class KnowledgeBaseTests
         Dim oKB As New KnowledgeBase With {.ConnectionString = ContentDatabase.ConnectionString, .ArticleID = intArticleID}
         oKB.GetKnowledgeBaseArticle()
         Assert.Equal("Printer offline", oKB.ArticleTitle)
+        Assert.Equal("KB" & intArticleID.ToString, oKB.ArticleNum)
         Assert.Equal("Restart the print spooler.", oKB.Section2)
     End Sub
 
