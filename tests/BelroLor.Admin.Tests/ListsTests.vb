@@ -48,6 +48,15 @@ Public Class ListsTests
     End Sub
 
     <Fact>
+    Public Sub FirstStartLists_OfTheDataScript_Listed()
+        Dim s = SignedIn()
+        Assert.Contains("Queue Changed", Open(s, "watcher.triggers.aspx").Body)
+        Assert.Contains(">Call Type</option>", Open(s, "TableEditMain.aspx").Body)
+        Assert.Contains("Australia/Sydney", Open(s, "user_timezone.aspx").Body)
+        Assert.Contains("Head Office", Open(s, "JourneyManagementRecord.aspx").Body)
+    End Sub
+
+    <Fact>
     Public Sub SecurityProfileList_Listed()
         Dim s = SignedIn()
         Assert.Contains("secprofile_list.aspx", Open(s, "secprofilemain.aspx").Body)

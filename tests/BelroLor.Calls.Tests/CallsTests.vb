@@ -319,20 +319,26 @@ Public Class CallsTests
         ' The page's script posts the file to the upload service.
         Dim strReply = Text.Encoding.UTF8.GetString(Bytes(s, "api/versaUploadAttachment/FileUploadService/" & Uri.EscapeDataString(strToken),
             New Dictionary(Of String, String) From {{"RecordTypeID", "1"}, {"RecordID", intCallID.ToString}, {"ActionCount", "0"}, {"UpdateGUID", strGuid}, {"TemplateID", "0"}},
-            "error-log.bin", bytFile))
+            "error-log.pdf", bytFile))
         Assert.Contains("Success: 1", strReply)
-        Assert.Contains("error-log.bin", s.Get("attachments.aspx?pagemode=1&recordtypeid=1&actioncount=0&recordid=" & intCallID.ToString & "&updateguid=" & strGuid).Body)
+        Assert.Contains("error-log.pdf", s.Get("attachments.aspx?pagemode=1&recordtypeid=1&actioncount=0&recordid=" & intCallID.ToString & "&updateguid=" & strGuid).Body)
 
         ' Sending the update binds the file to its history entry.
         Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "Log attached."}})
-        Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, "error-log.bin"))
+        Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, "error-log.pdf"))
         Assert.Equal(14, CInt(BelroLorFixture.Scalar("SELECT ActionID FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
 
         ' The call's file list links it; the link streams the same bytes.
         Dim list = s.Get("attachments.aspx?pagemode=0&recordtypeid=1&recordid=" & intCallID.ToString)
-        Dim strLink = Net.WebUtility.HtmlDecode(Regex.Match(list.Body, "href=""(getattachment\.aspx\?[^""]*)""[^>]*>error-log\.bin<").Groups(1).Value)
+        Dim strLink = Net.WebUtility.HtmlDecode(Regex.Match(list.Body, "href=""(getattachment\.aspx\?[^""]*)""[^>]*>error-log\.pdf<").Groups(1).Value)
         Assert.NotEqual("", strLink)
         Assert.Equal(bytFile, Bytes(s, strLink))
+        ' served with the content type of its file type
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strLink)), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        Using resp = req.GetResponse()
+            Assert.StartsWith("application/pdf", resp.ContentType)
+        End Using
     End Sub
 
     <Fact>

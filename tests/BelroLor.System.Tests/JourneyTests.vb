@@ -16,6 +16,8 @@ Public Class JourneyTests
         Dim intRecordID As Integer = 0
         Try
             Using u As New PagesUser
+                ' Journeys are for the members of the journeys' queue (queue 1 in the shipped settings).
+                BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (1, 1, @p0)", u.UserID)
                 Dim page = PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx"))
                 intRecordID = CInt(Regex.Match(page.Body, "id=""hdnRecordID""[^>]*value=""(\d+)""|value=""(\d+)""[^>]*id=""hdnRecordID""").Value.Split(""""c).First(Function(s) IsNumeric(s)))
                 Assert.Contains("Depot " & strTag, page.Body)
@@ -50,35 +52,26 @@ Public Class JourneyTests
                 ' The journey is listed among the current ones with its traveller and vehicle.
                 Dim list = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx"))
                 Assert.Matches("cmdRecordDblClick\(this, &#39;" & intRecordID.ToString & "&#39;\)[\s\S]*?Acme " & strTag & "[\s\S]*?Jo Driver[\s\S]*?1ABC234", list.Body)
+                BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Actions WHERE RecordID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intRecordID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
         End Try
     End Sub
 
-    ''' <summary>The site's folder: BELROLOR_TEST_SITE, else the one scripts/web-start.sh makes.</summary>
-    Private Shared Function SiteFolder() As String
-        Dim strSite = Environment.GetEnvironmentVariable("BELROLOR_TEST_SITE")
-        If strSite <> "" Then Return strSite
-        Return Path.Combine(BelroLorFixture.Root, ".run", "web", "009", "site")
-    End Function
-
     <Fact>
     Public Sub Journey_LoggedAsCall_TripsInDuressAndCompleted()
         Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
-        Dim strConfig = Path.Combine(SiteFolder(), "modules", "Jalnotix", "JourneyManagementConfig.xml")
-        Dim strOldConfig = File.ReadAllText(strConfig)
-        Dim intCallTemplateID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, QueueID, PriorityID, Subject, CallStatusID) VALUES (@p0, 1, 2, @p1, 2); SELECT SCOPE_IDENTITY()", "Journey " & strTag, "Journey " & strTag))
-        Dim intTaskTemplateID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID) VALUES (@p0, @p1, 2); SELECT SCOPE_IDENTITY()", "Trip " & strTag, "Trip " & strTag))
-        BelroLorFixture.Scalar("INSERT INTO tbl_ActionTemplatesEscalations (TemplateID, Recipients1) VALUES (@p0, N'control@localhost')", intTaskTemplateID)
         Dim intFrom = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(LocationID), 0) + 1 FROM tbl_ST_Locations"))
         BelroLorFixture.Scalar("INSERT INTO tbl_ST_Locations (LocationID, Location) VALUES (@p0, @p1), (@p2, @p3)", intFrom, "Depot " & strTag, intFrom + 1, "Mine " & strTag)
         Dim intRecordID As Integer = 0, intTripID As Integer = 0
         Try
-            ' The administrator names the queue and templates of journeys in the module's settings file.
-            File.WriteAllText(strConfig, strOldConfig.Replace("<QueueID>0<", "<QueueID>1<").Replace("<CallTemplate>0<", "<CallTemplate>" & intCallTemplateID.ToString & "<").Replace("<TaskTemplate>0<", "<TaskTemplate>" & intTaskTemplateID.ToString & "<"))
+            ' The shipped settings file names queue 1 and the journey and trip templates of the data script.
             Using u As New PagesUser
                 ' Journeys are for the members of the journeys' queue.
                 BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (1, 1, @p0)", u.UserID)
@@ -122,16 +115,12 @@ Public Class JourneyTests
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
-            File.WriteAllText(strConfig, strOldConfig)
             BelroLorFixture.Scalar("DELETE FROM tbl_Actions WHERE RecordID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_JourneyManagementRecords WHERE RecordID = @p0", intRecordID)
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
-            BelroLorFixture.Scalar("DELETE FROM tbl_CallTemplates WHERE TemplateID = @p0", intCallTemplateID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_ActionTemplatesEscalations WHERE TemplateID = @p0", intTaskTemplateID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_ActionTemplates WHERE TemplateID = @p0", intTaskTemplateID)
         End Try
     End Sub
 End Class

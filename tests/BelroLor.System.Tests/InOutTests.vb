@@ -1,0 +1,27 @@
+' J53 in/out board: a user goes out by a status of the shipped inout_settings.xml (the data script's call
+' templates In and Out): the status is logged as a call of the user's, and the board then shows the user away.
+<Collection("belrolor")>
+Public Class InOutTests
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub InOutBoard_UserGoesOut_ShownAway()
+        Using u As New PagesUser
+            Dim page = PagesUser.Ok(u.Session.Get("inout.aspx"))
+            Assert.Contains(">Out</option>", page.Body)
+            PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstReason", "3"}, {"lstActionFor", "0"}, {"txtNotes", ""}}))
+            Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) FROM tbl_Calls WHERE UserID = @p0", u.UserID))
+            Try
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_UserAvailability WHERE RecordID = @p0 AND TemplateID = 3 AND IsAvailable = 1", intCallID)))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_UserAvailability WHERE RecordID = @p0 AND TemplateID = 3", intCallID)))
+                Assert.Matches("Current status: <span[^>]*>Away<", PagesUser.Ok(u.Session.Get("inout.aspx")).Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_UserAvailability WHERE RecordID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
+            End Try
+        End Using
+    End Sub
+End Class
