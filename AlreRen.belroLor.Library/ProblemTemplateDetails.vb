@@ -14,11 +14,11 @@ Partial Public Class ProblemTemplateDetails
     Public Property BusinessProductivityLoss As String = String.Empty
     Public Property CauseCodeID As Integer
     Public Property CompanyID As Integer
-    Public Property CompanyIDGUID As Integer
+    Public Property CompanyIDGUID As String = String.Empty
     Public Property CompanyName As String = String.Empty
     Public Property Computer As String = String.Empty
     Public Property ContactID As Integer
-    Public Property ContactIDGUID As Integer
+    Public Property ContactIDGUID As String = String.Empty
     Public Property Department As String = String.Empty
     Public Property Description As String = String.Empty
     Public Property Division As String = String.Empty
@@ -40,11 +40,11 @@ Partial Public Class ProblemTemplateDetails
     Public Property QueueID As Integer
     Public Property ReceivedByID As Integer
     Public Property ReqCompanyID As Integer
-    Public Property ReqCompanyIDGUID As Integer
+    Public Property ReqCompanyIDGUID As String = String.Empty
     Public Property ReqCompanyName As String = String.Empty
     Public Property ReqComputer As String = String.Empty
     Public Property ReqContactID As Integer
-    Public Property ReqContactIDGUID As Integer
+    Public Property ReqContactIDGUID As String = String.Empty
     Public Property ReqDepartment As String = String.Empty
     Public Property ReqDivision As String = String.Empty
     Public Property ReqEmail As String = String.Empty

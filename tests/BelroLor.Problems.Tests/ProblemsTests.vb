@@ -110,4 +110,56 @@ Public Class ProblemsTests
         AssertGate(s, "ChangeRequestPolicies_list.aspx?del=1&policyid=" & ids(1), "Change Requests")
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestPolicies WHERE PolicyID = @p0", ids(1))))
     End Sub
+
+    ' A problem as manage_problem_rich.aspx saves it past its gate: a new number, the record, and an update's
+    ' audit entry as update_problem_rich.aspx writes it.
+    Private Shared Function LogProblem(strSubject As String, ByRef intActionCount As Integer) As Integer
+        Dim oSystemTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim intProblemID = oSystemTools.Get_NewProblem(False)
+        Dim oProblem As New ProblemDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ProblemID = intProblemID}
+        oProblem.Problem = strSubject
+        oProblem.ProblemStatusID = 1
+        oProblem.QueueID = 1
+        oProblem.DateEntered = Now
+        oProblem.WorkaroundDetails = "Restart the spooler."
+        oProblem.SetProblemDetails()
+        Dim oActions As New ProblemActionDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        intActionCount = oActions.Update_AuditLog(intProblemID, 0, 0, 1, 1, "Comments", "", "", "", "", strSubject & " update", "Spooler restarted.", "", 0, 0, 1, 0)
+        Return intProblemID
+    End Function
+
+    <Fact>
+    Public Sub Problems_HistoryReadingPaneAndServices_PagesBehindTheProblemGate()
+        Dim s = SignedIn()
+        For Each strPage In {"Problems.aspx", "custom_problems.aspx", "manage_problem_rich.aspx", "update_problem_rich.aspx?problemid=1", "printproblem.aspx?problemid=1"}
+            AssertGate(s, strPage, "Problems")
+        Next
+        For Each strSubject In {"Print spooler " & Guid.NewGuid.ToString("N").Substring(0, 8), "Mail relay " & Guid.NewGuid.ToString("N").Substring(0, 8)}
+            Dim intActionCount As Integer
+            Dim intProblemID = LogProblem(strSubject, intActionCount)
+            Dim log = s.Get("Problem_Action_Log.aspx?problemid=" & intProblemID)
+            Assert.True(log.Status = 200, log.Body)
+            Assert.Contains("cmdRecordDblClick(this, &#39;" & intActionCount & "&#39;)", log.Body)
+            Dim details = s.Get("Problem_Action_Details.aspx?problemid=" & intProblemID & "&actioncount=" & intActionCount)
+            Assert.True(details.Status = 200, details.Body)
+            Assert.Contains("Spooler restarted.", details.Body)
+            Dim pane = s.Get("ProblemReadingPane.aspx?problemid=" & intProblemID)
+            Assert.True(pane.Status = 200, pane.Body)
+            Assert.Contains(strSubject, pane.Body)
+            Dim check = s.Send("gotoproblem.asmx/CheckProblem", New Dictionary(Of String, String) From {{"intProblemID", intProblemID.ToString}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
+            Assert.True(check.Status = 200, check.Body)
+            Assert.Contains("<problemvalid>true</problemvalid>", check.Body)
+        Next
+        ' A number that is no problem: the go-to service says so.
+        Dim missing = s.Send("gotoproblem.asmx/CheckProblem", New Dictionary(Of String, String) From {{"intProblemID", "99999999"}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
+        Assert.Contains("<problemvalid>false</problemvalid>", missing.Body)
+        ' The template service gives a template's fields to the form (its requester's CRM ids are text).
+        Dim oTemplate As New ProblemTemplateDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .TemplateID = -99,
+            .TemplateName = "Spooler template", .Problem = "Print spooler stopped", .QueueID = 1, .CompanyIDGUID = Guid.NewGuid.ToString}
+        Dim intTemplateID = oTemplate.SetProblemTemplateDetails()
+        Dim template = s.Send("problemtemplate.asmx/ProblemTemplate", New Dictionary(Of String, String) From {{"intTemplateID", intTemplateID.ToString}})
+        Assert.True(template.Status = 200, template.Body)
+        Assert.Contains("<Problem>Print spooler stopped</Problem>", template.Body)
+        Assert.Contains("<CompanyIDGUID>" & oTemplate.CompanyIDGUID & "</CompanyIDGUID>", template.Body)
+    End Sub
 End Class

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="gotoproblem.asmx.vb" Class="BelroLor.gotoproblem" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="problemtemplate.asmx.vb" Class="BelroLor.problemtemplate" %>
