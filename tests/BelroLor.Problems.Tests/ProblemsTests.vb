@@ -162,4 +162,59 @@ Public Class ProblemsTests
         Assert.Contains("<Problem>Print spooler stopped</Problem>", template.Body)
         Assert.Contains("<CompanyIDGUID>" & oTemplate.CompanyIDGUID & "</CompanyIDGUID>", template.Body)
     End Sub
+
+    ' A change request as manage_changerequest_rich.aspx saves it past its gate, with an update's audit entry (comments).
+    Private Shared Function LogChangeRequest(strSubject As String, intPriorityID As Integer, ByRef intActionCount As Integer) As Integer
+        Dim oSystemTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim intChangeRequestID = oSystemTools.Get_NewChangeRequest(False)
+        Dim oChange As New ChangeRequestDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ChangeRequestID = intChangeRequestID}
+        oChange.ChangeRequest = strSubject
+        oChange.ChangeRequestStatusID = 1
+        oChange.ChangeRequestTypeID = 1
+        oChange.QueueID = 1
+        oChange.PriorityID = intPriorityID
+        oChange.DateEntered = Now
+        oChange.Justification = "Out of support."
+        oChange.SetChangeRequestDetails()
+        Dim oActions As New ChangeRequestActionDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        intActionCount = oActions.Update_AuditLog(intChangeRequestID, 0, 0, 237, 1, "Comments", "", "", "", "", strSubject & " update", "Plan agreed.", "", 0, 0, 1, 0)
+        Return intChangeRequestID
+    End Function
+
+    <Fact>
+    Public Sub ChangeRequests_HistoryReadingPanePrintAndServices_PagesBehindTheChangeRequestGate()
+        Dim s = SignedIn()
+        For Each strPage In {"ChangeRequests.aspx", "custom_changerequests.aspx", "manage_changerequest_rich.aspx", "update_changerequest_rich.aspx?changerequestid=1"}
+            AssertGate(s, strPage, "Change Requests")
+        Next
+        For Each strSubject In {"Mail upgrade " & Guid.NewGuid.ToString("N").Substring(0, 8), "Switch swap " & Guid.NewGuid.ToString("N").Substring(0, 8)}
+            Dim intActionCount As Integer
+            Dim intChangeRequestID = LogChangeRequest(strSubject, 1, intActionCount)
+            Dim log = s.Get("changerequest_action_log.aspx?changerequestid=" & intChangeRequestID)
+            Assert.True(log.Status = 200, log.Body)
+            Assert.Contains("cmdRecordDblClick(this, &#39;" & intActionCount & "&#39;)", log.Body)
+            Dim details = s.Get("changerequest_action_details.aspx?changerequestid=" & intChangeRequestID & "&actioncount=" & intActionCount)
+            Assert.True(details.Status = 200, details.Body)
+            Assert.Contains("Plan agreed.", details.Body)
+            Dim pane = s.Get("ChangeRequestReadingPane.aspx?changerequestid=" & intChangeRequestID)
+            Assert.True(pane.Status = 200, pane.Body)
+            Assert.Contains(strSubject, pane.Body)
+            ' The calendar's summary frame: the printable view with its history.
+            Dim print = s.Get("printchangerequest.aspx?changerequestid=" & intChangeRequestID)
+            Assert.True(print.Status = 200, print.Body)
+            Assert.Contains(strSubject, print.Body)
+            Assert.Contains("Out of support.", print.Body)
+            Dim check = s.Send("gotochangerequest.asmx/CheckChangeRequest", New Dictionary(Of String, String) From {{"intChangeRequestID", intChangeRequestID.ToString}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
+            Assert.True(check.Status = 200, check.Body)
+            Assert.Contains("<changerequestvalid>true</changerequestvalid>", check.Body)
+        Next
+        Dim missing = s.Send("gotochangerequest.asmx/CheckChangeRequest", New Dictionary(Of String, String) From {{"intChangeRequestID", "99999999"}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
+        Assert.Contains("<changerequestvalid>false</changerequestvalid>", missing.Body)
+        Dim oTemplate As New ChangeRequestTemplateDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .TemplateID = -99,
+            .TemplateName = "Upgrade template", .ChangeRequest = "Upgrade a server", .QueueID = 1}
+        Dim intTemplateID = oTemplate.SetChangeRequestTemplateDetails()
+        Dim template = s.Send("changerequesttemplate.asmx/ChangeRequestTemplate", New Dictionary(Of String, String) From {{"intTemplateID", intTemplateID.ToString}})
+        Assert.True(template.Status = 200, template.Body)
+        Assert.Contains("Upgrade a server", template.Body)
+    End Sub
 End Class

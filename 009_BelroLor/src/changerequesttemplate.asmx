@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="changerequesttemplate.asmx.vb" Class="BelroLor.changerequesttemplate" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="gotochangerequest.asmx.vb" Class="BelroLor.gotochangerequest" %>
