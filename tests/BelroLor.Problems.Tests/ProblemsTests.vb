@@ -217,4 +217,65 @@ Public Class ProblemsTests
         Assert.True(template.Status = 200, template.Body)
         Assert.Contains("Upgrade a server", template.Body)
     End Sub
+
+    ' The policy that matches a change request as its form's Apply policy (btnApplyPolicy) looks for it.
+    Private Shared Function ApplyPolicy(intChangeRequestID As Integer) As Integer
+        Dim oChange As New ChangeRequestDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ChangeRequestID = intChangeRequestID}
+        Assert.True(oChange.GetChangeRequestDetails())
+        Dim oPolicy As New ChangeRequestPolicy With {.ConnectionString = BelroLorFixture.ConnectionString,
+            .ChangeRequestTypeID = oChange.ChangeRequestTypeID, .QueueID = oChange.QueueID, .GroupID = oChange.SkillGroupID, .PriorityID = oChange.PriorityID,
+            .Key1 = oChange.Key1, .Key2 = oChange.Key2, .Key3 = oChange.Key3, .ProductTypeID = oChange.ProductTypeID, .ProductID = oChange.ProductID,
+            .ServiceAreaID = oChange.ServiceAreaID, .SymptomCodeID = oChange.SymptomCodeID}
+        oPolicy.SetChangeRequestPolicy(intChangeRequestID)
+        Return oPolicy.PolicyID
+    End Function
+
+    <Fact>
+    Public Sub ChangeApproval_PolicyAppliedApproverMailedAndDecided_BehindTheChangeRequestGate()
+        Dim s = SignedIn()
+        ' An approval policy for the change requests of type 1, queue 1 and priority 3, with two approvers.
+        BelroLorFixture.Scalar("DELETE FROM tbl_ChangeRequestPolicies WHERE ChangeRequestTypeID = 1 AND QueueID = 1 AND PriorityID = 3")
+        Dim strName = "Approval " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim form = s.Get("changerequestpolicy.aspx")
+        Dim saved = Submit(s, form, New Dictionary(Of String, String) From {
+            {"txtPolicyName", strName}, {"lstPolicyType", "1"}, {"cboxEnablePolicy", "on"}, {"lstChangeRequestType", "1"}, {"lstQueue", "1"}, {"lstPriority", "3"},
+            {"lstSkillGroup", "0"}, {"lstKey1", "0"}, {"lstKey2", "0"}, {"lstKey3", "0"}, {"lstDays", "1"}, {"lstMinApprovers", "0"},
+            {"hdnJSONApprovers", "[{""ContactID"":""" & Guid.NewGuid.ToString & """,""FirstName"":""Bob"",""LastName"":""Jones"",""Email"":""bob@example.com"",""IsMandatory"":true,""ProcessingOrder"":1}," &
+                                 "{""ContactID"":""" & Guid.NewGuid.ToString & """,""FirstName"":""Eve"",""LastName"":""Lee"",""Email"":""eve@example.com"",""IsMandatory"":false,""ProcessingOrder"":2}]"}})
+        Assert.True(saved.Status = 302, saved.Body)
+        Dim intPolicyID = CInt(BelroLorFixture.Scalar("SELECT PolicyID FROM tbl_ChangeRequestPolicies WHERE PolicyName = @p0", strName))
+
+        For Each intDecision In {1, 3}
+            Dim intActionCount As Integer
+            Dim intChangeRequestID = LogChangeRequest("Firewall rule " & intDecision, 3, intActionCount)
+            Assert.Equal(intPolicyID, ApplyPolicy(intChangeRequestID))
+            Dim oChange As New ChangeRequestDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ChangeRequestID = intChangeRequestID}
+            oChange.GetChangeRequestDetails()
+            Assert.Equal(2, oChange.ApprovalStatusID)
+            Assert.Equal({"bob@example.com", "eve@example.com"}, oChange.ChangeRequestApprovers.Select(Function(a) a.Email).ToArray())
+            Dim pane = s.Get("ChangeRequestReadingPane.aspx?changerequestid=" & intChangeRequestID)
+            Assert.Contains(strName, pane.Body)
+
+            ' The form's approver row opens the update form to mail that approver (update type 260), behind the gate;
+            ' past it the update is an "Email Approver" entry queued for obnoTia's mailer.
+            Dim oBob = oChange.ChangeRequestApprovers(0)
+            AssertGate(s, "update_changerequest_rich.aspx?nounlock=1&changerequestid=" & intChangeRequestID & "&approvallogid=" & oBob.ApprovalLogID, "Change Requests")
+            Dim oActions As New ChangeRequestActionDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+            Dim intMailCount = oActions.Update_AuditLog(intChangeRequestID, 0, 0, 260, _intAdminID, "Email Approver", "", oBob.Email, "", "", "Please approve", "Firewall rule", "", 0, 0, 1, 0)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestAudit WHERE ActionCount = @p0 AND ActionID = 260 AND SendMail = 1 AND MailTo = @p1", intMailCount, "bob@example.com")))
+            Assert.Contains("cmdRecordDblClick(this, &#39;" & intMailCount & "&#39;)", s.Get("changerequest_action_log.aspx?changerequestid=" & intChangeRequestID).Body)
+
+            ' Bob's decision (1 approved, 3 rejected) is written to his row of the approval log.
+            oBob.ApprovalStatusID = intDecision
+            oChange.SetChangeRequestApprovers(oChange.ChangeRequestApprovers)
+            Assert.Equal(intDecision, oChange.GetChangeRequestApproverByApprovalLogID(oBob.ApprovalLogID).ApprovalStatusID)
+        Next
+
+        ' A change request no policy matches (priority 2) gets no policy and no approvers.
+        Dim intOther As Integer
+        Dim intUnmatched = LogChangeRequest("Desk move", 2, intOther)
+        BelroLorFixture.Scalar("DELETE FROM tbl_ChangeRequestPolicies WHERE ChangeRequestTypeID = 1 AND QueueID = 1 AND PriorityID = 2")
+        Assert.Equal(0, ApplyPolicy(intUnmatched))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestApprovalLog WHERE ChangeRequestID = @p0", intUnmatched)))
+    End Sub
 End Class
