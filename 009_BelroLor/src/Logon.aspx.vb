@@ -158,7 +158,7 @@ Partial Public Class Logon1
                     blnLoggedIn = True
 
                     Session.Timeout = CInt(FormsAuthentication.Timeout.TotalMinutes)
-                    FormsAuthentication.RedirectFromLoginPage(txtUsername.Text, False)
+                    FormsAuthentication.RedirectFromLoginPage(oUserDetails.Username, False)
                 Else
                     blnLoggedIn = False
                 End If

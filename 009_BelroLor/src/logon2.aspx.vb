@@ -185,9 +185,9 @@ Public Class logon2
                     'Auto Create security cookie.
                     SetUserSession(intUserID)
                     blnCookieLogon = True
-                    If User.Identity.AuthenticationType = "Forms" Then
+                    If FormsAuthentication.IsEnabled Then
                         Session.Timeout = FormsAuthentication.Timeout.TotalMinutes
-                        FormsAuthentication.RedirectFromLoginPage(txtUsername.Value, False)
+                        FormsAuthentication.RedirectFromLoginPage(oUserDetails.Username, False)
                     Else
                         Server.Transfer("default.aspx")
                     End If
