@@ -12,14 +12,17 @@
         #tblMonth td.selected { background-color: #cce8ff; }
     </style>
 
+    <%-- The server's values in a script of their own: in a script that holds a server control as well, the
+         host's parser reads the script's text as markup and garbles it. --%>
     <script type="text/javascript">
-
         var gField = "<asp:Literal ID="Literal1" runat="server" />";
         var gDay = <asp:Literal ID="Literal3" runat="server" />, gMonth = <asp:Literal ID="Literal4" runat="server" />, gYear = <asp:Literal ID="Literal5" runat="server" />;
         var gHours = <asp:Literal ID="Literal6" runat="server" />, gMins = <asp:Literal ID="Literal7" runat="server" />, gPM = <asp:Literal ID="Literal8" runat="server" />;
         var gCalMode = "<asp:Literal ID="Literal9" runat="server" />", gCurrDate = "<asp:Literal ID="Literal10" runat="server" />";
         var gToday = [<asp:Literal ID="Literal11" runat="server" />, <asp:Literal ID="Literal12" runat="server" />, <asp:Literal ID="Literal13" runat="server" />];
         var gRegion = <%# oDateFormat.Region %>;
+    </script>
+    <script type="text/javascript">
         var gShowMonth = gMonth, gShowYear = gYear;
         var aryMonths = ["January", "February", "March", "April", "May", "June", "July", "August", "September", "October", "November", "December"];
 

@@ -161,7 +161,7 @@ Public Class ImageListing
             End If
         Else
             Dim litCtrl As New System.Web.UI.LiteralControl
-            litCtrl.Text = "<script>parent.document.getElementById(""FolderName"").innerHTML = '\';</script>"
+            litCtrl.Text = "<script>parent.document.getElementById(""FolderName"").innerHTML = '\\';</script>"
             Me.Page.Controls.Add(litCtrl)
         End If
 

@@ -10,8 +10,12 @@
 <head runat="server">
     <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
     <title>belroLor - Custom tabs</title>
+    <%-- The server's values in a script of their own: in a script that holds a server control as well, the
+         host's parser reads the script's text as markup (from "i <" on) and garbles it. --%>
     <script type="text/javascript">
         var gFields = [<asp:Literal ID="ltJSON" runat="server" />];
+    </script>
+    <script type="text/javascript">
         var gActive = -1, gRow = null;
 
         function CmdRecordClick(row) { }
