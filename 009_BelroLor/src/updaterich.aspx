@@ -92,7 +92,7 @@
             <div id="divAttachmentSpacer" runat="server" style="display:inline-block"></div>
             <div id="divAttachment" runat="server" style="display:inline-block"><button id="btnAttach" runat="server" type="button" onclick="cmdAttach();">Attach</button></div>
             <div id="divSpacer1" runat="server" style="display:inline-block"></div>
-            <asp:Button ID="btnUpdate" runat="server" Text="Update" OnClientClick="cmdSend(); return false;" />
+            <asp:Button ID="btnUpdate" runat="server" Text="Update" UseSubmitBehavior="false" OnClientClick="cmdSend(); return false;" />
         </div>
         <table class="tabs"><tr>
             <td id="tab1_2" runat="server">Update</td><td id="tab1_3" runat="server"></td><td id="tab1_4" runat="server"></td>
