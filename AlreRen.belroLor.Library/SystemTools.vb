@@ -48,20 +48,41 @@ Public Class SystemTools
         Return intMax
     End Function
 
+    ''' <summary>
+    ''' The next number of a counter that every process (the pages, the services) and every site shares: the
+    ''' column strCounter of the master counters row (tbl_Counters, RecID 1), moved on past the highest
+    ''' number stored in strTable, inside one transaction, so that a number handed out to a form that is not
+    ''' saved yet is never handed out again.
+    ''' </summary>
+    Private Function MasterNumber(ByVal strCounter As String, ByVal strTable As String, ByVal strKeyColumn As String) As Integer
+        Using oConnection As New SqlConnection(_strConnectionString)
+            oConnection.Open()
+            Using oTransaction As SqlTransaction = oConnection.BeginTransaction()
+                Using oCommand As New SqlCommand("UPDATE tbl_Counters SET " & strCounter & " = CASE WHEN ISNULL(" & strCounter & ", 0) >= ISNULL((SELECT MAX(" & strKeyColumn & ") FROM " & strTable & "), 0) " &
+                                                 "THEN ISNULL(" & strCounter & ", 0) + 1 ELSE (SELECT MAX(" & strKeyColumn & ") FROM " & strTable & ") + 1 END WHERE RecID = 1; " &
+                                                 "SELECT " & strCounter & " FROM tbl_Counters WHERE RecID = 1", oConnection, oTransaction)
+                    Dim objValue As Object = oCommand.ExecuteScalar()
+                    oTransaction.Commit()
+                    Return CInt(objValue)
+                End Using
+            End Using
+        End Using
+    End Function
+
     Public Function Get_NewCall(ByVal blnUseMasterCounters As Boolean) As Integer
-        Return NextNumber("CallID", "SELECT MAX(CallID) FROM tbl_Calls")
+        Return MasterNumber("CallCount", "tbl_Calls", "CallID")
     End Function
 
     Public Function Get_NewTask(ByVal blnUseMasterCounters As Boolean) As Integer
-        Return NextNumber("TaskID", "SELECT MAX(TaskID) FROM tbl_Actions")
+        Return MasterNumber("TaskCount", "tbl_Actions", "TaskID")
     End Function
 
     Public Function Get_NewProblem(ByVal blnUseMasterCounters As Boolean) As Integer
-        Return NextNumber("ProblemID", "SELECT MAX(ProblemID) FROM tbl_Problems")
+        Return MasterNumber("ProblemCount", "tbl_Problems", "ProblemID")
     End Function
 
     Public Function Get_NewChangeRequest(ByVal blnUseMasterCounters As Boolean) As Integer
-        Return NextNumber("ChangeRequestID", "SELECT MAX(ChangeRequestID) FROM tbl_ChangeRequests")
+        Return MasterNumber("ChangeRequestCount", "tbl_ChangeRequests", "ChangeRequestID")
     End Function
 
     ''' <summary>The next ActionCount of a call's audit entry.</summary>

@@ -1188,7 +1188,11 @@ GO
 
 CREATE TABLE [dbo].[tbl_Counters] (
 	[RecID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
-	[UnmanagedContacts] int NULL
+	[UnmanagedContacts] int NULL,
+	[CallCount] int NULL,
+	[TaskCount] int NULL,
+	[ProblemCount] int NULL,
+	[ChangeRequestCount] int NULL
 )
 GO
 
