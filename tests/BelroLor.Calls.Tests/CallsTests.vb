@@ -62,8 +62,9 @@ Public Class CallsTests
 
     ' Logs a call on manage_call_rich.aspx as the form posts it (save mode 2: save and close, which leaves it
     ' unlocked; 1: save and stay, the form reloads with the call locked to the user); gives the call's ID.
-    Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2, Optional strSkillGroup As String = "1") As Integer
-        Dim r = s.Get("manage_call_rich.aspx")
+    Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2, Optional strSkillGroup As String = "1",
+                             Optional r As BelroLorSession.Reply = Nothing) As Integer
+        If r Is Nothing Then r = s.Get("manage_call_rich.aspx")
         Assert.True(r.Status = 200, r.Body)
         Dim intCallID = CInt(Field(r, "hdnCallID"))
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {
@@ -103,6 +104,36 @@ Public Class CallsTests
 
         ' "call logged" in its history
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
+    End Sub
+
+    ' 013 logs a call from a due schedule (one tick of its timer, in this process) while an agent's new-call form,
+    ' which took its number when it opened, is still open; then the agent saves the form.
+    <Fact>
+    Public Sub NewCallForm_WhileTheSchedulerLogsACall_EachCallKeepsItsNumberAndHistory()
+        Dim s = SignedIn()
+        Dim form = s.Get("manage_call_rich.aspx")
+        Dim intFormCallID = CInt(Field(form, "hdnCallID"))
+
+        Dim strScheduled = "Scheduled " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim oTemplate As New CallTemplateDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .TemplateName = strScheduled, .Problem = strScheduled,
+                                                       .QueueID = 1, .CallStatusID = 1, .PriorityID = 2, .UserID = _intAdminID, .HDUserID = _intAdminID}
+        Dim intTemplateID = oTemplate.SetCallTemplateDetails()
+        ' its last repeat, due ten minutes ago
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallSchedules (ScheduleName, TemplateID, DateEntered, ScheduleStatus, StartDate, EndDateStatus, NextDate, Repeat, RepeatCount, Frequency, Every, Weekdays, " &
+                               "Sun, Mon, Tue, Wed, Thu, Fri, Sat, DayNum, WeekOfMonth, DayOfWeek) VALUES (@p0, @p1, @p2, 1, @p2, 2, @p3, 3, 2, 1, 1, 0, 1, 1, 1, 1, 1, 1, 1, 0, 0, 0)",
+                               strScheduled, intTemplateID, Now, Now.AddMinutes(-10))
+        Dim oScheduler As New BelroLorScheduler.Service1
+        GetType(BelroLorScheduler.Service1).GetMethod("Timer1_Elapsed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oScheduler, New Object() {Nothing, Nothing})
+        Dim intScheduledID = CInt(BelroLorFixture.Scalar("SELECT CallID FROM tbl_Calls WHERE Subject = @p0", strScheduled))
+        Dim intHistory = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intScheduledID))
+        Assert.NotEqual(intFormCallID, intScheduledID)
+
+        Dim strSubject = "Agent's call " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Assert.Equal(intFormCallID, LogCall(s, strSubject, 2, "1", form))
+
+        Assert.Equal(strScheduled, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intScheduledID)))
+        Assert.Equal(intHistory, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0", intScheduledID)))
+        Assert.Equal(strSubject, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intFormCallID)))
     End Sub
 
     ' The skill groups as one text, to see that logging a call leaves them as they were.
