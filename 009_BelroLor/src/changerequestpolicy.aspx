@@ -9,8 +9,10 @@
     <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
     <title>Approval policy</title>
     <script type="text/javascript" src="scripts/belrolor_calls.js"></script>
+    <%-- The approvers as the page renders them (a script block of its own: Mono's parser garbles the rest of a script
+         that holds a server control). --%>
+    <script type="text/javascript">var gApprovers = [<asp:Literal ID="ltJSON" runat="server" />];</script>
     <script type="text/javascript">
-        var gApprovers = [<asp:Literal ID="ltJSON" runat="server" />];
 
         // The approver list and the minimum-approvers choices drawn from gApprovers (in processing order).
         function cmdShowApprovers() {
