@@ -146,6 +146,13 @@ Public Class ProblemsTests
             Dim pane = s.Get("ProblemReadingPane.aspx?problemid=" & intProblemID)
             Assert.True(pane.Status = 200, pane.Body)
             Assert.Contains(strSubject, pane.Body)
+            ' Closed (as the update form's Resolve and Close leaves it): the pane shows it closed.
+            Dim oClosed As New ProblemDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ProblemID = intProblemID}
+            oClosed.GetProblemDetails()
+            oClosed.ProblemStatusID = 3
+            oClosed.Closed = Now
+            oClosed.SetProblemDetails()
+            Assert.Matches("Status</td><td>Closed<", s.Get("ProblemReadingPane.aspx?problemid=" & intProblemID).Body)
             Dim check = s.Send("gotoproblem.asmx/CheckProblem", New Dictionary(Of String, String) From {{"intProblemID", intProblemID.ToString}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
             Assert.True(check.Status = 200, check.Body)
             Assert.Contains("<problemvalid>true</problemvalid>", check.Body)
