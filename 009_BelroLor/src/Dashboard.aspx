@@ -34,7 +34,8 @@
         function cmdRecordClick(objRow, strRecordID, strRecordTypeID) {
         }
 
-        function cmdRecordDblClick(objRow, strRecordID, strRecordTypeID) {
+        function cmdRecordDblClick(objRow, strRecordID, strRecordTypeID, strTaskID) {
+            if (strTaskID) { window.open("manage_action_rich.aspx?taskid=" + strTaskID, "task" + strTaskID, "width=900,height=700"); return; }
             cmdGotoRecord(strRecordID, strRecordTypeID);
         }
 

@@ -49,6 +49,11 @@
 
         function cmdUpdateCall() { window.location = "updaterich.aspx?nounlock=1&callid=" + document.Form1.hdnCallID.value; }
         function cmdChildCall() { window.location = "manage_call_rich.aspx?mode=3&callid=" + document.Form1.hdnCallID.value; }
+        // The call's task tab (a call template's: its task templates).
+        function cmdTasks() {
+            var f = document.Form1, t = f.txtTemplateID.value;
+            window.open(t != "" && t != "0" ? "call_actions.aspx?recordtypeid=1&templateid=" + t : "call_actions.aspx?callid=" + f.hdnCallID.value, "_blank", "width=900,height=500");
+        }
         function cmdHistory() { window.open("action_log.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value, "_blank"); }
         function cmdAttachments() { window.open("attachmentmgr.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value + "&updateguid=" + document.Form1.txtUpdateGuid.value, "_blank"); }
 
@@ -128,6 +133,7 @@
             <div id="divUnreadEmail" runat="server" style="display:inline-block">Unread e-mail</div>
             <div id="divArchiveSpacer" runat="server" style="display:inline-block"></div>
             <div id="divArchive" runat="server" style="display:inline-block"><a href="javascript:window.open('viewArchivedCall.aspx?callid=' + document.Form1.hdnCallID.value, '_blank');">Archive</a></div>
+            <a href="javascript:cmdTasks();">Tasks</a>
             <a href="javascript:cmdHistory();">History</a>
         </div>
 

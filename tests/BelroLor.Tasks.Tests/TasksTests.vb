@@ -1,0 +1,132 @@
+' 009's task, billing and record template pages over HTTP, signed in as the administrator from the data script.
+' The database has no licence key: the pages of module 6 (Tasks) that check it (manage_action_rich, tasks,
+' call_actions, task_workflow) send the user to LicenseRestriction.aspx, which shows the page compiled; the job's
+' own code past that gate is tested through the library classes, pages and services it uses.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class TasksTests
+    Private ReadOnly _intAdminID As Integer
+
+    Public Sub New(fx As BelroLorFixture)
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
+    End Sub
+
+    Private Function SignedIn() As BelroLorSession
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Return s
+    End Function
+
+    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
+        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
+        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+    End Function
+
+    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
+    ' selected option (else its first), each text area; then the given fields.
+    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
+        Dim form As New Dictionary(Of String, String)
+        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
+        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
+            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
+            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
+            If strType = "checkbox" OrElse strType = "radio" Then
+                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
+            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
+                form(strName) = dec(attr(m.Value, "value"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
+            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
+            If opts.Count = 0 Then Continue For
+            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
+            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
+        Next
+        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
+            Dim strName = attr(m.Groups(1).Value, "name")
+            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
+        Next
+        For Each kv In fields
+            form(kv.Key) = kv.Value
+        Next
+        Return s.Send(r.Page, form)
+    End Function
+
+    ' A page of module 6 without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming the module.
+    Private Shared Sub AssertGate(s As BelroLorSession, strPage As String)
+        Dim r = s.Get(strPage)
+        Assert.True(r.Status = 302 AndAlso r.Location.Contains("LicenseRestriction.aspx"), strPage & ": " & r.Status & " " & r.Body)
+        Dim gate = s.Follow(r)
+        Assert.Equal(200, gate.Status)
+        Assert.Contains("The Tasks module is not included", gate.Body)
+    End Sub
+
+    ' A record of type 1 (call), 4 (problem) or 8 (change request) in queue 1, numbered as the record forms number them.
+    Private Shared Function NewRecord(intRecordTypeID As Integer, strSubject As String) As Integer
+        Dim oTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Select Case intRecordTypeID
+            Case 1
+                Dim intID = oTools.Get_NewCall(False)
+                BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, QueueID, CallStatusID, DateEntered, DueDate) VALUES (@p0, @p1, 1, 1, GETDATE(), GETDATE() + 2)", intID, strSubject)
+                Return intID
+            Case 4
+                Dim intID = oTools.Get_NewProblem(False)
+                BelroLorFixture.Scalar("INSERT INTO tbl_Problems (ProblemID, Subject, QueueID, ProblemStatusID, DateEntered, DueDate) VALUES (@p0, @p1, 1, 1, GETDATE(), GETDATE() + 2)", intID, strSubject)
+                Return intID
+            Case Else
+                Dim intID = oTools.Get_NewChangeRequest(False)
+                BelroLorFixture.Scalar("INSERT INTO tbl_ChangeRequests (ChangeRequestID, Subject, QueueID, ChangeRequestStatusID, DateEntered, DueDate) VALUES (@p0, @p1, 1, 1, GETDATE(), GETDATE() + 2)", intID, strSubject)
+                Return intID
+        End Select
+    End Function
+
+    ' A task on a record as manage_action_rich saves it past its gate (Get_Form, then SetTaskDetails).
+    Private Shared Function NewTask(intRecordID As Integer, intRecordTypeID As Integer, strTitle As String) As TaskDetails
+        Dim oTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim oTask As New TaskDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        oTask.TaskID = oTools.Get_NewTask(False)
+        oTask.RecordID = intRecordID
+        oTask.RecordTypeID = intRecordTypeID
+        oTask.ActionTitle = strTitle
+        oTask.ActionDescription = "Swap the drum unit."
+        oTask.ActionStatusID = 1
+        oTask.ActionTypeID = 1
+        oTask.AssignedToFirstName = "Tom"
+        oTask.AssignedToLastName = "Tech"
+        oTask.AssignedToEmail = "tom.tech@example.com"
+        oTask.DateEntered = Now
+        oTask.LastUpdated = Now
+        oTask.DueDate = Now.AddDays(1)
+        oTask.HDUserID = 1
+        Assert.True(oTask.SetTaskDetails())
+        Return oTask
+    End Function
+
+    <Fact>
+    Public Sub CreateTask_OnCallAndProblem_ShownInReadingPane_BehindTheTasksGate()
+        Dim s = SignedIn()
+        Dim intCallID = NewRecord(1, "Printer jam " & Guid.NewGuid.ToString("N").Substring(0, 6))
+        Dim intProblemID = NewRecord(4, "Printers jam")
+        AssertGate(s, "manage_action_rich.aspx?recordid=" & intCallID & "&recordtypeid=1")
+        AssertGate(s, "call_actions.aspx?callid=" & intCallID)
+        AssertGate(s, "tasks.aspx?recordid=" & intProblemID & "&recordtypeid=4")
+        For Each rec In {Tuple.Create(intCallID, 1), Tuple.Create(intProblemID, 4)}
+            Dim oTask = NewTask(rec.Item1, rec.Item2, "Drum " & rec.Item2)
+            AssertGate(s, "manage_action_rich.aspx?taskid=" & oTask.TaskID)
+            Dim pane = s.Get("ActionReadingPane.aspx?taskid=" & oTask.TaskID)
+            Assert.True(pane.Status = 200, pane.Body)
+            Assert.Contains("Task " & oTask.TaskID & ": Drum " & rec.Item2, pane.Body)
+            Assert.Contains("Swap the drum unit.", pane.Body)
+            Assert.Contains("tom.tech@example.com", pane.Body)
+        Next
+        ' A task that is not there is refused.
+        Dim missing = s.Get("ActionReadingPane.aspx?taskid=987654")
+        Assert.True(missing.Status = 302 AndAlso missing.Location.Contains("denied.aspx"), missing.Status & " " & missing.Body)
+    End Sub
+End Class
