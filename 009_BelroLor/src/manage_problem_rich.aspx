@@ -56,12 +56,17 @@
         function cmdHistory() { window.open("Problem_Action_Log.aspx?problemid=" + document.Form1.hdnProblemID.value, "_blank"); }
         function cmdAttachments() { window.open("attachmentmgr.aspx?recordtypeid=4&recordid=" + document.Form1.hdnProblemID.value + "&updateguid=" + document.Form1.txtUpdateGuid.value, "_blank"); }
 
-        // Double-click lookups and the CRM links of the form (their pop-up pages).
-        function cmdLookupList(intList, strField) { window.open("lookuplist.aspx?listid=" + intList + "&field=" + strField, "_blank", "width=400,height=400"); }
-        function cmdCRMLookUp(strMode) { window.open("CRMLookup.aspx?mode=" + strMode, "_blank", "width=700,height=500"); }
+        // Double-click lookups and the CRM links of the form (their pop-up pages), as manage_call_rich.aspx has them: a
+        // requester field's lookup is the CRM contact lookup (mode 1 the first requester, 2 the second).
+        function cmdLookupList(intList, strField) { cmdCRMLookUp(strField.indexOf("txtReq") == 0 ? "2" : "1", document.Form1[strField].value); }
+        function cmdCRMLookUp(strMode, strKeywords) {
+            var f = document.Form1, strText = strKeywords != null ? strKeywords : f[strMode == "2" ? "txtReqEmail" : "txtEmail"].value;
+            window.open("CRM_Search.aspx?mode=" + strMode + "&reqemail=" + encodeURIComponent(strText), "_blank", "width=700,height=500");
+        }
         function cmdGetSLA(intMode) { window.open("slasearch.aspx?mode=" + intMode + "&recordtypeid=4&recordid=" + document.Form1.hdnProblemID.value, "_blank", "width=700,height=500"); }
-        function CmdOpenCRMRecord(intType, strGuid) { window.open((intType == 1 ? "manage_organization.aspx?organizationidguid=" : "manage_contact.aspx?contactidguid=") + strGuid, "_blank"); }
-        function cmdGetBillableTime(strGuid) { window.open("billable_time.aspx?companyidguid=" + strGuid, "_blank", "width=500,height=400"); }
+        function CmdOpenCRMRecord(intType, strGuid) { window.open((intType == 1 ? "ManageOrganization.aspx?OrganizationID=" : "ManageContact.aspx?ContactID=") + strGuid, "_blank"); }
+        // The company's contracts, which hold its billable time.
+        function cmdGetBillableTime(strGuid) { window.open("ContractList.aspx?OrganizationID=" + strGuid, "_blank", "width=700,height=400"); }
 
         function init() {
             document.getElementById("edtDetails").value = document.Form1.txtDetails.value;
