@@ -11,7 +11,11 @@
     <script type="text/javascript">
         function post() { document.Form1.submit(); }
         function cmdSort(intOrderBy) { document.Form1.txtOrderByID.value = intOrderBy; post(); }
-        function cmdPage(intDir) { document.Form1.txtDir.value = intDir; post(); }
+        function cmdPage(intDir) {
+            var f = document.Form1, n = parseInt(f.lstPageNum.value, 10) + intDir;
+            if (n < 1 || n > parseInt(f.txtMaxPages.value, 10)) return;
+            f.txtDir.value = intDir; post();
+        }
         function cmdStatus() { document.Form1.txtProblemStatusID.value = document.Form1.lstStatus.value; document.Form1.lstPageNum.value = "1"; post(); }
         function cmdKey(intLevel) {
             var f = document.Form1;
