@@ -322,6 +322,12 @@ Public Class ReportsTests
 
         ' The page hands its counters script the user's API token (a new one at each sign-in).
         Assert.Matches("var UserSecurityToken = ""[^""]{8,}"";", r.Body)
+        ' Its counters (api/SummaryCounters): one row of named counts, the user's open calls first.
+        Dim strToken = Regex.Match(r.Body, "var UserSecurityToken = ""([^""]+)"";").Groups(1).Value
+        Dim cn = s.Get("api/SummaryCounters/GetSummaryCounters/" & Uri.EscapeDataString(strToken) & "/1/1")
+        Dim intMine = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 5, 7)", _intAdminID))
+        Assert.Matches("\{""CounterMode"":""10,101"",""CounterLabel"":""All Assigned To"",""CounterValue"":""" & intMine.ToString("N0", Globalization.CultureInfo.InvariantCulture) & """\}", cn.Body)
+        Assert.Matches("""CounterLabel"":""My Team"",", cn.Body)
 
         ' Global summary: the open calls per assignee of every queue.
         Dim g = s.Get("Dashboard.aspx?pagemode=2&recordtypeid=1")

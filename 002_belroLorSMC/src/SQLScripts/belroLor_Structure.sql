@@ -5024,39 +5024,45 @@ BEGIN
 END
 GO
 
--- Calls per status for the dashboard: the user's own (@ReqPageMode 1) or those of the user's queues.
+-- The dashboard's call counters (api/SummaryCounters), one row: the user's open calls by assignee, watch list, originator, team (queues), queues watched, as requestor.
 CREATE PROCEDURE [dbo].[sp_Get_Dashboard_Call_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.CallStatusID AS StatusID, S.CallStatusTitle AS StatusTitle, COUNT(R.CallID) AS NumRecords
-	FROM tbl_CallStatus S LEFT OUTER JOIN tbl_Calls R ON R.CallStatusID = S.CallStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-	GROUP BY S.CallStatusID, S.CallStatusTitle
-	ORDER BY S.CallStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.CallID IN (SELECT W.CallID FROM tbl_CallWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.CallID IN (SELECT W.CallID FROM tbl_CallWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 END
 GO
 
--- Problems per status for the dashboard, as the call summary.
+-- The dashboard's problem counters, one row, as the call summary.
 CREATE PROCEDURE [dbo].[sp_Get_Dashboard_Problem_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ProblemStatusID AS StatusID, S.ProblemStatusTitle AS StatusTitle, COUNT(R.ProblemID) AS NumRecords
-	FROM tbl_ProblemStatus S LEFT OUTER JOIN tbl_Problems R ON R.ProblemStatusID = S.ProblemStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-	GROUP BY S.ProblemStatusID, S.ProblemStatusTitle
-	ORDER BY S.ProblemStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.ProblemID IN (SELECT W.ProblemID FROM tbl_ProblemWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.ProblemID IN (SELECT W.ProblemID FROM tbl_ProblemWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 END
 GO
 
--- Change requests per status for the dashboard, as the call summary; @NumRec is the number of open ones.
+-- The dashboard's change request counters, one row, as the call summary; @NumRec is the number of open ones.
 CREATE PROCEDURE [dbo].[sp_Get_Dashboard_ChangeRequest_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL,
@@ -5066,19 +5072,21 @@ CREATE PROCEDURE [dbo].[sp_Get_Dashboard_ChangeRequest_Count_Summary]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ChangeRequestStatusID AS StatusID, S.ChangeRequestStatusTitle AS StatusTitle, COUNT(R.ChangeRequestID) AS NumRecords
-	FROM tbl_ChangeRequestStatus S LEFT OUTER JOIN tbl_ChangeRequests R ON R.ChangeRequestStatusID = S.ChangeRequestStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-		AND (ISNULL(@ReqQueueID, 0) = 0 OR R.QueueID = @ReqQueueID)
-	GROUP BY S.ChangeRequestStatusID, S.ChangeRequestStatusTitle
-	ORDER BY S.ChangeRequestStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.ChangeRequestID IN (SELECT W.ChangeRequestID FROM tbl_ChangeRequestWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.ChangeRequestID IN (SELECT W.ChangeRequestID FROM tbl_ChangeRequestWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 	SELECT @NumRec = COUNT(*) FROM tbl_ChangeRequests WHERE ChangeRequestStatusID IN (1, 2, 4, 5, 7)
 		AND (ISNULL(@ReqQueueID, 0) = 0 OR QueueID = @ReqQueueID)
 END
 GO
 
--- Tasks per status for the dashboard: the user's own (by e-mail, @ReqPageMode 1) or all.
+-- The dashboard's task counters, one row: open tasks, the user's (by e-mail), of watched calls, of the team's queues, logged by the user.
 CREATE PROCEDURE [dbo].[sp_Get_Dashboard_Task_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL,
@@ -5086,11 +5094,15 @@ CREATE PROCEDURE [dbo].[sp_Get_Dashboard_Task_Count_Summary]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ActionStatusID AS StatusID, S.ActionStatus AS StatusTitle, COUNT(T.TaskID) AS NumRecords
-	FROM tbl_ActionStatus S LEFT OUTER JOIN tbl_Actions T ON T.ActionStatusID = S.ActionStatusID
-		AND (ISNULL(@ReqPageMode, 0) <> 1 OR T.AssignedToEmail = @ReqUserEmail OR T.AssignedToEmail = (SELECT U.Email FROM tbl_Users U WHERE U.UserID = @ReqUserID))
-	GROUP BY S.ActionStatusID, S.ActionStatus
-	ORDER BY S.ActionStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = ISNULL(@ReqUserEmail, Email) FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8)) AS [All Open Tasks],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.AssignedToEmail = @Email) AS [Assigned To Me],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_CallWatchers WHERE Email = @Email)) AS [Watch List],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_Calls WHERE QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID))) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_Calls WHERE QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email))) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.HDUserID = @ReqUserID) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.HDUserID = @ReqUserID AND T.CallID IN (SELECT CallID FROM tbl_CallWatchers WHERE Email = @Email)) AS [Personal Watch List]
 END
 GO
 
@@ -6427,39 +6439,45 @@ BEGIN
 END
 GO
 
--- Customisable copy of sp_Get_Dashboard_Call_Count_Summary. Calls per status for the dashboard: the user's own (@ReqPageMode 1) or those of the user's queues.
+-- Customisable copy of sp_Get_Dashboard_Call_Count_Summary. The dashboard's call counters, one row.
 CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_Call_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.CallStatusID AS StatusID, S.CallStatusTitle AS StatusTitle, COUNT(R.CallID) AS NumRecords
-	FROM tbl_CallStatus S LEFT OUTER JOIN tbl_Calls R ON R.CallStatusID = S.CallStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-	GROUP BY S.CallStatusID, S.CallStatusTitle
-	ORDER BY S.CallStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.CallID IN (SELECT W.CallID FROM tbl_CallWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Calls R WHERE R.CallStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.CallID IN (SELECT W.CallID FROM tbl_CallWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 END
 GO
 
--- Customisable copy of sp_Get_Dashboard_Problem_Count_Summary. Problems per status for the dashboard, as the call summary.
+-- Customisable copy of sp_Get_Dashboard_Problem_Count_Summary. The dashboard's problem counters, one row, as the call summary.
 CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_Problem_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ProblemStatusID AS StatusID, S.ProblemStatusTitle AS StatusTitle, COUNT(R.ProblemID) AS NumRecords
-	FROM tbl_ProblemStatus S LEFT OUTER JOIN tbl_Problems R ON R.ProblemStatusID = S.ProblemStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-	GROUP BY S.ProblemStatusID, S.ProblemStatusTitle
-	ORDER BY S.ProblemStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.ProblemID IN (SELECT W.ProblemID FROM tbl_ProblemWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Problems R WHERE R.ProblemStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.ProblemID IN (SELECT W.ProblemID FROM tbl_ProblemWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 END
 GO
 
--- Customisable copy of sp_Get_Dashboard_ChangeRequest_Count_Summary. Change requests per status for the dashboard, as the call summary; @NumRec is the number of open ones.
+-- Customisable copy of sp_Get_Dashboard_ChangeRequest_Count_Summary. The dashboard's change request counters, one row, as the call summary; @NumRec is the number of open ones.
 CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_ChangeRequest_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL,
@@ -6469,19 +6487,21 @@ CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_ChangeRequest_Count_Summary]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ChangeRequestStatusID AS StatusID, S.ChangeRequestStatusTitle AS StatusTitle, COUNT(R.ChangeRequestID) AS NumRecords
-	FROM tbl_ChangeRequestStatus S LEFT OUTER JOIN tbl_ChangeRequests R ON R.ChangeRequestStatusID = S.ChangeRequestStatusID
-		AND ((ISNULL(@ReqPageMode, 0) = 1 AND R.UserID = @ReqUserID)
-		OR (ISNULL(@ReqPageMode, 0) <> 1 AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)))
-		AND (ISNULL(@ReqQueueID, 0) = 0 OR R.QueueID = @ReqQueueID)
-	GROUP BY S.ChangeRequestStatusID, S.ChangeRequestStatusTitle
-	ORDER BY S.ChangeRequestStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = Email FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.UserID = @ReqUserID) AS [All Assigned To],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.ChangeRequestID IN (SELECT W.ChangeRequestID FROM tbl_ChangeRequestWatchers W WHERE W.Email = @Email)) AS [My Watch List],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.HDUserID = @ReqUserID) AS [As Originator],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID)) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND R.QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email)) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email)) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_ChangeRequests R WHERE R.ChangeRequestStatusID IN (1, 2, 4, 5, 7) AND (R.Email = @Email OR R.ReqEmail = @Email) AND R.ChangeRequestID IN (SELECT W.ChangeRequestID FROM tbl_ChangeRequestWatchers W WHERE W.Email = @Email)) AS [Personal Watch List]
 	SELECT @NumRec = COUNT(*) FROM tbl_ChangeRequests WHERE ChangeRequestStatusID IN (1, 2, 4, 5, 7)
 		AND (ISNULL(@ReqQueueID, 0) = 0 OR QueueID = @ReqQueueID)
 END
 GO
 
--- Customisable copy of sp_Get_Dashboard_Task_Count_Summary. Tasks per status for the dashboard: the user's own (by e-mail, @ReqPageMode 1) or all.
+-- Customisable copy of sp_Get_Dashboard_Task_Count_Summary. The dashboard's task counters, one row: open tasks, the user's (by e-mail), of watched calls, of the team's queues, logged by the user.
 CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_Task_Count_Summary]
 	@ReqPageMode int = NULL,
 	@ReqUserID int = NULL,
@@ -6489,10 +6509,14 @@ CREATE PROCEDURE [dbo].[sp_Get_Custom_Dashboard_Task_Count_Summary]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT S.ActionStatusID AS StatusID, S.ActionStatus AS StatusTitle, COUNT(T.TaskID) AS NumRecords
-	FROM tbl_ActionStatus S LEFT OUTER JOIN tbl_Actions T ON T.ActionStatusID = S.ActionStatusID
-		AND (ISNULL(@ReqPageMode, 0) <> 1 OR T.AssignedToEmail = @ReqUserEmail OR T.AssignedToEmail = (SELECT U.Email FROM tbl_Users U WHERE U.UserID = @ReqUserID))
-	GROUP BY S.ActionStatusID, S.ActionStatus
-	ORDER BY S.ActionStatusID
+	DECLARE @Email nvarchar(255)
+	SELECT @Email = ISNULL(@ReqUserEmail, Email) FROM tbl_Users WHERE UserID = @ReqUserID
+	SELECT (SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8)) AS [All Open Tasks],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.AssignedToEmail = @Email) AS [Assigned To Me],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_CallWatchers WHERE Email = @Email)) AS [Watch List],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_Calls WHERE QueueID IN (SELECT QueueID FROM tbl_QueueUsers WHERE UserID = @ReqUserID))) AS [My Team],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.CallID IN (SELECT CallID FROM tbl_Calls WHERE QueueID IN (SELECT QueueID FROM tbl_QueueWatchers WHERE Email = @Email))) AS [Team Watch List],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.HDUserID = @ReqUserID) AS [All Personal],
+		(SELECT COUNT(*) FROM tbl_Actions T WHERE T.ActionStatusID NOT IN (1, 6, 7, 8) AND T.HDUserID = @ReqUserID AND T.CallID IN (SELECT CallID FROM tbl_CallWatchers WHERE Email = @Email)) AS [Personal Watch List]
 END
 GO
