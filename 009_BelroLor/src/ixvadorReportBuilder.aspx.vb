@@ -395,11 +395,9 @@ Public Class ixvadorReportBuilder
 
         gvReportListing.Columns(0).Visible = False
 
-        If intNumRows > 0 Then
-            lblSysMsg.Visible = False
-        Else
-            gvReportListing.Columns(1).Visible = False
-        End If
+        ' The column's visibility is kept in view state: set it both ways, or a first empty listing hides it for good.
+        lblSysMsg.Visible = (intNumRows = 0)
+        gvReportListing.Columns(1).Visible = (intNumRows > 0)
 
         lblNumRecords.Text = CStr(intNumRows)
 

@@ -126,7 +126,7 @@ Public Class BuilderTests
         Assert.Equal("2", Field(ran, "hdnTabID"))
     End Sub
 
-    <Fact(Skip:="On a database created afresh the page saved just now does not list the report yet (seen in CI, not where it was written); to be found")>
+    <Fact>
     Public Sub ReportBuilder_SavedRunExportedDeleted()
         Dim s = SignedIn()
         Dim strName = "Users by login " & Guid.NewGuid.ToString("N").Substring(0, 8)
