@@ -68,13 +68,15 @@ Public Class TimezoneFormatTools
 
     ''' <summary>
     ''' A date as the user typed it (user's culture, user's timezone) as "yyyy/MM/dd HH:mm:ss" in the
-    ''' database's timezone; "" when it is no date.
+    ''' database's timezone; a date typed without a time is a day: "yyyy/MM/dd", unconverted, as the pages
+    ''' compare it with CONVERT(nvarchar(10), ..., 111); "" when it is no date.
     ''' </summary>
     Public Function CorrectFormat(ByVal strFormDate As String, Optional ByVal TimezoneConvert As Boolean = True) As String
         Dim datDate As Date
         If strFormDate Is Nothing OrElse Not Date.TryParse(strFormDate, UserCulture, DateTimeStyles.None, datDate) Then
             Return ""
         End If
+        If Not strFormDate.Contains(":") Then Return datDate.ToString("yyyy/MM/dd", CultureInfo.InvariantCulture)
         If TimezoneConvert Then
             datDate = ConvertBetween(datDate, _strTimezone, _strDatabaseTimezone)
         End If

@@ -236,6 +236,23 @@ Public Class CallsTests
         Assert.Contains("cmdRecordDblClick(this, &#39;" & intCallID.ToString & "&#39;)", list.Body)
     End Sub
 
+    ' The list's "mark dead" and "close it and its duplicates": the calls of the same status, subject, requester
+    ' and day as the one chosen (the day as CorrectFormat answers a date without a time).
+    <Theory>
+    <InlineData("hdnBulkDead", 6)>
+    <InlineData("hdnBulkClose", 3)>
+    Public Sub WorkQueue_BulkStatus_ReachesTheDuplicates(strField As String, intStatusID As Integer)
+        Dim s = SignedIn()
+        Dim strSubject = "Duplicate " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intFirst = LogCall(s, strSubject), intSecond = LogCall(s, strSubject)
+        Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10")
+        Dim r = Submit(s, list, New Dictionary(Of String, String) From {{strField, intFirst.ToString}})
+        Assert.True(r.Status = 200, r.Body)
+        For Each intCallID In {intFirst, intSecond}
+            Assert.Equal(intStatusID, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Next
+    End Sub
+
     <Fact>
     Public Sub OpenCall_ShowsItsDetails_EditSavedWithAudit()
         Dim s = SignedIn()

@@ -94,6 +94,9 @@ Public Class UtilityTests
         oTools.Culture = "en-GB"
         Assert.Equal("2026/03/05 14:07:09", oTools.CorrectFormat("05/03/2026 14:07:09", False))
         Assert.Equal("", oTools.CorrectFormat("not a date", False))
+        ' a date without a time is that day, as the pages compare it (CONVERT(nvarchar(10), ..., 111))
+        oTools.Timezone = "Asia/Tokyo" : oTools.DatabaseTimezone = "UTC"
+        Assert.Equal("2026/03/05", oTools.CorrectFormat("05/03/2026"))
     End Sub
 
 End Class
