@@ -78,6 +78,7 @@ Public Class DateFormatTools
         _oGlobalSettings.ConnectionString = ConnectionString
         _oGlobalSettings.LoadSysSettings()
         _intRegionID = _oGlobalSettings.Region
+        oTimezoneFormatTools.Region = _intRegionID
         oTimezoneFormatTools.DatabaseTimezone = _oGlobalSettings.DatabaseTimezone
 
         If Not IsNothing(Session("HD_USER")) Then
@@ -97,6 +98,7 @@ Public Class DateFormatTools
         End Get
         Set(ByVal value As Integer)
             _intRegionID = value
+            oTimezoneFormatTools.Region = value
         End Set
     End Property
 

@@ -116,6 +116,9 @@ Public Class DateFormatToolsTests
             Assert.Equal(-1, oDateFormatTools.Region)
             Assert.Equal("UTC", oDateFormatTools.DatabaseTimezone)
             Assert.Equal("03/05/2026 14:07:09", oDateFormatTools.DisplayFormat(New Date(2026, 3, 5, 14, 7, 9)))
+            ' a page's own region (010's web.config Region) decides the format
+            oDateFormatTools.Region = 2
+            Assert.Equal("05/03/2026 2:07:09 PM", oDateFormatTools.DisplayFormat(New Date(2026, 3, 5, 14, 7, 9)))
             Assert.Equal("", New CRMDateFormatTools().DisplayFormat(DBNull.Value))
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = savedCulture
