@@ -584,14 +584,14 @@ Partial Public Class bulk_manage
         ", SymptomCodeID = " & oRecordDetails2.SymptomCodeID.ToString & ", CauseCodeID = " & oRecordDetails2.CauseCodeID.ToString & ", "
         If IsDate(oRecordDetails2.DueDate) Then
             If oRecordDetails2.DueDate <> Nothing Then strDueDate = Format(oRecordDetails2.DueDate, "yyyy/MM/dd HH:mm:ss")
-            strSQL += "DueDate = '" & strDueDate & "', "
+            strSQL += "DueDate = " & If(strDueDate = "", "NULL", "'" & strDueDate & "'") & ", "
         End If
         If bolDueDateNotification = True Then
             strSQL += "DueDateNotification = 0, "
         End If
         If IsDate(oRecordDetails2.EstSolDate) Then
             If oRecordDetails2.EstSolDate <> Nothing Then strEstSolDate = Format(oRecordDetails2.EstSolDate, "yyyy/MM/dd HH:mm:ss")
-            strSQL += "EstSolDate = '" & strEstSolDate & "', "
+            strSQL += "EstSolDate = " & If(strEstSolDate = "", "NULL", "'" & strEstSolDate & "'") & ", "
         End If
         If bolEstSolDateNotification = True Then
             strSQL += "EstSolDateNotification = 0, "
@@ -610,12 +610,11 @@ Partial Public Class bulk_manage
             "Email = @Email, Username = @Username, " &
             "Phone = @Phone, Division = @Division, " &
             "Department = @Department, Location = @Location, " &
-            "Computer = @Computer "
+            "Computer = @Computer, "
         End If
-        ' The requester clause starts with its own comma, so it relies on the text before it to
-        ' end without one.
+        ' Each clause ends with ", ", the last one is taken off before WHERE.
         If chkSROverride.Checked Then
-            strSQL += ", ReqCompanyID = " & oRecordDetails2.ReqCompanyID.ToString & ", ReqContactID = " & oRecordDetails2.ReqContactID.ToString & ", " &
+            strSQL += "ReqCompanyID = " & oRecordDetails2.ReqCompanyID.ToString & ", ReqContactID = " & oRecordDetails2.ReqContactID.ToString & ", " &
             "ReqCompanyIDGUID = @ReqCompanyIDGUID, " &
             "ReqContactIDGUID = @ReqContactIDGUID, " &
             "ReqCompanyName = @ReqCompanyName, ReqJobTitle = @ReqJobTitle, " &
@@ -624,8 +623,9 @@ Partial Public Class bulk_manage
             "ReqEmail = @ReqEmail, ReqUsername = @ReqUsername, " &
             "ReqPhone = @ReqPhone, ReqDivision = @ReqDivision, " &
             "ReqDepartment = @ReqDepartment, ReqLocation = @ReqLocation, " &
-            "ReqComputer = @ReqComputer "
+            "ReqComputer = @ReqComputer, "
         End If
+        strSQL = strSQL.Substring(0, strSQL.Length - 2) & " "
 
         Select Case intRecordTypeID
             Case recordtypes.call

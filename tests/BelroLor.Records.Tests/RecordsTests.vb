@@ -146,6 +146,25 @@ Public Class RecordsTests
         Next
     End Sub
 
+    ' Neither requester changed and the due date emptied: the calls are saved, their due date cleared.
+    <Fact>
+    Public Sub BulkManage_NoRequesterChange_EmptyDueDateCleared()
+        Dim s = SignedIn()
+        Dim intCall1 = LogCall(s, Unique("Bulk edit"), _intAdminID)
+        Dim intCall2 = LogCall(s, Unique("Bulk edit"), _intAdminID)
+        Dim r = s.Send("bulk_manage.aspx?dmode=1", New Dictionary(Of String, String) From {
+            {"bulkids", intCall1.ToString & "," & intCall2.ToString}, {"recordtypeid", "1"}})
+        Assert.True(r.Status = 200, r.Body)
+        Assert.DoesNotMatch("name=""chk[PS]ROverride""[^>]*checked", r.Body)
+
+        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstPriority", "4"}, {"txtDueDate", ""}})
+        Assert.True(saved.Status = 200, saved.Body)
+        For Each intCallID In {intCall1, intCall2}
+            Assert.Equal(4, CInt(CallValue("PriorityID", intCallID)))
+            Assert.True(IsDBNull(CallValue("DueDate", intCallID)))
+        Next
+    End Sub
+
     <Fact>
     Public Sub LinkToChild_CallBecomesChild_LinkBrokenOnDependencies()
         Dim s = SignedIn()
