@@ -1,6 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="link_to_child.aspx.vb" Inherits="BelroLor.link_to_child" EnableEventValidation="false" %>
 <%-- Make another record a child of this one (?recordid=N&recordtypeid=1|4|8): the number typed in
-     txtLinkRecordID gets this record as its parent (CallPID / ProblemPID / ChangeRequestPID). --%>
+     txtLinkRecordID gets this record as its parent (CallPID / ProblemPID / ChangeRequestPID); the page says
+     whether a record of that number was linked and closes itself when one was. --%>
 <!DOCTYPE html>
 <html lang="en">
 <head id="Head1" runat="server">
@@ -13,7 +14,7 @@
             f.submit();
         }
         function init() {
-            if ("<%= IsPostBack %>" == "True") {
+            if ("<%= blnLinked %>" == "True") {
                 if (window.opener) try { window.opener.location.reload(); } catch (e) { }
                 window.close();
             }
@@ -24,7 +25,7 @@
     <form id="Form1" runat="server">
         <input type="hidden" id="hdnRecordID" runat="server" />
         <input type="hidden" id="hdnRecordTypeID" runat="server" />
-        <% If IsPostBack Then %><p id="divSaved">Linked.</p><% End If %>
+        <% If IsPostBack Then %><p id="divSaved"><%= If(blnLinked, "Linked.", "Not linked: " & Server.HtmlEncode(lblCustLabel1.Text & " " & txtLinkRecordID.Value) & " was not found.") %></p><% End If %>
         <p>Child <asp:Label ID="lblCustLabel1" runat="server" /> number: <input type="text" id="txtLinkRecordID" runat="server" size="10" /></p>
         <input type="button" id="btnOK" runat="server" value="OK" onclick="cmdOK();" />
         <input type="button" id="btnCancel" runat="server" value="Cancel" onclick="window.close();" />

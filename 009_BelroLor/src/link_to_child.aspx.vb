@@ -27,6 +27,7 @@ Public Class link_to_child
 	Private strConnect As String = AppConfiguration.ConnectionStringSettings.ConnectionString
 	Private intSiteID As Integer = 0
 	Private oSecurityCheck As New SecurityCheck
+	Protected blnLinked As Boolean = False
 	Protected WithEvents txtLinkRecordID As System.Web.UI.HtmlControls.HtmlInputText
 	Public oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
 	Protected WithEvents btnOK As System.Web.UI.HtmlControls.HtmlInputButton
@@ -87,7 +88,7 @@ Public Class link_to_child
 				End If
 
 				If CheckPermission(intRecordID, intRecordTypeID) = True Then
-					SetLink(intSiteID, intRecordID, intRecordTypeID, intLinkRecordID)
+					blnLinked = SetLink(intSiteID, intRecordID, intRecordTypeID, intLinkRecordID)
 				End If
 			End If
 		End If
@@ -166,11 +167,11 @@ Public Class link_to_child
 					" WHERE ChangeRequestID = " & intLinkRecordID.ToString
 		End Select
 
-		objDatabase.ExecuteNonQuery(System.Data.CommandType.Text, strSQL)
+		Dim intRows As Integer = objDatabase.ExecuteNonQuery(System.Data.CommandType.Text, strSQL)
 
 		objDatabase = Nothing
 
-		Return True
+		Return intRows > 0
 	End Function
 
 End Class

@@ -176,6 +176,12 @@ Public Class RecordsTests
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"txtLinkRecordID", intChild.ToString}})
         Assert.True(saved.Status = 200, saved.Body)
         Assert.Equal(intParent, CInt(CallValue("CallPID", intChild)))
+        Assert.Contains("Linked.", saved.Body)
+        ' a number no call has is not linked, and the page says so
+        Dim missing = Submit(s, r, New Dictionary(Of String, String) From {{"txtLinkRecordID", "987654321"}})
+        Assert.True(missing.Status = 200, missing.Body)
+        Assert.Contains("was not found.", missing.Body)
+        Assert.DoesNotContain("Linked.", missing.Body)
 
         ' The parent's dependency chart shows the child with its break-link icon, which clears the link.
         Dim chart = s.Get("call_dependencies.aspx?callid=" & intParent.ToString)
