@@ -82,7 +82,7 @@ Public Class UploadDocument
             ' Determine bytes to read.
             intFilesize = CInt(objFile.ContentLength)
             ' Allocate the array.
-            ReDim bytes(intFilesize)
+            ReDim bytes(intFilesize - 1)
 
             ' Get the name of the file that is being uploaded.
             strFilename = objFile.FileName

@@ -374,6 +374,8 @@ Public Class CallsTests
         ' Sending the update binds the file to its history entry.
         Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "Log attached."}})
         Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, "error-log.pdf"))
+        ' stored as sent (010's getattachment.aspx hands out the whole stored object)
+        Assert.Equal(bytFile.Length, CInt(BelroLorFixture.Scalar("SELECT DATALENGTH(FileObject) FROM tbl_CallAuditAttach WHERE CallID = @p0", intCallID)))
         Assert.Equal(14, CInt(BelroLorFixture.Scalar("SELECT ActionID FROM tbl_CallAudit WHERE ActionCount = @p0", intActionCount)))
 
         ' The call's file list links it; the link streams the same bytes.

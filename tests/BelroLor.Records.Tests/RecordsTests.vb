@@ -264,6 +264,7 @@ Public Class RecordsTests
         Dim saved = SendFile(s, up, New Dictionary(Of String, String), "txtFilename", "C:\Users\ann\guide.txt", bytes)
         Assert.True(saved.Status = 200, saved.Body)
         Dim intDocID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_Documents WHERE ParentID = @p0 AND TypeID = 2 AND Filename = 'guide.txt'", intFolderID))
+        Assert.Equal(bytes.Length, CInt(BelroLorFixture.Scalar("SELECT DATALENGTH(FileObject) FROM tbl_Documents WHERE DocumentID = @p0", intDocID)))
 
         ' The library lists the folder at the top and the file inside it.
         Dim top = s.Get("documentexplorer.aspx?orderbyid=-3")
@@ -276,7 +277,7 @@ Public Class RecordsTests
 
         Dim doc = s.Get("GetDocument.aspx?documentid=" & intDocID.ToString)
         Assert.Equal(200, doc.Status)
-        Assert.StartsWith("Printer set-up guide, page 1.", doc.Body)
+        Assert.Equal("Printer set-up guide, page 1.", doc.Body)
 
         ' Deleted from the folder's list (the right-click menu's Delete, offered to a library manager).
         Dim menu = s.Get("document_context.aspx")

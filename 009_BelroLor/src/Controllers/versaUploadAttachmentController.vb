@@ -160,7 +160,7 @@ Namespace Controllers
                 oSystemTools.ConnectionString = strConnect
                 Dim lngLength
                 lngLength = inStream.Length
-                Dim outBuffer(lngLength) As Byte
+                Dim outBuffer(lngLength - 1) As Byte
                 Dim intFileNameLength As Integer = Len(strFileName)
                 ' Only the text after the last backslash is kept. For "C:\temp\a.txt" (length 13),
                 ' the last backslash is at 8 and Mid(name, 9, 5) gives "a.txt". With no backslash,
@@ -450,7 +450,7 @@ Namespace Controllers
                 ' lngLength is an Integer here. A stream longer than Int32.MaxValue bytes
                 ' therefore fails the conversion, and the save returns False.
                 lngLength = inStream.Length
-                Dim outBuffer(lngLength) As Byte
+                Dim outBuffer(lngLength - 1) As Byte
                 Dim intFileNameLength As Integer = Len(strFilename)
                 ' Same path stripping as in SaveAttachment: only the text after the last backslash
                 ' is stored.
