@@ -2,7 +2,7 @@
 <%-- Application settings (?typeid=1) or the settings of one portal instance (?typeid=2&instanceid=N), as
      modules/GlobalSettings/GlobalSettings.xml / PortalGlobalSettings.xml describe them (administrators
      only). Editing a value copies it to the row's hdnPropertyValue1..4 and marks the row changed; Save
-     posts the form and the changed rows are written. --%>
+     posts the form and the changed rows are written, then reloaded (hdnReload). --%>
 <!DOCTYPE html>
 <html lang="en">
 <head runat="server">
@@ -25,8 +25,14 @@
             }
         }
 
-        // Settings with choices get a list in place of their value box.
+        // Settings with choices get a list in place of their value box. After a save of the application's
+        // settings the page posts once more with hdnReload = 1, which reloads them for the application.
         function init() {
+            if (<%= If(IsPostBack AndAlso Request.Form("hdnReload") <> "1" AndAlso hdnTypeID.Value = "1", "true", "false") %>) {
+                document.form1.hdnReload.value = "1";
+                document.form1.submit();
+                return;
+            }
             var boxes = document.querySelectorAll("input[data-choiceid]");
             for (var i = 0; i < boxes.length; i++) {
                 var ids = boxes[i].getAttribute("data-choiceid").split("|"), texts = boxes[i].getAttribute("data-choicetext").split("|");

@@ -41,6 +41,28 @@ Public Class SettingsTests
         Assert.Equal("Key account", Field(r, RowPrefix(r, "VIPTag") & "hdnPropertyValue1"))
     End Sub
 
+    ' A saved setting is used at once: the saved page posts itself again (hdnReload = 1, as its script does on
+    ' load), which reloads the settings the application holds; here the search pages' months before today.
+    <Fact>
+    Public Sub Setting_Saved_ReloadedForTheApplication()
+        Dim strOld = Str("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = @p0", "SearchPreMonth")
+        Dim s = SignedIn()
+        Dim strYear = "<option selected=""selected"" value=""" & Year(DateAdd(DateInterval.Month, -27, Now)).ToString & """>"
+        Try
+            Dim r = Open(s, "manage_global_settings.aspx?typeid=1")
+            Assert.Contains("if (false)", r.Body)
+            Dim strRow = RowPrefix(r, "SearchPreMonth")
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{strRow & "hdnPropertyValue1", "27"}, {strRow & "hdnPropertyChanged", "1"}}))
+            Assert.Contains("if (true)", r.Body)
+            Assert.DoesNotContain(strYear, Open(s, "JourneyManagementSearch.aspx").Body)
+            Assert.Contains("if (false)", Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnReload", "1"}})).Body)
+            Assert.Contains(strYear, Open(s, "JourneyManagementSearch.aspx").Body)
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = @p1", strOld, "SearchPreMonth")
+            Submit(s, Open(s, "manage_global_settings.aspx?typeid=1"), New Dictionary(Of String, String) From {{"hdnReload", "1"}})
+        End Try
+    End Sub
+
     <Fact>
     Public Sub YesNoSetting_OffersItsChoices()
         Dim s = SignedIn()
