@@ -34,8 +34,8 @@ Public Class SecurityCheck
         Dim objUser As UserDetails
         Dim blnUserCheck As Boolean
         blnUserCheck = False
-        ' Session branch: reload the user's details on each request. If the reload fails, the
-        ' earlier session object is kept and still used.
+        ' Session branch: reload the user's details on each request, keeping the session's own
+        ' terminal-services choice. If the reload fails, the earlier session object is kept and still used.
         If IsNothing(Session("HD_USER")) = False Then
             If IsNumeric(Session("HD_USER").UserID) = True Then
                 _intUserID = Session("HD_USER").UserID
@@ -44,6 +44,7 @@ Public Class SecurityCheck
                 objUser.ConnectionString = _strConnectionString
                 objUser.UserID = _intUserID
                 If objUser.GetUserDetails = True Then
+                    objUser.TerminalServices = Session("HD_USER").TerminalServices
                     Session("HD_USER") = objUser
                 End If
                 ' Set from the session so that the culture step below has details to read.

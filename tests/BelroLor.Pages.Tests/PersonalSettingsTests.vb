@@ -31,6 +31,8 @@ Public Class PersonalSettingsTests
             Assert.DoesNotMatch("id=""cboxTS""[^>]*checked", page.Body)
             Dim r = u.Session.PostBack(page, New Dictionary(Of String, String) From {{"cboxTS", "on"}})
             Assert.Contains("window.close()", r.Body)
+            ' kept for the session by the pages that check the user on each request
+            PagesUser.Ok(u.Session.Get("user_timezone.aspx"))
             Assert.Matches("id=""cboxTS""[^>]*checked", u.Session.Get("session_settings.aspx").Body)
         End Using
     End Sub
