@@ -15,6 +15,7 @@ Partial Class user_timezone
 
     Public oGlobalSettings As New GlobalSettings
     Dim strConnect As String = oGlobalSettings.ConnectionString
+    Dim objUser As UserDetails
 
 #End Region
 
@@ -30,6 +31,7 @@ Partial Class user_timezone
         Else
             intUserID = oCheck.UserID
             lblUsername.Text = oCheck.UserDetails.Username
+            objUser = oCheck.UserDetails
         End If
 
         oCheck = Nothing
@@ -68,6 +70,7 @@ Partial Class user_timezone
         lstTimezone.DataBind()
 
         lstTimezone.Items.Insert(0, New ListItem("{ Select Below }", ""))
+        lstTimezone.SelectedIndex = lstTimezone.Items.IndexOf(lstTimezone.Items.FindByValue(objUser.UserTimezone))
 
     End Sub
 
@@ -94,6 +97,7 @@ Partial Class user_timezone
         lstRegion.DataBind()
 
         lstRegion.Items.Insert(0, New ListItem("{ Select Below }", ""))
+        lstRegion.SelectedIndex = lstRegion.Items.IndexOf(lstRegion.Items.FindByValue(objUser.UserRegion))
 
     End Sub
 

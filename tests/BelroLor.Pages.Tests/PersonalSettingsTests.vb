@@ -14,8 +14,11 @@ Public Class PersonalSettingsTests
             Assert.Contains(u.Username, page.Body)
             Assert.Contains("(UTC) Coordinated Universal Time", page.Body)
             Assert.Contains("English (United Kingdom)", page.Body)
+            ' the lists show the user's own; a list left as it is keeps its value
+            Assert.Contains("<option selected=""selected"" value=""UTC"">", page.Body)
+            Assert.Contains("<option selected=""selected"" value=""en-US"">", page.Body)
 
-            Dim r = u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstTimezone", "UTC"}, {"lstRegion", "en-GB"}})
+            Dim r = Submit(u.Session, page, New Dictionary(Of String, String) From {{"lstRegion", "en-GB"}})
             Assert.Equal(200, r.Status)
             Assert.Matches("id=""hdnUpdated""[^>]*value=""1""", r.Body)
             Assert.Equal("en-GB", CStr(BelroLorFixture.Scalar("SELECT UserRegion FROM tbl_Users WHERE UserID = @p0", u.UserID)))
