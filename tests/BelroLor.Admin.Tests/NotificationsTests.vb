@@ -60,8 +60,10 @@ Public Class NotificationsTests
         BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, LastUpdated) VALUES (@p0, GETDATE())", _strName & " Password reset")
         Dim intID = Int("SELECT TemplateID FROM tbl_CallTemplates WHERE TemplateName = @p0", _strName & " Password reset")
         Dim s = SignedIn()
-        Assert.Contains("template-list.aspx?recordtypeid=1", Open(s, "templatemain.aspx?recordtypeid=1").Body)
-        Dim r = Open(s, "template-list.aspx?recordtypeid=1&alpha=27")
+        ' the frame opens the list of every template (of any first letter) and offers the letters
+        Dim main = Open(s, "templatemain.aspx?recordtypeid=1")
+        Assert.Contains("cmdAlpha(", main.Body)
+        Dim r = Open(s, Net.WebUtility.HtmlDecode(Regex.Match(main.Body, "<iframe name=""frmList""[^>]*src=""([^""]*)""").Groups(1).Value))
         Assert.Contains("cmdSelect(this, '" & intID.ToString & "', '" & _strName & " Password reset');", Net.WebUtility.HtmlDecode(r.Body))
         Open(s, "template-list.aspx?recordtypeid=1&alpha=27&del=1&templateid=" & intID.ToString)
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_CallTemplates WHERE TemplateID = @p0", intID))
