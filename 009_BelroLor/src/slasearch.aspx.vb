@@ -110,11 +110,11 @@ Inherits System.Web.UI.Page
         Else
             If txtUpdate.Value = "0" Then
                 Search()
+                'A search post binds what it changed; any other post (a row's Set) keeps the grid
+                'as posted until its handler has read the row.
+                Page.DataBind()
             End If
             txtUpdate.Value = "1"
-            'Every time you post back you need to do the data binding
-            'for anything that has changed that you want to show.
-            Page.DataBind()
         End If
     End Sub
     Private Sub Page_Unload(sender As Object, e As EventArgs) Handles Me.Unload

@@ -113,8 +113,12 @@ Public Class NotificationsTests
         Assert.DoesNotContain(">Other<", r.Body)
         Assert.Equal("1", Regex.Match(r.Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
 
-        ' the row's list offers the SLAs in use
+        ' the row's list offers the SLAs in use; its Set gives the row the one chosen
         Assert.Contains("<option value=""" & _strName & " Silver"">", r.Body)
+        Dim strList = Regex.Match(r.Body, "name=""([^""]*lstSLA)""").Groups(1).Value
+        Dim strSet = Regex.Match(r.Body, "name=""([^""]*btnSetSLA)""").Groups(1).Value
+        Ok(Submit(s, r, New Dictionary(Of String, String) From {{strList, _strName & " Silver"}, {strSet, "Set"}}))
+        Assert.Equal(_strName & " Silver", Str("SELECT SLA FROM tbl_SLAMapping WHERE UID = @p0", intUID))
     End Sub
     <Fact>
     Public Sub ServiceCatalogue_ServiceAddedNamedRemoved()
