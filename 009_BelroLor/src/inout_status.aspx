@@ -25,7 +25,10 @@
             window.open("inout.aspx", "inout", "width=420,height=420");
         }
 
-        // The frame's tooltip functions, when the page is opened on its own.
+        // The frame's tooltip functions, when the page is opened on its own, and the names of the options
+        // the status light passes them.
+        var ABOVE = "ABOVE", TITLE = "TITLE", BGCOLOR = "BGCOLOR", FOLLOWMOUSE = "FOLLOWMOUSE", DELAY = "DELAY", HEIGHT = "HEIGHT",
+            CLICKSTICKY = "CLICKSTICKY", STICKY = "STICKY", DURATION = "DURATION", CLOSEBTN = "CLOSEBTN";
         if (top.Tip == undefined) {
             top.Tip = function (strHTML) { document.getElementById("inoutList").innerHTML = strHTML; };
             top.UnTip = function () { };

@@ -150,6 +150,13 @@ Public Class ReportsTests
         Assert.True(board.Status = 200, board.Body)
         Assert.Matches("id=""inoutStatus""[^>]*class=""status(Available|Away|AllAway)""", board.Body)
         Assert.Contains("At lunch " & strTag, board.Body)
+        ' the options the light passes Tip (ABOVE, TITLE ...) are names the page defines
+        Dim strOver = Net.WebUtility.HtmlDecode(Regex.Match(board.Body, "onmouseover=""([^""]*)""").Groups(1).Value)
+        Dim options = Regex.Matches(strOver.Substring(strOver.LastIndexOf("</div>")), "\b[A-Z]{4,}\b")
+        Assert.NotEmpty(options)
+        For Each m As Match In options
+            Assert.Matches("\b" & m.Value & " = """, board.Body)
+        Next
     End Sub
 
     ' Logs a call on manage_call_rich.aspx as its form posts it (save and stay); gives the call's ID.
