@@ -448,7 +448,9 @@ Partial Public Class JourneyManagementSearch
         End If
         strFilter = ""
         If (intSearchWithin = 0) Then
+            ' All Fields: the named ones (the slots after them are empty)
             intCurToggleSort = UBound(strSearchAreas)
+            While strSearchAreas(intCurToggleSort, 2) = "" : intCurToggleSort -= 1 : End While
         Else
             intCurToggleSort = 1
         End If

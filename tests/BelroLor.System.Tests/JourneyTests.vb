@@ -45,6 +45,10 @@ Public Class JourneyTests
                     {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
                     {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
                 Assert.Matches("Acme " & strTag & "[\s\S]*?Depot " & strTag & "[\s\S]*?Mine " & strTag, found.Body)
+                ' and by its company within all the journey's fields
+                Assert.Matches("id=""lblNumRecords"">1<", PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
+                    {"txtKeywords", "Acme " & strTag}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "0"}, {"lstStatus", "101"}, {"lstDateField", "1"},
+                    {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}})).Body)
                 Assert.Contains("<b>No Records To Display</b>", u.Session.PostBack(search, New Dictionary(Of String, String) From {
                     {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
                     {"startDate", "2026-11-01 00:00:00"}, {"endDate", "2026-11-30 23:59:59"}, {"txtPageNum", "1"}}).Body)
