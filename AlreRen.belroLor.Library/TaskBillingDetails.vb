@@ -11,15 +11,15 @@ Partial Public Class TaskBillingDetails
 
     Public Property ConnectionString As String = String.Empty
     Public Property BilledTo As Integer
-    Public Property Charge As Integer
+    Public Property Charge As Decimal
     Public Property ChargeCompany As String = String.Empty
     Public Property ChargeType As Integer
-    Public Property CumulativeAuditTime As String = String.Empty
+    Public Property CumulativeAuditTime As Integer
     Public Property CumulativeTime As Integer
     Public Property EstimatedTime As Integer
     Public Property Notes As String = String.Empty
     Public Property NumTransactions As Integer
-    Public Property Quote As Integer
+    Public Property Quote As Decimal
     Public Property RefNum As String = String.Empty
     Public Property SiteID As Integer
     Public Property SLA As String = String.Empty

@@ -110,7 +110,7 @@ Public Class viewArchivedTask
             obelroLorArchiveViewerTools.ConnectionString = strConnect
             If Not obelroLorArchiveViewerTools.GetArchiveDetailsByTaskID(intTaskID) Then
                 'do not allow access, redirect to error page
-                Server.Transfer("../../SystemMsg.aspx?msgmode=100")
+                Server.Transfer("SystemMsg.aspx?msgmode=100")
             End If
 
             'Does the action description contain HTML?
@@ -538,7 +538,7 @@ Public Class viewArchivedTask
 
 #Region "Deny"
     Sub DenyUser()
-        Response.Redirect("../../denied.aspx")
+        Response.Redirect("denied.aspx")
     End Sub
 
 #End Region

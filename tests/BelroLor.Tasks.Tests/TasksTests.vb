@@ -129,4 +129,42 @@ Public Class TasksTests
         Dim missing = s.Get("ActionReadingPane.aspx?taskid=987654")
         Assert.True(missing.Status = 302 AndAlso missing.Location.Contains("denied.aspx"), missing.Status & " " & missing.Body)
     End Sub
+    <Fact>
+    Public Sub UpdateTask_CommentsAndParentUpdate_InHistory_ArchivedTaskViewed()
+        Dim s = SignedIn()
+        Dim intCallID = NewRecord(1, "Toner low")
+        Dim intProblemID = NewRecord(4, "Toner runs out")
+        Dim oCallTask = NewTask(intCallID, 1, "Order toner")
+        Dim oProblemTask = NewTask(intProblemID, 4, "Find the toner supplier")
+
+        ' Comments with an hour of time on the call's task.
+        Dim form = s.Get("update_action_rich.aspx?taskid=" & oCallTask.TaskID)
+        Assert.True(form.Status = 200, form.Body)
+        Assert.Contains("Task Number " & oCallTask.TaskID, form.Body)
+        Assert.Equal("RE: Order toner", Field(form, "txtSubject"))
+        Dim sent = Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "Toner ordered from the usual supplier."}, {"lstHours", "1"}})
+        Assert.True(sent.Status = 200, sent.Body)
+        Dim intActionCount = CInt(BelroLorFixture.Scalar("SELECT MAX(ActionCount) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 84", oCallTask.TaskID))
+        Assert.Equal(3600, CInt(BelroLorFixture.Scalar("SELECT TimeWorked FROM tbl_ActionAudit WHERE ActionCount = @p0", intActionCount)))
+        Dim details = s.Get("Task-Action-Details.aspx?actioncount=" & intActionCount)
+        Assert.True(details.Status = 200, details.Body)
+        Assert.Contains("Toner ordered from the usual supplier.", Net.WebUtility.HtmlDecode(Field(details, "hdnMessage")))
+        Assert.Equal(oCallTask.TaskID.ToString, Field(details, "hdnTaskID"))
+
+        ' An update to the parent goes into the problem's history too (264).
+        form = s.Get("update_action_rich.aspx?taskid=" & oProblemTask.TaskID)
+        Assert.Contains("<option value=""10"">Update Parent</option>", form.Body)
+        Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "10"}, {"txtHTMLDocument", "Supplier found."}})
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 262", oProblemTask.TaskID)))
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ProblemAudit WHERE ProblemID = @p0 AND ActionID = 264", intProblemID)))
+
+        ' Archived: the task is read from its archive volume (this database), with its comments.
+        Assert.Contains("The archived copy of record  was not found.", s.Get("viewArchivedTask.aspx?taskid=" & oCallTask.TaskID).Body)
+        BelroLorFixture.Scalar("DELETE FROM tbl_ArchiveVolumes WHERE ArchiveID = 77; INSERT INTO tbl_ArchiveVolumes (ArchiveID, ArchiveServer, ArchiveDatabase, ArchiveUID, ArchivePWD) VALUES (77, '127.0.0.1', 'belroLor', 'sa', 'StandIn#1433')")
+        BelroLorFixture.Scalar("UPDATE tbl_Actions SET ArchiveID = 77 WHERE TaskID = @p0", oCallTask.TaskID)
+        Dim archived = s.Get("viewArchivedTask.aspx?taskid=" & oCallTask.TaskID)
+        Assert.True(archived.Status = 200, archived.Body)
+        Assert.Contains("Task " & oCallTask.TaskID & ": Order toner", archived.Body)
+        Assert.Contains("Toner ordered from the usual supplier.", archived.Body)
+    End Sub
 End Class

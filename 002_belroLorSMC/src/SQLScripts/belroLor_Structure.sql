@@ -388,7 +388,7 @@ CREATE TABLE [dbo].[tbl_ArchiveVolumes] (
 	[ArchiveID] int NULL,
 	[ArchivePWD] nvarchar(255) NULL,
 	[ArchiveServer] nvarchar(255) NULL,
-	[ArchiveUID] int NULL
+	[ArchiveUID] nvarchar(255) NULL
 )
 GO
 
@@ -4087,15 +4087,15 @@ GO
 
 CREATE TABLE [dbo].[tbl_ActionBilling] (
 	[BilledTo] int NULL,
-	[Charge] int NULL,
+	[Charge] decimal(18,2) NULL,
 	[ChargeCompany] nvarchar(255) NULL,
 	[ChargeType] int NULL,
-	[CumulativeAuditTime] nvarchar(255) NULL,
+	[CumulativeAuditTime] int NULL,
 	[CumulativeTime] int NULL,
 	[EstimatedTime] int NULL,
 	[Notes] nvarchar(max) NULL,
 	[NumTransactions] int NULL,
-	[Quote] int NULL,
+	[Quote] decimal(18,2) NULL,
 	[RefNum] nvarchar(255) NULL,
 	[SiteID] int NULL,
 	[SLA] nvarchar(255) NULL,
