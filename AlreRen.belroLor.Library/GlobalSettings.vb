@@ -80,12 +80,22 @@ Public Class GlobalSettings
 
     ''' <summary>
     ''' Reads every active setting, the system labels and the status names. Nothing is read while no
-    ''' connection string is known; a database error goes to the caller (the services and the web
-    ''' application decide themselves whether to go on).
+    ''' connection string is known, nor from a database that cannot be read or holds no settings (the
+    ''' console hands over master's at New Installation, and the connection it tried when its check
+    ''' failed): the caller goes on with the values held, and a setting read half a minute later tries
+    ''' the load again.
     ''' </summary>
     Public Sub LoadGlobalSettings()
-        LoadSysSettings()
-        LoadSysLabels()
+        Try
+            LoadSysSettings()
+        Catch ex As Exception
+            _datNextTry = Now.AddSeconds(30)
+        End Try
+        Try
+            LoadSysLabels()
+        Catch ex As Exception
+            _datNextLabelsTry = Now.AddSeconds(30)
+        End Try
     End Sub
 
     ''' <summary>Reads the active rows of tbl_ApplicationSettings.</summary>

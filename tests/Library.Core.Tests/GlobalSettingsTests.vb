@@ -98,11 +98,11 @@ Public Class GlobalSettingsTests
     End Sub
 
     <Fact>
-    Public Sub LoadGlobalSettings_WithUnreachableDatabase_Throws()
+    Public Sub LoadGlobalSettings_WithUnreachableDatabase_ReadsNothingAndDoesNotThrow()
         Dim oGlobalSettings As New GlobalSettings
         Try
             oGlobalSettings.ConnectionString = "Data Source=127.0.0.1,1;Initial Catalog=none;User ID=sa;Password=x;Connect Timeout=2"
-            Assert.ThrowsAny(Of Exception)(Sub() oGlobalSettings.LoadGlobalSettings())
+            oGlobalSettings.LoadGlobalSettings()
         Finally
             oGlobalSettings.ConnectionString = LibraryDatabase.ConnectionString
         End Try
