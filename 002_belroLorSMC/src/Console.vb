@@ -9,7 +9,7 @@ Imports Microsoft.Win32
 Imports System.Data
 
 
-Public Class Console
+Partial Public Class Console
     Inherits System.Windows.Forms.Form
 
     Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
