@@ -509,7 +509,10 @@ Public Class frmMain
         For i = 0 To FullFileNames.Count - 1
             logWriter.WriteLine(patch.ApplicationDirectory & FullFileNames(i))
 
-            File.Copy(patch.BackupDirectory & "\" & Path.GetFileName(FullFileNames(i)), patch.ApplicationDirectory & "\" & FullFileNames(i), True)
+            ' A file the patch added has no backup (BackupFiles copies only the files that were there)
+            If File.Exists(patch.BackupDirectory & "\" & Path.GetFileName(FullFileNames(i))) Then
+                File.Copy(patch.BackupDirectory & "\" & Path.GetFileName(FullFileNames(i)), patch.ApplicationDirectory & "\" & FullFileNames(i), True)
+            End If
         Next
     End Sub
 
