@@ -38,7 +38,7 @@ Public Class Installation
 
         Dim console As belroLor_SMC.Console = ConsoleTests.Open(Screen)
         ConsoleTests.ClickLink(console, "lblNewInstall")
-        ConsoleTests.Connect(console, Screen, "StandIn#1433")
+        ConsoleTests.Connect(console, "StandIn#1433")
         Assert.NotEqual("", belroLor_SMC.Console.strConnectionString)
         ConsoleTests.Find(Of TextBox)(console, "txtXMLScript").Text = Path.Combine(ScriptFolder, "dbcreate.xml")
         ConsoleTests.Find(Of Button)(console, "btnBrowserXML").PerformClick()
@@ -120,22 +120,15 @@ Public Class ConsoleTests
     End Sub
 
     ''' <summary>
-    ''' Connect as sa. After its own check the button loads the global settings of the database named, and an error
-    ''' there (master has no settings; a refused login) leaves the click: in the program it goes to the error dialog,
-    ''' after which the console goes on; here it is recorded with the dialogs' messages.
+    ''' Connect as sa. After its own check the button loads the global settings of the database named (master at New
+    ''' Installation, which holds none; the refused connection after a wrong password), and the console goes on.
     ''' </summary>
-    Public Shared Sub Connect(ByVal console As Form, ByVal screen As Screen, ByVal password As String)
+    Public Shared Sub Connect(ByVal console As Form, ByVal password As String)
         Find(Of RadioButton)(console, "radUserpass").Checked = True
         Find(Of TextBox)(console, "txtServerName").Text = "127.0.0.1"
         Find(Of TextBox)(console, "txtUsername").Text = "sa"
         Find(Of TextBox)(console, "txtPassword").Text = password
-        Try
-            Find(Of Button)(console, "Button1").PerformClick()
-        Catch ex As SqlException
-            SyncLock screen.Messages
-                screen.Messages.Add("Error dialog: " & ex.Message)
-            End SyncLock
-        End Try
+        Find(Of Button)(console, "Button1").PerformClick()
         Application.DoEvents()
     End Sub
 
@@ -152,7 +145,7 @@ Public Class ConsoleTests
         Dim console As belroLor_SMC.Console = Open(installation.Screen)
         ClickLink(console, "lblConfig")
         Find(Of TextBox)(console, "txtDatabase").Text = Installation.DatabaseName
-        Connect(console, installation.Screen, "StandIn#1433")
+        Connect(console, "StandIn#1433")
         Dim tabs As TabControl = Find(Of TabControl)(console, "TabControl1")
         tabs.SelectedTab = tabs.TabPages.Cast(Of TabPage).Single(Function(p) p.Name = "TabApplication")
         Application.DoEvents()
@@ -174,10 +167,13 @@ Public Class ConsoleTests
         Find(Of TextBox)(console, "txtDatabase").Text = Installation.DatabaseName
         Dim before As Integer = installation.Screen.Messages.Count
 
-        Connect(console, installation.Screen, "wrong password")
+        Connect(console, "wrong password")
 
         Assert.Equal(1, Find(Of TabControl)(console, "TabControl1").TabCount)
         Assert.Contains(installation.Screen.Messages.Skip(before), Function(m) m.Contains("sa"))
+        'the console goes on: the right password connects
+        Connect(console, "StandIn#1433")
+        Assert.Equal(3, Find(Of TabControl)(console, "TabControl1").TabCount)
         console.Close()
     End Sub
 End Class
