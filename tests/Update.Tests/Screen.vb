@@ -5,7 +5,8 @@ Imports System.Windows.Forms
 ''' <summary>
 ''' Runs the Windows Forms code under the tests on an X display: the one in DISPLAY, or an Xvfb the fixture starts
 ''' (and stops). Answers the program's modal dialogs as a user would: "I Agree" on the disclaimer, Yes (or OK) on
-''' a message box, whose text it records, and Cancel on any other dialog (a file dialog: the path is typed in).
+''' a message box, whose text it records, and Cancel on any other dialog, whose type it records (a file dialog: the
+''' path is typed in; the error dialog: Continue).
 ''' </summary>
 Public Class Screen
     Implements IDisposable
@@ -67,6 +68,9 @@ Public Class Screen
                 End SyncLock
                 form.DialogResult = DialogResult.Yes
             ElseIf form.Modal Then
+                SyncLock Messages
+                    Messages.Add(form.GetType.Name)
+                End SyncLock
                 form.DialogResult = DialogResult.Cancel
             End If
         Next

@@ -150,6 +150,93 @@ Public Class SoldeRaTests
         main.Close()
     End Sub
 
+    ''' <summary>
+    ''' soldeRa started as the program starts (its Sub Main, the application framework): Roll Back before any Apply
+    ''' fails in its click handler, and the exception, handed on as Windows Forms hands on what a click through the
+    ''' message loop leaves, brings up the error dialog; after Continue the program goes on.
+    ''' </summary>
+    <Fact>
+    Public Sub RollBackBeforeApplyShowsTheErrorDialogAndGoesOn()
+        screen.AnswerDialogs()
+        Dim before As Integer = screen.Messages.Count
+        Dim openAfterDialog As Boolean = False
+        Dim until As DateTime = DateTime.Now.AddSeconds(60)
+        Dim driver As New Timer With {.Interval = 200}
+        AddHandler driver.Tick,
+            Sub()
+                Dim main As Form = Application.OpenForms.OfType(Of soldeRa.frmMain).FirstOrDefault
+                If main Is Nothing OrElse Not main.Visible Then
+                    If DateTime.Now > until Then Application.Exit()
+                    Exit Sub
+                End If
+                driver.Stop()
+                Find(Of Button)(main, "btnConnect").PerformClick()
+                Find(Of TabControl)(main, "TabControl1").SelectedIndex = 1
+                Try
+                    Find(Of Button)(main, "btnRollBack").PerformClick()
+                Catch ex As Exception
+                    Application.OnThreadException(ex)
+                End Try
+                openAfterDialog = Application.OpenForms.Cast(Of Form).Contains(main)
+                main.Close()
+            End Sub
+        driver.Start()
+
+        AppDomain.CurrentDomain.ExecuteAssembly(GetType(soldeRa.frmMain).Assembly.Location)
+        driver.Dispose()
+
+        Assert.Contains("ThreadExceptionDialog", screen.Messages.Skip(before))
+        Assert.True(openAfterDialog)
+    End Sub
+
+    ''' <summary>
+    ''' The launcher (005) run from a folder holding 001 and 015, as the README runs it: it starts 015 by a Windows path
+    ''' (the folder &amp; "\soldeRa.exe"), and 015 goes on started by its own path, where soldeRa.exe.config is read.
+    ''' </summary>
+    <Fact>
+    Public Sub LauncherStartsSoldeRaByItsOwnPath()
+        Dim binDir As String = Path.GetDirectoryName(GetType(SoldeRaTests).Assembly.Location)
+        Dim folder As String = Path.Combine(Work, "launcher")
+        Directory.CreateDirectory(folder)
+        For Each name As String In New String() {"soldeRaStartup.exe", "soldeRaStartup.exe.config", "soldeRaCheck.exe", "soldeRaCheck.exe.config", "soldeRa.exe", "soldeRa.exe.config", "DotNetZip.dll"}
+            File.Copy(Path.Combine(binDir, name), Path.Combine(folder, name))
+        Next
+        Dim start As New ProcessStartInfo("mono", "soldeRaStartup.exe") With {.WorkingDirectory = folder, .UseShellExecute = False}
+        start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using launcher As Process = Process.Start(start)
+            Assert.True(launcher.WaitForExit(60000), "the launcher did not end")
+        End Using
+
+        Dim ownPath As Process() = {}
+        Dim windowsPath As Process() = {}
+        Try
+            Dim until As DateTime = DateTime.Now.AddSeconds(30)
+            Do
+                Threading.Thread.Sleep(500)
+                ownPath = Started(folder & "/soldeRa.exe")
+                windowsPath = Started(folder & "\soldeRa.exe")
+            Loop Until (ownPath.Length > 0 AndAlso windowsPath.Length = 0) OrElse DateTime.Now > until
+            Assert.Single(ownPath)
+            Assert.Empty(windowsPath)
+        Finally
+            For Each program As Process In ownPath.Concat(windowsPath)
+                program.Kill()
+            Next
+        End Try
+    End Sub
+
+    ''' <summary>The running programs whose command line names the given executable.</summary>
+    Private Shared Function Started(ByVal executable As String) As Process()
+        Return Process.GetProcesses.Where(
+            Function(p)
+                Try
+                    Return File.ReadAllText("/proc/" & p.Id & "/cmdline").Split(ChrW(0)).Contains(executable)
+                Catch ex As IOException
+                    Return False
+                End Try
+            End Function).ToArray
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.CurrentDirectory = startDirectory
         site.Dispose()
