@@ -54,6 +54,40 @@
             var f = document.Form1, t = f.txtTemplateID.value;
             window.open(t != "" && t != "0" ? "call_actions.aspx?recordtypeid=1&templateid=" + t : "call_actions.aspx?callid=" + f.hdnCallID.value, "_blank", "width=900,height=500");
         }
+        // Templates (templatemain.aspx as chooser, or ?reqtemplateid=N): calltemplate.asmx fills the new call's fields.
+        function cmdTemplates() { window.open("templatemain.aspx?dmode=1&recordtypeid=1", "_blank", "width=700,height=500"); }
+        function cmdApplyTemplate(intTemplateID) {
+            var f = document.Form1;
+            getTemplate("calltemplate.asmx/CallTemplate", { intTemplateID: intTemplateID }, function (v) {
+                var map = { txtProblem: "Problem", lstCallType: "CallTypeID", lstReceivedBy: "ReceivedByID", lstPriority: "PriorityID", lstUrgency: "UrgencyID",
+                    lstRisk: "RiskID", lstServiceArea: "ServiceAreaID", lstProductType: "ProductTypeID", lstProduct: "ProductID", lstImpact: "ImpactID",
+                    lstSymptomCode: "SymptomCodeID", lstCauseCode: "CauseCodeID" };
+                var aryContact = ["CompanyID", "ContactID", "CompanyIDGUID", "ContactIDGUID", "CompanyName", "JobTitle", "FirstName", "LastName", "Email", "Phone",
+                    "Division", "Department", "Location", "Computer", "Username"];
+                for (var i = 0; i < aryContact.length; i++) { map["txt" + aryContact[i]] = aryContact[i]; map["txtReq" + aryContact[i]] = "Req" + aryContact[i]; }
+                for (var k in map) if (v(map[k]) != "") setField(f[k], v(map[k]));
+                if (v("Description") != "") document.getElementById("edtDetails").value = v("Description");
+                if (v("Solution") != "") document.getElementById("edtSolution").value = v("Solution");
+                if (v("QueueID") != "0" && v("QueueID") != "") {
+                    var q = v("QueueID");
+                    f.lstQueue.value = q;
+                    fillSelectValue(f.lstSkillGroup, "HDAssignment.asmx/Assignment", { intAssignmentLevel: 2, intParent1ID: q, intParent2ID: 0 }, "assignmentdata", v("SkillGroupID"));
+                    fillSelectValue(f.lstUser, "HDAssignment.asmx/Assignment", { intAssignmentLevel: 3, intParent1ID: q, intParent2ID: v("SkillGroupID") }, "assignmentdata", v("UserID"));
+                    fillSelectValue(f.lstKey1, "HDKeys.asmx/Keys", { intKeyLevel: 1, intParent1ID: 0, intParent2ID: 0, intQueueID: q }, "keydata", v("Key1"));
+                    fillSelectValue(f.lstKey2, "HDKeys.asmx/Keys", { intKeyLevel: 2, intParent1ID: v("Key1"), intParent2ID: 0, intQueueID: q }, "keydata", v("Key2"));
+                    fillSelectValue(f.lstKey3, "HDKeys.asmx/Keys", { intKeyLevel: 3, intParent1ID: v("Key1"), intParent2ID: v("Key2"), intQueueID: q }, "keydata", v("Key3"));
+                }
+            });
+        }
+        // A saved call's due date moved: DueDate_Comments.aspx asks why and hands the reason back for the notice.
+        function cmdDueDateChanged() {
+            var f = document.Form1;
+            if (f.hdnUpdate.value == "1") window.open("DueDate_Comments.aspx?callid=" + f.hdnCallID.value, "_blank", "width=500,height=300");
+        }
+        function cmdSetDueDateComments(strComments) {
+            document.Form1.txtDueDateNotificationComments.value = strComments;
+            document.Form1.hdnDueDateChangeNotification.value = "1";
+        }
         function cmdHistory() { window.open("action_log.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value, "_blank"); }
         function cmdAttachments() { window.open("attachmentmgr.aspx?recordtypeid=1&recordid=" + document.Form1.hdnCallID.value + "&updateguid=" + document.Form1.txtUpdateGuid.value, "_blank"); }
 
@@ -77,6 +111,7 @@
             // A new call's queue is the user's default: offer its skill groups, users and categories.
             var f = document.Form1;
             if (f.lstQueue.value != "0" && f.lstSkillGroup.options.length <= 1) cmdQueueChange();
+            if (f.txtReqTemplateID.value != "") cmdApplyTemplate(f.txtReqTemplateID.value);
         }
     </script>
 </head>
@@ -133,6 +168,7 @@
             <div id="divUnreadEmail" runat="server" style="display:inline-block">Unread e-mail</div>
             <div id="divArchiveSpacer" runat="server" style="display:inline-block"></div>
             <div id="divArchive" runat="server" style="display:inline-block"><a href="javascript:window.open('viewArchivedCall.aspx?callid=' + document.Form1.hdnCallID.value, '_blank');">Archive</a></div>
+            <a href="javascript:cmdTemplates();">Template</a>
             <a href="javascript:cmdTasks();">Tasks</a>
             <a href="javascript:cmdHistory();">History</a>
         </div>
@@ -152,7 +188,7 @@
             <tr><td><asp:Label ID="lblCustLabel12" runat="server" /></td><td><select id="lstKey1" runat="server" onchange="cmdKeyChange(1);"></select></td></tr>
             <tr><td><asp:Label ID="lblCustLabel13" runat="server" /></td><td><select id="lstKey2" runat="server" onchange="cmdKeyChange(2);"></select></td></tr>
             <tr><td><asp:Label ID="lblCustLabel14" runat="server" /></td><td><select id="lstKey3" runat="server"></select></td></tr>
-            <tr><td>Due date</td><td><asp:TextBox ID="txtDueDate" runat="server" /> <asp:Image ID="imgSLALookup1" runat="server" ImageUrl="images/sla.png" AlternateText="SLA" /></td></tr>
+            <tr><td>Due date</td><td><asp:TextBox ID="txtDueDate" runat="server" onchange="cmdDueDateChanged();" /> <asp:Image ID="imgSLALookup1" runat="server" ImageUrl="images/sla.png" AlternateText="SLA" /></td></tr>
             <tr><td>Estimated solution date</td><td><asp:TextBox ID="txtEstSolDate" runat="server" /> <asp:Image ID="imgSLALookup2" runat="server" ImageUrl="images/sla.png" AlternateText="SLA" /></td></tr>
             <tr><td><asp:Label ID="lblCustLabel25" runat="server" /></td><td><asp:ListBox ID="lstProductType" runat="server" Rows="1" /></td></tr>
             <tr><td><asp:Label ID="lblCustLabel26" runat="server" /></td><td><asp:ListBox ID="lstProduct" runat="server" Rows="1" /></td></tr>

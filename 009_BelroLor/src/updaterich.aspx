@@ -10,6 +10,7 @@
 <head id="Head1" runat="server">
     <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
     <title><asp:Literal ID="LiteralTitle" runat="server" /></title>
+    <script type="text/javascript" src="scripts/belrolor_calls.js"></script>
     <script type="text/javascript">
         var AuthToken = "<%= AuthToken %>";
         var gUserID = "<asp:Literal ID="HDUserID" runat="server" />";
@@ -55,11 +56,29 @@
             if (t == "3" || t == "10") document.editor.lstStatus.value = "3";
         }
 
+        // Update templates (updatetemplatemain.aspx as chooser, or the one of the call's queue and categories):
+        // updatetemplate.asmx fills the update and stages the template's attachments under updateguid.
+        function cmdTemplates() { window.open("updatetemplatemain.aspx?dmode=1", "_blank", "width=700,height=500"); }
+        function cmdApplyTemplate(intTemplateID) {
+            var f = document.editor;
+            getTemplate("updatetemplate.asmx/UpdateTemplate", { intTemplateID: intTemplateID, intRecordID: f.hdnCallID.value || 0, intRecordTypeID: 1, strUpdateGUID: f.updateguid.value }, function (v) {
+                setField(f.lstUpdateType, v("UpdateTypeID")); setField(f.lstStatus, v("CallStatusID")); setField(f.lstClosureType, v("ClosureTypeID"));
+                setField(f.txtTo, v("MailTo")); setField(f.txtCc, v("MailCc")); setField(f.txtBcc, v("MailBcc")); setField(f.txtSubject, v("Subject"));
+                document.getElementById("edtUpdate").value = v("Body");
+                var oSig = document.getElementById("rbSig" + ((parseInt(v("SignatureID"), 10) || 0) + 1)); if (oSig) oSig.checked = true;
+                if (f.cboxAddToSolution) f.cboxAddToSolution.checked = v("CommentsToSolution") == "1";
+                if (f.cboxCloseConfirmation) f.cboxCloseConfirmation.checked = v("ClosedConfirmation") == "1";
+                document.getElementById("AttachmentsFrame").src = "attachments.aspx?pagemode=1&recordtypeid=1&recordid=" + f.hdnCallID.value + "&actioncount=0&updateguid=" + f.updateguid.value;
+                cmdUpdateType();
+            });
+        }
+
         function init() {
             var f = document.editor;
             document.getElementById("edtUpdate").value = f.txtHTMLDocument.value;
             if (f.hdnAlertMsg.value != "") alert(f.hdnAlertMsg.value);
             cmdUpdateType();
+            if (f.txtDisplayMode.value != "1" && f.hdnSaving.value != "1" && f.hdnUpdateTemplateID.value != "" && f.hdnUpdateTemplateID.value != "0") cmdApplyTemplate(f.hdnUpdateTemplateID.value);
         }
     </script>
 </head>
@@ -92,6 +111,7 @@
             <div id="divAttachmentSpacer" runat="server" style="display:inline-block"></div>
             <div id="divAttachment" runat="server" style="display:inline-block"><button id="btnAttach" runat="server" type="button" onclick="cmdAttach();">Attach</button></div>
             <div id="divSpacer1" runat="server" style="display:inline-block"></div>
+            <a href="javascript:cmdTemplates();">Template</a>
             <asp:Button ID="btnUpdate" runat="server" Text="Update" UseSubmitBehavior="false" OnClientClick="cmdSend(); return false;" />
         </div>
         <table class="tabs"><tr>

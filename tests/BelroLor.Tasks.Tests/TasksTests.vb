@@ -167,4 +167,43 @@ Public Class TasksTests
         Assert.Contains("Task " & oCallTask.TaskID & ": Order toner", archived.Body)
         Assert.Contains("Toner ordered from the usual supplier.", archived.Body)
     End Sub
+    <Fact>
+    Public Sub RecordTemplates_CallAndUpdateFilled_DueDateReasonAsked()
+        Dim s = SignedIn()
+        ' Two call templates: the new call form carries the one asked for, calltemplate.asmx gives its fields.
+        For Each strName In {"Printer", "Network"}
+            Dim strTag = strName & " " & Guid.NewGuid.ToString("N").Substring(0, 6)
+            BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, Subject, Description, QueueID, PriorityID, FirstName, Email) VALUES (@p0, @p1, N'<p>Steps & checks</p>', 1, 3, N'Ann', N'ann@example.com')", strTag, strName & " fault")
+            Dim intTemplateID = CInt(BelroLorFixture.Scalar("SELECT TemplateID FROM tbl_CallTemplates WHERE TemplateName = @p0", strTag))
+            Assert.Equal(intTemplateID.ToString, Field(s.Get("manage_call_rich.aspx?reqtemplateid=" & intTemplateID), "txtReqTemplateID"))
+            Dim xml = s.Send("calltemplate.asmx/CallTemplate", New Dictionary(Of String, String) From {{"intTemplateID", intTemplateID.ToString}})
+            Assert.True(xml.Status = 200, xml.Body)
+            Assert.Contains("<Problem>" & strName & " fault</Problem>", xml.Body)
+            Assert.Contains("<Description><![CDATA[<p>Steps & checks</p>]]></Description>", xml.Body)
+            Assert.Contains("<PriorityID>3</PriorityID>", xml.Body)
+            Assert.Contains("<Email>ann@example.com</Email>", xml.Body)
+        Next
+        ' A template that is not there fills nothing.
+        Assert.Matches("<Problem>\s*</Problem>", s.Send("calltemplate.asmx/CallTemplate", New Dictionary(Of String, String) From {{"intTemplateID", "999999"}}).Body)
+
+        ' An update template: its text for the update form, its file staged under the update's GUID.
+        Dim intCallID = NewRecord(1, "Password reset")
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallUpdateTemplates (TemplateName, Subject, Body, UpdateTypeID, CallStatusID) VALUES (N'Reset done', N'Your password', N'It has been reset.', 4, 3)")
+        Dim intUpdateTemplateID = CInt(BelroLorFixture.Scalar("SELECT MAX(TemplateID) FROM tbl_CallUpdateTemplates"))
+        BelroLorFixture.Scalar("INSERT INTO tbl_TemplateAttachments (TemplateID, TemplateTypeID, ActionCount, SeqNum, FileName, FileSize, FileObject, SiteID) VALUES (@p0, 13, 1, 1, N'howto.txt', 4, 0x74657374, 0)", intUpdateTemplateID)
+        Dim strGuid = Guid.NewGuid.ToString
+        Dim upd = s.Send("updatetemplate.asmx/UpdateTemplate", New Dictionary(Of String, String) From {
+            {"intTemplateID", intUpdateTemplateID.ToString}, {"intRecordID", intCallID.ToString}, {"intRecordTypeID", "1"}, {"strUpdateGUID", strGuid}})
+        Assert.True(upd.Status = 200, upd.Body)
+        Assert.Contains("<Subject>Your password</Subject>", upd.Body)
+        Assert.Contains("<UpdateTypeID>4</UpdateTypeID>", upd.Body)
+        Assert.Equal("howto.txt", CStr(BelroLorFixture.Scalar("SELECT FileName FROM tbl_CallAuditAttach WHERE CallID = @p0 AND UpdateGUID = @p1", intCallID, strGuid)))
+
+        ' Why the due date moved: the child calls' box only for a call with open children.
+        Dim ask = s.Get("DueDate_Comments.aspx?callid=" & intCallID)
+        Assert.True(ask.Status = 200, ask.Body)
+        Assert.Matches("<input[^>]*id=""cbOverride""[^>]*disabled", ask.Body)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, CallPID, Subject, QueueID, CallStatusID) VALUES (@p0, @p1, N'Child', 1, 1)", New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}.Get_NewCall(False), intCallID)
+        Assert.DoesNotMatch("<input[^>]*id=""cbOverride""[^>]*disabled", s.Get("DueDate_Comments.aspx?callid=" & intCallID).Body)
+    End Sub
 End Class

@@ -4771,6 +4771,9 @@ BEGIN
 		SELECT @FileName = FileName, @FileSize = FileSize, @FileObject = FileObject, @SiteID = SiteID FROM tbl_ProblemAuditAttach WHERE ProblemID = @SourceRecordID AND ActionCount = @SourceActionCount AND SeqNum = @SourceSeqNum
 	IF @SourceRecordTypeID = 8
 		SELECT @FileName = FileName, @FileSize = FileSize, @FileObject = FileObject, @SiteID = SiteID FROM tbl_ChangeRequestAuditAttach WHERE ChangeRequestID = @SourceRecordID AND ActionCount = @SourceActionCount AND SeqNum = @SourceSeqNum
+	-- 13: an update template's file (updatetemplate.asmx stages it for the update being written)
+	IF @SourceRecordTypeID = 13
+		SELECT @FileName = FileName, @FileSize = FileSize, @FileObject = FileObject, @SiteID = SiteID FROM tbl_TemplateAttachments WHERE TemplateID = @SourceRecordID AND TemplateTypeID = 13 AND ActionCount = @SourceActionCount AND SeqNum = @SourceSeqNum
 	IF @FileName IS NULL RETURN 0
 	IF @TargetRecordTypeID = 1
 	BEGIN

@@ -36,3 +36,29 @@ function fillSelectValue(lst, strUrl, oParams, strItem, strValue) {
     lst.value = strValue;
     fillSelect(lst, strUrl, oParams, strItem);
 }
+
+// Reads a template from an asmx method that answers <TemplateData> (calltemplate.asmx/CallTemplate,
+// updatetemplate.asmx/UpdateTemplate, actiontemplate.asmx/ActionTemplate) and hands fnFill a reader of its
+// elements' text ("" for one that is missing or holds only the white space of the service's indenting).
+function getTemplate(strUrl, oParams, fnFill) {
+    var body = [];
+    for (var k in oParams) body.push(encodeURIComponent(k) + "=" + encodeURIComponent(oParams[k]));
+    var req = new XMLHttpRequest();
+    req.open("POST", strUrl, true);
+    req.setRequestHeader("Content-Type", "application/x-www-form-urlencoded");
+    req.onreadystatechange = function () {
+        if (req.readyState != 4 || req.status != 200 || !req.responseXML) return;
+        var doc = req.responseXML;
+        fnFill(function (strTag) { var n = doc.getElementsByTagName(strTag)[0], t = n ? n.textContent : ""; return /^\s*$/.test(t) ? "" : t; });
+    };
+    req.send(body.join("&"));
+}
+
+// Sets a form field from a template value: a select is set only to an option it offers, a 0 id leaves it.
+function setField(o, strValue) {
+    if (!o) return;
+    if (o.tagName == "SELECT") {
+        if (strValue == "" || strValue == "0") return;
+        for (var i = 0; i < o.options.length; i++) if (o.options[i].value == strValue) { o.selectedIndex = i; return; }
+    } else o.value = strValue;
+}

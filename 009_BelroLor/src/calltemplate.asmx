@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="calltemplate.asmx.vb" Class="BelroLor.calltemplate" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="updatetemplate.asmx.vb" Class="BelroLor.updatetemplate" %>
