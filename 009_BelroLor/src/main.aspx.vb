@@ -487,6 +487,20 @@ Public Class main
         'Reload it with the system labels
         xmlDoc.LoadXml(strHTML)
 
+        ' Items of another role (Role="Admin" for administrators) are left out, as the versaMenu
+        ' control of BuildMenu leaves them out: an empty Role shows to everyone.
+        Dim lstOtherRole As New List(Of XmlNode)
+        For Each xmlItemNode In xmlDoc.SelectNodes("//MenuItem[@Role!='']")
+            Dim blnRoleMatch As Boolean = False
+            For Each strItemRole As String In Split(xmlItemNode.Attributes("Role").Value, ",")
+                If strItemRole.Trim().ToUpper() = strRole.ToUpper() Then blnRoleMatch = True
+            Next
+            If Not blnRoleMatch Then lstOtherRole.Add(xmlItemNode)
+        Next
+        For Each xmlItemNode In lstOtherRole
+            xmlItemNode.ParentNode.RemoveChild(xmlItemNode)
+        Next
+
         ' Build the HTML based on the menu groups
         Dim i2 As Integer = 0
         Dim strParentID As String = String.Empty
