@@ -16,6 +16,7 @@
             Case 13 : Return "Change Requests"
             Case 16 : Return "Timesheets"
             Case 17 : Return "VERSAchat"
+            Case 18 : Return "Task Workflow"
             Case Else : Return "Module " & intModuleID.ToString
         End Select
     End Function

@@ -12,6 +12,7 @@
 <head id="Head1" runat="server">
     <!-- #INCLUDE FILE="includes/inc_htmlhead_ng.aspx" -->
     <title><asp:Literal ID="LiteralTitle" runat="server" /></title>
+    <script type="text/javascript" src="scripts/belrolor_calls.js"></script>
     <script type="text/javascript">
         var gTexts = ["Details", "Notes", "Resolution"];
 
@@ -34,6 +35,23 @@
         function cmdAttachments() {
             var f = document.Form1;
             window.open("attachmentmgr.aspx?recordtypeid=2&recordid=" + f.txtTaskID.value + "&attactioncount=" + f.hdnAttActionCount.value, "_blank", "width=600,height=400");
+        }
+        // A task template chosen in actiontemplate_list.aspx fills the task (actiontemplate.asmx).
+        function cmdTemplates() { window.open("actiontemplate_list.aspx?alpha=27", "_blank", "width=600,height=500"); }
+        function cmdSelectActionTemplate(intTemplateID) {
+            var f = document.Form1;
+            getTemplate("actiontemplate.asmx/ActionTemplate", { intTemplateID: intTemplateID }, function (v) {
+                var map = { txtTitle: "ActionTitle", lstActionType: "ActionTypeID", lstActionCustom1: "ActionCustom1ID", lstActionCustom2: "ActionCustom2ID",
+                    lstActionCustom3: "ActionCustom3ID", lstStatus: "ActionStatusID", lstPercentComplete: "PercentComplete", lstRisk: "RiskID", lstDistributionGroup: "DistributionGroupID" };
+                var aryAssigned = ["CompanyID", "ContactID", "CompanyIDGUID", "ContactIDGUID", "CompanyName", "JobTitle", "FirstName", "LastName", "Email", "Phone",
+                    "Division", "Department", "Location", "Computer", "Username"];
+                for (var i = 0; i < aryAssigned.length; i++) map["txt" + aryAssigned[i]] = "AssignedTo" + aryAssigned[i];
+                for (var k in map) if (v(map[k]) != "") setField(f[k], v(map[k]));
+                for (var j = 0; j < gTexts.length; j++) if (v(j == 0 ? "ActionDescription" : gTexts[j]) != "") document.getElementById("edt" + gTexts[j]).value = v(j == 0 ? "ActionDescription" : gTexts[j]);
+                document.getElementById("cboxCustom1").checked = v("ActionCheck1") == "True";
+                f.cboxActionNotification.checked = v("SendNotification") == "True";
+                f.cboxIncludeAttachments.checked = v("IncludeAttachments") == "True";
+            });
         }
         function cmdArchive() { window.open("viewArchivedTask.aspx?taskid=" + document.Form1.txtTaskID.value, "_blank"); }
         function cmdUnreadEmail() { window.open("Task-Action-Details.aspx?taskid=" + document.Form1.txtTaskID.value + "&actioncount=0", "_blank", "width=800,height=600"); }
@@ -103,6 +121,7 @@
             <input type="button" id="btnSave" value="Save" onclick="cmdSave(1);" />
             <input type="button" id="btnSaveClose" value="Save and close" onclick="cmdSave(2);" />
             <div id="divGotoCallButton" runat="server" style="display:inline-block"></div>
+            <a href="javascript:cmdTemplates();">Template</a>
             <div id="divUpdateTask" runat="server" style="display:inline-block"><a href="javascript:cmdUpdateTask();">Update</a></div>
             <div id="divCalTask" runat="server" style="display:inline-block"></div>
             <div id="divAttachmentSpacer" runat="server" style="display:inline-block"></div>

@@ -206,4 +206,52 @@ Public Class TasksTests
         BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, CallPID, Subject, QueueID, CallStatusID) VALUES (@p0, @p1, N'Child', 1, 1)", New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}.Get_NewCall(False), intCallID)
         Assert.DoesNotMatch("<input[^>]*id=""cbOverride""[^>]*disabled", s.Get("DueDate_Comments.aspx?callid=" & intCallID).Body)
     End Sub
+    <Fact>
+    Public Sub TaskTemplates_ListedDatedApplied_TimelineAndWorkflow()
+        Dim s = SignedIn()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim ids As New List(Of Integer)
+        For Each strName In {"Zeta check " & strTag, "Zeta swap " & strTag}
+            BelroLorFixture.Scalar("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID, PercentComplete, LastUpdated) VALUES (@p0, @p1, 1, 50, GETDATE())", strName, strName & " title")
+            ids.Add(CInt(BelroLorFixture.Scalar("SELECT TemplateID FROM tbl_ActionTemplates WHERE TemplateName = @p0", strName)))
+        Next
+        ' The list by letter; a template applied to a task form; one removed.
+        Dim list = s.Get("actiontemplate_list.aspx?alpha=26")
+        Assert.True(list.Status = 200, list.Body)
+        Assert.Contains("cmdSelect(this, '" & ids(0) & "', 'Zeta check " & strTag & "');", Net.WebUtility.HtmlDecode(list.Body))
+        Assert.DoesNotContain("Zeta", s.Get("actiontemplate_list.aspx?alpha=1").Body)
+        Dim xml = s.Send("actiontemplate.asmx/ActionTemplate", New Dictionary(Of String, String) From {{"intTemplateID", ids(1).ToString}})
+        Assert.True(xml.Status = 200, xml.Body)
+        Assert.Contains("<ActionTitle>Zeta swap " & strTag & " title</ActionTitle>", xml.Body)
+        Assert.Contains("<PercentComplete>50</PercentComplete>", xml.Body)
+        s.Get("actiontemplate_list.aspx?del=1&templateid=" & ids(1))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ActionTemplates WHERE TemplateID = @p0", ids(1))))
+        AssertGate(s, "manage_action_rich.aspx?templateid=" & ids(0))
+
+        ' On a call template (as its task tab adds it), the task is dated 1 day after the call is logged, due 2 hours later.
+        BelroLorFixture.Scalar("INSERT INTO tbl_RecordTemplatesActions (TemplateID, RecordTypeID, ActionTemplateID, InstanceID) VALUES (1, 1, @p0, 1)", ids(0))
+        AssertGate(s, "tasks.aspx?templateid=1&recordtypeid=1")
+        Dim dates = s.Get("actiontemplate_duedate.aspx?templateid=1&recordtypeid=1&actiontemplateid=" & ids(0) & "&instanceid=1")
+        Assert.True(dates.Status = 200, dates.Body)
+        Dim saved = Submit(s, dates, New Dictionary(Of String, String) From {{"lstLoggedRelativeTo", "1"}, {"lstLoggedSign", "1"}, {"lstLoggedDays", "1"},
+            {"lstDueRelativeTo", "3"}, {"lstDueSign", "1"}, {"lstDueHours", "2"}})
+        Assert.Contains("window.close()", saved.Body)
+        Assert.Equal(86400, CInt(BelroLorFixture.Scalar("SELECT LoggedRelativeToValue FROM tbl_RecordTemplatesActions WHERE TemplateID = 1 AND ActionTemplateID = @p0", ids(0))))
+        Assert.Equal(7200, CInt(BelroLorFixture.Scalar("SELECT RelativeToValue FROM tbl_RecordTemplatesActions WHERE TemplateID = 1 AND ActionTemplateID = @p0", ids(0))))
+
+        ' A call's tasks on the time line; the workflow behind its gate; a record type without tasks refused.
+        Dim intCallID = NewRecord(1, "Office move")
+        NewTask(intCallID, 1, "Pack desks")
+        NewTask(intCallID, 1, "Move printers")
+        Dim timeline = s.Get("task_timeline.aspx?recordid=" & intCallID & "&recordtypeid=1")
+        Assert.True(timeline.Status = 200, timeline.Body)
+        Assert.Contains("Pack desks", timeline.Body)
+        Assert.Contains("Move printers", timeline.Body)
+        Assert.Contains("lstDisplayRes", timeline.Body)
+        Dim wrong = s.Get("task_timeline.aspx?recordid=" & intCallID & "&recordtypeid=2")
+        Assert.True(wrong.Status = 302 AndAlso wrong.Location.Contains("denied.aspx"), wrong.Status & " " & wrong.Body)
+        Dim gate = s.Get("task_workflow.aspx?recordid=" & intCallID & "&recordtypeid=1")
+        Assert.Contains("LicenseRestriction.aspx?moduleid=18", gate.Location)
+        Assert.Contains("The Task Workflow module is not included", s.Follow(gate).Body)
+    End Sub
 End Class

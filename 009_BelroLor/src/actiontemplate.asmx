@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="actiontemplate.asmx.vb" Class="BelroLor.actiontemplate" %>
