@@ -254,4 +254,24 @@ Public Class TasksTests
         Assert.Contains("LicenseRestriction.aspx?moduleid=18", gate.Location)
         Assert.Contains("The Task Workflow module is not included", s.Follow(gate).Body)
     End Sub
+    <Fact>
+    Public Sub Billing_TaskTimeAndCharge_TotalsShownOnTheArchivedTask()
+        Dim s = SignedIn()
+        BelroLorFixture.Scalar("DELETE FROM tbl_ArchiveVolumes WHERE ArchiveID = 78; INSERT INTO tbl_ArchiveVolumes (ArchiveID, ArchiveServer, ArchiveDatabase, ArchiveUID, ArchivePWD) VALUES (78, '127.0.0.1', 'belroLor', 'sa', 'StandIn#1433')")
+        Dim intCallID = NewRecord(1, "Laptop repair")
+        For Each bill In {Tuple.Create(5400, 12.5D, "1:30:00", "12.50"), Tuple.Create(0, 0D, "0:00:00", "0.00")}
+            Dim oTask = NewTask(intCallID, 1, "Replace keyboard")
+            BelroLorFixture.Scalar("UPDATE tbl_Actions SET ArchiveID = 78 WHERE TaskID = @p0", oTask.TaskID)
+            ' As the task form's billing control saves it (the second task has no time or charge booked).
+            If bill.Item1 <> 0 Then
+                Dim oBilling As New TaskBillingDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .TaskID = oTask.TaskID,
+                    .CumulativeTime = bill.Item1, .EstimatedTime = 7200, .Charge = bill.Item2, .Quote = 20D, .RefNum = "PO-77", .NumTransactions = 2}
+                oBilling.SetBillingDetails()
+            End If
+            Dim archived = s.Get("viewArchivedTask.aspx?taskid=" & oTask.TaskID)
+            Assert.True(archived.Status = 200, archived.Body)
+            Assert.Matches("<td>Time</td><td>" & bill.Item3 & "</td>", archived.Body)
+            Assert.Matches("<td>Charge</td><td>" & bill.Item4 & " ", archived.Body)
+        Next
+    End Sub
 End Class
