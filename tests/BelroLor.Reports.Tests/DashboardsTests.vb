@@ -1,0 +1,47 @@
+' 009's generic and CRM reporting dashboards over HTTP, signed in as the administrator from the data script: a
+' stored report run by its id, a definition posted from the page, and one its query check refuses.
+Imports System.Text.RegularExpressions
+
+<Collection("belrolor")>
+Public Class DashboardsTests
+    Private ReadOnly _fx As BelroLorFixture
+
+    Public Sub New(fx As BelroLorFixture)
+        _fx = fx
+        Assert.True(fx.StartError Is Nothing, fx.StartError)
+        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", "admin")
+    End Sub
+
+    <Fact>
+    Public Sub GenericAndCrmDashboards_CountFromTheRecords()
+        Dim s As New BelroLorSession
+        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Dim strTag = "DSH" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim strReport = "<Report><Title>Open calls " & strTag & "</Title>" &
+            "<Query>SELECT 'Open " & strTag & "' AS Kind, COUNT(*) AS NumCalls FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)</Query></Report>"
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Open calls " & strTag, strReport))
+        Dim intOpen = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)"))
+
+        ' The generic dashboard runs the stored report: its count of the open calls.
+        Dim g = s.Get("reporting_dashboard_generic.aspx?reportid=" & intReportID.ToString)
+        Assert.True(g.Status = 200, g.Body)
+        Assert.Matches("Open " & strTag & "\s*</td>\s*<td[^>]*>\s*" & intOpen.ToString & "\s*</td>", g.Body)
+
+        ' The CRM dashboard offers its parameters, and runs a definition posted from it over the CRM contacts.
+        Dim c = s.Get("crm_reporting_dashboard.aspx")
+        Assert.True(c.Status = 200, c.Body)
+        Assert.Matches("<select name=""lstParam1""[^>]*>\s*<option[^>]*value=""0"">All</option>", c.Body)
+        Dim intContacts = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact"))
+        Dim fields As New Dictionary(Of String, String) From {{"txtPrint", "0"}, {"txtFreeText", ""}, {"startDate", "2020-01-01"}, {"endDate", "2030-01-01"}, {"rbExport", "rbExport1"},
+            {"txtReport", "<Report><Title>Contacts</Title><Query>SELECT 'Contacts " & strTag & "' AS Kind, COUNT(*) AS Num FROM tbl_VCRMContact</Query></Report>"}}
+        Dim r = s.PostBack(c, fields)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Matches("Contacts " & strTag & "\s*</td>\s*<td[^>]*>\s*" & intContacts.ToString & "\s*</td>", r.Body)
+
+        ' A definition that would change data is refused.
+        fields("txtReport") = "<Report><Title>Bad</Title><Query>DELETE FROM tbl_Calls</Query></Report>"
+        Assert.Contains("Invalid Report", s.PostBack(s.Get("reporting_dashboard_generic.aspx"), fields).Body)
+        Assert.Equal(intOpen, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)")))
+    End Sub
+End Class
