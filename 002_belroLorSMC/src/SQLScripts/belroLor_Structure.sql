@@ -3829,7 +3829,7 @@ CREATE TABLE [dbo].[tbl_versaReports] (
 	[Description] nvarchar(max) NULL,
 	[LastUpdated] datetime NULL,
 	[LastUpdatedBy] int NULL,
-	[ReportData] varbinary(max) NULL,
+	[ReportData] nvarchar(max) NULL,
 	[ReportName] nvarchar(max) NULL
 )
 GO

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="versaReportBuilderService.asmx.vb" Class="BelroLor.versaReportBuilderService" %>
