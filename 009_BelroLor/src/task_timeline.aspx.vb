@@ -217,7 +217,7 @@ Public Class task_timeline
         cell.VAlign = "middle"
         cell.Width = "100%"
         cell.InnerHtml = "Time Line"
-        Dim optResolution As HtmlSelect = New HtmlSelect
+        Dim optResolution As HtmlSelect = New HtmlSelectDataBind ' Mono empties a plain HtmlSelect on the Page.DataBind below
         optResolution.Items.Add(New ListItem("Minutes", "1"))
         optResolution.Items.Add(New ListItem("Hours", "2"))
         optResolution.Items.Add(New ListItem("Days", "3"))

@@ -5,7 +5,7 @@ Imports OpenQA.Selenium
 Imports OpenQA.Selenium.Chrome
 
 <Collection("belrolor")>
-Public Class BrowserTests
+Partial Public Class BrowserTests
     Implements IDisposable
 
     Private ReadOnly _strProfile As String = Path.Combine(Path.GetTempPath(), "belrolor-chromium-" & Guid.NewGuid.ToString("N"))
