@@ -25,6 +25,12 @@
             f.submit();
         }
 
+        // The business information (employee number, organisation levels, assistant, manager) in its dialog,
+        // which writes it back into the hidden fields saved with the contact.
+        function CmdBusinessInfo() {
+            window.open("businessinfo.aspx", "businessinfo", "width=520,height=460");
+        }
+
         function CmdClose() {
             var f = document.Form1;
             f.hdnClose.value = "1";
@@ -103,7 +109,8 @@
                 <tr><td><label for="txtJobTitle">Job title</label></td><td><input type="text" id="txtJobTitle" runat="server" /></td>
                     <td></td><td><input type="checkbox" id="chkTrackName" runat="server" /> Track name changes <input type="checkbox" id="chkTrackJob" runat="server" /> Track job changes</td></tr>
                 <tr><td colspan="4" class="headingText">Business address <input type="checkbox" id="chkLinkOrganization" runat="server" /> Organisation's address
-                    <input type="checkbox" id="chkBMailingAddress" runat="server" /> Mailing address <input type="checkbox" id="chkBPrivate" runat="server" /> Private</td></tr>
+                    <input type="checkbox" id="chkBMailingAddress" runat="server" /> Mailing address <input type="checkbox" id="chkBPrivate" runat="server" /> Private
+                    <input type="button" class="btn" value="Business information" onclick="CmdBusinessInfo();" /></td></tr>
                 <tr><td><label for="txtBStreet1">Street</label></td><td><input type="text" id="txtBStreet1" runat="server" /></td>
                     <td><label for="txtBPhone1">Telephone</label></td><td><input type="text" id="txtBPhone1" runat="server" /></td></tr>
                 <tr><td></td><td><input type="text" id="txtBStreet2" runat="server" /></td><td></td><td><input type="text" id="txtBPhone2" runat="server" /></td></tr>

@@ -7,6 +7,23 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub J76_BusinessInformation_FromItsDialog_SavedWithTheContact()
+        Using u As New CrmUser
+            Dim strPage = "ManageContact.aspx?ContactID=" & u.ContactID.ToString
+            Dim page = CrmUser.Ok(u.Session.Get(strPage))
+            Assert.Contains("CmdBusinessInfo();", page.Body)
+            Assert.Contains("name=""txtEmployeeID""", CrmUser.Ok(u.Session.Get("businessinfo.aspx")).Body)
+            ' the dialog's OK writes its fields into the contact page's hidden fields, saved with the contact
+            CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                {"hdnEmployeeID", "E-42"}, {"hdnOrgLevel1", "Sales"}, {"hdnManagerName", "Max Boss"}, {"hdnManagerPhone", "0113 496 0000"}}))
+            page = CrmUser.Ok(u.Session.Get(strPage))
+            Assert.Equal("E-42", CrmUser.Field(page, "hdnEmployeeID"))
+            Assert.Equal("Sales", CrmUser.Field(page, "hdnOrgLevel1"))
+            Assert.Equal("Max Boss", CrmUser.Field(page, "hdnManagerName"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J59_NoteAndAddress_SavedOnTheirPages()
         Using u As New CrmUser
             Dim strQuery = "ParentTypeID=2&ParentID=" & u.ContactID.ToString
