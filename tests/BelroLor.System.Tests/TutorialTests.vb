@@ -9,6 +9,15 @@ Public Class TutorialTests
     End Sub
 
     <Fact>
+    Public Sub WhatsNew_HandedOutByTheTourGuide()
+        Using u As New PagesUser
+            Dim r = u.Session.Get("api/System/GetTourGuide/1")
+            Assert.Equal(200, r.Status)
+            Assert.Contains("What's new in belroLor", Text.RegularExpressions.Regex.Unescape(r.Body).Replace("\u0027", "'"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Tutorial_AddedPublished_Listed()
         Dim strTitle = "Tour " & Guid.NewGuid.ToString("N").Substring(0, 8)
         Try
