@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="SpellCheckService.asmx.vb" Class="BelroLor.SpellCheckService" %>

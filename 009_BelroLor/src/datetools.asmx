@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="datetools.vb" Class="BelroLor.datetools" %>
