@@ -4,7 +4,7 @@
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>
-Public Class CallsTests
+Partial Public Class CallsTests
     Private ReadOnly _fx As BelroLorFixture
     Private ReadOnly _intAdminID As Integer
 

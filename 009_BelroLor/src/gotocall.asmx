@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="gotocall.asmx.vb" Class="BelroLor.GotoCall" %>
