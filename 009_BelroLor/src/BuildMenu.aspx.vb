@@ -37,7 +37,7 @@ Public Class BuildMenu
 
         Dim strMenuFile As String
         Dim strFullFilePath As String = Request.PhysicalPath
-        strMenuFile = Left(strFullFilePath, InStrRev(strFullFilePath, "\")) & "menus\menu1.xml"
+        strMenuFile = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(strFullFilePath), "menus", "menu1.xml")
 
         Dim doc As XmlDocument = New XmlDocument()
         Dim node As XmlNode
@@ -150,7 +150,7 @@ Public Class BuildMenu
         objHTMLTableMenuList.Attributes.Add("onmouseout", "if (document.readyState == 'complete') aspnm_groupMsOut('MB1_Group" & intGroupID.ToString & "', 'MB1_item_" & intParentItemID.ToString & "', 'MB1_Group" & intParentGroupID.ToString & "', 0, null);")
 
         objHTMLTableMenuList.ID = "MB1_Group" & intGroupID.ToString
-        objHTMLTableMenuList.Attributes.Add("style", "z-index:999;position:absolute;visibility:hidden;z-index:999;left:0px;top:0px;")
+        objHTMLTableMenuList.Attributes.Add("style", "z-index:999;position:absolute;visibility:hidden;left:0px;top:0px;")
 
         ' DONE BUILDING OUR NEW MENU LIST
         Return objHTMLTableMenuList
