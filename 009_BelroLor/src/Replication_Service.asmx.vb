@@ -1,7 +1,7 @@
 Imports System.Web.Services
 Imports System.Web.Services.Protocols
 Imports System.ComponentModel
-Imports System.Data.OleDb
+Imports System.Data.SqlClient
 Imports System.Web
 
 <System.Web.Services.WebService(Namespace:="http://alreren.com/webservices/")>
@@ -35,12 +35,12 @@ Public Class ReplicationService
                                 ByVal intTimeWorked As Integer, ByVal intUserID As Integer, ByVal strDescription As String,
                                 ByVal strNotes As String, ByVal strHeaders As String, ByVal strMailTo As String, ByVal strMailCc As String,
                                 ByVal strMailBcc As String, ByVal strSubject As String, intResUserID As Integer) As Boolean
-        Dim Holder As New OleDbConnection
+        Dim Holder As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim intSendMail As Integer = 0
         Dim blnResult As Boolean = False
         Dim strColumns, strValues, strSQL As String
-        Dim tran As OleDbTransaction
+        Dim tran As SqlTransaction
 
         Try
             Holder.ConnectionString = strConnect
@@ -67,7 +67,7 @@ Public Class ReplicationService
                         strPerformedOn & ", " & intTimeWorked.ToString & ", " & intResUserID.ToString & ", " & intSysReplication.ToString & ", " & intSendMail & ")"
             strSQL = "INSERT INTO tbl_CallAudit " & strColumns & " VALUES " & strValues
 
-            Dim OleAuditCheck As New OleDbCommand("", Holder)
+            Dim OleAuditCheck As New SqlCommand("", Holder)
             OleAuditCheck.Transaction = tran
             OleAuditCheck.CommandText = strSQL
 
@@ -93,12 +93,12 @@ Public Class ReplicationService
 
     <System.Web.Services.WebMethod()>
     Public Function Set_AuditLogAttachment(ByVal intCallID As Integer, ByVal intActionCount As Integer, ByVal intSeqNum As Integer, ByVal strFileName As String, ByVal intFileSize As Integer, ByVal intSiteID As Integer) As Boolean
-        Dim Holder As New OleDbConnection
+        Dim Holder As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim strColumns, strValues, strSQL As String
         Dim blnResult As Boolean = False
-        Dim tran As OleDbTransaction
-        Dim objData As OleDbDataReader
+        Dim tran As SqlTransaction
+        Dim objData As SqlDataReader
         Dim bolInsert As Boolean
 
         Holder.ConnectionString = strConnect
@@ -109,7 +109,7 @@ Public Class ReplicationService
                 Holder.Open()
                 tran = Holder.BeginTransaction()
 
-                Dim OleAuditCheck As New OleDbCommand("", Holder)
+                Dim OleAuditCheck As New SqlCommand("", Holder)
                 OleAuditCheck.Transaction = tran
                 strSQL = "SELECT ActionCount FROM tbl_CallAuditAttach WHERE ActionCount = " & intActionCount.ToString & " AND SeqNum = " & intSeqNum.ToString
                 OleAuditCheck.CommandText = strSQL
@@ -205,12 +205,12 @@ Public Class ReplicationService
                             ByVal strReqComputer As String) As Boolean
 
 
-        Dim Holder As New OleDbConnection
+        Dim Holder As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim strColumns, strValues, strSQL As String
         Dim blnResult As Boolean = False
-        Dim tran As OleDbTransaction
-        Dim objData As OleDbDataReader
+        Dim tran As SqlTransaction
+        Dim objData As SqlDataReader
         Dim bolInsert As Boolean
 
         Holder.ConnectionString = strConnect
@@ -219,7 +219,7 @@ Public Class ReplicationService
             Holder.Open()
             tran = Holder.BeginTransaction()
 
-            Dim OleLoginCheck As New OleDbCommand("", Holder)
+            Dim OleLoginCheck As New SqlCommand("", Holder)
             OleLoginCheck.Transaction = tran
 
             If IsNumeric(intCallID) Then
@@ -378,7 +378,7 @@ Public Class ReplicationService
     <System.Web.Services.WebMethod()>
     Public Function Manage_DBRecords(strTableName As String, objSourceDBTableDataSet As DataSet) As Integer
 
-        Dim Holder As New OleDbConnection
+        Dim Holder As New SqlConnection
         Dim strSQL As String
         Dim intReturn As Integer
         Dim DestDBTableDataSet As New DataSet
@@ -394,7 +394,7 @@ Public Class ReplicationService
 
             strSQL = "DELETE FROM " & strTableName
 
-            Dim OleDBValuesCommand As New OleDbCommand("", Holder)
+            Dim OleDBValuesCommand As New SqlCommand("", Holder)
             OleDBValuesCommand.CommandText = strSQL
 
             OleDBValuesCommand.ExecuteNonQuery()
@@ -402,7 +402,7 @@ Public Class ReplicationService
 
             strSQL = "SELECT * FROM " & strTableName
 
-            Dim DestDbDataAdapter As New OleDbDataAdapter(strSQL, Holder)
+            Dim DestDbDataAdapter As New SqlDataAdapter(strSQL, Holder)
             DestDbDataAdapter.Fill(DestDBTableDataSet)
 
             Dim table1 As DataTable = objSourceDBTableDataSet.Tables(0)
@@ -415,7 +415,7 @@ Public Class ReplicationService
                 table2.Rows.Add(row1)
             Next
 
-            Dim sqlDBCommandBuilder As New OleDbCommandBuilder(DestDbDataAdapter)
+            Dim sqlDBCommandBuilder As New SqlCommandBuilder(DestDbDataAdapter)
             intReturn = DestDbDataAdapter.Update(DestDBTableDataSet)
 
             DestDbDataAdapter.Dispose()
@@ -437,14 +437,14 @@ Public Class ReplicationService
 
         'Obtain the Attachment
         Try
-            Dim Dbconn As OleDbConnection
+            Dim Dbconn As SqlConnection
             Dim strSQL As String
-            Dbconn = New OleDbConnection
+            Dbconn = New SqlConnection
             Dbconn.ConnectionString = strConnect
             strSQL = "Select FileName, FileSize, FileObject From tbl_CallAuditAttach Where ActionCount=" & intActionCount & " AND SeqNum=" & intSeqNum
-            Dim DbCommand As New OleDbCommand(strSQL, Dbconn)
+            Dim DbCommand As New SqlCommand(strSQL, Dbconn)
             Dim Attachments As New DataSet
-            Dim adapter As New OleDbDataAdapter(strSQL, Dbconn)
+            Dim adapter As New SqlDataAdapter(strSQL, Dbconn)
 
             adapter.Fill(Attachments, "Attachments")
             adapter.Dispose()

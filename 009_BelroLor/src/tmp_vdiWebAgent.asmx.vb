@@ -20,7 +20,7 @@ Imports System.Web.Security.AntiXss
 <ToolboxItem(False)> _
 Public Class ChartData
     Inherits System.Web.Services.WebService
-    Dim strAppPath As String = Server.MapPath("../../")
+    Dim strAppPath As String = Server.MapPath("~/")
     Dim strConnect As String = ConfigurationManager.ConnectionStrings("SqlServerConnectionString").ConnectionString
 
     <WebMethod()> _

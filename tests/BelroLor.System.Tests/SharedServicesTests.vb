@@ -1,9 +1,51 @@
-' J78 shared services the forms call: SpellCheckService.asmx offers suggestions from the lexicon (Application("sc"),
-' loaded at start), datetools.asmx does the forms' date sums.
+' J78 shared services: SpellCheckService.asmx offers suggestions from the lexicon (Application("sc"), loaded at start),
+' datetools.asmx does the forms' date sums, ChartData (tmp_vdiWebAgent.asmx) answers queries, ReplicationService
+' (Replication_Service.asmx) stores another site's entries; the shared pages (getstyle, junk3, alphafilter,
+' colourpalette) answer.
 <Collection("belrolor")>
 Public Class SharedServicesTests
     Public Sub New(fx As BelroLorFixture)
         Assert.True(fx.StartError Is Nothing, fx.StartError)
+    End Sub
+
+    <Fact>
+    Public Sub ChartData_AnswersAQuery_RefusesAnUpdate()
+        Using u As New PagesUser
+            Dim r = u.Session.Send("tmp_vdiWebAgent.asmx/getQueryData", New Dictionary(Of String, String) From {{"strQuery", "SELECT QueueID, QueueName FROM tbl_Queues WHERE QueueID = 1"}})
+            Assert.Equal(200, r.Status)
+            Assert.Contains("<QueueID>1</QueueID>", r.Body)
+            Assert.Contains("not allowed", u.Session.Send("tmp_vdiWebAgent.asmx/getQueryData", New Dictionary(Of String, String) From {{"strQuery", "UPDATE tbl_Queues SET QueueName = QueueName"}}).Body)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Replication_AnotherSitesAuditEntry_Stored()
+        Dim strText = "Replicated " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Try
+            Using u As New PagesUser
+                Dim r = u.Session.Send("Replication_Service.asmx/Set_AuditLog", New Dictionary(Of String, String) From {
+                    {"intActionCount", "9001"}, {"intCallID", "1"}, {"intSiteID", "2"}, {"intActionID", "1"}, {"strActionDate", "2026-01-02 09:30:00"},
+                    {"strPerformedOn", "not a date"}, {"intTimeWorked", "15"}, {"intUserID", "1"}, {"strDescription", strText}, {"strNotes", "O'Neil rang"},
+                    {"strHeaders", ""}, {"strMailTo", ""}, {"strMailCc", ""}, {"strMailBcc", ""}, {"strSubject", "s"}, {"intResUserID", "0"}})
+                Assert.Equal(200, r.Status)
+                Assert.Contains(">true</boolean>", r.Body)
+                Assert.Equal("O'Neil rang", CStr(BelroLorFixture.Scalar("SELECT Notes FROM tbl_CallAudit WHERE Description = @p0 AND SiteID = 2 AND PerformedOn IS NULL", strText)))
+            End Using
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE Description = @p0", strText)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SharedPages_Answer()
+        Using u As New PagesUser
+            Dim r = u.Session.Get("getstyle.aspx?cssname=belrolor.css")
+            Assert.Equal(200, r.Status)
+            Assert.StartsWith("/* belroLor", r.Body)
+            Assert.StartsWith("Record Invalid", u.Session.Get("junk3.aspx?id=999999").Body)
+            Assert.Contains("function cmdAlpha(n)", u.Session.Get("alphafilter.aspx").Body)
+            Assert.Contains("gAlertID = 2, gColour = ""FF0000""", u.Session.Get("colourpalette.aspx?aid=2&cval=FF0000").Body)
+        End Using
     End Sub
 
     <Fact>

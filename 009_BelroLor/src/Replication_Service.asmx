@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="Replication_Service.asmx.vb" Class="BelroLor.ReplicationService" %>

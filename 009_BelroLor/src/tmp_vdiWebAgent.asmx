@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="tmp_vdiWebAgent.asmx.vb" Class="BelroLor.ChartData" %>
