@@ -598,4 +598,13 @@ INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (262, N'Ta
 INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (263, N'Task Email Update On Call', 0)
 INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (264, N'Task Email Update On Problem', 0)
 INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (265, N'Task Email Update On Change Request', 0)
+-- CRM contact search (ContactList, ContactsPagingController): the fields a keyword (FieldTypeID 1) or a date
+-- (FieldTypeID 2) is looked for in; SearchWithinID 0 is all of them, 1 names, 2 organisation, 3 e-mail and telephone.
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (1, N'tbl_VCRMContact.FirstName', 1, 2, 1, 1)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (1, N'tbl_VCRMContact.LastName', 1, 2, 1, 1)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMOrganization.Name1', 1, 2, 1, 2)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMAddresses.EmailAddress1', 1, 2, 1, 3)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMAddresses.Telephone1', 1, 2, 1, 3)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMContact.DateEntered', 2, 2, 1, 1)
+INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMContact.LastUpdated', 2, 2, 1, 2)
 GO
