@@ -15,7 +15,7 @@
         }
 
         // Hands the contact to the form that opened the lookup: intWhich 1 first requester, 2 second, 3 both
-        // (its cmdSetContact when it has one, else its requester fields by name), then closes the lookup.
+        // (its cmdSetContact when it has one, else its requester fields by name: the CRM's ids are GUIDs), then closes the lookup.
         function cmdAddContact(intWhich) {
             var w = window.top.opener;
             if (!w || w.closed) return;
@@ -26,8 +26,8 @@
                 var of = w.document.forms[0], prefixes = intWhich == 3 ? ["txt", "txtReq"] : [intWhich == 2 ? "txtReq" : "txt"];
                 for (var i = 0; i < prefixes.length; i++) {
                     var p = prefixes[i];
-                    if (of[p + "CompanyID"]) of[p + "CompanyID"].value = strCompanyID;
-                    if (of[p + "ContactID"]) of[p + "ContactID"].value = strContactID;
+                    if (of[p + "CompanyIDGUID"]) of[p + "CompanyIDGUID"].value = strCompanyID;
+                    if (of[p + "ContactIDGUID"]) of[p + "ContactIDGUID"].value = strContactID;
                     if (of[p + "Email"]) of[p + "Email"].value = strEmail;
                 }
             }
