@@ -1195,11 +1195,12 @@ Partial Class ManageCorrespondence
     End Function
 
     ''' <summary>
-    ''' Tags match regardless of case, so "[firstname]" is replaced too. ContactID and
-    ''' OrganizationID must be GUID strings, because New Guid throws FormatException on an empty or
-    ''' malformed value. If the contact isn't found, the text comes back with its tags untouched.
+    ''' Tags match regardless of case, so "[firstname]" is replaced too. ContactID must be a GUID
+    ''' string; a contact with no organization (OrganizationID empty) gets empty organization tags.
+    ''' If the contact isn't found, the text comes back with its tags untouched.
     ''' </summary>
     Function ParseCRMTags(ByVal InputString As String, ByVal ContactID As String, ByVal OrganizationID As String) As String
+        If OrganizationID = "" Then OrganizationID = Guid.Empty.ToString
 
         'Get Contact Details
         Dim objContact As New ContactDetails
