@@ -32,6 +32,9 @@ Public Class Executor
     Private ReadOnly _s As TdsSession
     Private _procDepth As Integer
     Private _noCount As Boolean
+    ''' <summary>SET QUOTED_IDENTIFIER: OFF reads "..." in the session's batches as a string, as SQL Server does. A session
+    ''' starts with it OFF, the DB-Library default the suite's SQL was written for (009's hot news joins with ",").</summary>
+    Public QuotedIdentifier As Boolean
     Private _tranCount As Integer
     Private _rowCount As Long
     Private ReadOnly _identityInsert As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
@@ -41,6 +44,7 @@ Public Class Executor
 
     Public Sub New(session As TdsSession)
         _s = session
+        Translator.QuotedStrings = Not QuotedIdentifier
     End Sub
 
     Private ReadOnly Property Pg As NpgsqlConnection
@@ -662,7 +666,10 @@ Public Class Executor
             Case "DATEFORMAT"
                 Dim f = toks(2).Text.ToUpperInvariant()
                 Run("SET datestyle TO ISO, " & If(f.StartsWith("D"), "DMY", If(f.StartsWith("Y"), "YMD", "MDY")))
-            Case "ROWCOUNT", "TEXTSIZE", "ANSI_NULLS", "QUOTED_IDENTIFIER", "XACT_ABORT", "TRANSACTION", "LANGUAGE", "DATEFIRST", "LOCK_TIMEOUT",
+            Case "QUOTED_IDENTIFIER"
+                QuotedIdentifier = toks(2).IsWord("ON")
+                Translator.QuotedStrings = Not QuotedIdentifier
+            Case "ROWCOUNT", "TEXTSIZE", "ANSI_NULLS", "XACT_ABORT", "TRANSACTION", "LANGUAGE", "DATEFIRST", "LOCK_TIMEOUT",
                  "ARITHABORT", "CONCAT_NULL_YIELDS_NULL", "ANSI_WARNINGS", "ANSI_PADDING", "DEADLOCK_PRIORITY", "NUMERIC_ROUNDABORT",
                  "IMPLICIT_TRANSACTIONS", "FMTONLY", "STATISTICS", "ANSI_NULL_DFLT_ON", "ANSI_DEFAULTS", "CURSOR_CLOSE_ON_COMMIT", "NOEXEC",
                  "NO_BROWSETABLE", "ANSI_NULL_DFLT_OFF", "FORCEPLAN", "SHOWPLAN_TEXT", "SHOWPLAN_ALL", "SHOWPLAN_XML", "CONTEXT_INFO", "QUERY_GOVERNOR_COST_LIMIT"

@@ -74,6 +74,9 @@ Public Module Translator
 
     ' ---------------- tokens ----------------
 
+    ''' <summary>The session's QUOTED_IDENTIFIER OFF, on the thread that serves it: "..." is a string.</summary>
+    <ThreadStatic> Public QuotedStrings As Boolean
+
     Public Function Tokenize(sql As String) As List(Of Token)
         Dim res As New List(Of Token)
         Dim i = 0, n = sql.Length
@@ -96,15 +99,16 @@ Public Module Translator
                         i += 1
                     End If
                 Loop While depth > 0 AndAlso i < n
-            ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c) Then
+            ElseIf c = "'"c OrElse ((c = "N"c OrElse c = "n"c) AndAlso i + 1 < n AndAlso sql(i + 1) = "'"c) OrElse (c = """"c AndAlso QuotedStrings) Then
                 Dim start = i
-                If c <> "'"c Then i += 1
+                Dim q = If(c = """"c, """"c, "'"c)
+                If c <> q Then i += 1
                 i += 1
                 Dim sb As New StringBuilder()
                 While i < n
-                    If sql(i) = "'"c Then
-                        If i + 1 < n AndAlso sql(i + 1) = "'"c Then
-                            sb.Append("'"c) : i += 2
+                    If sql(i) = q Then
+                        If i + 1 < n AndAlso sql(i + 1) = q Then
+                            sb.Append(q) : i += 2
                         Else
                             i += 1 : Exit While
                         End If
