@@ -83,9 +83,9 @@
             <tr>
                 <td id="tabs1_1" runat="server" class="mditabon" onclick="CmdOnTabChange(1,1);">Details</td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_2" runat="server" class="mditaboff">Addresses</td>
+                <td id="tabs1_2" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,2);">Addresses <%# strAddressCount %></td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_3" runat="server" class="mditaboff">Notes</td>
+                <td id="tabs1_3" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,3);">Notes <%# strNotesCount %></td>
                 <td class="mditabspacer"></td>
                 <td id="tabs1_4" runat="server" class="mditaboff">Correspondence</td>
                 <td class="mditabspacer"></td>
@@ -154,6 +154,9 @@
                     <input type="button" value="Remove photo" onclick="document.Form1.hdnDPhoto.value='1';CmdSave(1);" /></td></tr>
             </table>
           </div>
+          <!-- The contact's further addresses and its notes, each listed (and opened) on its own page. -->
+          <div id="Layer1_2" style="display:none"><iframe id="fraAddresses" src="moreaddresses.aspx?ParentTypeID=2&amp;ParentID=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_3" style="display:none"><iframe id="fraNotes" src="Notes.aspx?ParentTypeID=2&amp;ParentID=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
         </div>
         <div id="ContentsLayer2" runat="server">
             <p class="headingText">Portal</p>
