@@ -5,8 +5,9 @@ Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
 
 ''' <summary>
-''' Builds the custom fields of tab 1 for one contact into tblCustomContact1, reading the field
-''' setup from tbl_VCRMCustomControlFields and the saved values from tbl_VCRMCustomControlData.
+''' Builds the custom fields of one contact tab (CustomTabID, as ManageContact sets it) into tblCustomContact1,
+''' reading the tab and field setup of manage-custom-tab (tbl_CustomControls, tbl_CustomControlFields) and
+''' the saved values from tbl_CustomControlData.
 ''' </summary>
 Public Class CustomContact1
     Inherits ModuleControl
@@ -50,7 +51,15 @@ Public Class CustomContact1
         End Set
     End Property
     Private _intParentTypeID As Integer = 0
-    Private _intCustomTabID As Integer = 0
+    Private _intCustomTabID As Integer = 1
+    Public Property CustomTabID() As Integer
+        Get
+            Return _intCustomTabID
+        End Get
+        Set(ByVal Value As Integer)
+            _intCustomTabID = Value
+        End Set
+    End Property
     Private _guidContactID As Guid = Guid.Empty
     Public Property ContactID() As Guid
         Get
@@ -186,12 +195,12 @@ Public Class CustomContact1
         ' The LEFT OUTER JOIN keeps fields that have no saved value for this contact, giving them
         ' a null CustomData. Only active fields on active tab 1 of parent type 2 are listed, in
         ' FieldSeqOrder.
-        strSQL = "SELECT tbl_VCRMCustomControlFields.*, tbl_VCRMCustomControls.TabBodyName, tbl_VCRMCustomControls.TabBodyNumCols, tbl_VCRMCustomControlData.CustomData" _
-        & " FROM tbl_VCRMCustomControlFields INNER JOIN tbl_VCRMCustomControls ON" _
-        & " tbl_VCRMCustomControls.TabID = tbl_VCRMCustomControlFields.CustomTabID AND tbl_VCRMCustomControls.ParentTypeID = 2 LEFT OUTER JOIN" _
-        & " tbl_VCRMCustomControlData ON tbl_VCRMCustomControlData.CustomFieldID = tbl_VCRMCustomControlFields.FieldID AND tbl_VCRMCustomControlData.ParentID = '" & _guidContactID.ToString() & "'" _
-        & " WHERE tbl_VCRMCustomControls.Status = 1 AND tbl_VCRMCustomControlFields.FieldStatus = 1 AND tbl_VCRMCustomControls.TabID = 1" _
-        & " ORDER BY tbl_VCRMCustomControlFields.FieldSeqOrder"
+        strSQL = "SELECT tbl_CustomControlFields.*, tbl_CustomControls.TabBodyName, tbl_CustomControls.TabBodyNumCols, tbl_CustomControlData.CustomData" _
+        & " FROM tbl_CustomControlFields INNER JOIN tbl_CustomControls ON" _
+        & " tbl_CustomControls.TabID = tbl_CustomControlFields.CustomTabID AND tbl_CustomControls.ParentTypeID = 2 AND tbl_CustomControlFields.ParentTypeID = 2 LEFT OUTER JOIN" _
+        & " tbl_CustomControlData ON tbl_CustomControlData.CustomFieldID = tbl_CustomControlFields.FieldID AND tbl_CustomControlData.ParentID = '" & _guidContactID.ToString() & "'" _
+        & " WHERE tbl_CustomControls.Status = 1 AND tbl_CustomControlFields.FieldStatus = 1 AND tbl_CustomControls.TabID = " & _intCustomTabID.ToString() _
+        & " ORDER BY tbl_CustomControlFields.FieldSeqOrder"
 
         Dim objDatabase As New SqlDatabase(_strConnectionString)
         Dim dtrControlFields As SqlDataReader
@@ -206,6 +215,7 @@ Public Class CustomContact1
                 ' Defaults to one label/control pair per row when the tab gives no column count.
                 TotalNumCols = dtrControlFields("TabBodyNumCols")
             End If
+            CustomControlData = ""
             If Not IsDBNull(dtrControlFields("CustomData")) Then
                 CustomControlData = dtrControlFields("CustomData")
             End If
@@ -401,19 +411,37 @@ Public Class CustomContact1
             intFieldsProcessed = intFieldsProcessed + 2
         Loop
     End Sub
+    ''' <summary>
+    ''' Saves the value posted for each field of the tab (its text box, text area, list or chosen radio
+    ''' button, named as LoadControlData names them) in tbl_CustomControlData: the contact's row of the field
+    ''' is updated, or added when it has none.
+    ''' </summary>
     Public Sub SaveControlData()
-        Dim strMode As String = ""
-        Dim strSQLType As String = ""
         Dim objDatabaseTrans As New SqlDatabase(_strConnectionString)
         Dim objDBCommandWrapper As System.Data.Common.DbCommand
-        If IsUpdate() Then
-            strSQL = "UPDATE tbl_VCRMCustomControlData SET CustomData = @CustomData WHERE ParentTypeID = 2 AND CustomTabID = 1" _
-                     & "ParentID = '" & _guidContactID.ToString() & "'"
-
-        Else
-
-        End If
-
+        Dim dstFields As DataSet = objDatabaseTrans.ExecuteDataSet(CommandType.Text, "SELECT FieldID, FieldName, FieldType, LookupTable FROM tbl_CustomControlFields" _
+            & " WHERE ParentTypeID = 2 AND CustomTabID = " & _intCustomTabID.ToString() & " AND FieldStatus = 1")
+        For Each drField As DataRow In dstFields.Tables(0).Rows
+            Dim strKey As String = ""
+            Select Case CInt(drField("FieldType"))
+                Case 1, 2 : strKey = "txt" & drField("FieldName")
+                Case 3 : strKey = "lst" & drField("FieldName")
+                Case 4 : strKey = "rad" & drField("LookupTable")
+            End Select
+            Dim strValue As String = Request.Form(UniqueID & IdSeparator & strKey)
+            If strKey = "" Or strValue Is Nothing Then Continue For
+            strSQL = "UPDATE tbl_CustomControlData SET CustomData = @CustomData WHERE ParentTypeID = 2 AND CustomTabID = @CustomTabID" _
+                     & " AND CustomFieldID = @CustomFieldID AND ParentID = @ParentID"
+            For Each strStatement As String In {strSQL, "INSERT INTO tbl_CustomControlData (ParentTypeID, CustomTabID, CustomFieldID, ParentID, CustomData)" _
+                     & " VALUES (2, @CustomTabID, @CustomFieldID, @ParentID, @CustomData)"}
+                objDBCommandWrapper = objDatabaseTrans.GetSqlStringCommand(strStatement)
+                objDatabaseTrans.AddInParameter(objDBCommandWrapper, "CustomData", SqlDbType.NVarChar, strValue)
+                objDatabaseTrans.AddInParameter(objDBCommandWrapper, "CustomTabID", SqlDbType.Int, _intCustomTabID)
+                objDatabaseTrans.AddInParameter(objDBCommandWrapper, "CustomFieldID", SqlDbType.Int, CInt(drField("FieldID")))
+                objDatabaseTrans.AddInParameter(objDBCommandWrapper, "ParentID", SqlDbType.UniqueIdentifier, _guidContactID)
+                If objDatabaseTrans.ExecuteNonQuery(objDBCommandWrapper) > 0 Then Exit For
+            Next
+        Next
     End Sub
     ''' <summary>
     ''' True when any data row exists for this contact, whatever its field, tab or parent type.
@@ -421,7 +449,7 @@ Public Class CustomContact1
     Function IsUpdate() As Boolean
         IsUpdate = False
         ' Assigns the shared strSQL field, replacing any statement built earlier in the request.
-        strSQL = "SELECT ParentID FROM tbl_VCRMCustomControlData WHERE ParentID = '" & _guidContactID.ToString & "'"
+        strSQL = "SELECT ParentID FROM tbl_CustomControlData WHERE ParentID = '" & _guidContactID.ToString & "'"
 
         Dim objDatabase As New SqlDatabase(_strConnectionString)
         Dim dtrInfo As SqlDataReader

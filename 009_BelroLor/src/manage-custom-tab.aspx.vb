@@ -54,7 +54,7 @@ Public Class manage_custom_tab
         End Property
 
         'Default User Control for belroLor
-        Private _ControlFilePath As String = "~/Controls/CustomControls/CustomControl.ascx"
+        Private _ControlFilePath As String = "~/Controls/CustomControls/CustomContact1.ascx"
         Property ControlFilePath As String
             Get
                 Return _ControlFilePath

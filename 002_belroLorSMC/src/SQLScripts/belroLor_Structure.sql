@@ -1208,6 +1208,7 @@ CREATE TABLE [dbo].[tbl_CurrentVersion] (
 GO
 
 CREATE TABLE [dbo].[tbl_CustomControlData] (
+	[CustomData] nvarchar(max) NULL,
 	[CustomFieldID] int NULL,
 	[CustomTabID] int NULL,
 	[ParentID] uniqueidentifier NULL,
@@ -1221,7 +1222,7 @@ CREATE TABLE [dbo].[tbl_CustomControlFields] (
 	[FieldChoices] nvarchar(255) NULL,
 	[FieldCssStyle] nvarchar(255) NULL,
 	[FieldDataType] int NULL,
-	[FieldID] int NULL,
+	[FieldID] int IDENTITY(1,1) NOT NULL,
 	[FieldLabel] nvarchar(255) NULL,
 	[FieldMaxCharacters] int NULL,
 	[FieldMinCharacters] int NULL,
