@@ -20,6 +20,8 @@ SITE=$RUN/site
 SOCK=$RUN/fastcgi.sock
 
 mkdir -p "$RUN/tmp"
+# 009 joins its file paths with backslashes (temp folder, exports): Mono maps them with MONO_IOMAP.
+[ "$NUM" = 009 ] && export MONO_IOMAP=${MONO_IOMAP:-all}
 
 # Build (dotnet build does only what is out of date in the part and the projects it references).
 dotnet build "$PROJ" -nologo -v q -clp:ErrorsOnly > "$RUN/build.log" 2>&1 || { cat "$RUN/build.log"; exit 1; }

@@ -1,6 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="printcall.aspx.vb" Inherits="BelroLor.printcall" %>
 <%-- The printable view of a call (?callid; ?printall=1 everything without the options). "PDF" posts the view to
-     report_download.aspx, which gives it back as a PDF. --%>
+     report_download.aspx, which gives it back as a PDF. "Zip" (?exportzip=1) writes the call's PDF and attachments
+     to a zip in the temp folder, which downloadfile.aspx then sends. --%>
 <!DOCTYPE html>
 <html lang="en">
 <head runat="server">
@@ -15,6 +16,13 @@
 
         function cmdShowAll() {
             location.href = "printcall.aspx?printall=1&callid=" + document.Form1.txtCallID.value;
+        }
+
+        function cmdExportZip() {
+            location.href = "printcall.aspx?exportzip=1&callid=" + document.Form1.txtCallID.value;
+        }
+        if (/[?&]exportzip=1(&|$)/i.test(location.search)) {
+            window.onload = function () { location.href = "downloadfile.aspx?recordtypeid=1&recordid=" + document.Form1.txtCallID.value; };
         }
 
         function cmdExportPDF() {
@@ -38,6 +46,7 @@
             <input type="button" id="btnPrint" runat="server" value="Print" onclick="window.print();" />
             <input type="button" id="btnShowAll" runat="server" value="Show all" onclick="cmdShowAll();" />
             <input type="button" value="PDF" onclick="cmdExportPDF();" />
+            <input type="button" value="Zip" onclick="cmdExportZip();" />
         </div>
         <div id="divPrint">
             <asp:Image ID="imgCorporateLogo1" runat="server" />
