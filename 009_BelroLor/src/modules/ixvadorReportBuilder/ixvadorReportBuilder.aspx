@@ -40,6 +40,84 @@
             f.endDate.value = f.field7.value + "-" + f.field6.value + "-" + f.field5.value;
         }
 
+        // The report's type (a template of versaReportBuilderService: its base table, date field and fields), its
+        // category (narrows the types) and chart, chosen from the lists; the fields ticked make hdnReportFields.
+        var gTemplates = [];
+
+        function loadTemplates(intID) {
+            var x = new XMLHttpRequest();
+            x.open("GET", "../../versaReportBuilderService.asmx/GetReportTemplate?TemplateId=" + intID);
+            x.onload = function () {
+                var t = x.status == 200 && x.responseXML ? x.responseXML.getElementsByTagName("ReportTemplate")[0] : null;
+                if (t) { gTemplates.push({ id: intID, xml: t }); loadTemplates(intID + 1); } else fillLists();
+            };
+            x.onerror = fillLists;
+            x.send();
+        }
+
+        function addOption(o, strValue, strText) { o.options[o.options.length] = new Option(strText, strValue); }
+
+        function fillLists() {
+            var f = document.forms[0], c = f.lstReportCategory, seen = {};
+            c.options.length = 0;
+            addOption(c, "", "All");
+            for (var i = 0; i < gTemplates.length; i++) {
+                var strCat = gTemplates[i].xml.getAttribute("category");
+                if (!seen[strCat]) { seen[strCat] = 1; addOption(c, strCat, strCat); }
+            }
+            c.value = f.hdnReportCategory.value;
+            f.lstChartType.options.length = 0;
+            var aryCharts = [["", "None"], ["COLUMN", "Column"], ["BAR", "Bar"], ["LINE", "Line"], ["PIE", "Pie"]];
+            for (var i = 0; i < aryCharts.length; i++) addOption(f.lstChartType, aryCharts[i][0], aryCharts[i][1]);
+            f.lstChartType.value = f.hdnReportChart.value;
+            cmdCategoryChange(true);
+        }
+
+        function cmdCategoryChange(blnKeep) {
+            var f = document.forms[0], o = f.lstReportType;
+            f.hdnReportCategory.value = f.lstReportCategory.value;
+            o.options.length = 0;
+            addOption(o, "0", "{ Select Below }");
+            for (var i = 0; i < gTemplates.length; i++) {
+                if (f.hdnReportCategory.value == "" || gTemplates[i].xml.getAttribute("category") == f.hdnReportCategory.value) addOption(o, gTemplates[i].id, gTemplates[i].xml.getAttribute("name"));
+            }
+            o.value = f.hdnReportTemplateID.value;
+            if (o.selectedIndex < 0) o.selectedIndex = 0;
+            cmdTypeChange(blnKeep === true);
+        }
+
+        function cmdTypeChange(blnKeep) {
+            var f = document.forms[0], d = document.getElementById("divFields"), t = null;
+            for (var i = 0; i < gTemplates.length; i++) if (gTemplates[i].id == f.lstReportType.value) t = gTemplates[i].xml;
+            var strKept = ";" + f.hdnReportFields.value + ";";
+            d.innerHTML = "";
+            f.hdnReportTemplateID.value = t ? f.lstReportType.value : "0";
+            if (!t) return;
+            if (!blnKeep) strKept = "";
+            f.hdnBaseTable.value = t.getAttribute("basetable");
+            f.hdnDateField.value = t.getAttribute("datefield") || "0";
+            if (f.hdnReportCategory.value == "") f.hdnReportCategory.value = t.getAttribute("category");
+            var aryFields = t.getElementsByTagName("Field");
+            for (var i = 0; i < aryFields.length; i++) {
+                var a = aryFields[i], strField = [f.hdnBaseTable.value, a.getAttribute("name"), a.getAttribute("alias"),
+                    a.getAttribute("link") || "null", a.getAttribute("target") || "", "0"].join("|");
+                var l = document.createElement("label"), b = document.createElement("input");
+                b.type = "checkbox"; b.value = strField; b.onclick = cmdFieldsChange;
+                b.checked = strKept == "" || strKept.indexOf(";" + strField + ";") >= 0;
+                l.appendChild(b); l.appendChild(document.createTextNode(" " + a.getAttribute("alias") + " "));
+                d.appendChild(l);
+            }
+            cmdFieldsChange();
+        }
+
+        function cmdFieldsChange() {
+            var aryBoxes = document.getElementById("divFields").getElementsByTagName("input"), aryFields = [];
+            for (var i = 0; i < aryBoxes.length; i++) if (aryBoxes[i].checked) aryFields.push(aryBoxes[i].value);
+            document.forms[0].hdnReportFields.value = aryFields.join(";");
+        }
+
+        window.onload = function () { loadTemplates(1); };
+
         function cmdRun(intExport, intPrint) {
             var f = document.forms[0];
             cmdSetDates();
@@ -106,9 +184,10 @@
 
             <h3>Report</h3>
             <table class="form">
-                <tr><td>Type</td><td><select id="lstReportType" runat="server"></select></td>
-                    <td>Category</td><td><select id="lstReportCategory" runat="server"></select></td>
-                    <td>Chart</td><td><select id="lstChartType" runat="server"></select></td></tr>
+                <tr><td>Type</td><td><select id="lstReportType" runat="server" onchange="cmdTypeChange(false);"></select></td>
+                    <td>Category</td><td><select id="lstReportCategory" runat="server" onchange="cmdCategoryChange(false);"></select></td>
+                    <td>Chart</td><td><select id="lstChartType" runat="server" onchange="document.forms[0].hdnReportChart.value = this.value;"></select></td></tr>
+                <tr><td>Fields</td><td colspan="5"><div id="divFields"></div></td></tr>
                 <tr><td>Show</td><td><select id="lstShow" runat="server">
                         <option value="0">All</option><option value="10">Top 10</option><option value="50">Top 50</option><option value="100">Top 100</option>
                     </select></td>
