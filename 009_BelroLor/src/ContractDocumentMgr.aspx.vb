@@ -62,7 +62,7 @@ Public Class ContractDocumentMgr
         oFile = Request.Files(0)
         intFileSize = oFile.ContentLength
 
-        ReDim arrFileData(intFileSize)
+        ReDim arrFileData(intFileSize - 1)
 
         strFilename = oFile.FileName
         intLenFileName = Len(strFilename)
