@@ -319,6 +319,11 @@ Partial Public Class printcall
             Dim objRequest As WebRequest = WebRequest.Create((Replace(HttpContext.Current.Request.Url.AbsoluteUri, HttpContext.Current.Request.Url.Query, "", , , CompareMethod.Text)) + "?printall=1&callid=" + intCallID.ToString())
             objRequest.Method = "GET"
             objRequest.PreAuthenticate = True
+            ' Under forms authentication the print view is read with the user's sign-in ticket.
+            If Request.Cookies(Security.FormsAuthentication.FormsCookieName) IsNot Nothing Then
+                CType(objRequest, HttpWebRequest).CookieContainer = New CookieContainer
+                CType(objRequest, HttpWebRequest).CookieContainer.Add(New Cookie(Security.FormsAuthentication.FormsCookieName, Request.Cookies(Security.FormsAuthentication.FormsCookieName).Value, "/", Request.Url.Host))
+            End If
 
             If oGlobalSettings.SysServiceUserName <> "" And oGlobalSettings.SysServicePassword <> "" Then
                 objRequest.UseDefaultCredentials = False
