@@ -95,6 +95,10 @@ Public Class ReportsTests
         Assert.True(news.Status = 200, news.Body)
         Assert.Matches(strTitle & "</td><td>" & strCategory & "</td><td>Mail is moved to the new server on Saturday.</td>", news.Body)
         Assert.Contains("#ffeb9c", news.Body)
+        ' With no queue named, the page shows the news of the user's own queues (queue 1 among them).
+        Dim mine = s.Get("hotnews.aspx")
+        Assert.True(mine.Status = 200, mine.Body)
+        Assert.Contains(strTitle, mine.Body)
     End Sub
 
     ' The site's folder: BELROLOR_TEST_SITE, else where scripts/web-start.sh copies it.
@@ -224,12 +228,35 @@ Public Class ReportsTests
         Assert.Contains("EVALUATION", strText)
     End Sub
 
+    <Fact>
+    Public Sub PrintCall_ExportedAsZip_DownloadsTheCallsPdf()
+        Dim s = SignedIn()
+        Dim strSubject = "Fax offline " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, strSubject, "The fax on floor 2 is offline.")
+        ' The Zip button: the call's PDF (and attachments) zipped in the temp folder, then sent by downloadfile.aspx.
+        Dim r = s.Get("printcall.aspx?exportzip=1&callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("downloadfile.aspx?recordtypeid=1&recordid=", r.Body)
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("downloadfile.aspx?recordtypeid=1&recordid=" & intCallID.ToString)), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), ms As New MemoryStream
+            Assert.Equal("application/zip", resp.ContentType)
+            resp.GetResponseStream().CopyTo(ms)
+            ms.Position = 0
+            Using zip As New Compression.ZipArchive(ms), pdf = zip.Entries.Single(Function(x) x.Name = "Call - " & intCallID.ToString & ".pdf").Open(), bytes As New MemoryStream
+                pdf.CopyTo(bytes)
+                ' The call's printed view, read with the user's sign-in.
+                Assert.Contains(strSubject, New Global.EvoPdf.PdfToText.PdfToTextConverter().ConvertToText(bytes.ToArray))
+            End Using
+        End Using
+    End Sub
+
     ' A stored report (user security, active): the calls of the given subjects counted, a table and a column chart.
     Private Shared Function NewCountReport(strName As String, strSubjectLike As String) As Integer
         Dim strReport = "<Report><Title>" & strName & "</Title>" &
             "<Query>SELECT Subject, COUNT(*) AS NumCalls FROM tbl_Calls WHERE Subject LIKE '" & strSubjectLike & "' GROUP BY Subject ORDER BY Subject</Query>" &
             "<Table position=""BELOW"">TRUE</Table>" &
-            "<ChartData type=""COLUMN"" xcol=""0"" ycol=""1"" width=""420"" height=""300"" xaxislabel=""Subject"" yaxislabel=""Calls"">TRUE</ChartData></Report>"
+            "<ChartData type=""COLUMN"" xcol=""1"" ycol=""2"" width=""420"" height=""300"" xaxislabel=""Subject"" yaxislabel=""Calls"">TRUE</ChartData></Report>"
         Return CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
             "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, strReport))
     End Function
@@ -260,9 +287,21 @@ Public Class ReportsTests
         Dim strUrl = Regex.Match(strSrc, "src=""/?([^""]+)""").Groups(1).Value
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strUrl)), Net.HttpWebRequest)
         req.CookieContainer = s.Cookies
-        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), img = Drawing.Image.FromStream(resp.GetResponseStream())
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), img = New Drawing.Bitmap(resp.GetResponseStream())
             Assert.Equal(420, img.Width)
             Assert.Equal(300, img.Height)
+            ' The chart shows the counts: two columns in the series' colour, the first (2 calls) twice as tall as the second.
+            Dim lstHeights As New List(Of Integer), intHeight = 0
+            For x = 0 To img.Width - 1
+                Dim intColumn = 0
+                For y = 0 To img.Height - 1
+                    If img.GetPixel(x, y).ToArgb = Drawing.ColorTranslator.FromHtml("#418CF0").ToArgb Then intColumn += 1
+                Next
+                If intColumn = 0 AndAlso intHeight > 0 Then lstHeights.Add(intHeight)
+                intHeight = If(intColumn = 0, 0, Math.Max(intHeight, intColumn))
+            Next
+            Assert.Equal(2, lstHeights.Count)
+            Assert.InRange(lstHeights(0) / lstHeights(1), 1.8, 2.2)
         End Using
     End Sub
 
