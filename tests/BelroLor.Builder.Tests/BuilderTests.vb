@@ -127,6 +127,29 @@ Public Class BuilderTests
     End Sub
 
     <Fact>
+    Public Sub ReportBuilder_TypeChosenFromItsTemplate_RunsItsFields()
+        Dim s = SignedIn()
+        ' The builder's type and category lists come from versaReportBuilderService's templates; template 2 is the
+        ' users, with its base table, date field and fields, which the chosen type hands to the page's hidden fields.
+        Dim t = s.Get("versaReportBuilderService.asmx/GetReportTemplate?TemplateId=2")
+        Assert.True(t.Status = 200, t.Body)
+        Dim xTemplate = Xml.Linq.XDocument.Parse(t.Body).Root
+        Assert.Equal("Users", xTemplate.Attribute("name").Value)
+        Dim strBaseTable = xTemplate.Attribute("basetable").Value
+        Dim strFields = String.Join(";", xTemplate.Elements("Field").Take(2).Select(Function(x) String.Join("|", {strBaseTable, x.Attribute("name").Value, x.Attribute("alias").Value, "null", "", "0"})))
+
+        Dim strPage = "modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"
+        Dim r = s.Get(strPage)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("versaReportBuilderService.asmx/GetReportTemplate", r.Body)
+        Dim ran = Submit(s, r, New Dictionary(Of String, String) From {
+            {"hdnReportTemplateID", "2"}, {"hdnBaseTable", strBaseTable}, {"hdnReportFields", strFields},
+            {"hdnDateField", xTemplate.Attribute("datefield").Value}, {"hdnSave", "0"}})
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("<td>admin</td>\s*<td>" & _intAdminID.ToString & "</td>", ran.Body)
+    End Sub
+
+    <Fact>
     Public Sub ReportBuilder_SavedRunExportedDeleted()
         Dim s = SignedIn()
         Dim strName = "Users by login " & Guid.NewGuid.ToString("N").Substring(0, 8)
