@@ -61,6 +61,9 @@ Public Class CrmTests
             Dim strOrgID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", "Org " & u.Username))
 
             Dim page = PagesUser.Ok(u.Session.Get("ManageContact.aspx?OrganizationID=" & strOrgID))
+            ' Its menu bar saves (Save runs the page's CmdSave) with versaMenu's script loaded.
+            Assert.Matches("id=""GM1_Item1""[^>]*onclick=""CmdSave\(1\);""", page.Body)
+            Assert.Contains("scripts/versamenu.js", page.Body)
             Dim r = PagesUser.Ok(u.Session.Follow(Submit(u.Session, page, New Dictionary(Of String, String) From {
                 {"txtFirstName", "Bea"}, {"txtLastName", strLast}, {"txtJobTitle", "Buyer"}, {"txtBEmail1", strLast & "@example.org"}, {"txtBPhone1", "0113 111"}})))
             Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), ContactID) FROM tbl_VCRMContact WHERE LastName = @p0", strLast))
@@ -71,6 +74,12 @@ Public Class CrmTests
 
             Dim list = PagesUser.Ok(u.Session.Get("ContactList.aspx?OrganizationID=" & strOrgID))
             Assert.Contains(strLast, list.Body)
+
+            ' Found by the contacts list's search box (any word, all fields); a double-click opens the contact.
+            Dim found = PagesUser.Ok(u.Session.Send("ContactList.aspx", New Dictionary(Of String, String) From {
+                {"hdnKeywords", strLast}, {"hdnUsing", "1"}, {"hdnSearchWithin", "0"}}))
+            Assert.Contains(strLast, found.Body)
+            Assert.Contains(("CmdEditContact('" & strID & "');").ToLower, Net.WebUtility.HtmlDecode(found.Body).ToLower)
         Finally
             RemoveCrmUser(u)
         End Try

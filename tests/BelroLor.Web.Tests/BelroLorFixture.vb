@@ -90,6 +90,7 @@ Public Class BelroLorSession
         Public Location As String
         Public Body As String
         Public Page As String
+        Public ContentType As String
     End Class
 
     Public Shared Function Url(page As String) As String
@@ -121,7 +122,7 @@ Public Class BelroLorSession
         End Try
         Using resp
             Using sr As New StreamReader(resp.GetResponseStream(), Encoding.UTF8)
-                Return New Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = page}
+                Return New Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = page, .ContentType = resp.ContentType}
             End Using
         End Using
     End Function
