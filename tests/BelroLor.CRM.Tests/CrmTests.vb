@@ -1,5 +1,6 @@
 ' J59-J65 from their pages with the CRM module Full (CRMModule 2 of the data script), as a signed-in user of the
 ' CRM's Administrator security profile working on a contact of its own.
+Imports System.Text.RegularExpressions
 <Collection("belrolor")>
 Public Class CrmTests
     Public Sub New(fx As BelroLorFixture)
@@ -109,6 +110,66 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub J60_Correspondence_EmailToAContactWithNoOrganisation_Saved()
+        Using u As New CrmUser
+            Dim guidContactID = Guid.NewGuid
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Solo', @p2, 0, 0)", guidContactID, u.UserID, u.Username)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (2, @p0, 1)", guidContactID)
+            ' As ManageContact saves a contact of no organisation: its address linked with an empty organisation.
+            Dim guidAddressID = Guid.NewGuid, strEmail = "solo" & u.Email
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, EmailAddress1) VALUES (@p0, @p1, 2, 1, 1, @p2)", guidAddressID, guidContactID, strEmail)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactOrganization (ContactID, AddressID, IsPrimaryOrganization, OrganizationNumber) VALUES (@p0, @p1, 1, 1)", guidContactID, guidAddressID)
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & guidContactID.ToString))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"selType", "4"}, {"lstMins", "05"}, {"hdnTo", strEmail},
+                    {"txtSubject", "Hello [FIRSTNAME][COMPANYNAME1]"}, {"txtHTMLDocument", "<p>Dear [FIRSTNAME]</p>"}}))
+                Assert.Equal("Hello Solo", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_VCRMCorrespondence WHERE ContactID = @p0 AND SendMail = 1", guidContactID)))
+            Finally
+                For Each strSql In {"DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", "DELETE FROM tbl_VCRMContactOrganization WHERE ContactID = @p0", "DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p0",
+                                    "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", "DELETE FROM tbl_VCRMContact WHERE ContactID = @p0"}
+                    BelroLorFixture.Scalar(strSql, guidContactID)
+                Next
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J77_CustomTabOfContacts_ShownOnTheContactAndSaved()
+        Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
+        Dim intTabID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(TabID), 0) + 1 FROM tbl_CustomControls"))
+        Using u As New CrmUser
+            Try
+                ' A tab of contacts with one text field, as manage-custom-tab saves it; custom controls turned on.
+                BelroLorFixture.Scalar("INSERT INTO tbl_CustomControls (ControlPath, ParentTypeID, Status, TabBodyNumCols, TabID, TabName) " &
+                    "VALUES (N'~/Controls/CustomControls/CustomContact1.ascx', 2, 1, 2, @p0, @p1)", intTabID, "Tab" & u.Username)
+                BelroLorFixture.Scalar("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus, TableLookup) " &
+                    "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1, 0 FROM tbl_CustomControls WHERE TabID = @p0", intTabID, "Lic" & u.Username)
+                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'1' WHERE Name = N'EnableCustomControls'")
+                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
+
+                Dim page = CrmUser.Ok(u.Session.Get("ManageContact.aspx?ContactID=" & u.ContactID.ToString))
+                Assert.Contains(">Tab" & u.Username & "</td>", page.Body)
+                Dim strField = Regex.Match(page.Body, "name=""([^""]*\$txtLic" & u.Username & ")""").Groups(1).Value
+                Assert.NotEqual("", strField)
+                ' Beside it, the Addresses and Notes tabs list the contact's addresses and notes.
+                Assert.Contains("moreaddresses.aspx?ParentTypeID=2&amp;ParentID=" & u.ContactID.ToString, page.Body)
+                Assert.Contains("Notes.aspx?ParentTypeID=2&amp;ParentID=" & u.ContactID.ToString, page.Body)
+
+                Dim saved = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{strField, "L-4711"}}))
+                Assert.Equal("L-4711", CStr(BelroLorFixture.Scalar("SELECT CustomData FROM tbl_CustomControlData WHERE ParentID = @p0 AND CustomTabID = @p1", u.ContactID, intTabID)))
+                Assert.Matches("name=""" & Regex.Escape(strField) & """[^>]*value=""L-4711""", saved.Body)
+            Finally
+                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = N'EnableCustomControls'", If(strOld, "0"))
+                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
+                BelroLorFixture.Scalar("DELETE FROM tbl_CustomControlData WHERE CustomTabID = @p0", intTabID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CustomControlFields WHERE CustomTabID = @p0", intTabID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CustomControls WHERE TabID = @p0", intTabID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J61_Contract_SavedOnItsPage()
         Using u As New CrmUser
             Try
@@ -136,7 +197,8 @@ Public Class CrmTests
                 Dim docs = CrmUser.Ok(u.Session.Get("ContractDocumentList.aspx?RecordID=" & intID.ToString))
                 Assert.Contains("terms.txt", docs.Body)
                 Dim doc = u.Session.Get("ContractDocumentView.aspx?RecordID=" & intID.ToString & "&SeqNum=1")
-                Assert.StartsWith("Terms and conditions", doc.Body)
+                Assert.Equal("Terms and conditions", doc.Body)
+                Assert.Equal("text/plain", doc.ContentType)
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAttachments WHERE RecordID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContractFinancials WHERE ContractID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
@@ -221,7 +283,9 @@ Public Class CrmTests
                 Dim pdf = u.Session.Send("QuoteToPDF.aspx", New Dictionary(Of String, String) From {
                     {"QuoteID", intQuoteID.ToString}, {"RenderTypeID", "-1"}, {"HtmlDoc", "<html><body><p>Quote: Widget x 3</p></body></html>"}})
                 Assert.Equal(200, pdf.Status)
+                Assert.Equal("application/pdf", pdf.ContentType)
                 Assert.StartsWith("%PDF", pdf.Body)
+                Assert.EndsWith("%%EOF", pdf.Body.TrimEnd())
 
                 ' The contact's quotes list shows it; removing it there deletes the quote and its items.
                 Dim main = CrmUser.Ok(u.Session.Get("quotemain.aspx?ContactIDGUID=" & u.ContactID.ToString))
