@@ -158,7 +158,7 @@ Partial Class versaCAT_Search
             Dim sMenuItem As Integer
 
             strPath = Request.PhysicalApplicationPath
-            sPath = Left(strPath, InStrRev(strPath, "\")) & "\modules\VersaCAT_Contacts\settings.xml"
+            sPath = strPath & "modules/VersaCAT_Contacts/settings.xml"
 
             Dim strSetting As String
             xmlDoc.Load(sPath)

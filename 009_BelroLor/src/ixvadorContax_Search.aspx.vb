@@ -118,12 +118,12 @@ Public Class ixvadorContax_Search
         Try
 
             Dim strAppPath As String = Request.PhysicalApplicationPath
-            Dim strSettingsPath As String = Left(strAppPath, InStrRev(strAppPath, "\")) & "\settings.xml"
+            Dim strSettingsPath As String = strAppPath & "settings.xml"
 
             ' If the settings file is missing from the application folder, the module's own
             ' settings file is used instead.
             If Not IO.File.Exists(strSettingsPath) Then
-                strSettingsPath = Left(strAppPath, InStrRev(strAppPath, "\")) & "modules\ixvadorContax\settings.xml"
+                strSettingsPath = strAppPath & "modules/ixvadorContax/settings.xml"
             End If
 
             ' Stops the loader from fetching external DTDs or entities named in the file.

@@ -147,10 +147,10 @@ Public Class versaContax_Search_Panel1
             strPath = Request.PhysicalApplicationPath
             Dim strSettingsFilePath As String
 
-            strSettingsFilePath = Left(strPath, InStrRev(strPath, "\")) & "\settings.xml"
+            strSettingsFilePath = strPath & "settings.xml"
 
             If System.IO.File.Exists(strSettingsFilePath) = False Then
-                strSettingsFilePath = Left(strPath, InStrRev(strPath, "\")) & "modules\versaContax\settings.xml"
+                strSettingsFilePath = strPath & "modules/versaContax/settings.xml"
             End If
 
             xmlSettings.Load(strSettingsFilePath)

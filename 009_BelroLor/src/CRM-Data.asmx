@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="CRM-Data.asmx.vb" Class="BelroLor.contact_service" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="address_service.asmx.vb" Class="BelroLor.address_service" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="category_service.asmx.vb" Class="BelroLor.category_service" %>

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="slalookup.asmx.vb" Class="BelroLor.slalookup" %>
