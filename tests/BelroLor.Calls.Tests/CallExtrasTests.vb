@@ -37,4 +37,40 @@ Partial Public Class CallsTests
         Assert.Equal(302, saved.Status)
         Assert.Equal(datBefore.Year - 1, CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID)).Year)
     End Sub
+
+    ' The lite user interface: its frame stays behind the licence check; a call logged in manage_call_lite.aspx is listed
+    ' by its queue in mainlite8.aspx (callslite), gets a comment and is closed in updatelite.aspx, which goes to closelite.htm.
+    <Fact>
+    Public Sub Lite_LogListUpdateClose_TwoCalls()
+        Dim s = SignedIn()
+        Assert.EndsWith("License.aspx?error=1", s.Get("mainlite.aspx").Location)
+        For Each strSubject In {"Lite printer " & Guid.NewGuid.ToString("N").Substring(0, 8), "Lite scanner " & Guid.NewGuid.ToString("N").Substring(0, 8)}
+            Dim form = s.Get("manage_call_lite.aspx")
+            Assert.True(form.Status = 200, form.Body)
+            Dim intCallID = CInt(Field(form, "txtCallID"))
+            Dim saved = Submit(s, form, New Dictionary(Of String, String) From {
+                {"hdnSaveMode", "1"}, {"txtProblem", strSubject}, {"txtDetails", "Paper jam."}, {"lstQueue", "1"}, {"lstSkillGroup", "1"},
+                {"lstUser", _intAdminID.ToString}, {"lstPriority", "2"}, {"lstCallType", "1"}, {"lstReceivedBy", "1"},
+                {"txtFirstName", "Bo"}, {"txtLastName", "Ek"}, {"txtEmail", "bo.ek@example.com"}})
+            Assert.True(saved.Status = 200, saved.Body)
+            Assert.Equal(strSubject, Field(saved, "txtProblem"))
+            Assert.Equal(strSubject, CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+            Assert.Contains("manage_call_lite.aspx?callid=" & intCallID.ToString & """", s.Get("mainlite8.aspx?pagemode=2&queueid=1&callstatusid=-1").Body)
+
+            Dim update = s.Get("updatelite.aspx?callid=" & intCallID.ToString)
+            Assert.True(update.Status = 200, update.Body)
+            Dim sent = Submit(s, update, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"lstStatus", "2"}, {"txtBody", "Tray two cleared."}})
+            Assert.True(sent.Status = 302 AndAlso sent.Location.EndsWith("closelite.htm"), sent.Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND Notes LIKE '%Tray two cleared%'", intCallID)))
+
+            sent = Submit(s, s.Get("updatelite.aspx?callid=" & intCallID.ToString), New Dictionary(Of String, String) From {
+                {"lstUpdateType", "3"}, {"lstStatus", "3"}, {"lstClosureType", "1"}, {"lstResolvedBy", _intAdminID.ToString}, {"txtBody", "Fixed."}})
+            Assert.Equal(302, sent.Status)
+            Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+            Assert.DoesNotContain("manage_call_lite.aspx?callid=" & intCallID.ToString & """", s.Get("mainlite8.aspx?pagemode=2&queueid=1&callstatusid=-1").Body)
+        Next
+        ' A call of no such number is refused.
+        Dim intNone = CInt(BelroLorFixture.Scalar("SELECT MAX(CallID) FROM tbl_Calls")) + 1000
+        Assert.Contains("SystemMsg.aspx?msgmode=2", s.Get("manage_call_lite.aspx?callid=" & intNone.ToString).Location)
+    End Sub
 End Class
