@@ -128,6 +128,7 @@ Public Class QueuesTests
 
     <Fact>
     Public Sub Mailbox_AddedSetForAQueueRemoved()
+        NewQueue()
         Dim s = SignedIn()
         Dim r = Open(s, "manage_multi_mailbox.aspx")
         r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnAdd", "1"}}))
@@ -135,7 +136,7 @@ Public Class QueuesTests
         Try
             Dim name = Function(strID As String) Text.RegularExpressions.Regex.Match(r.Body, "name=""([^""]*\$" & strID & ")""").Groups(1).Value
             Dim strSave = Text.RegularExpressions.Regex.Match(r.Body, "__doPostBack\(&#39;([^&]*btnUpdate)&#39;").Groups(1).Value
-            ' the list's second queue (the first is "{ Select Below }"), and IMAP
+            ' the list's second queue (the save takes none at the list's first place), and IMAP
             Dim strQueue = OptionAt(r, name("lstQueue"), 1), strProtocol = "2"
             r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
                 {name("txtMailServer"), "127.0.0.1"}, {name("txtMailboxProfile"), "support@example.com"}, {name("txtMailboxPort"), "1110"},
