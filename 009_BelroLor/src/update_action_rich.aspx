@@ -48,9 +48,12 @@
             }
         };
 
+        // The text area fills the window's height (the body's resize calls it, also while the page is still loading).
         function cmdUpdateScreen() {
-            var h = window.innerHeight - document.getElementById("edtUpdate").offsetTop - 120;
-            if (h > 120) document.getElementById("edtUpdate").style.height = h + "px";
+            var o = document.getElementById("edtUpdate");
+            if (!o) return;
+            var h = window.innerHeight - o.offsetTop - 120;
+            if (h > 120) o.style.height = h + "px";
         }
 
         function initialise() {
