@@ -20,7 +20,8 @@ Public Class ExportsTests
         ' The zip a print page's exportzip=1 leaves in the TempFolder, named as the page names it.
         Dim strTemp = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'TempFolder'"))
         Dim strLabel = CStr(BelroLorFixture.Scalar("SELECT CustomLabel FROM tbl_SystemLabels WHERE SystemLabel = N'SysLabel1'"))
-        Dim strZip = strTemp & If(strTemp.EndsWith("\"), "", "\") & strLabel & " - " & intCallID.ToString & ".zip"
+        ' The site runs with MONO_IOMAP=all, so its backslashes are folder separators here.
+        Dim strZip = (strTemp & If(strTemp.EndsWith("\"), "", "\") & strLabel & " - " & intCallID.ToString & ".zip").Replace("\"c, Path.DirectorySeparatorChar)
         Dim strContent = "PK export of call " & intCallID.ToString
         IO.File.WriteAllText(strZip, strContent)
 
