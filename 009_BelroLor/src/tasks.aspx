@@ -3,7 +3,7 @@
      manage_action_rich.aspx, a double click opens a task, Time line and Workflow show the plan. The task tab of a
      record template (?templateid&recordtypeid): its task templates, Select adds one (actiontemplate_list.aspx
      as chooser; posts hdnActionTemplateID), Remove takes one off (hdnDelActionTemplateID + hdnInstanceID), Dates
-     sets its relative dates (actiontemplate_duedate.aspx). Module 6 (Tasks). --%>
+     sets its relative dates (actiontemplate_duedate.aspx). A task clicked shows in the reading pane below. Module 6 (Tasks). --%>
 <!DOCTYPE html>
 <html lang="en">
 <head runat="server">
@@ -14,6 +14,7 @@
         function cmdRecordClick(row, strTaskID) {
             if (gSelectedRow) gSelectedRow.className = gSelectedRow.className.replace(" selected", "");
             row.className += " selected"; gSelectedRow = row;
+            document.getElementById("ifmReadingPane").src = "ActionReadingPane.aspx?taskid=" + strTaskID;
         }
         function cmdRecordDblClick(row, strTaskID) { window.open("manage_action_rich.aspx?taskid=" + strTaskID, "task" + strTaskID, "width=900,height=700"); }
         function cmdNew() {
@@ -83,6 +84,7 @@
                 </ItemTemplate></asp:TemplateColumn>
             </Columns>
         </asp:DataGrid>
+        <iframe id="ifmReadingPane" src="about:blank" style="width:100%;height:300px;border:1px solid #ccc"></iframe>
     </form>
 </body>
 </html>
