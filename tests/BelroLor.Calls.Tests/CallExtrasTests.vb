@@ -73,4 +73,53 @@ Partial Public Class CallsTests
         Dim intNone = CInt(BelroLorFixture.Scalar("SELECT MAX(CallID) FROM tbl_Calls")) + 1000
         Assert.Contains("SystemMsg.aspx?msgmode=2", s.Get("manage_call_lite.aspx?callid=" & intNone.ToString).Location)
     End Sub
+
+    ' Sends an update of the call with a file uploaded as the update form's script uploads it; gives the file's
+    ' ActionCount and SeqNum.
+    Private Function AttachToUpdate(s As BelroLorSession, intCallID As Integer, strFileName As String, bytFile As Byte()) As Integer()
+        Dim form = s.Get("updaterich.aspx?callid=" & intCallID.ToString)
+        Dim strGuid = Field(form, "updateguid")
+        Dim mgr = s.Get("attachmentmgr.aspx?recordtypeid=1&recordid=" & intCallID.ToString & "&attactioncount=0&updateguid=" & strGuid)
+        Dim strToken = Regex.Match(mgr.Body, "var AuthToken = ""([^""]*)""").Groups(1).Value
+        Assert.Contains("Success: 1", Text.Encoding.UTF8.GetString(Bytes(s, "api/versaUploadAttachment/FileUploadService/" & Uri.EscapeDataString(strToken),
+            New Dictionary(Of String, String) From {{"RecordTypeID", "1"}, {"RecordID", intCallID.ToString}, {"ActionCount", "0"}, {"UpdateGUID", strGuid}, {"TemplateID", "0"}},
+            strFileName, bytFile)))
+        Submit(s, form, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "File attached."}})
+        Return {CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, strFileName)),
+                CInt(BelroLorFixture.Scalar("SELECT SeqNum FROM tbl_CallAuditAttach WHERE CallID = @p0 AND FileName = @p1", intCallID, strFileName))}
+    End Function
+
+    ' A stored e-mail opens in modules/ShowMessage/ShowMessage.aspx (where getattachment.aspx sends it), whose parser
+    ' stays behind its licence; a stored file is shown in place through getstream.aspx; ShowMessageStream.aspx has
+    ' nothing to give before a message was shown.
+    <Fact>
+    Public Sub StoredMail_OpensInShowMessage_FileThroughGetStream()
+        Dim s = SignedIn()
+        ' getattachment.aspx shows a stored e-mail when RenderEMLAttachments is set (the settings page reloads them).
+        Dim reload = Sub(strValue As String)
+                         BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = @p1", strValue, "RenderEMLAttachments")
+                         s.Send("manage_global_settings.aspx?typeid=1", New Dictionary(Of String, String) From {{"__EVENTTARGET", ""}, {"hdnReload", "1"}})
+                     End Sub
+        reload("1")
+        Try
+        For Each strName In {"Stored mail A", "Stored mail B"}
+            Dim intCallID = LogCall(s, strName)
+            Dim bytMail = Text.Encoding.ASCII.GetBytes("From: ann.lee@example.com" & vbCrLf & "To: desk@example.com" & vbCrLf & "Subject: " & strName & vbCrLf & vbCrLf & "Hello." & vbCrLf)
+            Dim ids = AttachToUpdate(s, intCallID, "mail.eml", bytMail)
+            Dim r = s.Get("getattachment.aspx?siteid=1&recordtypeid=1&actioncount=" & ids(0).ToString & "&seqnum=" & ids(1).ToString)
+            Assert.True(r.Status = 302 AndAlso r.Location.Contains("modules/ShowMessage/ShowMessage.aspx?"), r.Body)
+            Dim shown = s.Follow(r)
+            Assert.True(shown.Status = 200, shown.Body)
+            Assert.Contains("There was an error parsing the message.", shown.Body)
+            Assert.Contains("LicenseException", shown.Body)
+
+            Dim bytText = Text.Encoding.ASCII.GetBytes("report of " & strName)
+            ids = AttachToUpdate(s, intCallID, "report.txt", bytText)
+            Assert.Equal(bytText, Bytes(s, "getstream.aspx?recordtypeid=1&actioncount=" & ids(0).ToString & "&seqnum=" & ids(1).ToString))
+        Next
+        Finally
+            reload("0")
+        End Try
+        Assert.Equal(404, s.Get("modules/ShowMessage/ShowMessageStream.aspx?index=1").Status)
+    End Sub
 End Class

@@ -1,0 +1,2 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="ShowMessageAttachment.aspx.vb" Inherits="BelroLor.ShowMessageAttachment" %>
+<%-- One attachment of a stored e-mail (?recordtypeid&actioncount&seqnum&attid, linked from ShowMessage.aspx): its bytes. --%>
