@@ -246,7 +246,7 @@ Public Class CRMSecProfile_Settings
 
 
                 'Redirect to self so that data save to database can be validated
-                Response.Redirect("CRMSecProfile_Settings.aspx?spid=" & intProfileID)
+                Response.Redirect("crmsecprofile_settings.aspx?spid=" & intProfileID)
             End If
         End If
 
