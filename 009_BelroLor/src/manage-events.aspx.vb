@@ -252,8 +252,9 @@ Public Class manage_events
                         hdnErrorMsg.Value = ""
 
                         ' The event is saved first, so the tweet and Facebook entries read the
-                        ' saved title and text. The returned ID is used for the queue rows.
+                        ' saved title and text by its ID. The returned ID is used for the queue rows.
                         intEventID = oEventDetails.SetEvent
+                        txtEventID.Value = intEventID.ToString
 
                         TweetEvent(oEventDetails.CategoryID)
 

@@ -82,11 +82,10 @@ Public Class CrmAdminTests
             Try
                 BelroLorFixture.Scalar("INSERT INTO tbl_EventCategories (CategoryTitle, TwitterTo, TwitterSubject, TwitterBody) VALUES (@p0, N'tweets@example.org', 1, 1)", strTitle)
                 Dim intCatID = CInt(BelroLorFixture.Scalar("SELECT CategoryID FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle))
-                BelroLorFixture.Scalar("INSERT INTO tbl_Events (EventTitle, EventItem, EventStartDate, EventEndDate, CategoryID, QueueID, EventPublish) VALUES (@p0, N'Free entry.', GETDATE(), DATEADD(hour, 1, GETDATE()), @p1, 1, 0)", strTitle, intCatID)
-                Dim intID = CInt(BelroLorFixture.Scalar("SELECT EventID FROM tbl_Events WHERE EventTitle = @p0", strTitle))
-                ' Saved again with the tweet box ticked: an "Event Tweet" entry (action -50) to be sent.
-                Dim page = CrmUser.Ok(u.Session.Get("manage-events.aspx?eventid=" & intID.ToString))
-                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"lstCategory", intCatID.ToString}, {"cboxTweet", "on"}}))
+                ' A new event saved with the tweet box ticked: an "Event Tweet" entry (action -50) to be sent.
+                Dim page = CrmUser.Ok(u.Session.Get("manage-events.aspx"))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"txtEventID", "0"}, {"txtTitle", strTitle}, {"txtEventItem", "Free entry."}, {"lstCategory", intCatID.ToString}, {"cboxTweet", "on"}}))
                 Using c As New SqlConnection(BelroLorFixture.ConnectionString)
                     c.Open()
                     Using cmd As New SqlCommand("SELECT MailTo, Subject, Notes, SendMail FROM tbl_CallAudit WHERE ActionID = -50 AND UserID = @p0", c)
@@ -207,7 +206,9 @@ Public Class CrmAdminTests
                     rights("radio" & i.ToString) = If(i = 0 OrElse i = 7, "1", "0")
                 Next
                 r = u.Post(settings, rights)
-                Assert.True(r.Status = 302, r.Status.ToString & " " & r.Body)
+                ' Back on its own page (by the name it is served under: the host tells letter cases apart).
+                Assert.True(r.Status = 302 AndAlso r.Location.EndsWith("/crmsecprofile_settings.aspx?spid=" & intSPID.ToString), r.Status.ToString & " " & r.Location & " " & r.Body)
+                Assert.Contains("Can Manage Documents", CrmUser.Ok(u.Session.Get("crmsecprofile_settings.aspx?spid=" & intSPID.ToString)).Body)
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT CanEditRecords FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT CanManageDocuments FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
                 Assert.False(CBool(BelroLorFixture.Scalar("SELECT CanEditNotes FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intSPID)))
