@@ -188,8 +188,8 @@ Partial Class inout_settings
         oXMLOverallConfig.PreserveWhitespace = True
         oXMLOverallConfig.Normalize()
 
-        ' Overwrites the file and saves it as UTF-16.
-        Dim oWriter As New System.Xml.XmlTextWriter(Server.MapPath("inout_settings.xml"), System.Text.Encoding.Unicode)
+        ' Overwrites the file in the UTF-8 its declaration names (UTF-16 under it was read back as UTF-8).
+        Dim oWriter As New System.Xml.XmlTextWriter(Server.MapPath("inout_settings.xml"), System.Text.Encoding.UTF8)
         oWriter.Formatting = System.Xml.Formatting.Indented
         oXMLOverallConfig.WriteTo(oWriter)
         oWriter.Close()
@@ -230,7 +230,7 @@ Partial Class inout_settings
                 hdnTemplateID.Value = "0"
                 oXMLOverallConfig.PreserveWhitespace = True
 
-                Dim oWriter As New System.Xml.XmlTextWriter(Server.MapPath("inout_settings.xml"), System.Text.Encoding.Unicode)
+                Dim oWriter As New System.Xml.XmlTextWriter(Server.MapPath("inout_settings.xml"), System.Text.Encoding.UTF8)
                 oWriter.Formatting = System.Xml.Formatting.Indented
                 oXMLOverallConfig.WriteTo(oWriter)
                 oWriter.Close()

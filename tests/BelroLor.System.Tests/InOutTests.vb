@@ -24,4 +24,28 @@ Public Class InOutTests
             End Try
         End Using
     End Sub
+    ' J53: the administrator adds a call template to the board's settings as an "in" status and removes it again;
+    ' a user who is no administrator is sent away.
+    <Fact>
+    Public Sub InOutSettings_TemplateAddedAndRemoved_AdministratorsOnly()
+        Using u As New PagesUser
+            Dim page = PagesUser.Ok(u.Session.Get("inout_settings.aspx"))
+            Assert.Matches("<td>In</td>\s*<td>\s*In\s*</td>[\s\S]*<td>Out</td>\s*<td>\s*Out\s*</td>", page.Body)
+            Assert.DoesNotContain(">In</option>", page.Body)
+            Assert.Contains("<option value=""1"">Journey</option>", page.Body)
+            page = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"hdnAction", "1"}, {"lstTemplateName", "1"}, {"lstTemplateType", "1"}}))
+            Try
+                Assert.Matches("<td>Journey</td>\s*<td>\s*In\s*</td>[\s\S]*cmdRemove\(&#39;1&#39;, &#39;Journey&#39;\)", page.Body)
+                Assert.DoesNotContain("<option value=""1"">Journey</option>", page.Body)
+            Finally
+                page = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"hdnAction", "2"}, {"hdnTemplateID", "1"}}))
+            End Try
+            Assert.DoesNotContain("<td>Journey</td>", page.Body)
+            Assert.Contains("<option value=""1"">Journey</option>", page.Body)
+            Assert.Contains("<td>Out</td>", page.Body)
+        End Using
+        Using u As New PagesUser(2)
+            Assert.Contains("denied.aspx", u.Session.Get("inout_settings.aspx").Location)
+        End Using
+    End Sub
 End Class
