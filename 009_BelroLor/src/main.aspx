@@ -51,7 +51,8 @@
                 cmdChangePassword();
             } else {
                 if (chg == "-1") document.getElementById("divPwdExpiry").style.display = "";
-                var def = document.Form1.hdnMyHome.value == "1" ? document.Form1.hdnMyHomeMain.value : "";
+                // My Home: the navigation page the My Home Navigation setting names (it frames its own pages), else My Home Main.
+                var def = document.Form1.hdnMyHome.value == "1" ? (document.Form1.hdnMyHomeNavigation.value || document.Form1.hdnMyHomeMain.value) : "";
                 if (def != "") cmdBrowseTo(def);
                 else if (document.Form1.hdnDefaultQueueID.value != "" && document.Form1.hdnDefaultQueueID.value != "0") cmdUpdateQueue(document.Form1.hdnDefaultQueueID.value);
             }

@@ -127,4 +127,18 @@ Public Class JourneyTests
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
         End Try
     End Sub
+    ' J54: the journey dashboard's navigation lists the journey pages and frames the current journeys.
+    <Fact>
+    Public Sub JourneyDashboardNav_LinksTheJourneyPages()
+        Using u As New PagesUser
+            BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, SecProfileID, UserID) VALUES (1, 1, @p0)", u.UserID)
+            Dim page = PagesUser.Ok(u.Session.Get("JourneyManagementDashboardNav.aspx"))
+            Assert.Matches("id=""ifmJourney""[^>]*src=""JourneyManagementRecords.aspx""", page.Body)
+            For Each strPage In {"JourneyManagementRecords.aspx", "JourneyManagementRecord.aspx", "JourneyManagementSearch.aspx"}
+                Assert.Contains("('" & strPage & "')", page.Body)
+                PagesUser.Ok(u.Session.Get(strPage))
+            Next
+            BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
+        End Using
+    End Sub
 End Class
