@@ -122,7 +122,7 @@ Public Class asset_list
             Case 8
                 strOrderBy = "Location"
             Case 9
-                strOrderBy = "Status"
+                strOrderBy = "AssetStatus"
             Case 10
                 strOrderBy = "LastUpdated"
             Case Else

@@ -114,7 +114,7 @@
             <div id="tile6" runat="server" class="tile"><span id="tiletab6" runat="server"><asp:Label ID="lblStatus6" runat="server" /></span></div>
             <div id="tile7" runat="server" class="tile"><span id="tiletab7" runat="server"><asp:Label ID="lblStatus8" runat="server" /></span></div>
         </div>
-        <div id="divAssets" runat="server"></div>
+        <div id="divAssets" runat="server"><a href="javascript:cmdBrowseTo('assetmain.aspx');">Assets</a></div>
 
         <!-- The content frame -->
         <iframe id="ifmMain" name="ifmMain" class="mainframe" src="about:blank"></iframe>

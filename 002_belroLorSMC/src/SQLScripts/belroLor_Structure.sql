@@ -5887,7 +5887,8 @@ BEGIN
 END
 GO
 
--- Asset search; @Filter is a condition on tbl_Assets built by the search page.
+-- Asset search; @Filter is a condition on tbl_Assets built by the search page; @ReqStatusID 100 and 101 (the
+-- page's "Doesn't Matter") take every status.
 CREATE PROCEDURE [dbo].[sp_Asset_Search_By_Page]
 	@Filter varchar(4000) = NULL,
 	@ReqStatusID int = NULL,
@@ -5903,10 +5904,10 @@ BEGIN
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
 	SET @Params = N'@Filter varchar(4000), @ReqStatusID int, @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
-	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
+	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) IN (0, 100, 101) OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
 	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
-	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_Assets.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_Assets.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_Assets.AssetTypeID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_Assets.AssetTypeID END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_Assets.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_Assets.Model END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_Assets.SerialNumber END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_Assets.SerialNumber END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_Assets.AssetID END DESC, tbl_Assets.AssetID) AS RowNum, tbl_Assets.AssetID, tbl_Assets.AssetDisplayID, tbl_Assets.AssetTypeID, tbl_Assets.AssetStatusID, tbl_Assets.Model, tbl_Assets.SerialNumber, tbl_Assets.LastUpdated FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) = 0 OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
+	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_Assets.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_Assets.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_Assets.AssetTypeID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_Assets.AssetTypeID END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN tbl_Assets.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN tbl_Assets.Model END DESC, CASE WHEN @SortBy = 4 AND @SortOrder = 0 THEN tbl_Assets.SerialNumber END, CASE WHEN @SortBy = 4 AND @SortOrder <> 0 THEN tbl_Assets.SerialNumber END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_Assets.AssetID END DESC, tbl_Assets.AssetID) AS RowNum, tbl_Assets.AssetID, tbl_Assets.AssetDisplayID, tbl_Assets.AssetTypeID, tbl_Assets.AssetStatusID, tbl_Assets.Model, tbl_Assets.SerialNumber, tbl_Assets.LastUpdated, tbl_Assets.ComputerName, (tbl_Assets.FirstName + '' '' + tbl_Assets.Surname) AS AssignedTo, tbl_Assets.BDivision, tbl_Assets.BDepartment, tbl_Assets.BLocation, (SELECT AssetType FROM tbl_AssetTypes WHERE AssetTypeID = tbl_Assets.AssetTypeID) AS AssetType, (SELECT AssetStatus FROM tbl_AssetStatus WHERE AssetStatusID = tbl_Assets.AssetStatusID) AS AssetStatus FROM tbl_Assets' + N' WHERE (ISNULL(@ReqStatusID, 0) IN (0, 100, 101) OR tbl_Assets.AssetStatusID = @ReqStatusID)' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
 	EXEC sp_executesql @SQL, @Params, @Filter, @ReqStatusID, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
