@@ -20,6 +20,7 @@
         function CmdUseDefault() { if (document.Form1.chkDefault.checked) { CmdCopy("Default", "From"); document.Form1.txtFromName.value = document.Form1.hdnDefaultName.value; } }
         function CmdPrint() { window.open("QuoteSummary.aspx?quoteid=" + document.Form1.hdnQuoteID.value, "_blank", "width=900,height=700"); }
         function CmdClose() { window.close(); }
+        function CmdSave(blnClose) { if (blnClose) document.Form1.hdnSaveClose.value = "True"; else document.Form1.hdnSave.value = "1"; document.Form1.submit(); }
     </script>
 </head>
 <body>
@@ -67,7 +68,7 @@
         <input type="hidden" id="hdnDefaultState" runat="server" />
         <input type="hidden" id="hdnDefaultZip" runat="server" />
         <asp:PlaceHolder ID="plc1" runat="server" />
-        <p><input type="button" value="Print" onclick="CmdPrint();" /> <input type="button" value="Close" onclick="CmdClose();" /></p>
+        <p><input type="button" value="Save" onclick="CmdSave(false);" /> <input type="button" value="Save and close" onclick="CmdSave(true);" /> <input type="button" value="Print" onclick="CmdPrint();" /> <input type="button" value="Close" onclick="CmdClose();" /></p>
         <table>
             <tr><td>Name</td><td><asp:TextBox ID="txtName" runat="server" /></td><td>Status</td><td><asp:DropDownList ID="ddlStatus" runat="server" /></td></tr>
             <tr><td><asp:Label ID="lblSubTotal" runat="server" Text="Sub total" /></td><td><asp:TextBox ID="txtSubTotal" runat="server" ReadOnly="true" /></td>
@@ -100,7 +101,7 @@
             <label><input type="checkbox" id="chkEnableFooterText" runat="server" /> Footer text</label><br />
             <asp:TextBox ID="txtAddFooterText" runat="server" TextMode="MultiLine" Rows="3" Columns="60" />
         </p>
-        <iframe src="QuoteItems.aspx?quoteID=<%# hdnQuoteID.Value %>" width="100%" height="250"></iframe>
+        <iframe src="QuoteItems.aspx?quoteID=<%= hdnQuoteID.Value %>" width="100%" height="250"></iframe>
     </form>
 </body>
 </html>

@@ -67,15 +67,22 @@ Partial Public Class QuoteInterface
         Else
             gQuoteID = CType(hdnQuoteID.Value, Integer)
 
+            If hdnSave.Value = "1" OrElse hdnSaveClose.Value = "True" Then
+                hdnSave.Value = ""
+                SaveQuote()
+            End If
+
             ' Resetting the flag makes it apply to a single post only.
             If hdnSaveClose.Value = "True" Then
                 hdnSaveClose.Value = "False"
+                Dim oClientUtils As New ClientUtils
+                oClientUtils.CloseThisWindow(Me)
             End If
 
         End If
     End Sub
     Sub LoadStatus()
-        Dim PrimaryKeyValue
+        Dim PrimaryKeyValue = gQuoteID
         Dim sSQL As String = String.Empty
 
         sSQL = "SELECT QuoteStatusID, QuoteStatusTitle FROM tbl_VCRMQuoteStatus"
@@ -97,7 +104,7 @@ Partial Public Class QuoteInterface
         End If
     End Sub
     Public Sub SetStatus()
-        Dim PrimaryKeyValue
+        Dim PrimaryKeyValue = gQuoteID
         Dim sSQL As String = String.Empty
 
         sSQL = "SELECT Name, QuoteStatusID FROM tbl_VCRMQuotes WHERE QuoteID=" & PrimaryKeyValue
@@ -418,14 +425,108 @@ Partial Public Class QuoteInterface
 
     End Sub
     Sub CustomSettings()
-        Dim PrimaryKeyValue
+        Dim PrimaryKeyValue = gQuoteID
 
         If PrimaryKeyValue = 0 Then
             'if defaults are required
             Me.chkCustomiseHeader.Checked = False
             Me.chkCustomiseFooter.Checked = False
-
+        Else
+            ' A saved quote shows its own settings (QuoteSettingDetails).
+            Dim oSettings As New QuoteSettingDetails
+            oSettings.ConnectionString = strConnect
+            oSettings.QuoteID = PrimaryKeyValue
+            If oSettings.GetQuoteSettingDetails() Then
+                chkCustomiseHeader.Checked = (oSettings.CustomiseHeader = "1")
+                chkCustomiseFooter.Checked = (oSettings.CustomiseFooter = "1")
+                chkHideAddress.Checked = oSettings.HideAddress
+                chkConvertInvoice.Checked = oSettings.ConvertToInvoice
+                chkDefaultAddFields.Checked = oSettings.DefaultsEnabled
+                If ddlCurrency.Items.FindByValue(oSettings.CurrencyID.ToString) IsNot Nothing Then ddlCurrency.SelectedValue = oSettings.CurrencyID.ToString
+                txtOrganisationNumber.Value = oSettings.OrganizationNumber.ToString
+                txtPhone.Value = oSettings.Phone
+                txtEmail.Value = oSettings.Email
+            End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Saves the quote's header: its row in tbl_VCRMQuotes (a new one for the contact while the quote has
+    ''' no ID), its from (category 1) and to (category 2) addresses, and its settings through
+    ''' QuoteSettingDetails. A header image chosen with "Own header image" ticked is kept as the quote's
+    ''' image (TypeID 3, footer 4), as ixvadorQuoteImageHandler serves it.
+    ''' </summary>
+    Sub SaveQuote()
+        Dim db As New SqlDatabase(strConnect)
+        Dim oCmd As System.Data.Common.DbCommand
+        If gQuoteID = 0 Then
+            oCmd = db.GetSqlStringCommand("INSERT INTO tbl_VCRMQuotes (Name, QuoteStatusID, ContactID, LastUpdated) VALUES (@Name, @QuoteStatusID, @ContactID, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)")
+            db.AddInParameter(oCmd, "ContactID", DbType.Guid, If(hdnContactIDGUID.Value = "", CObj(DBNull.Value), New Guid(hdnContactIDGUID.Value)))
+        Else
+            oCmd = db.GetSqlStringCommand("UPDATE tbl_VCRMQuotes SET Name = @Name, QuoteStatusID = @QuoteStatusID, LastUpdated = GETDATE() WHERE QuoteID = @QuoteID; SELECT @QuoteID")
+            db.AddInParameter(oCmd, "QuoteID", DbType.Int32, gQuoteID)
+        End If
+        db.AddInParameter(oCmd, "Name", DbType.String, txtName.Text)
+        db.AddInParameter(oCmd, "QuoteStatusID", DbType.Int32, CInt(Val(ddlStatus.SelectedValue)))
+        gQuoteID = CInt(db.ExecuteDataSet(oCmd).Tables(0).Rows(0)(0))
+        hdnQuoteID.Value = gQuoteID.ToString
+
+        oCmd = db.GetSqlStringCommand("DELETE FROM tbl_VCRMQuoteAddresses WHERE QuoteID = @QuoteID AND AddressCategory IN (1, 2)")
+        db.AddInParameter(oCmd, "QuoteID", DbType.Int32, gQuoteID)
+        db.ExecuteNonQuery(oCmd)
+        SaveAddress(db, 1, ddlFromAddressType, txtFromAddressName, txtFromName, txtFromAddress, txtFromAddress2, txtFromCity, selFromCountries, hdnFromStateName.Value, txtFromZip)
+        SaveAddress(db, 2, ddlAddressType, txtAddressName, txtCRMName, txtAddress, txtAddress2, txtCity, selCountries, hdnStateName.Value, txtZip)
+
+        Dim oSettings As New QuoteSettingDetails
+        oSettings.ConnectionString = strConnect
+        oSettings.QuoteID = gQuoteID
+        oSettings.CustomiseHeader = If(chkCustomiseHeader.Checked, "1", "0")
+        oSettings.CustomiseFooter = If(chkCustomiseFooter.Checked, "1", "0")
+        oSettings.HideAddress = chkHideAddress.Checked
+        oSettings.ConvertToInvoice = chkConvertInvoice.Checked
+        oSettings.DefaultsEnabled = chkDefaultAddFields.Checked
+        oSettings.CurrencyID = CInt(Val(ddlCurrency.SelectedValue))
+        oSettings.OrganizationNumber = CInt(Val(txtOrganisationNumber.Value))
+        oSettings.Phone = txtPhone.Value
+        oSettings.Email = txtEmail.Value
+        oSettings.SetQuoteSettingDetails()
+
+        SaveImage(db, 3, chkCustomiseHeader.Checked, txtHeaderFileName.PostedFile)
+        SaveImage(db, 4, chkCustomiseFooter.Checked, txtFooterFileName.PostedFile)
+    End Sub
+
+    Sub SaveAddress(ByVal db As SqlDatabase, ByVal intCategory As Integer, ByVal ddlType As DropDownList, ByVal txtAddressName As TextBox, ByVal txtName As TextBox,
+                    ByVal txtAddress1 As TextBox, ByVal txtAddress2 As TextBox, ByVal txtCity As TextBox, ByVal selCountry As HtmlControls.HtmlSelect, ByVal strState As String, ByVal txtZip As TextBox)
+        ' Address1 is what this page reads back, Address what the summary prints.
+        Dim oCmd = db.GetSqlStringCommand("INSERT INTO tbl_VCRMQuoteAddresses (QuoteID, AddressCategory, AddressTypeID, AddressName, Name, Address, Address1, Address2, City, CountryName, StateName, Zip) " &
+                                          "VALUES (@QuoteID, @AddressCategory, @AddressTypeID, @AddressName, @Name, @Address, @Address, @Address2, @City, @CountryName, @StateName, @Zip)")
+        db.AddInParameter(oCmd, "QuoteID", DbType.Int32, gQuoteID)
+        db.AddInParameter(oCmd, "AddressCategory", DbType.Int32, intCategory)
+        db.AddInParameter(oCmd, "AddressTypeID", DbType.Int32, CInt(Val(ddlType.SelectedValue)))
+        db.AddInParameter(oCmd, "AddressName", DbType.String, txtAddressName.Text)
+        db.AddInParameter(oCmd, "Name", DbType.String, txtName.Text)
+        db.AddInParameter(oCmd, "Address", DbType.String, txtAddress1.Text)
+        db.AddInParameter(oCmd, "Address2", DbType.String, txtAddress2.Text)
+        db.AddInParameter(oCmd, "City", DbType.String, txtCity.Text)
+        db.AddInParameter(oCmd, "CountryName", DbType.String, If(selCountry.SelectedIndex > 0, selCountry.Items(selCountry.SelectedIndex).Text, ""))
+        db.AddInParameter(oCmd, "StateName", DbType.String, strState)
+        db.AddInParameter(oCmd, "Zip", DbType.String, txtZip.Text)
+        db.ExecuteNonQuery(oCmd)
+    End Sub
+
+    Sub SaveImage(ByVal db As SqlDatabase, ByVal intTypeID As Integer, ByVal blnCustomised As Boolean, ByVal oFile As HttpPostedFile)
+        If Not blnCustomised OrElse oFile Is Nothing OrElse oFile.ContentLength = 0 Then Exit Sub
+        Dim FileData(oFile.ContentLength - 1) As Byte
+        oFile.InputStream.Read(FileData, 0, oFile.ContentLength)
+        Dim oCmd = db.GetSqlStringCommand("DELETE FROM tbl_VCRMQuoteAttachments WHERE QuoteID = @QuoteID AND TypeID = @TypeID; " &
+                                          "INSERT INTO tbl_VCRMQuoteAttachments (QuoteID, TypeID, EnableStatus, ContentType, FileName, FileSize, FileObject) VALUES (@QuoteID, @TypeID, 1, @ContentType, @FileName, @FileSize, @FileObject)")
+        db.AddInParameter(oCmd, "QuoteID", DbType.Int32, gQuoteID)
+        db.AddInParameter(oCmd, "TypeID", DbType.Int32, intTypeID)
+        db.AddInParameter(oCmd, "ContentType", DbType.String, oFile.ContentType)
+        db.AddInParameter(oCmd, "FileName", DbType.String, IO.Path.GetFileName(oFile.FileName.Replace("\", "/")))
+        db.AddInParameter(oCmd, "FileSize", DbType.Int32, oFile.ContentLength)
+        db.AddInParameter(oCmd, "FileObject", DbType.Binary, FileData)
+        db.ExecuteNonQuery(oCmd)
     End Sub
     Sub LoadHiddenDefault()
         'Set Default Fields

@@ -247,13 +247,22 @@ Public Class CrmTests
     <Fact>
     Public Sub J64_QuoteItem_AddedTotalledAndPrinted()
         Using u As New CrmUser
-            ' No page of the tree creates a quote's header and address rows: the quote is the contact's own here.
-            Dim intQuoteID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuotes (Name, QuoteStatusID, ContactID, LastUpdated) VALUES (N'Quote', 1, @p0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", u.ContactID))
-            For intCategory = 1 To 2
-                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuoteAddresses (QuoteID, AddressCategory, AddressTypeID, AddressName, Name, Address, Address2, City, StateName, CountryName, Zip) " &
-                    "VALUES (@p0, @p1, 1, N'Main', @p2, N'1 Dock Rd', N'', N'Hull', N'', N'', N'HU1')", intQuoteID, intCategory, If(intCategory = 1, "Sales", "Cora"))
-            Next
+            ' A new quote's header saved from its page: the quote, its from and to addresses and its settings.
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'4 Quay St', City = N'Hull' WHERE AddressID = @p0", u.AddressID)
+            Dim quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=0"))
+            Assert.Contains("4 Quay St", CrmUser.Field(quote, "hdnAddress"))
+            quote = CrmUser.Ok(u.Post(quote, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txtName", "Quote"}, {"txtFromName", "Sales"},
+                {"txtCRMName", "Cora"}, {"txtAddress", "4 Quay St"}, {"txtCity", "Hull"}, {"txtPhone", "01482 1"}, {"chkHideAddress", "on"}}))
+            Dim intQuoteID = CInt(CrmUser.Field(quote, "hdnQuoteID"))
             Try
+                Assert.Equal(u.ContactID, CType(BelroLorFixture.Scalar("SELECT ContactID FROM tbl_VCRMQuotes WHERE QuoteID = @p0 AND Name = N'Quote'", intQuoteID), Guid))
+                Assert.Equal("Sales", CStr(BelroLorFixture.Scalar("SELECT Name FROM tbl_VCRMQuoteAddresses WHERE QuoteID = @p0 AND AddressCategory = 1", intQuoteID)))
+                Assert.Equal("4 Quay St", CStr(BelroLorFixture.Scalar("SELECT Address FROM tbl_VCRMQuoteAddresses WHERE QuoteID = @p0 AND AddressCategory = 2", intQuoteID)))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT HideAddress FROM tbl_VCRMQuoteSettings WHERE QuoteID = @p0 AND Phone = N'01482 1'", intQuoteID)))
+                ' Opened again, it shows its header.
+                quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
+                Assert.Equal("Quote", CrmUser.Field(quote, "txtName"))
+                Assert.Equal("01482 1", CrmUser.Field(quote, "txtPhone"))
                 Dim page = CrmUser.Ok(u.Session.Get("ManageItemCatalog.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
                     {"btnUpdate", "Save"}, {"txtQuantity", "3"}, {"txtCode", "W-1"}, {"txtDescription", "Widget"},
@@ -267,13 +276,9 @@ Public Class CrmTests
                 Assert.Equal("40.00", CrmUser.Field(items, "hdnTotal"))
                 Assert.Equal(36.0, CDbl(BelroLorFixture.Scalar("SELECT QuoteTotal FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
 
-                ' The quote's page opens with the contact's address to quote to.
-                BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'4 Quay St', City = N'Hull' WHERE AddressID = @p0", u.AddressID)
-                Dim quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
-                Assert.Contains("4 Quay St", quote.Body)
-
-                ' Its printable summary lists the item; a header image stored for the quote is served to it.
+                ' Its printable summary lists the item (one not yet saved has none to show); a header image stored for the quote is served to it.
                 Assert.Contains("Widget", CrmUser.Ok(u.Session.Get("QuoteSummary.aspx?QuoteID=" & intQuoteID.ToString)).Body)
+                Assert.Contains("Quote must be saved", CrmUser.Ok(u.Session.Get("QuoteSummary.aspx?QuoteID=0")).Body)
                 BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuoteAttachments (QuoteID, TypeID, FileName, ContentType, FileSize, FileObject) VALUES (@p0, 3, N'head.png', N'image/png', 4, @p1)", intQuoteID, New Byte() {137, 80, 78, 71})
                 Dim img = u.Session.Get("ixvadorQuoteImageHandler.ashx?TypeID=3&QuoteID=" & intQuoteID.ToString)
                 Assert.Equal(200, img.Status)
@@ -293,6 +298,12 @@ Public Class CrmTests
                 CrmUser.Ok(u.Post(main, New Dictionary(Of String, String) From {{"hdnQuoteID", intQuoteID.ToString}, {"hdnRemoveCheck", "True"}}))
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)))
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
+
+                ' The defaults a quote starts from (QuoteID 0), saved on their settings page.
+                Dim settings = CrmUser.Ok(u.Session.Get("Quotes.Settings.aspx"))
+                settings = CrmUser.Ok(u.Post(settings, New Dictionary(Of String, String) From {{"hdnSaveClose", "True"}, {"txtName", "Sales"}, {"txtPhone", "01482 0"}}))
+                Assert.Equal("01482 0", CrmUser.Field(settings, "txtPhone"))
+                Assert.Equal("Sales", CStr(BelroLorFixture.Scalar("SELECT Name FROM tbl_VCRMQuoteAddresses WHERE QuoteID = 0 AND AddressCategory = 3")))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteAttachments WHERE QuoteID = @p0", intQuoteID)
