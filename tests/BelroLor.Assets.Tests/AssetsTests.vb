@@ -65,6 +65,24 @@ Public Class AssetsTests
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Assets WHERE AssetID = @p0", intID2)))
     End Sub
 
+    ' J39: the booking calendar's week, Sunday to Saturday, for a signed-in user: seven day headers, named after their
+    ' own dates, a page back and a page forward a week apart; without sign-in the sign-in page answers instead.
+    <Fact>
+    Public Sub BookingSchedule()
+        Assert.Equal(302, New BelroLorSession().Get("api/Bookings/GetBookingSchedule/1/0").Status)
+        Dim s = SignedIn()
+        Dim dteSunday = Date.Today.AddDays(-CInt(Date.Today.DayOfWeek))
+        For Each kv In {New With {.Path = "-1/1", .Start = dteSunday.AddDays(-7)}, New With {.Path = "1/0", .Start = dteSunday}, New With {.Path = "1/1", .Start = dteSunday.AddDays(7)}}
+            Dim r = s.Get("api/Bookings/GetBookingSchedule/" & kv.Path)
+            Assert.Equal(200, r.Status)
+            Dim days = Regex.Matches(r.Body, """DateValue"":""([^""]*)"",""DayName"":""([^""]*)""")
+            Assert.Equal(7, days.Count)
+            For i = 0 To 6
+                Assert.Equal(kv.Start.AddDays(i).ToString("MMM dd", Globalization.CultureInfo.CurrentCulture) & " " & kv.Start.AddDays(i).DayOfWeek.ToString, days(i).Groups(1).Value & " " & days(i).Groups(2).Value)
+            Next
+        Next
+    End Sub
+
     ' An asset saved as manage_asset saves a new one; its ID read back by its display ID.
     Private Shared Function AddAsset(strDisplayID As String, strModel As String) As Integer
         Dim oAsset As New BelroLor.AssetDetails With {.ConnectionString = BelroLorFixture.ConnectionString,

@@ -50,7 +50,7 @@ Namespace Controllers
 
                 objDisplay.DateValue = Format(CurrentDate, "MMM dd")
 
-                objDisplay.DayName = WeekdayName(Microsoft.VisualBasic.DateAndTime.Weekday(CurrentDate, FirstDayOfWeek.Monday))
+                objDisplay.DayName = WeekdayName(Microsoft.VisualBasic.DateAndTime.Weekday(CurrentDate, FirstDayOfWeek.Monday), False, FirstDayOfWeek.Monday)
 
                 listDisplay.Add(objDisplay)
 
