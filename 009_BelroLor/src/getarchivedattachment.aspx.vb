@@ -150,7 +150,7 @@ Partial Class getarchivedattachment
                         rdr = Nothing
                         db = Nothing
                     Else
-                        Server.Transfer("../../denied.aspx")
+                        Server.Transfer("denied.aspx")
                     End If
                 Catch ex As Exception
                     Server.Transfer("~/SystemError.aspx")

@@ -95,12 +95,12 @@ Partial Class viewArchivedCall
 
         'Security check
         If oSecurityCheck.CheckCall(intCallID, CType(Session.Item("HD_USER"), UserDetails).UserID) = 0 Then
-            Server.Transfer("../../denied.aspx")
+            Server.Transfer("denied.aspx")
         End If
 
         obelroLorArchiveViewerTools.ConnectionString = strConnect
         If Not obelroLorArchiveViewerTools.GetArchiveDetailsByCallID(intCallID) Then
-            Server.Transfer("../../SystemMsg.aspx?msgmode=100")
+            Server.Transfer("SystemMsg.aspx?msgmode=100")
         End If
 
         LiteralTitle.Text = oGlobalSettings.SysLabels("SysLabel1") & " Details [ " & oGlobalSettings.SysLabels("SysLabel2") & " " & intCallID.ToString & " ]"

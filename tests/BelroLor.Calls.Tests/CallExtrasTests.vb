@@ -122,4 +122,30 @@ Partial Public Class CallsTests
         End Try
         Assert.Equal(404, s.Get("modules/ShowMessage/ShowMessageStream.aspx?index=1").Status)
     End Sub
+
+    ' An archived call is read from its archive volume (here this database): its details, and its files through
+    ' getarchivedattachment.aspx and getarchivedstream.aspx; a call not archived is refused.
+    <Fact>
+    Public Sub ArchivedCall_ReadFromItsVolume_WithItsFiles()
+        Dim s = SignedIn()
+        BelroLorFixture.Scalar("DELETE FROM tbl_ArchiveVolumes WHERE ArchiveID = 79; INSERT INTO tbl_ArchiveVolumes (ArchiveID, ArchiveServer, ArchiveDatabase, ArchiveUID, ArchivePWD) VALUES (79, '127.0.0.1', 'belroLor', 'sa', 'StandIn#1433')")
+        For Each strSubject In {"Archived printer", "Archived scanner"}
+            Dim intCallID = LogCall(s, strSubject)
+            Dim bytFile = Text.Encoding.ASCII.GetBytes("log of " & strSubject)
+            Dim ids = AttachToUpdate(s, intCallID, "archived.log", bytFile)
+            ' the file as one logged with the call (the archived page lists those)
+            ids(0) = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID))
+            BelroLorFixture.Scalar("UPDATE tbl_CallAuditAttach SET ActionCount = @p1 WHERE CallID = @p0", intCallID, ids(0))
+            Assert.Contains("was not found", s.Get("viewArchivedCall.aspx?callid=" & intCallID.ToString).Body)
+
+            BelroLorFixture.Scalar("UPDATE tbl_Calls SET ArchiveID = 79 WHERE CallID = @p0", intCallID)
+            Dim r = s.Get("viewArchivedCall.aspx?callid=" & intCallID.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Contains(intCallID.ToString & ": " & strSubject, r.Body)
+            Dim strLink = Net.WebUtility.HtmlDecode(Regex.Match(r.Body, "href=""(getarchivedattachment\.aspx\?[^""]*)""").Groups(1).Value)
+            Assert.Contains("&seqnum=" & ids(1).ToString, strLink)
+            Assert.Equal(bytFile, Bytes(s, strLink))
+            Assert.Equal(bytFile, Bytes(s, "getarchivedstream.aspx?recordid=" & intCallID.ToString & "&recordtypeid=1&actioncount=" & ids(0).ToString & "&seqnum=" & ids(1).ToString))
+        Next
+    End Sub
 End Class
