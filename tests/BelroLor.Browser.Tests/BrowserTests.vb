@@ -114,6 +114,18 @@ Partial Public Class BrowserTests
         Find("#lstSkillGroup option[value='1']").Click()
         WaitFor(Function() _driver.FindElements(By.CssSelector("#lstUser option[value='" & _intAdminID.ToString & "']")).Count > 0, "the skill group's users")
         Find("#lstUser option[value='" & _intAdminID.ToString & "']").Click()
+        Dim strCall = _driver.CurrentWindowHandle
+        ' The requester's look-up (a double click on the e-mail box; the other requester fields are filled from it)
+        ' opens the CRM contact look-up, searching for the box's text.
+        Type("txtEmail", "ann.lee@example.com")
+        Call New Interactions.Actions(_driver).DoubleClick(Find("#txtEmail")).Perform()
+        WaitFor(Function() _driver.WindowHandles.Count = 2, "the look-up's window")
+        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) h <> strCall))
+        WaitFor(Function() _driver.Url.Contains("CRM_Search.aspx"), "the look-up")
+        Assert.Equal("ann.lee@example.com", Value("txtKeyWords"))
+        NoScriptErrors()
+        _driver.Close()
+        _driver.SwitchTo().Window(strCall)
         Type("txtProblem", "Printer jams " & _strName)
         Type("edtDetails", "Tray 2 jams on every page.")
         Post(Sub() Find("#btnSave").Click())
@@ -154,10 +166,11 @@ Partial Public Class BrowserTests
         While CInt(Value("lstPageNum")) < intPages
             Post(Sub() Find("#btnNext").Click())
         End While
+        Dim html = Find("html")
         Find("#btnNext").Click()
         Threading.Thread.Sleep(1000)
-        Assert.Equal(intPages.ToString, Value("lstPageNum"))
-        Assert.NotEmpty(_driver.FindElements(By.CssSelector("#dgCalls tr")))
+        Assert.Equal("html", html.TagName)
+        Assert.True(_driver.FindElements(By.CssSelector("#dgCalls tr")).Count > 1, "the last page is empty")
         BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'20' WHERE Name = N'PageSize'")
         Go("sysinfo.aspx")
         Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
