@@ -94,8 +94,8 @@ Public Class IxvadorAssetAttachmentMgr
         ' *** get length of attachment ***
         intFileLen = field.ContentLength
 
-        ' *** Create new byte array, make bigger by one digit ***
-        Dim barrImageData(intFileLen) As Byte
+        ' *** Create new byte array, the file's own length ***
+        Dim barrImageData(intFileLen - 1) As Byte
 
         ' *** Get Filename ***
         strFilename = field.FileName

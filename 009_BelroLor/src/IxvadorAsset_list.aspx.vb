@@ -53,6 +53,7 @@ Public Class IxvadorAsset_list
                 Response.Redirect("../../LicenseRestriction.aspx?moduleid=" & ModuleID.Asset)
             End If
         End If
+        intNumLicensedAssets = oLicense.NumAgentAssets
         oLicense = Nothing
 
         ' The delete and the bind run only on the first request. Postbacks do not repeat them.
@@ -187,9 +188,9 @@ Public Class IxvadorAsset_list
             strFirstLetter = Chr(intSurname + 64)
         End If
 
-        ' A value of 255 lists every matching row. Any other value becomes the TOP row limit in
-        ' the query.
-        If intNumLicensedAssets = 255 Then
+        ' The licence's agent-PC count: 2550 (its largest) lists every matching row. Any other value
+        ' becomes the TOP row limit in the query.
+        If intNumLicensedAssets = 2550 Then
             strSQL = "SELECT tbl_IxvadorAssets.AssetID, tbl_IxvadorAssets.AssetPID, tbl_IxvadorAssets.AssetDisplayID, tbl_IxvadorAssets.Model, tbl_IxvadorAssets.Configuration, tbl_IxvadorAssets.Location, tbl_IxvadorAssets.BOrg1, tbl_IxvadorAssets.AssetTypeID, tbl_IxvadorAssets.AssetStatusID, tbl_IxvadorAssets.SerialNumber, (tbl_IxvadorAssets.FirstName + ' ' + tbl_IxvadorAssets.Surname) AS AssignedTo, tbl_IxvadorAssets.LastUpdated, (select AssetType from tbl_IxvadorAssetTypes where AssetTypeID = tbl_IxvadorAssets.AssetTypeID) AS AssetType, (select AssetStatus from tbl_IxvadorAssetStatus where AssetStatusID = tbl_IxvadorAssets.AssetStatusID) AS AssetStatus, (SELECT COUNT(AssetID) FROM tbl_IxvadorAssets AliasIxvadorAssets WHERE AssetPID = tbl_IxvadorAssets.AssetID) AS NumChildAssets FROM tbl_IxvadorAssets"
         Else
             strSQL = "SELECT TOP " & intNumLicensedAssets & " tbl_IxvadorAssets.AssetID, tbl_IxvadorAssets.AssetPID, tbl_IxvadorAssets.AssetDisplayID, tbl_IxvadorAssets.Model, tbl_IxvadorAssets.Configuration, tbl_IxvadorAssets.Location, tbl_IxvadorAssets.BOrg1, tbl_IxvadorAssets.AssetTypeID, tbl_IxvadorAssets.AssetStatusID, tbl_IxvadorAssets.SerialNumber, (tbl_IxvadorAssets.FirstName + ' ' + tbl_IxvadorAssets.Surname) AS AssignedTo, tbl_IxvadorAssets.LastUpdated, (select AssetType from tbl_IxvadorAssetTypes where AssetTypeID = tbl_IxvadorAssets.AssetTypeID) AS AssetType, (select AssetStatus from tbl_IxvadorAssetStatus where AssetStatusID = tbl_IxvadorAssets.AssetStatusID) AS AssetStatus, (SELECT COUNT(AssetID) FROM tbl_IxvadorAssets AliasIxvadorAssets WHERE AssetPID = tbl_IxvadorAssets.AssetID) AS NumChildAssets FROM tbl_IxvadorAssets"

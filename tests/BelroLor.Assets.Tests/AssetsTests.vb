@@ -83,6 +83,121 @@ Public Class AssetsTests
         Next
     End Sub
 
+    ' J38: two PCs recorded as 006 records them (IxvadorAssetsDSN): the frame's list page opens on their statuses and
+    ' its list keeps to the licence's agent-PC count (none without a key); each opens with its details and its
+    ' diagram through ixvadorAssets_service; a file is attached, listed and deleted; both are linked to a call as
+    ' Call_IxvadorAssets links them (past its gate) and one removed.
+    <Fact>
+    Public Sub AgentPCs()
+        Dim s = SignedIn()
+        Dim strTag = "PC" & DateTime.Now.Ticks.ToString.Substring(10)
+        Dim intPC1 = AgentPC(strTag & "A", "Dell 7090"), intPC2 = AgentPC(strTag & "B", "HP 800")
+        Dim r = s.Get("IxvadorAssetmain.aspx")
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains(">Active</option>", r.Body)
+        r = s.Get("IxvadorAsset_list.aspx?alpha=27")
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.DoesNotContain(strTag, r.Body)
+
+        For Each kv In {New With {.ID = intPC1, .Name = strTag & "A", .Model = "Dell 7090"}, New With {.ID = intPC2, .Name = strTag & "B", .Model = "HP 800"}}
+            Dim oPC As New BelroLor.IxvadorAsset_Agent_PC_Details With {.ConnectionString = BelroLorFixture.ConnectionString, .AssetID = kv.ID}
+            Assert.True(oPC.Get_Details())
+            Assert.Equal(kv.Model, oPC.Model)
+            r = s.Send("ixvadorAssets_service.asmx/GetAssetModel", New Dictionary(Of String, String) From {{"AssetID", kv.ID.ToString}})
+            Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+            Assert.Contains("""key"":""" & kv.Name & """", Net.WebUtility.HtmlDecode(r.Body))
+        Next
+        Assert.False(New BelroLor.IxvadorAsset_Agent_PC_Details With {.ConnectionString = BelroLorFixture.ConnectionString, .AssetID = -7}.Get_Details())
+
+        Dim data = Text.Encoding.ASCII.GetBytes("scan notes")
+        Assert.Equal(200, Upload(s, s.Get("IxvadorAssetAttachmentMgr.aspx?assetid=" & intPC1), "notes.txt", data))
+        Assert.Equal(data.Length, CInt(BelroLorFixture.Scalar("SELECT DATALENGTH(FileObject) FROM tbl_IxvadorAssetAttachments WHERE AssetID = @p0", intPC1)))
+        r = s.Get("IxvadorAssetAttachments.aspx?pagemode=0&assetid=" & intPC1)
+        Assert.Contains("notes.txt", r.Body)
+        r = s.PostBack(r, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"seqnum", "1"}})
+        Assert.DoesNotContain("notes.txt", r.Body)
+
+        Dim oTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim intCallID = oTools.Get_NewCall(False)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, QueueID, CallStatusID, DateEntered, DueDate) VALUES (@p0, @p1, 1, 1, GETDATE(), GETDATE() + 2)", intCallID, strTag)
+        AssertGate(s, "Call_IxvadorAssets.aspx?callid=" & intCallID)
+        Dim oLink As New AlreRen.belroLor.Library.VersaAssetDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        oLink.AddAssetToCall(intCallID, intPC1, 0)
+        oLink.AddAssetToCall(intCallID, intPC2, 0)
+        Assert.Equal({strTag & "A", strTag & "B"}, CallPCs(intCallID))
+        oLink.RemoveAssetFromCall(intCallID, intPC2, 0)
+        Assert.Equal({strTag & "A"}, CallPCs(intCallID))
+    End Sub
+
+    ' A computer as 006's agent service records it: its number by serial number, then its system details.
+    Private Shared Function AgentPC(strSerial As String, strModel As String) As Integer
+        Using c As New SqlConnection(BelroLorFixture.ConnectionString)
+            c.Open()
+            Dim cmd As New SqlCommand("sp_versaAssets_GetAssetIDBySerialNumber", c) With {.CommandType = CommandType.StoredProcedure}
+            cmd.Parameters.AddWithValue("@SerialNumber", strSerial)
+            Dim intID = CInt(cmd.ExecuteScalar())
+            cmd = New SqlCommand("sp_versaAssets_SaveComputerSystem", c) With {.CommandType = CommandType.StoredProcedure}
+            cmd.Parameters.AddWithValue("@AssetID", intID)
+            cmd.Parameters.AddWithValue("@Name", strSerial)
+            cmd.Parameters.AddWithValue("@Model", strModel)
+            cmd.Parameters.AddWithValue("@OSName", "Windows 10")
+            cmd.ExecuteNonQuery()
+            Return intID
+        End Using
+    End Function
+
+    ' Call_IxvadorAssets' list: the display IDs sp_Get_IxvadorAssets_For_Call_By_Page gives for the call.
+    Private Shared Function CallPCs(intCallID As Integer) As String()
+        Using c As New SqlConnection(BelroLorFixture.ConnectionString)
+            c.Open()
+            Dim cmd As New SqlCommand("sp_Get_IxvadorAssets_For_Call_By_Page", c) With {.CommandType = CommandType.StoredProcedure}
+            For Each p In {New SqlParameter("@ReqCallID", intCallID), New SqlParameter("@SortBy", 1), New SqlParameter("@SortOrder", 0), New SqlParameter("@CurrentPage", 1), New SqlParameter("@PageSize", 10)}
+                cmd.Parameters.Add(p)
+            Next
+            cmd.Parameters.Add("@TotalRecords", SqlDbType.Int).Direction = ParameterDirection.Output
+            Dim lst As New List(Of String)
+            Using rd = cmd.ExecuteReader()
+                While rd.Read()
+                    lst.Add(CStr(rd("AssetDisplayID")))
+                End While
+            End Using
+            Return lst.ToArray()
+        End Using
+    End Function
+
+    ' Posts a page's form as multipart (its hidden fields and one file in txtFilename); gives the reply's status.
+    Private Shared Function Upload(s As BelroLorSession, r As BelroLorSession.Reply, strFile As String, data As Byte()) As Integer
+        Dim strBoundary = "----b" & Guid.NewGuid.ToString("N")
+        Dim ms As New MemoryStream
+        Dim w = Sub(t As String)
+                    Dim b = Text.Encoding.UTF8.GetBytes(t)
+                    ms.Write(b, 0, b.Length)
+                End Sub
+        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*type=""hidden""[^>]*>")
+            Dim strName = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
+            If strName <> "" Then w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & strName & """" & vbCrLf & vbCrLf & Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value) & vbCrLf)
+        Next
+        w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFile & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        ms.Write(data, 0, data.Length)
+        w(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(r.Page)), Net.HttpWebRequest)
+        req.Method = "POST"
+        req.AllowAutoRedirect = False
+        req.CookieContainer = s.Cookies
+        req.ContentType = "multipart/form-data; boundary=" & strBoundary
+        Dim body = ms.ToArray()
+        Using st = req.GetRequestStream()
+            st.Write(body, 0, body.Length)
+        End Using
+        Try
+            Using resp = CType(req.GetResponse(), Net.HttpWebResponse)
+                Return CInt(resp.StatusCode)
+            End Using
+        Catch ex As Net.WebException When ex.Response IsNot Nothing
+            Return CInt(CType(ex.Response, Net.HttpWebResponse).StatusCode)
+        End Try
+    End Function
+
     ' An asset saved as manage_asset saves a new one; its ID read back by its display ID.
     Private Shared Function AddAsset(strDisplayID As String, strModel As String) As Integer
         Dim oAsset As New BelroLor.AssetDetails With {.ConnectionString = BelroLorFixture.ConnectionString,

@@ -249,6 +249,11 @@ INSERT INTO tbl_kbcounters (ArticleCount) VALUES (0)
 INSERT INTO tbl_CurrentVersion (CurrentVersion) VALUES (N'1.0.0.0')
 INSERT INTO tbl_Sites (isMasterSite) VALUES (1)
 GO
+-- Agent-found computers (IxvadorAssetsDSN): 006's sp_versaAssets_GetAssetIDBySerialNumber adds each new one with
+-- type 1 and status 1; 009's ixvadorAssets_service joins both (its categories name the agent's workstations).
+INSERT INTO tbl_ixvadorAssetTypes (AssetTypeID, AssetType, IconFile) VALUES (1, N'Workstation (ixvadorAssets Agent)', N'windows_os.png')
+INSERT INTO tbl_IxvadorAssetStatus (AssetStatusID, AssetStatus) VALUES (1, N'Active')
+GO
 -- Record types (IDs as the code uses them: 1 call, 2 task, 4 problem, 8 change request).
 INSERT INTO tbl_RecordTypes (RecordTypeID, RecordType) VALUES (1, N'Call')
 INSERT INTO tbl_RecordTypes (RecordTypeID, RecordType) VALUES (2, N'Task')

@@ -5459,7 +5459,8 @@ BEGIN
 END
 GO
 
--- Asset number of the computer with this serial number; a computer not seen before is added first. Returns one row.
+-- Asset number of the computer with this serial number; a computer not seen before is added first (no parent:
+-- AssetPID 0, which 009's asset diagram reads as a number). Returns one row.
 CREATE PROCEDURE [dbo].[sp_versaAssets_GetAssetIDBySerialNumber]
 	@SerialNumber nvarchar(4000) = NULL
 AS
@@ -5469,7 +5470,7 @@ BEGIN
 	SELECT @AssetID = MIN(AssetID) FROM tbl_IxvadorAssets WHERE SerialNumber = @SerialNumber
 	IF @AssetID IS NULL
 	BEGIN
-		INSERT INTO tbl_IxvadorAssets (SerialNumber, AssetDisplayID, AssetTypeID, AssetStatusID, LastUpdated) VALUES (@SerialNumber, @SerialNumber, 1, 1, GETDATE())
+		INSERT INTO tbl_IxvadorAssets (SerialNumber, AssetDisplayID, AssetPID, AssetTypeID, AssetStatusID, LastUpdated) VALUES (@SerialNumber, @SerialNumber, 0, 1, 1, GETDATE())
 		SET @AssetID = SCOPE_IDENTITY()
 	END
 	SELECT @AssetID AS AssetID
@@ -6022,7 +6023,7 @@ BEGIN
 END
 GO
 
--- Calls linked to a scanned computer.
+-- Calls linked to a scanned computer (tbl_RecordAssets, record type 1, as Call_IxvadorAssets links them).
 CREATE PROCEDURE [dbo].[sp_Get_Calls_For_IxvadorAsset_By_Page]
 	@ReqAssetID int = NULL,
 	@SortBy int = NULL,
@@ -6033,9 +6034,9 @@ CREATE PROCEDURE [dbo].[sp_Get_Calls_For_IxvadorAsset_By_Page]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT @TotalRecords = COUNT(*) FROM tbl_CallAssets L INNER JOIN tbl_Calls C ON C.CallID = L.CallID LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.AssetID = @ReqAssetID AND ISNULL(L.Removed, 0) = 0
+	SELECT @TotalRecords = COUNT(*) FROM tbl_RecordAssets L INNER JOIN tbl_Calls C ON C.CallID = L.RecordID AND L.RecordTypeID = 1 LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.AssetID = @ReqAssetID AND ISNULL(L.Removed, 0) = 0
 	SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN C.CallID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN C.CallID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN S.CallStatusTitle END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN S.CallStatusTitle END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN C.DateEntered END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN C.DateEntered END DESC, CASE WHEN @SortOrder <> 0 THEN C.CallID END DESC, C.CallID) AS RowNum, L.AssetID, A.AssetDisplayID, C.CallID, C.CallStatusID, S.CallStatusTitle, C.DateEntered, C.DueDate, C.LastUpdated
-		FROM tbl_CallAssets L INNER JOIN tbl_Calls C ON C.CallID = L.CallID LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.AssetID = @ReqAssetID AND ISNULL(L.Removed, 0) = 0) AS PagedRows
+		FROM tbl_RecordAssets L INNER JOIN tbl_Calls C ON C.CallID = L.RecordID AND L.RecordTypeID = 1 LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.AssetID = @ReqAssetID AND ISNULL(L.Removed, 0) = 0) AS PagedRows
 	WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize
 	ORDER BY PagedRows.RowNum
 END
@@ -6052,9 +6053,9 @@ CREATE PROCEDURE [dbo].[sp_Get_IxvadorAssets_For_Call_By_Page]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT @TotalRecords = COUNT(*) FROM tbl_CallAssets L INNER JOIN tbl_Calls C ON C.CallID = L.CallID LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.CallID = @ReqCallID AND ISNULL(L.Removed, 0) = 0
+	SELECT @TotalRecords = COUNT(*) FROM tbl_RecordAssets L INNER JOIN tbl_Calls C ON C.CallID = L.RecordID AND L.RecordTypeID = 1 LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.RecordID = @ReqCallID AND ISNULL(L.Removed, 0) = 0
 	SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN A.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN A.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN A.LastUpdated END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN A.LastUpdated END DESC, CASE WHEN @SortOrder <> 0 THEN L.AssetID END DESC, L.AssetID) AS RowNum, L.AssetID, A.AssetDisplayID, C.CallID, C.CallStatusID, S.CallStatusTitle, C.DateEntered, C.DueDate, A.LastUpdated
-		FROM tbl_CallAssets L INNER JOIN tbl_Calls C ON C.CallID = L.CallID LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.CallID = @ReqCallID AND ISNULL(L.Removed, 0) = 0) AS PagedRows
+		FROM tbl_RecordAssets L INNER JOIN tbl_Calls C ON C.CallID = L.RecordID AND L.RecordTypeID = 1 LEFT OUTER JOIN tbl_IxvadorAssets A ON A.AssetID = L.AssetID LEFT OUTER JOIN tbl_CallStatus S ON S.CallStatusID = C.CallStatusID WHERE L.RecordID = @ReqCallID AND ISNULL(L.Removed, 0) = 0) AS PagedRows
 	WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize
 	ORDER BY PagedRows.RowNum
 END

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="ixvadorAssets_service.asmx.vb" Class="BelroLor.ixvadorAssets_service" %>
