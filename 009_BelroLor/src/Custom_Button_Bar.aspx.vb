@@ -53,9 +53,9 @@ Public Class Custom_Button_Bar
         If oGlobalSettings.CustomButtonBarXML <> "" Then
             objCustomButtonBarXML.LoadXml(oGlobalSettings.CustomButtonBarXML)
         Else
-            ' The path is cut after its last backslash, so "C:\site\Custom_Button_Bar.aspx"
-            ' becomes "C:\site\CustomButtonBar.xml".
-            strFyle = Left(strFyle, InStrRev(strFyle, "\")) & "CustomButtonBar.xml"
+            ' CustomButtonBar.xml in the page's folder: "C:\site\Custom_Button_Bar.aspx"
+            ' gives "C:\site\CustomButtonBar.xml".
+            strFyle = IO.Path.Combine(IO.Path.GetDirectoryName(strFyle), "CustomButtonBar.xml")
             objCustomButtonBarXML.Load(strFyle)
         End If
 

@@ -56,4 +56,29 @@ Public Class PersonalSettingsTests
             Assert.DoesNotContain("http://intranet.example.org/", r.Body)
         End Using
     End Sub
+
+    ' My Home (main_panels.aspx): the links chosen in user_custom_settings.aspx and the user's reports listed by
+    ' user_custom_page.aspx, each opened in its target (a panel through cmdOpenWinFrame); a report with no name is
+    ' "Untitled"; the summary and the button bar beside them.
+    <Fact>
+    Public Sub MyHome_ChosenLinksAndReports_OpenInTheirTargets()
+        Using u As New PagesUser
+            Dim page = PagesUser.Ok(u.Session.Get("user_custom_settings.aspx"))
+            PagesUser.Ok(Submit(u.Session, page, New Dictionary(Of String, String) From {{"txtTitle", "Intranet"}, {"txtURL", "http://intranet.example.org/"}, {"lstTarget", "_self"}}))
+            ' a link aimed at a panel of My Home, and two reports
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET Customisation = REPLACE(Customisation, '</MyLinks>', '<Link title=""Queue"" target=""rightFrame1"">calls.aspx?queueid=1</Link></MyLinks>') WHERE UserID = @p0", u.UserID)
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET Customisation = REPLACE(Customisation, '<MyReports />', '<MyReports><Report name=""Open calls"">reporting.aspx?reportid=1</Report><Report name="""">reporting.aspx?reportid=2</Report></MyReports>') WHERE UserID = @p0", u.UserID)
+
+            Dim home = PagesUser.Ok(u.Session.Get("user_custom_page.aspx"))
+            Assert.Matches("href=""http://intranet.example.org/""[^>]*>Intranet<", home.Body)
+            Assert.Contains("javascript:cmdOpenWinFrame(&#39;calls.aspx?queueid=1&#39;, &#39;rightFrame1&#39;);", home.Body)
+            Assert.Matches("href=""reporting.aspx\?reportid=1""[^>]*>Open calls<", home.Body)
+            Assert.Matches("href=""reporting.aspx\?reportid=2""[^>]*>Untitled<", home.Body)
+            Assert.Contains("Home1_TileButton2_btnTitle", home.Body)
+
+            Assert.Contains("src=""user_custom_page.aspx""", PagesUser.Ok(u.Session.Get("main_panels.aspx")).Body)
+            Assert.Contains("Page Tester", PagesUser.Ok(u.Session.Get("QuickSummary.aspx")).Body)
+            Assert.Contains("window.open('manage_call_rich.aspx', '_blank')", PagesUser.Ok(u.Session.Get("Custom_Button_Bar.aspx")).Body)
+        End Using
+    End Sub
 End Class
