@@ -148,4 +148,22 @@ Partial Public Class CallsTests
             Assert.Equal(bytFile, Bytes(s, "getarchivedstream.aspx?recordid=" & intCallID.ToString & "&recordtypeid=1&actioncount=" & ids(0).ToString & "&seqnum=" & ids(1).ToString))
         Next
     End Sub
+
+    ' The custom view of a queue (custom_calls.aspx): its calls with the columns of custom_calls.xml, a header sorting;
+    ' a view of no queue, user or custom mode is refused.
+    <Fact>
+    Public Sub CustomCalls_QueueListedWithConfiguredColumns()
+        Dim s = SignedIn()
+        Dim intFirst = LogCall(s, "Custom view " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim intSecond = LogCall(s, "Custom view " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim r = s.Get("custom_calls.aspx?queueid=1&orderbyid=-10")
+        Assert.True(r.Status = 200, r.Body)
+        For Each intCallID In {intFirst, intSecond}
+            Assert.Contains("cmdRecordDblClick(this, &#39;" & intCallID.ToString & "&#39;)", r.Body)
+        Next
+        Assert.Contains("javascript:cmdSort(", r.Body)
+        ' newest first
+        Assert.True(r.Body.IndexOf("cmdRecordDblClick(this, &#39;" & intSecond.ToString & "&#39;)") < r.Body.IndexOf("cmdRecordDblClick(this, &#39;" & intFirst.ToString & "&#39;)"))
+        Assert.EndsWith("denied.aspx", s.Get("custom_calls.aspx").Location)
+    End Sub
 End Class
