@@ -85,7 +85,7 @@ Public Class AssetsTests
 
     ' J38: two PCs recorded as 006 records them (IxvadorAssetsDSN): the frame's list page opens on their statuses and
     ' its list keeps to the licence's agent-PC count (none without a key); each opens with its details and its
-    ' diagram through ixvadorAssets_service; a file is attached, listed and deleted; both are linked to a call as
+    ' diagram through ixvadorAssets_service, and both are listed as the PCs of a software product; a file is attached, listed and deleted; both are linked to a call as
     ' Call_IxvadorAssets links them (past its gate) and one removed.
     <Fact>
     Public Sub AgentPCs()
@@ -108,6 +108,12 @@ Public Class AssetsTests
             Assert.Contains("""key"":""" & kv.Name & """", Net.WebUtility.HtmlDecode(r.Body))
         Next
         Assert.False(New BelroLor.IxvadorAsset_Agent_PC_Details With {.ConnectionString = BelroLorFixture.ConnectionString, .AssetID = -7}.Get_Details())
+        Dim intSoftware = AgentPC(strTag & "SW", "")
+        BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Inventory (AssetID, ClientID) SELECT @p0, @p1 UNION ALL SELECT @p0, @p2", intSoftware, intPC1, intPC2)
+        r = s.Get("Ixvador_Asset_Agent_PCs_Software_Licenses.aspx?assetid=" & intSoftware)
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains(strTag & "A<", r.Body)
+        Assert.Contains(strTag & "B<", r.Body)
 
         Dim data = Text.Encoding.ASCII.GetBytes("scan notes")
         Assert.Equal(200, Upload(s, s.Get("IxvadorAssetAttachmentMgr.aspx?assetid=" & intPC1), "notes.txt", data))
