@@ -60,4 +60,26 @@ Public Class PasswordResetTests
         Assert.Equal(200, r.Status)
         Assert.Contains("Unable to determine your account information", r.Body)
     End Sub
+
+    ' The older lockout page (account_lockout.aspx?userid=N), open without a sign-in: a user locked a minute ago is
+    ' told so with the minutes left counting down; one whose last failed attempt is older than AccountLockoutTimer
+    ' (5 minutes) is not locked; its reset link leads to the account's reset form.
+    <Fact>
+    Public Sub AccountLockout_MinutesLeftOnlyWithinTheTimer()
+        Using u As New PagesUser, v As New PagesUser
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID IN (@p0, @p1); INSERT INTO tbl_UserLockout (UserID, RetryAttempts, LastAttemptDate) VALUES (@p0, 3, DATEADD(minute, -1, GETDATE())), (@p1, 3, DATEADD(minute, -10, GETDATE()))", u.UserID, v.UserID)
+            Dim visitor As New BelroLorSession
+            Dim locked = PagesUser.Ok(visitor.Get("account_lockout.aspx?userid=" & u.UserID.ToString))
+            Assert.Contains("Your account has been locked out.", locked.Body)
+            Assert.Matches("<span id=""lockouttimer"">4 minutes</span>", locked.Body)
+            Dim intSeconds = CInt(Regex.Match(locked.Body, "var intCounter = (\d+);").Groups(1).Value)
+            Assert.InRange(intSeconds, 200, 240)
+
+            Dim free = PagesUser.Ok(visitor.Get("account_lockout.aspx?userid=" & v.UserID.ToString))
+            Assert.DoesNotContain("locked out", free.Body)
+            Assert.Contains("var intCounter = 0;", free.Body)
+
+            Assert.EndsWith("Account/ForgotPassword", visitor.Get("password_reset.aspx").Location)
+        End Using
+    End Sub
 End Class
