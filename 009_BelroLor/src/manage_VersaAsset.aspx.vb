@@ -728,9 +728,12 @@ Public Class manage_VersaAsset
                 strControlPath = ""
         End Select
 
-        Dim oControl As UserControl = CType(LoadControl(strControlPath), UserControl)
-        oControl.ID = "ucAssetModule"
-        Me.divAssetModule.Controls.Add(oControl)
+        ' An asset type with no module (Case Else) adds no control.
+        If strControlPath <> "" Then
+            Dim oControl As UserControl = CType(LoadControl(strControlPath), UserControl)
+            oControl.ID = "ucAssetModule"
+            Me.divAssetModule.Controls.Add(oControl)
+        End If
 
         Return True
 

@@ -135,6 +135,67 @@ Public Class AssetsTests
         Assert.Equal({strTag & "A"}, CallPCs(intCallID))
     End Sub
 
+    ' J36: two VersaAssets (VersaAssetsDSN) saved as manage_VersaAsset saves them, a new number and then an edit that
+    ' writes its audit log; its search, form and record pages reach their gate; the second is linked to the first and
+    ' unlinked on its links page (not to itself, which the page refuses); the audit log lists the edit; a PC's
+    ' software inventory lists its products.
+    <Fact>
+    Public Sub VersaAssets()
+        Dim s = SignedIn()
+        Dim strTag = "VA" & DateTime.Now.Ticks.ToString.Substring(10)
+        Dim intA = SaveVersaAsset(0, strTag & "-A", "Switch 24"), intB = SaveVersaAsset(0, strTag & "-B", "Router 1")
+        For Each strPage In {"VersaAsset_search.aspx", "manage_VersaAsset.aspx?assetid=" & intA, "Record_VersaAssets.aspx?recordid=1&recordtypeid=1", "RDPConnection.aspx?computername=pc1"}
+            AssertGate(s, strPage)
+        Next
+
+        SaveVersaAsset(intA, strTag & "-A", "Switch 48")
+        Dim r = s.Get("VersaAsset_AuditLogs.aspx?assetid=" & intA)
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains("cmdRecordClick(this, '1');", Net.WebUtility.HtmlDecode(r.Body))
+
+        r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intA)
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT ISNULL(AssetPID, 0) FROM tbl_VersaAssets WHERE AssetID = @p0", intA)))
+        r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB)
+        Assert.Contains(strTag & "-B", r.Body)
+        Assert.Equal(intA, CInt(BelroLorFixture.Scalar("SELECT AssetPID FROM tbl_VersaAssets WHERE AssetID = @p0", intB)))
+        Assert.Contains(strTag & "-A", s.Get("VersaAsset_links.aspx?assetid=" & intB).Body)
+        r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB & "&remove=1")
+        Assert.DoesNotContain(strTag & "-B", r.Body)
+
+        Dim intPC = AgentPC(strTag & "PC", "Dell 5000"), intProduct = AgentPC(strTag & "SW", "")
+        BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Product (AssetID, ProductName, ProductVersion) VALUES (@p0, @p1, N'2.1')", intProduct, strTag & " Office")
+        BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Inventory (AssetID, ClientID) VALUES (@p0, @p1)", intProduct, intPC)
+        r = s.Get("VersaAsset_Agent_PC_Software_Inventory.aspx?assetid=" & intPC)
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains(strTag & " Office", r.Body)
+        For Each strPage In {"Inventory_Software_Panels.aspx?clientid=" & intPC, "Inventory_Software.aspx?clientid=" & intPC, "Product_Components_Panels.aspx?productid=" & intProduct, "Product_Components.aspx?clientid=" & intPC & "&productid=" & intProduct}
+            r = s.Get(strPage)
+            Assert.True(r.Status = 200, strPage & ": " & r.Body)
+        Next
+    End Sub
+
+    ' manage_VersaAsset's save: a new asset gets the next number; an existing one is read back first and its changes
+    ' go to its audit log, then it is saved.
+    Private Function SaveVersaAsset(intAssetID As Integer, strDisplayID As String, strModel As String) As Integer
+        Dim oAsset As New AlreRen.belroLor.Library.VersaAssetDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        If intAssetID = 0 Then
+            intAssetID = New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}.Get_NewVersaAsset()
+        Else
+            Dim oOld As New AlreRen.belroLor.Library.VersaAssetDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .AssetID = intAssetID}
+            Assert.True(oOld.GetAssetDetails())
+            oAsset.AssetID = intAssetID
+            oAsset.AssetDisplayID = strDisplayID
+            oAsset.Model = strModel
+            oAsset.GenerateAuditLogs(oOld, oAsset, New AlreRen.belroLor.Library.VersaAsset_AuditLog With {.ConnectionString = BelroLorFixture.ConnectionString}, 0, _intAdminID, New GlobalSettings)
+        End If
+        oAsset.AssetID = intAssetID
+        oAsset.AssetDisplayID = strDisplayID
+        oAsset.Model = strModel
+        oAsset.SetAssetDetails()
+        Return intAssetID
+    End Function
+
     ' A computer as 006's agent service records it: its number by serial number, then its system details.
     Private Shared Function AgentPC(strSerial As String, strModel As String) As Integer
         Using c As New SqlConnection(BelroLorFixture.ConnectionString)
