@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="goto_record.aspx.vb" Inherits="BelroLor.goto_record" %>
 <%-- A record by its number (?recordid=N, the link a notice mail carries): the calls, problems, change requests and
      tasks of that number, each with its Goto; one found is opened at once. A call is checked first through
-     gotocall.asmx (found, in one of the user's queues, locked by another: then opened read-only). --%>
+     gotocall.asmx (found, in one of the user's queues, locked: then opened read-only). --%>
 <!DOCTYPE html>
 <html lang="en">
 <head id="Head1" runat="server">
@@ -23,7 +23,7 @@
                 var v = function (strTag) { var n = req.responseXML.getElementsByTagName(strTag)[0]; return n ? n.textContent : ""; };
                 if (v("callvalid") != "true") showMessage("Record " + intRecordID + " was not found.");
                 else if (v("uservalid") != "true") showMessage("You are not a member of this record's queue.");
-                else if (v("calllocked") != "0" && v("calllocked") != gUserID) {
+                else if (v("calllocked") != "0") {
                     showMessage("Record " + intRecordID + " is locked by " + v("lockedby") + ": it opens read-only.");
                     window.location = "manage_call_rich.aspx?mode=-1&callid=" + intRecordID;
                 }

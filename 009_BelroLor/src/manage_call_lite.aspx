@@ -46,7 +46,7 @@
             }
         }
 
-        function cmdUpdateCall() { window.location = "updatelite.aspx?nounlock=1&callid=" + document.Form1.txtCallID.value; }
+        function cmdUpdateCall() { window.location = "updatelite.aspx?callid=" + document.Form1.txtCallID.value; }
         function cmdChildCall() { window.location = "manage_call_lite.aspx?mode=3&callid=" + document.Form1.txtCallID.value; }
         // The call's task tab (a call template's: its task templates).
         function cmdTasks() {
