@@ -25,17 +25,18 @@ Partial Public Class CallsTests
     <Fact>
     Public Sub Properties_LoggedDateChanged_Saved()
         Dim s = SignedIn()
-        Dim intCallID = LogCall(s, "Properties")
-        Dim r = s.Get("properties.aspx?recordid=" & intCallID.ToString & "&recordtypeid=1")
-        Assert.True(r.Status = 200, r.Body)
-        Dim strShown = Field(r, "txtLoggedDate")
-        Assert.NotEqual("", strShown)
-        Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"txtLoggedDate", "not a date"}})
-        Assert.Equal(302, saved.Status)
-        Dim datBefore = CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID))
-        saved = Submit(s, r, New Dictionary(Of String, String) From {{"txtLoggedDate", strShown.Replace(datBefore.Year.ToString, (datBefore.Year - 1).ToString)}})
-        Assert.Equal(302, saved.Status)
-        Assert.Equal(datBefore.Year - 1, CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID)).Year)
+        For Each strSubject In {"Properties A", "Properties B"}
+            Dim intCallID = LogCall(s, strSubject)
+            Dim r = s.Get("properties.aspx?recordid=" & intCallID.ToString & "&recordtypeid=1")
+            Assert.True(r.Status = 200, r.Body)
+            Dim strShown = Field(r, "txtLoggedDate")
+            Assert.NotEqual("", strShown)
+            Dim datBefore = CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID))
+            Assert.Equal(302, Submit(s, r, New Dictionary(Of String, String) From {{"txtLoggedDate", "not a date"}}).Status)
+            Assert.Equal(datBefore, CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+            Assert.Equal(302, Submit(s, r, New Dictionary(Of String, String) From {{"txtLoggedDate", strShown.Replace(datBefore.Year.ToString, (datBefore.Year - 1).ToString)}}).Status)
+            Assert.Equal(datBefore.Year - 1, CDate(BelroLorFixture.Scalar("SELECT DateEntered FROM tbl_Calls WHERE CallID = @p0", intCallID)).Year)
+        Next
     End Sub
 
     ' The lite user interface: its frame stays behind the licence check; a call logged in manage_call_lite.aspx is listed
