@@ -138,7 +138,7 @@ Public Class AssetsTests
     ' J36: two VersaAssets (VersaAssetsDSN) saved as manage_VersaAsset saves them, a new number and then an edit that
     ' writes its audit log; its search, form and record pages reach their gate; the second is linked to the first and
     ' unlinked on its links page (not to itself, which the page refuses); the audit log lists the edit; a PC's
-    ' software inventory lists its products.
+    ' software inventory lists its products; a CRM organisation's assets list its PC.
     <Fact>
     Public Sub VersaAssets()
         Dim s = SignedIn()
@@ -151,7 +151,8 @@ Public Class AssetsTests
         SaveVersaAsset(intA, strTag & "-A", "Switch 48")
         Dim r = s.Get("VersaAsset_AuditLogs.aspx?assetid=" & intA)
         Assert.True(r.Status = 200, r.Page & ": " & r.Body)
-        Assert.Contains("cmdRecordClick(this, '1');", Net.WebUtility.HtmlDecode(r.Body))
+        Dim intAction = CInt(BelroLorFixture.Scalar("SELECT MAX(AssetActionCount) FROM tbl_VersaAssetAuditLog WHERE AssetID = @p0", intA))
+        Assert.Contains("cmdRecordClick(this, '" & intAction & "');", Net.WebUtility.HtmlDecode(r.Body))
 
         r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intA)
         Assert.True(r.Status = 200, r.Page & ": " & r.Body)
@@ -169,6 +170,12 @@ Public Class AssetsTests
         r = s.Get("VersaAsset_Agent_PC_Software_Inventory.aspx?assetid=" & intPC)
         Assert.True(r.Status = 200, r.Page & ": " & r.Body)
         Assert.Contains(strTag & " Office", r.Body)
+        Dim strOrg = Guid.NewGuid.ToString
+        BelroLorFixture.Scalar("UPDATE tbl_IxvadorAssets SET CompanyIDGUID = @p0 WHERE AssetID = @p1", strOrg, intPC)
+        r = s.Get("velverex_assets.aspx?companyidguid=" & strOrg)
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains(strTag & "PC<", r.Body)
+        Assert.DoesNotContain(strTag & "SW<", r.Body)
         For Each strPage In {"Inventory_Software_Panels.aspx?clientid=" & intPC, "Inventory_Software.aspx?clientid=" & intPC, "Product_Components_Panels.aspx?productid=" & intProduct, "Product_Components.aspx?clientid=" & intPC & "&productid=" & intProduct}
             r = s.Get(strPage)
             Assert.True(r.Status = 200, strPage & ": " & r.Body)

@@ -6061,7 +6061,8 @@ BEGIN
 END
 GO
 
--- Scanned computers of a CRM organisation or contact.
+-- Scanned computers of a CRM organisation or contact; @ReqStatusID 100 (velverex_assets' every status) or 0
+-- takes all, a GUID of '' or 'NA' (the page's none) any organisation or contact.
 CREATE PROCEDURE [dbo].[sp_Get_VelveRex_IxvadorAssets_By_Page]
 	@ReqCompanyIDGUID varchar(4000) = NULL,
 	@ReqContactIDGUID varchar(4000) = NULL,
@@ -6074,9 +6075,9 @@ CREATE PROCEDURE [dbo].[sp_Get_VelveRex_IxvadorAssets_By_Page]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT @TotalRecords = COUNT(*) FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') = '' OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') = '' OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) = 0 OR A.AssetStatusID = @ReqStatusID)
+	SELECT @TotalRecords = COUNT(*) FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') IN ('', 'NA') OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') IN ('', 'NA') OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) IN (0, 100) OR A.AssetStatusID = @ReqStatusID)
 	SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN A.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN A.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN A.ComputerName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN A.ComputerName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN A.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN A.Model END DESC, CASE WHEN @SortOrder <> 0 THEN A.AssetID END DESC, A.AssetID) AS RowNum, A.AssetID, A.AssetDisplayID, A.AssetTypeID, A.AssetStatusID, A.ComputerName, A.Model, A.SerialNumber, A.LastUpdated
-		FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') = '' OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') = '' OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) = 0 OR A.AssetStatusID = @ReqStatusID)) AS PagedRows
+		FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') IN ('', 'NA') OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') IN ('', 'NA') OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) IN (0, 100) OR A.AssetStatusID = @ReqStatusID)) AS PagedRows
 	WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize
 	ORDER BY PagedRows.RowNum
 END
@@ -6437,9 +6438,9 @@ CREATE PROCEDURE [dbo].[sp_Get_VelveRex_Assets_By_Page]
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT @TotalRecords = COUNT(*) FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') = '' OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') = '' OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) = 0 OR A.AssetStatusID = @ReqStatusID)
+	SELECT @TotalRecords = COUNT(*) FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') IN ('', 'NA') OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') IN ('', 'NA') OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) IN (0, 100) OR A.AssetStatusID = @ReqStatusID)
 	SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN A.AssetDisplayID END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN A.AssetDisplayID END DESC, CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN A.ComputerName END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN A.ComputerName END DESC, CASE WHEN @SortBy = 3 AND @SortOrder = 0 THEN A.Model END, CASE WHEN @SortBy = 3 AND @SortOrder <> 0 THEN A.Model END DESC, CASE WHEN @SortOrder <> 0 THEN A.AssetID END DESC, A.AssetID) AS RowNum, A.AssetID, A.AssetDisplayID, A.AssetTypeID, A.AssetStatusID, A.ComputerName, A.Model, A.SerialNumber, A.LastUpdated
-		FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') = '' OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') = '' OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) = 0 OR A.AssetStatusID = @ReqStatusID)) AS PagedRows
+		FROM tbl_IxvadorAssets A WHERE (ISNULL(@ReqCompanyIDGUID, '') IN ('', 'NA') OR A.CompanyIDGUID = @ReqCompanyIDGUID) AND (ISNULL(@ReqContactIDGUID, '') IN ('', 'NA') OR A.ContactIDGUID = @ReqContactIDGUID) AND (ISNULL(@ReqStatusID, 0) IN (0, 100) OR A.AssetStatusID = @ReqStatusID)) AS PagedRows
 	WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize
 	ORDER BY PagedRows.RowNum
 END
