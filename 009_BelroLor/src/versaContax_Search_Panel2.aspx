@@ -18,7 +18,8 @@
         }
 
         // Hands the contact to the form that opened the lookup: intWhich 1 first requester, 2 second, 3 both
-        // (its cmdSetContact when it has one, else its requester fields by name), then closes the lookup.
+        // (its cmdSetContact when it has one, else its requester fields by name: the CRM's ids are GUIDs, the unmanaged
+        // contacts' (module 1) numbers), then closes the lookup.
         function cmdAddContact(intWhich) {
             var w = window.top.opener;
             if (!w || w.closed) return;
@@ -27,10 +28,11 @@
                 w.cmdSetContact(intWhich, strCompanyID, strContactID, strNum, strEmail);
             } else {
                 var of = w.document.forms[0], prefixes = intWhich == 3 ? ["txt", "txtReq"] : [intWhich == 2 ? "txtReq" : "txt"];
+                var g = document.Form1.hdnCRMModule.value == "1" ? "" : "GUID";
                 for (var i = 0; i < prefixes.length; i++) {
                     var p = prefixes[i];
-                    if (of[p + "CompanyID"]) of[p + "CompanyID"].value = strCompanyID;
-                    if (of[p + "ContactID"]) of[p + "ContactID"].value = strContactID;
+                    if (of[p + "CompanyID" + g]) of[p + "CompanyID" + g].value = strCompanyID;
+                    if (of[p + "ContactID" + g]) of[p + "ContactID" + g].value = strContactID;
                     if (of[p + "Email"]) of[p + "Email"].value = strEmail;
                 }
             }
