@@ -24,8 +24,9 @@
             objRow.className += " selectedRow";
         }
 
-        function CmdOpenSummary(strID) {
-            window.status = strID;
+        // The clicked row's summary, in the summary frame under the list.
+        function CmdOpenSummary(strID, strOrgID) {
+            document.getElementById("frmSummary").src = "ContactSummary.aspx?ContactID=" + strID + (strOrgID ? "&OrganizationID=" + strOrgID : "");
         }
 
         function CmdEditContact(strID) {
@@ -123,5 +124,6 @@
             </tr>
         </table>
     </form>
+    <iframe id="frmSummary" name="frmSummary" src="about:blank" style="width:100%;height:320px;border:0"></iframe>
 </body>
 </html>

@@ -322,7 +322,8 @@ Public Class ManageContactOrganization
         objAddressDetails.Address2 = txtStreet2.Value
         objAddressDetails.Address3 = txtStreet3.Value
         objAddressDetails.City = txtCity.Value
-        objAddressDetails.StateID = CType(selStates.Items(selStates.SelectedIndex).Value, Integer)
+        ' The states are refilled in the browser for the chosen country (CRM-Country-State.asmx), so the posted one is read.
+        objAddressDetails.StateID = CInt(Val(Request.Form(selStates.UniqueID)))
         objAddressDetails.Zip = txtPCode.Value
         objAddressDetails.CountryID = CType(selCountries.Items(selCountries.SelectedIndex).Value, Integer)
         objAddressDetails.Telephone1 = txtPhone1.Value

@@ -17,7 +17,7 @@
             f.submit();
         }
         function CmdClose() { window.close(); }
-        function CmdAddContacts() { window.open("ContactSelection.aspx?mode=dgroup", "_blank", "width=700,height=500"); }
+        function CmdAddContacts() { window.open("ContactSelection.aspx?ParentTypeID=3&selMode=2", "_blank", "width=700,height=500"); }
         function CmdAddMember(strContactID) {
             var f = document.form1, a = f.hdnMemberList.value == "" ? [] : f.hdnMemberList.value.split(";");
             if (a.indexOf(strContactID) < 0) a.push(strContactID);

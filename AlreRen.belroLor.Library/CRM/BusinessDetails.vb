@@ -81,6 +81,11 @@ Public Class BusinessDetails
     Public Sub SetContactOrganization()
         Using cn As SqlConnection = CRMConnect(ConnectionString)
             Dim strSQL As String
+            ' A further organisation not yet numbered (0) takes the contact's next number, which the caller reads back.
+            If OrganizationNumber < 1 Then
+                OrganizationNumber = CInt(CRMNewCommand(cn, "SELECT ISNULL(MAX(OrganizationNumber), 0) + 1 FROM tbl_VCRMContactOrganization WHERE ContactID = @ContactID",
+                    "@ContactID", ContactID).ExecuteScalar())
+            End If
             If CRMExists(cn, "SELECT ContactID FROM tbl_VCRMContactOrganization WHERE ContactID = @ContactID AND OrganizationNumber = @OrganizationNumber",
                       "@ContactID", ContactID, "@OrganizationNumber", OrganizationNumber) Then
                 strSQL = "UPDATE tbl_VCRMContactOrganization SET OrganizationID = @OrganizationID, AddressID = @AddressID, Name1 = @Name1, " &

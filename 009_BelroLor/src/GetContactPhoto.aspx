@@ -1,0 +1,2 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="GetContactPhoto.aspx.vb" Inherits="BelroLor.GetContactPhoto" %>
+<%-- Streams a contact's photo (tbl_VCRMContactPhoto, ?ContactID=GUID), scaled down to iWidth pixels when it is larger. --%>
