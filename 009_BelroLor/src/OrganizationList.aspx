@@ -24,8 +24,9 @@
             objRow.className += " selectedRow";
         }
 
+        // The clicked row's summary, in the summary frame under the list.
         function CmdOpenSummary(strID) {
-            window.status = strID;
+            document.getElementById("frmSummary").src = "OrganizationSummary.aspx?OrganizationID=" + strID;
         }
 
         function CmdEditOrganization(strID) {
@@ -105,5 +106,6 @@
             </tr>
         </table>
     </form>
+    <iframe id="frmSummary" name="frmSummary" src="about:blank" style="width:100%;height:320px;border:0"></iframe>
 </body>
 </html>

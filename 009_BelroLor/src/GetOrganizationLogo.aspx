@@ -1,0 +1,2 @@
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="GetOrganizationLogo.aspx.vb" Inherits="BelroLor.GetOrganizationLogo" %>
+<%-- Streams an organisation's logo (tbl_VCRMOrganization.LogoImage, ?OrganizationID=GUID), scaled down to iWidth pixels when it is larger. --%>
