@@ -60,4 +60,117 @@ Public Class CrmLookupTests
             End Try
         End Using
     End Sub
+    ' A 1x1 PNG, as an uploaded photo or logo is stored.
+    Private Shared ReadOnly Png As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8BQDwAEhQGAhKmMIQAAAABJRU5ErkJggg==")
+
+    ' A page's reply as bytes (an image), in the user's session.
+    Private Shared Function Bytes(u As CrmUser, strPage As String) As Byte()
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(strPage)), Net.HttpWebRequest)
+        req.CookieContainer = u.Session.Cookies
+        Using resp = req.GetResponse(), ms As New MemoryStream
+            resp.GetResponseStream().CopyTo(ms)
+            Return ms.ToArray()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub J57_Organisation_PickedSummarisedWithItsLogo()
+        Using u As New CrmUser
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (1, @p0, 1)", u.OrganizationID)
+            Try
+                ' The picker lists the organisations the user may see, each with its id for the opener's hidden field.
+                Dim page = CrmUser.Ok(u.Session.Get("OrganizationSelection.aspx?updateField=txtOrganizationName&hiddenField=hdnOrganizationID"))
+                Assert.Contains("<option value=""" & u.OrganizationID.ToString & """>Org " & u.Username & "</option>", page.Body)
+                ' Without the field to fill it refuses.
+                Assert.Contains("crm_denied.aspx", u.Session.Get("OrganizationSelection.aspx").Location)
+                ' The summary: the organisation, its primary contact and, ticked, its contacts.
+                page = CrmUser.Ok(u.Session.Get("OrganizationSummary.aspx?orgcon=1&OrganizationID=" & u.OrganizationID.ToString))
+                Assert.Contains("Org " & u.Username, page.Body)
+                Assert.Contains("Cora", page.Body)
+                Assert.Contains("GetOrganizationLogo.aspx?OrganizationID=" & u.OrganizationID.ToString, page.Body)
+                ' The logo as stored, the image alone.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMOrganization SET LogoFilename = N'logo.png', LogoWidth = 1, LogoHeight = 1, LogoSize = @p1, LogoImage = @p2 WHERE OrganizationID = @p0", u.OrganizationID, Png.Length, Png)
+                Dim logo = Bytes(u, "GetOrganizationLogo.aspx?OrganizationID=" & u.OrganizationID.ToString & "&iWidth=170")
+                Assert.Equal(Png, logo)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", u.OrganizationID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J58_Contact_PickedSummarisedWithItsPhoto_AndAddedToAnotherOrganisation()
+        Using u As New CrmUser
+            Dim gOther = Guid.NewGuid
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMOrganization (OrganizationID, Name1, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, 0, 0)", gOther, "Other " & u.Username)
+            Try
+                ' The picker lists the contact with its organisation; without the record type it refuses.
+                Dim page = CrmUser.Ok(u.Session.Get("ContactSelection.aspx?ParentTypeID=3&selMode=2&updateField=txtTo&hiddenField=hdnTo"))
+                Assert.Contains(u.OrganizationID.ToString & ",Org " & u.Username & "," & u.ContactID.ToString & ",-1,Cora,," & u.Username & "," & u.Email, page.Body)
+                Assert.Contains("crm_denied.aspx", u.Session.Get("ContactSelection.aspx").Location)
+                ' The summary with the photo as stored.
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactPhoto (ContactID, ImageFileName1, ImageWidth1, ImageHeight1, ImageSize1, ImageBinary1) VALUES (@p0, N'me.png', 1, 1, @p1, @p2)", u.ContactID, Png.Length, Png)
+                page = CrmUser.Ok(u.Session.Get("ContactSummary.aspx?ContactID=" & u.ContactID.ToString & "&OrganizationID=" & u.OrganizationID.ToString))
+                Assert.Contains("Cora", page.Body)
+                Assert.Contains(u.Email, page.Body)
+                Assert.Contains("GetContactPhoto.aspx?ContactID=" & u.ContactID.ToString, page.Body)
+                Assert.Equal(Png, Bytes(u, "GetContactPhoto.aspx?ContactID=" & u.ContactID.ToString & "&iWidth=170"))
+                ' The contact joins a further organisation (its number 2) with its job title there.
+                page = CrmUser.Ok(u.Session.Get("ManageContactOrganization.aspx?ContactID=" & u.ContactID.ToString))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"hdnOrganizationID", gOther.ToString}, {"hdnOrganization", "Other " & u.Username}, {"txtJobTitle", "Buyer"}, {"txtCity", "York"}}))
+                Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT OrganizationNumber FROM tbl_VCRMContactOrganization WHERE ContactID = @p0 AND OrganizationID = @p1 AND JobTitle = N'Buyer'", u.ContactID, gOther)))
+                page = CrmUser.Ok(u.Session.Get("ManageContactOrganization.aspx?OrgNum=2&ContactID=" & u.ContactID.ToString))
+                Assert.Equal("York", CrmUser.Field(page, "txtCity"))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactPhoto WHERE ContactID = @p0", u.ContactID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMOrganization WHERE OrganizationID = @p0", gOther)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J59_AddressCountryStatesAndCategorySets()
+        Using u As New CrmUser
+            Dim strName = u.Username
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMCountries (CountryCode, CountryName) VALUES (N'ZZ', @p0)", strName)
+            Dim intCountry = CInt(BelroLorFixture.Scalar("SELECT CountryID FROM tbl_VCRMCountries WHERE CountryName = @p0", strName))
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMStateProvince (CountryID, StateCode, StateID, StateName) VALUES (@p0, N'NR', 990001, N'North Riding')", intCountry)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactPrimaryCategory (PrimaryCategory) VALUES (@p0)", "P " & strName)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactSecondaryCategory (SecondaryCategory) VALUES (@p0)", "S " & strName)
+            Dim intP = CInt(BelroLorFixture.Scalar("SELECT PrimaryCategoryID FROM tbl_VCRMContactPrimaryCategory WHERE PrimaryCategory = @p0", "P " & strName))
+            Dim intS = CInt(BelroLorFixture.Scalar("SELECT SecondaryCategoryID FROM tbl_VCRMContactSecondaryCategory WHERE SecondaryCategory = @p0", "S " & strName))
+            Try
+                ' The contact's addresses to choose from; without a contact it refuses.
+                Dim page = CrmUser.Ok(u.Session.Get("addressSelection.aspx?updateField=txtAddress&hiddenField=hdnAddressID&ContactID=" & u.ContactID.ToString))
+                Assert.Contains("value=""" & u.AddressID.ToString & """", page.Body)
+                Assert.Contains("crm_denied.aspx", u.Session.Get("addressSelection.aspx?updateField=txtAddress").Location)
+                ' A country's states.
+                Assert.Contains("<StateName>North Riding</StateName>", CrmUser.Ok(u.Session.Get("CRM-Country-State.asmx/GetStatesByCountry?CountryID=" & intCountry.ToString)).Body)
+                ' A category set made on its page pairs the secondary category with the primary one, as the
+                ' category service then offers it; made again it stays one set; deleted, the service offers none.
+                page = CrmUser.Ok(u.Session.Get("categorysets.aspx?ParentTypeID=2"))
+                Dim fields As New Dictionary(Of String, String) From {{"ParentTypeID", "2"}, {"CategorySetID", "0"}, {"Category1", intP.ToString}, {"Category2", intS.ToString}, {"delmode", "0"}}
+                Dim r = u.Session.Send("categorysets.aspx?ParentTypeID=2", fields)
+                Assert.Equal(302, r.Status)
+                u.Session.Send("categorysets.aspx?ParentTypeID=2", fields)
+                Dim intSet = CInt(BelroLorFixture.Scalar("SELECT MIN(CategorySetID) FROM tbl_VCRMCategorySets WHERE ParentTypeID = 2 AND PrimaryCategoryID = @p0", intP))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMCategorySets WHERE ParentTypeID = 2 AND PrimaryCategoryID = @p0", intP)))
+                page = CrmUser.Ok(u.Session.Get("categorysets.aspx?ParentTypeID=2"))
+                Assert.Contains("cmdRecordDblClick(this, &#39;2&#39;, &#39;" & intSet.ToString & "&#39;", page.Body)
+                Dim strService = "category_service.asmx/GetSecondaryCategories?intParentTypeID=2&intPrimaryCategoryID=" & intP.ToString
+                Assert.Contains("S " & strName, CrmUser.Ok(u.Session.Get(strService)).Body)
+                u.Session.Send("categorysets.aspx?ParentTypeID=2", New Dictionary(Of String, String) From {{"ParentTypeID", "2"}, {"CategorySetID", intSet.ToString}, {"Category1", "0"}, {"Category2", "0"}, {"delmode", "1"}})
+                Assert.DoesNotContain("S " & strName, CrmUser.Ok(u.Session.Get(strService)).Body)
+                ' The CRM search offers the contacts' primary categories.
+                Assert.Contains("P " & strName, CrmUser.Ok(u.Session.Get("CRMSearch.aspx?ParentTypeID=2")).Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCategorySets WHERE PrimaryCategoryID = @p0 AND ParentTypeID = 2", intP)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactPrimaryCategory WHERE PrimaryCategoryID = @p0", intP)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContactSecondaryCategory WHERE SecondaryCategoryID = @p0", intS)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMStateProvince WHERE CountryID = @p0", intCountry)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCountries WHERE CountryID = @p0", intCountry)
+            End Try
+        End Using
+    End Sub
 End Class
