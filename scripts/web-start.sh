@@ -47,6 +47,14 @@ if [ -n "$BELROLOR_DB_SERVER$BELROLOR_DB_NAME$BELROLOR_DB_LOGIN$BELROLOR_DB_PASS
   done
 fi
 
+# Settings given as BELROLOR_APPSETTINGS="key=value;key=value" replace those of the part's web.config appSettings.
+if [ -n "$BELROLOR_APPSETTINGS" ]; then
+  IFS=';' read -ra KVS <<< "$BELROLOR_APPSETTINGS"
+  for kv in "${KVS[@]}"; do
+    sed -i "s#<add key=\"${kv%%=*}\" value=\"[^\"]*\"#<add key=\"${kv%%=*}\" value=\"${kv#*=}\"#" "$SITE"/[Ww]eb.config
+  done
+fi
+
 sed -e "s#@RUN@#$RUN#g" -e "s#@SITE@#$SITE#g" -e "s#@SOCK@#$SOCK#g" -e "s#@PORT@#$PORT#g" \
   "$ROOT/scripts/web/nginx.conf.template" > "$RUN/nginx.conf"
 

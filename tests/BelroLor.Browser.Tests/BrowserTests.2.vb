@@ -40,4 +40,62 @@ Partial Public Class BrowserTests
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 84 AND Notes = @p1", intTaskID, "Glass cleaned."))
         NoScriptErrors()
     End Sub
+    ' J55 click to dial: with 3CX integration off (web.config) the dialler says so; on, its frame sends the
+    ' make-call request of the user's extension (the txt3CX fields of the contact under the user's e-mail) to the
+    ' 3CX server web.config names, here a listener on this machine; a number without digits is refused.
+    <Fact>
+    Public Sub PhoneDialer_SendsTheDialRequestToThe3CXServerOfTheSettings()
+        SignInTyped()
+        Go("phone_dialer.aspx?telephone=0891234567")
+        Assert.Equal("3CX Integration is not enabled.", Find("#lblMessage").Text)
+
+        Dim intTabID = 900000 + New Random().Next(99999)
+        Dim gContact = Guid.NewGuid
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Try
+            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControls (ParentTypeID, TabID, TabName, Status) VALUES (2, @p0, N'3CX', 1)", intTabID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControlFields (ParentTypeID, CustomTabID, FieldName) VALUES (2, @p0, N'txt3CXExtension'), (2, @p0, N'txt3CXPassword')", intTabID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, EmailAddress1) SELECT NEWID(), @p0, 2, 1, Email FROM tbl_Users WHERE UserID = @p1", gContact, _intAdminID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControlData (ParentID, ParentTypeID, CustomTabID, CustomFieldID, CustomData) SELECT @p0, 2, @p1, FieldID, CASE FieldName WHEN N'txt3CXExtension' THEN N'101' ELSE N'4321' END FROM tbl_CustomControlFields WHERE CustomTabID = @p1", gContact, intTabID)
+            Restart009("Enable3CXIntegration=true;ServerPort3CX=" & CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
+            _driver.Manage().Cookies.DeleteAllCookies()
+            SignInTyped()
+            ' The 3CX server: answers the one request it gets (the frame's load waits for it) and keeps its request line.
+            Dim request = Task.Run(Function()
+                                       Using client = listener.AcceptTcpClient(), reader As New StreamReader(client.GetStream())
+                                           Dim strLine = reader.ReadLine()
+                                           Dim reply = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Length: 0" & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
+                                           client.GetStream().Write(reply, 0, reply.Length)
+                                           Return strLine
+                                       End Using
+                                   End Function)
+            Go("phone_dialer.aspx?telephone=" & Uri.EscapeDataString("(08) 9123 4567"))
+            Assert.Equal("Dialing (08) 9123 4567...", Find("#lblMessage").Text)
+            Assert.True(request.Wait(30000), "no dial request came")
+            Assert.Equal("GET /ivr/PbxAPI.aspx?func=make_call&from=101&to=90891234567&pin=4321 HTTP/1.1", request.Result)
+            Go("phone_dialer.aspx?telephone=abc")
+            Assert.Equal("Invalid telephone number to dial. Please check the number and try again.", Find("#lblMessage").Text)
+            NoScriptErrors()
+        Finally
+            listener.Stop()
+            Restart009("")
+            BelroLorFixture.Scalar("DELETE FROM tbl_CustomControlData WHERE CustomTabID = @p0", intTabID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_CustomControlFields WHERE CustomTabID = @p0", intTabID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_CustomControls WHERE TabID = @p0", intTabID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p0", gContact)
+        End Try
+    End Sub
+
+    ' 009 started again on its port, its web.config's appSettings given in strSettings (web-start.sh's BELROLOR_APPSETTINGS).
+    Private Shared Sub Restart009(strSettings As String)
+        Dim psi As New ProcessStartInfo("bash", """" & Path.Combine(BelroLorFixture.Root, "scripts", "web-start.sh") & """ 009 " & BelroLorFixture.Port) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        psi.EnvironmentVariables("BELROLOR_APPSETTINGS") = strSettings
+        Using p = Process.Start(psi)
+            Dim strOutput = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, strOutput)
+        End Using
+    End Sub
 End Class

@@ -1241,7 +1241,6 @@ GO
 CREATE TABLE [dbo].[tbl_CustomControls] (
 	[ControlID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
 	[ControlPath] nvarchar(255) NULL,
-	[CustomData] varbinary(max) NULL,
 	[DefaultTabName] nvarchar(255) NULL,
 	[ParentTypeID] int NULL,
 	[Status] bit NULL DEFAULT 0,
