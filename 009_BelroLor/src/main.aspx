@@ -20,7 +20,9 @@
             for (var i = 0; i < lst.options.length; i++) {
                 if (lst.options[i].value == strQueueID) lst.selectedIndex = i;
             }
-            cmdBrowseTo("queue_navbar.aspx?queueid=" + strQueueID + "&recordtypeid=1");
+            // My Timesheet (-100): the timesheets' navigation.
+            if (strQueueID == "-100") cmdBrowseTo("nav.aspx");
+            else cmdBrowseTo("queue_navbar.aspx?queueid=" + strQueueID + "&recordtypeid=1");
         }
 
         function vm_closeSubMenus(strMenu, intLevel) {
