@@ -420,7 +420,7 @@ Partial Public Class ixvadorContaxImport
         Next i
 
         '// Get the route to the files.
-        Dim dirMappings As New DirectoryInfo(Server.MapPath(("Mappings")))
+        Dim dirMappings As New DirectoryInfo(Server.MapPath(("mappings")))
         Dim arrFileInfo() As FileInfo
         '// Get only *.mp files.
         arrFileInfo = dirMappings.GetFiles("*.mp")

@@ -415,7 +415,7 @@ Public Class KeysetImport
             oDataTable.Columns.Add(oDataColumn)
         Next
 
-        Dim strPath As String = Server.MapPath("Mappings")
+        Dim strPath As String = Server.MapPath("mappings")
         Dim oDirectory As New IO.DirectoryInfo(strPath)
         Dim oFiles() As FileInfo = oDirectory.GetFiles("*.mp")
         Dim oFile As FileInfo

@@ -1002,7 +1002,7 @@ Public Class versaAssetsImport
         Next
 
         ' Populate the DataTable with the saved mapping files.
-        dInfo = New IO.DirectoryInfo(System.Web.HttpContext.Current.Server.MapPath("Mappings"))
+        dInfo = New IO.DirectoryInfo(System.Web.HttpContext.Current.Server.MapPath("mappings"))
         ' The Mappings folder must exist; GetFiles throws otherwise, and Page_Load does not catch
         ' it.
         aryFiles = dInfo.GetFiles("*.mp")

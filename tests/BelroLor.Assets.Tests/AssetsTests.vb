@@ -182,6 +182,35 @@ Public Class AssetsTests
         Next
     End Sub
 
+    ' J37: the three import pages open; a column map is saved and loaded through each mapping service and listed by
+    ' the pages; an Excel preview goes through OleDb's ACE provider, which is not here: the page reports its error.
+    <Fact>
+    Public Sub ExcelImports()
+        Dim s = SignedIn()
+        Dim strMap = "h40map" & DateTime.Now.Ticks.ToString.Substring(10)
+        For Each kv In {New With {.Service = "services/mapping_service.asmx", .Name = strMap & "a", .Columns = "AssetDisplayID,SerialNumber"}, New With {.Service = "services/contacts_mapping_service.asmx", .Name = strMap & "c", .Columns = "FirstName,LastName"}}
+            Dim r = s.Send(kv.Service & "/SaveMappingFile", New Dictionary(Of String, String) From {{"Filename", kv.Name}, {"ColumnData", kv.Columns}})
+            Assert.True(r.Status = 200 AndAlso r.Body.Contains("Mapping file saved!"), kv.Service & ": " & r.Body)
+            r = s.Send(kv.Service & "/LoadMappingFile", New Dictionary(Of String, String) From {{"Filename", kv.Name & ".mp"}})
+            Dim strJson = Net.WebUtility.HtmlDecode(r.Body)
+            For Each strColumn In kv.Columns.Split(","c)
+                Assert.Contains("""name"":""" & strColumn & """", strJson)
+            Next
+        Next
+        For Each strPage In {"versaAssetsImport.aspx", "ixvadorContaxImport.aspx", "keysetImport.aspx"}
+            Dim r = s.Get(strPage)
+            Assert.True(r.Status = 200, strPage & ": " & r.Body)
+            Assert.Contains("CmdRecordClick(this, '" & strMap & "a.mp');", Net.WebUtility.HtmlDecode(r.Body))
+        Next
+        Assert.Equal(200, s.Get("versaAssetsViewLog.aspx").Status)
+        Assert.Equal(200, s.Get("versaContaxViewLog.aspx").Status)
+
+        Dim strBody As String = ""
+        Dim page = s.Get("versaAssetsImport.aspx")
+        Assert.Equal(200, Upload(s, page, "assets.xlsx", Text.Encoding.ASCII.GetBytes("PK not a workbook"), New Dictionary(Of String, String) From {{"hdnPreview", "1"}, {"txtSheetName", "Sheet1"}}, strBody))
+        Assert.Contains("An error has occurred during loading of Excel file.", Net.WebUtility.HtmlDecode(strBody))
+    End Sub
+
     ' manage_VersaAsset's save: a new asset gets the next number; an existing one is read back first and its changes
     ' go to its audit log, then it is saved.
     Private Function SaveVersaAsset(intAssetID As Integer, strDisplayID As String, strModel As String) As Integer
@@ -240,16 +269,25 @@ Public Class AssetsTests
     End Function
 
     ' Posts a page's form as multipart (its hidden fields and one file in txtFilename); gives the reply's status.
-    Private Shared Function Upload(s As BelroLorSession, r As BelroLorSession.Reply, strFile As String, data As Byte()) As Integer
+    Private Shared Function Upload(s As BelroLorSession, r As BelroLorSession.Reply, strFile As String, data As Byte(), Optional fields As Dictionary(Of String, String) = Nothing, Optional ByRef strBody As String = "") As Integer
         Dim strBoundary = "----b" & Guid.NewGuid.ToString("N")
         Dim ms As New MemoryStream
         Dim w = Sub(t As String)
                     Dim b = Text.Encoding.UTF8.GetBytes(t)
                     ms.Write(b, 0, b.Length)
                 End Sub
+        Dim form As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(r.Body, "<input[^>]*type=""hidden""[^>]*>")
             Dim strName = Regex.Match(m.Value, "name=""([^""]*)""").Groups(1).Value
-            If strName <> "" Then w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & strName & """" & vbCrLf & vbCrLf & Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value) & vbCrLf)
+            If strName <> "" Then form(strName) = Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
+        Next
+        If fields IsNot Nothing Then
+            For Each kv In fields
+                form(kv.Key) = kv.Value
+            Next
+        End If
+        For Each kv In form
+            If True Then w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
         Next
         w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFile & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
         ms.Write(data, 0, data.Length)
@@ -265,6 +303,7 @@ Public Class AssetsTests
         End Using
         Try
             Using resp = CType(req.GetResponse(), Net.HttpWebResponse)
+                strBody = New StreamReader(resp.GetResponseStream()).ReadToEnd()
                 Return CInt(resp.StatusCode)
             End Using
         Catch ex As Net.WebException When ex.Response IsNot Nothing

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="../contacts_mapping_service.asmx.vb" Class="BelroLor.contacts_mapping_service" %>
