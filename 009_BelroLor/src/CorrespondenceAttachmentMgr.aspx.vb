@@ -94,7 +94,7 @@ Public Class CorrespondenceAttachmentMgr
 
         Dim oFile As HttpPostedFile = Request.Files(0)
         Dim intFilesize As Integer = oFile.ContentLength
-        Dim byteFileBinary(intFilesize) As Byte
+        Dim byteFileBinary(intFilesize - 1) As Byte
         Dim strFilename As String = oFile.Filename
 
         Dim intLength As Integer = Len(strFilename)

@@ -25,6 +25,31 @@
         }
         function CmdClose() { window.close(); }
         function CmdAddress(strField) { document.getElementById("edt" + strField).focus(); }
+        // Attachments are kept under the mail's (or template's) hdnUpdateGuid until it is saved.
+        function CmdAttachments() {
+            var f = document.editor;
+            if (f.hdnReadonly.value == "1") return;
+            window.open("CorrespondenceAttachmentMgr.aspx?CorrespondenceID=" + f.hdnCorrespondenceID.value + "&TemplateID=" + f.hdnTemplateID.value + "&UpdateGuid=" + f.hdnUpdateGuid.value, "_blank", "width=600,height=400");
+        }
+        function CmdTemplates() { window.open("CorrespondenceTemplateMain.aspx?dmode=1", "_blank", "width=700,height=500"); }
+        // From CorrespondenceTemplateMain's Apply: the template's fields (o), and its files copied to this mail.
+        function cmdApplyTemplate(intTemplateID, o) {
+            var f = document.editor, pick = function (sel, v) { for (var i = 0; i < sel.options.length; i++) if (sel.options[i].value == v) sel.selectedIndex = i; };
+            if (o.MailTo) document.getElementById("edtTo").value = o.MailTo;
+            if (o.MailCc) document.getElementById("edtCc").value = o.MailCc;
+            if (o.MailBcc) document.getElementById("edtBcc").value = o.MailBcc;
+            if (o.Subject) f.txtSubject.value = o.Subject;
+            if (o.Message) document.getElementById("edtBody").value = o.Message;
+            if (o.CorrespondenceTypeID) pick(f.selType, o.CorrespondenceTypeID);
+            if (o.CorrespondenceCategoryID) pick(f.selCategory, o.CorrespondenceCategoryID);
+            if (o.NumAtts > 0) {
+                var fr = document.createElement("iframe");
+                fr.style.display = "none";
+                fr.onload = function () { try { f.lblAttachments.value = fr.contentWindow.getFileNames(); } catch (err) { } };
+                fr.src = "CorrespondenceAttachments.aspx?pagemode=3&TemplateID=" + intTemplateID + "&UpdateGuid=" + f.hdnUpdateGuid.value;
+                document.body.appendChild(fr);
+            }
+        }
         window.onload = function () {
             var f = document.editor;
             document.getElementById("edtTo").value = f.hdnTo.value;
@@ -66,8 +91,8 @@
             <tr><td><button id="btnBcc" runat="server" type="button" onclick="CmdAddress('Bcc');">Bcc</button></td><td colspan="3"><input type="text" id="edtBcc" size="70" /></td></tr>
             <tr id="trTemplateName" runat="server"><td>Template name</td><td colspan="3"><input type="text" id="txtTemplateName" runat="server" size="70" /></td></tr>
             <tr><td>Subject</td><td colspan="3"><input type="text" id="txtSubject" runat="server" size="70" /></td></tr>
-            <tr><td id="tdSpacer1" runat="server"><img id="imgAttachment" runat="server" src="images/attach.gif" alt="Attachments" /><img id="imgAttachmentSpacer" runat="server" src="images/spacer.gif" alt="" /></td>
-                <td colspan="3"><input type="text" id="lblAttachments" runat="server" readonly="readonly" size="70" /></td></tr>
+            <tr><td id="tdSpacer1" runat="server"><img id="imgAttachment" runat="server" src="images/attach.gif" alt="Attachments" onclick="CmdAttachments();" style="cursor:pointer" /><img id="imgAttachmentSpacer" runat="server" src="images/spacer.gif" alt="" /></td>
+                <td colspan="3"><input type="text" id="lblAttachments" runat="server" readonly="readonly" size="70" /> <input type="button" value="Templates" onclick="CmdTemplates();" /></td></tr>
         </table>
         <textarea id="edtBody" rows="14" cols="80"></textarea>
         <bl:HtmlIframe runat="server" id="VersaEditFrame" src="about:blank" style="display:none" />

@@ -80,8 +80,8 @@ Public Class getcrmstream
                     'Retrieve the actual binary data
                     objReader.GetBytes(2, 0, fData, 0, fData.Length)
 
-                    SetContentType(strFileName)
                     Response.Clear()
+                    Response.ContentType = SetContentType(strFileName)
                     Response.Buffer = False
                     Response.BinaryWrite(fData)
 

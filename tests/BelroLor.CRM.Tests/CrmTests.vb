@@ -110,6 +110,44 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub J60_Correspondence_ToTwoContactsWithAnAttachment()
+        Using u As New CrmUser
+            ' A second contact of the organisation, with an address of its own.
+            Dim guidContactID = Guid.NewGuid, guidAddressID = Guid.NewGuid, strEmail = "second" & u.Email
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Sam', @p2, 0, 0)", guidContactID, u.UserID, u.Username)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, EmailAddress1) VALUES (@p0, @p1, 2, 1, 1, @p2)", guidAddressID, guidContactID, strEmail)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationID, AddressID, IsPrimaryOrganization, OrganizationNumber) VALUES (@p0, @p1, @p2, 1, 1)", guidContactID, u.OrganizationID, guidAddressID)
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
+                Dim strGuid = CrmUser.Field(page, "hdnUpdateGuid")
+                ' The file uploaded in the attachments window, kept under the mail's UpdateGuid and listed there.
+                Dim mgr = CrmUser.Ok(u.Session.Get("CorrespondenceAttachmentMgr.aspx?CorrespondenceID=&TemplateID=&UpdateGuid=" & strGuid))
+                Dim bytFile = Text.Encoding.ASCII.GetBytes("Terms: thirty days.")
+                CrmUser.Ok(u.PostFile(mgr, "txtFilename", "terms.txt", bytFile))
+                Assert.Contains("terms.txt", CrmUser.Ok(u.Session.Get("CorrespondenceAttachments.aspx?UpdateGuid=" & strGuid)).Body)
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"selType", "4"}, {"hdnTo", u.Email & "; " & strEmail}, {"txtSubject", "Terms"}, {"txtHTMLDocument", "<p>Attached.</p>"}}))
+                ' One mail for each, left for 008 with the file as uploaded (its own length), and opened from the mail.
+                For Each strTo In {u.Email, strEmail}
+                    Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), CorrespondenceID) FROM tbl_VCRMCorrespondence WHERE SendMail = 1 AND MailTo = @p0", strTo))
+                    Assert.Equal(bytFile.Length, CInt(BelroLorFixture.Scalar("SELECT DATALENGTH(FileObject) FROM tbl_VCRMCorrespondenceAttachments WHERE CorrespondenceID = @p0 AND FileName = N'terms.txt' AND FileSize = @p1", strID, bytFile.Length)))
+                    For Each strPage In {"getcrmattachment.aspx", "getcrmstream.aspx"}
+                        Assert.Equal("Terms: thirty days.", CrmUser.Ok(u.Session.Get(strPage & "?CorrespondenceID=" & strID & "&SeqNum=1")).Body)
+                    Next
+                    ' No file named: refused.
+                    Assert.Contains("crm_denied", CrmUser.Ok(u.Session.Get("getcrmattachment.aspx?CorrespondenceID=" & strID)).Body.ToLower)
+                Next
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondenceAttachments WHERE CorrespondenceID IN (SELECT CorrespondenceID FROM tbl_VCRMCorrespondence WHERE ContactID = @p0)", u.ContactID)
+                For Each strSql In {"DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", "DELETE FROM tbl_VCRMContactOrganization WHERE ContactID = @p1",
+                                    "DELETE FROM tbl_VCRMAddresses WHERE ParentID = @p1", "DELETE FROM tbl_VCRMContact WHERE ContactID = @p1"}
+                    BelroLorFixture.Scalar(strSql, u.ContactID, guidContactID)
+                Next
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J60_Correspondence_EmailToAContactWithNoOrganisation_Saved()
         Using u As New CrmUser
             Dim guidContactID = Guid.NewGuid
@@ -409,6 +447,10 @@ Public Class CrmTests
                 Dim intID = CInt(CrmUser.Field(page, "hdnTemplateID"))
                 Assert.Equal("Welcome, [FIRSTNAME]", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0 AND TemplateName = @p1", intID, strName)))
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?alpha=23")).Body)
+                ' Chosen in the template chooser, whose Apply reads it through CRM-Correspondence.asmx (none: NotFound).
+                Assert.Contains("CorrespondenceTemplateList.aspx", CrmUser.Ok(u.Session.Get("CorrespondenceTemplateMain.aspx?dmode=1")).Body)
+                Assert.Contains("<TemplateName>" & strName & "</TemplateName>", CrmUser.Ok(u.Session.Get("CRM-Correspondence.asmx/GetCorrespondenceTemplate?TemplateID=" & intID.ToString)).Body)
+                Assert.Contains("<NotFound />", CrmUser.Ok(u.Session.Get("CRM-Correspondence.asmx/GetCorrespondenceTemplate?TemplateID=0")).Body)
                 CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?del=1&alpha=27&templateid=" & intID.ToString))
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0", intID)))
             Finally

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="CRM-Correspondence.asmx.vb" Class="BelroLor.correspondence_service" %>
