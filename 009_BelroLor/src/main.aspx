@@ -20,8 +20,9 @@
             for (var i = 0; i < lst.options.length; i++) {
                 if (lst.options[i].value == strQueueID) lst.selectedIndex = i;
             }
-            // My Timesheet (-100): the timesheets' navigation.
+            // My Timesheet (-100) and My Calendar (-6): their navigation pages.
             if (strQueueID == "-100") cmdBrowseTo("nav.aspx");
+            else if (strQueueID == "-6") cmdBrowseTo("versaCalendar_Nav.aspx");
             else cmdBrowseTo("queue_navbar.aspx?queueid=" + strQueueID + "&recordtypeid=1");
         }
 

@@ -79,6 +79,7 @@
                 <input type="button" id="btnPrev" runat="server" value="&lt; Previous" onclick="cmdWeek(-1);" />
                 <input type="button" id="btnNext" runat="server" value="Next &gt;" onclick="cmdWeek(1);" />
                 <input type="text" id="txtGotoDate" runat="server" size="12" />
+                <input type="button" value="..." title="Select date" onclick="window.open('versafctcalendar.aspx?dfield=txtGotoDate&dmode=1', 'versafctcalendar', 'width=260,height=300');" />
                 <input type="button" id="btnGotoDate" runat="server" value="Go" onclick="cmdGotoDate();" />
             </p>
             <asp:GridView ID="gvTimesheet" runat="server" AutoGenerateColumns="false" ShowFooter="true" CssClass="table" GridLines="None">
