@@ -138,7 +138,8 @@ Public Class AssetsTests
     ' J36: two VersaAssets (VersaAssetsDSN) saved as manage_VersaAsset saves them, a new number and then an edit that
     ' writes its audit log; its search, form and record pages reach their gate; the second is linked to the first and
     ' unlinked on its links page (not to itself, which the page refuses); the audit log lists the edit; a PC's
-    ' software inventory lists its products; a CRM organisation's assets list its PC.
+    ' software inventory lists its products; a CRM organisation's assets list its PC; the second, a software asset, is
+    ' found by the noise filter page and given a filter there.
     <Fact>
     Public Sub VersaAssets()
         Dim s = SignedIn()
@@ -163,6 +164,23 @@ Public Class AssetsTests
         Assert.Contains(strTag & "-A", s.Get("VersaAsset_links.aspx?assetid=" & intB).Body)
         r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB & "&remove=1")
         Assert.DoesNotContain(strTag & "-B", r.Body)
+
+        BelroLorFixture.Scalar("INSERT INTO tbl_VersaAsset_SMS_Software (AssetID) VALUES (@p0)", intB)
+        BelroLorFixture.Scalar("INSERT INTO tbl_VersaAssetNoiseFilterTypes (NoiseFilter) VALUES (@p0)", strTag & " driver")
+        Dim intNoise = CInt(BelroLorFixture.Scalar("SELECT NoiseFilterID FROM tbl_VersaAssetNoiseFilterTypes WHERE NoiseFilter = @p0", strTag & " driver"))
+        Dim search = Function(strNoise As String) s.PostBack(s.Get("VersaAsset_SMS_Software_Noise_Filter.aspx"), New Dictionary(Of String, String) From {
+            {"txtUpdate", "0"}, {"txtKeywords", strTag}, {"lstSearchUsing", "1"}, {"lstSearchWithin", "2"}, {"lstNoiseFilter", strNoise}, {"lstPageNum", "1"}})
+        r = search("0")
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Contains(strTag & "-B<", r.Body)
+        Assert.DoesNotContain(strTag & "-A<", r.Body)
+        Dim strSet = Regex.Match(r.Body, "name=""([^""]*btnSetFilter)""").Groups(1).Value
+        Dim strList = Regex.Match(r.Body, "name=""([^""]*lstCurrentNoiseFilter)""").Groups(1).Value
+        r = s.PostBack(r, New Dictionary(Of String, String) From {{strSet, "Set"}, {strList, intNoise.ToString}})
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Equal(intNoise, CInt(BelroLorFixture.Scalar("SELECT NoiseFilterID FROM tbl_VersaAsset_SMS_Software_Noise WHERE AssetID = @p0", intB)))
+        Assert.Contains(strTag & "-B<", search(intNoise.ToString).Body)
+        Assert.DoesNotContain(strTag & "-B<", search("-1").Body)
 
         Dim intPC = AgentPC(strTag & "PC", "Dell 5000"), intProduct = AgentPC(strTag & "SW", "")
         BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Product (AssetID, ProductName, ProductVersion) VALUES (@p0, @p1, N'2.1')", intProduct, strTag & " Office")

@@ -5960,7 +5960,8 @@ BEGIN
 END
 GO
 
--- Software noise filters; @Filter is a condition on the filter text.
+-- Software assets with their noise filter (VersaAsset_SMS_Software_Noise_Filter); @Filter is the page's condition on
+-- tbl_VersaAssets and tbl_VersaAsset_SMS_Software_Noise. Sorted by 1 asset number, 2 asset ID.
 CREATE PROCEDURE [dbo].[sp_SMS_Software_Noise_Filter_Search_By_Page]
 	@Filter nvarchar(4000) = NULL,
 	@SortBy int = NULL,
@@ -5975,10 +5976,10 @@ BEGIN
 	DECLARE @Params nvarchar(max)
 	DECLARE @Total int
 	SET @Params = N'@Filter nvarchar(4000), @SortBy int, @SortOrder int, @CurrentPage int, @PageSize int, @Total int OUTPUT'
-	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VersaAsset_SMS_Software_Noise' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
+	SET @SQL = N'SELECT @Total = COUNT(*) FROM tbl_VersaAssets INNER JOIN tbl_VersaAsset_SMS_Software ON tbl_VersaAsset_SMS_Software.AssetID = tbl_VersaAssets.AssetID LEFT OUTER JOIN tbl_VersaAsset_SMS_Software_Noise ON tbl_VersaAsset_SMS_Software_Noise.AssetID = tbl_VersaAssets.AssetID' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END
 	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 	SET @TotalRecords = @Total
-	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 1 AND @SortOrder = 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END, CASE WHEN @SortBy = 1 AND @SortOrder <> 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VersaAsset_SMS_Software_Noise.NoiseFilter END DESC, tbl_VersaAsset_SMS_Software_Noise.NoiseFilter) AS RowNum, tbl_VersaAsset_SMS_Software_Noise.NoiseFilterID, tbl_VersaAsset_SMS_Software_Noise.AssetID, tbl_VersaAsset_SMS_Software_Noise.NoiseFilter FROM tbl_VersaAsset_SMS_Software_Noise' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
+	SET @SQL = N'SELECT * FROM (SELECT ROW_NUMBER() OVER (ORDER BY CASE WHEN @SortBy = 2 AND @SortOrder = 0 THEN tbl_VersaAssets.AssetDisplayID END, CASE WHEN @SortBy = 2 AND @SortOrder <> 0 THEN tbl_VersaAssets.AssetDisplayID END DESC, CASE WHEN @SortOrder <> 0 THEN tbl_VersaAssets.AssetID END DESC, tbl_VersaAssets.AssetID) AS RowNum, tbl_VersaAssets.AssetID, tbl_VersaAssets.AssetDisplayID, tbl_VersaAsset_SMS_Software_Noise.NoiseFilterID FROM tbl_VersaAssets INNER JOIN tbl_VersaAsset_SMS_Software ON tbl_VersaAsset_SMS_Software.AssetID = tbl_VersaAssets.AssetID LEFT OUTER JOIN tbl_VersaAsset_SMS_Software_Noise ON tbl_VersaAsset_SMS_Software_Noise.AssetID = tbl_VersaAssets.AssetID' + N' WHERE 1 = 1' + CASE WHEN ISNULL(@Filter, N'') = N'' THEN N'' ELSE N' AND (' + @Filter + N')' END + N') AS PagedRows WHERE PagedRows.RowNum > (@CurrentPage - 1) * @PageSize AND PagedRows.RowNum <= @CurrentPage * @PageSize ORDER BY PagedRows.RowNum'
 	EXEC sp_executesql @SQL, @Params, @Filter, @SortBy, @SortOrder, @CurrentPage, @PageSize, @Total = @Total OUTPUT
 END
 GO
