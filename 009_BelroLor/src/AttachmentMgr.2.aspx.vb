@@ -57,7 +57,7 @@ Partial Public Class kb_AttachmentMgr
             'Get the size of the file in bytes
             intFileSize = rqfFileToUpload.ContentLength
             'Allocate space for raw binary file data
-            ReDim bytFileData(intFileSize)
+            ReDim bytFileData(intFileSize - 1)
 
             'Get the name of the file, stripping the path
 

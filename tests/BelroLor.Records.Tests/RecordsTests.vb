@@ -5,7 +5,7 @@
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>
-Public Class RecordsTests
+Partial Public Class RecordsTests
     Private ReadOnly _fx As BelroLorFixture
     Private ReadOnly _intAdminID As Integer
 

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="FormServices.asmx.vb" Class="BelroLor.FormServices" %>

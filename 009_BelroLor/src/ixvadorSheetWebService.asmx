@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="ixvadorSheetWebService.asmx.vb" Class="BelroLor.ixvadorSheetWebService" %>

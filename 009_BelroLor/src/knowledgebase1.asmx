@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="knowledgebase1.asmx.vb" Class="BelroLor.knowledgebase1" %>

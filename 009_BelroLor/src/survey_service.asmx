@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" CodeBehind="survey_service.asmx.vb" Class="BelroLor.survey_service" %>
