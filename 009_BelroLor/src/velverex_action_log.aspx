@@ -26,7 +26,19 @@
             f.hdnCallID.value = intCallID; f.hdnActionCount.value = intActionCount; f.hdnLinkID.value = intLinkID;
         }
         function cmdRecordDblClick(o, intCallID, intActionCount, intLinkID) { window.open("manage_call_rich.aspx?callid=" + intCallID, "_blank"); }
-        function goContext(o, intCallID, intActionCount, intLinkID) { cmdRecordClick(o, intCallID, intActionCount, intLinkID); }
+        // Right-click: velverex_action_log_context.aspx as a menu at the pointer; its items call cmdContextMenu(n).
+        function goContext(o, intCallID, intActionCount, intLinkID) {
+            cmdRecordClick(o, intCallID, intActionCount, intLinkID);
+            var e = window.event, m = document.getElementById("ifContext");
+            m.style.left = (e ? e.pageX : 0) + "px"; m.style.top = (e ? e.pageY : 0) + "px";
+            m.src = "velverex_action_log_context.aspx"; m.style.display = "block";
+        }
+        function cmdContextMenu(n) {
+            var f = document.Form1;
+            document.getElementById("ifContext").style.display = "none";
+            if (n == 0) cmdRecordDblClick(null, f.hdnCallID.value); else cmdMarkAs(n);
+        }
+        document.onclick = function () { var m = document.getElementById("ifContext"); if (m) m.style.display = "none"; };
         function cmdMarkAs(intMarkAs) {
             var f = document.Form1;
             if (f.hdnActionCount.value == "") { alert("Please select a row."); return; }
@@ -83,6 +95,7 @@
             </Columns>
         </asp:DataGrid>
         <asp:Literal ID="ltSysMsg" runat="server" />
+        <iframe id="ifContext" style="display:none; position:absolute; width:130px; height:130px; border:1px solid #999; background:#fff;"></iframe>
     </form>
 </body>
 </html>

@@ -21,7 +21,19 @@
         function cmdMarkAsRead(intCallID) { document.Form1.txtMarkAsRead.value = intCallID; cmdSubmit(); }
         function cmdRecordClick(o, intCallID) { if (objRow) objRow.style.backgroundColor = ""; objRow = o; o.style.backgroundColor = "#ddeeff"; }
         function cmdRecordDblClick(o, intCallID) { window.open("manage_call_rich.aspx?callid=" + intCallID, "_blank"); }
-        function goContext(o, intCallID) { cmdRecordClick(o, intCallID); }
+        // Right-click: VelveRex_calls_context.aspx as a menu at the pointer; its items call cmdContextMenu(n).
+        var gCallID = 0;
+        function goContext(o, intCallID) {
+            cmdRecordClick(o, intCallID); gCallID = intCallID;
+            var e = window.event, m = document.getElementById("ifContext");
+            m.style.left = (e ? e.pageX : 0) + "px"; m.style.top = (e ? e.pageY : 0) + "px";
+            m.src = "VelveRex_calls_context.aspx"; m.style.display = "block";
+        }
+        function cmdContextMenu(n) {
+            document.getElementById("ifContext").style.display = "none";
+            if (n == 1) cmdRecordDblClick(null, gCallID); else if (n == 2) cmdUnlockCall(gCallID); else if (n == 3) cmdMarkAsRead(gCallID);
+        }
+        document.onclick = function () { var m = document.getElementById("ifContext"); if (m) m.style.display = "none"; };
         function cmdMarkAsDead(intCallID) { cmdRecordDblClick(null, intCallID); }
     </script>
 </head>
@@ -76,6 +88,7 @@
             </Columns>
         </asp:DataGrid>
         <asp:Literal ID="ltSysMsg" runat="server" />
+        <iframe id="ifContext" style="display:none; position:absolute; width:120px; height:70px; border:1px solid #999; background:#fff;"></iframe>
     </form>
 </body>
 </html>

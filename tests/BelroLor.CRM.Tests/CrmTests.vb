@@ -460,6 +460,49 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub J65_CrmReports_ListedReadAndRemoved()
+        Using u As New CrmUser
+            Dim strName = "Zeta " & u.Username
+            Dim intID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+                "VALUES (@p0, N'Calls & contacts', N'<Report />', 1, 2, 1, @p1, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, u.UserID))
+            Try
+                ' A user who may run no reports is refused the list.
+                Assert.DoesNotContain(strName, u.Session.Get("crm_report_list.aspx?alpha=26").Body)
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
+                Dim ss As New BelroLorSession
+                Assert.Equal(302, ss.SignIn(u.Username, "pw-" & u.Username).Status)
+                Assert.Contains("crm_report_list.aspx", CrmUser.Ok(ss.Get("crm_reportsmain.aspx")).Body)
+                Dim list = CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&dmode=0&rmode=0"))
+                Assert.Contains("cmdSelect(&#39;" & intID.ToString & "&#39;, &#39;" & strName & "&#39;)", list.Body)
+                ' Read back through crm_report.asmx, as the reports' pages ask for it.
+                Dim xml = CrmUser.Ok(ss.Get("crm_report.asmx/GetReportByID?intReportID=" & intID.ToString)).Body
+                Assert.Contains("<ReportName>" & strName & "</ReportName>", xml)
+                Assert.Contains("<Description>Calls &amp; contacts</Description>", xml)
+                ' Removed from the list by an administrator.
+                Assert.DoesNotContain(strName, CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&del=1&reportid=" & intID.ToString)).Body)
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = @p0", intID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub J65_ActivityContextMenus_AndMaintenanceAlert()
+        Using u As New CrmUser
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = GETDATE(), ScheduledMaintenanceNotes = N'Replace the filters.' WHERE ContactID = @p0", u.ContactID)
+            Dim alert = CrmUser.Ok(u.Session.Get("AlertMaintenance.aspx?ParentTypeID=2&ParentID=" & u.ContactID.ToString)).Body
+            Assert.Contains("Cora " & u.Username, alert)
+            Assert.Contains("Replace the filters.", alert)
+            ' The calls' and the call history's right-click menus, each item handed to its list.
+            Assert.Contains("VelveRex_calls_context.aspx", CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString)).Body)
+            Assert.Contains("parent.cmdContextMenu(2)", CrmUser.Ok(u.Session.Get("VelveRex_calls_context.aspx")).Body)
+            Assert.Contains("velverex_action_log_context.aspx", CrmUser.Ok(u.Session.Get("velverex_action_log.aspx?contactidguid=" & u.ContactID.ToString)).Body)
+            Assert.Contains("parent.cmdContextMenu(10)", CrmUser.Ok(u.Session.Get("velverex_action_log_context.aspx")).Body)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J59_Categories_AddedListedAndRemoved()
         Using u As New CrmUser
             For Each strKind In {"Primary", "Secondary"}
