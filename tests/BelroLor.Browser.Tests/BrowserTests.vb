@@ -143,7 +143,12 @@ Partial Public Class BrowserTests
         NoScriptErrors()
 
         ' The queue's list, five calls a page (the settings reloaded on the service page): sorted, paged to the
-        ' call, which is unlocked from its lock; Next on the last page stays there.
+        ' call, which is unlocked from its lock; Next on the last page stays there. Five copies of the call fill
+        ' the queue past one page on a new database.
+        For i = 1 To 5
+            BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, DateEntered, DueDate) " &
+                "SELECT (SELECT MAX(CallID) + 1 FROM tbl_Calls), Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, DateEntered, DueDate FROM tbl_Calls WHERE CallID = @p0", intCallID)
+        Next
         BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'5' WHERE Name = N'PageSize'")
         Go("sysinfo.aspx")
         Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
