@@ -54,7 +54,7 @@ Public Class function_service
     Private strConnect As String = oGlobalSettings.CRMDSN
     Private strSQL As String
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
    Public Function GetFunctionByName(ByVal FunctionName As String) As XmlDocument
 
         Dim oDoc As New XmlDocument
@@ -83,7 +83,7 @@ Public Class function_service
 
     End Function
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
     Public Function GetExactFunctionByName(ByVal FunctionName As String) As XmlDocument
 
         Dim oDoc As New XmlDocument
@@ -113,7 +113,7 @@ Public Class function_service
     End Function
 
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
    Public Function GetFunctionNameByID(ByVal FunctionID As String) As XmlDocument
 
         Dim oDoc As New XmlDocument

@@ -262,6 +262,9 @@ Public Class CrmTests
 
                 ' Listed among the venues; MainVenues marks it to be deleted.
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("VenueList.aspx")).Body)
+                ' Offered in the venue picker (which needs the field it fills).
+                Assert.Contains("<option value=""" & strVenueID & """>" & strName & "</option>", CrmUser.Ok(u.Session.Get("VenueSelection.aspx?updateField=txtVenue&hiddenField=hdnVenueID")).Body)
+                Assert.Contains("crm_denied.aspx", u.Session.Get("VenueSelection.aspx").Location)
                 Dim main = CrmUser.Ok(u.Session.Get("MainVenues.aspx"))
                 Assert.Equal(302, u.Post(main, New Dictionary(Of String, String) From {{"hdnVenueID", strVenueID}, {"hdnDelete", "1"}}).Status)
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT ToBeDeleted FROM tbl_VCRMVenue WHERE VenueID = @p0", New Guid(strVenueID))))
@@ -273,6 +276,11 @@ Public Class CrmTests
                 Dim functions = CrmUser.Ok(u.Session.Get("FunctionList.aspx?AFilter=Gala"))
                 Assert.Contains("Gala " & u.Username, functions.Body)
                 Assert.Contains(strName, functions.Body)
+                ' Found by CRM-Function.asmx: by the start of its name, by its whole name and by its ID.
+                For Each strQuery In {"GetFunctionByName?FunctionName=Gala", "GetExactFunctionByName?FunctionName=Gala%20" & u.Username, "GetFunctionNameByID?FunctionID=" & guidFunction.ToString}
+                    Assert.Contains("<FunctionName>Gala " & u.Username & "</FunctionName>", CrmUser.Ok(u.Session.Get("CRM-Function.asmx/" & strQuery)).Body)
+                Next
+                Assert.Contains("<NotFound />", CrmUser.Ok(u.Session.Get("CRM-Function.asmx/GetExactFunctionByName?FunctionName=Gala")).Body)
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAddresses WHERE ParentTypeID = 3 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 5 AND ParentID IN (SELECT VenueID FROM tbl_VCRMVenue WHERE VenueName1 = @p0)", strName)
