@@ -13,12 +13,6 @@ Public Class SchedulingTests
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", "admin")
     End Sub
 
-    Private Function SignedIn() As BelroLorSession
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
-        Return s
-    End Function
-
     ' A page of module 3 without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming it.
     Private Shared Sub AssertGate(s As BelroLorSession, strPage As String)
         Dim r = s.Get(strPage)

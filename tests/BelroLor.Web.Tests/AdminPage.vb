@@ -1,5 +1,5 @@
-' Helpers of the administration tests: a session signed in as the administrator from the data script, and
-' a form posted back as a browser posts it.
+' Helpers of the 009 page tests (linked into each project): a session signed in as the administrator from the
+' data script, and a form posted back as a browser posts it.
 Imports System.Text.RegularExpressions
 
 Public Module AdminPage
@@ -82,7 +82,7 @@ Public Module AdminPage
         End Try
         Using resp
             Using sr As New StreamReader(resp.GetResponseStream(), Text.Encoding.UTF8)
-                Return New BelroLorSession.Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = strPage}
+                Return New BelroLorSession.Reply With {.Status = CInt(resp.StatusCode), .Location = resp.Headers("Location"), .Body = sr.ReadToEnd(), .Page = strPage, .ContentType = resp.ContentType}
             End Using
         End Using
     End Function
