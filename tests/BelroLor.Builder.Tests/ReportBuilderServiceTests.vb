@@ -12,8 +12,7 @@ Public Class ReportBuilderServiceTests
 
     <Fact>
     Public Sub StoredReport_ReadAndItsQueryRun_ThroughTheService()
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Dim s = SignedIn()
         Dim strName = "Sign-ins " & Guid.NewGuid.ToString("N").Substring(0, 8)
         Dim strQuery = "SELECT Username, UserID + 0 AS Num FROM tbl_Users WHERE Username = 'admin'"
         Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_versaReports (ReportName, ReportData, CreatedBy, DateEntered, LastUpdated) VALUES (@p0, @p1, 1, GETDATE(), GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)",

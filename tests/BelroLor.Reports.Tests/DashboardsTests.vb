@@ -14,8 +14,7 @@ Public Class DashboardsTests
 
     <Fact>
     Public Sub GenericAndCrmDashboards_CountFromTheRecords()
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Dim s = SignedIn()
         Dim strTag = "DSH" & Guid.NewGuid.ToString("N").Substring(0, 6)
         Dim strReport = "<Report><Title>Open calls " & strTag & "</Title>" &
             "<Query>SELECT 'Open " & strTag & "' AS Kind, COUNT(*) AS NumCalls FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)</Query></Report>"

@@ -14,8 +14,7 @@ Public Class ExportsTests
 
     <Fact>
     Public Sub DownloadFile_HandsOverTheExportOnce_BuildMenuDrawsTheMenu()
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Dim s = SignedIn()
         Dim intCallID = 900000 + New Random().Next(99999)
         ' The zip a print page's exportzip=1 leaves in the TempFolder, named as the page names it.
         Dim strTemp = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'TempFolder'"))

@@ -33,8 +33,7 @@ Public Class VersaBoardTests
 
     <Fact>
     Public Sub Board_TilesAdded_ShowTheirReportsFigures()
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
+        Dim s = SignedIn()
         Dim strTag = "VB" & Guid.NewGuid.ToString("N").Substring(0, 6)
         Dim intReports(1) As Integer
         For i = 0 To 1
