@@ -234,6 +234,9 @@ Public Class CrmTests
                 CrmUser.Ok(u.PostFile(page, "txtFilename", "terms.txt", Text.Encoding.ASCII.GetBytes("Terms and conditions")))
                 Dim docs = CrmUser.Ok(u.Session.Get("ContractDocumentList.aspx?RecordID=" & intID.ToString))
                 Assert.Contains("terms.txt", docs.Body)
+                ' Its right-click menu, whose items the list carries out.
+                Assert.Contains("dtPickerContract_DocumentMgr.aspx", docs.Body)
+                Assert.Contains("parent.cmdContextMenu(3)", CrmUser.Ok(u.Session.Get("dtPickerContract_DocumentMgr.aspx")).Body)
                 Dim doc = u.Session.Get("ContractDocumentView.aspx?RecordID=" & intID.ToString & "&SeqNum=1")
                 Assert.Equal("Terms and conditions", doc.Body)
                 Assert.Equal("text/plain", doc.ContentType)
