@@ -10,7 +10,7 @@
     <script type="text/javascript">
         var gRow = null;
         function post() { document.getElementById("txtUpdate").value = "0"; document.Form1.submit(); }
-        function cmdSearch() { document.getElementById("lstPageNum").value = "1"; document.getElementById("txtDir").value = "0"; post(); }
+        function cmdSearch() { var p = document.getElementById("lstPageNum"); if (p) p.value = "1"; document.getElementById("txtDir").value = "0"; post(); }
         function cmdSort(n) { document.getElementById("txtOrderByID").value = n; document.getElementById("txtDir").value = "0"; post(); }
         function cmdPage(intDir) { document.getElementById("txtDir").value = intDir; post(); }
         function cmdRecordClick(row, intID) { if (gRow) gRow.className = ""; gRow = row; row.className = "selected"; }

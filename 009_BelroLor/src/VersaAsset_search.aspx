@@ -11,7 +11,7 @@
     <script type="text/javascript">
         var gRow = null;
         function query(strName) { var m = new RegExp("[?&]" + strName + "=([^&]*)", "i").exec(window.location.search); return m ? decodeURIComponent(m[1]) : ""; }
-        function cmdSearch() { document.getElementById("lstPageNum").value = "1"; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
+        function cmdSearch() { var p = document.getElementById("lstPageNum"); if (p) p.value = "1"; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
         function cmdSort(n) { document.getElementById("txtOrderByID").value = n; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
         function cmdPage(intDir) { document.getElementById("txtDir").value = intDir; document.Form1.submit(); }
         function cmdRecordClick(row, intID) { if (gRow) gRow.className = ""; gRow = row; row.className = "selected"; }

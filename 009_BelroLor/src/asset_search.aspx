@@ -10,7 +10,7 @@
     <title>belroLor - Asset search</title>
     <script type="text/javascript">
         var gRow = null;
-        function cmdSearch() { document.getElementById("lstPageNum").value = "1"; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
+        function cmdSearch() { var p = document.getElementById("lstPageNum"); if (p) p.value = "1"; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
         function cmdSort(n) { document.getElementById("txtOrderByID").value = n; document.getElementById("txtDir").value = "0"; document.Form1.submit(); }
         function cmdPage(intDir) { document.getElementById("txtDir").value = intDir; document.Form1.submit(); }
         function cmdRecordClick(row, intID) {

@@ -24,7 +24,7 @@
             };
             req.send(strData);
         }
-        function destinations() { return document.getElementsByName("lstDestination").length ? document.getElementsByName("lstDestination") : document.querySelectorAll("select[id$='lstDestination']"); }
+        function destinations() { return document.querySelectorAll("select[name$='lstDestination']"); }
         function mappedFields() {
             var a = [], l = destinations();
             for (var i = 0; i < l.length; i++) a.push(l[i].value);
