@@ -194,7 +194,7 @@ Public Class AssetsTests
         Assert.True(r.Status = 200, r.Page & ": " & r.Body)
         Assert.Contains(strTag & "PC<", r.Body)
         Assert.DoesNotContain(strTag & "SW<", r.Body)
-        For Each strPage In {"Inventory_Software_Panels.aspx?clientid=" & intPC, "Inventory_Software.aspx?clientid=" & intPC, "Product_Components_Panels.aspx?productid=" & intProduct, "Product_Components.aspx?clientid=" & intPC & "&productid=" & intProduct}
+        For Each strPage In {"Inventory_Software_Panels.aspx?clientid=" & intPC, "Inventory_Software.aspx?clientid=" & intPC, "Product_Components_Panels.aspx?productid=" & intProduct, "Product_Components.aspx?clientid=" & intPC & "&productid=" & intProduct, "IxvadorAsset_SMS_PC_Software_Licenses.aspx?assetid=" & intPC & "&productid=" & intProduct}
             r = s.Get(strPage)
             Assert.True(r.Status = 200, strPage & ": " & r.Body)
         Next
