@@ -17,10 +17,10 @@
         function cmdPage(intDir) { document.getElementById("txtDir").value = intDir; document.Form1.submit(); }
         function cmdSort(n) { document.getElementById("txtOrderByID").value = n; document.Form1.submit(); }
         function cmdChoose() { window.open("IxvadorAssetmain.aspx?dmode=1", "_blank"); }
-        // IxvadorAssetmain's Apply in choose mode hands the chosen PC here: added by its number.
+        // IxvadorAssetmain's Apply in choose mode hands the chosen PC here: added by its asset ID.
         function cmdApplyAsset(intID, strName) {
-            document.getElementById("lstAssetHandle").value = "5";
-            document.getElementById("txtAssetHandle").value = intID;
+            document.getElementById("lstAssetHandle").value = "1";
+            document.getElementById("txtAssetHandle").value = strName;
             document.getElementById("btnAdd").click();
         }
     </script>
