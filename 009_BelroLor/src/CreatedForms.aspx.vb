@@ -37,7 +37,6 @@ Public Class CreatedForms
 
         strConnect = oGlobalSettings.FCTDSN
         intRegion = oGlobalSettings.Region
-        objDateFormat.Region = intRegion
         Dim objSecurity As New SecurityCheck
         objSecurity.ConnectionString = oGlobalSettings.ConnectionString
         If objSecurity.RunCheck = True Then
@@ -53,6 +52,7 @@ Public Class CreatedForms
         End If
 
         objDateFormat = New DateFormatTools(strConnect)
+        objDateFormat.Region = intRegion
         intPageSize = 10
         intPageSize = oGlobalSettings.PageSize
 

@@ -613,3 +613,28 @@ INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, Paren
 INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMContact.DateEntered', 2, 2, 1, 1)
 INSERT INTO tbl_VCRMSearchableFields (DisplayName, FieldName, FieldTypeID, ParentTypeID, SearchOrder, SearchWithinID) VALUES (0, N'tbl_VCRMContact.LastUpdated', 2, 2, 1, 2)
 GO
+-- Forms and surveys (versaFCT, versaSurvey): the question types their designers offer (formedit.aspx, manage-survey.aspx:
+-- 2 plain text, 3 HTML text, 4 choices, 5 number, 6 currency, 7 date, 8 drop-down list) and the currency formats.
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Yes / No')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Plain Text')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'HTML Text')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Multiple Choice')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Number')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Currency')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Date')
+INSERT INTO tbl_VFCTResponseTypes (ResponseType) VALUES (N'Drop Down List')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Yes / No')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Plain Text')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'HTML Text')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Multiple Choice')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Number')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Currency')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Date')
+INSERT INTO tbl_VSCTResponseTypes (ResponseType) VALUES (N'Drop Down List')
+INSERT INTO tbl_VFCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'United Kingdom', N'', N'£')
+INSERT INTO tbl_VFCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'United States', N'', N'$')
+INSERT INTO tbl_VFCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'Europe', N'', N'€')
+INSERT INTO tbl_VSCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'United Kingdom', N'', N'£')
+INSERT INTO tbl_VSCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'United States', N'', N'$')
+INSERT INTO tbl_VSCTCurrencyFormat (CountryName, PostSymbol, PreSymbol) VALUES (N'Europe', N'', N'€')
+GO

@@ -3877,7 +3877,6 @@ CREATE TABLE [dbo].[tbl_VFCTQuestions] (
 	[QuestionID] int IDENTITY(1,1) NOT NULL PRIMARY KEY,
 	[FormID] int NULL,
 	[Question] nvarchar(max) NULL,
-	[ResponseType] int NULL,
 	[ResponseTypeID] int NULL,
 	[SeqOrder] int NULL,
 	[DateOnly] bit NULL DEFAULT 0,
@@ -3961,7 +3960,6 @@ CREATE TABLE [dbo].[tbl_VSCTQuestions] (
 	[Choices] nvarchar(max) NULL,
 	[FormID] int NULL,
 	[Question] nvarchar(max) NULL,
-	[ResponseType] int NULL,
 	[ResponseTypeID] int NULL,
 	[SeqOrder] int NULL,
 	[DateOnly] bit NULL DEFAULT 0,
@@ -5730,7 +5728,7 @@ BEGIN
 END
 GO
 
--- Adds a question to a form, or changes it when @QuestionID is given; a new question goes last.
+-- Adds a question to a form, or changes it when @QuestionID is one of the form's; a new question goes last.
 CREATE PROCEDURE [dbo].[sp_AddQuestion_ToForm]
 	@FormID int = NULL,
 	@QuestionID int = NULL,
@@ -5757,7 +5755,7 @@ AS
 BEGIN
 	SET NOCOUNT ON
 	DECLARE @SeqOrder int
-	IF ISNULL(@QuestionID, 0) > 0 AND EXISTS (SELECT QuestionID FROM tbl_VFCTQuestions WHERE QuestionID = @QuestionID)
+	IF ISNULL(@QuestionID, 0) > 0 AND EXISTS (SELECT QuestionID FROM tbl_VFCTQuestions WHERE QuestionID = @QuestionID AND FormID = @FormID)
 		UPDATE tbl_VFCTQuestions SET Question = @Question, ResponseTypeID = @ResponseTypeID, DateOnly = @DateOnly, MinValue = @MinValue, MaxValue = @MaxValue,
 			DecimalPlaces = @DecimalPlaces, ShowAsPercent = @ShowAsPercent, CurrencyFormat = @CurrencyFormat, Choices = @Choices, ChoiceFormat = @ChoiceFormat,
 			AdditionalField = @AdditionalField, ResponseStyle = @ResponseStyle, RequiredResponse = @RequiredResponse, ErrorMessage = @ErrorMessage, AllowHTML = @AllowHTML,
@@ -5875,14 +5873,17 @@ BEGIN
 END
 GO
 
--- Questions of a form in their order; without @Admin only the questions of a published form.
+-- Questions of a form in their order (its number, then AddQuestionToForm's fields from QuestionID to UpdatedBy); without @Admin only the questions of a published form.
 CREATE PROCEDURE [dbo].[sp_GetFormQuestions]
 	@FormID int = NULL,
 	@Admin bit = NULL
 AS
 BEGIN
 	SET NOCOUNT ON
-	SELECT Q.* FROM tbl_VFCTQuestions Q INNER JOIN tbl_VFCTForms F ON F.FormID = Q.FormID
+	SELECT Q.FormID, Q.QuestionID, Q.Question, Q.ResponseTypeID, Q.DateOnly, Q.MinValue, Q.MaxValue, Q.DecimalPlaces, Q.ShowAsPercent, Q.CurrencyFormat,
+		Q.Choices, Q.ChoiceFormat, Q.AdditionalField, Q.ResponseStyle, Q.RequiredResponse, Q.ErrorMessage, Q.AllowHTML, Q.MaxCharacters, Q.DefaultValue,
+		Q.CreatedBy, Q.UpdatedBy, Q.SeqOrder
+	FROM tbl_VFCTQuestions Q INNER JOIN tbl_VFCTForms F ON F.FormID = Q.FormID
 	WHERE Q.FormID = @FormID AND (@Admin = 1 OR F.Publish = 1) ORDER BY Q.SeqOrder
 END
 GO

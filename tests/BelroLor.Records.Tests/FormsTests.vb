@@ -1,0 +1,50 @@
+' 009's forms (module 4, J40) over HTTP: the designer's frame (FormMain) and a record's forms (record_forms) stop at
+' the module's gate with no licence key; the form designer (formedit), its service (FormServices.asmx), the forms'
+' list (CreatedForms) and responses (FormResponses) are open to the administrator and tested through them.
+Imports System.Text.RegularExpressions
+
+Partial Public Class RecordsTests
+
+    <Fact>
+    Public Sub Forms_DesignedWithQuestionsReorderedClonedAndDeleted()
+        Dim s = SignedIn()
+        AssertGate(s, "FormMain.aspx", "Module 9")
+        AssertGate(s, "record_forms.aspx?recordtypeid=1&recordid=1", "Module 4")
+        For Each strName In {Unique("Intake"), Unique("Handover")}
+            ' A new form saved, then two questions added to it.
+            Dim edit = s.Get("formedit.aspx")
+            Assert.True(edit.Status = 200, edit.Body)
+            edit = Submit(s, edit, New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "Asked at intake."}, {"chkPublish", "on"}})
+            Assert.True(edit.Status = 200, edit.Body)
+            Dim intFormID = CInt(BelroLorFixture.Scalar("SELECT FormID FROM tbl_VFCTForms WHERE FormName = @p0", strName))
+            Assert.Equal(intFormID.ToString, Field(edit, "hdnFormID"))
+            edit = Submit(s, edit, New Dictionary(Of String, String) From {{"hdnCancelQ", "1"}, {"txtQuestion", "Asset tag?"}, {"selResponseType", "2"}, {"txtMaxChars2", "20"}})
+            edit = Submit(s, edit, New Dictionary(Of String, String) From {{"hdnCancelQ", "1"}, {"txtQuestion", "Colour?"}, {"selResponseType", "4"}, {"txtChoices4", "Red" & vbLf & "Blue"}, {"radChoice", "radRadio"}})
+            Dim ids = Regex.Matches(edit.Body, "CmdEditRecord\((\d+)\)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList
+            Assert.Equal(2, ids.Count)
+            Assert.Equal("RADIO", CStr(BelroLorFixture.Scalar("SELECT ChoiceFormat FROM tbl_VFCTQuestions WHERE QuestionID = @p0", CInt(ids(1)))))
+            ' Reordered through the service, and read back by it as the editor loads a question.
+            Dim moved = s.Send("FormServices.asmx/ChangeQuestionOrder", New Dictionary(Of String, String) From {{"FormID", intFormID.ToString}, {"SeqOrder", ids(1) & "," & ids(0)}})
+            Assert.True(moved.Status = 200, moved.Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT SeqOrder FROM tbl_VFCTQuestions WHERE QuestionID = @p0", CInt(ids(1)))))
+            Dim details = s.Send("FormServices.asmx/GetQuestionDetails", New Dictionary(Of String, String) From {{"FormID", intFormID.ToString}, {"QuestionID", ids(0)}})
+            Assert.Contains("<Question>Asset tag?</Question>", details.Body)
+            ' Cloned from the forms' list with its questions; the first question deleted in the designer.
+            Dim list = s.Get("CreatedForms.aspx")
+            Assert.True(list.Status = 200, list.Body)
+            Assert.Contains("cmdClone(" & intFormID & ",", list.Body)
+            Assert.Equal(302, s.PostBack(list, New Dictionary(Of String, String) From {{"hdnClone", "1"}, {"hdnFormID", intFormID.ToString}}).Status)
+            Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VFCTQuestions q JOIN tbl_VFCTForms f ON f.FormID = q.FormID WHERE f.FormName = @p0 AND f.FormID <> @p1", strName, intFormID)))
+            Submit(s, s.Get("formedit.aspx?FormID=" & intFormID), New Dictionary(Of String, String) From {{"hdnCancelQ", "2"}, {"hdnQuestionID", ids(1)}})
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT SeqOrder FROM tbl_VFCTQuestions WHERE QuestionID = @p0", CInt(ids(0)))))
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VFCTQuestions WHERE FormID = @p0", intFormID)))
+            ' Its responses: none yet.
+            Dim responses = s.Get("FormResponses.aspx?formid=" & intFormID)
+            Assert.True(responses.Status = 200, responses.Body)
+            Assert.Contains("No Records To Display", responses.Body)
+        Next
+        ' A form that is not there says so.
+        Assert.Contains("Error retrieving form details", s.Get("formedit.aspx?FormID=999999").Body)
+    End Sub
+
+End Class
