@@ -10,14 +10,7 @@ Public Class AssetsTests
     Public Sub New(fx As BelroLorFixture)
         Assert.True(fx.StartError Is Nothing, fx.StartError)
         _intAdminID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin"))
-        BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
     End Sub
-
-    Private Function SignedIn() As BelroLorSession
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
-        Return s
-    End Function
 
     ' A page of module 5 without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming it.
     Private Shared Sub AssertGate(s As BelroLorSession, strPage As String)
