@@ -15,51 +15,6 @@ Partial Public Class CallsTests
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
     End Sub
 
-    ' A session signed in as the administrator.
-    Private Function SignedIn() As BelroLorSession
-        Dim s As New BelroLorSession
-        Assert.Equal(302, s.SignIn("admin", "admin").Status)
-        Return s
-    End Function
-
-    Private Shared Function Field(r As BelroLorSession.Reply, strName As String) As String
-        Dim m = Regex.Match(r.Body, "<input[^>]*name=""" & strName & """[^>]*>")
-        Return Net.WebUtility.HtmlDecode(Regex.Match(m.Value, "value=""([^""]*)""").Groups(1).Value)
-    End Function
-
-    ' Posts a page's form as a browser does: every enabled input (hidden, text, checked boxes), each select's
-    ' selected option (else its first), each text area; then the given fields.
-    Private Shared Function Submit(s As BelroLorSession, r As BelroLorSession.Reply, fields As Dictionary(Of String, String)) As BelroLorSession.Reply
-        Dim form As New Dictionary(Of String, String)
-        Dim dec = Function(v As String) Net.WebUtility.HtmlDecode(v)
-        Dim attr = Function(tag As String, a As String) Regex.Match(tag, "\s" & a & "=""([^""]*)""").Groups(1).Value
-        For Each m As Match In Regex.Matches(r.Body, "<input[^>]*>")
-            Dim strName = attr(m.Value, "name"), strType = attr(m.Value, "type").ToLower
-            If strName = "" OrElse m.Value.Contains("disabled=") Then Continue For
-            If strType = "checkbox" OrElse strType = "radio" Then
-                If m.Value.Contains("checked=") Then form(strName) = If(attr(m.Value, "value") = "", "on", dec(attr(m.Value, "value")))
-            ElseIf strType <> "button" AndAlso strType <> "submit" AndAlso strType <> "file" AndAlso strType <> "image" Then
-                form(strName) = dec(attr(m.Value, "value"))
-            End If
-        Next
-        For Each m As Match In Regex.Matches(r.Body, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
-            Dim strName = attr(m.Groups(1).Value, "name")
-            If strName = "" OrElse m.Groups(1).Value.Contains("disabled=") Then Continue For
-            Dim opts = Regex.Matches(m.Groups(2).Value, "<option([^>]*)>")
-            If opts.Count = 0 Then Continue For
-            Dim sel = opts.Cast(Of Match).FirstOrDefault(Function(o) o.Value.Contains("selected="))
-            form(strName) = dec(attr(If(sel, opts(0)).Groups(1).Value, "value"))
-        Next
-        For Each m As Match In Regex.Matches(r.Body, "<textarea([^>]*)>(.*?)</textarea>", RegexOptions.Singleline)
-            Dim strName = attr(m.Groups(1).Value, "name")
-            If strName <> "" Then form(strName) = dec(m.Groups(2).Value)
-        Next
-        For Each kv In fields
-            form(kv.Key) = kv.Value
-        Next
-        Return s.Send(r.Page, form)
-    End Function
-
     ' Logs a call on manage_call_rich.aspx as the form posts it (save mode 2: save and close, which leaves it
     ' unlocked; 1: save and stay, the form reloads with the call locked to the user); gives the call's ID.
     Private Function LogCall(s As BelroLorSession, strSubject As String, Optional intSaveMode As Integer = 2, Optional strSkillGroup As String = "1",
