@@ -14,15 +14,6 @@ Public Class ProblemsTests
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
     End Sub
 
-    ' A page of a module without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming the module.
-    Private Shared Sub AssertGate(s As BelroLorSession, strPage As String, strModule As String)
-        Dim r = s.Get(strPage)
-        Assert.True(r.Status = 302 AndAlso r.Location.Contains("LicenseRestriction.aspx"), strPage & ": " & r.Status & " " & r.Body)
-        Dim gate = s.Follow(r)
-        Assert.Equal(200, gate.Status)
-        Assert.Contains("The " & strModule & " module is not included", gate.Body)
-    End Sub
-
     <Fact>
     Public Sub ApprovalPolicies_AddEditCheckConflict_BehindTheChangeRequestGate()
         Dim s = SignedIn()

@@ -13,18 +13,11 @@ Public Class SchedulingTests
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", "admin")
     End Sub
 
-    ' A page of module 3 without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming it.
-    Private Shared Sub AssertGate(s As BelroLorSession, strPage As String)
-        Dim r = s.Get(strPage)
-        Assert.True(r.Status = 302 AndAlso r.Location.Contains("LicenseRestriction.aspx?moduleid=3"), strPage & ": " & r.Status & " " & r.Body)
-        Assert.Contains("The Scheduling module is not included", s.Follow(r).Body)
-    End Sub
-
     <Fact>
     Public Sub CallSchedules_PagesReachTheSchedulingGate()
         Dim s = SignedIn()
         For Each strPage In {"schedulemain.aspx", "schedule_list.aspx?alpha=27", "schedule.aspx?scheduleid=0"}
-            AssertGate(s, strPage)
+            AssertGate(s, strPage, "Scheduling", 3)
         Next
     End Sub
 
@@ -57,6 +50,6 @@ Public Class SchedulingTests
         Assert.DoesNotContain("Weekly " & strTag, d.Body)
         Assert.Contains("Monthly " & strTag, d.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ReportSchedules WHERE ScheduleID = @p0", intWeekly)))
-        AssertGate(s, "reporting_schedule.aspx?scheduleid=" & intMonthly.ToString)
+        AssertGate(s, "reporting_schedule.aspx?scheduleid=" & intMonthly.ToString, "Scheduling", 3)
     End Sub
 End Class

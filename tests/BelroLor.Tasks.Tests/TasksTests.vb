@@ -14,15 +14,6 @@ Public Class TasksTests
         BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", _intAdminID)
     End Sub
 
-    ' A page of module 6 without a licence key: it compiles and sends the user to LicenseRestriction.aspx naming the module.
-    Private Shared Sub AssertGate(s As BelroLorSession, strPage As String)
-        Dim r = s.Get(strPage)
-        Assert.True(r.Status = 302 AndAlso r.Location.Contains("LicenseRestriction.aspx"), strPage & ": " & r.Status & " " & r.Body)
-        Dim gate = s.Follow(r)
-        Assert.Equal(200, gate.Status)
-        Assert.Contains("The Tasks module is not included", gate.Body)
-    End Sub
-
     ' A record of type 1 (call), 4 (problem) or 8 (change request) in queue 1, numbered as the record forms number them.
     Private Shared Function NewRecord(intRecordTypeID As Integer, strSubject As String) As Integer
         Dim oTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
@@ -69,12 +60,12 @@ Public Class TasksTests
         Dim s = SignedIn()
         Dim intCallID = NewRecord(1, "Printer jam " & Guid.NewGuid.ToString("N").Substring(0, 6))
         Dim intProblemID = NewRecord(4, "Printers jam")
-        AssertGate(s, "manage_action_rich.aspx?recordid=" & intCallID & "&recordtypeid=1")
-        AssertGate(s, "call_actions.aspx?callid=" & intCallID)
-        AssertGate(s, "tasks.aspx?recordid=" & intProblemID & "&recordtypeid=4")
+        AssertGate(s, "manage_action_rich.aspx?recordid=" & intCallID & "&recordtypeid=1", "Tasks")
+        AssertGate(s, "call_actions.aspx?callid=" & intCallID, "Tasks")
+        AssertGate(s, "tasks.aspx?recordid=" & intProblemID & "&recordtypeid=4", "Tasks")
         For Each rec In {Tuple.Create(intCallID, 1), Tuple.Create(intProblemID, 4)}
             Dim oTask = NewTask(rec.Item1, rec.Item2, "Drum " & rec.Item2)
-            AssertGate(s, "manage_action_rich.aspx?taskid=" & oTask.TaskID)
+            AssertGate(s, "manage_action_rich.aspx?taskid=" & oTask.TaskID, "Tasks")
             Dim pane = s.Get("ActionReadingPane.aspx?taskid=" & oTask.TaskID)
             Assert.True(pane.Status = 200, pane.Body)
             Assert.Contains("Task " & oTask.TaskID & ": Drum " & rec.Item2, pane.Body)
@@ -182,11 +173,11 @@ Public Class TasksTests
         Assert.Contains("<PercentComplete>50</PercentComplete>", xml.Body)
         s.Get("actiontemplate_list.aspx?del=1&templateid=" & ids(1))
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ActionTemplates WHERE TemplateID = @p0", ids(1))))
-        AssertGate(s, "manage_action_rich.aspx?templateid=" & ids(0))
+        AssertGate(s, "manage_action_rich.aspx?templateid=" & ids(0), "Tasks")
 
         ' On a call template (as its task tab adds it), the task is dated 1 day after the call is logged, due 2 hours later.
         BelroLorFixture.Scalar("INSERT INTO tbl_RecordTemplatesActions (TemplateID, RecordTypeID, ActionTemplateID, InstanceID) VALUES (1, 1, @p0, 1)", ids(0))
-        AssertGate(s, "tasks.aspx?templateid=1&recordtypeid=1")
+        AssertGate(s, "tasks.aspx?templateid=1&recordtypeid=1", "Tasks")
         Dim dates = s.Get("actiontemplate_duedate.aspx?templateid=1&recordtypeid=1&actiontemplateid=" & ids(0) & "&instanceid=1")
         Assert.True(dates.Status = 200, dates.Body)
         Dim saved = Submit(s, dates, New Dictionary(Of String, String) From {{"lstLoggedRelativeTo", "1"}, {"lstLoggedSign", "1"}, {"lstLoggedDays", "1"},

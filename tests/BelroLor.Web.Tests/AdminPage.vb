@@ -12,6 +12,17 @@ Public Module AdminPage
         Return s
     End Function
 
+    ''' <summary>A page of a module without a licence key: it compiles and sends the user to LicenseRestriction.aspx
+    ''' (for that module ID where one is given), which names the module.</summary>
+    Public Sub AssertGate(s As BelroLorSession, strPage As String, strModule As String, Optional intModuleID As Integer = 0)
+        Dim r = s.Get(strPage)
+        Dim strGate = "LicenseRestriction.aspx" & If(intModuleID = 0, "", "?moduleid=" & intModuleID.ToString)
+        Assert.True(r.Status = 302 AndAlso r.Location.Contains(strGate), strPage & ": " & r.Status & " " & r.Body)
+        Dim gate = s.Follow(r)
+        Assert.Equal(200, gate.Status)
+        Assert.Contains("The " & strModule & " module is not included", gate.Body)
+    End Sub
+
     ''' <summary>Opens a page, asserting it answers 200 (the error page's text otherwise).</summary>
     Public Function Open(s As BelroLorSession, strPage As String) As BelroLorSession.Reply
         Return Ok(s.Get(strPage))
