@@ -66,7 +66,7 @@ Public Class crm_report_list
         If blnAccess = False Then
             ' *** Redirect
             objSecurityCheck = Nothing
-            Server.Transfer("../../crm_denied.aspx")
+            Server.Transfer("crm_denied.aspx")
         End If             ' *** Access Check
 
         ' *** Check if page has been posted back

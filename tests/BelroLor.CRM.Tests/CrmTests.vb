@@ -478,7 +478,9 @@ Public Class CrmTests
                 "VALUES (@p0, N'Calls & contacts', N'<Report />', 1, 2, 1, @p1, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, u.UserID))
             Try
                 ' A user who may run no reports is refused the list.
-                Assert.DoesNotContain(strName, u.Session.Get("crm_report_list.aspx?alpha=26").Body)
+                Dim denied = CrmUser.Ok(u.Session.Get("crm_report_list.aspx?alpha=26"))
+                Assert.DoesNotContain(strName, denied.Body)
+                Assert.Contains("mailto:", denied.Body)
                 BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
                 Dim ss As New BelroLorSession
                 Assert.Equal(302, ss.SignIn(u.Username, "pw-" & u.Username).Status)
