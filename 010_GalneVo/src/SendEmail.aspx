@@ -26,7 +26,7 @@
         <input type="hidden" id="updateguid" runat="server" />
         <input type="hidden" id="txtHTMLDocument" runat="server" />
         <vm:versaMenu ID="MB1_" runat="server" xmlsrc="portal_menu.xml" />
-        <h3><%# Literaltitle.Text %></h3>
+        <h3><%= Literaltitle.Text %></h3>
         <table>
             <tr>
                 <td id="tdButtonSend" runat="server"><div id="divButtonSend" runat="server"><input type="button" id="btnSubmit" runat="server" value="Send" onclick="cmdSend();" /></div></td>

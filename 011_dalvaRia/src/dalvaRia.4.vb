@@ -564,7 +564,7 @@ Partial Public Class dalvaRia
 
                     If intApplyDefaultQueue <> 1 And Not blnRedirect Then
                         If intMailboxQueueID <> 0 Then
-                            If intMailboxQueueIndex > 0 Then
+                            If intMailboxQueueIndex <> -1 Then
                                 intQueueIndex = intMailboxQueueIndex
                                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Multi Mailbox Enabled. New Calls Will Be Mapped To The Default Queue Of The Mailbox.")
                             End If
@@ -1036,6 +1036,7 @@ Partial Public Class dalvaRia
                 intActionID = oTaskDetails1.Update_TaskAuditLog(intTaskID, oTaskDetails1.RecordID, oTaskDetails1.RecordTypeID, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
                                                         strSubject, strBody_New, "", 0, 0, intNotify, 1)
 
+                Process_Attachments(objMail, intSiteID, intTaskID, 2, intActionID, strTempAttFolder)
                 ' Look for tasks and task updates in the email body if tasks via email
                 ' has been enabled
 

@@ -139,6 +139,25 @@ Public Class MailInTests
     End Sub
 
     <Fact>
+    Public Sub ReplyToATask_KeepsItsFilesUnderTheTaskUpdate()
+        Dim intTaskID = 81010
+        MailInHost.Run("INSERT INTO tbl_Actions (TaskID, SiteID, RecordID, RecordTypeID, ActionStatusID) VALUES (@id, 1, 80001, 1, 1)", New SqlParameter("@id", intTaskID))
+        Dim msg = MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, "RE: Task [TASK:" & intTaskID & "]", "Logs attached.")
+        Dim builder As New BodyBuilder With {.TextBody = "Logs attached."}
+        builder.Attachments.Add("first.log", System.Text.Encoding.UTF8.GetBytes("one"), New ContentType("text", "plain"))
+        builder.Attachments.Add("second.log", System.Text.Encoding.UTF8.GetBytes("two"), New ContentType("text", "plain"))
+        msg.Body = builder.ToMessageBody()
+        MailInHost.Deliver(msg)
+
+        TickLicensed()
+
+        Dim intActionCount = CInt(MailInHost.Scalar("SELECT ActionCount FROM tbl_ActionAudit WHERE TaskID = @id AND ActionID = 76", New SqlParameter("@id", intTaskID)))
+        Dim dt = MailInHost.Rows("SELECT FileName FROM tbl_ActionAuditAttach WHERE TaskID = @id AND ActionCount = @a ORDER BY SeqNum",
+                                 New SqlParameter("@id", intTaskID), New SqlParameter("@a", intActionCount))
+        Assert.Equal({"first.log", "second.log"}, dt.Rows.Cast(Of DataRow).Select(Function(r) CStr(r("FileName"))))
+    End Sub
+
+    <Fact>
     Public Sub XmlMail_CreatesACallFromItsData()
         Dim strSubject = Unique("Logged from the web form")
         Dim strBody = "Form data follows" & vbCrLf & "{LogCall}{CallData}{SiteID}1{/SiteID}{QueueID}" & MailInHost.BillingQueueID & "{/QueueID}{CallStatusID}1{/CallStatusID}" &
@@ -200,6 +219,23 @@ Public Class MailInTests
 
         Assert.Equal(MailInHost.BillingQueueID, CInt(CallBySubject(strSubject)("QueueID")))
         Assert.Equal(0, MailInHost.Waiting())
+    End Sub
+
+    <Fact>
+    Public Sub WithSeveralMailboxes_MailInTheFirstQueuesMailboxGoesToThatQueue()
+        ' QueueID 1, the Service Desk of a new database, is the first row of the queues the service reads
+        MailInHost.Run("UPDATE tbl_MailBoxes SET MailboxQueueID = 1")
+        Try
+            Dim strSubject = Unique("Mailbox of the service desk")
+            MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, strSubject, "Hello desk."))
+
+            MailInService.Licensed(True)
+            _multi.Tick()
+
+            Assert.Equal(1, CInt(CallBySubject(strSubject)("QueueID")))
+        Finally
+            MailInHost.Run("UPDATE tbl_MailBoxes SET MailboxQueueID = @q", New SqlParameter("@q", MailInHost.BillingQueueID))
+        End Try
     End Sub
 
     <Fact>

@@ -102,6 +102,17 @@ Public Class PortalTests
     End Sub
 
     <Fact>
+    Public Sub NewCallAndReplyWindows_ShowTheirHeading()
+        NewClient("hal" & _tag, "pw-" & _tag, "hal" & _tag & "@portal.example")
+        Dim intOwn = NewCall("hal" & _tag & "@portal.example", "Disk full " & _tag, "drive C")
+        Dim s As New PortalSession
+        Assert.Equal(302, LogOn(s, "hal" & _tag, "pw-" & _tag).Status)
+
+        Assert.Contains("<h3>Log A New ", s.Get("SendEmail.aspx").Body)
+        Assert.Contains("<h3>Reply To An Existing ", s.Get("SendEmail.aspx?callid=" & intOwn).Body)
+    End Sub
+
+    <Fact>
     Public Sub MenuItems_CallFunctionsOfThePageThatShowsThem()
         NewClient("gil" & _tag, "pw-" & _tag, "gil" & _tag & "@portal.example")
         Dim s As New PortalSession
