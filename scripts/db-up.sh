@@ -47,8 +47,12 @@ else
 fi
 
 PSQL="$PGBIN/psql -h $PGDIR -p $PGPORT -U postgres -X -q -v ON_ERROR_STOP=1"
-if [ "$(as_pg $PSQL -d postgres -tAc "select 1 from pg_database where datname='sqlserver'")" != 1 ]; then
-  as_pg $PSQL -d postgres -c "create database sqlserver"
+# ICU's root collation orders text as SQL Server's default collation does: punctuation ("{ Select Below }") first.
+# A database made by an earlier db-up with the C collation is made anew (run db-create.sh again).
+PROVIDER=$(as_pg $PSQL -d postgres -tAc "select datlocprovider from pg_database where datname='sqlserver'")
+if [ "$PROVIDER" != i ]; then
+  [ -z "$PROVIDER" ] || as_pg $PSQL -d postgres -c "drop database sqlserver with (force)"
+  as_pg $PSQL -d postgres -c "create database sqlserver template template0 locale_provider icu icu_locale 'und'"
 fi
 as_pg $PSQL -d postgres -v pw="$SAPW" <<'SQL'
 select format('create role sa login password %L', :'pw') where not exists (select 1 from pg_roles where rolname = 'sa') \gexec

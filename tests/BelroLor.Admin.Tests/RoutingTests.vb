@@ -45,6 +45,10 @@ Public Class RoutingTests
         Dim s = SignedIn()
         Assert.Contains("tagroutingrule_list.aspx", Open(s, "tagroutingrulemain.aspx").Body)
         Dim r = Open(s, "tagroute_rule.aspx")
+        ' a new rule's templates show the placeholder, which sorts before the templates' names as in SQL Server
+        For Each strList In {"lstCallTemplate", "lstTaskTemplate"}
+            Assert.Matches("name=""" & strList & """[^>]*>\s*<option (selected=""selected"" )?value=""0"">{ Select Below }<", r.Body)
+        Next
         ' a task added before the rule is saved is not kept
         r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtName", _strName}, {"btnAddTask", "Add task"}, {"txtTaskTagStart", "[T]"}, {"txtTaskTagEnd", "[/T]"}, {"lstTaskTemplate", "1"}, {"lstTaskRelativeTo", "1"}, {"txtTaskRelativeTime", "3600"}}))
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_TagRoutingRules WHERE TagRoutingName = @p0", _strName))
@@ -52,6 +56,7 @@ Public Class RoutingTests
         Dim intID = Int("SELECT TagRoutingID FROM tbl_TagRoutingRules WHERE TagRoutingName = @p0", _strName)
         Assert.Equal(intID.ToString, Field(r, "hdnRuleID"))
         r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnSave", ""}, {"btnAddTask", "Add task"}, {"txtTaskTagStart", "[T]"}, {"txtTaskTagEnd", "[/T]"}, {"lstTaskTemplate", "1"}, {"lstTaskRelativeTo", "2"}, {"txtTaskRelativeTime", "3600"}}))
+        Assert.Matches("name=""lstTaskTemplate""[^>]*>\s*<option selected=""selected"" value=""0"">{ Select Below }<", r.Body)
         Dim strXml = Str("SELECT TagRoutingData FROM tbl_TagRoutingRules WHERE TagRoutingID = @p0", intID)
         Assert.Contains("<Tag>[VIP]</Tag>", strXml)
         Assert.Contains("<CallTemplate>1</CallTemplate>", strXml)

@@ -356,13 +356,13 @@ Public Class StandInTests
             End Using
             ' a list concatenated with FOR XML PATH('')
             Assert.Equal("High,Low,Medium", Scalar(c, "SELECT SUBSTRING((SELECT ',' + Risk AS [text()] FROM tbl_Risk ORDER BY Risk FOR XML PATH('')), 2, 1000)"))
-            ' key/value lists with UNION, a temporary table
+            ' key/value lists with UNION (punctuation sorts before letters, as in SQL Server), a temporary table
             Dim t As New DataTable()
             Using da As New SqlDataAdapter("SELECT RiskID AS [Key], Risk AS [Value] FROM tbl_Risk UNION SELECT 0 As [Key], '{ Any }' As [Value] ORDER BY [Value]", c)
                 da.Fill(t)
             End Using
             Assert.Equal("Key", t.Columns(0).ColumnName)
-            Assert.Equal(New String() {"High", "Low", "Medium", "{ Any }"}, t.Rows.Cast(Of DataRow)().Select(Function(row) CStr(row("Value"))).ToArray())
+            Assert.Equal(New String() {"{ Any }", "High", "Low", "Medium"}, t.Rows.Cast(Of DataRow)().Select(Function(row) CStr(row("Value"))).ToArray())
             Assert.Equal(2, CInt(Scalar(c, "SELECT RiskID INTO #Active FROM tbl_Risk WHERE Active = 1; SELECT COUNT(*) FROM #Active")))
             Assert.Equal(True, Scalar(c, "SELECT 1 AS Active, -1 AS RiskID UNION SELECT Active, RiskID FROM tbl_Risk ORDER BY RiskID"))
             ' INSERT without a column list leaves out the identity column; INTO and FROM are optional
