@@ -21,8 +21,8 @@
         <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgAttachment" runat="server" /></ItemTemplate></asp:TemplateColumn>
         <asp:BoundColumn DataField="TaskID" />
         <asp:BoundColumn DataField="ActionTitle" />
-        <asp:BoundColumn DataField="ActionStatus" />
-        <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Trim(DataBinder.Eval(Container.DataItem, "AssignedToFirstName") & " " & DataBinder.Eval(Container.DataItem, "AssignedToLastName"))) %></ItemTemplate></asp:TemplateColumn>
+        <asp:BoundColumn DataField="RecordStatus" />
+        <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Trim(DataBinder.Eval(Container.DataItem, "CFN") & " " & DataBinder.Eval(Container.DataItem, "CLN"))) %></ItemTemplate></asp:TemplateColumn>
         <asp:TemplateColumn><ItemTemplate><asp:Label ID="datedue" runat="server" /></ItemTemplate></asp:TemplateColumn>
     </Columns>
 </asp:DataGrid>

@@ -297,6 +297,29 @@ Partial Public Class RecordsTests
     End Sub
 
     <Fact>
+    Public Sub ImageLibrary_JpegAndPngLinks_ListTheirPictures()
+        Dim s = SignedIn()
+        ' A JPEG and a PNG in a folder of their own, with the content types the library keeps.
+        Dim intLevelID = New Random().Next(100000, 999999)
+        Dim strJpeg = Unique("photo") & ".jpg", strPng = Unique("logo") & ".png"
+        For Each pic In {({strJpeg, "image/jpeg"}), ({strPng, "image/png"})}
+            BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, Title, ImageName, ContentType, ImageSize, ImageWidth, ImageHeight, Publish, DateEntered, LastUpdated) VALUES (1, 0, @p0, @p1, @p1, @p2, 2048, 40, 20, 1, GETDATE(), GETDATE())", intLevelID, pic(0), pic(1))
+        Next
+        Dim top = s.Get("imagelisting.aspx")
+        Assert.True(top.Status = 200, top.Body)
+        ' The JPEG link (CmdType(1)) lists the JPEG, the PNG link (CmdType(3)) the PNG.
+        Dim jpeg = Submit(s, top, New Dictionary(Of String, String) From {{"hdnLevelID", intLevelID.ToString}, {"hdnTypeID", "1"}})
+        Assert.True(jpeg.Status = 200, jpeg.Body)
+        Assert.Contains(strJpeg, jpeg.Body)
+        Assert.DoesNotContain(strPng, jpeg.Body)
+        Dim png = Submit(s, top, New Dictionary(Of String, String) From {{"hdnLevelID", intLevelID.ToString}, {"hdnTypeID", "3"}})
+        Assert.True(png.Status = 200, png.Body)
+        Assert.Contains(strPng, png.Body)
+        Assert.DoesNotContain(strJpeg, png.Body)
+        BelroLorFixture.Scalar("DELETE FROM tbl_Images WHERE LinkedID = @p0", intLevelID)
+    End Sub
+
+    <Fact>
     Public Sub RecordLinks_AddAndRemove_BothDirections()
         Dim s = SignedIn()
         Dim intCallA = LogCall(s, Unique("Link A"), _intAdminID)

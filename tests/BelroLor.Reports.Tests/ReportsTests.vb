@@ -358,4 +358,32 @@ Public Class ReportsTests
         Dim intUserLoad = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 7)", _intAdminID))
         Assert.Matches("<td>System Administrator</td>\s*<td>" & intUserLoad.ToString & "</td>", cl.Body)
     End Sub
+
+    <Fact>
+    Public Sub Dashboard_MyHome_ListsMyOpenTasks()
+        Dim s = SignedIn()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, "Laptop swap " & strTag, "Swap the laptop of desk 7.")
+        ' Two tasks of the call assigned to the administrator (by e-mail): one open, one completed.
+        Dim strInsert = "INSERT INTO tbl_Actions (TaskID, RecordID, RecordTypeID, ActionTitle, ActionStatusID, DateEntered, AssignedToEmail) " &
+            "SELECT ISNULL(MAX(TaskID), 0) + 1, @p0, 1, @p1, @p2, GETDATE(), (SELECT Email FROM tbl_Users WHERE UserID = @p3) FROM tbl_Actions"
+        BelroLorFixture.Scalar(strInsert, intCallID, "Copy profile " & strTag, 3, _intAdminID)
+        BelroLorFixture.Scalar(strInsert, intCallID, "Order laptop " & strTag, 1, _intAdminID)
+        ' My summary's task list: the open task only.
+        Dim r = s.Get("Dashboard.aspx?pagemode=1&recordtypeid=1")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("Copy profile " & strTag, r.Body)
+        Assert.DoesNotContain("Order laptop " & strTag, r.Body)
+    End Sub
+
+    <Fact>
+    Public Sub Dashboard_MyQueues_ShowsAnUnassignedCallOfMyQueue()
+        Dim s = SignedIn()
+        Dim strSubject = "Unassigned call " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intCallID = LogCall(s, strSubject, "Logged to the Service Desk queue, assigned to no one.")
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET UserID = 0 WHERE CallID = @p0", intCallID)
+        Dim r = s.Get("Dashboard.aspx?pagemode=3&recordtypeid=1&sortbyid=-10")
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains(strSubject, r.Body)
+    End Sub
 End Class

@@ -176,16 +176,18 @@ Public Class ScriptSetTests
         End Using
     End Sub
 
-    ''' <summary>sp_Call_Search_By_Page applies the search page's condition on vew_CallAndAuditDetails.</summary>
+    ''' <summary>sp_Call_Search_By_Page applies the search page's condition on vew_CallAndAuditDetails and its status
+    ''' codes: 100 (Current, the page's default) the open calls, 101 (Doesn't Matter) any.</summary>
     <Fact>
-    Public Sub CallSearchAppliesTheFilterOfTheSearchPage()
+    Public Sub CallSearchAppliesTheFilterAndStatusOfTheSearchPage()
         Using c = _db.Open()
             Dim intCallID = NewCall(c, 903, 1, "Printer on fire")
+            NewCall(c, 903, 3, "Printer fixed")
             NewCall(c, 903, 1, "Mouse broken")
             Using cmd As New SqlCommand("sp_Call_Search_By_Page", c)
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.Parameters.Add("@Filter", SqlDbType.NVarChar).Value = "(vew_CallAndAuditDetails.Subject Like '%printer%') AND (vew_CallAndAuditDetails.QueueID = 903) "
-                cmd.Parameters.Add("@ReqStatusID", SqlDbType.Int).Value = 0
+                cmd.Parameters.Add("@ReqStatusID", SqlDbType.Int).Value = 100
                 cmd.Parameters.Add("@SortBy", SqlDbType.Int).Value = 1
                 cmd.Parameters.Add("@SortOrder", SqlDbType.Int).Value = 0
                 cmd.Parameters.Add("@CurrentPage", SqlDbType.Int).Value = 1
@@ -200,6 +202,9 @@ Public Class ScriptSetTests
                 End Using
                 Assert.Equal(1, CInt(cmd.Parameters("@TotalRecords").Value))
                 Assert.Equal(intCallID, CInt(dt.Rows(0)("RecordID")))
+                cmd.Parameters("@ReqStatusID").Value = 101
+                cmd.ExecuteNonQuery()
+                Assert.Equal(2, CInt(cmd.Parameters("@TotalRecords").Value))
             End Using
         End Using
     End Sub
