@@ -114,12 +114,14 @@ Partial Public Class ixvadorContaxImport
         Try
             '// Variable Declarations
             Dim dbExcel As OleDbConnection
+            '// The string passes OleDbConnectionStringBuilder first: where OleDb is not implemented (Mono) that throws
+            '// before a connection is half made, whose finalizer would throw again and end the site's process.
             If strExcelFile.Substring(strExcelFile.LastIndexOf(".")).ToLower = ".xlsx" Then
                 '// This is the connection string for when an Excel file is open.
-                dbExcel = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 12.0 Xml;HDR=YES;IMEX=1;""")
+                dbExcel = New OleDbConnection(New OleDbConnectionStringBuilder("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 12.0 Xml;HDR=YES;IMEX=1;""").ConnectionString)
             Else
                 '// This is the connection string for when an Excel file is open.
-                dbExcel = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 8.0;HDR=YES;IMEX=1;""")
+                dbExcel = New OleDbConnection(New OleDbConnectionStringBuilder("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 8.0;HDR=YES;IMEX=1;""").ConnectionString)
             End If
             _strMSExcelSheetName = txtSheetName.Value
             Dim strSQL As String = String.Empty

@@ -100,10 +100,12 @@ Public Class KeysetImport
         Dim intRowCount As Integer
 
         Try
+            ' The string passes OleDbConnectionStringBuilder first: where OleDb is not implemented (Mono) that throws
+            ' before a connection is half made, whose finalizer would throw again and end the site's process.
             If (strExcelFile.Substring(strExcelFile.LastIndexOf(".")).ToLower = ".xlsx") Then
-                da = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 12.0 Xml;HDR=YES;IMEX=1;""")
+                da = New System.Data.OleDb.OleDbConnection(New System.Data.OleDb.OleDbConnectionStringBuilder("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 12.0 Xml;HDR=YES;IMEX=1;""").ConnectionString)
             Else
-                da = New System.Data.OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 8.0;HDR=YES;IMEX=1;""")
+                da = New System.Data.OleDb.OleDbConnection(New System.Data.OleDb.OleDbConnectionStringBuilder("Provider=Microsoft.ACE.OLEDB.12.0; Data Source= " & strExcelFile & ";Extended Properties=""Excel 8.0;HDR=YES;IMEX=1;""").ConnectionString)
             End If
 
             _strMSExcelSheetName = txtSheetName.Value

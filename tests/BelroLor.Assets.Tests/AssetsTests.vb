@@ -194,7 +194,9 @@ Public Class AssetsTests
     End Sub
 
     ' J37: the three import pages open; a column map is saved and loaded through each mapping service and listed by
-    ' the pages; an Excel preview goes through OleDb's ACE provider, which is not here: the page reports its error.
+    ' the pages; an Excel preview goes through OleDb's ACE provider, which is not here: the page reports its error. Mono has
+    ' no OleDb, whose half-made connection would throw from its finalizer after a garbage collection (the big sheets bring
+    ' them on) and end the site: it outlives three previews a page.
     <Fact>
     Public Sub ExcelImports()
         Dim s = SignedIn()
@@ -216,10 +218,15 @@ Public Class AssetsTests
         Assert.Equal(200, s.Get("versaAssetsViewLog.aspx").Status)
         Assert.Equal(200, s.Get("versaContaxViewLog.aspx").Status)
 
-        Dim strBody As String = ""
-        Dim page = s.Get("versaAssetsImport.aspx")
-        Assert.Equal(200, Upload(s, page, "assets.xlsx", Text.Encoding.ASCII.GetBytes("PK not a workbook"), New Dictionary(Of String, String) From {{"hdnPreview", "1"}, {"txtSheetName", "Sheet1"}}, strBody))
-        Assert.Contains("An error has occurred during loading of Excel file.", Net.WebUtility.HtmlDecode(strBody))
+        For intRound = 1 To 3
+            For Each strPage In {"versaAssetsImport.aspx", "ixvadorContaxImport.aspx", "keysetImport.aspx"}
+                Dim strBody As String = ""
+                Assert.Equal(200, Upload(s, s.Get(strPage), "sheet.xlsx", New Byte(6 * 1024 * 1024) {}, New Dictionary(Of String, String) From {{"hdnPreview", "1"}, {"txtSheetName", "Sheet1"}}, strBody))
+                Assert.Contains("An error has occurred during loading of Excel file.", Net.WebUtility.HtmlDecode(strBody))
+            Next
+        Next
+        Threading.Thread.Sleep(2000)
+        Assert.Equal(200, s.Get("keysetImport.aspx").Status)
     End Sub
 
     ' manage_VersaAsset's save: a new asset gets the next number; an existing one is read back first and its changes
