@@ -6,10 +6,13 @@
         Dim intModuleID As Integer
         Integer.TryParse(Request.QueryString("moduleid"), intModuleID)
         Select Case intModuleID
+            Case 2 : Return "Routing"
             Case 3 : Return "Scheduling"
+            Case 4 : Return "Forms"
             Case 5 : Return "Assets"
             Case 6 : Return "Tasks"
             Case 8 : Return "Knowledge Base"
+            Case 9 : Return "Form Builder"
             Case 10 : Return "VERSAtrak"
             Case 11 : Return "VERSAsheet"
             Case 12 : Return "Problems"

@@ -9,7 +9,7 @@
     <HeaderTemplate><table class="grid" id="tblCallsLite"><tr><th>#</th><th>Subject</th><th>Status</th><th>Priority</th><th>Requester</th><th>Due</th></tr></HeaderTemplate>
     <ItemTemplate>
         <tr onclick="window.location='manage_call_lite.aspx?callid=<%# Eval("CallID") %>';" style="cursor:pointer">
-            <td><a href="manage_call_lite.aspx?callid=<%# Eval("CallID") %>"><%# Eval("CallID") %></a></td>
+            <td><a href="manage_call_lite.aspx?callid=<%# Eval("CallID") %>" onclick="event.stopPropagation();"><%# Eval("CallID") %></a></td>
             <td><%# Server.HtmlEncode(HTMLToPlainText(Convert.ToString(Eval("Subject")))) %></td>
             <td><%# Eval("CallStatusTitle") %></td>
             <td><%# Eval("PriorityLabel") %></td>

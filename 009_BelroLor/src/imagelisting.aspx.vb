@@ -113,11 +113,11 @@ Public Class ImageListing
         While oRst.Read
             If oRst("TypeID") = 0 Then
                 DeleteAllFromFolder(oRst("ImageID"))
-                strDel = "Delete From tbl_Images Where ImageID = " & FolderID _
-                & ";Delete From tbl_Images Where LinkID = " & FolderID
-                oData.ExecuteNonQuery(CommandType.Text, strDel)
             End If
         End While
+        strDel = "Delete From tbl_Images Where ImageID = " & FolderID _
+        & ";Delete From tbl_Images Where LinkID = " & FolderID
+        oData.ExecuteNonQuery(CommandType.Text, strDel)
         oRst.Close()
         oRst = Nothing
     End Sub

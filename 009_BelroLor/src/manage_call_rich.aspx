@@ -200,25 +200,25 @@
 
         <h4>Requester <input type="checkbox" id="cboxOverride1" runat="server" /> override</h4>
         <table class="form">
-            <tr><td><asp:Label ID="lblCustLabel15" runat="server" /></td><td><asp:TextBox ID="txtCompanyName" runat="server" /> <asp:Image ID="imgLinkOrganization" runat="server" ImageUrl="images/organization.png" Visible="false" /> <asp:Image ID="imgBillableTimes" runat="server" ImageUrl="images/clock.png" Visible="false" /></td><td><asp:Label ID="lblCustLabel20" runat="server" /></td><td><asp:TextBox ID="txtReqCompanyName" runat="server" /> <asp:Image ID="imgLinkReqOrganization" runat="server" ImageUrl="images/organization.png" Visible="false" /></td></tr>
+            <tr><td>Company</td><td><asp:TextBox ID="txtCompanyName" runat="server" /> <asp:Image ID="imgLinkOrganization" runat="server" ImageUrl="images/organization.png" Visible="false" /> <asp:Image ID="imgBillableTimes" runat="server" ImageUrl="images/clock.png" Visible="false" /></td><td>Company</td><td><asp:TextBox ID="txtReqCompanyName" runat="server" /> <asp:Image ID="imgLinkReqOrganization" runat="server" ImageUrl="images/organization.png" Visible="false" /></td></tr>
             <tr><td>Job title</td><td><asp:TextBox ID="txtJobTitle" runat="server" /></td><td>Job title</td><td><asp:TextBox ID="txtReqJobTitle" runat="server" /></td></tr>
-            <tr><td><asp:Label ID="lblCustLabel16" runat="server" /></td><td><asp:TextBox ID="txtFirstName" runat="server" /></td><td><asp:Label ID="lblCustLabel21" runat="server" /></td><td><asp:TextBox ID="txtReqFirstName" runat="server" /></td></tr>
-            <tr><td><asp:Label ID="lblCustLabel17" runat="server" /></td><td><asp:TextBox ID="txtLastName" runat="server" /> <asp:Image ID="imgLinkContact" runat="server" ImageUrl="images/contact.png" Visible="false" /></td><td><asp:Label ID="lblCustLabel22" runat="server" /></td><td><asp:TextBox ID="txtReqLastName" runat="server" /> <asp:Image ID="imgLinkReqContact" runat="server" ImageUrl="images/contact.png" Visible="false" /></td></tr>
-            <tr><td><asp:Label ID="lblCustLabel18" runat="server" /></td><td><asp:TextBox ID="txtEmail" runat="server" /></td><td><asp:Label ID="lblCustLabel23" runat="server" /></td><td><asp:TextBox ID="txtReqEmail" runat="server" /></td></tr>
+            <tr><td>First name</td><td><asp:TextBox ID="txtFirstName" runat="server" /></td><td>First name</td><td><asp:TextBox ID="txtReqFirstName" runat="server" /></td></tr>
+            <tr><td>Last name</td><td><asp:TextBox ID="txtLastName" runat="server" /> <asp:Image ID="imgLinkContact" runat="server" ImageUrl="images/contact.png" Visible="false" /></td><td>Last name</td><td><asp:TextBox ID="txtReqLastName" runat="server" /> <asp:Image ID="imgLinkReqContact" runat="server" ImageUrl="images/contact.png" Visible="false" /></td></tr>
+            <tr><td>E-mail</td><td><asp:TextBox ID="txtEmail" runat="server" /></td><td>E-mail</td><td><asp:TextBox ID="txtReqEmail" runat="server" /></td></tr>
             <tr><td><asp:Label ID="lblCustLabel19" runat="server" /></td><td><asp:TextBox ID="txtUsername" runat="server" /></td><td><asp:Label ID="lblCustLabel24" runat="server" /></td><td><asp:TextBox ID="txtReqUsername" runat="server" /></td></tr>
             <tr><td>Phone</td><td><asp:TextBox ID="txtPhone" runat="server" /></td><td>Phone</td><td><asp:TextBox ID="txtReqPhone" runat="server" /></td></tr>
-            <tr><td>Division</td><td><asp:TextBox ID="txtDivision" runat="server" /></td><td>Division</td><td><asp:TextBox ID="txtReqDivision" runat="server" /></td></tr>
-            <tr><td>Department</td><td><asp:TextBox ID="txtDepartment" runat="server" /></td><td>Department</td><td><asp:TextBox ID="txtReqDepartment" runat="server" /></td></tr>
-            <tr><td>Location</td><td><asp:TextBox ID="txtLocation" runat="server" /></td><td>Location</td><td><asp:TextBox ID="txtReqLocation" runat="server" /></td></tr>
-            <tr><td>Computer</td><td><asp:TextBox ID="txtComputer" runat="server" /></td><td>Computer</td><td><asp:TextBox ID="txtReqComputer" runat="server" /></td></tr>
+            <tr><td><asp:Label ID="lblCustLabel15" runat="server" /></td><td><asp:TextBox ID="txtDivision" runat="server" /></td><td><asp:Label ID="lblCustLabel20" runat="server" /></td><td><asp:TextBox ID="txtReqDivision" runat="server" /></td></tr>
+            <tr><td><asp:Label ID="lblCustLabel16" runat="server" /></td><td><asp:TextBox ID="txtDepartment" runat="server" /></td><td><asp:Label ID="lblCustLabel21" runat="server" /></td><td><asp:TextBox ID="txtReqDepartment" runat="server" /></td></tr>
+            <tr><td><asp:Label ID="lblCustLabel17" runat="server" /></td><td><asp:TextBox ID="txtLocation" runat="server" /></td><td><asp:Label ID="lblCustLabel22" runat="server" /></td><td><asp:TextBox ID="txtReqLocation" runat="server" /></td></tr>
+            <tr><td><asp:Label ID="lblCustLabel18" runat="server" /></td><td><asp:TextBox ID="txtComputer" runat="server" /></td><td><asp:Label ID="lblCustLabel23" runat="server" /></td><td><asp:TextBox ID="txtReqComputer" runat="server" /></td></tr>
         </table>
 
         <h4><asp:Label ID="lblCustLabel3" runat="server" /> <asp:Literal ID="ltProblemText" runat="server" Visible="false" /></h4>
         <asp:TextBox ID="txtProblem" runat="server" Width="90%" />
-        <h4><asp:Label ID="lblCustLabel6" runat="server" Text="Details" /></h4>
+        <h4>Details</h4>
         <textarea id="edtDetails" rows="8" cols="80"></textarea>
         <bl:HtmlIframe runat="server" id="VersaEditFrame" src="about:blank" style="display:none" />
-        <h4>Solution <select id="lstSolutionType" runat="server"></select></h4>
+        <h4>Solution &nbsp; <asp:Label ID="lblCustLabel6" runat="server" /> <select id="lstSolutionType" runat="server"></select></h4>
         <textarea id="edtSolution" rows="5" cols="80"></textarea>
         <bl:HtmlIframe runat="server" id="VersaEditFrameSolution" src="about:blank" style="display:none" />
         <bl:HtmlIframe runat="server" id="IxvadorEditFrameSolution" src="about:blank" style="display:none" />

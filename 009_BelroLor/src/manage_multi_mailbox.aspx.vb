@@ -109,8 +109,8 @@ Partial Class manage_multi_mailbox
 
     myData.ExecuteNonQuery(CommandType.Text, strQuery)
 
-    ' Set before rebinding so the first row by MailboxID renders in edit mode.
-    Me.gvMailboxes.EditIndex = 0
+    ' Set before rebinding so the new row, the last by MailboxID, renders in edit mode.
+    Me.gvMailboxes.EditIndex = myData.ExecuteDataSet(CommandType.Text, "SELECT MailboxID FROM tbl_MailBoxes").Tables(0).Rows.Count - 1
     Call Me.BindGridView()
 
   End Sub

@@ -60,7 +60,7 @@ Partial Class queuefilter
             If Not Request.QueryString.Get("queueid") Is Nothing Then
                 strQuery = strQuery.Replace(String.Concat("queueid=", Request.QueryString.Get("queueid")), String.Concat("queueid=", QueueID.ToString))
             Else
-                strQuery = strQuery & String.Concat("&queueid=", intDefaultQueueID.ToString)
+                strQuery = strQuery & String.Concat("&queueid=", QueueID.ToString)
             End If
 
             If Not Request.QueryString.Get("startDate") Is Nothing Then
@@ -81,9 +81,9 @@ Partial Class queuefilter
             End If
 
         Else
-            ' An empty query gets the Current status and the user's default queue.
+            ' An empty query gets the Current status and this queue.
             strQuery = "statusid=100"
-            strQuery = strQuery & "&" & String.Format("queueid={0}", intDefaultQueueID.ToString)
+            strQuery = strQuery & "&" & String.Format("queueid={0}", QueueID.ToString)
         End If
 
         Return String.Concat(Request.CurrentExecutionFilePath, "?", strQuery)

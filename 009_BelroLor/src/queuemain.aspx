@@ -1,6 +1,6 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="queuemain.aspx.vb" Inherits="BelroLor.queuemain" %>
 <%-- Queues: the list (queue_list.aspx); Add / Edit open manage_queue.aspx, Remove deletes the chosen queue;
-     members, skill groups, key sets and watchers of the chosen queue. --%>
+     members, skill groups, members' skill groups and security profiles, key sets and watchers of the chosen queue. --%>
 <!DOCTYPE html>
 <html lang="en">
 <head runat="server">
@@ -29,6 +29,7 @@
             <input type="button" class="btn" value="Refresh" onclick="cmdRefresh();" />
             <input type="button" class="btn" value="Members" onclick="if (gID != 0) window.open('manage_queue_users.aspx?queueid=' + gID, '_blank');" />
             <input type="button" class="btn" value="Skill groups" onclick="if (gID != 0) window.open('manage_queue_groups.aspx?queueid=' + gID, '_blank');" />
+            <input type="button" class="btn" value="Member profiles" onclick="if (gID != 0) window.open('manage_queue_user_groups.aspx?queueid=' + gID, '_blank');" />
             <input type="button" class="btn" value="Key sets" onclick="if (gID != 0) window.open('keysets_main.aspx?queueid=' + gID, '_blank');" />
             <input type="button" class="btn" value="Watchers" onclick="if (gID != 0) window.open('watchers.aspx?watchertype=1&amp;queueid=' + gID, '_blank');" />
             <input type="button" id="btnNewCallQueueWatchers" runat="server" class="btn" value="New call watchers" onclick="if (gID != 0) window.open('watchers.aspx?watchertype=4&amp;recordtypeid=1&amp;queueid=' + gID, '_blank');" />

@@ -1,5 +1,5 @@
 ' The frame's menu (main.aspx): the versaMenu control renders menus/main_Menu.xml by role, and every page the
-' menus (main_Menu.xml and the Default theme's main_Menu_Default.xml) open in the frame opens for the administrator.
+' menus (main_Menu.xml and the Default theme's main_Menu_Default.xml) open in the frame or a window opens for the administrator.
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>
@@ -27,11 +27,15 @@ Public Class MenuTests
         Dim s = SignedIn()
         Dim lstPages As New List(Of String)
         For Each strFile In {"main_Menu.xml", "main_Menu_Default.xml"}
-            For Each m As Match In Regex.Matches(File.ReadAllText(Path.Combine(Menus(), strFile)), "cmdBrowseTo\('([^']+)'\)")
+            For Each m As Match In Regex.Matches(File.ReadAllText(Path.Combine(Menus(), strFile)), "(?:cmdBrowseTo|window\.open)\('([^']+)'")
                 If Not lstPages.Contains(m.Groups(1).Value) Then lstPages.Add(m.Groups(1).Value)
             Next
         Next
         Assert.Contains("templatemain.aspx?recordtypeid=4", lstPages)
+        ' the pages nothing else opens: session settings and client access contacts in windows of their own, custom tabs
+        Assert.Contains("window.open('session_settings.aspx',", strUser)
+        Assert.Contains("window.open('VersaCAT_Search.aspx',", strAdmin)
+        Assert.Contains("manage-custom-tab.aspx", lstPages)
         For Each strPage In lstPages
             Dim r = s.Get(strPage)
             ' the change request policies answer with their module's licence gate

@@ -129,6 +129,9 @@ Public Class QueuesTests
     <Fact>
     Public Sub Mailbox_AddedSetForAQueueRemoved()
         NewQueue()
+        ' another mailbox stands: Add New opens the new row, not it
+        BelroLorFixture.Scalar("INSERT INTO tbl_Mailboxes (MailServer, MailboxProfile, MailboxPassword, MailboxPort, MailboxSSL, MailboxQueueID, Status, MailServerTimeout, MailboxAuthMode, MailProtocol) " &
+            "VALUES (N'localhost', @p0, N'', 110, 0, 1, 0, 60, 0, 1)", _strName)
         Dim s = SignedIn()
         Dim r = Open(s, "manage_multi_mailbox.aspx")
         r = Ok(Submit(s, r, New Dictionary(Of String, String) From {{"hdnAdd", "1"}}))
@@ -156,7 +159,7 @@ Public Class QueuesTests
             Ok(Submit(s, r, New Dictionary(Of String, String) From {{"__EVENTTARGET", strRemove}, {"__EVENTARGUMENT", ""}}))
             Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_MailBoxes WHERE MailboxID = @p0", intID))
         Finally
-            BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0", intID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0 OR MailboxProfile = @p1", intID, _strName)
         End Try
     End Sub
     <Fact>

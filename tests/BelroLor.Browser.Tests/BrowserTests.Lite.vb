@@ -1,4 +1,4 @@
-' The rest of BrowserTests: the lite user interface, deep links and My Home in Chromium.
+' The rest of BrowserTests: the lite user interface (its list and queue filter), deep links and My Home in Chromium.
 Imports OpenQA.Selenium
 
 Partial Public Class BrowserTests
@@ -30,7 +30,15 @@ Partial Public Class BrowserTests
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND Notes LIKE N'%Cable replaced.%'", intCallID))
         Assert.Equal(0, Int("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID))
         Go("mainlite8.aspx?pagemode=2&queueid=1&callstatusid=-1")
-        Assert.NotEmpty(_driver.FindElements(By.CssSelector("a[href='manage_call_lite.aspx?callid=" & intCallID.ToString & "']")))
+        ' its number opens it once, for editing; Save and close leaves it unlocked
+        Post(Sub() Find("a[href='manage_call_lite.aspx?callid=" & intCallID.ToString & "']").Click())
+        Assert.EndsWith("/manage_call_lite.aspx?callid=" & intCallID.ToString, _driver.Url)
+        Post(Sub() Find("#btnSaveClose").Click())
+        Assert.Equal(0, Int("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID))
+        ' the queue filter, opened as My calls opens it: a queue link opens its own queue
+        Go("mainlite8.aspx?pagemode=2")
+        Post(Sub() Find(".queuefilter a").Click())
+        Assert.Contains("queueid=-1", _driver.Url)
         NoScriptErrors()
 
         ' The deep link: gotocall.asmx checks the call, then the call form opens.

@@ -30,7 +30,9 @@ Partial Public Class BrowserTests
         _driver.Quit()
         BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'20' WHERE Name = N'PageSize'")
         BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", _strName)
+        BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE QueueID IN (SELECT QueueID FROM tbl_Queues WHERE QueueName = @p0)", _strName)
         BelroLorFixture.Scalar("DELETE FROM tbl_Queues WHERE QueueName = @p0", _strName)
+        BelroLorFixture.Scalar("DELETE FROM tbl_ClientAccess WHERE Username = @p0", _strName)
         Try
             Directory.Delete(_strProfile, True)
         Catch ex As IOException

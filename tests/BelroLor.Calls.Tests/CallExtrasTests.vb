@@ -124,6 +124,19 @@ Partial Public Class CallsTests
         Assert.Equal(404, s.Get("modules/ShowMessage/ShowMessageStream.aspx?index=1").Status)
     End Sub
 
+    ' The call forms label each requester field by its name (SysLabel15-18 are Division, Department, Location, Computer)
+    ' and the solution type list by SysLabel6.
+    <Fact>
+    Public Sub CallForms_EachFieldBesideItsLabel()
+        Dim s = SignedIn()
+        For Each strPage In {"manage_call_rich.aspx", "manage_call_lite.aspx"}
+            Dim r = Open(s, strPage)
+            Assert.Matches("<td>E-mail</td><td><input[^>]*id=""txtEmail""", r.Body)
+            Assert.Matches(">Computer</span></td><td><input[^>]*id=""txtComputer""", r.Body)
+            Assert.Matches("<h4>Solution &nbsp; <span[^>]*>Solution Type</span> <select[^>]*id=""lstSolutionType""", r.Body)
+        Next
+    End Sub
+
     ' An archived call is read from its archive volume (here this database): its details, and its files through
     ' getarchivedattachment.aspx and getarchivedstream.aspx; a call not archived is refused.
     <Fact>
@@ -143,6 +156,9 @@ Partial Public Class CallsTests
             Dim r = s.Get("viewArchivedCall.aspx?callid=" & intCallID.ToString)
             Assert.True(r.Status = 200, r.Body)
             Assert.Contains(intCallID.ToString & ": " & strSubject, r.Body)
+            ' each field beside its label
+            Assert.Contains("<td>E-mail</td><td>ann.lee@example.com</td>", r.Body)
+            Assert.Contains("Description</span></h4><div class=""readingtext"">", r.Body)
             Dim strLink = Net.WebUtility.HtmlDecode(Regex.Match(r.Body, "href=""(getarchivedattachment\.aspx\?[^""]*)""").Groups(1).Value)
             Assert.Contains("&seqnum=" & ids(1).ToString, strLink)
             Assert.Equal(bytFile, Bytes(s, strLink))

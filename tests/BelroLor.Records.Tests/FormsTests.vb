@@ -8,8 +8,8 @@ Partial Public Class RecordsTests
     <Fact>
     Public Sub Forms_DesignedWithQuestionsReorderedClonedAndDeleted()
         Dim s = SignedIn()
-        AssertGate(s, "FormMain.aspx", "Module 9")
-        AssertGate(s, "record_forms.aspx?recordtypeid=1&recordid=1", "Module 4")
+        AssertGate(s, "FormMain.aspx", "Form Builder")
+        AssertGate(s, "record_forms.aspx?recordtypeid=1&recordid=1", "Forms")
         For Each strName In {Unique("Intake"), Unique("Handover")}
             ' A new form saved, then two questions added to it.
             Dim edit = s.Get("formedit.aspx")

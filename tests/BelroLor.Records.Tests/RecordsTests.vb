@@ -293,7 +293,11 @@ Partial Public Class RecordsTests
         Dim del = Submit(s, inside, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnImageID", intImageID.ToString}})
         Assert.True(del.Status = 200, del.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0", intImageID)))
-        BelroLorFixture.Scalar("DELETE FROM tbl_Images WHERE LevelID = @p0 AND TypeID = 0", intLevelID)
+        ' A folder holding a picture (and no folder) is deleted with it.
+        Dim intFolderID = CInt(BelroLorFixture.Scalar("SELECT ImageID FROM tbl_Images WHERE LevelID = @p0 AND TypeID = 0", intLevelID))
+        BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, LinkID, Title, ImageName, Publish, DateEntered, LastUpdated) VALUES (1, 0, @p0, @p1, @p2, @p2, 1, GETDATE(), GETDATE())", intLevelID, intFolderID, strImage)
+        Assert.True(Submit(s, top, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnImageID", intFolderID.ToString}}).Status = 200)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0 OR LinkID = @p0", intFolderID)))
     End Sub
 
     <Fact>
