@@ -129,6 +129,7 @@ Public Class ixvadorReportBuilder
             If IsNumeric(Request.QueryString("reportid")) Then
 
                 hdnReportID.Value = Request.QueryString("reportid")
+                Me.LoadReport(CInt(hdnReportID.Value))
             
 			End If
 
@@ -587,6 +588,39 @@ Public Class ixvadorReportBuilder
             End If
 
         End If
+
+    End Sub
+
+	''' <summary>
+	''' Read a saved report back into the fields the page's lists are restored from
+	''' </summary>
+    Private Sub LoadReport(ByVal intReportID As Integer)
+
+        Dim cmdLoad As New SqlCommand("SELECT ReportName, ReportData FROM tbl_ixvadorReports WHERE ReportID = @ReportID")
+        cmdLoad.Parameters.AddWithValue("@ReportID", intReportID)
+        Dim objDataSet As DataSet = New SqlDatabase(strConnect).ExecuteDataSet(cmdLoad)
+        If objDataSet.Tables(0).Rows.Count = 0 Then Exit Sub
+
+        Dim xmlReport As New System.Xml.XmlDocument()
+        xmlReport.LoadXml(CStr(objDataSet.Tables(0).Rows(0)("ReportData")))
+        Dim xData As System.Xml.XmlElement = xmlReport.DocumentElement
+        hdnReportName.Value = CStr(objDataSet.Tables(0).Rows(0)("ReportName"))
+        hdnReportTemplateID.Value = xData("TemplateID").InnerText
+        hdnReportCategory.Value = xData("ReportCategory").InnerText
+        hdnReportChart.Value = xData("ReportChart").InnerText
+        lstShow.Value = xData("ShowTop").InnerText
+        cboxShowTable.Checked = CBool(xData("ShowTable").InnerText)
+        hdnDateField.Value = xData("DateFilter")("DateField").InnerText
+        hdnAppliedFilters.Value = xData("Filters").InnerText
+        hdnReportFields.Value = xData("Fields").InnerText
+        ' Each field begins with the base table
+        hdnBaseTable.Value = Split(hdnReportFields.Value, "|")(0)
+
+        ' The saved dates (year-month-day) in the day, month and year lists
+        For intMode As Integer = 1 To 2
+            Dim strDate As String = xData("DateFilter")(If(intMode = 1, "StartDate", "EndDate")).InnerText
+            If IsDate(strDate) Then Me.Set_Date(intMode, DateAndTime.Day(CDate(strDate)), Month(CDate(strDate)), Year(CDate(strDate)))
+        Next
 
     End Sub
 

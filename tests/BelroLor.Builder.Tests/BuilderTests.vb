@@ -111,7 +111,7 @@ Public Class BuilderTests
         Dim strPage = "modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"
         Dim fields As New Dictionary(Of String, String) From {
             {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "tbl_Users|tbl_Users.Username|Login|null||0;tbl_Users|tbl_Users.UserID|Number|null||0"},
-            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}}
+            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}, {"hdnReportChart", "PIE"}, {"startDate", "2025-02-03"}}
 
         ' Saved under a name, the report is listed with its definition.
         Dim r = s.Get(strPage)
@@ -126,10 +126,15 @@ Public Class BuilderTests
         Assert.Contains("<Fields>" & fields("hdnReportFields") & "</Fields>", CStr(BelroLorFixture.Scalar("SELECT ReportData FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)))
         Assert.Contains("CmdDeleteReport(" & intReportID.ToString & ", '" & strName & "');", Net.WebUtility.HtmlDecode(saved.Body))
 
-        ' Run, the results hold the row the filter (a text value, sent as a parameter) keeps.
-        Dim run As New Dictionary(Of String, String)(fields)
-        run("hdnSave") = "0"
-        Dim ran = Submit(s, saved, run)
+        ' Reopened by its ID (a double-click in the list), the page holds its fields, filters, chart and dates; Run, the
+        ' results hold the row the filter (a text value, sent as a parameter) keeps.
+        Dim reopened = s.Get(strPage & "?reportid=" & intReportID.ToString)
+        For Each strField In {"hdnBaseTable", "hdnReportFields", "hdnAppliedFilters", "hdnReportChart"}
+            Assert.Equal(fields(strField), Field(reopened, strField))
+        Next
+        Assert.Contains("<option selected=""selected"" value=""2025"">2025</option>", reopened.Body)
+        Dim run As New Dictionary(Of String, String) From {{"hdnSave", "0"}}
+        Dim ran = Submit(s, reopened, run)
         Assert.True(ran.Status = 200, ran.Body)
         Assert.Matches("<td>admin</td>\s*<td>" & _intAdminID.ToString & "</td>", ran.Body)
         Assert.Equal("2", Field(ran, "hdnTabID"))
