@@ -21,7 +21,7 @@
         }
 
         function cmdSearch() {
-            document.Form1.txtPageNum.value = "1";
+            if (document.Form1.txtPageNum) document.Form1.txtPageNum.value = "1";
             document.Form1.txtDir.value = "0";
             cmdSubmit();
         }

@@ -12,7 +12,9 @@
             location.href = "hotnews.aspx?queueid=" + document.Form1.hdnQueueID.value + "&orderbyid=" + intOrderByID;
         }
 
+        // The list in hotnewsmain's frame: the row's item (its NewsID in the date cell's hidden box) is the chosen one.
         function CmdRecordClick(objRow) {
+            if (parent && parent.cmdItemSelected) parent.cmdItemSelected(objRow.cells[3].getElementsByTagName("input")[0].value, objRow.cells[0].innerText);
         }
 
         function cmdRecordDblClick(objRow) {
@@ -31,7 +33,7 @@
                     <asp:BoundColumn DataField="CategoryTitle" />
                     <asp:BoundColumn DataField="NewsItem" />
                     <asp:TemplateColumn>
-                        <ItemTemplate><asp:Label ID="daterange" runat="server" /></ItemTemplate>
+                        <ItemTemplate><asp:Label ID="daterange" runat="server" /><input type="hidden" value="<%# Eval("NewsID") %>" /></ItemTemplate>
                     </asp:TemplateColumn>
                 </Columns>
             </asp:DataGrid>

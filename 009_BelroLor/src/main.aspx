@@ -20,9 +20,10 @@
             for (var i = 0; i < lst.options.length; i++) {
                 if (lst.options[i].value == strQueueID) lst.selectedIndex = i;
             }
-            // My Timesheet (-100) and My Calendar (-6): their navigation pages.
+            // My Timesheet (-100) and My Calendar (-6): their navigation pages; a versaBoard (-10000 - its ID): the board.
             if (strQueueID == "-100") cmdBrowseTo("nav.aspx");
             else if (strQueueID == "-6") cmdBrowseTo("versaCalendar_Nav.aspx");
+            else if (strQueueID <= -10000) cmdBrowseTo("modules/versaBoard/versaBoard.aspx?versaboardid=" + (-10000 - strQueueID) + "&pageid=1");
             else cmdBrowseTo("queue_navbar.aspx?queueid=" + strQueueID + "&recordtypeid=1");
         }
 

@@ -17,7 +17,7 @@
         .versaBoardReport, .versaBoardDesign, .versaBoardReportBorder-Default { position: absolute; }
         .versaBoardDesign { border: 1px dashed #888; }
         .versaBoardDesign.over { border-color: #06c; }
-        #divToolbarItems { float: right; width: 240px; }
+        #divToolbarItems { float: right; width: 240px; position: relative; z-index: 1; }
         .toolboxItemOver { background: #cce8ff; cursor: pointer; }
         .toolboxItem { cursor: pointer; }
         .versaBoardSettings { position: absolute; right: 260px; top: 40px; z-index: 1000; background: #fff; border: 1px solid #888; padding: 8px; }
