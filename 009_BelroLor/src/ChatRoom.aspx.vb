@@ -59,6 +59,7 @@ Public Class ChatRoom
             divConversations.Visible = True
             hdnLoggedIn.Value = "1"
             CheckForActiveChatRooms()
+            CheckForActiveUsers()
         End If
 
 
