@@ -45,6 +45,11 @@
                 if (l) l.style.display = (i == intTab) ? "" : "none";
             }
         }
+        // The contact's documents: a new folder (0), a file uploaded into a folder (1, 0 = none) or opened (2).
+        function CmdDocument(intTypeID, intID) {
+            if (intTypeID == 2) { window.open("crm_GetDocument.aspx?documentid=" + intID, "_blank"); return; }
+            window.open((intTypeID == 0 ? "crm_ManageFolder.aspx" : "crm_UploadDocument.aspx") + "?parentid=" + intID + "&ContactID=" + document.Form1.hdnContactID.value, "crmdocument", "width=520,height=360");
+        }
         function top_tab_over(o, n) { o.className = "mditabover"; }
         function top_tab_out(o, n) { o.className = "mditaboff"; }
 
@@ -87,9 +92,11 @@
                 <td class="mditabspacer"></td>
                 <td id="tabs1_3" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,3);">Notes <%# strNotesCount %></td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_4" runat="server" class="mditaboff">Correspondence</td>
+                <td id="tabs1_4" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,4);">Correspondence <%# strCorrespondenceCount %></td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_5" runat="server" class="mditaboff">Calls</td>
+                <td id="tabs1_5" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,5);">Calls <%# strCaseCount %></td>
+                <td class="mditabspacer"></td>
+                <td id="tabs1_6" class="mditaboff" onclick="CmdOnTabChange(1,6);">Documents <%# strDocumentCount %></td>
             </tr>
         </table>
 
@@ -157,6 +164,19 @@
           <!-- The contact's further addresses and its notes, each listed (and opened) on its own page. -->
           <div id="Layer1_2" style="display:none"><iframe id="fraAddresses" src="moreaddresses.aspx?ParentTypeID=2&amp;ParentID=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
           <div id="Layer1_3" style="display:none"><iframe id="fraNotes" src="Notes.aspx?ParentTypeID=2&amp;ParentID=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_4" style="display:none"><iframe id="fraCorrespondence" src="Correspondences.aspx?ParentTypeID=2&amp;ContactID=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_5" style="display:none"><iframe id="fraCalls" src="velverex_calls.aspx?contactidguid=<%# hdnContactID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_6" style="display:none">
+            <input type="button" value="New folder" onclick="CmdDocument(0, 0);" /> <input type="button" value="Upload" onclick="CmdDocument(1, 0);" />
+            <asp:GridView ID="gvDocuments" runat="server" AutoGenerateColumns="false" GridLines="None">
+                <Columns>
+                    <asp:BoundField DataField="Folder" HeaderText="Folder" />
+                    <asp:BoundField DataField="Title" HeaderText="Title" />
+                    <asp:BoundField DataField="Filename" HeaderText="File" />
+                    <asp:TemplateField><ItemTemplate><input type="button" value="<%# If(CInt(Eval("TypeID")) = 1, "Upload", "Open") %>" onclick="CmdDocument(<%# Eval("TypeID") %>, <%# Eval("DocumentID") %>);" /></ItemTemplate></asp:TemplateField>
+                </Columns>
+            </asp:GridView>
+          </div>
         </div>
         <div id="ContentsLayer2" runat="server">
             <p class="headingText">Portal</p>

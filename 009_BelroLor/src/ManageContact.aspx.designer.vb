@@ -1119,4 +1119,13 @@ Partial Public Class ManageContact
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Protected WithEvents ltrLevelArray As Global.System.Web.UI.WebControls.Literal
+
+    '''<summary>
+    '''gvDocuments control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents gvDocuments As Global.System.Web.UI.WebControls.GridView
 End Class

@@ -52,7 +52,7 @@ Partial Public Class ManageContact
     Public strContractCount As String
     Public strDocumentCount As String
     Public strGroupOwner As String
-    Public intMaxTopTabs As Integer = 5
+    Public intMaxTopTabs As Integer = 6
 
 
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
@@ -336,7 +336,7 @@ Partial Public Class ManageContact
                 If hdnContactMode.Value = "1" Then
                     strURL = strURL & "&ContactMode=1"
                 End If
-                Server.Transfer(strURL)
+                Response.Redirect(strURL)
             End If
         End If
 
@@ -546,6 +546,12 @@ Partial Public Class ManageContact
             strDocumentCount = "*"
         End If
         objDR7.Close()
+
+        'The documents, listed on their tab with the folder each is in.
+        Dim objDBCommandWrapper As System.Data.Common.DbCommand = objDatabase.GetSqlStringCommand("SELECT d.DocumentID, d.TypeID, d.Title, d.Filename, f.Title AS Folder FROM tbl_VCRMDocuments d " &
+            "LEFT OUTER JOIN tbl_VCRMDocuments f ON f.DocumentID = d.ParentID WHERE d.ContactID = @ContactID ORDER BY ISNULL(f.Title, d.Title), d.TypeID, d.Title")
+        objDatabase.AddInParameter(objDBCommandWrapper, "ContactID", SqlDbType.UniqueIdentifier, New Guid(hdnContactID.Value))
+        gvDocuments.DataSource = objDatabase.ExecuteDataSet(objDBCommandWrapper)
 
     End Sub
 

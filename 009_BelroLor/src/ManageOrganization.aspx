@@ -35,6 +35,11 @@
                 if (l) l.style.display = (i == intTab) ? "" : "none";
             }
         }
+        // The organisation's documents: a new folder (0), a file uploaded into a folder (1, 0 = none) or opened (2).
+        function CmdDocument(intTypeID, intID) {
+            if (intTypeID == 2) { window.open("crm_GetDocument.aspx?documentid=" + intID, "_blank"); return; }
+            window.open((intTypeID == 0 ? "crm_ManageFolder.aspx" : "crm_UploadDocument.aspx") + "?parentid=" + intID + "&OrganizationID=" + document.Form1.hdnOrganizationID.value, "crmdocument", "width=520,height=360");
+        }
         function top_tab_over(o, n) { o.className = "mditabover"; }
         function top_tab_out(o, n) { o.className = "mditaboff"; }
 
@@ -66,11 +71,13 @@
             <tr>
                 <td id="tabs1_1" runat="server" class="mditabon" onclick="CmdOnTabChange(1,1);">Details</td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_2" runat="server" class="mditaboff">Contacts <%# strContactCount %></td>
+                <td id="tabs1_2" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,2);">Contacts <%# strContactCount %></td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_3" runat="server" class="mditaboff">Addresses <%# strAddressCount %></td>
+                <td id="tabs1_3" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,3);">Addresses <%# strAddressCount %></td>
                 <td class="mditabspacer"></td>
-                <td id="tabs1_4" runat="server" class="mditaboff">Notes <%# strNotesCount %></td>
+                <td id="tabs1_4" runat="server" class="mditaboff" onclick="CmdOnTabChange(1,4);">Notes <%# strNotesCount %></td>
+                <td class="mditabspacer"></td>
+                <td id="tabs1_5" class="mditaboff" onclick="CmdOnTabChange(1,5);">Documents <%# strDocumentCount %></td>
             </tr>
         </table>
 
@@ -117,6 +124,21 @@
                 <tr><td>Logo</td><td colspan="3"><img id="imgLogo" runat="server" alt="" /> <input type="file" name="fileLogo" />
                     <input type="button" value="Remove logo" onclick="document.Form1.hdnDLogo.value='1';CmdSave(1);" /></td></tr>
             </table>
+          </div>
+          <!-- The organisation's contacts, further addresses, notes and documents. -->
+          <div id="Layer1_2" style="display:none"><iframe id="fraContacts" src="ContactList.aspx?OrganizationID=<%# hdnOrganizationID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_3" style="display:none"><iframe id="fraAddresses" src="moreaddresses.aspx?ParentTypeID=1&amp;ParentID=<%# hdnOrganizationID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_4" style="display:none"><iframe id="fraNotes" src="Notes.aspx?ParentTypeID=1&amp;ParentID=<%# hdnOrganizationID.Value %>" style="width:100%;height:420px;border:0"></iframe></div>
+          <div id="Layer1_5" style="display:none">
+            <input type="button" value="New folder" onclick="CmdDocument(0, 0);" /> <input type="button" value="Upload" onclick="CmdDocument(1, 0);" />
+            <asp:GridView ID="gvDocuments" runat="server" AutoGenerateColumns="false" GridLines="None">
+                <Columns>
+                    <asp:BoundField DataField="Folder" HeaderText="Folder" />
+                    <asp:BoundField DataField="Title" HeaderText="Title" />
+                    <asp:BoundField DataField="Filename" HeaderText="File" />
+                    <asp:TemplateField><ItemTemplate><input type="button" value="<%# If(CInt(Eval("TypeID")) = 1, "Upload", "Open") %>" onclick="CmdDocument(<%# Eval("TypeID") %>, <%# Eval("DocumentID") %>);" /></ItemTemplate></asp:TemplateField>
+                </Columns>
+            </asp:GridView>
           </div>
         </div>
         <div id="ContentsLayer2" runat="server">

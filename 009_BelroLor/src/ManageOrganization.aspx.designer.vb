@@ -713,4 +713,13 @@ Partial Public Class ManageOrganization
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
     Protected WithEvents hdnCreateOPA As Global.System.Web.UI.HtmlControls.HtmlInputHidden
+
+    '''<summary>
+    '''gvDocuments control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents gvDocuments As Global.System.Web.UI.WebControls.GridView
 End Class

@@ -42,7 +42,7 @@ Public Class ManageOrganization
     Public strContractCount, strDocumentCount As String
     Public strGroupOwner As String
     Public strPageTitle As String = ""
-    Public intMaxTopTabs As Integer = 4 'Maximum number of additional tabs allowed, not including the default tab
+    Public intMaxTopTabs As Integer = 5 'Maximum number of additional tabs allowed, not including the default tab
     Dim objDateFormatTools As DateFormatTools
     Dim objSecurityProfile As New CRMSecurityProfile
     Dim objSecurityCheck As New SecurityCheck
@@ -309,8 +309,8 @@ Public Class ManageOrganization
             End If
 
             If blnNewOrganization = True Then
-                'Transfer to ManageOrganization so the additional tabs will appear once an record has been saved and a OrganizationID has been assigned.
-                Server.Transfer("ManageOrganization.aspx?OrganizationID=" & hdnOrganizationID.Value)
+                'Go to ManageOrganization (a GET, which a reload does not post again) so the additional tabs will appear once an record has been saved and a OrganizationID has been assigned.
+                Response.Redirect("ManageOrganization.aspx?OrganizationID=" & hdnOrganizationID.Value)
             End If
         End If
 
@@ -500,6 +500,11 @@ Public Class ManageOrganization
             strDocumentCount = "*"
         End If
         objDataReader.Close()
+        'The documents, listed on their tab with the folder each is in.
+        dbCommandWrapper = objSqlConnection.GetSqlStringCommand("SELECT d.DocumentID, d.TypeID, d.Title, d.Filename, f.Title AS Folder FROM tbl_VCRMDocuments d " &
+            "LEFT OUTER JOIN tbl_VCRMDocuments f ON f.DocumentID = d.ParentID WHERE d.OrganizationID = @OrganizationID ORDER BY ISNULL(f.Title, d.Title), d.TypeID, d.Title")
+        objSqlConnection.AddInParameter(dbCommandWrapper, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
+        gvDocuments.DataSource = objSqlConnection.ExecuteDataSet(dbCommandWrapper)
     End Sub
 
     Sub CheckSecurityProfile()

@@ -1,0 +1,129 @@
+' The rest of BrowserTests: the CRM record pages' tabs, documents, quote items and pickers in Chromium; the records
+' are named after the test (_strName) and removed with what was made under them.
+Imports OpenQA.Selenium
+
+Partial Public Class BrowserTests
+
+    ' The window a click opened besides the windows strOpen, switched to.
+    Private Sub SwitchToNew(ParamArray strOpen As String())
+        WaitFor(Function() _driver.WindowHandles.Count > strOpen.Length, "a window to open")
+        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) Not strOpen.Contains(h)))
+    End Sub
+
+    Private Sub AssertTab(strTab As String, strFrame As String, strText As String)
+        Find("#" & strTab).Click()
+        _driver.SwitchTo().Frame(strFrame)
+        WaitFor(Function() Find("body").Text.Contains(strText), strText & " on the tab's page")
+        _driver.SwitchTo().DefaultContent()
+    End Sub
+
+    Private Sub RemoveCrmRecords()
+        For Each strSql In {"DELETE FROM tbl_Calls WHERE LastName = @p0", "DELETE FROM tbl_VCRMCorrespondence WHERE Subject = @p0",
+                            "DELETE FROM tbl_VCRMNotes WHERE Subject = @p0",
+                            "DELETE FROM tbl_VCRMDocuments WHERE ContactID IN (SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0) OR OrganizationID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE Name1 = @p0)",
+                            "DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID IN (SELECT QuoteID FROM tbl_VCRMQuotes WHERE Name = @p0)",
+                            "DELETE FROM tbl_VCRMQuoteAddresses WHERE QuoteID IN (SELECT QuoteID FROM tbl_VCRMQuotes WHERE Name = @p0)",
+                            "DELETE FROM tbl_VCRMQuoteSettings WHERE QuoteID IN (SELECT QuoteID FROM tbl_VCRMQuotes WHERE Name = @p0)", "DELETE FROM tbl_VCRMQuotes WHERE Name = @p0",
+                            "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID IN (SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0) OR ParentID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE Name1 = @p0)",
+                            "DELETE FROM tbl_VCRMAddresses WHERE ParentID IN (SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0) OR ParentID IN (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE Name1 = @p0)",
+                            "DELETE FROM tbl_VCRMContactOrganization WHERE ContactID IN (SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0)",
+                            "DELETE FROM tbl_VCRMContact WHERE LastName = @p0", "DELETE FROM tbl_VCRMOrganization WHERE Name1 = @p0", "DELETE FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0"}
+            BelroLorFixture.Scalar(strSql, _strName)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Crm_TabsOfAnOrganisationAndItsContact_ShowTheirRecords()
+        SignInTyped()
+        Try
+            ' An organisation made on its page, and a contact of it made from its Contacts tab's New (a window of its own).
+            Go("ManageOrganization.aspx")
+            Type("txtOrganization", _strName)
+            Post(Sub() Find("#btnApply").Click())
+            Dim strOrgID = Value("hdnOrganizationID")
+            Dim strMain = _driver.CurrentWindowHandle
+            Find("#tabs1_2").Click()
+            _driver.SwitchTo().Frame("fraContacts")
+            Find("input[value='New']").Click()
+            _driver.SwitchTo().DefaultContent()
+            SwitchToNew(strMain)
+            Type("txtFirstName", "Cora")
+            Type("txtLastName", _strName)
+            Post(Sub() Find("input[value='Save']").Click())
+            Dim strContactID = Value("hdnContactID")
+
+            ' The contact's correspondence and calls, the organisation's further address, note and document.
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMCorrespondence (CorrespondenceID, ContactID, Subject, ActionID, DateEntered, PerformedOn, SendMail, IsUnread, Flag) " &
+                "VALUES (NEWID(), @p0, @p1, 1, GETDATE(), GETDATE(), 0, 0, 0)", New Guid(strContactID), _strName)
+            BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, ContactIDGUID, FirstName, LastName, DateEntered, DueDate) " &
+                "SELECT ISNULL(MAX(CallID), 0) + 1, N'Printer jams', 1, 1, 1, 0, 2, @p0, N'Cora', @p1, GETDATE(), GETDATE() FROM tbl_Calls", strContactID, _strName)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, AddressName, Address1, City) " &
+                "VALUES (NEWID(), @p0, 1, 2, 1, N'Depot', N'9 Mill Lane', N'Leeds')", New Guid(strOrgID))
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMNotes (NoteID, ParentID, ParentTypeID, Subject, Body, CreatedBy, DateEntered, LastUpdated) VALUES (NEWID(), @p0, 1, @p1, N'Rang.', 1, GETDATE(), GETDATE())", New Guid(strOrgID), _strName)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMDocuments (TypeID, ParentID, OrganizationID, Title, Filename, FileSize) VALUES (2, 0, @p0, @p1, N'terms.txt', 0)", New Guid(strOrgID), _strName)
+            _driver.Navigate().Refresh()
+            AssertTab("tabs1_4", "fraCorrespondence", _strName)
+            AssertTab("tabs1_5", "fraCalls", "Printer jams")
+            _driver.Close()
+            _driver.SwitchTo().Window(strMain)
+            _driver.Navigate().Refresh()
+            AssertTab("tabs1_2", "fraContacts", _strName)
+            AssertTab("tabs1_3", "fraAddresses", "9 Mill Lane")
+            AssertTab("tabs1_4", "fraNotes", _strName)
+            Find("#tabs1_5").Click()
+            Assert.Contains("terms.txt", Find("#Layer1_5").Text)
+            NoScriptErrors()
+        Finally
+            RemoveCrmRecords()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Crm_DocumentsTab_AFileUploadedIntoANewFolder()
+        SignInTyped()
+        Dim strFile = Path.Combine(_strProfile & "-files", "march.txt")
+        Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+        File.WriteAllText(strFile, "Invoice 42: paid")
+        Try
+            ' A contact made on its page; its Documents tab's New folder (a name required) in the folder's pop-up.
+            Go("ManageContact.aspx")
+            Type("txtFirstName", "Cora")
+            Type("txtLastName", _strName)
+            Post(Sub() Find("input[value='Save']").Click())
+            Dim strMain = _driver.CurrentWindowHandle
+            Find("#tabs1_6").Click()
+            Find("#Layer1_6 input[value='New folder']").Click()
+            SwitchToNew(strMain)
+            _driver.ExecuteScript("window.alert = function (t) { window.lastAlert = t; };")
+            Find("#btnUpdate").Click()
+            Assert.Equal("Enter a folder name.", CStr(_driver.ExecuteScript("return window.lastAlert;")))
+            Type("txtFolderName", "Invoices")
+            Find("#btnUpdate").Click()
+            ' The pop-up closes and reloads the contact's page, which lists the folder (the contact not made again).
+            WaitFor(Function() _driver.WindowHandles.Count = 1, "the folder's window to close")
+            _driver.SwitchTo().Window(strMain)
+            WaitFor(Function() _driver.FindElements(By.CssSelector("#gvDocuments input[value='Upload']")).Count = 1, "the folder in the list")
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_VCRMContact WHERE LastName = @p0", _strName))
+
+            ' A file uploaded into the folder from its row, listed in it and opened from there.
+            Find("#tabs1_6").Click()
+            Find("#gvDocuments input[value='Upload']").Click()
+            SwitchToNew(strMain)
+            Type("txtTitle", "March invoice")
+            Find("#txtFilename").SendKeys(strFile)
+            Find("input[value='Save']").Click()
+            WaitFor(Function() _driver.WindowHandles.Count = 1, "the upload's window to close")
+            _driver.SwitchTo().Window(strMain)
+            WaitFor(Function() _driver.FindElements(By.CssSelector("#gvDocuments input[value='Open']")).Count = 1, "the file in the list")
+            Find("#tabs1_6").Click()
+            Assert.Contains("Invoices March invoice march.txt", Find("#gvDocuments").Text)
+            Find("#gvDocuments input[value='Open']").Click()
+            SwitchToNew(strMain)
+            WaitFor(Function() Find("body").Text = "Invoice 42: paid", "the file")
+            NoScriptErrors()
+        Finally
+            RemoveCrmRecords()
+            Directory.Delete(Path.GetDirectoryName(strFile), True)
+        End Try
+    End Sub
+End Class
