@@ -101,7 +101,7 @@
             <label><input type="checkbox" id="chkEnableFooterText" runat="server" /> Footer text</label><br />
             <asp:TextBox ID="txtAddFooterText" runat="server" TextMode="MultiLine" Rows="3" Columns="60" />
         </p>
-        <iframe src="QuoteItems.aspx?quoteID=<%= hdnQuoteID.Value %>" width="100%" height="250"></iframe>
+        <iframe src="QuoteItems.aspx?quoteID=<%= hdnQuoteID.Value %>&amp;ContactIDGUID=<%= hdnContactIDGUID.Value %>" width="100%" height="250"></iframe>
     </form>
 </body>
 </html>

@@ -126,4 +126,41 @@ Partial Public Class BrowserTests
             Directory.Delete(Path.GetDirectoryName(strFile), True)
         End Try
     End Sub
+
+    ' The items frame's Add or Edit (a row chosen first) in ManageItemCatalog's pop-up, which reloads the frame; the quote's
+    ' total follows.
+    Private Sub QuoteItem(strButton As String, strCode As String, strQuantity As String, strCost As String, strTotal As String)
+        Dim strMain = _driver.CurrentWindowHandle
+        _driver.SwitchTo().Frame(0)
+        If strButton = "Edit item" Then Find("#gvQuoteItems tr[onclick] td:nth-child(2)").Click()
+        Find("input[value='" & strButton & "']").Click()
+        _driver.SwitchTo().DefaultContent()
+        SwitchToNew(strMain)
+        Type("txtCode", strCode)
+        Type("txtQuantity", strQuantity)
+        Type("txtUnitCost", strCost)
+        Find("#btnUpdate").Click()
+        WaitFor(Function() _driver.WindowHandles.Count = 1, "the item's window to close")
+        _driver.SwitchTo().Window(strMain)
+        WaitFor(Function() Value("txtTotal") = strTotal, "the total " & strTotal)
+    End Sub
+
+    <Fact>
+    Public Sub Crm_QuoteItems_AddedAndEdited_TheTotalFollows()
+        SignInTyped()
+        Try
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (NEWID(), 1, N'Cora', @p0, 0, 0)", _strName)
+            Go("QuoteInterface.aspx?QuoteID=0&ContactIDGUID=" & CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), ContactID) FROM tbl_VCRMContact WHERE LastName = @p0", _strName)))
+            Type("txtName", _strName)
+            Post(Sub() Find("input[value='Save']").Click())
+            QuoteItem("Add item", "A1", "2", "10", "20.00")
+            QuoteItem("Add item", "B2", "1", "5", "25.00")
+            QuoteItem("Edit item", "A1", "3", "10", "35.00")
+            Assert.Equal(2, Int("SELECT COUNT(*) FROM tbl_VCRMQuoteItems i JOIN tbl_VCRMQuotes q ON q.QuoteID = i.QuoteID WHERE q.Name = @p0", _strName))
+            Assert.Equal(35, Int("SELECT QuoteTotal FROM tbl_VCRMQuotes WHERE Name = @p0", _strName))
+            NoScriptErrors()
+        Finally
+            RemoveCrmRecords()
+        End Try
+    End Sub
 End Class
