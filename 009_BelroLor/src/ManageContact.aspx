@@ -117,7 +117,8 @@
                     <td></td><td><input type="checkbox" id="chkTrackName" runat="server" /> Track name changes <input type="checkbox" id="chkTrackJob" runat="server" /> Track job changes</td></tr>
                 <tr><td colspan="4" class="headingText">Business address <input type="checkbox" id="chkLinkOrganization" runat="server" /> Organisation's address
                     <input type="checkbox" id="chkBMailingAddress" runat="server" /> Mailing address <input type="checkbox" id="chkBPrivate" runat="server" /> Private
-                    <input type="button" class="btn" value="Business information" onclick="CmdBusinessInfo();" /></td></tr>
+                    <input type="button" class="btn" value="Business information" onclick="CmdBusinessInfo();" />
+                    <input type="button" class="btn" value="Further organisation" onclick="if (document.Form1.hdnContactID.value != '') window.open('ManageContactOrganization.aspx?ContactID=' + document.Form1.hdnContactID.value, 'contactorganization', 'width=760,height=600');" /></td></tr>
                 <tr><td><label for="txtBStreet1">Street</label></td><td><input type="text" id="txtBStreet1" runat="server" /></td>
                     <td><label for="txtBPhone1">Telephone</label></td><td><input type="text" id="txtBPhone1" runat="server" /></td></tr>
                 <tr><td></td><td><input type="text" id="txtBStreet2" runat="server" /></td><td></td><td><input type="text" id="txtBPhone2" runat="server" /></td></tr>

@@ -14,7 +14,7 @@
         function CmdSave(intMode) {
             var f = document.Form1;
             if (f.hdnReadonly.value == "1") return;
-            if (f.txtOrganizationName.value != f.hdnOrganization.value) { f.hdnOrganization.value = f.txtOrganizationName.value; f.hdnOrganizationID.value = ""; }
+            f.hdnOrganization.value = f.txtOrganizationName.value;
             if (f.hdnOrganization.value == "" && f.hdnOrganizationID.value == "") { alert("Please choose an organisation."); return; }
             f.hdnSave.value = intMode;
             f.submit();
@@ -77,7 +77,7 @@
         <asp:PlaceHolder ID="plc1" runat="server" />
 
         <table class="form-table">
-            <tr><td>Organisation</td><td colspan="3"><input type="text" id="txtOrganizationName" name="txtOrganizationName" />
+            <tr><td>Organisation</td><td colspan="3"><input type="text" id="txtOrganizationName" name="txtOrganizationName" onchange="document.Form1.hdnOrganizationID.value = '';" />
                 <input type="button" id="btnSelectOrganization" value="..." onclick="CmdSelectOrganization();" />
                 <input type="button" value="Business information" onclick="CmdBusinessInfo();" /></td></tr>
             <tr><td>Job title</td><td><input type="text" id="txtJobTitle" runat="server" /></td>

@@ -91,7 +91,7 @@
                 <tr><td><label for="txtContactName">Primary contact</label></td><td><input type="hidden" id="hdnContactName" runat="server" /><input type="text" id="txtContactName" onchange="document.Form1.hdnContactName.value = this.value;" /></td>
                     <td><label for="selCategory1">Category</label></td><td><select id="selCategory1" runat="server"></select> <select id="selCategory2" runat="server"></select></td></tr>
                 <tr><td><label for="txtAccountManager">Account manager</label></td><td><input type="text" id="txtAccountManager" runat="server" /></td>
-                    <td>Owner group</td><td><%# strGroupOwner %></td></tr>
+                    <td>Owner group</td><td><%# strGroupOwner %> <input type="button" value="..." onclick="window.open('crm_security_groups.aspx?updateField=hdnGroupOwnerIDList&amp;ParentTypeID=1&amp;ParentID=' + document.Form1.hdnOrganizationID.value + '&amp;OwnerList=' + document.Form1.hdnGroupOwnerIDList.value, 'securitygroups', 'width=520,height=420');" /></td></tr>
                 <tr><td><label for="selLeadSource">Lead source</label></td><td><select id="selLeadSource" runat="server"></select></td>
                     <td><label for="selIndustry">Industry</label></td><td><select id="selIndustry" runat="server"></select></td></tr>
                 <tr><td><label for="selOrganizationType">Type</label></td><td><select id="selOrganizationType" runat="server"></select></td>

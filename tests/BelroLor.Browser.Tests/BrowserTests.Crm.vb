@@ -163,4 +163,50 @@ Partial Public Class BrowserTests
             RemoveCrmRecords()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub Crm_Pickers_OwnerGroupsOfAnOrganisation_AFurtherOrganisationOfAContact()
+        SignInTyped()
+        Try
+            ' The organisation's owner groups chosen in crm_security_groups, a second group added, and saved.
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, CanViewRecords, CanEditRecords) VALUES (@p0, 1, 1)", _strName)
+            Go("ManageOrganization.aspx")
+            Type("txtOrganization", _strName)
+            Post(Sub() Find("#btnApply").Click())
+            Dim strMain = _driver.CurrentWindowHandle
+            Find("input[value='...']").Click()
+            SwitchToNew(strMain)
+            Find("#lstAvailableProfiles option").Click()
+            Find("input[value='>']").Click()
+            Find("#btnOK").Click()
+            _driver.SwitchTo().Window(strMain)
+            Post(Sub() Find("#btnApply").Click())
+            Assert.Equal(2, Int("SELECT COUNT(*) FROM tbl_VCRMRecordSecurity WHERE ParentTypeID = 1 AND ParentID = (SELECT OrganizationID FROM tbl_VCRMOrganization WHERE Name1 = @p0)", _strName))
+
+            ' A contact's further organisation (ManageContactOrganization), that organisation chosen in OrganizationSelection.
+            Go("ManageContact.aspx")
+            Type("txtFirstName", "Cora")
+            Type("txtLastName", _strName)
+            Post(Sub() Find("input[value='Save']").Click())
+            strMain = _driver.CurrentWindowHandle
+            Find("input[value='Further organisation']").Click()
+            SwitchToNew(strMain)
+            Dim strOrganisation = _driver.CurrentWindowHandle
+            Find("#btnSelectOrganization").Click()
+            SwitchToNew(strMain, strOrganisation)
+            Type("txtName", _strName)
+            Find("#selOrganizations option[value='" & CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", _strName)).ToLower & "']").Click()
+            Find("#btnOK").Click()
+            _driver.SwitchTo().Window(strOrganisation)
+            Type("txtJobTitle", "Adviser")
+            Find("[onclick='CmdSave(2);']").Click()
+            WaitFor(Function() _driver.WindowHandles.Count = 1, "the further organisation's window to close")
+            Assert.Equal("Adviser", CStr(BelroLorFixture.Scalar("SELECT co.JobTitle FROM tbl_VCRMContactOrganization co JOIN tbl_VCRMContact c ON c.ContactID = co.ContactID " &
+                "JOIN tbl_VCRMOrganization o ON o.OrganizationID = co.OrganizationID WHERE c.LastName = @p0 AND o.Name1 = @p0 AND co.OrganizationNumber = 2", _strName)))
+            _driver.SwitchTo().Window(strMain)
+            NoScriptErrors()
+        Finally
+            RemoveCrmRecords()
+        End Try
+    End Sub
 End Class
