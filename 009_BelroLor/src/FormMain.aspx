@@ -1,5 +1,5 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="FormMain.aspx.vb" Inherits="BelroLor.FormMain" %>
-<%-- Forms (module 4): the list (Form_List.aspx); Add / Edit open formedit.aspx, Remove deletes the chosen form, Clone
+<%-- Forms (the Form Builder, module 9): the list (Form_List.aspx); Add / Edit open formedit.aspx, Remove deletes the chosen form, Clone
      posts hdnCheckID (with hdnCloneAnswers). ?dmode=1: pop-up picker, Apply hands the chosen form to the opener
      (record_forms.aspx). --%>
 <!DOCTYPE html>
