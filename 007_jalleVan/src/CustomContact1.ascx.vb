@@ -89,7 +89,8 @@ Public Class CustomContact1
 
         ' Dynamically built controls are not kept between requests, so LoadControlData runs on
         ' every request, first visit and postback alike. Saving comes first so the rebuilt
-        ' controls read back whatever the save wrote.
+        ' controls read back whatever the save wrote. They are built after the DataBind, which on
+        ' Mono empties an HtmlSelect's items.
         If Page.IsPostBack Then
             ' With no contact set there is nothing to save against. The load below then finds no
             ' saved data and shows every field empty.
@@ -97,8 +98,8 @@ Public Class CustomContact1
                 SaveControlData()
             End If
         End If
-        LoadControlData()
         Page.DataBind()
+        LoadControlData()
 
     End Sub
     ''' <summary>
@@ -335,6 +336,7 @@ Public Class CustomContact1
                                 ' Spaces in the choice become underscores in the ID, so "Diesel
                                 ' Only" gives "radDiesel_Only".
                                 rboOption.ID = "rad" & Replace(Trim(strSplType(intOptionIndex)), " ", "_")
+                                rboOption.Value = Trim(strSplType(intOptionIndex))
                                 If Not CustomControlData = "" Then
                                     If String.Compare(CustomControlData, Trim(strSplType(intOptionIndex)), True) = 0 Then
                                         rboOption.Checked = True
@@ -428,7 +430,7 @@ Public Class CustomContact1
                 Case 3 : strKey = "lst" & drField("FieldName")
                 Case 4 : strKey = "rad" & drField("LookupTable")
             End Select
-            Dim strValue As String = Request.Form(UniqueID & IdSeparator & strKey)
+            Dim strValue As String = If(Request.Form(UniqueID & IdSeparator & strKey), Request.Form(strKey)) ' Mono names a radio group by its bare Name
             If strKey = "" Or strValue Is Nothing Then Continue For
             strSQL = "UPDATE tbl_CustomControlData SET CustomData = @CustomData WHERE ParentTypeID = 2 AND CustomTabID = @CustomTabID" _
                      & " AND CustomFieldID = @CustomFieldID AND ParentID = @ParentID"

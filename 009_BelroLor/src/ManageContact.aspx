@@ -55,7 +55,7 @@
 
     </script>
 </head>
-<body>
+<body onload="CmdOnTabChange(1, 1);">
     <form id="Form1" runat="server" enctype="multipart/form-data">
         <input type="hidden" id="hdnReadonly" runat="server" value="0" />
         <input type="hidden" id="hdnPWDChange" runat="server" />

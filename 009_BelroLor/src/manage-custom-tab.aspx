@@ -137,7 +137,7 @@
                     <td>Label</td><td><input type="text" name="txtFLabel" class="form-control" /></td></tr>
                 <tr><td>Type</td><td><select id="lstFType" runat="server" class="form-control"><option value="1">Text box</option><option value="2">Text area</option><option value="3">Drop-down list</option><option value="4">Radio buttons</option><option value="5">Check box</option></select></td>
                     <td>Data</td><td><select id="lstDType" runat="server" class="form-control"><option value="0">Value</option><option value="-2">Heading</option></select></td></tr>
-                <tr><td>Choices (a|b|c)</td><td><input type="text" name="txtFChoices" class="form-control" /></td>
+                <tr><td>Choices (a;b;c)</td><td><input type="text" name="txtFChoices" class="form-control" /></td>
                     <td>Most characters</td><td><input type="text" name="txtFMax" class="form-control" /></td></tr>
             </table>
             <asp:UpdatePanel ID="UpdatePanel1" runat="server">

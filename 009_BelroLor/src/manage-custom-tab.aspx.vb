@@ -1462,7 +1462,7 @@ Public Class manage_custom_tab
 
                     Else '// not dropshop - clear these fields
 
-                        objCF.DataLookup = False
+                        objCF.DataLookup = Not objJSON.DataChoices = "" '// typed choices: the control reads FieldChoices of a lookup field only
                         objCF.FieldDataSource = ""
                         objCF.FieldDataMember = ""
                         objCF.FieldDataValue = ""

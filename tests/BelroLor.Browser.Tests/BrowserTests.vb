@@ -69,7 +69,7 @@ Partial Public Class BrowserTests
                     Try
                         Dim strTag = html.TagName
                         Return False
-                    Catch ex As StaleElementReferenceException
+                    Catch ex As WebDriverException When TypeOf ex Is StaleElementReferenceException OrElse ex.Message.Contains("does not belong to the document") ' Chromium at times says so of a node of the page gone
                         Return CStr(_driver.ExecuteScript("return document.readyState")) = "complete"
                     End Try
                 End Function, "the page to post")

@@ -208,6 +208,43 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub J77_TypedChoices_SavedByTheDesigner_OfferedOnTheContact()
+        Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
+        Using u As New CrmUser
+            Try
+                ' A contacts' tab saved by manage-custom-tab's script: a drop-down (type 3) and radio buttons (4), each with typed choices.
+                Dim fields As New Dictionary(Of String, String) From {{"lstTabType", "2"}, {"lstTabID", "-1"}, {"txtTabLabel", "Tab" & u.Username},
+                    {"lstColumns", "2"}, {"chkTabStatus", "on"}, {"hdnSaveMe", "1"}, {"hdnMaxNumControls", "2"}}
+                For i = 1 To 2
+                    fields("hdnData_00" & i) = "{""CssStyle"":"""",""DataChoices"":""Red;Blue"",""DataMember"":"""",""DataSource"":"""",""DataType"":0,""DataValue"":""""," &
+                        """FieldID"":-1,""FieldType"":" & (i + 2) & ",""Label"":""Colour"",""MaxChars"":0,""MinChars"":0,""Name"":""Colour" & i & """,""SeqNo"":" & i & "}"
+                Next
+                CrmUser.Ok(u.Post(CrmUser.Ok(u.Session.Get("manage-custom-tab.aspx")), fields))
+                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'1' WHERE Name = N'EnableCustomControls'")
+                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
+
+                Dim page = CrmUser.Ok(u.Session.Get("ManageContact.aspx?ContactID=" & u.ContactID.ToString))
+                Assert.Matches("<option value=""Red"">Red</option>\s*<option value=""Blue"">Blue</option>", page.Body)
+                Dim strList = Regex.Match(page.Body, "name=""([^""]*\$lstColour1)""").Groups(1).Value
+                Dim strRadio = Regex.Match(Regex.Match(page.Body, "<input[^>]*value=""Blue""[^>]*type=""radio""[^>]*>").Value, "name=""([^""]*)""").Groups(1).Value
+                Assert.Contains(">Red</label>", page.Body)
+                ' Blue chosen in each: saved, and shown chosen again.
+                Dim saved = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{strList, "Blue"}, {strRadio, "Blue"}}))
+                Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CustomControlData WHERE ParentID = @p0 AND CustomData = N'Blue'", u.ContactID)))
+                Assert.Matches("<option selected=""selected"" value=""Blue"">", saved.Body)
+                Assert.Matches("<input[^>]*value=""Blue""[^>]*checked", saved.Body)
+            Finally
+                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = N'EnableCustomControls'", If(strOld, "0"))
+                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
+                For Each strSql In {"DELETE FROM tbl_CustomControlData WHERE ParentID = @p1", "DELETE FROM tbl_CustomControlFields WHERE ControlID IN (SELECT ControlID FROM tbl_CustomControls WHERE TabName = @p0)",
+                                    "DELETE FROM tbl_CustomControls WHERE TabName = @p0"}
+                    BelroLorFixture.Scalar(strSql, "Tab" & u.Username, u.ContactID)
+                Next
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub J61_Contract_SavedOnItsPage()
         Using u As New CrmUser
             Try
