@@ -414,24 +414,29 @@ Public Class CustomContact1
         Loop
     End Sub
     ''' <summary>
-    ''' Saves the value posted for each field of the tab (its text box, text area, list or chosen radio
-    ''' button, named as LoadControlData names them) in tbl_CustomControlData: the contact's row of the field
+    ''' Saves the value posted for each field of the tab (its text box, text area, list, chosen radio
+    ''' button or ticked check box, named as LoadControlData names them) in tbl_CustomControlData: the contact's row of the field
     ''' is updated, or added when it has none.
     ''' </summary>
     Public Sub SaveControlData()
         Dim objDatabaseTrans As New SqlDatabase(_strConnectionString)
         Dim objDBCommandWrapper As System.Data.Common.DbCommand
-        Dim dstFields As DataSet = objDatabaseTrans.ExecuteDataSet(CommandType.Text, "SELECT FieldID, FieldName, FieldType, LookupTable FROM tbl_CustomControlFields" _
+        Dim dstFields As DataSet = objDatabaseTrans.ExecuteDataSet(CommandType.Text, "SELECT FieldID, FieldName, FieldType, LookupTable, FieldChoices FROM tbl_CustomControlFields" _
             & " WHERE ParentTypeID = 2 AND CustomTabID = " & _intCustomTabID.ToString() & " AND FieldStatus = 1")
         For Each drField As DataRow In dstFields.Tables(0).Rows
             Dim strKey As String = ""
+            Dim strValue As String = Nothing
             Select Case CInt(drField("FieldType"))
                 Case 1, 2 : strKey = "txt" & drField("FieldName")
                 Case 3 : strKey = "lst" & drField("FieldName")
                 Case 4 : strKey = "rad" & drField("LookupTable")
+                Case 5 : strValue = "" ' a typed choice's box is posted only when ticked: the ticked choice, or none
+                    For Each strChoice As String In Split(drField("FieldChoices").ToString(), ";")
+                        If Request.Form(UniqueID & IdSeparator & "rad" & Replace(Trim(strChoice), " ", "_")) IsNot Nothing Then strValue = Trim(strChoice)
+                    Next
             End Select
-            Dim strValue As String = If(Request.Form(UniqueID & IdSeparator & strKey), Request.Form(strKey)) ' Mono names a radio group by its bare Name
-            If strKey = "" Or strValue Is Nothing Then Continue For
+            If strKey <> "" Then strValue = If(Request.Form(UniqueID & IdSeparator & strKey), Request.Form(strKey)) ' Mono names a radio group by its bare Name
+            If strValue Is Nothing Then Continue For
             strSQL = "UPDATE tbl_CustomControlData SET CustomData = @CustomData WHERE ParentTypeID = 2 AND CustomTabID = @CustomTabID" _
                      & " AND CustomFieldID = @CustomFieldID AND ParentID = @ParentID"
             For Each strStatement As String In {strSQL, "INSERT INTO tbl_CustomControlData (ParentTypeID, CustomTabID, CustomFieldID, ParentID, CustomData)" _
