@@ -497,6 +497,18 @@ Public Class main
             Next
             If Not blnRoleMatch Then lstOtherRole.Add(xmlItemNode)
         Next
+        ' As BuildMenu, the CRM entries go without the CRM module, the events entries without CRM events.
+        Dim strLeftOut As String = String.Empty
+        If oGlobalSettings.CRMModule <> CRMModuleStatus.Full Then
+            strLeftOut = "//MenuItem[@Text='velveRex' or @Text='Distribution Group']"
+        ElseIf AppConfiguration.EnableCRMEvents = False Then
+            strLeftOut = "//MenuItem[@Text='Events' or @Text='Manage Event Venues']"
+        End If
+        If strLeftOut <> String.Empty Then
+            For Each xmlItemNode In xmlDoc.SelectNodes(strLeftOut)
+                lstOtherRole.Add(xmlItemNode)
+            Next
+        End If
         For Each xmlItemNode In lstOtherRole
             xmlItemNode.ParentNode.RemoveChild(xmlItemNode)
         Next

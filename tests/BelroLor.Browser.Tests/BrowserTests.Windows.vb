@@ -1,11 +1,12 @@
 ' The rest of BrowserTests: pages of windows of their own, opened by the frame's menu (menus/main_Menu.xml, its item's
-' script run as main.aspx's menu runs it) or by the queues' page; each one's OK saves and closes its window.
+' script run as main.aspx's menu runs it) or by the queues' page; each one's OK saves and closes its window. The Default
+' theme's menu (main_Menu_Default.xml): its CRM tools in the frame.
 Imports OpenQA.Selenium
 
 Partial Public Class BrowserTests
 
-    Private Sub RunMenuItem(strText As String)
-        Dim menu = Xml.Linq.XDocument.Load(Path.Combine(BelroLorFixture.Root, "009_BelroLor", "src", "menus", "main_Menu.xml"))
+    Private Sub RunMenuItem(strText As String, Optional strMenu As String = "main_Menu.xml")
+        Dim menu = Xml.Linq.XDocument.Load(Path.Combine(BelroLorFixture.Root, "009_BelroLor", "src", "menus", strMenu))
         _driver.ExecuteScript(menu.Descendants("MenuItem").First(Function(x) CStr(x.Attribute("Text")) = strText).Attribute("OnClick").Value)
     End Sub
 
@@ -62,5 +63,35 @@ Partial Public Class BrowserTests
         ClosedBy(Sub() Find("#btnOK").Click(), strMain)
         Assert.Equal(intProfileID, Int("SELECT SecProfileID FROM tbl_QueueUsers WHERE QueueID = @p0 AND UserID = @p1", intQueueID, _intAdminID))
         NoScriptErrors()
+    End Sub
+
+    ' Issue 53: the Default theme's menu (main_Menu_Default.xml, from which BuildBootstrapMenu builds the frame's menu
+    ' on a new database) opens the CRM tools in the frame, main.aspx's script run on a page of the site (the frame is
+    ' behind the licence check); Custom Tabs' designer saves a new tab of contacts.
+    <Fact>
+    Public Sub DefaultMenu_CrmToolsOpenInTheFrame_CustomTabsSavesAContactTab()
+        SignInTyped()
+        Dim strScript = Text.RegularExpressions.Regex.Match(File.ReadAllText(Path.Combine(BelroLorFixture.Root, "009_BelroLor", "src", "main.aspx")),
+            "<script type=""text/javascript"">(.*?)</script>", Text.RegularExpressions.RegexOptions.Singleline).Groups(1).Value
+        For Each strItem In {"Distribution Group=Manage Distribution Group - New", "Events=Events", "Manage Event Venues=Venues", "Quotes=Quotes",
+                             "CRM Security Profiles=CRM security profiles", "CRM Labels=CRM system labels", "Custom Tabs=belroLor - Custom tabs"}
+            Go("License.aspx")
+            _driver.ExecuteScript("var s = document.createElement('script'); s.text = arguments[0]; document.head.appendChild(s);" &
+                "document.body.innerHTML = '<iframe id=""ifmMain""></iframe>';", strScript)
+            RunMenuItem(strItem.Split("="c)(0), "main_Menu_Default.xml")
+            _driver.SwitchTo().Frame("ifmMain")
+            WaitFor(Function() CStr(_driver.ExecuteScript("return document.title;")) = strItem.Split("="c)(1), strItem)
+        Next
+        Try
+            Find("#lstTabType option[value='2']").Click()
+            Type("txtTabLabel", _strName)
+            Type("txtTabTitle", "Licences")
+            Find("#chkTabStatus").Click()
+            Post(Sub() Find("input[value='Save tab']").Click())
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_CustomControls WHERE TabName = @p0 AND ParentTypeID = 2 AND TabBodyName = N'Licences' AND Status = 1", _strName))
+            NoScriptErrors()
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_CustomControls WHERE TabName = @p0", _strName)
+        End Try
     End Sub
 End Class
