@@ -87,77 +87,22 @@ Partial Public Class BrowserTests
         End Try
     End Sub
 
-    ' J77 a contact's custom tab (007's CustomContact1 on ManageContact): the page opens on its Details tab, the custom
-    ' tab's fields hidden until its tab is chosen.
-    <Fact>
-    Public Sub ContactsCustomTab_HiddenUntilItsTabIsChosen()
+    ' A contact with a custom tab of CustomContact1 (its fields added by strFields, given the tab's id and the name),
+    ' custom controls on and reloaded, signed in; body runs on the contact's id, then all of it is removed again.
+    Private Sub WithContactCustomTab(strFields As String, body As Action(Of Guid))
         Dim intTabID = 900000 + New Random().Next(99999)
         Dim gContact = Guid.NewGuid
         Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
         Try
             BelroLorFixture.Scalar("INSERT INTO tbl_CustomControls (ControlPath, ParentTypeID, Status, TabID, TabName) VALUES (N'~/Controls/CustomControls/CustomContact1.ascx', 2, 1, @p0, @p1)", intTabID, _strName)
-            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus) " &
-                "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1 FROM tbl_CustomControls WHERE TabID = @p0", intTabID, _strName)
+            BelroLorFixture.Scalar(strFields, intTabID, _strName)
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Cora', @p2, 0, 0)", gContact, _intAdminID, _strName)
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (2, @p0, 1)", gContact)
             BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'1' WHERE Name = N'EnableCustomControls'")
             SignInTyped()
             Go("sysinfo.aspx")
             Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
-            Go("ManageContact.aspx?ContactID=" & gContact.ToString)
-            Assert.True(Find("#txtFirstName").Displayed)
-            Assert.False(Find("input[id$='txt" & _strName & "']").Displayed)
-            Find("td[title='" & _strName & "']").Click()
-            Assert.True(Find("input[id$='txt" & _strName & "']").Displayed)
-            Assert.False(Find("#txtFirstName").Displayed)
-            NoScriptErrors()
-        Finally
-            For Each strSql In {"DELETE FROM tbl_CustomControlFields WHERE CustomTabID = @p0", "DELETE FROM tbl_CustomControls WHERE TabID = @p0",
-                                "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p1", "DELETE FROM tbl_VCRMContact WHERE ContactID = @p1"}
-                BelroLorFixture.Scalar(strSql, intTabID, gContact)
-            Next
-            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = N'EnableCustomControls'", If(strOld, "0"))
-            Go("sysinfo.aspx")
-            Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
-        End Try
-    End Sub
-
-    ' J77 a check-box field of a contact's custom tab (typed choices "Email;Phone"): its ticked choice is saved with the
-    ' text field and shown ticked when the contact is opened again; unticked and saved, no box is ticked.
-    <Fact>
-    Public Sub ContactsCustomTab_CheckBoxChoice_SavedAndUnticked()
-        Dim intTabID = 900000 + New Random().Next(99999)
-        Dim gContact = Guid.NewGuid
-        Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
-        Dim openTab = Sub()
-                          Go("ManageContact.aspx?ContactID=" & gContact.ToString)
-                          Find("td[title='" & _strName & "']").Click()
-                      End Sub
-        Try
-            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControls (ControlPath, ParentTypeID, Status, TabID, TabName) VALUES (N'~/Controls/CustomControls/CustomContact1.ascx', 2, 1, @p0, @p1)", intTabID, _strName)
-            BelroLorFixture.Scalar("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus, TableLookup, FieldChoices, LookupTable, LookupFieldID, LookupFieldName) " &
-                "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1, 0, N'', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0 UNION ALL " &
-                "SELECT ControlID, 2, @p0, 5, N'Via' + @p1, N'Contact by', 2, 1, 1, N'Email;Phone', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0", intTabID, _strName)
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Cora', @p2, 0, 0)", gContact, _intAdminID, _strName)
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (2, @p0, 1)", gContact)
-            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'1' WHERE Name = N'EnableCustomControls'")
-            SignInTyped()
-            Go("sysinfo.aspx")
-            Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
-            openTab()
-            Find("input[id$='txt" & _strName & "']").SendKeys("L-123")
-            Find("input[id$='radPhone']").Click()
-            Post(Sub() Find("input[value='Save']").Click())
-            openTab()
-            Assert.True(Find("input[id$='radPhone']").Selected)
-            Assert.False(Find("input[id$='radEmail']").Selected)
-            Assert.Equal("L-123", Find("input[id$='txt" & _strName & "']").GetAttribute("value"))
-            Find("input[id$='radPhone']").Click()
-            Post(Sub() Find("input[value='Save']").Click())
-            openTab()
-            Assert.False(Find("input[id$='radPhone']").Selected)
-            Assert.False(Find("input[id$='radEmail']").Selected)
-            NoScriptErrors()
+            body(gContact)
         Finally
             For Each strSql In {"DELETE FROM tbl_CustomControlData WHERE ParentID = @p1", "DELETE FROM tbl_CustomControlFields WHERE CustomTabID = @p0", "DELETE FROM tbl_CustomControls WHERE TabID = @p0",
                                 "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p1", "DELETE FROM tbl_VCRMContact WHERE ContactID = @p1"}
@@ -167,6 +112,52 @@ Partial Public Class BrowserTests
             Go("sysinfo.aspx")
             Post(Sub() Find("a[href='javascript:cmdReload(1);']").Click())
         End Try
+    End Sub
+
+    ' J77 a contact's custom tab (007's CustomContact1 on ManageContact): the page opens on its Details tab, the custom
+    ' tab's fields hidden until its tab is chosen.
+    <Fact>
+    Public Sub ContactsCustomTab_HiddenUntilItsTabIsChosen()
+        WithContactCustomTab("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus) " &
+                "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1 FROM tbl_CustomControls WHERE TabID = @p0",
+            Sub(gContact)
+                Go("ManageContact.aspx?ContactID=" & gContact.ToString)
+                Assert.True(Find("#txtFirstName").Displayed)
+                Assert.False(Find("input[id$='txt" & _strName & "']").Displayed)
+                Find("td[title='" & _strName & "']").Click()
+                Assert.True(Find("input[id$='txt" & _strName & "']").Displayed)
+                Assert.False(Find("#txtFirstName").Displayed)
+                NoScriptErrors()
+            End Sub)
+    End Sub
+
+    ' J77 a check-box field of a contact's custom tab (typed choices "Email;Phone"): its ticked choice is saved with the
+    ' text field and shown ticked when the contact is opened again; unticked and saved, no box is ticked.
+    <Fact>
+    Public Sub ContactsCustomTab_CheckBoxChoice_SavedAndUnticked()
+        WithContactCustomTab("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus, TableLookup, FieldChoices, LookupTable, LookupFieldID, LookupFieldName) " &
+                "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1, 0, N'', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0 UNION ALL " &
+                "SELECT ControlID, 2, @p0, 5, N'Via' + @p1, N'Contact by', 2, 1, 1, N'Email;Phone', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0",
+            Sub(gContact)
+                Dim openTab = Sub()
+                                  Go("ManageContact.aspx?ContactID=" & gContact.ToString)
+                                  Find("td[title='" & _strName & "']").Click()
+                              End Sub
+                openTab()
+                Find("input[id$='txt" & _strName & "']").SendKeys("L-123")
+                Find("input[id$='radPhone']").Click()
+                Post(Sub() Find("input[value='Save']").Click())
+                openTab()
+                Assert.True(Find("input[id$='radPhone']").Selected)
+                Assert.False(Find("input[id$='radEmail']").Selected)
+                Assert.Equal("L-123", Find("input[id$='txt" & _strName & "']").GetAttribute("value"))
+                Find("input[id$='radPhone']").Click()
+                Post(Sub() Find("input[value='Save']").Click())
+                openTab()
+                Assert.False(Find("input[id$='radPhone']").Selected)
+                Assert.False(Find("input[id$='radEmail']").Selected)
+                NoScriptErrors()
+            End Sub)
     End Sub
 
     ' 009 started again on its port, its web.config's appSettings given in strSettings (web-start.sh's BELROLOR_APPSETTINGS).
