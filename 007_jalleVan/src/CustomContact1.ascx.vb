@@ -430,9 +430,12 @@ Public Class CustomContact1
                 Case 1, 2 : strKey = "txt" & drField("FieldName")
                 Case 3 : strKey = "lst" & drField("FieldName")
                 Case 4 : strKey = "rad" & drField("LookupTable")
-                Case 5 : strValue = "" ' a typed choice's box is posted only when ticked: the ticked choice, or none
+                Case 5 : strValue = "" ' a box is posted only when ticked: the ticked typed choice or list row's id, or none
                     For Each strChoice As String In Split(drField("FieldChoices").ToString(), ";")
                         If Request.Form(UniqueID & IdSeparator & "rad" & Replace(Trim(strChoice), " ", "_")) IsNot Nothing Then strValue = Trim(strChoice)
+                    Next
+                    For Each strName As String In Request.Form.AllKeys
+                        If InStr(strName, UniqueID & IdSeparator & "chk" & drField("LookupTable") & "_") = 1 Then strValue = Request.Form(strName)
                     Next
             End Select
             If strKey <> "" Then strValue = If(Request.Form(UniqueID & IdSeparator & strKey), Request.Form(strKey)) ' Mono names a radio group by its bare Name

@@ -135,9 +135,23 @@ Partial Public Class BrowserTests
     ' text field and shown ticked when the contact is opened again; unticked and saved, no box is ticked.
     <Fact>
     Public Sub ContactsCustomTab_CheckBoxChoice_SavedAndUnticked()
+        CheckBoxFieldSavedAndUnticked("N'Email;Phone', N'', N'', N''", "radPhone", "radEmail")
+    End Sub
+
+    ' J77 the same with the field's choices from the list tbl_Urgency (a box per urgency, its value the row's id).
+    <Fact>
+    Public Sub ContactsCustomTab_LookupCheckBox_SavedAndUnticked()
+        Dim urgencyBox = Function(strUrgency As String) "chktbl_Urgency_" & BelroLorFixture.Scalar("SELECT UrgencyID FROM tbl_Urgency WHERE Urgency = @p0", strUrgency).ToString
+        CheckBoxFieldSavedAndUnticked("N'', N'tbl_Urgency', N'UrgencyID', N'Urgency'", urgencyBox("Medium"), urgencyBox("Low"))
+    End Sub
+
+    ' A contact tab with a text field and a check-box field (strChoices: its FieldChoices, LookupTable, LookupFieldID and
+    ' LookupFieldName): the box strTicked, ticked and saved, is ticked again with the text kept, strOther not; unticked
+    ' and saved, neither is.
+    Private Sub CheckBoxFieldSavedAndUnticked(strChoices As String, strTicked As String, strOther As String)
         WithContactCustomTab("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus, TableLookup, FieldChoices, LookupTable, LookupFieldID, LookupFieldName) " &
                 "SELECT ControlID, 2, @p0, 1, @p1, N'Licence no.', 1, 1, 0, N'', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0 UNION ALL " &
-                "SELECT ControlID, 2, @p0, 5, N'Via' + @p1, N'Contact by', 2, 1, 1, N'Email;Phone', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0",
+                "SELECT ControlID, 2, @p0, 5, N'Via' + @p1, N'Contact by', 2, 1, 1, " & strChoices & " FROM tbl_CustomControls WHERE TabID = @p0",
             Sub(gContact)
                 Dim openTab = Sub()
                                   Go("ManageContact.aspx?ContactID=" & gContact.ToString)
@@ -145,17 +159,17 @@ Partial Public Class BrowserTests
                               End Sub
                 openTab()
                 Find("input[id$='txt" & _strName & "']").SendKeys("L-123")
-                Find("input[id$='radPhone']").Click()
+                Find("input[id$='" & strTicked & "']").Click()
                 Post(Sub() Find("input[value='Save']").Click())
                 openTab()
-                Assert.True(Find("input[id$='radPhone']").Selected)
-                Assert.False(Find("input[id$='radEmail']").Selected)
+                Assert.True(Find("input[id$='" & strTicked & "']").Selected)
+                Assert.False(Find("input[id$='" & strOther & "']").Selected)
                 Assert.Equal("L-123", Find("input[id$='txt" & _strName & "']").GetAttribute("value"))
-                Find("input[id$='radPhone']").Click()
+                Find("input[id$='" & strTicked & "']").Click()
                 Post(Sub() Find("input[value='Save']").Click())
                 openTab()
-                Assert.False(Find("input[id$='radPhone']").Selected)
-                Assert.False(Find("input[id$='radEmail']").Selected)
+                Assert.False(Find("input[id$='" & strTicked & "']").Selected)
+                Assert.False(Find("input[id$='" & strOther & "']").Selected)
                 NoScriptErrors()
             End Sub)
     End Sub
