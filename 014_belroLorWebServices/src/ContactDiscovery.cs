@@ -277,6 +277,7 @@ namespace belroLorWebServices
                 // The configured query runs as plain text, and the columns read below are matched
                 // by name.
                 dr = (SqlDataReader)database.ExecuteReader(CommandType.Text, strSQL);
+                using (dr)
                 while (dr.Read())
                 {
                     bFoundRecord = true;
