@@ -48,6 +48,7 @@ namespace belroLorWebServices
             }
             catch (Exception)
             {
+                throw;
             }
             objGlobalSettings = null;
 #endif
