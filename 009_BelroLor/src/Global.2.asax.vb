@@ -39,9 +39,9 @@ Public Class [Global]
 
         ' Fires when the application is started
         Dim objGlobalSettings As New Library.GlobalSettings
+        objGlobalSettings.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString
         Try
 
-            objGlobalSettings.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString
             objGlobalSettings.LoadGlobalSettings()
             Dim strLexiconFile As String = objGlobalSettings.LexiconFile
             sc = New SpellChk(strLexiconFile)

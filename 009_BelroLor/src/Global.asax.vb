@@ -23,11 +23,11 @@ Public Class MvcApplication
         RouteConfig.RegisterRoutes(RouteTable.Routes)
         BundleConfig.RegisterBundles(BundleTable.Bundles)
 
+        oGlobalSettings.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString
         ' Any failure in here is swallowed. The site still starts, but Application("sc") may be
         ' unset.
         Try
             ' Initialise license keys
-            oGlobalSettings.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString
             ' Needs the connection string set first. LexiconFile below comes from these settings.
             oGlobalSettings.LoadGlobalSettings()
             ' Email application license keys
