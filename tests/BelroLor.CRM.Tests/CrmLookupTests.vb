@@ -9,7 +9,7 @@ Public Class CrmLookupTests
     End Sub
 
     <Fact>
-    Public Sub J56_RequesterLookup_SearchPickAndSLA()
+    Public Sub RequesterLookup_SearchPickAndSLA()
         Using u As New CrmUser
             ' The look-up opened with the requester's e-mail address searches the settings' e-mail field for it.
             Dim page = CrmUser.Ok(u.Session.Get("ixvadorContax_Search.aspx?mode=1&reqemail=" & Uri.EscapeDataString(u.Email)))
@@ -74,7 +74,7 @@ Public Class CrmLookupTests
     End Function
 
     <Fact>
-    Public Sub J57_Organisation_PickedSummarisedWithItsLogo()
+    Public Sub Organisation_PickedSummarisedWithItsLogo()
         Using u As New CrmUser
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMRecordSecurity (ParentTypeID, ParentID, SecProfileID) VALUES (1, @p0, 1)", u.OrganizationID)
             Try
@@ -99,7 +99,7 @@ Public Class CrmLookupTests
     End Sub
 
     <Fact>
-    Public Sub J58_Contact_PickedSummarisedWithItsPhoto_AndAddedToAnotherOrganisation()
+    Public Sub Contact_PickedSummarisedWithItsPhoto_AndAddedToAnotherOrganisation()
         Using u As New CrmUser
             Dim gOther = Guid.NewGuid
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMOrganization (OrganizationID, Name1, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, 0, 0)", gOther, "Other " & u.Username)
@@ -130,7 +130,7 @@ Public Class CrmLookupTests
     End Sub
 
     <Fact>
-    Public Sub J59_AddressCountryStatesAndCategorySets()
+    Public Sub AddressCountryStatesAndCategorySets()
         Using u As New CrmUser
             Dim strName = u.Username
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMCountries (CountryCode, CountryName) VALUES (N'ZZ', @p0)", strName)

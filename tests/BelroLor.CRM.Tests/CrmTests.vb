@@ -8,7 +8,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J76_BusinessInformation_FromItsDialog_SavedWithTheContact()
+    Public Sub BusinessInformation_FromItsDialog_SavedWithTheContact()
         Using u As New CrmUser
             Dim strPage = "ManageContact.aspx?ContactID=" & u.ContactID.ToString
             Dim page = CrmUser.Ok(u.Session.Get(strPage))
@@ -25,7 +25,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J59_NoteAndAddress_SavedOnTheirPages()
+    Public Sub NoteAndAddress_SavedOnTheirPages()
         Using u As New CrmUser
             Dim strQuery = "ParentTypeID=2&ParentID=" & u.ContactID.ToString
             Dim page = CrmUser.Ok(u.Session.Get("ManageNote.aspx?" & strQuery))
@@ -68,7 +68,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J60_Correspondence_EmailToAContact_LeftForBriteLio()
+    Public Sub Correspondence_EmailToAContact_LeftForBriteLio()
         Using u As New CrmUser
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
@@ -110,7 +110,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J60_Correspondence_ToTwoContactsWithAnAttachment()
+    Public Sub Correspondence_ToTwoContactsWithAnAttachment()
         Using u As New CrmUser
             ' A second contact of the organisation, with an address of its own.
             Dim guidContactID = Guid.NewGuid, guidAddressID = Guid.NewGuid, strEmail = "second" & u.Email
@@ -148,7 +148,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J60_Correspondence_EmailToAContactWithNoOrganisation_Saved()
+    Public Sub Correspondence_EmailToAContactWithNoOrganisation_Saved()
         Using u As New CrmUser
             Dim guidContactID = Guid.NewGuid
             BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Solo', @p2, 0, 0)", guidContactID, u.UserID, u.Username)
@@ -173,7 +173,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J77_CustomTabOfContacts_ShownOnTheContactAndSaved()
+    Public Sub CustomTabOfContacts_ShownOnTheContactAndSaved()
         Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
         Dim intTabID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(TabID), 0) + 1 FROM tbl_CustomControls"))
         Using u As New CrmUser
@@ -208,7 +208,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J77_TypedChoices_SavedByTheDesigner_OfferedOnTheContact()
+    Public Sub TypedChoices_SavedByTheDesigner_OfferedOnTheContact()
         Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
         Using u As New CrmUser
             Try
@@ -245,7 +245,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J61_Contract_SavedOnItsPage()
+    Public Sub Contract_SavedOnItsPage()
         Using u As New CrmUser
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("ManageContract.aspx?ParentTypeID=2&ContactID=" & u.ContactID.ToString))
@@ -286,7 +286,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J63_Venue_SavedOnItsPage()
+    Public Sub Venue_SavedOnItsPage()
         Using u As New CrmUser
             Dim strName = "Hall " & u.Username
             Try
@@ -331,7 +331,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J64_QuoteItem_AddedTotalledAndPrinted()
+    Public Sub QuoteItem_AddedTotalledAndPrinted()
         Using u As New CrmUser
             ' A new quote's header saved from its page: the quote, its from and to addresses and its settings.
             BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'4 Quay St', City = N'Hull' WHERE AddressID = @p0", u.AddressID)
@@ -400,7 +400,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J65_CallsOfAContact_ListedForAMemberOfTheirQueue()
+    Public Sub CallsOfAContact_ListedForAMemberOfTheirQueue()
         Using u As New CrmUser
             Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
             BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, ContactIDGUID, FirstName, LastName, DateEntered, DueDate) " &
@@ -460,7 +460,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J60_DistributionGroup_SavedAndEmailedThrough()
+    Public Sub DistributionGroup_SavedAndEmailedThrough()
         Using u As New CrmUser
             Dim strGroup = "Group " & u.Username
             Try
@@ -485,7 +485,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J60_CorrespondenceTemplate_SavedAndListed()
+    Public Sub CorrespondenceTemplate_SavedAndListed()
         Using u As New CrmUser
             Dim strName = "Welcome " & u.Username
             Try
@@ -508,7 +508,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J65_CrmReports_ListedReadAndRemoved()
+    Public Sub CrmReports_ListedReadAndRemoved()
         Using u As New CrmUser
             Dim strName = "Zeta " & u.Username
             Dim intID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
@@ -538,7 +538,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J65_ActivityContextMenus_AndMaintenanceAlert()
+    Public Sub ActivityContextMenus_AndMaintenanceAlert()
         Using u As New CrmUser
             BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = GETDATE(), ScheduledMaintenanceNotes = N'Replace the filters.' WHERE ContactID = @p0", u.ContactID)
             Dim alert = CrmUser.Ok(u.Session.Get("AlertMaintenance.aspx?ParentTypeID=2&ParentID=" & u.ContactID.ToString)).Body
@@ -553,7 +553,7 @@ Public Class CrmTests
     End Sub
 
     <Fact>
-    Public Sub J59_Categories_AddedListedAndRemoved()
+    Public Sub Categories_AddedListedAndRemoved()
         Using u As New CrmUser
             For Each strKind In {"Primary", "Secondary"}
                 Dim strName = strKind & " " & u.Username

@@ -7,7 +7,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J33_EventCategory_SavedAndListed()
+    Public Sub EventCategory_SavedAndListed()
         Using u As New CrmUser
             Dim strTitle = "Open day " & u.Username
             Try
@@ -34,7 +34,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J33_Event_SavedWithItsPublishingQueues()
+    Public Sub Event_SavedWithItsPublishingQueues()
         Using u As New CrmUser
             Dim strTitle = "Launch " & u.Username
             Try
@@ -76,7 +76,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J33_EventTweet_LeftInTheAuditLogForObnoTia()
+    Public Sub EventTweet_LeftInTheAuditLogForObnoTia()
         Using u As New CrmUser
             Dim strTitle = "Tweeted " & u.Username
             Try
@@ -109,7 +109,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J62_FolderAndDocument_OfAContact()
+    Public Sub FolderAndDocument_OfAContact()
         Using u As New CrmUser
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("crm_ManageFolder.aspx?parentid=0&ContactID=" & u.ContactID.ToString))
@@ -142,7 +142,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J66_SystemLabel_CustomTextEditedInTheList()
+    Public Sub SystemLabel_CustomTextEditedInTheList()
         Using u As New CrmUser
             Dim intLabelID = 90000 + New Random().Next(9999)
             Dim strSystem = "Label " & u.Username
@@ -167,7 +167,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J66_SecurityGroupsPicker_SplitsTheRecordsProfiles()
+    Public Sub SecurityGroupsPicker_SplitsTheRecordsProfiles()
         Using u As New CrmUser
             ' The contact is in profile 1 (CrmUser): listed as current, the others as available.
             Dim page = CrmUser.Ok(u.Session.Get("crm_security_groups.aspx?updatefield=hdnGroupOwnerIDList&ParentTypeID=2&ParentID=" & u.ContactID.ToString))
@@ -183,7 +183,7 @@ Public Class CrmAdminTests
     End Sub
 
     <Fact>
-    Public Sub J66_SecurityProfile_AddedGivenRightsAndRemoved()
+    Public Sub SecurityProfile_AddedGivenRightsAndRemoved()
         Using u As New CrmUser
             Dim strName = "Profile " & u.Username
             Try
