@@ -1,4 +1,4 @@
-' J71 categories (three levels of keys) and key sets per queue; J77 lookup lists (tables registered in
+' Categories (three levels of keys) and key sets per queue; lookup lists (tables registered in
 ' tbl_SystemTables) edited on TableEditRecordList.aspx.
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' J77 custom fields: a custom tab of CRM accounts with its fields (manage-custom-tab.aspx), as the page's
+' Custom fields: a custom tab of CRM accounts with its fields (manage-custom-tab.aspx), as the page's
 ' script posts it.
 Imports System.Text.RegularExpressions
 

@@ -1,5 +1,5 @@
-' The administration lists and their frame pages: users (J67), skill groups (J68), security profiles (J69),
-' queues (J70) - listed, and removed from the list page as the frame's Remove does.
+' The administration lists and their frame pages: users, skill groups, security profiles,
+' queues - listed, and removed from the list page as the frame's Remove does.
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>

@@ -1,4 +1,4 @@
-' J72 watchers, J73 SLAs, J74 record and update templates.
+' Watchers, SLAs, record and update templates.
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>

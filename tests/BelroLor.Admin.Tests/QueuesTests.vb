@@ -1,4 +1,4 @@
-' J70 queues: a queue's details, its skill groups; a new queue refused by the licence (no key).
+' Queues: a queue's details, its skill groups; a new queue refused by the licence (no key).
 
 <Collection("belrolor")>
 Public Class QueuesTests

@@ -1,4 +1,4 @@
-' J75 mail routing rules: the rule lists (routingrulemain, tagroutingrulemain) list, reorder and remove rules; a rule's
+' Mail routing rules: the rule lists (routingrulemain, tagroutingrulemain) list, reorder and remove rules; a rule's
 ' own page (manage_rule, module 2) stops at its licence gate; a tag routing rule is saved with its call tag and a
 ' task tag in the XML the mail-in service 011 reads.
 Imports System.Text.RegularExpressions

@@ -1,4 +1,4 @@
-' J76 system settings: manage_global_settings.aspx lists the settings GlobalSettings.xml describes and
+' System settings: manage_global_settings.aspx lists the settings GlobalSettings.xml describes and
 ' writes the rows marked changed.
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' J67 users, J68 skill groups, J69 security profiles: the administration pop-ups opened directly by a
+' Users, skill groups, security profiles: the administration pop-ups opened directly by a
 ' signed-in administrator (the main frame's licence check sends users to License.aspx, no key).
 
 <Collection("belrolor")>

@@ -1,6 +1,6 @@
 ' 009's asset pages (module 5) over HTTP, signed in as the administrator from the data script. The database has
 ' no licence key: the pages that check module 5 send the user to LicenseRestriction.aspx, which shows the page
-' compiled; the job's own code past that gate is tested through the classes, procedures, pages and services it uses.
+' compiled; the module's own code past that gate is tested through the classes, procedures, pages and services it uses.
 Imports System.Text.RegularExpressions
 
 <Collection("belrolor")>
@@ -21,7 +21,7 @@ Public Class AssetsTests
         Assert.Contains("The Assets module is not included", gate.Body)
     End Sub
 
-    ' J35: the register's pages reach their gate; an asset is added and edited as manage_asset saves it, listed by
+    ' The register's pages reach their gate; an asset is added and edited as manage_asset saves it, listed by
     ' its first letter in asset_list, found by asset_search's procedure, and removed from the list; an unknown
     ' asset is not loaded.
     <Fact>
@@ -58,7 +58,7 @@ Public Class AssetsTests
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Assets WHERE AssetID = @p0", intID2)))
     End Sub
 
-    ' J39: the booking calendar's week, Sunday to Saturday, for a signed-in user: seven day headers, named after their
+    ' The booking calendar's week, Sunday to Saturday, for a signed-in user: seven day headers, named after their
     ' own dates, a page back and a page forward a week apart; without sign-in the sign-in page answers instead.
     <Fact>
     Public Sub BookingSchedule()
@@ -76,7 +76,7 @@ Public Class AssetsTests
         Next
     End Sub
 
-    ' J38: two PCs recorded as 006 records them (IxvadorAssetsDSN): the frame's list page opens on their statuses and
+    ' Two PCs recorded as 006 records them (IxvadorAssetsDSN): the frame's list page opens on their statuses and
     ' its list keeps to the licence's agent-PC count (none without a key); each opens with its details and its
     ' diagram through ixvadorAssets_service, and both are listed as the PCs of a software product; a file is attached, listed and deleted; both are linked to a call as
     ' Call_IxvadorAssets links them (past its gate) and one removed.
@@ -128,7 +128,7 @@ Public Class AssetsTests
         Assert.Equal({strTag & "A"}, CallPCs(intCallID))
     End Sub
 
-    ' J36: two VersaAssets (VersaAssetsDSN) saved as manage_VersaAsset saves them, a new number and then an edit that
+    ' Two VersaAssets (VersaAssetsDSN) saved as manage_VersaAsset saves them, a new number and then an edit that
     ' writes its audit log; its search, form and record pages reach their gate; the second is linked to the first and
     ' unlinked on its links page (not to itself, which the page refuses); the audit log lists the edit; a PC's
     ' software inventory lists its products; a CRM organisation's assets list its PC; the second, a software asset, is
@@ -193,7 +193,7 @@ Public Class AssetsTests
         Next
     End Sub
 
-    ' J37: the three import pages open; a column map is saved and loaded through each mapping service and listed by
+    ' The three import pages open; a column map is saved and loaded through each mapping service and listed by
     ' the pages; an Excel preview goes through OleDb's ACE provider, which is not here: the page reports its error. Mono has
     ' no OleDb, whose half-made connection would throw from its finalizer after a garbage collection (the big sheets bring
     ' them on) and end the site: it outlives three previews a page.

@@ -40,7 +40,7 @@ Partial Public Class BrowserTests
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 84 AND Notes = @p1", intTaskID, "Glass cleaned."))
         NoScriptErrors()
     End Sub
-    ' J55 click to dial: with 3CX integration off (web.config) the dialler says so; on, its frame sends the
+    ' Click to dial: with 3CX integration off (web.config) the dialler says so; on, its frame sends the
     ' make-call request of the user's extension (the txt3CX fields of the contact under the user's e-mail) to the
     ' 3CX server web.config names, here a listener on this machine; a number without digits is refused.
     <Fact>
@@ -114,7 +114,7 @@ Partial Public Class BrowserTests
         End Try
     End Sub
 
-    ' J77 a contact's custom tab (007's CustomContact1 on ManageContact): the page opens on its Details tab, the custom
+    ' A contact's custom tab (007's CustomContact1 on ManageContact): the page opens on its Details tab, the custom
     ' tab's fields hidden until its tab is chosen.
     <Fact>
     Public Sub ContactsCustomTab_HiddenUntilItsTabIsChosen()
@@ -131,14 +131,14 @@ Partial Public Class BrowserTests
             End Sub)
     End Sub
 
-    ' J77 a check-box field of a contact's custom tab (typed choices "Email;Phone"): its ticked choice is saved with the
+    ' A check-box field of a contact's custom tab (typed choices "Email;Phone"): its ticked choice is saved with the
     ' text field and shown ticked when the contact is opened again; unticked and saved, no box is ticked.
     <Fact>
     Public Sub ContactsCustomTab_CheckBoxChoice_SavedAndUnticked()
         CheckBoxFieldSavedAndUnticked("N'Email;Phone', N'', N'', N''", "radPhone", "radEmail")
     End Sub
 
-    ' J77 the same with the field's choices from the list tbl_Urgency (a box per urgency, its value the row's id).
+    ' The same with the field's choices from the list tbl_Urgency (a box per urgency, its value the row's id).
     <Fact>
     Public Sub ContactsCustomTab_LookupCheckBox_SavedAndUnticked()
         Dim urgencyBox = Function(strUrgency As String) "chktbl_Urgency_" & BelroLorFixture.Scalar("SELECT UrgencyID FROM tbl_Urgency WHERE Urgency = @p0", strUrgency).ToString

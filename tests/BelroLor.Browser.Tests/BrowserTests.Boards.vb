@@ -1,11 +1,11 @@
-' The rest of BrowserTests: a versaBoard made from its toolbox and opened from the queue selector (J48), the journey
-' search (J54) and hot news chosen in its list, edited and unpublished (J31), in Chromium.
+' The rest of BrowserTests: a versaBoard made from its toolbox and opened from the queue selector, the journey
+' search and hot news chosen in its list, edited and unpublished, in Chromium.
 Imports System.Text.RegularExpressions
 Imports OpenQA.Selenium
 
 Partial Public Class BrowserTests
 
-    ' J48: the designer's toolbox (New versaBoard, then a report dragged onto the page) makes a board; the queue
+    ' The designer's toolbox (New versaBoard, then a report dragged onto the page) makes a board; the queue
     ' selector lists it as -10000 - its ID (main.aspx.vb) and, chosen, opens it. The selector is main.aspx's, behind
     ' the licence check: its script runs here on a page of the site.
     <Fact>
@@ -36,7 +36,7 @@ Partial Public Class BrowserTests
         NoScriptErrors()
     End Sub
 
-    ' J54: a journey and its trip saved in the journey's form are found by the first Search.
+    ' A journey and its trip saved in the journey's form are found by the first Search.
     <Fact>
     Public Sub Journey_FoundByTheFirstSearch()
         SignInTyped()
@@ -58,7 +58,7 @@ Partial Public Class BrowserTests
         NoScriptErrors()
     End Sub
 
-    ' J31: an item chosen in hot news' list (hotnewsmain's frame) opens with Edit, which saves its change; chosen
+    ' An item chosen in hot news' list (hotnewsmain's frame) opens with Edit, which saves its change; chosen
     ' again, Unpublish opens it to take it off.
     <Fact>
     Public Sub HotNews_ChosenItemEditedAndUnpublished()

@@ -1,5 +1,5 @@
 ' The rest of BrowserTests: the form designer's and a knowledge base article's attachment and key set scripts in
-' Chromium (J40, J30); confirm boxes answered by the test's own function.
+' Chromium; confirm boxes answered by the test's own function.
 Imports OpenQA.Selenium
 
 Partial Public Class BrowserTests

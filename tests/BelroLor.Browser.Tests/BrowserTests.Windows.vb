@@ -65,7 +65,7 @@ Partial Public Class BrowserTests
         NoScriptErrors()
     End Sub
 
-    ' Issue 53: the Default theme's menu (main_Menu_Default.xml, from which BuildBootstrapMenu builds the frame's menu
+    ' The Default theme's menu (main_Menu_Default.xml, from which BuildBootstrapMenu builds the frame's menu
     ' on a new database) opens the CRM tools in the frame, main.aspx's script run on a page of the site (the frame is
     ' behind the licence check); Custom Tabs' designer saves a new tab of contacts.
     <Fact>

@@ -1,4 +1,4 @@
-' J56-J59 through the CRM's look-up pages and services (group H of the pages without markup), as CrmTests'
+' The CRM's look-up pages and services, as CrmTests'
 ' signed-in user of the CRM's Administrator security profile with a contact of its own (CRM module 2).
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' J59-J65 from their pages with the CRM module Full (CRMModule 2 of the data script), as a signed-in user of the
+' The CRM's pages with the CRM module Full (CRMModule 2 of the data script), as a signed-in user of the
 ' CRM's Administrator security profile working on a contact of its own.
 Imports System.Text.RegularExpressions
 <Collection("belrolor")>

@@ -1,4 +1,4 @@
-' J33, J62 and J66 from their pages with the CRM module Full, as a signed-in administrator in the CRM's
+' The CRM's pages with the CRM module Full, as a signed-in administrator in the CRM's
 ' Administrator security profile (BelroLor.CRM.Tests' CrmUser).
 <Collection("belrolor")>
 Public Class CrmAdminTests

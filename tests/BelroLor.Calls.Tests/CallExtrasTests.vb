@@ -1,4 +1,4 @@
-' 009's call extras over HTTP (issue group C): deep links, a call's properties, the lite pages, archive and stored mail.
+' 009's call extras over HTTP: deep links, a call's properties, the lite pages, archive and stored mail.
 Imports System.Text.RegularExpressions
 
 Partial Public Class CallsTests

@@ -1,4 +1,4 @@
-' J56-J58 from their pages with the CRM module Full (CRMModule 2 of the data script): an organisation and a contact
+' The CRM's pages with the CRM module Full (CRMModule 2 of the data script): an organisation and a contact
 ' created on ManageOrganization.aspx / ManageContact.aspx and listed by OrganizationList.aspx / ContactList.aspx;
 ' the requester lookup pop-up of the call form finds a contact.
 Imports System.Text.RegularExpressions

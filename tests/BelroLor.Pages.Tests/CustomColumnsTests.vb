@@ -1,4 +1,4 @@
-' J06 grid columns from customise_columns.aspx (an administrator's page, open while custom views are on): the choice
+' Grid columns from customise_columns.aspx (an administrator's page, open while custom views are on): the choice
 ' is saved in tbl_Users.Customisation and the contacts list's columns (api/ContactsPaging/GetGridColumns) follow it.
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' J05 and J06 from their pages: own time zone/region (user_timezone.aspx), terminal-services mode for the
+' Personal settings from their pages: own time zone/region (user_timezone.aspx), terminal-services mode for the
 ' session (session_settings.aspx), grid columns (customise_columns.aspx) and home links (user_custom_settings.aspx).
 <Collection("belrolor")>
 Public Class PersonalSettingsTests

@@ -1,4 +1,4 @@
-' J28 from search.aspx: the record search (standard and full-text tabs). The record types it searches come from the
+' The record search of search.aspx (standard and full-text tabs). The record types it searches come from the
 ' licence (calls with a valid key, problems with module 12, change requests with module 13); the licence check
 ' stays in force, so without a key the page offers none.
 Imports System.Text.RegularExpressions

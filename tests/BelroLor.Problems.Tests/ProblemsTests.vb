@@ -1,6 +1,6 @@
 ' 009's problem, change request and approval policy pages over HTTP, signed in as the administrator from the data
 ' script. The database has no licence key: the pages of modules 12 (Problems) and 13 (Change Requests) that check
-' their module send the user to LicenseRestriction.aspx, which shows the page compiled; the job's own code past
+' their module send the user to LicenseRestriction.aspx, which shows the page compiled; the modules' own code past
 ' that gate is tested through the pages, services and procedures it uses.
 Imports System.Text.RegularExpressions
 

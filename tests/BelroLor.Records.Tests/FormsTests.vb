@@ -1,4 +1,4 @@
-' 009's forms (module 4, J40) over HTTP: the designer's frame (FormMain) and a record's forms (record_forms) stop at
+' 009's forms (module 4) over HTTP: the designer's frame (FormMain) and a record's forms (record_forms) stop at
 ' the module's gate with no licence key; the form designer (formedit), its service (FormServices.asmx), the forms'
 ' list (CreatedForms) and responses (FormResponses) are open to the administrator and tested through them.
 Imports System.Text.RegularExpressions

@@ -1,5 +1,5 @@
-' 009's knowledge base (module 8), hot news and announcement pages over HTTP (J29-J32). The database has no licence
-' key: the pages that check module 8 send the user to LicenseRestriction.aspx, which shows they compile; the jobs'
+' 009's knowledge base (module 8), hot news and announcement pages over HTTP. The database has no licence
+' key: the pages that check module 8 send the user to LicenseRestriction.aspx, which shows they compile; the module's
 ' own pages and services past that gate (attachments, key sets, an article's links, the article service) are
 ' tested through those.
 Imports System.Net
@@ -75,7 +75,7 @@ Partial Public Class RecordsTests
         Dim intCallID = LogCall(s, Unique("KB"), _intAdminID)
         For Each strTitle In {Unique("Printer offline"), Unique("VPN drops")}
             Dim intArticleID = SaveArticle(strTitle)
-            ' J30: a file attached through the article's attachment manager, listed, opened and deleted.
+            ' A file attached through the article's attachment manager, listed, opened and deleted.
             Dim mgr = s.Get("kb_AttachmentMgr.aspx?articleid=" & intArticleID)
             Assert.True(mgr.Status = 200, mgr.Body)
             Dim bytFile = Encoding.UTF8.GetBytes("Steps for " & strTitle)
@@ -85,13 +85,13 @@ Partial Public Class RecordsTests
             Assert.True(list.Status = 200, list.Body)
             Assert.Contains("kb_getattachment.aspx?articleid=" & intArticleID & "&amp;seqnum=1&amp;siteid=1", list.Body)
             Assert.Contains("cmdDelAttachment(&#39;" & intArticleID & "&#39;, &#39;1&#39;)", list.Body)
-            ' J29: the attachment opens as the file alone.
+            ' The attachment opens as the file alone.
             Assert.Equal(bytFile, GetBytes(s, "kb_getattachment.aspx?articleid=" & intArticleID & "&seqnum=1&siteid=1"))
             Assert.DoesNotContain("cmdDelAttachment(&#39;", s.Get("kb_attachments.aspx?pagemode=1&articleid=" & intArticleID).Body)
             Assert.Equal(200, s.PostBack(list, New Dictionary(Of String, String) From {{"hdnSeqNum", "1"}}).Status)
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
 
-            ' J30: a key set added (twice: kept once), listed and removed.
+            ' A key set added (twice: kept once), listed and removed.
             Dim keyset As New Dictionary(Of String, String) From {{"articleid", intArticleID.ToString}, {"queueid", "1"}, {"key1", "0"}, {"key2", "0"}, {"key3", "0"}}
             For i = 1 To 2
                 Dim added = s.Send("kb_keysets.aspx", keyset)
@@ -104,7 +104,7 @@ Partial Public Class RecordsTests
             Assert.Equal(302, s.Send("kb_keysets.aspx", keyset).Status)
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbkeysets WHERE ArticleID = @p0", intArticleID)))
 
-            ' J29: the article linked to the call, read through the service, and unlinked.
+            ' The article linked to the call, read through the service, and unlinked.
             Dim links = s.Get("RecordKBArticles.aspx?parenttypeid=1&parentid=" & intCallID)
             Assert.True(links.Status = 200, links.Body)
             links = s.PostBack(links, New Dictionary(Of String, String) From {{"hdnAdd", "1"}, {"txtAdd", intArticleID.ToString}})
@@ -126,7 +126,7 @@ Partial Public Class RecordsTests
     <Fact>
     Public Sub HotNewsFrameAndAnnouncementSearch_OpenForAnAdministrator()
         Dim s = SignedIn()
-        ' J31: the module's frame lists the queue's hot news and adds / edits them in manage_news.aspx.
+        ' The module's frame lists the queue's hot news and adds / edits them in manage_news.aspx.
         For Each intQueueID In {1, 2}
             Dim main = s.Get("hotnewsmain.aspx?queueid=" & intQueueID)
             Assert.True(main.Status = 200, main.Body)
@@ -137,7 +137,7 @@ Partial Public Class RecordsTests
         Dim picker = s.Get("hotnewsmain.aspx?queueid=1&dmode=1")
         Assert.DoesNotContain("id=""btnAdd""", picker.Body)
         Assert.Contains("id=""btnApply""", picker.Body)
-        ' J32: announcements are switched off in the delivered settings, so their search is denied.
+        ' Announcements are switched off in the delivered settings, so their search is denied.
         Dim r = s.Get("announcement_search.aspx")
         Assert.True(r.Status = 302 AndAlso r.Location.Contains("denied.aspx"), r.Status & " " & r.Body)
     End Sub

@@ -1,5 +1,5 @@
-' 009's record pages over HTTP, signed in as the administrator from the data script: reassign (J12), bulk edit
-' (J13), parent/child links (J14), unlock (J15), document library (J26), image library (J27). The main frame's
+' 009's record pages over HTTP, signed in as the administrator from the data script: reassign, bulk edit,
+' parent/child links, unlock, document library, image library. The main frame's
 ' licence check sends a signed-in user to License.aspx (no key); these pages are opened directly, as the frame's
 ' pop-ups and content frame open them.
 Imports System.Text.RegularExpressions

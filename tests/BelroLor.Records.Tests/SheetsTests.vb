@@ -1,4 +1,4 @@
-' 009's sheets (module 11, J42) over HTTP: sheetmain, sheettemplatelist and Record_Sheets stop at the licence gate with
+' 009's sheets (module 11) over HTTP: sheetmain, sheettemplatelist and Record_Sheets stop at the licence gate with
 ' no key; the sheet's own data path past it, ixvadorSheetWebService.asmx, is tested on two calls' sheets.
 Imports System.Text.RegularExpressions
 

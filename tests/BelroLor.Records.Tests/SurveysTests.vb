@@ -1,4 +1,4 @@
-' 009's surveys (module 10, J41) over HTTP: the module's frames (survey_main, versasurvey-list, versasurveymain) stop at
+' 009's surveys (module 10) over HTTP: the module's frames (survey_main, versasurvey-list, versasurveymain) stop at
 ' the licence gate with no key; the survey designer (manage-survey), its service (survey_service.asmx) and the
 ' responses (survey_responses) are open to the administrator and tested through them.
 Imports System.Text.RegularExpressions

@@ -1,4 +1,4 @@
-' J51 calendars: My Calendar (CalendarPage with its CalendarModule, framed by versaCalendar_Nav) shows the user's
+' Calendars: My Calendar (CalendarPage with its CalendarModule, framed by versaCalendar_Nav) shows the user's
 ' calls and tasks on their due dates, each opening its summary (CalendarSummary, behind the main licence check);
 ' the date picker (versafctcalendar) hands the chosen day to its opener.
 Imports System.Text.RegularExpressions

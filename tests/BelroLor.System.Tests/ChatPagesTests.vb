@@ -1,4 +1,4 @@
-' J52 chat: the status bar's chat status (modules/versaChat/chatroomstatus.aspx) follows the user's chat sign-in
+' Chat: the status bar's chat status (modules/versaChat/chatroomstatus.aspx) follows the user's chat sign-in
 ' (tbl_ChatAvailableUsers); ChatRoom reaches its module 17 gate (no key in a new database). Past the gate, its two
 ' calls of the chat service its versaChatWebAPI setting names (scripts/chat-start.sh's stand-in).
 Imports System.Text.RegularExpressions

@@ -1,4 +1,4 @@
-' J53 in/out board: a user goes out by a status of the shipped inout_settings.xml (the data script's call
+' In/out board: a user goes out by a status of the shipped inout_settings.xml (the data script's call
 ' templates In and Out): the status is logged as a call of the user's, and the board then shows the user away.
 <Collection("belrolor")>
 Public Class InOutTests
@@ -24,7 +24,7 @@ Public Class InOutTests
             End Try
         End Using
     End Sub
-    ' J53: the administrator adds a call template to the board's settings as an "in" status and removes it again;
+    ' The administrator adds a call template to the board's settings as an "in" status and removes it again;
     ' a user who is no administrator is sent away.
     <Fact>
     Public Sub InOutSettings_TemplateAddedAndRemoved_AdministratorsOnly()

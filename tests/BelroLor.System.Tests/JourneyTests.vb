@@ -1,4 +1,4 @@
-' J54 journey management: a journey record (numbered as a call) with the traveller and vehicle, and its trip legs
+' Journey management: a journey record (numbered as a call) with the traveller and vehicle, and its trip legs
 ' (each numbered as a task) between locations of tbl_ST_Locations.
 Imports System.Text.RegularExpressions
 
@@ -127,7 +127,7 @@ Public Class JourneyTests
             BelroLorFixture.Scalar("DELETE FROM tbl_ST_Locations WHERE LocationID IN (@p0, @p1)", intFrom, intFrom + 1)
         End Try
     End Sub
-    ' J54: the journey dashboard's navigation lists the journey pages and frames the current journeys.
+    ' The journey dashboard's navigation lists the journey pages and frames the current journeys.
     <Fact>
     Public Sub JourneyDashboardNav_LinksTheJourneyPages()
         Using u As New PagesUser

@@ -1,4 +1,4 @@
-' J03 reset a forgotten password: Account/ForgotPassword asks api/System/EmailPasswordReset (no sign-in) to queue
+' Reset a forgotten password: Account/ForgotPassword asks api/System/EmailPasswordReset (no sign-in) to queue
 ' the reset mail for the mail-out service; the mail's link Account/PasswordReset/<code> lets the user set a new
 ' password through api/System/UpdateNewPassword, with which the user signs in.
 Imports System.Text.RegularExpressions

@@ -1,4 +1,4 @@
-' J78 operate the back-end services: sysinfo.aspx shows each service's last heartbeat (tbl_ServiceState) and
+' Operate the back-end services: sysinfo.aspx shows each service's last heartbeat (tbl_ServiceState) and
 ' a Restart link that sets the service's restart flag; the licence facts read as unlicensed. getlogfile.aspx shows
 ' a service's log from the temp folder.
 <Collection("belrolor")>

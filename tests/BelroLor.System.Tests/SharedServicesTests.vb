@@ -1,4 +1,4 @@
-' J78 shared services: SpellCheckService.asmx offers suggestions from the lexicon (Application("sc"), loaded at start),
+' Shared services: SpellCheckService.asmx offers suggestions from the lexicon (Application("sc"), loaded at start),
 ' datetools.asmx does the forms' date sums, ChartData (tmp_vdiWebAgent.asmx) answers queries, ReplicationService
 ' (Replication_Service.asmx) stores another site's entries; the shared pages (getstyle, junk3, alphafilter,
 ' colourpalette) answer.

@@ -1,4 +1,4 @@
-' J50 timesheets (module 16): the week grid, its assignments and its navigation reach the module's licence gate
+' Timesheets (module 16): the week grid, its assignments and its navigation reach the module's licence gate
 ' (no key in a new database): their markup compiles, and the user is sent to LicenseRestriction.aspx.
 <Collection("belrolor")>
 Public Class TimesheetTests

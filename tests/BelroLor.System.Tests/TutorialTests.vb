@@ -1,4 +1,4 @@
-' J34 tutorials / guided tours: an administrator adds a tutorial on manage_versaTutorial.aspx; published, it is
+' Tutorials / guided tours: an administrator adds a tutorial on manage_versaTutorial.aspx; published, it is
 ' listed by versaTutorialAgent.asmx for the tour client, and versaTutorial.aspx offers the list to edit.
 Imports System.Text.RegularExpressions
 

@@ -1,6 +1,6 @@
 ' 009's task, billing and record template pages over HTTP, signed in as the administrator from the data script.
 ' The database has no licence key: the pages of module 6 (Tasks) that check it (manage_action_rich, tasks,
-' call_actions, task_workflow) send the user to LicenseRestriction.aspx, which shows the page compiled; the job's
+' call_actions, task_workflow) send the user to LicenseRestriction.aspx, which shows the page compiled; the module's
 ' own code past that gate is tested through the library classes, pages and services it uses.
 Imports System.Text.RegularExpressions
 

@@ -1,4 +1,4 @@
-' J75: the mail routing rule manage_rule.aspx saves past its module 2 gate (RoutingRule), against a belroLor
+' The mail routing rule manage_rule.aspx saves past its module 2 gate (RoutingRule), against a belroLor
 ' database created from 002's script set; 011 reads the rule and its conditions from these rows.
 <Collection("WebDatabase")>
 Public Class RoutingRuleTests
