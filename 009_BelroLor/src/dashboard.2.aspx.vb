@@ -161,7 +161,6 @@ Partial Public Class reporting_dashboard
                         blnPrint = True
                         intType = 1
                     Else
-                        'Fixes issue 20651
                         'see if report is for paramter one and auto run
                         If (strReport.IndexOf("[PARAM") <> -1) Or (strReport.IndexOf("[PARAMTEXT") <> -1) Then
                             blnDesignMode = False
