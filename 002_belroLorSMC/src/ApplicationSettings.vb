@@ -1046,7 +1046,6 @@ Public Class ApplicationSettings
         ' Keys read from the database that have no XML setting are appended here with a timestamp.
         If Not blnFound Then
             If File.Exists(strFileName) Then
-                'Bug fix 3978
                 Dim fi As New FileInfo(strFileName)
                 ' Length / 1024 is the size in KB, and above 4096 KB the file is emptied before
                 ' appending. Example: 4,194,305 bytes is 4096.001 KB and triggers the reset.
@@ -1285,7 +1284,7 @@ Public Class ApplicationSettings
                 'Proceed with update
                 Dim i As Integer
                 Dim strText As String = ""
-                'Bug 4953: different logic for Windows and Native login
+                'Different logic for Windows and Native login
                 If Console.radWinNT.Checked Then
                     strText = Console.strServerName & ";" & Console.strDatabase & ";" & "SSPI" & ";" & "SSPI"
                 Else
