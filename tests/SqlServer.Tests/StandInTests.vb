@@ -1,5 +1,5 @@
 ' Tests of the SQL Server stand-in through System.Data.SqlClient: tables, parameters, types, stored
-' procedures, errors and a sample of the suite's own statements (survey db.md).
+' procedures, errors and a sample of the suite's own statements.
 Public Class StandInTests
     Implements IClassFixture(Of StandInFixture)
 
