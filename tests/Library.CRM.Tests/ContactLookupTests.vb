@@ -1,5 +1,5 @@
 ''' <summary>
-''' The sender lookup of 011 (dalvaRia.5.vb, Log_NewCall): the configured queries get the address or
+''' The sender lookup of 011 (dalvaRia.NewCall.vb, Log_NewCall): the configured queries get the address or
 ''' domain filled in, quotes doubled, and ContactLookup runs them against the CRM.
 ''' </summary>
 <Collection("CRMDatabase")>
