@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Search.Crm.aspx.vb" Inherits="BelroLor.CRM_Search" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="CRM_Search.aspx.vb" Inherits="BelroLor.CRM_Search" %>
 
 <!DOCTYPE html>
 <html lang="en">

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="Asset_search.Versa.aspx.vb" Inherits="BelroLor.VersaAsset_search" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="VersaAsset_search.aspx.vb" Inherits="BelroLor.VersaAsset_search" %>
 <%-- VersaAssets search (module 5; the database VersaAssetsDSN names) [?dmode=1: chooser, a row hands the asset to
      the opener]: keywords within one field or all, status and type, a page at a time (sp_VersaAsset_Search_By_Page);
      a row opens the asset (manage_VersaAsset.aspx), New opens a new asset of the chosen type, Clone copies one;

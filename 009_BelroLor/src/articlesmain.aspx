@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="list.Articles.aspx.vb" Inherits="BelroLor.articlesmain" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="articlesmain.aspx.vb" Inherits="BelroLor.articlesmain" %>
 <%-- Knowledge base articles of a queue (module 8; ?queueid, all for an administrator): the list (article_list.aspx);
      Add / Edit open manage_article.aspx, Remove deletes the chosen article. ?dmode=1: pop-up picker, Apply hands the
      chosen article to the opener. --%>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="main.HotNews.aspx.vb" Inherits="BelroLor.hotnewsmain" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="hotnewsmain.aspx.vb" Inherits="BelroLor.hotnewsmain" %>
 <%-- Hot news of a queue (?queueid; all for an administrator or a queue's news manager): the items (hotnews.aspx);
      Add / Edit open manage_news.aspx. ?dmode=1: pop-up picker, Apply hands the chosen item to the opener. --%>
 <!DOCTYPE html>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="AttachmentMgr.Kb.aspx.vb" Inherits="BelroLor.kb_AttachmentMgr" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="kb_AttachmentMgr.aspx.vb" Inherits="BelroLor.kb_AttachmentMgr" %>
 <%-- Attach files to a knowledge base article (?articleid): the chosen file is posted back and stored in
      tbl_kbarticlesattach under the article's next SeqNum; the article's attachments (kb_attachments.aspx) are listed below. --%>
 <!DOCTYPE html>

@@ -1,4 +1,4 @@
-<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="dashboard.PageLoad.aspx.vb" Inherits="BelroLor.reporting_dashboard" ValidateRequest="false" %>
+<%@ Page Language="vb" AutoEventWireup="false" CodeBehind="reporting_dashboard.aspx.vb" Inherits="BelroLor.reporting_dashboard" ValidateRequest="false" %>
 <%-- The report viewer: ?reportid runs a stored report (tables and charts); ?design=1 shows the parameters and the
      report definition (txtReport) to run from here; export 1 screen, 2 Word, 3 Excel, 4 PDF. --%>
 <!DOCTYPE html>
