@@ -1,4 +1,4 @@
-' The rest of BrowserTests: the task and record template pages' scripts in Chromium.
+' The rest of BrowserTests: the task and record template pages' scripts, the phone dialler and a contact's custom tab, in Chromium.
 Imports OpenQA.Selenium
 
 Partial Public Class BrowserTests
