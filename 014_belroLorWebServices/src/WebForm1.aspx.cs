@@ -30,7 +30,7 @@ namespace belroLorWebServices
         {
             get
             {
-                return Assembly.GetExecutingAssembly().GetName().Name.ToString();
+                return Assembly.GetExecutingAssembly().GetName().Name;
             }
         }
 
@@ -38,7 +38,7 @@ namespace belroLorWebServices
         {
             get
             {
-                return Assembly.GetExecutingAssembly().GetName().FullName.ToString();
+                return Assembly.GetExecutingAssembly().GetName().FullName;
             }
         }
 
