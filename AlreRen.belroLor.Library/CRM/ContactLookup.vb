@@ -68,7 +68,7 @@ Public Class ContactLookup
 
     Private Function Field(ByVal dr As SqlDataReader, ByVal strName As String) As String
         If Not CRMHasColumn(dr, strName) Then Return ""
-        Return CRMStr(dr(strName)).ToString()
+        Return CRMStr(dr(strName))
     End Function
 
 End Class
