@@ -143,11 +143,11 @@ Public Class MailUtil
     Private Shared Function RegionDate(ByVal datValue As Date, ByVal intRegion As Integer) As String
         If datValue = Date.MinValue Then Return ""
         Select Case intRegion
-            Case -1
+            Case enumRegion.US
                 Return datValue.ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
-            Case -2
+            Case enumRegion.UK
                 Return datValue.ToString("dd/MM/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
-            Case 1
+            Case enumRegion.US_12
                 Return datValue.ToString("MM/dd/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)
             Case Else
                 Return datValue.ToString("dd/MM/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture)

@@ -229,11 +229,11 @@ Public Class SystemTools
     Private Shared Function FormatForRegion(ByVal datDate As Date, ByVal intRegion As Integer) As String
         Dim strFormat As String
         Select Case intRegion
-            Case -1
+            Case enumRegion.US
                 strFormat = "MM/dd/yyyy HH:mm:ss"
-            Case -2
+            Case enumRegion.UK
                 strFormat = "dd/MM/yyyy HH:mm:ss"
-            Case 1
+            Case enumRegion.US_12
                 strFormat = "MM/dd/yyyy h:mm:ss tt"
             Case Else
                 strFormat = "dd/MM/yyyy h:mm:ss tt"

@@ -122,11 +122,11 @@ Public Class TimezoneFormatTools
         Dim strDate As String
         Dim strTime As String
         Select Case _intRegion
-            Case -1
+            Case enumRegion.US
                 strDate = "MM/dd/yyyy" : strTime = "HH:mm:ss"
-            Case -2
+            Case enumRegion.UK
                 strDate = "dd/MM/yyyy" : strTime = "HH:mm:ss"
-            Case 1
+            Case enumRegion.US_12
                 strDate = "MM/dd/yyyy" : strTime = "h:mm:ss tt"
             Case Else
                 strDate = "dd/MM/yyyy" : strTime = "h:mm:ss tt"
