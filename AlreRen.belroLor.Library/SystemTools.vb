@@ -288,13 +288,13 @@ Public Class SystemTools
         Dim strTable As String
         Dim strKey As String
         Select Case intRecordTypeID
-            Case 1
+            Case ActionTypes.Calls
                 strTable = "tbl_CallAuditAttach" : strKey = "CallID"
-            Case 2
+            Case ActionTypes.Tasks
                 strTable = "tbl_ActionAuditAttach" : strKey = "TaskID"
-            Case 4
+            Case ActionTypes.Problems
                 strTable = "tbl_ProblemAuditAttach" : strKey = "ProblemID"
-            Case 8
+            Case ActionTypes.ChangeRequests
                 strTable = "tbl_ChangeRequestAuditAttach" : strKey = "ChangeRequestID"
             Case Else
                 Exit Sub
