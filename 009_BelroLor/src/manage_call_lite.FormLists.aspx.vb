@@ -27,7 +27,7 @@ Partial Public Class manage_call_lite
         oCallDetails2.CallID = CInt(Me.txtCallID.Value)
         ' The session must hold a UserDetails under "HD_USER", or this throws. The name is stored
         ' as first and last name joined by one space.
-        oCallDetails2.HDUserFullName = CType(CType(Session("HD_USER"), UserDetails).UserFirstName & " " & CType(Session("HD_USER"), UserDetails).UserLastName, String)
+        oCallDetails2.HDUserFullName = CType(Session("HD_USER"), UserDetails).UserFirstName & " " & CType(Session("HD_USER"), UserDetails).UserLastName
         oCallDetails2.CallTypeID = CInt(Me.lstCallType.SelectedItem.Value)
         oCallDetails2.CallType = Me.lstCallType.SelectedItem.Text
         oCallDetails2.ReceivedByID = CInt(Me.lstReceivedBy.SelectedItem.Value)

@@ -187,9 +187,9 @@ Partial Class reporting_dashboard_generic
       Dim G As String = String.Empty
 
 
-      strTheDay = CStr(intTheDay.ToString("00"))
-      strTheMonth = CStr(intTheMonth.ToString("00"))
-      strTheYear = CStr(intTheYear.ToString)
+      strTheDay = intTheDay.ToString("00")
+      strTheMonth = intTheMonth.ToString("00")
+      strTheYear = intTheYear.ToString
       DaysInMonth(1) = 31 : DaysInMonth(2) = 28 : DaysInMonth(3) = 31 : DaysInMonth(4) = 30 : DaysInMonth(5) = 31 : DaysInMonth(6) = 30 : DaysInMonth(7) = 31
       DaysInMonth(8) = 31 : DaysInMonth(9) = 30 : DaysInMonth(10) = 31 : DaysInMonth(11) = 30 : DaysInMonth(12) = 31
 
@@ -202,7 +202,7 @@ Partial Class reporting_dashboard_generic
 
             'Put the Days in
             If intTheMonth <> 2 Then
-               intNumDaysInMonth = CInt(DaysInMonth(intTheMonth))
+               intNumDaysInMonth = DaysInMonth(intTheMonth)
             ElseIf (intTheYear / 4) = Int(intTheYear / 4) Then
                intNumDaysInMonth = 29
             Else
@@ -210,7 +210,7 @@ Partial Class reporting_dashboard_generic
             End If
 
             For C = 1 To intNumDaysInMonth
-               G = CStr(C.ToString("00"))
+               G = C.ToString("00")
                Me.field2.Items.Add(New ListItem(Text:=G, Value:=G))
             Next
             Me.field2.DataBind()
@@ -249,7 +249,7 @@ Partial Class reporting_dashboard_generic
 
             'Put the Days in
             If intTheMonth <> 2 Then
-               intNumDaysInMonth = CInt(DaysInMonth(intTheMonth))
+               intNumDaysInMonth = DaysInMonth(intTheMonth)
             ElseIf (intTheYear / 4) = Int(intTheYear / 4) Then
                intNumDaysInMonth = 29
             Else
@@ -257,7 +257,7 @@ Partial Class reporting_dashboard_generic
             End If
 
             For C = 1 To intNumDaysInMonth
-               G = CStr(C.ToString("00"))
+               G = C.ToString("00")
                Me.field5.Items.Add(New ListItem(Text:=G, Value:=G))
             Next
             Me.field5.DataBind()
