@@ -204,10 +204,10 @@ Partial Public Class ixvadorContaxImport
     Function SetImportAs() As Boolean
 
         '// Insert Options into the List box.
-        lstImportAs.Items.Add(New ListItem("{ Select Below }", CInt(0)))
-        lstImportAs.Items.Add(New ListItem("belroLor Contacts", CInt(1)))
-        lstImportAs.Items.Add(New ListItem("velveRex Contacts", CInt(2)))
-        lstImportAs.Items.Add(New ListItem("velveRex Organisations", CInt(3)))
+        lstImportAs.Items.Add(New ListItem("{ Select Below }", 0))
+        lstImportAs.Items.Add(New ListItem("belroLor Contacts", 1))
+        lstImportAs.Items.Add(New ListItem("velveRex Contacts", 2))
+        lstImportAs.Items.Add(New ListItem("velveRex Organisations", 3))
         lstImportAs.SelectedIndex = 0
         lstImportAs.Enabled = True
         Return True
@@ -216,12 +216,12 @@ Partial Public Class ixvadorContaxImport
     Function SetLookupVia() As Boolean
 
         lstLookupVia.Items.Clear()
-        lstLookupVia.Items.Add(New ListItem("Auto Detect", CInt(0)))
-        lstLookupVia.Items.Add(New ListItem("Username", CInt(1)))
-        lstLookupVia.Items.Add(New ListItem("Email", CInt(2)))
-        lstLookupVia.Items.Add(New ListItem("EmployeeID", CInt(3)))
-        lstLookupVia.Items.Add(New ListItem("First Name and Last Name", CInt(4)))
-        lstLookupVia.Items.Add(New ListItem("First Name, Middle Name and Last Name", CInt(5)))
+        lstLookupVia.Items.Add(New ListItem("Auto Detect", 0))
+        lstLookupVia.Items.Add(New ListItem("Username", 1))
+        lstLookupVia.Items.Add(New ListItem("Email", 2))
+        lstLookupVia.Items.Add(New ListItem("EmployeeID", 3))
+        lstLookupVia.Items.Add(New ListItem("First Name and Last Name", 4))
+        lstLookupVia.Items.Add(New ListItem("First Name, Middle Name and Last Name", 5))
         lstLookupVia.SelectedIndex = 0
         Return True
 

@@ -59,11 +59,11 @@ Partial Public Class manage_sla_sets
 
             Page.DataBind()
 
-            Call Set_Keys(CInt(1))
-            Call Set_Keys(CInt(2))
-            Call Set_Keys(CInt(3))
-            Call Set_Keys(CInt(4))
-            Call Set_Keys(CInt(5))
+            Call Set_Keys(1)
+            Call Set_Keys(2)
+            Call Set_Keys(3)
+            Call Set_Keys(4)
+            Call Set_Keys(5)
 
             Call Set_AvailableSLAs("")
         Else

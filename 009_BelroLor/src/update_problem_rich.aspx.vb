@@ -1054,7 +1054,7 @@ Public Class update_problem_rich
         strHH = lstHours.SelectedItem.Value
         strMM = lstMins.SelectedItem.Value
         strSS = lstSec.SelectedItem.Value
-        intTimeSpent = ((CInt(3600) * CInt(Int(strHH))) + (CInt(60) * CInt(Int(strMM))) + CInt(Int(strSS)))
+        intTimeSpent = ((3600 * CInt(Int(strHH))) + (60 * CInt(Int(strMM))) + CInt(Int(strSS)))
 
         strUpdateBody = txtHTMLDocument.Value
         strComments = strUpdateBody

@@ -773,7 +773,7 @@ Namespace Controllers
                             For j = 0 To v_ubound
                                 v_strSQLWhereClause = v_strSQLWhereClause & v_strFieldName & " Like '%" & v_arrKeyword(j) & "%' "
 
-                                If j <> v_ubound And v_ubound <> CInt(0) Then
+                                If j <> v_ubound And v_ubound <> 0 Then
                                     v_strSQLWhereClause = v_strSQLWhereClause & " Or "
                                 End If
                             Next
