@@ -290,7 +290,7 @@ namespace belroLorWebServices
                     // Each read has its own catch, so a missing column or a failed conversion
                     // affects only that field. The field stays empty, or keeps the previous row's
                     // value, and the others still load.
-                    try { _strContactID = "" + Conversions.ToString(dr["ContactID"]).ToString(); } catch (Exception) { }
+                    try { _strContactID = "" + Conversions.ToString(dr["ContactID"]); } catch (Exception) { }
                     // Casting DBNull to Guid throws, so a null ID leaves this field as it was.
                     try { _strCompanyIDGUID = "" + ((Guid)dr["CompanyIDGUID"]).ToString(); } catch (Exception) { }
                     try { _strContactIDGUID = "" + ((Guid)dr["ContactIDGUID"]).ToString(); } catch (Exception) { }
