@@ -306,7 +306,6 @@ namespace belroLorWebServices
                     try { _strCField9 = "" + dr["CField9"]; } catch (Exception) { }
                     try { _strCField10 = "" + dr["CField10"]; } catch (Exception) { }
                 }
-                dr.Close();
                 dr = null;
                 database = null;
             }
