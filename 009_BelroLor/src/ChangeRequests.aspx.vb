@@ -438,8 +438,8 @@ Partial Class ChangeRequests
         Dim strPRequestorEmail As String = String.Empty
         Dim strChangeRequestDead As String = String.Empty
         Dim strChangeRequestDeadIDs As String = String.Empty
-        Dim intChangeRequestAuditID As Integer = 0
-        Dim intUserID As Object = Nothing
+        Dim intSysReplication As Integer = 0
+        Dim intSiteID As Object = Nothing
         Dim oDB As New SqlDatabase(strConnect)
         Dim oDR As SqlClient.SqlDataReader
         Dim oSelectCommand As DbCommand
@@ -503,7 +503,7 @@ Partial Class ChangeRequests
                 oChangeRequestActionDetails.ConnectionString =
                     strConnect
 
-                intChangeRequestAuditID = CInt((2) ^ intUserID)
+                intSysReplication = CInt((2) ^ intSiteID)
                 hdnBulkDead.Value = ""
                 strSQL = "SELECT " +
                     "tbl_ChangeRequests.ChangeRequestID, " +
@@ -540,7 +540,7 @@ Partial Class ChangeRequests
                         'Dead
                         strChangeRequestDead = "UPDATE tbl_ChangeRequests " +
                             "Set SysReplication = " +
-                            intChangeRequestAuditID.ToString + ", " +
+                            intSysReplication.ToString + ", " +
                             "ChangeRequestStatusID = 6, " +
                             "PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "' " +
                             "WHERE ChangeRequestID = " +
@@ -552,7 +552,7 @@ Partial Class ChangeRequests
                         Dim lngCRActionTypeID As Integer = 239
 
                         oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, _
-                            intUserID, lngCRActionTypeID, oSecurityCheck.UserID, _
+                            intSiteID, lngCRActionTypeID, oSecurityCheck.UserID, _
                             strMessage, "", _
                             "", "", "", _
                             strSubject, "", "", _
@@ -605,8 +605,8 @@ Partial Class ChangeRequests
         Dim strDateEntered As String = String.Empty
         Dim strPRequestorName As String = String.Empty
         Dim strPRequestorEmail As String = String.Empty
-        Dim intChangeRequestAuditID As Integer = 0
-        Dim intUserID As Object = Nothing
+        Dim intSysReplication As Integer = 0
+        Dim intSiteID As Object = Nothing
         Dim oDB As New SqlDatabase(strConnect)
         Dim oDR As SqlClient.SqlDataReader
         Dim oSelectCommand As DbCommand
@@ -678,7 +678,7 @@ Partial Class ChangeRequests
                 oMailUtil.ConnectionString =
                     strConnect
 
-                intChangeRequestAuditID = CInt((2) ^ intUserID)
+                intSysReplication = CInt((2) ^ intSiteID)
                 hdnBulkClose.Value = ""
                 strSQL = "SELECT " +
                     "tbl_ChangeRequests.QueueID, " +
@@ -715,7 +715,7 @@ Partial Class ChangeRequests
                     If intPChangeRequestID = 0 And InStr(strChangeRequestCloseIDs, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
                         strChangeRequestUpdateBulkQuery = "UPDATE tbl_ChangeRequests " +
                             "Set SysReplication = " +
-                            intChangeRequestAuditID.ToString + ", " +
+                            intSysReplication.ToString + ", " +
                             "ChangeRequestStatusID = 3, " +
                             "Closed = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', " +
                             "PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', " +
@@ -761,7 +761,7 @@ Partial Class ChangeRequests
                         Dim strMessage As String = CStr(oGlobalSettings.SysLabels("SysLabel45")) + " Status changed from " + strChangeRequestStatus + " to " + CStr(oGlobalSettings.SysChangeRequestStatus(3)) + " via Bulk " + CStr(oGlobalSettings.SysChangeRequestStatus(3)) + "."
                         Dim lngCRActionTypeID As Integer = 239
                         oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, _
-                            intUserID, lngCRActionTypeID, oSecurityCheck.UserID, _
+                            intSiteID, lngCRActionTypeID, oSecurityCheck.UserID, _
                             strMessage, "", _
                             "", "", "", _
                             strSubject, "", "", _

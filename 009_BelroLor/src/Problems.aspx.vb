@@ -431,9 +431,9 @@ Public Class Problems
         Dim strPRequestorName As String = String.Empty
         Dim strPRequestorEmail As String = String.Empty
 
-        Dim objDTF1 As Object
-        Dim objSysLabel1 As Object
-        Dim objSysLabel2 As Object
+        Dim strPerformedOn As Object
+        Dim intSysReplication As Object
+        Dim intSiteID As Object
 
         If intProblemID <> 0 Then
             strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.ProblemStatusID, ProblemStatusTitle, tbl_Problems.Subject, DateEntered, CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) As PRequestorName, Email As PRequestorEmail FROM tbl_Problems with (NOLOCK) INNER JOIN tbl_ProblemStatus ON tbl_ProblemStatus.ProblemStatusID = tbl_Problems.ProblemStatusID  WHERE tbl_Problems.ProblemID = " + intProblemID.ToString
@@ -463,7 +463,7 @@ Public Class Problems
                 Dim strReplicateSQL As String = String.Empty
                 Dim strLinkTable As String = String.Empty
 
-                objSysLabel1 = CInt(2 ^ objSysLabel2)
+                intSysReplication = CInt(2 ^ intSiteID)
                 hdnBulkDead.Value = ""
 
                 strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered " & _
@@ -489,7 +489,7 @@ Public Class Problems
                     strDateEntered = odtf.DisplayFormat(CDate(dr("DateEntered")), True)
 
                     If intProblemPID = 0 And InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 Then
-                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + objSysLabel1.ToString + ", ProblemStatusID = 6, PerformedOn = '" & objDTF1 & "' "
+                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 6, PerformedOn = '" & strPerformedOn & "' "
 
                         strReplicateSQL += "WHERE ProblemID = " + intProblemID.ToString
                         oDatabase.ExecuteNonQuery(CommandType.Text, strReplicateSQL)
@@ -497,7 +497,7 @@ Public Class Problems
                         Dim strActivity As String = CStr(oGlobalSettings.SysLabels("SysLabel33")) + " Status changed from " + strProblemStatusTitle + " to " + CStr(oGlobalSettings.SysProblemStatus(6)) + " via bulk " + CStr(oGlobalSettings.SysProblemStatus(6)) + "."
                         Dim intEventType As Integer = 130
 
-                        oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(objSysLabel2), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                        oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(intSiteID), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkDead.Value = hdnBulkDead.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else
@@ -533,8 +533,8 @@ Public Class Problems
         Dim strPRequestorName As String = String.Empty
         Dim strPRequestorEmail As String = String.Empty
 
-        Dim objSysLabel1 As Object
-        Dim objSysLabel2 As Object
+        Dim intSysReplication As Object
+        Dim intSiteID As Object
 
         Dim intCallTemplateID As Integer = 0
         Dim intQueueID As Integer = 0
@@ -569,7 +569,7 @@ Public Class Problems
                 Dim strReplicateSQL As String = String.Empty
                 Dim strLinkTable As String = String.Empty
 
-                objSysLabel1 = CInt(2 ^ objSysLabel2)
+                intSysReplication = CInt(2 ^ intSiteID)
                 hdnBulkClose.Value = ""
 
                 strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered " & _
@@ -596,7 +596,7 @@ Public Class Problems
                     strDateEntered = odtf.DisplayFormat(CDate(dr("DateEntered")), True)
 
                     If intProblemPID = 0 And InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 Then
-                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + objSysLabel1.ToString + ", ProblemStatusID = 6, Closed = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE ProblemID = " + intProblemID.ToString
+                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 6, Closed = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE ProblemID = " + intProblemID.ToString
                         oDatabase.ExecuteNonQuery(CommandType.Text, strReplicateSQL)
 
                         'Retrieve Close Template
@@ -634,7 +634,7 @@ Public Class Problems
                         Dim strActivity As String = CStr(oGlobalSettings.SysLabels("SysLabel33")) + " Status changed from " + strProblemStatusTitle + " to " + CStr(oGlobalSettings.SysProblemStatus(3)) + " via Bulk " + CStr(oGlobalSettings.SysProblemStatus(3)) + "."
                         Dim intEventType As Integer = 130
 
-                        oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(objSysLabel2), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                        oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(intSiteID), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkClose.Value = hdnBulkClose.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else

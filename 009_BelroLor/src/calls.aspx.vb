@@ -473,12 +473,12 @@ Public Class calls
             Dim objActions As New ActionDetails
             objActions.ConnectionString = strConnect
             Dim strContext As String = String.Empty
-            Dim intActionID As Object
-            Dim intActionTypeID As Object
+            Dim intSysReplication As Object
+            Dim intSiteID As Object
             Dim strActionUIDs As String = String.Empty
             Dim strSQL2 As String = String.Empty
 
-            intActionID = CInt(2 ^ intActionTypeID)
+            intSysReplication = CInt(2 ^ intSiteID)
 
             hdnBulkDead.Value = ""
             strSQL = "SELECT tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.DateEntered"
@@ -507,13 +507,13 @@ Public Class calls
 
                 If intCallPID = 0 And (InStr(strActionUIDs, intBulkDead.ToString, CompareMethod.Text) = 0) Then
                     strSQL2 = "UPDATE tbl_Calls Set "
-                    strSQL2 = strSQL2 & "SysReplication = " & intActionID.ToString & ", "
+                    strSQL2 = strSQL2 & "SysReplication = " & intSysReplication.ToString & ", "
                     strSQL2 = strSQL2 & "CallStatusID = 6, "
                     strSQL2 = strSQL2 & "PerformedOn = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "' "
                     strSQL2 = strSQL2 & "WHERE CallID = " & intBulkDead.ToString
                     dbApp.ExecuteNonQuery(CommandType.Text, strSQL2)
                     strContext = oGlobalSettings.SysLabels("SysLabel1") & " Status changed from " & strCallStatus & " to " & oGlobalSettings.SysCallStatus(6) & " via Bulk " & oGlobalSettings.SysCallStatus(6) & "."
-                    objActions.Update_AuditLog(intBulkDead, 0, intActionTypeID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                    objActions.Update_AuditLog(intBulkDead, 0, intSiteID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
                     hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel2") & ": " & intBulkDead.ToString & "<br />"
                     hdnBulkDead.Value = hdnBulkDead.Value & "Status: " & strCallStatus & "<br />"
                     hdnBulkDead.Value = hdnBulkDead.Value & "Subject: " & strSubject & "<br />"
@@ -580,12 +580,12 @@ Public Class calls
             Dim objMailUtil As New MailUtil
             objMailUtil.ConnectionString = strConnect
             Dim strContext As String = String.Empty
-            Dim intActionID As Object
-            Dim intActionTypeID As Object
+            Dim intSysReplication As Object
+            Dim intSiteID As Object
             Dim strActionUIDs As String = String.Empty
             Dim strSQL2 As String = String.Empty
 
-            intActionID = CInt(2 ^ intActionTypeID)
+            intSysReplication = CInt(2 ^ intSiteID)
 
             hdnBulkClose.Value = ""
             strSQL = "SELECT tbl_Calls.QueueID, tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.Description, tbl_Calls.DateEntered"
@@ -616,7 +616,7 @@ Public Class calls
 
                 If intCallPID = 0 And (InStr(strActionUIDs, intBulkClose.ToString, CompareMethod.Text) = 0) Then
                     strSQL2 = "UPDATE tbl_Calls Set "
-                    strSQL2 = strSQL2 & "SysReplication = " & intActionID.ToString & ", "
+                    strSQL2 = strSQL2 & "SysReplication = " & intSysReplication.ToString & ", "
                     strSQL2 = strSQL2 & "CallStatusID = 3, "
                     strSQL2 = strSQL2 & "Closed = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', "
                     strSQL2 = strSQL2 & "PerformedOn = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', "
@@ -646,7 +646,7 @@ Public Class calls
                     objCallUpdateTemplateDetails = Nothing
 
                     strContext = oGlobalSettings.SysLabels("SysLabel1") & " Status changed from " & strCallStatus & " to " & oGlobalSettings.SysCallStatus(3) & " via Bulk " & oGlobalSettings.SysCallStatus(3) & "."
-                    objActions.Update_AuditLog(intBulkClose, 0, intActionTypeID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, strDescription, "", 0, 0, 1, 1, strGeoLocation)
+                    objActions.Update_AuditLog(intBulkClose, 0, intSiteID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, strDescription, "", 0, 0, 1, 1, strGeoLocation)
                     hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel2") & ": " & intBulkClose.ToString & "<br />"
                     hdnBulkClose.Value = hdnBulkClose.Value & "Status: " & strCallStatus & "<br />"
                     hdnBulkClose.Value = hdnBulkClose.Value & "Subject: " & strSubject & "<br />"

@@ -642,8 +642,8 @@ Public Class custom_calls
 
     Sub MarkBulkDead()
 
-        Dim intGetRnd As Object
         Dim intSysReplication As Object
+        Dim intSiteID As Object
         Dim intCallID As Integer = CInt(hdnBulkDead.Value)
         Dim intParentCallID As Integer = 0
         Dim intCallStatusID As Integer = 0
@@ -700,7 +700,7 @@ Public Class custom_calls
                 Dim strQuery As String = String.Empty
                 Dim failedCallIDs As String = String.Empty
 
-                intGetRnd = CInt(2 ^ intSysReplication)
+                intSysReplication = CInt(2 ^ intSiteID)
                 hdnBulkDead.Value = ""
 
 
@@ -731,7 +731,7 @@ Public Class custom_calls
 
                     If intParentCallID = 0 And InStr(failedCallIDs, intCallID.ToString, CompareMethod.Text) = 0 Then
 
-                        strQuery = "UPDATE tbl_Calls Set SysReplication = " + intGetRnd.ToString + ", CallStatusID = 6, PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "' WHERE CallID = " + intCallID.ToString
+                        strQuery = "UPDATE tbl_Calls Set SysReplication = " + intSysReplication.ToString + ", CallStatusID = 6, PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "' WHERE CallID = " + intCallID.ToString
                         db.ExecuteNonQuery(CommandType.Text, strQuery)
 
                         Dim strLogEntry As String
@@ -739,7 +739,7 @@ Public Class custom_calls
                         strLogEntry = CStr(oGlobalSettings.SysLabels("SysLabel1")) + " Status changed from " + strStatusTitle + " to " + CStr(oGlobalSettings.SysCallStatus(6)) + " via Bulk " + CStr(oGlobalSettings.SysCallStatus(6)) + "."
                         intActionTypeID = 17
 
-                        objActionDetails.Update_AuditLog(intCallID, 0, intSysReplication, intActionTypeID, oSecurityCheck.UserID, strLogEntry, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                        objActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionTypeID, oSecurityCheck.UserID, strLogEntry, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkDead.Value += CStr(oGlobalSettings.SysLabels("SysLabel2")) + ": " + intCallID.ToString + "<br />" _
                                 + "Status: " + strStatusTitle + "<br />" _
@@ -781,8 +781,8 @@ Public Class custom_calls
 
     Sub MarkBulkClose()
 
-        Dim intGetRnd As Object
         Dim intSysReplication As Object
+        Dim intSiteID As Object
         Dim intCallID As Integer = CInt(hdnBulkClose.Value)
         Dim intParentCallID As Integer = 0
         Dim intCallStatusID As Integer = 0
@@ -848,7 +848,7 @@ Public Class custom_calls
                 Dim strQuery As String = String.Empty
                 Dim failedCallIDs As String = String.Empty
 
-                intGetRnd = CInt(2 ^ intSysReplication)
+                intSysReplication = CInt(2 ^ intSiteID)
                 hdnBulkClose.Value = ""
 
 
@@ -881,7 +881,7 @@ Public Class custom_calls
 
                     If intParentCallID = 0 And InStr(failedCallIDs, intCallID.ToString, CompareMethod.Text) = 0 Then
 
-                        strQuery = "UPDATE tbl_Calls Set SysReplication = " + intGetRnd.ToString + ", CallStatusID = 3, Closed = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE CallID = " + intCallID.ToString
+                        strQuery = "UPDATE tbl_Calls Set SysReplication = " + intSysReplication.ToString + ", CallStatusID = 3, Closed = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE CallID = " + intCallID.ToString
                         db.ExecuteNonQuery(CommandType.Text, strQuery)
 
                         Dim objQueue As New AlreRen.belroLor.Library.QueueDetails
@@ -914,7 +914,7 @@ Public Class custom_calls
                         strLogEntry = CStr(oGlobalSettings.SysLabels("SysLabel1")) + " Status changed from " + strStatusTitle + " to " + CStr(oGlobalSettings.SysCallStatus(3)) + " via Bulk " + CStr(oGlobalSettings.SysCallStatus(3)) + "."
                         intActionTypeID = 17
 
-                        objActionDetails.Update_AuditLog(intCallID, 0, intSysReplication, intActionTypeID, oSecurityCheck.UserID, strLogEntry, "", "", "", "", strSubject, strDescription, "", 0, 0, 1, 1, strGeoLocation)
+                        objActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionTypeID, oSecurityCheck.UserID, strLogEntry, "", "", "", "", strSubject, strDescription, "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkClose.Value += CStr(oGlobalSettings.SysLabels("SysLabel2")) + ": " + intCallID.ToString + "<br />" _
                                 + "Status: " + strStatusTitle + "<br />" _

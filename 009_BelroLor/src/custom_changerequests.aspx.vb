@@ -579,7 +579,7 @@ Partial Public Class custom_changerequests
 
     Sub MarkBulkDead()
         Dim intReplication As Object
-        Dim objRegionID As Object = Nothing
+        Dim intSiteID As Object = Nothing
 
         Dim intChangeRequestID As Integer = CType(hdnBulkDead.Value, Integer)
         Dim intChangeRequestPID As Integer = 0
@@ -640,7 +640,7 @@ Partial Public Class custom_changerequests
 
                 Dim strSQL_update As String = String.Empty
                 Dim strChildChangeRequests As String = String.Empty
-                intReplication = CInt(2 ^ objRegionID)
+                intReplication = CInt(2 ^ intSiteID)
                 hdnBulkDead.Value = ""
 
                 strSQL = "SELECT tbl_ChangeRequests.ChangeRequestID, tbl_ChangeRequests.ChangeRequestPID, tbl_ChangeRequests.Subject, tbl_ChangeRequests.DateEntered FROM tbl_ChangeRequests with (NOLOCK) " &
@@ -675,7 +675,7 @@ Partial Public Class custom_changerequests
                         oDatabase.ExecuteNonQuery(CommandType.Text, strSQL_update)
                         Dim strActionDetails As String = oGlobalSettings.SysLabels("SysLabel45") & " Status changed from " & strChangeRequestStatusTitle & " to " & oGlobalSettings.SysChangeRequestStatus(6) & " via Bulk " & oGlobalSettings.SysChangeRequestStatus(6) & "."
                         Dim intAction As Integer = 239
-                        oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(objRegionID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                        oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(intSiteID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else
@@ -706,7 +706,7 @@ Partial Public Class custom_changerequests
 
     Sub MarkBulkClose()
         Dim intReplication As Object
-        Dim objRegionID As Object = Nothing
+        Dim intSiteID As Object = Nothing
 
         Dim intChangeRequestID As Integer = CType(hdnBulkClose.Value, Integer)
         Dim intChangeRequestPID As Integer = 0
@@ -773,7 +773,7 @@ Partial Public Class custom_changerequests
 
                 Dim strSQL_update As String = String.Empty
                 Dim strChildChangeRequests As String = String.Empty
-                intReplication = CInt(2 ^ objRegionID)
+                intReplication = CInt(2 ^ intSiteID)
                 hdnBulkClose.Value = ""
 
 
@@ -836,7 +836,7 @@ Partial Public Class custom_changerequests
 
                         Dim strActionDetails As String = oGlobalSettings.SysLabels("SysLabel45") & " Status changed from " & strChangeRequestStatusTitle & " to " & oGlobalSettings.SysChangeRequestStatus(3) & " via Bulk " & oGlobalSettings.SysChangeRequestStatus(3) & "."
                         Dim intAction As Integer = 239
-                        oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(objRegionID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                        oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(intSiteID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
                         hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else

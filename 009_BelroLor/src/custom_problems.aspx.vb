@@ -453,12 +453,12 @@ Partial Class custom_problems
     Sub MarkBulkDead()
         Dim strName As Object
         Dim strEmail As Object
-        Dim strAction As Object
+        Dim strPerformedOn As Object
         Dim intBulkDead As Integer = CInt(hdnBulkDead.Value)
         Dim intPID As Integer = 0
-        Dim intRID As Integer = 0
+        Dim intStatusID As Integer = 0
+        Dim intSiteID As Integer
         Dim intSysReplication As Integer
-        Dim intSysRep As Integer
         Dim strStatus As String = String.Empty
         Dim strSubject As String = String.Empty
         Dim strDate As String = String.Empty
@@ -472,7 +472,7 @@ Partial Class custom_problems
         reader = oDB.ExecuteReader(CommandType.Text, strSQL)
         If reader.Read = True Then
             If IsDBNull(reader.Item("ProblemPID")) = False Then intPID = reader.Item("ProblemPID")
-            If IsDBNull(reader.Item("ProblemStatusID")) = False Then intRID = reader.Item("ProblemStatusID")
+            If IsDBNull(reader.Item("ProblemStatusID")) = False Then intStatusID = reader.Item("ProblemStatusID")
             If IsDBNull(reader.Item("ProblemStatusTitle")) = False Then strStatus = reader.Item("ProblemStatusTitle")
             If IsDBNull(reader.Item("Subject")) = False Then strSubject = reader.Item("Subject")
             If IsDBNull(reader.Item("DateEntered")) = False Then strDate = Format(CDate(reader.Item("DateEntered")), "yyyy/MM/dd")
@@ -491,11 +491,11 @@ Partial Class custom_problems
         oProblemActionDetails.ConnectionString = strConnect
         Dim strUpdate As String = String.Empty
 
-        intSysRep = 2 ^ intSysReplication
+        intSysReplication = 2 ^ intSiteID
         hdnBulkDead.Value = ""
 
         strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered FROM tbl_Problems with (NOLOCK) " & _
-        " WHERE tbl_Problems.ProblemStatusID = " & intRID.ToString & _
+        " WHERE tbl_Problems.ProblemStatusID = " & intStatusID.ToString & _
         " And CONVERT(nvarchar(10), tbl_Problems.DateEntered, 111) = @EnteredDate " & _
         " AND tbl_Problems.Subject LIKE '%' + @Subject + '%' " & _
         " AND CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) LIKE @RequestorName" & _
@@ -518,14 +518,14 @@ Partial Class custom_problems
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
             If intPID = 0 And InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Dead
-                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysRep.ToString & ", ProblemStatusID = 6, PerformedOn = '" & strAction & "' " & _
+                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & strPerformedOn & "' " & _
                 "WHERE ProblemID = " & intBulkDead.ToString
                 oDB.ExecuteNonQuery(CommandType.Text, strUpdate)
                 'Audit Entry
                 Dim strAuditText As String = oGlobalSettings.SysLabels.Item("SysLabel33") & " Status changed from " & strStatus & " to " & oGlobalSettings.SysProblemStatus.Item(6) & " via bulk " & oGlobalSettings.SysProblemStatus.Item(6) & "."
                 'Write action to database
                 Dim intActivity As Integer = 130 'By Status
-                oProblemActionDetails.Update_AuditLog(intBulkDead, 0, intSysReplication, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                oProblemActionDetails.Update_AuditLog(intBulkDead, 0, intSiteID, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
                 hdnBulkDead.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkDead.ToString & "<br />" & "Status: " & strStatus & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
             Else
                 If InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 And intBulkDead > 0 Then strCheckRIDs &= intBulkDead.ToString & ";"
@@ -541,12 +541,12 @@ Partial Class custom_problems
         End If
     End Sub
     Sub MarkBulkClose()
-        Dim intSysRep As Object
-        Dim intSysReplication As Integer = CInt(hdnBulkClose.Value)
+        Dim intSysReplication As Object
+        Dim intBulkClose As Integer = CInt(hdnBulkClose.Value)
         Dim intPID As Integer = 0
-        Dim intRID As Integer = 0
-        Dim intAction As Object
-        Dim intSysRep2 As Object
+        Dim intStatusID As Integer = 0
+        Dim intSiteID As Object
+        Dim objStatus As Object
         Dim strStatus As String = String.Empty
         Dim strSubject As String = String.Empty
         Dim strDescription As String = String.Empty
@@ -557,15 +557,15 @@ Partial Class custom_problems
         Dim intQueueID As Integer = 0
         Dim intArchiveCallMessage As Integer = 0
 
-        If intSysReplication = 0 Then Exit Sub
+        If intBulkClose = 0 Then Exit Sub
         strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.ProblemStatusID, ProblemStatusTitle, tbl_Problems.Subject, DateEntered, CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) As PRequestorName, Email As PRequestorEmail FROM tbl_Problems with (NOLOCK) INNER JOIN tbl_ProblemStatus ON tbl_ProblemStatus.ProblemStatusID = tbl_Problems.ProblemStatusID "
         Dim oDB As New SqlDatabase(strConnect)
-        strSQL = strSQL & " WHERE tbl_Problems.ProblemID = " & intSysReplication.ToString
+        strSQL = strSQL & " WHERE tbl_Problems.ProblemID = " & intBulkClose.ToString
         Dim reader As SqlDataReader
         reader = oDB.ExecuteReader(CommandType.Text, strSQL)
         If reader.Read = True Then
             If IsDBNull(reader.Item("ProblemPID")) = False Then intPID = reader.Item("ProblemPID")
-            If IsDBNull(reader.Item("ProblemStatusID")) = False Then intRID = reader.Item("ProblemStatusID")
+            If IsDBNull(reader.Item("ProblemStatusID")) = False Then intStatusID = reader.Item("ProblemStatusID")
             If IsDBNull(reader.Item("ProblemStatusTitle")) = False Then strStatus = reader.Item("ProblemStatusTitle")
             If IsDBNull(reader.Item("Subject")) = False Then strSubject = reader.Item("Subject")
             If IsDBNull(reader.Item("DateEntered")) = False Then strDate = Format(CDate(reader.Item("DateEntered")), "yyyy/MM/dd")
@@ -575,7 +575,7 @@ Partial Class custom_problems
         reader.Close()
         reader = Nothing
         If intPID <> 0 Then
-            hdnBulkClose.Value = "" & oGlobalSettings.SysLabels.Item("SysLabel34") & " " & intSysReplication.ToString & " has dependency records. Can only be '" & oGlobalSettings.SysProblemStatus.Item(3) & "' individually."
+            hdnBulkClose.Value = "" & oGlobalSettings.SysLabels.Item("SysLabel34") & " " & intBulkClose.ToString & " has dependency records. Can only be '" & oGlobalSettings.SysProblemStatus.Item(3) & "' individually."
             Exit Sub
         End If
         Dim oDateFormatTools As New DateFormatTools(strConnect)
@@ -586,11 +586,11 @@ Partial Class custom_problems
         oMailUtil.ConnectionString = strConnect
         Dim strUpdate As String = String.Empty
 
-        intSysRep = 2 ^ intAction
+        intSysReplication = 2 ^ intSiteID
         hdnBulkClose.Value = ""
 
         strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.Description, tbl_Problems.DateEntered " & "FROM tbl_Problems with (NOLOCK) " & _
-" WHERE tbl_Problems.ProblemStatusID = " & intRID.ToString & _
+" WHERE tbl_Problems.ProblemStatusID = " & intStatusID.ToString & _
 " And CONVERT(nvarchar(10), tbl_Problems.DateEntered, 111) = @EnteredDate " & _
 " AND tbl_Problems.Subject LIKE '%' + @Subject + '%' " & _
 " AND CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) LIKE @RequestorName" & _
@@ -604,7 +604,7 @@ Partial Class custom_problems
         reader = oDB.ExecuteReader(oFindCommand)
         While reader.Read = True
             intQueueID = reader.Item("QueueID")
-            intSysReplication = reader.Item("ProblemID")
+            intBulkClose = reader.Item("ProblemID")
             If IsDBNull(reader.Item("ProblemPID")) = False Then
                 intPID = reader.Item("ProblemPID")
             Else
@@ -613,17 +613,17 @@ Partial Class custom_problems
             strSubject = reader.Item("Subject")
             strDescription = reader.Item("Description")
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
-            If intPID = 0 And InStr(strCheckRIDs, intSysReplication.ToString, CompareMethod.Text) = 0 Then
+            If intPID = 0 And InStr(strCheckRIDs, intBulkClose.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Closure
-                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysRep.ToString & ", ProblemStatusID = 3, Closed = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', PerformedOn = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', ResUserID = " & oSecurityCheck.UserID & "" & _
-                "WHERE ProblemID = " & intSysReplication.ToString
+                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 3, Closed = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', PerformedOn = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', ResUserID = " & oSecurityCheck.UserID & "" & _
+                "WHERE ProblemID = " & intBulkClose.ToString
                 oDB.ExecuteNonQuery(CommandType.Text, strUpdate)
                 Dim oQueueDetails As New AlreRen.belroLor.Library.QueueDetails
                 oQueueDetails.ConnectionString = strConnect
                 oQueueDetails.QueueID = intQueueID
                 If oQueueDetails.GetQueueDetails Then intArchiveCallMessage = oQueueDetails.CallCloseTemplateID
                 oQueueDetails = Nothing
-                oMailUtil.GetProblemDetails(intSysReplication)
+                oMailUtil.GetProblemDetails(intBulkClose)
                 Dim oCallUpdateTemplateDetails As New AlreRen.belroLor.Library.CallUpdateTemplateDetails
                 oCallUpdateTemplateDetails.ConnectionString = strConnect
                 oCallUpdateTemplateDetails.TemplateID = intArchiveCallMessage
@@ -642,12 +642,12 @@ Partial Class custom_problems
                 Dim strAuditText As String = oGlobalSettings.SysLabels.Item("SysLabel33") & " Status changed from " & strStatus & " to " & oGlobalSettings.SysProblemStatus.Item(3) & " via Bulk " & oGlobalSettings.SysProblemStatus.Item(3) & "."
                 'Write action to database
                 Dim intActivity As Integer = 130 'By Status
-                oProblemActionDetails.Update_AuditLog(intSysReplication, 0, intAction, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
-                hdnBulkClose.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intSysReplication.ToString & "<br />" & "Status: " & intSysRep2 & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
+                oProblemActionDetails.Update_AuditLog(intBulkClose, 0, intSiteID, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                hdnBulkClose.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkClose.ToString & "<br />" & "Status: " & objStatus & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
 
             Else
 
-                If InStr(strCheckRIDs, intSysReplication.ToString, CompareMethod.Text) = 0 And intSysReplication > 0 Then strCheckRIDs &= intSysReplication.ToString & ";"
+                If InStr(strCheckRIDs, intBulkClose.ToString, CompareMethod.Text) = 0 And intBulkClose > 0 Then strCheckRIDs &= intBulkClose.ToString & ";"
                 If InStr(strCheckRIDs, intPID.ToString, CompareMethod.Text) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
             End If
         End While

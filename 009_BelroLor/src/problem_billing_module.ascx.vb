@@ -159,8 +159,8 @@ Public Class ProblemBillingModule
         oProblemBillingDetails.ConnectionString = oGlobalSettings.ConnectionString
         ' SysReplication is a bit flag for the site, 2 raised to SiteID, so site 3 gives 8. CInt
         ' throws OverflowException from SiteID 31 upward.
-        Dim intAssignID As Integer = CInt(2 ^ CInt(intSiteID))
-        oProblemBillingDetails.SysReplication = intAssignID
+        Dim intSysReplication As Integer = CInt(2 ^ CInt(intSiteID))
+        oProblemBillingDetails.SysReplication = intSysReplication
 
         ' Text that is not numeric is saved as 0, the Unassigned entry.
         If IsNumeric(lstCompany.Value) Then

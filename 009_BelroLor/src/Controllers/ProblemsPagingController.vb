@@ -1379,7 +1379,7 @@ Namespace Controllers
             Dim strStatusTitle As String = String.Empty
             Dim strSubject As String = String.Empty
             Dim strDateEntered As String = String.Empty
-            Dim intDecimalCount As Integer = 0
+            Dim intSiteID As Integer = 0
             Dim strOriginator As String = String.Empty
             Dim strOriginatorEmail As String = String.Empty
             Dim intRecLocked As Integer = 0
@@ -1422,8 +1422,8 @@ Namespace Controllers
                         oProblmeActionDetails.ConnectionString = strConnect
                         Dim strUpdateMaster As String = String.Empty
                         Dim strProcessedMaster As String = String.Empty
-                        Dim intDecValue As Integer = 0
-                        intDecValue = 2 ^ intDecimalCount
+                        Dim intSysReplication As Integer = 0
+                        intSysReplication = 2 ^ intSiteID
 
                         Dim strClosedDate As String = objtzFormat.CorrectFormat(strDateEntered, True)
 
@@ -1445,12 +1445,12 @@ Namespace Controllers
                             strDateEntered = objtzFormat.DisplayFormat(CDate(sdr("DateEntered")), True)
 
                             If intPProblemID = 0 And InStr(strProcessedMaster, intProblemID.ToString, CompareMethod.Text) = 0 Then
-                                strUpdateMaster = "UPDATE tbl_Problems Set SysReplication = " & intDecValue.ToString & ", ProblemStatusID = 6, PerformedOn = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "' WHERE ProblemID = " + intProblemID.ToString
+                                strUpdateMaster = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "' WHERE ProblemID = " + intProblemID.ToString
                                 db.ExecuteNonQuery(CommandType.Text, strUpdateMaster)
 
                                 Dim strNotes As String = String.Empty
                                 strNotes = oGlobalSettings.SysLabels("SysLabel33") & " Status changed from " & strStatusTitle & " to " & oGlobalSettings.SysProblemStatus(6) & " via bulk " & oGlobalSettings.SysProblemStatus(6) & "."
-                                oProblmeActionDetails.Update_AuditLog(intProblemID, 0, intDecimalCount, 130, intHDUserID, strNotes, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
+                                oProblmeActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, 130, intHDUserID, strNotes, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
                                 strSysMsg = strSysMsg & oGlobalSettings.SysLabels("SysLabel34") & ": " & intProblemID.ToString & "<br />" & "Status: " & strStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br />" + "<br />"
                             Else
                                 If InStr(strProcessedMaster, intProblemID.ToString, CompareMethod.Text) = 0 And intProblemID > 0 Then strProcessedMaster = strProcessedMaster & intProblemID.ToString & ";"
