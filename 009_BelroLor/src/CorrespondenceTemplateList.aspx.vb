@@ -86,22 +86,22 @@ Public Class CorrespondenceTemplateList
         Dim db As Database
 
         Dim ds As New DataSet
-        Dim intPage As Integer
+        Dim intAlpha As Integer
         Dim strLetter As String
 
         If IsNumeric(Request.QueryString("alpha")) = True Then
-            intPage = CInt(Request.QueryString("alpha"))
-            If intPage = 27 Then
+            intAlpha = CInt(Request.QueryString("alpha"))
+            If intAlpha = 27 Then
                 strLetter = ""
             Else
-                If intPage < 1 Or intPage > 26 Then
-                    intPage = 1
+                If intAlpha < 1 Or intAlpha > 26 Then
+                    intAlpha = 1
                 End If
-                strLetter = Chr(intPage + 64)
+                strLetter = Chr(intAlpha + 64)
             End If
         Else
-            intPage = 1
-            strLetter = Chr(intPage + 64)
+            intAlpha = 1
+            strLetter = Chr(intAlpha + 64)
         End If
 
         db = New SqlDatabase(strConnect)

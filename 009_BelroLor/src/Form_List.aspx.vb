@@ -67,29 +67,29 @@ Public Class Form_List
     End Function
 
     Public Function Set_Forms() As Boolean
-        Dim intSelection As Integer
+        Dim intAlpha As Integer
         Dim strSelection As String
 
         If IsNumeric(Request.QueryString("alpha")) = True Then
-            intSelection = CInt(Request.QueryString("alpha"))
+            intAlpha = CInt(Request.QueryString("alpha"))
 
             ' 27 means show all forms, so no WHERE filter is added.
-            If intSelection = 27 Then
+            If intAlpha = 27 Then
                 strSelection = ""
             Else
                 ' Any other number outside 1-26 falls back to "A", as does a missing or
                 ' non-numeric value.
-                If intSelection < 1 Or intSelection > 26 Then
-                    intSelection = 1
+                If intAlpha < 1 Or intAlpha > 26 Then
+                    intAlpha = 1
                 End If
 
                 ' Maps 1-26 to the letters A-Z by character code, so 1 gives "A" (65) and 26 gives
                 ' "Z" (90).
-                strSelection = Chr(intSelection + 64)
+                strSelection = Chr(intAlpha + 64)
             End If
         Else
-            intSelection = 1
-            strSelection = Chr(intSelection + 64)
+            intAlpha = 1
+            strSelection = Chr(intAlpha + 64)
         End If
 
         strSQL = "SELECT FormID, FormName, LastUpdated FROM tbl_VFCTForms"

@@ -96,7 +96,7 @@ Public Class IxvadorAsset_list
     End Function
 
     Function Set_Assets() As Boolean
-        Dim intSurname As Integer
+        Dim intAlpha As Integer
         Dim intFilter As Integer
         Dim intStatus As Integer
         Dim strSearchField As String
@@ -173,19 +173,19 @@ Public Class IxvadorAsset_list
 
         If IsNumeric(Request.QueryString("alpha")) = True Then
             'Get the first letter of the surname
-            intSurname = CInt(Request.QueryString("alpha"))
-            If intSurname = 27 Then
+            intAlpha = CInt(Request.QueryString("alpha"))
+            If intAlpha = 27 Then
                 strFirstLetter = ""
             Else
-                If intSurname < 1 Or intSurname > 26 Then intSurname = 1
+                If intAlpha < 1 Or intAlpha > 26 Then intAlpha = 1
                 ' Letters map as 1 -> "A" and 26 -> "Z". 27 means no letter filter. Values outside
                 ' 1..27 fall back to "A".
-                strFirstLetter = Chr(intSurname + 64)
+                strFirstLetter = Chr(intAlpha + 64)
             End If
         Else
             ' With no numeric alpha value, the list starts at "A" rather than showing every asset.
-            intSurname = 1
-            strFirstLetter = Chr(intSurname + 64)
+            intAlpha = 1
+            strFirstLetter = Chr(intAlpha + 64)
         End If
 
         ' The licence's agent-PC count: 2550 (its largest) lists every matching row. Any other value

@@ -57,7 +57,7 @@ Public Class asset_list
     End Function
 
     Public Function Set_Assets() As Boolean
-        Dim intRecordNo As Integer
+        Dim intAlpha As Integer
         Dim strAlpha As String
         Dim strColumn As String
         Dim strOrderBy As String
@@ -140,25 +140,25 @@ Public Class asset_list
 
         If IsNumeric(Request.QueryString("alpha")) = True Then
             'Alpha Bar Present
-            intRecordNo = CInt(Request.QueryString("alpha"))
-            If intRecordNo = 27 Then
+            intAlpha = CInt(Request.QueryString("alpha"))
+            If intAlpha = 27 Then
                 'Display all the records (do not apply Criteria)
                 strAlpha = ""
             Else
                 ' request from the user is a valid number
                 ' check to see if the displayno is between 1 and 26
-                If intRecordNo < 1 Or intRecordNo > 26 Then
+                If intAlpha < 1 Or intAlpha > 26 Then
                     ' if not set this to one (show records that begin with A)
-                    intRecordNo = 1
+                    intAlpha = 1
                 End If
                 ' convert to the character equivalent
                 ' add 64 to match the character set requirements
-                strAlpha = Chr(intRecordNo + 64)
+                strAlpha = Chr(intAlpha + 64)
             End If
         Else
             ' request for page is invalid - default to 1
-            intRecordNo = 1
-            strAlpha = Chr(intRecordNo + 64)
+            intAlpha = 1
+            strAlpha = Chr(intAlpha + 64)
         End If
 
         'create sqlstring

@@ -91,25 +91,25 @@ Public Class routingrule_list
     End Function
 
     Public Function Set_Rules() As Boolean
-        Dim intAscii As Integer = 0
+        Dim intAlpha As Integer = 0
         Dim strAlpha As String = ""
 
         'get the constraint
         If IsNumeric(Request.QueryString("alpha")) Then
-            intAscii = CInt(Request.QueryString("alpha"))
+            intAlpha = CInt(Request.QueryString("alpha"))
 
-            If intAscii = 27 Then
+            If intAlpha = 27 Then
                 strAlpha = ""
             Else
-                If intAscii < 1 Or intAscii > 26 Then
-                    intAscii = 1 '1 = A
+                If intAlpha < 1 Or intAlpha > 26 Then
+                    intAlpha = 1 '1 = A
                 End If
 
-                strAlpha = Chr(intAscii + 64)
+                strAlpha = Chr(intAlpha + 64)
             End If
         Else
-            intAscii = 1 '1 = A
-            strAlpha = Chr(intAscii + 64)
+            intAlpha = 1 '1 = A
+            strAlpha = Chr(intAlpha + 64)
         End If
 
         strSQL = "SELECT RuleID, RuleOrder, RuleName, Status, LastUpdated FROM tbl_RoutingRules"

@@ -60,23 +60,23 @@ Partial Class versaSheetTemplateList
     End Function
 
     Public Function Set_SystemTemplates() As Boolean
-        Dim intCurrent As Integer = 0
+        Dim intAlpha As Integer = 0
         Dim strAlpha As String = String.Empty
         ' alpha picks the initial letter: 1 to 26 map through Chr(n + 64) to A to Z, 27 means no
         ' filter, other numbers fall back to 1. A missing or non-numeric value also gives A.
         If IsNumeric(Request.QueryString("alpha")) Then
-            intCurrent = CInt(Request.QueryString("alpha"))
-            If intCurrent = 27 Then
+            intAlpha = CInt(Request.QueryString("alpha"))
+            If intAlpha = 27 Then
                 strAlpha = ""
             Else
-                If intCurrent < 1 Or intCurrent > 26 Then
-                    intCurrent = 1
+                If intAlpha < 1 Or intAlpha > 26 Then
+                    intAlpha = 1
                 End If
-                strAlpha = CStr(Chr(intCurrent + 64))
+                strAlpha = CStr(Chr(intAlpha + 64))
             End If
         Else
-            intCurrent = 1
-            strAlpha = CStr(Chr(intCurrent + 64))
+            intAlpha = 1
+            strAlpha = CStr(Chr(intAlpha + 64))
         End If
 
         Dim db As New SqlDatabase(strConnect)
