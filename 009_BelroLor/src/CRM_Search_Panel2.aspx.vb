@@ -54,7 +54,7 @@ Partial Class CRM_Search_Panel2
         ' Case blocks below then fall to Case Else.
         Dim intMode As Integer
         Dim intRec As Integer
-        Dim strCoName As String = ""
+        Dim strContactID As String = ""
         Dim strCoID As String = ""
         Dim intComID As Integer = 0
         ' Only modules 1 and 3 overwrite this. Other modules keep -1, and mode 12 below tests it
@@ -124,7 +124,7 @@ Partial Class CRM_Search_Panel2
                 oVCRMContacts.ConnectionString = oGlobalSettings.CRMDSN
                 strCoID = CType(Request.QueryString("companyid"), String)
                 ' For module 2 the "contactid" value is taken as text, with no numeric check.
-                strCoName = CType(Request.QueryString("contactid"), String)
+                strContactID = CType(Request.QueryString("contactid"), String)
 
                 ' companynum is optional. intComID stays 0 when it is absent or not numeric.
                 If IsNumeric(Request.QueryString("companynum")) Then
@@ -134,13 +134,13 @@ Partial Class CRM_Search_Panel2
                 ' A missing query value comes back as Nothing, and VB compares Nothing equal to
                 ' "", so this redirects. Response.Redirect ends the response, so the lookup below
                 ' does not run.
-                If strCoName = "" Then
+                If strContactID = "" Then
                     'if no company then close the window - should never happen
                     Response.Redirect("close.htm")
                 End If
 
                 oVCRMContacts.GUIDCompanyID = strCoID
-                oVCRMContacts.GUIDContactID = strCoName
+                oVCRMContacts.GUIDContactID = strContactID
                 oVCRMContacts.CompanyNumber = intComID
                 oVCRMContacts.Get_ContactDetails()
 
@@ -168,15 +168,15 @@ Partial Class CRM_Search_Panel2
 
             If intCRMModule = 4 Then
                 oMSCRMContacts.ConnectionString = oGlobalSettings.CRMDSN
-                strCoName = CType(Request.QueryString("contactid"), String)
+                strContactID = CType(Request.QueryString("contactid"), String)
 
                 ' Same rule as module 2: an absent contactid redirects before the lookup.
-                If strCoName = "" Then
+                If strContactID = "" Then
                     'if no company then close the window - should never happen
                     Response.Redirect("close.htm")
                 End If
 
-                oMSCRMContacts.GUIDContactID = strCoName
+                oMSCRMContacts.GUIDContactID = strContactID
                 oMSCRMContacts.Get_ContactDetails()
 
                 pnlContact4.Visible = True
@@ -277,8 +277,8 @@ Partial Class CRM_Search_Panel2
                     ' from the query string and lands in an inline handler.
                     If intContactID <> 0 Then
                         btnAdd.Attributes.Add("onclick", "cmdAdd('" & intMode.ToString & "', '" & intContactID.ToString & "')")
-                    ElseIf strCoName <> "" Then
-                        btnAdd.Attributes.Add("onclick", "cmdAdd('" & intMode.ToString & "', '" & HttpUtility.JavaScriptStringEncode(strCoName) & "')")
+                    ElseIf strContactID <> "" Then
+                        btnAdd.Attributes.Add("onclick", "cmdAdd('" & intMode.ToString & "', '" & HttpUtility.JavaScriptStringEncode(strContactID) & "')")
                     Else
                         btnAdd.Attributes.Add("onclick", "cmdAdd('" & intMode.ToString & "', '" & intDeleteConID.ToString & "')")
                     End If

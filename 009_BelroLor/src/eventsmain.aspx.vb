@@ -22,7 +22,7 @@ Public Class eventsmain
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim intIncidentID As Integer = 0
+        Dim intQueueID As Integer = 0
         Dim blnAdmin As Boolean = False
         Dim blnSecurityProfile As Boolean = False
 
@@ -35,8 +35,8 @@ Public Class eventsmain
             If oSecurityCheck.IsAdministrator Then
                 blnAdmin = True
             ElseIf IsNumeric(Request.QueryString("queueid")) Then
-                intIncidentID = CInt(Request.QueryString("queueid"))
-                If oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, intIncidentID) Then
+                intQueueID = CInt(Request.QueryString("queueid"))
+                If oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, intQueueID) Then
                     If oSecurityProfile.ManageEvents Then
                         blnSecurityProfile = True
                     End If
@@ -58,12 +58,12 @@ Public Class eventsmain
             ' Administrators may arrive without a queueid, so a missing or non-numeric value is
             ' stored as 0.
             If IsNumeric(Request.QueryString("queueid")) Then
-                intIncidentID = CInt(Request.QueryString("queueid"))
+                intQueueID = CInt(Request.QueryString("queueid"))
             Else
-                intIncidentID = 0
+                intQueueID = 0
             End If
 
-            hdnQueueID.Value = intIncidentID.ToString
+            hdnQueueID.Value = intQueueID.ToString
 
             ' Only dmode 1 changes the layout; any other value keeps the edit buttons shown and
             ' Apply hidden.

@@ -26,7 +26,7 @@ Public Class hotnewsmain
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Dim intQueueID As Integer
-        Dim intCheckList As Integer
+        Dim intCheckedQueueID As Integer
 
         Dim blnIsAdmin, blnHasAccess As Boolean
         blnIsAdmin = False
@@ -44,11 +44,11 @@ Public Class hotnewsmain
                 'for queue level administration, make sure that the user has
                 'access to see the queue.
                 If IsNumeric(Request.QueryString("queueid")) Then
-                    intCheckList = CInt(Request.QueryString("queueid"))
+                    intCheckedQueueID = CInt(Request.QueryString("queueid"))
 
                     ' Access is granted per queue, so a user who is not an administrator and has
                     ' no numeric queueid is always denied.
-                    If oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, intCheckList) Then
+                    If oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, intCheckedQueueID) Then
                         If oSecurityProfile.ManageHotNews Then
                             blnHasAccess = True
                         End If

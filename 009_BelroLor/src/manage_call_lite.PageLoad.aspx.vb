@@ -13,7 +13,7 @@ Partial Public Class manage_call_lite
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         Dim intNewReqUserID As Integer = 0
-        Dim strNewReqUserFullName As String = String.Empty
+        Dim strNewCallLoggedDate As String = String.Empty
         Dim strCallID As String = String.Empty
         Dim strDefaultKeys As String = String.Empty
         Dim blnUseContact As Boolean = False
@@ -437,13 +437,13 @@ Partial Public Class manage_call_lite
 
                     ' Only a value that parses as a date is passed on. Anything else becomes an
                     ' empty string.
-                    strNewReqUserFullName = Request.QueryString("reqloggeddate")
+                    strNewCallLoggedDate = Request.QueryString("reqloggeddate")
 
-                    If Not IsDate(strNewReqUserFullName) Then
-                        strNewReqUserFullName = ""
+                    If Not IsDate(strNewCallLoggedDate) Then
+                        strNewCallLoggedDate = ""
                     End If
 
-                    SetFormToNewCall(blnUseContact, blnPhoneRoute, intRouteScreenPop, strLocation, strLanguage, strCompanyIDGuid, strContactIDGUID, strNewReqUserFullName, intUserEntryMode, strUserEntry, strCallerID, strCustLabel8, intNewReqUserID)
+                    SetFormToNewCall(blnUseContact, blnPhoneRoute, intRouteScreenPop, strLocation, strLanguage, strCompanyIDGuid, strContactIDGUID, strNewCallLoggedDate, intUserEntryMode, strUserEntry, strCallerID, strCustLabel8, intNewReqUserID)
 
                     If blnPhoneRoute Then
                         Set_ContactDetails(blnUseContact, strCompanyIDGuid, strContactIDGUID, blnPhoneRoute, True, intUserEntryMode, strUserEntry, strCallerID)

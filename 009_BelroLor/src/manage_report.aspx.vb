@@ -48,7 +48,7 @@ Public Class manage_report
         oDateFormat = New DateFormatTools(strConnect)
 
         'Variables
-        Dim intListID As Integer = 0
+        Dim intReportID As Integer = 0
 
         'Default Vars
         LiteralTitle.Text = "Manage Report"
@@ -60,21 +60,21 @@ Public Class manage_report
             'Check to see if this is an edit
             If IsNumeric(Request.QueryString("reportid")) Then
 
-                intListID = Request.QueryString("reportid")
+                intReportID = Request.QueryString("reportid")
 
                 ' A negative id opens the report read-only, with saving switched off.
-                If intListID < 0 Then
+                If intReportID < 0 Then
                     LiteralTitle.Text = "Manage Report (READONLY)"
                     btnOK.Disabled = True
                 End If
 
-                oReportDetails.ID = intListID
+                oReportDetails.ID = intReportID
 
                 If Not oReportDetails.GetReportDetails Then
 
                     ' A report that cannot be loaded leaves the hidden field at 0 rather than the
                     ' requested id.
-                    intListID = 0
+                    intReportID = 0
 
                 End If
             End If
@@ -125,7 +125,7 @@ Public Class manage_report
             Set_Type(oReportDetails.TypeID)
 
             ' This hidden field is the only place the id survives to the postback that saves.
-            txtReportID.Value = intListID.ToString
+            txtReportID.Value = intReportID.ToString
 
             Page.DataBind()
 

@@ -72,7 +72,7 @@ Public Class update_action_rich
         Dim intTaskID As Integer = 0
         Dim intRecordID As Integer = 0
         Dim intRecordTypeID As Integer = 0
-        Dim intActionCount As Integer = 0
+        Dim intDisplayMode As Integer = 0
         Dim intUpdateContactModule As Integer = 0
         Dim blnValidAccess As Boolean = False
         Dim strUpdateGUID As String = String.Empty
@@ -123,11 +123,11 @@ Public Class update_action_rich
         If Not (Page.IsPostBack) Then
 
             If IsNumeric(Request.QueryString("dmode")) Then
-                intActionCount = CInt(Request.QueryString("dmode"))
+                intDisplayMode = CInt(Request.QueryString("dmode"))
             Else
-                intActionCount = 0
+                intDisplayMode = 0
             End If
-            txtDisplayMode.Value = intActionCount.ToString
+            txtDisplayMode.Value = intDisplayMode.ToString
 
             pgBody.Attributes.Add("onload", "initialise();")
             pgBody.Attributes.Add("onresize", "cmdUpdateScreen();")
@@ -144,7 +144,7 @@ Public Class update_action_rich
 
             strUpdateGUID = oUtils1.GUIDGen()
 
-            If intActionCount = 0 Or intActionCount = 2 Then
+            If intDisplayMode = 0 Or intDisplayMode = 2 Then
                 'Setup a couple of default text items
                 blnValidAccess = False
 

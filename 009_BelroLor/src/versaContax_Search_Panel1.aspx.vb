@@ -462,7 +462,7 @@ Public Class versaContax_Search_Panel1
 
     Public Sub CheckContact(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
 
-        Dim strEXContactID As String = ""
+        Dim strOrganizationID As String = ""
         Dim strContactID As String = ""
         Dim strOrgNumber As String = ""
         Dim strOrgName As String = ""
@@ -533,7 +533,7 @@ Public Class versaContax_Search_Panel1
                 lblContact = CType(objArgs.Item.FindControl("lblContact"), Label)
 
                 If IsDBNull(objRowView("OrganizationID")) = False Then
-                    strEXContactID = CType(objRowView("OrganizationID"), Guid).ToString()
+                    strOrganizationID = CType(objRowView("OrganizationID"), Guid).ToString()
                 End If
 
                 If IsDBNull(objRowView("ContactID")) = False Then
@@ -578,7 +578,7 @@ Public Class versaContax_Search_Panel1
                 lblContact.Text = Server.HtmlEncode(strContactName & " (" & strOrgName & ")")
 
                 strEmail = System.Web.HttpUtility.JavaScriptStringEncode(strEmail)
-                objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & strEXContactID & "', '" & strContactID & "', '" & strOrgNumber & "','" & strEmail & "');"
+                objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & strOrganizationID & "', '" & strContactID & "', '" & strOrgNumber & "','" & strEmail & "');"
 
             End If
 
@@ -627,7 +627,7 @@ Public Class versaContax_Search_Panel1
                 lblContact = CType(objArgs.Item.FindControl("lblContact"), Label)
 
                 If IsDBNull(objRowView("OrganizationID")) = False Then
-                    strEXContactID = CType(objRowView("OrganizationID"), Guid).ToString()
+                    strOrganizationID = CType(objRowView("OrganizationID"), Guid).ToString()
                 End If
 
                 If IsDBNull(objRowView("ContactID")) = False Then
@@ -671,7 +671,7 @@ Public Class versaContax_Search_Panel1
                 End If
 
                 strEmail = System.Web.HttpUtility.JavaScriptStringEncode(strEmail)
-                objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & strEXContactID & "', '" & strContactID & "', '" & strOrgNumber & "', '" & strEmail & "');"
+                objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & strOrganizationID & "', '" & strContactID & "', '" & strOrgNumber & "', '" & strEmail & "');"
 
             End If
 
