@@ -21,11 +21,11 @@ Public Class MailBeeTests
 
     Private Shared Function SendTest(ByVal subject As String, ByVal attachment As String) As Boolean
         Dim objSMTP As New MailBee.SmtpMail.Smtp
-        Dim objSmptServer As MailBee.SmtpMail.SmtpServer =
+        Dim objSmtpServer As MailBee.SmtpMail.SmtpServer =
                 objSMTP.SmtpServers.Add("127.0.0.1", MailHostFixture.User, MailHostFixture.Password)
-        objSmptServer.Port = MailHostFixture.SmtpPort
-        objSmptServer.SslMode = CType(1, MailBee.Security.SslStartupMode)
-        objSmptServer.SslProtocol = CType(0, MailBee.Security.SecurityProtocol)
+        objSmtpServer.Port = MailHostFixture.SmtpPort
+        objSmtpServer.SslMode = CType(1, MailBee.Security.SslStartupMode)
+        objSmtpServer.SslProtocol = CType(0, MailBee.Security.SecurityProtocol)
         objSMTP.Connect()
         objSMTP.Hello()
         objSMTP.Login()

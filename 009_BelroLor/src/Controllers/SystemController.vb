@@ -561,31 +561,31 @@ Namespace Controllers
                         strDebugMsg &= ">> Send 'Test Email' using SMTP" & vbCrLf
                         Try
                             Dim objSMTP As New MailBee.SmtpMail.Smtp
-                            Dim objSmptServer As MailBee.SmtpMail.SmtpServer = _
+                            Dim objSmtpServer As MailBee.SmtpMail.SmtpServer = _
                                     objSMTP.SmtpServers.Add(strSMTPServer, strSMTPUsername, strConPWD)
 
-                            objSmptServer.Port = intMailServerPort
+                            objSmtpServer.Port = intMailServerPort
                             If intSMTPSSLTLS >= 3 Then
-                                objSmptServer.SslMode = CType(0, MailBee.Security.SslStartupMode)
+                                objSmtpServer.SslMode = CType(0, MailBee.Security.SslStartupMode)
                             Else
-                                objSmptServer.SslMode = CType(1, MailBee.Security.SslStartupMode)
+                                objSmtpServer.SslMode = CType(1, MailBee.Security.SslStartupMode)
                             End If
 
                             Select Case intSMTPSSLTLS
                                 Case 3
-                                    objSmptServer.SslProtocol = CType(12, MailBee.Security.SecurityProtocol)
+                                    objSmtpServer.SslProtocol = CType(12, MailBee.Security.SecurityProtocol)
                                 Case 4
-                                    objSmptServer.SslProtocol = CType(48, MailBee.Security.SecurityProtocol)
+                                    objSmtpServer.SslProtocol = CType(48, MailBee.Security.SecurityProtocol)
                                 Case 5
-                                    objSmptServer.SslProtocol = CType(192, MailBee.Security.SecurityProtocol)
+                                    objSmtpServer.SslProtocol = CType(192, MailBee.Security.SecurityProtocol)
                                 Case Else
-                                    objSmptServer.SslProtocol = CType(0, MailBee.Security.SecurityProtocol)
+                                    objSmtpServer.SslProtocol = CType(0, MailBee.Security.SecurityProtocol)
                             End Select
 
                             If intSMTPSSLTLS > 0 Then
                                 ' Use SSL/TLS
                                 If blnStartTLS Then
-                                    objSmptServer.SslMode = CType(2, MailBee.Security.SslStartupMode)
+                                    objSmtpServer.SslMode = CType(2, MailBee.Security.SslStartupMode)
                                 End If
                             End If
 
@@ -622,7 +622,7 @@ Namespace Controllers
                             objSMTP.Disconnect()
                             objSMTP.Dispose()
                             objSMTP = Nothing
-                            objSmptServer = Nothing
+                            objSmtpServer = Nothing
                             strDebugMsg &= ">> Disconnect from SMTP server." & vbCrLf
                         Catch ex As Exception
                             blnResult = False
