@@ -497,13 +497,13 @@ Public Class ChangeRequestPolicy
 
         If blnNewRecord = True Then
 
-            Dim x1 As String = "(DateEntered, LastUpdated, PolicyName, PolicyDetails, PolicyType, ChangeRequestTypeID, QueueID, GroupID, PriorityID, " & _
+            Dim strColumns As String = "(DateEntered, LastUpdated, PolicyName, PolicyDetails, PolicyType, ChangeRequestTypeID, QueueID, GroupID, PriorityID, " & _
                                "Key1, Key2, Key3, ProductTypeID, ProductID, ServiceAreaID, SymptomCodeID, " & _
                                "RelativeDueDate, IsWorkingHours, MinNumApprovers, IsActive)"
-            Dim x2 As String = "(@DateEntered, @LastUpdated, @PolicyName, @PolicyDetails, @PolicyType, @ChangeRequestTypeID, @QueueID, @GroupID, @PriorityID, " & _
+            Dim strValues As String = "(@DateEntered, @LastUpdated, @PolicyName, @PolicyDetails, @PolicyType, @ChangeRequestTypeID, @QueueID, @GroupID, @PriorityID, " & _
                                 "@Key1, @Key2, @Key3, @ProductTypeID, @ProductID, @ServiceAreaID, @SymptomCodeID, " & _
                                 "@RelativeDueDate, @IsWorkingHours, @MinNumApprovers, @IsActive)"
-            strSQL = "INSERT INTO tbl_ChangeRequestPolicies " & x1 & " VALUES " & x2
+            strSQL = "INSERT INTO tbl_ChangeRequestPolicies " & strColumns & " VALUES " & strValues
             strSQL += "; SELECT PolicyID FROM tbl_ChangeRequestPolicies WHERE (PolicyID = @@IDENTITY)"
             dbCmd = db.GetSqlStringCommand(strSQL)
             ' DateEntered is set only on insert. The update keeps the stored value and refreshes
@@ -576,9 +576,9 @@ Public Class ChangeRequestPolicy
         db.ExecuteNonQuery(dbCmd)
 
         For intRecord As Integer = 0 To PolicyApprovers.Count - 1
-            Dim x1 As String = "(PolicyID, SeqNum, ContactID, FirstName, LastName, Email, IsMandatory)"
-            Dim x2 As String = "(@PolicyID, @SeqNum, @ContactID, @FirstName, @LastName, @Email, @IsMandatory)"
-            strSQL = "INSERT INTO tbl_ChangeRequestPolicyApprovers " & x1 & " VALUES " & x2
+            Dim strColumns As String = "(PolicyID, SeqNum, ContactID, FirstName, LastName, Email, IsMandatory)"
+            Dim strValues As String = "(@PolicyID, @SeqNum, @ContactID, @FirstName, @LastName, @Email, @IsMandatory)"
+            strSQL = "INSERT INTO tbl_ChangeRequestPolicyApprovers " & strColumns & " VALUES " & strValues
             dbCmd = db.GetSqlStringCommand(strSQL)
             db.AddInParameter(dbCmd, "@PolicyID", SqlDbType.Int, intPolicyID)
             ' SeqNum is written as given from ProcessingOrder and is not renumbered from the list

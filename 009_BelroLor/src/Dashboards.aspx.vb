@@ -169,9 +169,9 @@ Partial Public Class reporting_dashboard
 
         Dim calcDate As DateTime = Nothing
         Dim sReturn As String = String.Empty
-        Dim teken As String
+        Dim strKeyword As String
 
-        teken = ConvertSpecialCases(inputDate)
+        strKeyword = ConvertSpecialCases(inputDate)
 
         Dim dateOnly As String = String.Empty
         Dim parameter As Integer = Nothing
@@ -181,25 +181,25 @@ Partial Public Class reporting_dashboard
         Dim dateRel() As String = New String(2) {}
         ' The text after the first "-" or "+" must be a whole number, or CInt throws.
         ' "LASTMONTH" becomes "THISMONTH -1", giving dateOnly "THISMONTH" and parameter 1.
-        If teken.Contains("-") Then
-            Dim parts() As String = teken.Split("-")
+        If strKeyword.Contains("-") Then
+            Dim parts() As String = strKeyword.Split("-")
             dateOnly = parts(0).Trim
             parameter = CInt(parts(1).Trim)
-        ElseIf teken.Contains("+") Then
-            Dim parts() As String = teken.Split("+")
+        ElseIf strKeyword.Contains("+") Then
+            Dim parts() As String = strKeyword.Split("+")
             dateOnly = parts(0).Trim
             parameter = CInt(parts(1).Trim)
         Else
-            dateOnly = teken
+            dateOnly = strKeyword
             parameter = 0
         End If
 
 
         Select Case dateOnly
             Case "THISYEAR"
-                If teken.Contains("-") Then
+                If strKeyword.Contains("-") Then
                     calcDate = Now.AddYears(0 - parameter)
-                ElseIf teken.Contains("+") Then
+                ElseIf strKeyword.Contains("+") Then
                     calcDate = Now.AddYears(parameter)
                 Else
                     calcDate = Now
@@ -212,9 +212,9 @@ Partial Public Class reporting_dashboard
                     sReturn = calcDate.Year.ToString() & strDelimiter & "12" & strDelimiter & DateTime.DaysInMonth(calcDate.Year, 12).ToString()
                 End If
             Case "THISMONTH"
-                If teken.Contains("-") Then
+                If strKeyword.Contains("-") Then
                     calcDate = Now.AddMonths(0 - parameter)
-                ElseIf teken.Contains("+") Then
+                ElseIf strKeyword.Contains("+") Then
                     calcDate = Now.AddMonths(parameter)
                 Else
                     calcDate = Now
@@ -228,11 +228,11 @@ Partial Public Class reporting_dashboard
 
                 End If
             Case "THISWEEK"
-                If teken.Contains("-") Then
+                If strKeyword.Contains("-") Then
                     ' The offset counts whole weeks: "THISWEEK -1" steps back 7 days and then
                     ' moves to that week's Monday or Sunday.
                     calcDate = Now.AddDays(-7 * parameter)
-                ElseIf teken.Contains("+") Then
+                ElseIf strKeyword.Contains("+") Then
                     calcDate = Now.AddDays(7 * parameter)
                 Else
                     calcDate = Now
@@ -244,9 +244,9 @@ Partial Public Class reporting_dashboard
                 End If
                 sReturn = calcDate.Year.ToString() & strDelimiter & Format(calcDate.Month, "0#") & strDelimiter & Format(calcDate.Day, "0#")
             Case "THISDAY"
-                If teken.Contains("-") Then
+                If strKeyword.Contains("-") Then
                     calcDate = Now.AddDays(0 - parameter)
-                ElseIf teken.Contains("+") Then
+                ElseIf strKeyword.Contains("+") Then
                     calcDate = Now.AddDays(parameter)
                 Else
                     calcDate = Now
@@ -255,9 +255,9 @@ Partial Public Class reporting_dashboard
             ' Plain "TODAY" is turned into "THISDAY" before this point. Only "TODAY" with an
             ' offset, such as "TODAY +2", reaches this case.
             Case "TODAY"
-                If teken.Contains("-") Then
+                If strKeyword.Contains("-") Then
                     calcDate = Now.AddDays(0 - parameter)
-                ElseIf teken.Contains("+") Then
+                ElseIf strKeyword.Contains("+") Then
                     calcDate = Now.AddDays(parameter)
                 Else
                     calcDate = Now

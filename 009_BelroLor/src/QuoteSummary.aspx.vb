@@ -52,10 +52,10 @@ Public Class QuoteSummary
     Dim strConnect As String = AlreRen.belroLor.Library.AppConfiguration.ConnectionStringSettings.ConnectionString
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim SecuuroFnex As SecurityCheck = New SecurityCheck
-        SecuuroFnex.ConnectionString = strConnect
+        Dim oSecurityCheck As SecurityCheck = New SecurityCheck
+        oSecurityCheck.ConnectionString = strConnect
 
-        If Not SecuuroFnex.RunCheck Then
+        If Not oSecurityCheck.RunCheck Then
             Response.Redirect("../../crm_denied.aspx")
         End If
 

@@ -821,7 +821,7 @@ Partial Public Class updatelite
         Dim blnNotifyRequestor As Boolean = False
         Dim oCheckDetails As Boolean
         Dim strCallAttachmentGUID As String = String.Empty
-        Dim strCally2 As String = String.Empty
+        Dim strPerformedOn As String = String.Empty
         Dim strUpdateFormat As String = String.Empty
 
         Dim objActionDetails As New ActionDetails()
@@ -862,7 +862,7 @@ Partial Public Class updatelite
         Else
             strDateCleared = Format(Now(), "yyyy/MM/dd HH:mm:ss")
         End If
-        strCally2 = strDateCleared
+        strPerformedOn = strDateCleared
 
         Dim strHour As String = lstHours.SelectedItem.Value
         Dim strMin As String = lstMins.SelectedItem.Value
@@ -985,7 +985,7 @@ Partial Public Class updatelite
                     Call objActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intAuditActionID, intUserID, strLogMessage, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                 End If
             End If
-            Call Update_CallStatus(intCallID, intSiteID, intNewCallStatusID, intResolvedByID, strCally2)
+            Call Update_CallStatus(intCallID, intSiteID, intNewCallStatusID, intResolvedByID, strPerformedOn)
             strLogMessage = CStr(oGlobalSettings.SysLabels("SysLabel1")) & " Status changed from " & strCallStatusTitle & " to " & strCallStatus
             intAuditActionID = 17
 

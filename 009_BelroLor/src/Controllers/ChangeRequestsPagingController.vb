@@ -305,12 +305,12 @@ Namespace Controllers
                         Dim dtEntered As DateTime = Nothing
 
                         ' Set SysVisualAlerts Settings
-                        Dim intTest As Object
-                        Dim strTest As Object
+                        Dim intAlertIndex As Object
+                        Dim intAlertThreshold As Object
                         Dim intDueMinutes As Object
                         Dim intElapsedMinutes As Object
-                        Dim strTest2 As Object
-                        Dim intTest3 As Object
+                        Dim intElapsedPercent As Object
+                        Dim intIndex As Object
                         Dim intAlertSetting As Object
                         Dim objColumnConfig As New XmlDocument
                         Dim nodeListConfig As XmlNodeList = Nothing
@@ -384,7 +384,7 @@ Namespace Controllers
                             If IsDate(dtDueDate) = True Then
                                 gridDueDate = Replace(objTZConverter.DisplayFormat(dtDueDate, True), " ", "<br />", 1, 1)
                                 ' setup background color
-                                intTest = 0
+                                intAlertIndex = 0
                                 If intStatus <> 3 And intStatus <> 6 And intStatus <> 8 Then
                                     If blnUseSystemAlerts = True Then
                                         SysVisualAlerts.QueueID = intQueue
@@ -423,30 +423,30 @@ Namespace Controllers
                                         End If
                                     End If
 
-                                    For intTest3 = 10 To 1 Step -1
-                                        If IsNumeric(arrCustomAlerts(intTest3, 1)) = True And arrCustomAlerts(intTest3, 2) <> "" Then
-                                            strTest = CInt(arrCustomAlerts(intTest3, 1))
+                                    For intIndex = 10 To 1 Step -1
+                                        If IsNumeric(arrCustomAlerts(intIndex, 1)) = True And arrCustomAlerts(intIndex, 2) <> "" Then
+                                            intAlertThreshold = CInt(arrCustomAlerts(intIndex, 1))
                                             Select Case intAlertSetting
                                                 Case 0
-                                                    If DateDiff(DateInterval.Minute, Now, dtDueDate) < strTest Then
-                                                        intTest = intTest3
+                                                    If DateDiff(DateInterval.Minute, Now, dtDueDate) < intAlertThreshold Then
+                                                        intAlertIndex = intIndex
                                                     End If
                                                 Case 1
                                                     intDueMinutes = DateDiff(DateInterval.Minute, dtEntered, dtDueDate)
                                                     intElapsedMinutes = DateDiff(DateInterval.Minute, dtEntered, Now)
-                                                    strTest2 = 0
+                                                    intElapsedPercent = 0
                                                     If intDueMinutes <> 0 Then
-                                                        strTest2 = CInt(Math.Abs((intElapsedMinutes / intDueMinutes) * 100))
+                                                        intElapsedPercent = CInt(Math.Abs((intElapsedMinutes / intDueMinutes) * 100))
                                                     End If
-                                                    If strTest2 > strTest Then
-                                                        intTest = intTest3
+                                                    If intElapsedPercent > intAlertThreshold Then
+                                                        intAlertIndex = intIndex
                                                     End If
                                             End Select
                                         End If
                                     Next
 
-                                    If intTest <> 0 Then
-                                        objCustCol.DisplayValues.Add(arrCustomAlerts(intTest, 2))
+                                    If intAlertIndex <> 0 Then
+                                        objCustCol.DisplayValues.Add(arrCustomAlerts(intAlertIndex, 2))
                                         objCustCol.ColumnWidths.Add("0")
                                     Else
                                         objCustCol.DisplayValues.Add("#ffffff")
@@ -544,20 +544,20 @@ Namespace Controllers
                                             End If
                                         Case "System.String"
                                             strFieldName = ""
-                                            For intTest3 = 0 To UBound(arrFields)
-                                                If arrFields(intTest3).Trim <> "" Then
+                                            For intIndex = 0 To UBound(arrFields)
+                                                If arrFields(intIndex).Trim <> "" Then
                                                     Try
-                                                        If IsDBNull(dr1(arrFields(intTest3).Trim)) = False Then
-                                                            If arrFields(intTest3).Trim = "ChangeRequestStatusTitle" And intStatus = 1 Then
-                                                                strFieldName = strFieldName + If(strFieldName <> "", " ", "") + "<b>" + CStr(dr1(arrFields(intTest3).Trim)) + "</b>"
+                                                        If IsDBNull(dr1(arrFields(intIndex).Trim)) = False Then
+                                                            If arrFields(intIndex).Trim = "ChangeRequestStatusTitle" And intStatus = 1 Then
+                                                                strFieldName = strFieldName + If(strFieldName <> "", " ", "") + "<b>" + CStr(dr1(arrFields(intIndex).Trim)) + "</b>"
                                                             Else
-                                                                strFieldName = strFieldName + If(strFieldName <> "", " ", "") + CStr(dr1(arrFields(intTest3).Trim))
+                                                                strFieldName = strFieldName + If(strFieldName <> "", " ", "") + CStr(dr1(arrFields(intIndex).Trim))
                                                             End If
                                                         Else
                                                             strFieldName = strFieldName + "" ' there was a null present
                                                         End If
                                                     Catch
-                                                        strFieldName = strFieldName + Replace(arrFields(intTest3).Trim, "'", "")
+                                                        strFieldName = strFieldName + Replace(arrFields(intIndex).Trim, "'", "")
                                                     End Try
 
                                                 End If
