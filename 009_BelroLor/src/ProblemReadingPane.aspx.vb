@@ -23,8 +23,8 @@ Partial Public Class ProblemReadingPane
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim i As Integer = 0
-        Dim n As Integer = 0
+        Dim intProblemID As Integer = 0
+        Dim intActionCount As Integer = 0
 
         intRegion = oGlobalSettings.Region
         strCorporateLogo1 = oGlobalSettings.CorporateLogo1
@@ -35,31 +35,31 @@ Partial Public Class ProblemReadingPane
 
         oDateFormat = New DateFormatTools(strConnect)
 
-        i = 0
+        intProblemID = 0
 
         If Not Page.IsPostBack Then
             If IsNumeric(Request.QueryString("problemid")) Then
-                i = CType(Request.QueryString("problemid"), Integer)
-                If oSecurityCheck.CheckProblem(i, CType(Session("HD_USER"), UserDetails).UserID) = 0 Then
+                intProblemID = CType(Request.QueryString("problemid"), Integer)
+                If oSecurityCheck.CheckProblem(intProblemID, CType(Session("HD_USER"), UserDetails).UserID) = 0 Then
                     Server.Transfer("denied.aspx")
                 End If
             End If
         Else
             If IsNumeric(hdnProblemID.Value) Then
-                i = CType(hdnProblemID.Value, Integer)
-                If oSecurityCheck.CheckProblem(i, CType(Session("HD_USER"), UserDetails).UserID) = 0 Then
+                intProblemID = CType(hdnProblemID.Value, Integer)
+                If oSecurityCheck.CheckProblem(intProblemID, CType(Session("HD_USER"), UserDetails).UserID) = 0 Then
                     Server.Transfer("denied.aspx")
                 End If
             End If
         End If
 
         If oGlobalSettings.UserAccessAudit Then
-            oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, i, -6, 0, 0, "")
+            oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intProblemID, -6, 0, 0, "")
         End If
 
-        If i <> 0 Then
+        If intProblemID <> 0 Then
 
-            oProblemDetails.ProblemID = i
+            oProblemDetails.ProblemID = intProblemID
             oProblemDetails.GetProblemDetails()
 
             If AppConfiguration.CheckBodyForHTML Then
@@ -83,14 +83,14 @@ Partial Public Class ProblemReadingPane
                 strEstSolDate = oDateFormat.DisplayFormat(oProblemDetails.EstSolDate, True)
             End If
 
-            n = GetActionCount(i)
-            If n <> 0 Then
-                ltProblemAttachments.Text = BuildAttachmentLinks(n)
+            intActionCount = GetActionCount(intProblemID)
+            If intActionCount <> 0 Then
+                ltProblemAttachments.Text = BuildAttachmentLinks(intActionCount)
             Else
                 ltProblemAttachments.Text = "No Attachments"
             End If
 
-            hdnProblemID.Value = i.ToString()
+            hdnProblemID.Value = intProblemID.ToString()
 
         End If
 

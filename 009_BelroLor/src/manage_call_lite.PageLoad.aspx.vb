@@ -21,7 +21,7 @@ Partial Public Class manage_call_lite
         Dim strContactIDGUID As String = String.Empty
         Dim intGetSLA As Integer = 0
         Dim intCallTemplateID As Integer = 0
-        Dim intBlnReqAssetID As Integer = 0
+        Dim intReqAssetID As Integer = 0
         Dim strUserEntry As String = String.Empty
         Dim strCallerID As String = String.Empty
         Dim intUserEntryMode As Integer = 0
@@ -458,11 +458,11 @@ Partial Public Class manage_call_lite
                     End If
 
                     If IsNumeric(Request.QueryString("reqassetid")) Then
-                        intBlnReqAssetID = CInt(Request.QueryString("reqassetid"))
+                        intReqAssetID = CInt(Request.QueryString("reqassetid"))
                         If oGlobalSettings.IxvadorAssets Then
                             Dim oVAInfo As New IxvadorAssetDetails
                             oVAInfo.ConnectionString = oGlobalSettings.IxvadorAssetsDSN
-                            oVAInfo.AddAssetToRecord(intCallID, 1, intBlnReqAssetID, intSiteID)
+                            oVAInfo.AddAssetToRecord(intCallID, 1, intReqAssetID, intSiteID)
                         End If
                     End If
 

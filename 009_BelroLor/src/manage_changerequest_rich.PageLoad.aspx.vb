@@ -16,7 +16,7 @@ Partial Public Class manage_changerequest_rich
         Dim intSaveMode As Integer = 0
         Dim strRecordID As String = String.Empty
         Dim strDefaultKeyLabel As String = String.Empty
-        Dim strScheduleDate As String = String.Empty
+        Dim strReqLoggedDate As String = String.Empty
         Dim blnCreateChangeRequest As Boolean = False
         Dim strCompanyIDGUID As String = String.Empty
         Dim strContactIDGUID As String = String.Empty
@@ -245,13 +245,13 @@ Partial Public Class manage_changerequest_rich
                 Else
                     'create a new change request
                     blnNewChangeRequest = True
-                    strScheduleDate = Request.QueryString("reqloggeddate")
+                    strReqLoggedDate = Request.QueryString("reqloggeddate")
                     ' A reqloggeddate that is not a date is dropped, and the new request gets no
                     ' schedule date.
-                    If IsDate(strScheduleDate) = False Then
-                        strScheduleDate = ""
+                    If IsDate(strReqLoggedDate) = False Then
+                        strReqLoggedDate = ""
                     End If
-                    SetFormToNewChangeRequest(blnCreateChangeRequest, strCompanyIDGUID, strContactIDGUID, strScheduleDate, strDefaultKeyLabel)
+                    SetFormToNewChangeRequest(blnCreateChangeRequest, strCompanyIDGUID, strContactIDGUID, strReqLoggedDate, strDefaultKeyLabel)
                     If IsNumeric(Request.QueryString("reqtemplateid")) Then
                         txtReqTemplateID.Value = Request.QueryString("reqtemplateid")
                     Else

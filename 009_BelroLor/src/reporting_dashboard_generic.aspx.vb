@@ -37,7 +37,7 @@ Partial Class reporting_dashboard_generic
 
    End Sub
    Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
-      Dim i As Integer = 0
+      Dim intReportID As Integer = 0
       Dim intYear As Integer = 0
       Dim intMonth As Integer = 0
       Dim intDay As Integer = 0
@@ -79,10 +79,10 @@ Partial Class reporting_dashboard_generic
       '-------------------------------------------------------
       If Request.TotalBytes = 0 Then
          If IsNumeric(Request.QueryString("reportid")) Then
-            i = CInt(Request.QueryString("reportid"))
+            intReportID = CInt(Request.QueryString("reportid"))
             Dim oReportDetails As New ReportDetails
             oReportDetails.ConnectionString = oGlobalSettings.ConnectionString
-            oReportDetails.ID = i
+            oReportDetails.ID = intReportID
             If oReportDetails.GetReportDetails() Then
                strReport = oReportDetails.Report
                blnPrint = True
@@ -92,7 +92,7 @@ Partial Class reporting_dashboard_generic
             oReportDetails = Nothing
          End If
          If blnLoadPage Then
-            If Not Custom_Query(i, strFreeText, strStartDate, strEndDate, strParam, strReport) Then
+            If Not Custom_Query(intReportID, strFreeText, strStartDate, strEndDate, strParam, strReport) Then
                Me.ltSysMsg.Text = "Invalid Report"
             Else
                Me.ltSysMsg.Text = ""
@@ -140,7 +140,7 @@ Partial Class reporting_dashboard_generic
          strReport = Request.Form("txtReport")
          Me.txtReport.Value = strReport
 
-         If Not Custom_Query(i, strFreeText, strStartDate, strEndDate, strParam, strReport) Then
+         If Not Custom_Query(intReportID, strFreeText, strStartDate, strEndDate, strParam, strReport) Then
             Me.ltSysMsg.Text = "Invalid Report"
             Me.ltSysMsg.Visible = True
 
