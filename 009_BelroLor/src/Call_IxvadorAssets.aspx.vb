@@ -294,7 +294,7 @@ Public Class Call_IxvadorAssets
         Dim strDate As String
         Dim lblLabel As Label
         Dim intID As Integer = 0
-        Dim strActivate As String = ""
+        Dim strAssetDisplayID As String = ""
 
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
             Dim drv As DataRowView = CType(objArgs.Item.DataItem, DataRowView)
@@ -302,12 +302,12 @@ Public Class Call_IxvadorAssets
             intID = 0
             If IsDBNull(drv("AssetID")) = False Then intID = drv("AssetID")
             If IsDBNull(drv("AssetDisplayID")) = False Then
-                strActivate = drv("AssetDisplayID")
-                strActivate = Replace(strActivate, "'", "\'")
+                strAssetDisplayID = drv("AssetDisplayID")
+                strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
             End If
 
-            objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intID.ToString & "', '" & strActivate & "');"
-            objArgs.Item.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & intID.ToString & "', '" & strActivate & "');"
+            objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intID.ToString & "', '" & strAssetDisplayID & "');"
+            objArgs.Item.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & intID.ToString & "', '" & strAssetDisplayID & "');"
             'Last Updated Date
             lblLabel = objArgs.Item.FindControl("lastdate")
             If IsDBNull(drv("LastUpdated")) = False Then

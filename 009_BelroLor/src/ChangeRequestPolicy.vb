@@ -987,23 +987,23 @@ Public Class ChangeRequestPolicy
     End Function
 
     Public Shared Function DeserializeToChangeRequestPolicyApprover(jsonString As String) As ChangeRequestPolicyApprover
-        Dim cereal As ChangeRequestPolicyApprover
+        Dim objApprover As ChangeRequestPolicyApprover
         ' The text is encoded as UTF-16 bytes. The JSON reader used by this serializer detects
         ' that encoding as well as UTF-8.
         Using stream As New MemoryStream(Encoding.Unicode.GetBytes(jsonString))
             Dim deserialize As New DataContractJsonSerializer(GetType(ChangeRequestPolicyApprover))
-            cereal = DirectCast(deserialize.ReadObject(stream), ChangeRequestPolicyApprover)
+            objApprover = DirectCast(deserialize.ReadObject(stream), ChangeRequestPolicyApprover)
         End Using
-        Return cereal
+        Return objApprover
     End Function
 
     Public Shared Function DeserializeToListOfChangeRequestPolicyApprover(jsonString As String) As List(Of ChangeRequestPolicyApprover)
-        Dim cereal As List(Of ChangeRequestPolicyApprover)
+        Dim lstApprovers As List(Of ChangeRequestPolicyApprover)
         Using stream As New MemoryStream(Encoding.Unicode.GetBytes(jsonString))
             Dim deserialize As New DataContractJsonSerializer(GetType(List(Of ChangeRequestPolicyApprover)))
-            cereal = DirectCast(deserialize.ReadObject(stream), List(Of ChangeRequestPolicyApprover))
+            lstApprovers = DirectCast(deserialize.ReadObject(stream), List(Of ChangeRequestPolicyApprover))
         End Using
-        Return cereal
+        Return lstApprovers
     End Function
 
     ''' <summary>

@@ -309,7 +309,7 @@ Public Class JourneyManagementRecord
 #End Region
 
 	Public Sub CheckTrip(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
-        Dim ds, dr As DateTime
+        Dim datDepartureTime, datDestinationTime As DateTime
         Dim intActionStatusID As Integer
         Dim strStartDateTime As String = String.Empty, strEndDate As String = String.Empty, blnOverDue As Boolean
         Dim intDateDiff As Integer, strTripDuration As String = String.Empty
@@ -334,19 +334,19 @@ Public Class JourneyManagementRecord
 
             lblDepartureTime = CType(objArgs.Item.FindControl("DepartureTime"), Label)
             If Not IsDBNull(drv("DepartureTime")) Then
-                ds = CDate(drv("DepartureTime"))
+                datDepartureTime = CDate(drv("DepartureTime"))
 
                 Select Case intRegion
                     Case enumRegion.US
-                        strStartDateTime = Format(ds, "MM/dd/yyyy") & "<br />" & Format(ds, "HH:mm:ss")
+                        strStartDateTime = Format(datDepartureTime, "MM/dd/yyyy") & "<br />" & Format(datDepartureTime, "HH:mm:ss")
                     Case enumRegion.UK
-                        strStartDateTime = Format(ds, "dd/MM/yyyy") & "<br />" & Format(ds, "HH:mm:ss")
+                        strStartDateTime = Format(datDepartureTime, "dd/MM/yyyy") & "<br />" & Format(datDepartureTime, "HH:mm:ss")
                     Case enumRegion.US_12
-                        strStartDateTime = Format(ds, "MM/dd/yyyy") & "<br />" & Format(ds, "h:mm:ss tt")
+                        strStartDateTime = Format(datDepartureTime, "MM/dd/yyyy") & "<br />" & Format(datDepartureTime, "h:mm:ss tt")
                     Case enumRegion.UK_12
-                        strStartDateTime = Format(ds, "dd/MM/yyyy") & "<br />" & Format(ds, "h:mm:ss tt")
+                        strStartDateTime = Format(datDepartureTime, "dd/MM/yyyy") & "<br />" & Format(datDepartureTime, "h:mm:ss tt")
                     Case Else
-                        strStartDateTime = Format(ds, "dd/MM/yyyy") & "<br />" & Format(ds, "h:mm:ss tt")
+                        strStartDateTime = Format(datDepartureTime, "dd/MM/yyyy") & "<br />" & Format(datDepartureTime, "h:mm:ss tt")
                 End Select
 
                 lblDepartureTime.Text = strStartDateTime
@@ -354,19 +354,19 @@ Public Class JourneyManagementRecord
 
             lblDestinationTime = CType(objArgs.Item.FindControl("DestinationTime"), Label)
             If Not IsDBNull(drv("DestinationTime")) Then
-                dr = CDate(drv("DestinationTime"))
+                datDestinationTime = CDate(drv("DestinationTime"))
 
                 Select Case intRegion
                     Case enumRegion.US
-                        strEndDate = Format(dr, "MM/dd/yyyy") & "<br />" & Format(dr, "HH:mm:ss")
+                        strEndDate = Format(datDestinationTime, "MM/dd/yyyy") & "<br />" & Format(datDestinationTime, "HH:mm:ss")
                     Case enumRegion.UK
-                        strEndDate = Format(dr, "dd/MM/yyyy") & "<br />" & Format(dr, "HH:mm:ss")
+                        strEndDate = Format(datDestinationTime, "dd/MM/yyyy") & "<br />" & Format(datDestinationTime, "HH:mm:ss")
                     Case enumRegion.US_12
-                        strEndDate = Format(dr, "MM/dd/yyyy") & "<br />" & Format(dr, "h:mm:ss tt")
+                        strEndDate = Format(datDestinationTime, "MM/dd/yyyy") & "<br />" & Format(datDestinationTime, "h:mm:ss tt")
                     Case enumRegion.UK_12
-                        strEndDate = Format(dr, "dd/MM/yyyy") & "<br />" & Format(dr, "h:mm:ss tt")
+                        strEndDate = Format(datDestinationTime, "dd/MM/yyyy") & "<br />" & Format(datDestinationTime, "h:mm:ss tt")
                     Case Else
-                        strEndDate = Format(dr, "dd/MM/yyyy") & "<br />" & Format(dr, "h:mm:ss tt")
+                        strEndDate = Format(datDestinationTime, "dd/MM/yyyy") & "<br />" & Format(datDestinationTime, "h:mm:ss tt")
                 End Select
 
                 lblDestinationTime.Text = strEndDate
@@ -400,7 +400,7 @@ Public Class JourneyManagementRecord
 
             intDateDiff = 0
             strTripDuration = String.Empty
-            intDateDiff = CInt(DateDiff(DateInterval.Second, ds, dr))
+            intDateDiff = CInt(DateDiff(DateInterval.Second, datDepartureTime, datDestinationTime))
             If intDateDiff > 0 Then
 
                 Dim intHours As Integer = 0, intMins As Integer = 0

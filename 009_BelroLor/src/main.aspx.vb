@@ -337,10 +337,10 @@ Public Class main
                         Dim xmlNode1 As XmlNode = xmlItemNode.ParentNode
                         ' The sibling after an item that has a Role attribute is treated as its
                         ' separator and removed with it.
-                        Dim nxSharper As XmlNode = xmlItemNode.NextSibling
+                        Dim xmlSeparatorNode As XmlNode = xmlItemNode.NextSibling
                         'remove the separator under-line unless we are menuID 0 that doesn't have one
                         If Not strTreeViewID = "" Then
-                            xmlNode1.RemoveChild(nxSharper)
+                            xmlNode1.RemoveChild(xmlSeparatorNode)
                         End If
                         xmlNode1.RemoveChild(xmlItemNode)
                         Exit For
@@ -388,11 +388,11 @@ Public Class main
                     End If
 
                     If blnIsMyQueue = True Then
-                        Dim nxSharper As XmlNode = xmlItemNode.NextSibling
+                        Dim xmlSeparatorNode As XmlNode = xmlItemNode.NextSibling
 
                         ' remove the separator under-line unless we are menuID 0 that doesn't have one
                         If Not strTreeViewID = "" Then
-                            xmlnodeparent.RemoveChild(nxSharper)
+                            xmlnodeparent.RemoveChild(xmlSeparatorNode)
                         End If
 
                         ' remove the menu item

@@ -1580,14 +1580,14 @@ Public Class manage_custom_tab
     ''' Builds one CustomFieldJSON from a single JSON object string.
     ''' </summary>
     Function DeserializeToCustomFieldInfo(jsonString As String) As CustomFieldJSON
-        Dim u As CustomFieldJSON
+        Dim objCustomField As CustomFieldJSON
         ' DataContractJsonSerializer does not run field initializers. A member missing from the
         ' JSON leaves a string property as Nothing, not "". In VB, Nothing = "" is True, so the
         ' comparisons on these values still treat it as empty.
         Using s As MemoryStream = New MemoryStream(Encoding.Unicode.GetBytes(jsonString))
-            u = DirectCast(New DataContractJsonSerializer(GetType(CustomFieldJSON)).ReadObject(s), CustomFieldJSON)
+            objCustomField = DirectCast(New DataContractJsonSerializer(GetType(CustomFieldJSON)).ReadObject(s), CustomFieldJSON)
         End Using
-        Return u
+        Return objCustomField
     End Function
 
     ''' <summary>

@@ -57,12 +57,12 @@ Public Class versaQueueList
         End Set
     End Property
     Public Shared Function DeserializeToListOfQueues(jsonString As String) As List(Of versaQueue)
-        Dim ds As List(Of versaQueue)
+        Dim lstQueues As List(Of versaQueue)
         Using ms As System.IO.MemoryStream = New System.IO.MemoryStream(System.Text.Encoding.Unicode.GetBytes(jsonString))
             Dim serializer As New System.Runtime.Serialization.Json.DataContractJsonSerializer(GetType(List(Of versaQueue)))
-            ds = DirectCast(serializer.ReadObject(ms), List(Of versaQueue))
+            lstQueues = DirectCast(serializer.ReadObject(ms), List(Of versaQueue))
         End Using
-        Return ds
+        Return lstQueues
     End Function
 
     Public Function DeserializeFromJsonObject(jsonString As String) As versaQueue
