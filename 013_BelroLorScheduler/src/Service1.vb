@@ -2686,7 +2686,7 @@ Public Class Service1
     ''' blnIncludeAttachments as False.
     ''' </summary>
     Public Function CreateTaskNotification(ByVal oTaskDetails1 As TaskDetails, ByVal intHDUserID As Integer, ByVal blnIncludeAttachments As Boolean) As Integer
-        Dim oActionE As New CallDetails
+        Dim oCallDetailsE As New CallDetails
         Dim oQueueE As New QueueDetails
         Dim oActionDetailsE As New TaskActionDetails
         Dim oUtils1 As New utils1
@@ -2699,15 +2699,15 @@ Public Class Service1
         Dim iActionAttachmentsLog As Integer = 0
         Dim strGUID As String = String.Empty
 
-        oActionE.ConnectionString = strConnect
+        oCallDetailsE.ConnectionString = strConnect
         oQueueE.ConnectionString = strConnect
         oActionDetailsE.ConnectionString = strConnect
         oUtils1.ConnectionString = strConnect
         oMailUtilE.ConnectionString = strConnect
 
-        oActionE.CallID = oTaskDetails1.RecordID
-        oActionE.GetCallDetails()
-        oQueueE.QueueID = oActionE.QueueID
+        oCallDetailsE.CallID = oTaskDetails1.RecordID
+        oCallDetailsE.GetCallDetails()
+        oQueueE.QueueID = oCallDetailsE.QueueID
 
         oQueueE.GetQueueDetails()
 
@@ -2742,7 +2742,7 @@ Public Class Service1
 
         oActionDetailsE.MarkForResend(iResult, intSiteID)
 
-        oActionE = Nothing
+        oCallDetailsE = Nothing
         oQueueE = Nothing
         oActionDetailsE = Nothing
         oUtils1 = Nothing
@@ -2957,15 +2957,15 @@ Public Class Service1
             Dim xmlNode As XmlNode = xmlDoc.GetElementsByTagName("connectionStrings").[Item](0)
             Dim xmlChildren As XmlNodeList = xmlNode.ChildNodes
             Dim xmlAtts As XmlAttributeCollection
-            Dim xmlhild As XmlNode
+            Dim xmlChild As XmlNode
             Dim xmlAttr As XmlAttribute
             Dim x_Name As String = String.Empty
             Dim x_ConnectionString As String = String.Empty
 
-            For Each xmlhild In xmlChildren
+            For Each xmlChild In xmlChildren
                 x_Name = String.Empty
                 x_ConnectionString = String.Empty
-                xmlAtts = xmlhild.Attributes
+                xmlAtts = xmlChild.Attributes
                 For Each xmlAttr In xmlAtts
                     ' process the name attribute
                     If String.Compare(xmlAttr.Name, "name") = 0 Then
