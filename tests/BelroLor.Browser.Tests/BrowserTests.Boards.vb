@@ -74,7 +74,7 @@ Partial Public Class BrowserTests
             _driver.SwitchTo().DefaultContent()
             Find(strButton).Click()
             WaitFor(Function() _driver.WindowHandles.Count = 2, "the item's window")
-            _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) h <> strMain))
+            SwitchToOpened(_driver.WindowHandles.First(Function(h) h <> strMain))
             WaitFor(Function() _driver.FindElements(By.Id("txtTitle")).Count = 1, "the item's form")
             If strButton = "#btnEdit" Then Type("txtTitle", "Edited " & _strName) Else Find("#cboxPublish").Click()
             Find("#btnOK").Click()

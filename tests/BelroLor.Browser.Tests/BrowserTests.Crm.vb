@@ -7,7 +7,7 @@ Partial Public Class BrowserTests
     ' The window a click opened besides the windows strOpen, switched to.
     Private Sub SwitchToNew(ParamArray strOpen As String())
         WaitFor(Function() _driver.WindowHandles.Count > strOpen.Length, "a window to open")
-        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) Not strOpen.Contains(h)))
+        SwitchToOpened(_driver.WindowHandles.First(Function(h) Not strOpen.Contains(h)))
     End Sub
 
     Private Sub AssertTab(strTab As String, strFrame As String, strText As String)

@@ -31,7 +31,7 @@ Partial Public Class BrowserTests
         Dim strMain = _driver.CurrentWindowHandle
         _driver.ExecuteScript("window.open('update_action_rich.aspx?taskid=" & intTaskID & "', 'upd');")
         WaitFor(Function() _driver.WindowHandles.Count = 2, "the update window")
-        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) h <> strMain))
+        SwitchToOpened(_driver.WindowHandles.First(Function(h) h <> strMain))
         Assert.Equal("RE: Clean scanner", Value("txtSubject"))
         Type("edtUpdate", "Glass cleaned.")
         Find("#btnSubmit").Click()

@@ -15,7 +15,7 @@ Partial Public Class BrowserTests
         Dim before = _driver.WindowHandles.ToList
         action()
         WaitFor(Function() _driver.WindowHandles.Count > before.Count, "the window")
-        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) Not before.Contains(h)))
+        SwitchToOpened(_driver.WindowHandles.First(Function(h) Not before.Contains(h)))
     End Sub
 
     ' Does what closes this window, then works in strBack.

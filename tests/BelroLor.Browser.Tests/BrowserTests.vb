@@ -39,6 +39,13 @@ Partial Public Class BrowserTests
         End Try
     End Sub
 
+    ' Works in the window that a click opened, its page come first: chromedriver, sent a command while the window
+    ' still goes from its first empty page to that page, at times waits for the empty page's document for good.
+    Private Sub SwitchToOpened(strWindow As String)
+        Threading.Thread.Sleep(1000)
+        _driver.SwitchTo().Window(strWindow)
+    End Sub
+
     Private Sub Go(strPage As String)
         _driver.Navigate().GoToUrl(BelroLorSession.Url(strPage))
     End Sub
@@ -122,7 +129,7 @@ Partial Public Class BrowserTests
         Type("txtEmail", "ann.lee@example.com")
         Call New Interactions.Actions(_driver).DoubleClick(Find("#txtEmail")).Perform()
         WaitFor(Function() _driver.WindowHandles.Count = 2, "the look-up's window")
-        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) h <> strCall))
+        SwitchToOpened(_driver.WindowHandles.First(Function(h) h <> strCall))
         WaitFor(Function() _driver.Url.Contains("CRM_Search.aspx"), "the look-up")
         Assert.Equal("ann.lee@example.com", Value("txtKeyWords"))
         NoScriptErrors()
@@ -203,7 +210,7 @@ Partial Public Class BrowserTests
         _driver.SwitchTo().DefaultContent()
         Find("input[value='Edit']").Click()
         WaitFor(Function() _driver.WindowHandles.Count = 2, "the queue's window")
-        _driver.SwitchTo().Window(_driver.WindowHandles.First(Function(h) h <> strMain))
+        SwitchToOpened(_driver.WindowHandles.First(Function(h) h <> strMain))
         WaitFor(Function() _driver.FindElements(By.Id("txtQueueDesc")).Count > 0, "the queue's form")
         Type("txtQueueDesc", "Second line support")
         NoScriptErrors()
