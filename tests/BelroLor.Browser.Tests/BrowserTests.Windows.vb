@@ -45,7 +45,7 @@ Partial Public Class BrowserTests
         Type("txtLastName", "Client")
         ClosedBy(Sub() Find("#btnOK").Click(), strSearch)
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_ClientAccess WHERE Username = @p0 AND Surname = N'Client'", _strName))
-        ClosedBy(Sub() _driver.Close(), strMain)
+        ClosedBy(Sub() Find("#btnClose").Click(), strMain)
 
         ' A queue member's security profile: the queue chosen on the queues' page, then Member profiles
         BelroLorFixture.Scalar("INSERT INTO tbl_Queues (QueueName, QueueDesc, QueueStatus, PriorityStart, StartHour, StartMin, EndHour, EndMin, OnlyWeekdays, DefaultGroupID, DefaultUserID) " &
