@@ -84,8 +84,8 @@ Module Module1
 
         Try
             Dim request As HttpWebRequest = CType(WebRequest.Create(InstallerSite & VersionFile), HttpWebRequest)
-            Dim response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-            Dim s As Stream = response.GetResponseStream()
+            Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+            Using s As Stream = response.GetResponseStream()
 
             Dim buffer As [Byte]()
             buffer = New [Byte](10) {}
@@ -107,8 +107,10 @@ Module Module1
                 bytesToRead -= bytesInOneRead
             End While
 
-            tmpInstaller = New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead))
-            fullInstaller = tmpInstaller
+            tmpInstaller = New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead)) & New StreamReader(s, Encoding.ASCII).ReadToEnd()
+            fullInstaller = tmpInstaller.Trim()
+            End Using
+            End Using
 
         Catch ex As Exception
             fullInstaller = ex.Message ' return an error
@@ -119,10 +121,10 @@ Module Module1
     Private Sub UpdateInstaller(ByVal file As String)
         'update the installer with the new capabilities
         Dim request As HttpWebRequest = CType(WebRequest.Create(InstallerSite & file), HttpWebRequest)
-        Dim response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-        Dim networkStream As Stream = response.GetResponseStream()
+        Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
+        Using networkStream As Stream = response.GetResponseStream()
 
-        ' We are getting up to 200001 bytes of data from the networkStream.
+        ' We are getting the data from the networkStream in blocks of up to 200001 bytes.
         Dim buffer As [Byte]()
         buffer = New [Byte](200000) {}
         '
@@ -144,10 +146,18 @@ Module Module1
         End While
 
         'Write the updated file in the local process directory
-        Dim localfile As New FileStream(CurrentDirectory & file, FileMode.Create)
+        Using localfile As New FileStream(CurrentDirectory & file, FileMode.Create)
         localfile.Write(buffer, 0, bytesAlreadyRead)
+        bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
+        While bytesInOneRead > 0
+            localfile.Write(buffer, 0, bytesInOneRead)
+            bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
+        End While
 
         networkStream.Close()
         localfile.Close()
+        End Using
+        End Using
+        End Using
     End Sub
 End Module
