@@ -419,7 +419,7 @@ Public Class ApplicationSettings
                         End If
                     End If
 
-                Case 3
+                Case 3, 4
                     Dim arrValue() As String = Split(strValue, vbLf)
                     Dim arrDisplayValue() As String = Split(strDisplay, vbLf)
                     objControl = New ComboBox
@@ -597,7 +597,9 @@ Public Class ApplicationSettings
                     objCombo = CType(objTableLayout.Controls(1), ComboBox)
                     Dim objDataValueType As New DataValueType
                     objDataValueType = CType(objCombo.SelectedItem, DataValueType)
-                    UpdateDataTable(strName, objDataValueType.DataValue, False)
+                    If objDataValueType IsNot Nothing Then
+                        UpdateDataTable(strName, objDataValueType.DataValue, False)
+                    End If
                 ElseIf String.Compare(objTableLayout.Controls(1).GetType.ToString, "belroLor_SMC.CustomConnection") = 0 Then
                     Dim objCustomConnection As New CustomConnection
                     objCustomConnection = CType(objTableLayout.Controls(1), CustomConnection)
@@ -739,7 +741,7 @@ Public Class ApplicationSettings
                     objFileStream.Close()
                 End If
 
-                'Connection passwords are not written to the file
+                'Passwords are not written to the file
                 Dim strLogValue As String = strValue
                 If intTypeID = 5 Or intTypeID = 6 Then
                     Dim arrLogValue() As String = Split(strValue, ";")
@@ -749,6 +751,11 @@ Public Class ApplicationSettings
                     End If
                     strLogValue = Join(arrLogValue, ";")
                 End If
+                For Each objLogRow As DataRow In objDataTable.Rows
+                    If String.Compare(UCase(CStr(objLogRow.Item(1))), UCase(strName)) = 0 And String.Compare(CStr(objLogRow.Item(6)), "Password") = 0 Then
+                        strLogValue = "****"
+                    End If
+                Next
 
                 Dim objStreamWriter As New StreamWriter(strFileName, True)
                 objStreamWriter.WriteLine(strName & ": " & strLogValue)
@@ -1332,11 +1339,14 @@ Public Class ApplicationSettings
             Dim objSQL As New SqlDatabase(Console.strConnectionString)
             Dim objDataReader As SqlClient.SqlDataReader
             objDataReader = objSQL.ExecuteReader(CommandType.Text, strSQLQuery)
-            Do While objDataReader.Read
-                strSelectValue = strSelectValue & CType(objDataReader.Item("KeyValue"), String) & vbLf
-                strSelectText = strSelectText & CType(objDataReader.Item("KeyText"), String) & vbLf
-            Loop
-            objDataReader.Close()
+            Try
+                Do While objDataReader.Read
+                    strSelectValue = strSelectValue & CType(objDataReader.Item("KeyValue"), String) & vbLf
+                    strSelectText = strSelectText & CType(objDataReader.Item("KeyText"), String) & vbLf
+                Loop
+            Finally
+                objDataReader.Close()
+            End Try
             objDataReader = Nothing
             objSQL = Nothing
         End If
