@@ -45,9 +45,9 @@ Partial Public Class Console
     Private oMyEncryptDecrypt As New MyEncryption
 
     ''' <summary>
-    ''' eventScriptComplete is raised on a worker thread (SetPermissions or
-    ''' ExecuteDictionaryScript), so the handler must reach the form through Invoke. Invoke blocks
-    ''' that worker until ScriptComplete returns.
+    ''' eventScriptComplete is raised by SetPermissions or
+    ''' ExecuteDictionaryScript, and the handler reaches the form through Invoke. Invoke returns
+    ''' once ScriptComplete returns.
     ''' </summary>
     Private Sub OnScriptComplete()
         ' Invoke runs ScriptComplete on the UI thread
@@ -903,6 +903,10 @@ Partial Public Class Console
     ''' blnSQLResult False, and the chain moves on.
     ''' </summary>
     Public Sub ExecuteDBCreateScript()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf ExecuteDBCreateScript))
+            Return
+        End If
         'Prepare Output Files to log script results
         Dim blnSQLResult As Boolean = False
 
@@ -993,6 +997,10 @@ Partial Public Class Console
 
 
     Public Sub ExecuteStructScript()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf ExecuteStructScript))
+            Return
+        End If
         'Prepare Output Files to log script results
         Dim blnSQLResult As Boolean = False
         Dim strErrorMessage As String = String.Empty
@@ -1041,6 +1049,10 @@ Partial Public Class Console
 
 
     Public Sub ExecuteDataScript()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf ExecuteDataScript))
+            Return
+        End If
         'Prepare Output Files to log script results
         Dim blnSQLResult As Boolean = False
         Dim strErrorMessage As String = String.Empty
@@ -1088,6 +1100,10 @@ Partial Public Class Console
     End Sub
 
     Public Sub ExecuteDictionaryScript()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf ExecuteDictionaryScript))
+            Return
+        End If
         'Prepare Output Files to log script results
         Dim blnSQLResult As Boolean = False
         Dim strErrorMessage As String = String.Empty
@@ -1155,12 +1171,16 @@ Partial Public Class Console
     End Sub
 
     ''' <summary>
-    ''' First step of the script chain, run on a worker thread. Copies the create script to a .bak,
+    ''' First step of the script chain, started on a worker thread and run on the UI thread. Copies the create script to a .bak,
     ''' then fills its placeholders in place: &lt;BELROLOR_DBNAME&gt; with the typed name,
     ''' &lt;TRUSTEDACCOUNT&gt; by Windows version, and &lt;AUTHTYPE&gt; with WINNT or SQL.
     ''' ExecuteDBCreateScript restores the file from the .bak afterwards.
     ''' </summary>
     Public Sub ReplaceScriptDBName()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf ReplaceScriptDBName))
+            Return
+        End If
 
         Dim blnCreateFail As Boolean = False
 
@@ -1306,6 +1326,7 @@ Partial Public Class Console
                 Me.objThread.Start()
 
                 'Subscribe to complete event
+                RemoveHandler eventScriptComplete, AddressOf OnScriptComplete
                 AddHandler eventScriptComplete, AddressOf OnScriptComplete
 
             End If
@@ -1324,6 +1345,7 @@ Partial Public Class Console
             Me.objThread.Start()
 
             'Subscribe to complete event
+            RemoveHandler eventScriptComplete, AddressOf OnScriptComplete
             AddHandler eventScriptComplete, AddressOf OnScriptComplete
 
         End If
@@ -1482,6 +1504,10 @@ Partial Public Class Console
     ''' without the reconnect.
     ''' </summary>
     Public Sub SetPermissions()
+        If Me.InvokeRequired Then
+            Me.Invoke(New MethodInvoker(AddressOf SetPermissions))
+            Return
+        End If
         'Global Variables
 
         Dim intOSMajor As Integer, intOSMinor As Integer
@@ -1536,7 +1562,7 @@ Partial Public Class Console
 
                 RecordConnectionLog("Setup database permissions for local account")
 
-                File.Copy(strCurrentScriptFullPath, strScriptFilePath & "\" + Replace(strDBCreateScriptWinNT, "sql", "bak"))
+                File.Copy(strCurrentScriptFullPath, strScriptFilePath & "\" + Replace(strDBCreateScriptWinNT, "sql", "bak"), True)
 
                 ' Reading file content
                 Dim strReadExistingScript As StreamReader = File.OpenText(strCurrentScriptFullPath)
@@ -1799,6 +1825,10 @@ Partial Public Class Console
 
         RecordWinServicesLog("Installing belroLor Windows Services...")
 
+        Button2.Enabled = False
+        btnRun.Visible = False
+        pbWinInstallProgress.Visible = True
+
         'execute the non-UI thread
         objThread = New Threading.Thread(AddressOf RunInstaller)
 
@@ -1807,10 +1837,6 @@ Partial Public Class Console
 
         'start the thread
         objThread.Start()
-
-        Button2.Enabled = False
-        btnRun.Visible = False
-        pbWinInstallProgress.Visible = True
 
     End Sub
 
@@ -1857,6 +1883,9 @@ Partial Public Class Console
 
         Catch ex As Exception
             RecordWinServicesLog(ex.Message)
+            Button2.Enabled = True
+            btnRun.Visible = True
+            pbWinInstallProgress.Visible = False
         End Try
 
     End Sub
