@@ -33,6 +33,7 @@ Public Class DatabaseSettings
             txtCATConfig.Text = "C:\Program Files (x86)\AlreRen\belroLor\versaCAT\Web.Config"
             txtWinServiceDSN.Text = "C:\Program Files (x86)\AlreRen\belroLor\belroLorWindowsServices\belroLorDSN.xml"
         End If
+        keyView32.Close()
     End Sub
 
     ''' <summary>
@@ -116,19 +117,23 @@ Public Class DatabaseSettings
                 System.IO.Directory.CreateDirectory(Console.strBasePath & "\Backup")
             End If
             ' Copy the config file to the backup directory
-            Dim fOut As New StreamWriter(Console.strBasePath & "\Backup\" & configName & "_" & configInfo.Name)
-            Dim fIn As New StreamReader(configFile)
+            Dim fOut As StreamWriter = Nothing
+            Dim fIn As StreamReader = Nothing
+            Try
+                fOut = New StreamWriter(Console.strBasePath & "\Backup\" & configName & "_" & configInfo.Name)
+                fIn = New StreamReader(configFile)
 
-            ' The copy is made line by line, so line endings are written as CRLF, with one after
-            ' the last line, and the encoding is the writer's default.
-            Do While fIn.Peek <> -1
-                fOut.WriteLine(fIn.ReadLine)
-            Loop
-
-            ' Close the input, output streams
-            fIn.Close()
+                ' The copy is made line by line, so line endings are written as CRLF, with one after
+                ' the last line, and the encoding is the writer's default.
+                Do While fIn.Peek <> -1
+                    fOut.WriteLine(fIn.ReadLine)
+                Loop
+            Finally
+                ' Close the input, output streams
+                If fIn IsNot Nothing Then fIn.Close()
+                If fOut IsNot Nothing Then fOut.Close()
+            End Try
             fIn = Nothing
-            fOut.Close()
             fOut = Nothing
 
             RecordDSNLog("A backup of '" & configName & "' config file has been created as '" & configName & "_" & configInfo.Name & "'.")
@@ -191,10 +196,10 @@ Public Class DatabaseSettings
                             End If
                         End If
                     Catch ex As Exception
-                        ' An error logs the key in upper case with its message and ends the scan;
-                        ' the document is still saved below.
+                        ' An error logs the key in upper case with its message and returns False
+                        ' without saving the document.
                         RecordDSNLog(UCase(keyVal) & ": " & ex.Message)
-                        Exit For
+                        Return False
                     End Try
 
                 Next ConfigRecord
@@ -270,7 +275,9 @@ Public Class DatabaseSettings
         ' A fresh dialog is made per click and disposed afterwards.
         OpenFileDialog1 = New OpenFileDialog()
 
-        OpenFileDialog1.InitialDirectory = New FileInfo(txtWebConfig.Text).DirectoryName
+        If Trim(txtWebConfig.Text) <> "" Then
+            OpenFileDialog1.InitialDirectory = New FileInfo(txtWebConfig.Text).DirectoryName
+        End If
         OpenFileDialog1.Filter = "Configuration files (*.config)|*.config"
         OpenFileDialog1.ShowDialog()
 
