@@ -876,14 +876,22 @@ Public Function SetKnowledgeBaseArticle() As Boolean
     If blnIsNew = True Then
         ' The next ArticleID comes from the single counter row RecID 1, plus one. If that row is
         ' missing, intArticleID keeps whatever the caller set, and the insert uses it.
-        strSQL = "SELECT ArticleCount FROM tbl_kbcounters WHERE RecID=1"
+        ' The counter is moved on and read back inside one transaction, so two saves at once never
+        ' take the same number.
+        strSQL = "UPDATE tbl_kbcounters SET ArticleCount = ArticleCount + 1 WHERE RecID=1; SELECT ArticleCount FROM tbl_kbcounters WHERE RecID=1"
 
-        DS = dbaData.ExecuteReader(CommandType.Text, strSQL)
-
-        If (DS.Read) Then
-            intArticleID = CType(DS.Item("ArticleCount"), Integer)
-            intArticleID = intArticleID + 1
-        End If
+        Using cnCounter As New SqlConnection(strConnectionString)
+            cnCounter.Open()
+            Using trnCounter As SqlTransaction = cnCounter.BeginTransaction()
+                Using cmdCounter As New SqlCommand(strSQL, cnCounter, trnCounter)
+                    Dim objCount As Object = cmdCounter.ExecuteScalar()
+                    If objCount IsNot Nothing AndAlso Not IsDBNull(objCount) Then
+                        intArticleID = CType(objCount, Integer)
+                    End If
+                End Using
+                trnCounter.Commit()
+            End Using
+        End Using
         ' For example, prefix "KB" and a counter of 41 give ArticleID 42 and ArticleNum "KB42".
         ' Both are left in the fields, so the caller can read them after a successful insert.
         strArticleNum = strArticlePrefix & intArticleID.ToString()
@@ -892,7 +900,7 @@ Public Function SetKnowledgeBaseArticle() As Boolean
 
         ' The counter is written before the article is inserted, so a failed insert still leaves
         ' this number used up. The next new article gets the number after it.
-        strSQL = "UPDATE tbl_kbcounters SET ArticleCount = " & intArticleID.ToString() & " Where RecID=1"
+        strSQL = "UPDATE tbl_kbcounters SET ArticleCount = " & intArticleID.ToString() & " Where RecID=1 AND ArticleCount < " & intArticleID.ToString()
 
         intResult = dbaData.ExecuteNonQuery(CommandType.Text, strSQL)
 
@@ -901,7 +909,7 @@ Public Function SetKnowledgeBaseArticle() As Boolean
         ' New rows always get KBID 1, whatever the KnowledgeBaseID property holds. ArticleDate and
         ' ArticleUpdate are both set from Now. The format is a 12-hour clock with an AM/PM
         ' designator, so 2:05 pm is written as 02:05:00 PM.
-        strValues = "(" & intArticleID.ToString() & ", @ArticleNum, @ArticleTitle, 1, " & intQueueID.ToString() & ", " & intCategoryID.ToString() & ", '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & "@ArticleGroup1, @ArticleGroup2, @ArticleGroup3, @ArticleGroup4, @ArticleGroup5, @Section1, @Section2, @Section3, @Section4, @Section5, @Section6, @Section7, " & DBBoolean(blnEnablePublicAccess) & ", " & DBBoolean(blnPublishSection1) & ", " & DBBoolean(blnPublishSection2) & ", " & DBBoolean(blnPublishSection3) & ", " & DBBoolean(blnPublishSection4) & ", " & DBBoolean(blnPublishSection5) & ", " & DBBoolean(blnPublishSection6) & ", " & DBBoolean(blnPublishSection7) & ")"
+        strValues = "(" & intArticleID.ToString() & ", @ArticleNum, @ArticleTitle, 1, " & intQueueID.ToString() & ", " & intCategoryID.ToString() & ", '" & Now().ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', '" & Now().ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', " & "@ArticleGroup1, @ArticleGroup2, @ArticleGroup3, @ArticleGroup4, @ArticleGroup5, @Section1, @Section2, @Section3, @Section4, @Section5, @Section6, @Section7, " & DBBoolean(blnEnablePublicAccess) & ", " & DBBoolean(blnPublishSection1) & ", " & DBBoolean(blnPublishSection2) & ", " & DBBoolean(blnPublishSection3) & ", " & DBBoolean(blnPublishSection4) & ", " & DBBoolean(blnPublishSection5) & ", " & DBBoolean(blnPublishSection6) & ", " & DBBoolean(blnPublishSection7) & ")"
 
         strSQL = "INSERT INTO tbl_kbarticles " & strFieldString & " VALUES " & strValues
     Else
@@ -910,7 +918,7 @@ Public Function SetKnowledgeBaseArticle() As Boolean
         strSQL = "UPDATE tbl_kbarticles Set ArticleTitle = @ArticleTitle, " & _
                  "QueueID = " & intQueueID.ToString() & ", " & _
                  "CategoryID = " & intCategoryID.ToString() & ", " & _
-                 "ArticleUpdate = '" & Format(Now(), "yyyy/MM/dd hh:mm:ss tt") & "', " & _
+                 "ArticleUpdate = '" & Now().ToString("yyyy/MM/dd hh:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture) & "', " & _
                  "ArticleGroup1 = @ArticleGroup1, " & _
                  "ArticleGroup2 = @ArticleGroup2, " & _
                  "ArticleGroup3 = @ArticleGroup3, " & _
