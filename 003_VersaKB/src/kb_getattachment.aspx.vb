@@ -69,7 +69,9 @@ Public Class kb_getattachment
             ' intDefaultSiteID is always 1, so this rests on articleid and seqnum. A missing or
             ' zero value for either sends nothing.
             If intArticleID <> 0 And iSeqNum <> 0 And intDefaultSiteID <> 0 Then
-                Load_FileTypes(objDSFileTypes)
+                If Not Load_FileTypes(objDSFileTypes) Then
+                    Throw New InvalidOperationException("File types could not be loaded.")
+                End If
 
                 Try
                     Dim dbkbAttach As New SqlDatabase(strConnectionString)
@@ -77,7 +79,7 @@ Public Class kb_getattachment
                     sSQL = "Select FileName, FileSize, FileObject From tbl_kbarticlesattach Where ArticleID=" & intArticleID.ToString & " AND SeqNum=" & iSeqNum.ToString
 
                     ' Execute the SQL command as text
-                    Dim dr As SqlDataReader = dbkbAttach.ExecuteReader(System.Data.CommandType.Text, sSQL)
+                    Using dr As SqlDataReader = dbkbAttach.ExecuteReader(System.Data.CommandType.Text, sSQL)
 
                     ' Read the Data into the Reader object
                     If dr.Read() Then
@@ -118,10 +120,11 @@ Public Class kb_getattachment
                     End If
 
                     ' Close the Reader object after use
-                    dr.Close()
-                    dr = Nothing
+                    End Using
                     dbkbAttach = Nothing
                 Catch ex As Exception
+                    System.Diagnostics.Trace.TraceError(ex.ToString())
+                    Throw
                 End Try
 
             End If
