@@ -154,6 +154,9 @@ Public Class versamenu
         Dim strNodeAttributes As String = ""
         Dim intNodeType As Integer = 0
         Dim intCurrentID As Integer = 0
+        ' Number of the group whose children this call walks, taken before nested groups
+        ' are counted.
+        Dim intOwnGroupID As Integer = intGroupID
         ' Static locals keep one value per instance across every recursion level, so a nested
         ' MenuGroup overwrites them before the enclosing group closes.
         Static intMyParentID As Integer
@@ -190,7 +193,7 @@ Public Class versamenu
                     End If
                     Dim oMenuItemProperties As New MenuItemProperies
                     oMenuItemProperties = GetItemAttributes(childNode)
-                    strHTML = strHTML & CreateItemHTML(intDepth, intGroupID, intListID, oMenuItemProperties, blnHasChildren)
+                    strHTML = strHTML & CreateItemHTML(intDepth, intOwnGroupID, intListID, oMenuItemProperties, blnHasChildren)
                 Case Else
                     intNodeType = 0
             End Select
@@ -198,7 +201,7 @@ Public Class versamenu
             ' Recurse before closing the element, so nested groups are numbered and written
             ' out first.
             If childNode.ChildNodes.Count > 0 Then
-                strHTML = strHTML & GetChildren(childNode, intNodeType, strHTML)
+                strHTML = strHTML & GetChildren(childNode, intNodeType, "")
             End If
 
             Select Case strNodeName
@@ -313,9 +316,9 @@ Public Class versamenu
         Dim strParentName As String = "null"
         If blnHasChildren Then
             ' The submenu is taken to be the next group number, because the item's own
-            ' MenuGroup child is numbered right after the current group. For example, an item
-            ' in Group1 opens Group2.
-            strParentName = "'" & strBaseID & "Group" & (intParentID + 1).ToString() & "'"
+            ' MenuGroup child is numbered right after the last group counted so far. For
+            ' example, the first item with a submenu in Group1 opens Group2.
+            strParentName = "'" & strBaseID & "Group" & (intGroupID + 1).ToString() & "'"
             If oMenuProperties.ExpandIcon <> "" Then
                 strRightIcon = "<div><img class=""ExpandIcon"" src=""" & oMenuProperties.ImageBaseURL & oMenuProperties.ExpandIcon & """ /></div>"
             End If
