@@ -5,9 +5,10 @@ Public Class Form1
     Sub CheckForUpdates()
         Dim isError As Boolean = False
         Try
-            ' This path is relative to the working directory, which may not be this executable's
+            ' This path is built from this executable's
             ' folder.
-            Dim _ProcessStartInfo As New ProcessStartInfo(Environment.CurrentDirectory & "\soldeRaCheck.exe")
+            Dim _ProcessStartInfo As New ProcessStartInfo(Application.StartupPath & "\soldeRaCheck.exe")
+            _ProcessStartInfo.WorkingDirectory = Application.StartupPath
             _ProcessStartInfo.RedirectStandardOutput = True
             _ProcessStartInfo.WindowStyle = ProcessWindowStyle.Hidden
             ' Output redirection and CreateNoWindow both require UseShellExecute to be False.
@@ -15,6 +16,7 @@ Public Class Form1
             _ProcessStartInfo.CreateNoWindow = True
             Dim _Process As Process
             _Process = Process.Start(_ProcessStartInfo)
+            _Process.StandardOutput.ReadToEnd()
             _Process.WaitForExit()
         Catch ex As Exception
             isError = True
@@ -27,7 +29,8 @@ Public Class Form1
         ' The helper's exit code is never read, so any run that finishes counts as success.
         If isError = False Then
             Try
-                Dim _ProcessStartInfo As New ProcessStartInfo(Environment.CurrentDirectory & "\soldeRa.exe")
+                Dim _ProcessStartInfo As New ProcessStartInfo(Application.StartupPath & "\soldeRa.exe")
+                _ProcessStartInfo.WorkingDirectory = Application.StartupPath
                 Process.Start(_ProcessStartInfo)
             Catch ex As Exception
                 isError = True
