@@ -15,7 +15,7 @@ Public Class IxvadorAssets
     Public Function GetAssetID(ByVal SerialNumber As String) As Integer
         Try
             Dim intResponse As Integer
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -25,6 +25,7 @@ Public Class IxvadorAssets
             intResponse = Integer.Parse(cmd.ExecuteScalar.ToString)
             cn.Dispose()
             cmd.Dispose()
+            End Using
             Return intResponse
         Catch ex As Exception
             Throw ex
@@ -35,7 +36,7 @@ Public Class IxvadorAssets
     <WebMethod()> _
     Public Function SaveAgentScans(ByVal AssetID As Integer) As Boolean
         Try
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -45,6 +46,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -64,7 +66,7 @@ Public Class IxvadorAssets
                                      ByVal Size As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -83,6 +85,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -322,8 +325,8 @@ Public Class IxvadorAssets
                               ByVal Status As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
+            Using cn As New SqlClient.SqlConnection(connectionString)
+            Using cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
             cmd.CommandText = "dbo.sp_versaAssets_SaveSound"
@@ -341,6 +344,8 @@ Public Class IxvadorAssets
             cn.Open()
             cmd.ExecuteNonQuery()
             cn.Dispose()
+            End Using
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -453,7 +458,7 @@ Public Class IxvadorAssets
                                                ByVal FileVersion As String, _
                                                ByVal FileSize As Integer) As Boolean
         Try
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -467,6 +472,7 @@ Public Class IxvadorAssets
             cn.Open()
             AssetID = CInt(cmd.ExecuteScalar())
             cn.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -478,7 +484,7 @@ Public Class IxvadorAssets
                                                ByVal FileID As Integer,
                                                ByVal FileModifiedDate As String) As Boolean
         Try
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -491,6 +497,7 @@ Public Class IxvadorAssets
             cn.Open()
             AssetID = CInt(cmd.ExecuteScalar())
             cn.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
