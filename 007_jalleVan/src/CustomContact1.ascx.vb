@@ -212,6 +212,9 @@ Public Class CustomContact1
         Dim blnTableLookup As Boolean = 0
         Dim CustomControlData As String = ""
         Do While dtrControlFields.Read
+            CustomControlData = ""
+            intControlFieldType = 0
+            blnTableLookup = False
             If Not IsDBNull(dtrControlFields("TabBodyNumCols")) Then
                 ' Defaults to one label/control pair per row when the tab gives no column count.
                 TotalNumCols = dtrControlFields("TabBodyNumCols")
@@ -322,6 +325,12 @@ Public Class CustomContact1
                     objCustomControl.CellSpacing = "0"
                     objCustomControl.CellPadding = "3"
                     objCustomControl.Attributes("style") = "padding-left: 0; padding-top: 0;"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells.Add(New HtmlTableCell)
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Align = "left"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).VAlign = "top"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).NoWrap = True
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Width = "200"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Controls.Add(objCustomControl)
                     If blnTableLookup Then
                         Dim boolLookupExist As Boolean = LookupTableExists(objCustomControl, 4, CustomControlData, dtrControlFields("LookupTable"), dtrControlFields("LookupFieldID"), dtrControlFields("LookupFieldName"))
                         If Not boolLookupExist Then
@@ -333,9 +342,10 @@ Public Class CustomContact1
                                 ' All fallback buttons of this field share one Name, so they form
                                 ' one group.
                                 rboOption.Name = "rad" & dtrControlFields("LookupTable")
-                                ' Spaces in the choice become underscores in the ID, so "Diesel
-                                ' Only" gives "radDiesel_Only".
-                                rboOption.ID = "rad" & Replace(Trim(strSplType(intOptionIndex)), " ", "_")
+                                ' Spaces in the choice become underscores in the ID, which also
+                                ' carries the field name, so "Diesel Only" in field Fuel gives
+                                ' "radFuel_Diesel_Only".
+                                rboOption.ID = "rad" & dtrControlFields("FieldName") & "_" & Replace(Trim(strSplType(intOptionIndex)), " ", "_")
                                 rboOption.Value = Trim(strSplType(intOptionIndex))
                                 If Not CustomControlData = "" Then
                                     If String.Compare(CustomControlData, Trim(strSplType(intOptionIndex)), True) = 0 Then
@@ -358,12 +368,6 @@ Public Class CustomContact1
                             Next
                         End If
                     End If
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells.Add(New HtmlTableCell)
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Align = "left"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).VAlign = "top"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).NoWrap = True
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Width = "200"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Controls.Add(objCustomControl)
                 Case 5 ' check box
                     objCustomControl = New HtmlTable
                     objCustomControl.ID = "tbl" & dtrControlFields("FieldName")
@@ -371,6 +375,12 @@ Public Class CustomContact1
                     objCustomControl.CellSpacing = "0"
                     objCustomControl.CellPadding = "3"
                     objCustomControl.Attributes("style") = "padding-left: 0; padding-top: 0;"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells.Add(New HtmlTableCell)
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Align = "left"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).VAlign = "top"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).NoWrap = True
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Width = "200"
+                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Controls.Add(objCustomControl)
                     If blnTableLookup Then
                         Dim boolLookupExist As Boolean = LookupTableExists(objCustomControl, 5, CustomControlData, dtrControlFields("LookupTable"), dtrControlFields("LookupFieldID"), dtrControlFields("LookupFieldName"))
                         If Not boolLookupExist Then
@@ -379,7 +389,7 @@ Public Class CustomContact1
                             Dim intOptionIndex As Integer = 0
                             For intOptionIndex = 0 To UBound(strSplType)
                                 Dim chkLookupOption As New HtmlInputCheckBox
-                                chkLookupOption.ID = "rad" & Replace(Trim(strSplType(intOptionIndex)), " ", "_")
+                                chkLookupOption.ID = "chk" & dtrControlFields("FieldName") & "_" & Replace(Trim(strSplType(intOptionIndex)), " ", "_")
                                 If Not CustomControlData = "" Then
                                     If String.Compare(CustomControlData, Trim(strSplType(intOptionIndex)), True) = 0 Then
                                         chkLookupOption.Checked = True
@@ -401,17 +411,12 @@ Public Class CustomContact1
                             Next
                         End If
                     End If
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells.Add(New HtmlTableCell)
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Align = "left"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).VAlign = "top"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).NoWrap = True
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Width = "200"
-                    tblCustomContact1.Rows(tblCustomContact1.Rows.Count - 1).Cells(intFieldsProcessed + 1).Controls.Add(objCustomControl)
             End Select
 
 
             intFieldsProcessed = intFieldsProcessed + 2
         Loop
+        dtrControlFields.Close()
     End Sub
     ''' <summary>
     ''' Saves the value posted for each field of the tab (its text box, text area, list, chosen radio
@@ -432,7 +437,7 @@ Public Class CustomContact1
                 Case 4 : strKey = "rad" & drField("LookupTable")
                 Case 5 : strValue = "" ' a box is posted only when ticked: the ticked typed choice or list row's id, or none
                     For Each strChoice As String In Split(drField("FieldChoices").ToString(), ";")
-                        If Request.Form(UniqueID & IdSeparator & "rad" & Replace(Trim(strChoice), " ", "_")) IsNot Nothing Then strValue = Trim(strChoice)
+                        If Request.Form(UniqueID & IdSeparator & "chk" & drField("FieldName") & "_" & Replace(Trim(strChoice), " ", "_")) IsNot Nothing Then strValue = Trim(strChoice)
                     Next
                     For Each strName As String In Request.Form.AllKeys
                         If InStr(strName, UniqueID & IdSeparator & "chk" & drField("LookupTable") & "_") = 1 Then strValue = Request.Form(strName)

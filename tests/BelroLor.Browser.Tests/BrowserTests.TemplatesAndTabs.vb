@@ -135,7 +135,7 @@ Partial Public Class BrowserTests
     ' text field and shown ticked when the contact is opened again; unticked and saved, no box is ticked.
     <Fact>
     Public Sub ContactsCustomTab_CheckBoxChoice_SavedAndUnticked()
-        CheckBoxFieldSavedAndUnticked("N'Email;Phone', N'', N'', N''", "radPhone", "radEmail")
+        CheckBoxFieldSavedAndUnticked("N'Email;Phone', N'', N'', N''", "chkVia" & _strName & "_Phone", "chkVia" & _strName & "_Email")
     End Sub
 
     ' The same with the field's choices from the list tbl_Urgency (a box per urgency, its value the row's id).
