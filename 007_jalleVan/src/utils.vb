@@ -89,7 +89,7 @@ Public Class DateFormat
 				strTempDate = intDateParts(3) + "-" + intDateParts(2) + "-" + intDateParts(1)
 
 			Case Else
-				strTempDate = intDateParts(3) + "-" + intDateParts(2) + "-" + intDateParts(1)
+				strTempDate = intDateParts(3) + "-" + intDateParts(1) + "-" + intDateParts(2)
 
 		End Select
 
@@ -597,7 +597,7 @@ Public Class utils1
 		Dim strChar As String
 
 		blnStringTrigger = False
-		intStartInStr = InStr(UCase(strSourceString), UCase(strFieldName))
+		intStartInStr = InStr(UCase("&" + strSourceString), UCase("&" + strFieldName + "="))
 
 		If Not intStartInStr = 0 Then
 			intStartInStr += Len(strFieldName) + 1
