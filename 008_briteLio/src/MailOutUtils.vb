@@ -166,7 +166,12 @@ Public Class MailOutUtils
             End If
             strOut = strIn
         Else
-            strOut = ""
+            intPos1 = InStr(strIn, "<")
+            If intPos1 > 1 Then
+                strOut = Trim(Left(strIn, intPos1 - 1))
+            Else
+                strOut = ""
+            End If
         End If
 
         ' strIn now holds the quoted name if there was one, otherwise the whole trimmed input.
@@ -444,6 +449,7 @@ Public Class MailOutUtils
         Next
 
         If Not blnConnect Then
+            objSMTP.Dispose()
             Return False
         End If
 
