@@ -92,7 +92,7 @@ Public Class briteLio
         ' Use the registry key name from the app settings if it is present
         ' otherwise use the default value
         Me.strRegistryKeyName = ConfigurationManager.AppSettings("RegistryKeyName")
-        If Me.strRegistryKeyName.Trim() = "" Then
+        If Me.strRegistryKeyName Is Nothing OrElse Me.strRegistryKeyName.Trim() = "" Then
             Me.strRegistryKeyName = "SOFTWARE\AlreRen\BelroLor"
         End If
 
@@ -121,7 +121,7 @@ Public Class briteLio
             Me.strConnect = Me.GetXMLConnectionString(Me.strConnectionStringXML)
         End If
 
-        If Me.strConnect = "" Then
+        If Me.strConnect = "" AndAlso ConfigurationManager.ConnectionStrings("CRMDSN") IsNot Nothing Then
             Me.strConnect = ConfigurationManager.ConnectionStrings("CRMDSN").ConnectionString
         End If
 
@@ -129,7 +129,7 @@ Public Class briteLio
         'Fallback to Registry Settings
         If Me.strConnect = "" Then
             Try
-                Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\AlreRen\BelroLor", False)
+                Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey(Me.strRegistryKeyName, False)
                 Me.strConnect = CStr(RegKey.GetValue("CRMDSN"))
                 RegKey.Close()
             Catch ex As Exception
@@ -570,10 +570,9 @@ Public Class briteLio
 
             scString = System.ServiceProcess.ServiceController.GetServices()
             While cntsc < scString.Length
-                ' Matches the installed service whose display name equals this ServiceName,
-                ' ignoring case. A service with a different display name is not found and keeps
-                ' running.
-                If scString(cntsc).DisplayName.ToUpper() = Me.ServiceName.ToUpper() Then
+                ' Matches the installed service whose service name equals this ServiceName,
+                ' ignoring case.
+                If scString(cntsc).ServiceName.ToUpper() = Me.ServiceName.ToUpper() Then
                     scString(cntsc).Stop()
                 End If
                 cntsc = cntsc + 1
@@ -904,11 +903,10 @@ Public Class briteLio
                 If Trim(strOwnerFullName) = "" Then
                     strRecordTypeDisplayName = Trim(strRecordTypeDisplayName)
                     intStart = InStr(strRecordTypeDisplayName, "[")
-                    intEnd = InStr(strRecordTypeDisplayName, "]")
+                    intEnd = InStr(intStart + 1, strRecordTypeDisplayName, "]")
                     If (intStart <> 0) And (intEnd <> 0) Then
                         ' Turns the "]" position into the length of the text between the brackets.
-                        ' If "]" comes before "[", the length is negative, Mid throws, and the
-                        ' catch returns the original input and sets blnCriticalError.
+                        ' The "]" is only looked for after the "[", so the length is never negative.
                         intEnd = (intEnd) - (intStart + 1)
                         strFromName = Trim(Mid(strRecordTypeDisplayName, intStart + 1, intEnd))
                     Else
@@ -999,6 +997,7 @@ Public Class briteLio
             SqlGetReader.AddInParameter(cmd, "@SeqNum", DbType.Int32, intSeqNum)
             Dim rdrData As SqlDataReader
             rdrData = CType(SqlGetReader.ExecuteReader(cmd), SqlDataReader)
+            Try
 
             Do While rdrData.Read
                 strFileName = rdrData.GetString(0)
@@ -1011,6 +1010,7 @@ Public Class briteLio
                 strSafeFileName = strTempAttachFolder & "\" & strSafeFileName
 
                 fs = New System.IO.FileStream(strSafeFileName, FileMode.OpenOrCreate, FileAccess.Write) 'create a filestream instance for the file we are going to write to
+                Try
 
                 bw = New System.IO.BinaryWriter(fs) 'instantiate a binarywriter instance. use the filestream instance we created in the last line as the parameter
 
@@ -1027,11 +1027,14 @@ Public Class briteLio
                 bw.Write(byteArray, 0, CInt(blockSize)) ' write to file the number of bytes that we just read from the Datastream
 
                 bw.Flush() ' flush the buffer
-                bw.Close() ' close the file
+                Finally
+                If bw IsNot Nothing Then bw.Close() ' close the file
                 fs.Close() ' Once the file is written and closed, you can move on to the next record
+                End Try
             Loop
-
+            Finally
             rdrData.Close()
+            End Try
             rdrData = Nothing
             SqlGetReader = Nothing
 
@@ -1114,14 +1117,16 @@ Public Class briteLio
                 strCSName = String.Empty
                 strCS = String.Empty
 
+                If xnl.Attributes IsNot Nothing Then
                 For Each xmlAtrrb As XmlAttribute In xnl.Attributes
                     If (0 = String.Compare(xmlAtrrb.Name, "name")) Then
                         strCSName = xmlAtrrb.InnerXml.ToString
                     End If
                     If (0 = String.Compare(xmlAtrrb.Name, "connectionString")) Then
-                        strCS = xmlAtrrb.InnerXml.ToString
+                        strCS = xmlAtrrb.Value
                     End If
                 Next
+                End If
 
                 ' Extract the required connection string
                 If strCSName.ToLower() = "sqlserverconnectionstring" Then
