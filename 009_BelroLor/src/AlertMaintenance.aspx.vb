@@ -90,7 +90,7 @@ Public Class AlertMaintenance
         dr = Database.ExecuteReader(cmd)
 
         If dr.Read() Then
-            If Not IsDBNull(dr.Item("Title")) Then strTitle = CType(dr.Item("Title"), String) & "<br />"
+            If Not IsDBNull(dr.Item("Title")) Then strTitle = Server.HtmlEncode(CType(dr.Item("Title"), String)) & "<br />"
 
             If Not IsDBNull(dr.Item("ScheduledMaintenance")) Then
                 strCurrentMaintenance = objDateFormatTools.DisplayFormat(CType(dr.Item("ScheduledMaintenance"), Date), True)
@@ -99,7 +99,7 @@ Public Class AlertMaintenance
             End If
 
             If Not IsDBNull(dr.Item("ScheduledMaintenanceNotes")) Then
-                strCurrentMaintenanceNotes = CType(dr.Item("ScheduledMaintenanceNotes"), String)
+                strCurrentMaintenanceNotes = Server.HtmlEncode(CType(dr.Item("ScheduledMaintenanceNotes"), String))
                 strCurrentMaintenanceNotes = Replace(strCurrentMaintenanceNotes, Chr(13), "<br />")
             End If
 
