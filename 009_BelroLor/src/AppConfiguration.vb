@@ -208,7 +208,7 @@ Public Class AppConfiguration
         Get
             Dim intLoginAttempts As Integer = 3
             Try
-                intLoginAttempts = CInt(ConfigurationManager.AppSettings.Get("LoginAttempts"))
+                intLoginAttempts = CInt(If(ConfigurationManager.AppSettings.Get("LoginAttempts"), "3"))
             Catch ex As Exception
                 intLoginAttempts = 3
             End Try
@@ -221,7 +221,7 @@ Public Class AppConfiguration
         Get
             Dim intAcclockoutTimer As Integer = 5
             Try
-                intAcclockoutTimer = CInt(ConfigurationManager.AppSettings.Get("AccountLockoutTimer"))
+                intAcclockoutTimer = CInt(If(ConfigurationManager.AppSettings.Get("AccountLockoutTimer"), "5"))
             Catch ex As Exception
                 intAcclockoutTimer = 5
             End Try
