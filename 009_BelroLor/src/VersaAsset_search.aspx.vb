@@ -494,7 +494,7 @@ Partial Class VersaAsset_search
         cmd = Nothing
         db = Nothing
 
-        For intCount = 1 To 10
+        For intCount = 1 To 11
             If intCount = Math.Abs(intOrderByID) Then
                 ' Reverse the sort
                 intDir = intOrderByID * -1
