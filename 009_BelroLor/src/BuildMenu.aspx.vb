@@ -52,9 +52,9 @@ Public Class BuildMenu
         ' Create a new Menubar
         objHTMLTableMenubar = NewMenubar(intGroupID)
 
-        Response.Write(GetChildNodes(doc.ChildNodes, 0, False))
+        Trace.Write(GetChildNodes(doc.ChildNodes, 0, False))
 
-        Response.Write("<br><br>Num Items = " & intNumItems.ToString)
+        Trace.Write("<br><br>Num Items = " & intNumItems.ToString)
 
         FinalizeMenubar(objHTMLTableRowMenubar)
 
@@ -296,6 +296,10 @@ Public Class BuildMenu
         For Each objNode In objNodeList
 
             blnMenuItem = False
+            blnNewMenuGroup = False
+            strLabel = ""
+            strLeftIcon = ""
+            strLeftIconOver = ""
 
             ' ******************************************************
             ' GET THE TAG-SPECIFIC PROPERTIES HERE
@@ -313,6 +317,7 @@ Public Class BuildMenu
 
             ' loop through and make sure we properly  create our MENUBAR ITEM...
             Dim a As XmlAttribute
+            If Not attrs Is Nothing Then
             For Each a In attrs
 
                 ' ************************************************************************
@@ -346,6 +351,7 @@ Public Class BuildMenu
                 End If
 
             Next
+            End If
 
 
 
@@ -379,7 +385,7 @@ Public Class BuildMenu
                     ' ADD THE LI TO THE LIST...
                     objHtmlTableCell.Controls.Add(AddMenuListItem(strLabel, strLeftIcon, strLeftIconOver, intNumItems))
 
-                    Response.Write("Added List Item<br>")
+                    Trace.Write("Added List Item<br>")
 
                 End If
 
@@ -395,6 +401,7 @@ Public Class BuildMenu
             If objNode.HasChildNodes Then
                 intLevel += 1
                 retString += GetChildNodes(objNode.ChildNodes, intLevel, blnNewMenuGroup)
+                intLevel -= 1
             End If
 
         Next
