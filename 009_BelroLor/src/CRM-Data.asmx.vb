@@ -76,7 +76,7 @@ Public Class contact_service
                      "<FirstName/><MiddleName/><LastName/>" & _
                          "<AddressID/><OrganizationID/>" & _
                          "<OrganizationName/>" & _
-                        "<UnknownUser>" & aData(0) & "</UnknownUser></Table>"
+                        "<UnknownUser>" & System.Security.SecurityElement.Escape(aData(0)) & "</UnknownUser></Table>"
                 End If
             Next
             strBuild += "</NewDataSet>"
@@ -104,7 +104,7 @@ Public Class contact_service
                 strBuild += "<Table><ContactID><![CDATA[" & oContactDetails.ContactID.ToString & "]]></ContactID>" & _
                  "<FirstName><![CDATA[" & oContactDetails.FirstName & "]]></FirstName><MiddleName><![CDATA[" & oContactDetails.MiddleName & "]]></MiddleName><LastName><![CDATA[" & oContactDetails.LastName & "]]></LastName>" & _
                      "<AddressID><![CDATA[" & oContactDetails.AddressID.ToString & "]]></AddressID><OrganizationID><![CDATA[" & oContactDetails.OrganizationID.ToString & "]]></OrganizationID>" & _
-                     "<OrganizationName><![CDATA[" & Replace(oContactDetails.OrganizationName, "&", "&amp;") & "]]></OrganizationName>" & _
+                     "<OrganizationName><![CDATA[" & oContactDetails.OrganizationName & "]]></OrganizationName>" & _
                     "<UnknownUser/></Table>"
             Else
                 strBuild += "<Table><ContactID /><FirstName /><MiddleName /><LastName /><AddressID /><OrganizationID /><OrganizationName /><UnknownUser><![CDATA[" & aList(i) & "]]></UnknownUser></Table>"
@@ -134,7 +134,7 @@ Public Class contact_service
 
         If ds.Tables(0).Rows.Count > 0 Then
             strBuild = "<NewDataSet><Table><ContactID>" & strContactID & "</ContactID>" & _
-             "<FirstName><![CDATA[" & Replace(ds.Tables(0).Rows(0).Item("FirstName").ToString, "&", "&amp;") & "]]></FirstName><MiddleName><![CDATA[" & Replace(ds.Tables(0).Rows(0).Item("MiddleName").ToString, "&", "&amp;") & "]]></MiddleName><LastName><![CDATA[" & Replace(ds.Tables(0).Rows(0).Item("LastName").ToString, "&", "&amp;") & "]]></LastName><ToBeDeleted>" & CBool(ds.Tables(0).Rows(0).Item("ToBeDeleted")) & "</ToBeDeleted></Table></NewDataSet>"
+             "<FirstName><![CDATA[" & ds.Tables(0).Rows(0).Item("FirstName").ToString & "]]></FirstName><MiddleName><![CDATA[" & ds.Tables(0).Rows(0).Item("MiddleName").ToString & "]]></MiddleName><LastName><![CDATA[" & ds.Tables(0).Rows(0).Item("LastName").ToString & "]]></LastName><ToBeDeleted>" & CBool(ds.Tables(0).Rows(0).Item("ToBeDeleted")) & "</ToBeDeleted></Table></NewDataSet>"
         End If
 
         oDoc.LoadXml(strBuild)
@@ -147,8 +147,6 @@ Public Class contact_service
 
         Dim oDoc As New XmlDocument
         Dim strBuild As String = "<NewDataSet><NotFound /></NewDataSet>"
-
-        strFullName = Replace(strFullName, "&", "&amp;")
 
         strSQL = "Select DISTINCT tbl_VCRMContact.ContactID, FirstName, MiddleName, LastName, " & _
             "tbl_VCRMAddresses.AddressID, tbl_VCRMOrganization.OrganizationID, " & _
@@ -178,7 +176,7 @@ Public Class contact_service
             Dim i As Integer
             For i = 0 To ds.Tables(0).Rows.Count - 1
                 strBuild += "<Table><ContactID>" & ds.Tables(0).Rows(i).Item("ContactID").ToString & "</ContactID>" & _
-                 "<FirstName>" & ds.Tables(0).Rows(i).Item("FirstName").ToString & "</FirstName><MiddleName>" & ds.Tables(0).Rows(i).Item("MiddleName").ToString & "</MiddleName><LastName>" & ds.Tables(0).Rows(i).Item("LastName").ToString & "</LastName>" & _
+                 "<FirstName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(i).Item("FirstName").ToString) & "</FirstName><MiddleName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(i).Item("MiddleName").ToString) & "</MiddleName><LastName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(i).Item("LastName").ToString) & "</LastName>" & _
                      "<AddressID>" & ds.Tables(0).Rows(i).Item("AddressID").ToString & "</AddressID><OrganizationID>" & ds.Tables(0).Rows(i).Item("OrganizationID").ToString & "</OrganizationID>" & _
                      "<OrganizationName>" & Replace(ds.Tables(0).Rows(i).Item("OrganizationName").ToString, "&", "&amp;") & "</OrganizationName>" & _
                     "<ToBeDeleted>" & CBool(ds.Tables(0).Rows(i).Item("ToBeDeleted")) & "</ToBeDeleted></Table>"
@@ -221,7 +219,7 @@ Public Class contact_service
 
         If ds.Tables(0).Rows.Count > 0 Then
             strBuild = "<Table><ContactID>" & ds.Tables(0).Rows(0).Item("ContactID").ToString & "</ContactID>" & _
-             "<FirstName>" & ds.Tables(0).Rows(0).Item("FirstName").ToString & "</FirstName><MiddleName>" & ds.Tables(0).Rows(0).Item("MiddleName").ToString & "</MiddleName><LastName>" & ds.Tables(0).Rows(0).Item("LastName").ToString & "</LastName>" & _
+             "<FirstName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(0).Item("FirstName").ToString) & "</FirstName><MiddleName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(0).Item("MiddleName").ToString) & "</MiddleName><LastName>" & System.Security.SecurityElement.Escape(ds.Tables(0).Rows(0).Item("LastName").ToString) & "</LastName>" & _
                  "<AddressID>" & ds.Tables(0).Rows(0).Item("AddressID").ToString & "</AddressID><OrganizationID>" & ds.Tables(0).Rows(0).Item("OrganizationID").ToString & "</OrganizationID>" & _
                  "<OrganizationName>" & Replace(ds.Tables(0).Rows(0).Item("OrganizationName").ToString, "&", "&amp;") & "</OrganizationName><UnknownUser/></Table>"
         End If
