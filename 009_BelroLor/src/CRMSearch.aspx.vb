@@ -62,7 +62,7 @@ Public Class CRMSearch
 
                     strKeywords = Trim(arrKeywordData(1))
 
-                    If Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
+                    If Len(strKeywords) > 1 And Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
                         strKeywords = Mid(strKeywords, 2, Len(strKeywords) - 2)
                         txtKeywords.Value = strKeywords
                         radExact.Checked = True
