@@ -87,8 +87,14 @@ Public Class CRMSecProfile
             lstSecProfiles.Items.Add(New ListItem(objReader("ProfileName"), objReader("SecProfileID")))
             If Not IsDBNull(objReader("ProfileDesc")) Then
                 strTemp = objReader("ProfileDesc")
+                strTemp = Replace(strTemp, "\", "\\")
                 strTemp = Replace(strTemp, "'", "\'")
                 strTemp = Replace(strTemp, vbCrLf, "")
+                strTemp = Replace(strTemp, vbCr, "\r")
+                strTemp = Replace(strTemp, vbLf, "\n")
+                strTemp = Replace(strTemp, ChrW(&H2028), "\u2028")
+                strTemp = Replace(strTemp, ChrW(&H2029), "\u2029")
+                strTemp = Replace(strTemp, "<", "\x3C")
             Else
                 strTemp = ""
             End If
