@@ -142,6 +142,7 @@ Public Class CRM_Contact
         sdpSQL = New SqlDatabase(strConnect)
         sqlState = "SELECT DISTINCT SLA FROM tbl_SLAMapping ORDER BY SLA"
         Reader = CType(sdpSQL.ExecuteReader(CommandType.Text, sqlState), SqlClient.SqlDataReader)
+        Try
         lstTCustom1.Items.Add(New ListItem("{ Select Below }", ""))
         Do While Reader.Read
             If Not IsDBNull(Reader.Item("SLA")) Then
@@ -155,7 +156,9 @@ Public Class CRM_Contact
             If intItem <> -1 Then lstTCustom1.SelectedIndex = intItem
         End If
 
-        Reader.Close()
+        Finally
+            Reader.Close()
+        End Try
         Reader = Nothing
         sdpSQL = Nothing
 
