@@ -127,6 +127,10 @@ Public Class ManageVenue
         Else 'Save
             Call CheckSecurityProfile()
 
+            ' The lists are rebuilt below, so they keep the state and country that were posted.
+            strSelectedState = selStates.Value
+            strSelectedCountry = selCountries.Value
+
             ' intReadonly is set only by CheckSecurityProfile, so the check above must run first.
             ' Otherwise a view-only user's postback would be saved.
             If intReadonly <> 1 Then
