@@ -314,10 +314,11 @@ Partial Class CRM_Search_Panel1
 #Region " Prepare arrays of keywords and search areas "
         'Prepare arrays
         If blnANYSearchMethod Then
-            ' ANY splits on single spaces. Consecutive spaces yield empty words, and each becomes
-            ' "%%", which matches any non-null value. Example: "jo  smith" gives "jo", "" and
-            ' "smith".
-            strKeyWordsArray = Split(strKeyWords, " ")
+            ' ANY splits on spaces and drops empty words. Example: "jo  smith" gives "jo" and
+            ' "smith". With no words at all, one empty keyword remains and becomes "%%", which
+            ' matches any non-null value.
+            strKeyWordsArray = Array.FindAll(Split(strKeyWords, " "), Function(strWord As String) strWord <> "")
+            If strKeyWordsArray.Length = 0 Then strKeyWordsArray = New String() {""}
             intDim1 = UBound(strKeyWordsArray)
         Else
             ' ALL keeps the whole phrase as one keyword, so "jo smith" matches only where that
