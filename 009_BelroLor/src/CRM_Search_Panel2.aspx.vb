@@ -57,10 +57,10 @@ Partial Class CRM_Search_Panel2
         Dim strContactID As String = ""
         Dim strCoID As String = ""
         Dim intComID As Integer = 0
-        ' Only modules 1 and 3 overwrite this. Other modules keep -1, and mode 12 below tests it
-        ' against 0.
+        ' Only modules 1 and 3 overwrite intContactID. Other modules keep 0, so mode 12 below
+        ' falls through to the contact text.
         Dim intCoNum As Integer = -1
-        Dim intContactID As Integer = -1
+        Dim intContactID As Integer = 0
         Dim intDeleteConID As Integer = 0
 
         ' These settings are read again on every request, postbacks included.
