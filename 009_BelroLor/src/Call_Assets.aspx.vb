@@ -145,7 +145,7 @@ Public Class Call_Assets
             End If
 
             'refresh page w/ call id
-            Server.Transfer("Call_Assets.aspx?callid=" & intCallID.ToString())
+            Response.Redirect("Call_Assets.aspx?callid=" & intCallID.ToString())
 
         End If
 
