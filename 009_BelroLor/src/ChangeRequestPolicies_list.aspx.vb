@@ -178,9 +178,9 @@ Public Class ChangeRequestPolicies_list
             If (IsDBNull(drvPolicy("PolicyID")) = False) Then intPolicyID = CInt(drvPolicy("PolicyID"))
             If (IsDBNull(drvPolicy("PolicyName")) = False) Then
                 strPolicyName = CStr(drvPolicy("PolicyName"))
-                ' Apostrophes are escaped so one in the name does not end the single-quoted
-                ' argument in the onclick script.
-                strPolicyName = Replace(strPolicyName, "'", "\'")
+                ' Backslashes, apostrophes and line breaks are escaped so none in the name ends the
+                ' single-quoted argument in the onclick script.
+                strPolicyName = Replace(Replace(Replace(Replace(strPolicyName, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n")
             End If
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intPolicyID.ToString & "', '" & strPolicyName & "');"
 
