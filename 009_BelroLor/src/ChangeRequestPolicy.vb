@@ -535,6 +535,7 @@ Public Class ChangeRequestPolicy
                 ' value use it.
                 PolicyID = dr("PolicyID")
             End If
+            dr.Close()
         Else
 
             strSQL = "UPDATE tbl_ChangeRequestPolicies " & _
@@ -670,7 +671,7 @@ Public Class ChangeRequestPolicy
         End If
         Dim db As New SqlDatabase(strConnectionString)
         objDR = db.ExecuteReader(CommandType.Text, strSQL)
-        If objDR.Read() Then
+        While objDR.Read()
             intNumPolicies = intNumPolicies + 1
             If Not IsDBNull(objDR("PolicyID")) Then
                 PolicyID = objDR("PolicyID")
@@ -678,7 +679,7 @@ Public Class ChangeRequestPolicy
                 PolicyID = 0
             End If
 
-        End If
+        End While
         objDR.Close()
         If intNumPolicies > 1 Then
             intPolicyID = (intNumPolicies * -1)
@@ -945,7 +946,7 @@ Public Class ChangeRequestPolicy
             If Not IsDBNull(objDR("PolicyName")) Then
                 strConflictPolicyName = objDR("PolicyName")
             Else
-                strConflictPolicyName = 0
+                strConflictPolicyName = String.Empty
             End If
         End If
         objDR.Close()
