@@ -81,6 +81,8 @@ Public Class ChangeRequestReadingPane
             If Not oUtils.HTMLCheck(oChangeRequestDetails.Description) Then
                 oChangeRequestDetails.Description = oUtils.ConvertToSpecialChars(oChangeRequestDetails.Description)
                 oChangeRequestDetails.Description = Replace(oChangeRequestDetails.Description, vbCr, "<br>")
+            Else
+                oChangeRequestDetails.Description = ClientUtils.CheckForScript(oChangeRequestDetails.Description)
             End If
 
             oDateFormat.Region = intRegion
@@ -207,6 +209,7 @@ Public Class ChangeRequestReadingPane
                 strMessage = Replace(strMessage, vbCr, "<br>")
             Else
                 strFormat = "HTML"
+                strMessage = ClientUtils.CheckForScript(strMessage)
             End If
 
             strFrom = ""
