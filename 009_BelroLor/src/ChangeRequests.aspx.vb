@@ -202,7 +202,7 @@ Partial Class ChangeRequests
         txtOrderByID.Value = intOrderByID.ToString
         txtUnlockChangeRequestID.Value = intUnlockChangeRequestID.ToString
 
-        If IsNumeric(intQueueID) Then
+        If intQueueID <> 0 Then
             'Load visual alerts
             oVisualAlerts.QueueID = intQueueID
             oVisualAlerts.GetVisualAlerts()
@@ -536,7 +536,7 @@ Partial Class ChangeRequests
 
                     strSubject = CStr(oDR("Subject"))
                     strDateEntered = oDateFormatTools.DisplayFormat(CDate(oDR("DateEntered")), True)
-                    If intPChangeRequestID = 0 And InStr(strChangeRequestDeadIDs, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
+                    If intPChangeRequestID = 0 And InStr(";" + strChangeRequestDeadIDs, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 Then
                         'Dead
                         strChangeRequestDead = "UPDATE tbl_ChangeRequests " +
                             "Set SysReplication = " +
@@ -562,13 +562,13 @@ Partial Class ChangeRequests
 
 
                     Else
-                        If InStr(strChangeRequestDeadIDs, intChangeRequestID.ToString, CompareMethod.Text) = 0 And _
+                        If InStr(";" + strChangeRequestDeadIDs, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And _
                             intChangeRequestID > 0 Then
 
                             strChangeRequestDeadIDs = strChangeRequestDeadIDs +
                                 intChangeRequestID.ToString + ";"
                         End If
-                        If InStr(strChangeRequestDeadIDs, intPChangeRequestID.ToString, CompareMethod.Text) = 0 And
+                        If InStr(";" + strChangeRequestDeadIDs, ";" + intPChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And
                             intPChangeRequestID > 0 Then
 
                             strChangeRequestDeadIDs = strChangeRequestDeadIDs +
@@ -642,6 +642,9 @@ Partial Class ChangeRequests
                 If Not IsDBNull(oDR("ChangeRequestID")) Then
                     intChangeRequestID = CInt(oDR("ChangeRequestID"))
                 End If
+                If Not IsDBNull(oDR("ChangeRequestPID")) Then
+                    intPChangeRequestID = CInt(oDR("ChangeRequestPID"))
+                End If
                 If Not IsDBNull(oDR("ChangeRequestStatusID")) Then
                     intChangeRequestStatusID = CInt(oDR("ChangeRequestStatusID"))
                 End If
@@ -712,7 +715,7 @@ Partial Class ChangeRequests
 
                     strSubject = CStr(oDR("Subject"))
                     strDateEntered = oDateFormatTools.DisplayFormat(CDate(oDR("DateEntered")), True)
-                    If intPChangeRequestID = 0 And InStr(strChangeRequestCloseIDs, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
+                    If intPChangeRequestID = 0 And InStr(";" + strChangeRequestCloseIDs, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 Then
                         strChangeRequestUpdateBulkQuery = "UPDATE tbl_ChangeRequests " +
                             "Set SysReplication = " +
                             intSysReplication.ToString + ", " +
@@ -770,13 +773,13 @@ Partial Class ChangeRequests
                         hdnBulkClose.Value = hdnBulkClose.Value + CStr(oGlobalSettings.SysLabels("SysLabel42")) + ": " + intChangeRequestID.ToString + "<br />Status: " + strChangeRequestStatus + "<br />" + "Subject: " + Server.HtmlEncode(strSubject) + "<br />" + "Logged Date: " + strDateEntered + "<br /><br />"
 
                     Else
-                        If InStr(strChangeRequestCloseIDs, intChangeRequestID.ToString, CompareMethod.Text) = 0 And _
+                        If InStr(";" + strChangeRequestCloseIDs, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And _
                             intChangeRequestID > 0 Then
 
                             strChangeRequestCloseIDs = strChangeRequestCloseIDs +
                                 intChangeRequestID.ToString + ";"
                         End If
-                        If InStr(strChangeRequestCloseIDs, intPChangeRequestID.ToString, CompareMethod.Text) = 0 And
+                        If InStr(";" + strChangeRequestCloseIDs, ";" + intPChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And
                             intPChangeRequestID > 0 Then
 
                             strChangeRequestCloseIDs = strChangeRequestCloseIDs +
@@ -996,7 +999,7 @@ Partial Class ChangeRequests
             End If
             intCharCount = 500
             If Len(strChangeRequestTitle) > intCharCount Then
-                Do While Not Len(strChangeRequestTitle) > intCharCount AndAlso Not Mid(strChangeRequestTitle, intCharCount, 1) = " "
+                Do While Len(strChangeRequestTitle) > intCharCount AndAlso Not Mid(strChangeRequestTitle, intCharCount, 1) = " "
                     intCharCount += 1
                 Loop
                 strChangeRequestTitle = Mid(strChangeRequestTitle, 1, intCharCount) + vbCrLf + vbCrLf + "more..."
