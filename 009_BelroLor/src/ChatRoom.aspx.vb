@@ -123,13 +123,12 @@ Public Class ChatRoom
         Dim oWebRequestResponse As HttpWebRequest = HttpWebRequest.Create(ConfigurationManager.AppSettings("versaChatWebAPI") & "GetCurrentActiveUsers")
         oWebRequestResponse.Method = "GET"
         oWebRequestResponse.ContentType = "text/plain"
-        oWebRequestResponse.GetResponse.ContentType = "text/plain"
-
-        Dim oStreamReader As New StreamReader(oWebRequestResponse.GetResponse.GetResponseStream)
-
         Dim strResponse As String = String.Empty
-        strResponse = oStreamReader.ReadToEnd
-        oStreamReader.Dispose()
+        Using oWebResponse As WebResponse = oWebRequestResponse.GetResponse
+            Using oStreamReader As New StreamReader(oWebResponse.GetResponseStream)
+                strResponse = oStreamReader.ReadToEnd
+            End Using
+        End Using
         oWebRequestResponse = Nothing
 
         If strResponse <> "" Then
@@ -166,7 +165,7 @@ Public Class ChatRoom
 
             Dim objRowView As DataRowView = CType(objArgs.Row.DataItem, DataRowView)
             objArgs.Row.Attributes("style") = "cursor:default;"
-            objArgs.Row.Attributes("ondblclick") = "initiateChatSysUser('" & objRowView("FirstName").ToString & "', '" & objRowView("LastName").ToString & "', '" & objRowView("Email").ToString & "', " & intReqUserID.ToString & ");"
+            objArgs.Row.Attributes("ondblclick") = "initiateChatSysUser('" & HttpUtility.JavaScriptStringEncode(objRowView("FirstName").ToString) & "', '" & HttpUtility.JavaScriptStringEncode(objRowView("LastName").ToString) & "', '" & HttpUtility.JavaScriptStringEncode(objRowView("Email").ToString) & "', " & intReqUserID.ToString & ");"
 
             CType(objArgs.Row.FindControl("lblFullName"), Label).Text = HttpUtility.HtmlEncode(CStr(objRowView("FirstName")) & " " & CStr(objRowView("LastName")))
 
