@@ -685,7 +685,7 @@ GetCategory:
                 End If
             End If
 
-            lblName.Text = drv("FullName").ToString
+            lblName.Text = Server.HtmlEncode(drv("FullName").ToString)
 
             If Not IsDBNull(drv("Name1")) Then
                 lblOrganization.Text = drv("Name1").ToString
@@ -696,7 +696,7 @@ GetCategory:
             If Not IsDBNull(drv("Telephone1")) Then
                 strPhone = CType(drv("Telephone1"), String)
                 If Not String.IsNullOrEmpty(strPhone) And AppConfiguration.Enable3CXIntegration Then
-                    lblPhone.Text = "<img title=""click to dial"" src=""../../images/makecall.png"" hspace=""4"" vspace=""0"" border=""0"" style=""cursor:pointer"" onclick=""javascript:void(window.open('../../phone_dialer.aspx?telephone=" & strPhone & "', 'PhoneDialer', 'width=400,height=320,left=100,top=100'))""/>" & strPhone
+                    lblPhone.Text = "<img title=""click to dial"" src=""../../images/makecall.png"" hspace=""4"" vspace=""0"" border=""0"" style=""cursor:pointer"" onclick=""javascript:void(window.open('../../phone_dialer.aspx?telephone=" & Server.HtmlEncode(Replace(Server.UrlEncode(strPhone), "'", "%27")) & "', 'PhoneDialer', 'width=400,height=320,left=100,top=100'))""/>" & Server.HtmlEncode(strPhone)
                 Else
                     lblPhone.Text = strPhone
                 End If
@@ -707,7 +707,7 @@ GetCategory:
 
             If Not IsDBNull(drv("EmailAddress1")) Then
                 strString = CType(drv("EmailAddress1"), String)
-                Static objRegEx As New Regex("^[_a-z0-9-]+(.[a-z0-9-]+)@[a-z0-9-]+(.[a-z0-9-]+)*(.[a-z]{2,4})$")
+                Static objRegEx As New Regex("^[_a-z0-9-]+(.[a-z0-9-]+)?@[a-z0-9-]+(.[a-z0-9-]+)*(.[a-z]{2,4})$", RegexOptions.IgnoreCase)
 
                 If objRegEx.IsMatch(strString) Then
                     hypEmail.Text = strString
