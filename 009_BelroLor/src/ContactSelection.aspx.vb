@@ -167,6 +167,7 @@ Public Class ContactSelection
         Dim dr As SqlDataReader
         Dim db As Database = New SqlDatabase(strConnect)
         dr = db.ExecuteReader(CommandType.Text, strSQL)
+        Try
         Do While dr.Read
             'Set Full Name For Display
             strFirstName = dr("FirstName")
@@ -193,11 +194,11 @@ Public Class ContactSelection
             If strUpdateField = "txtPrimaryContact" Then
                 strFullName = strLastName & ", " & strFirstName
                 If Not strMiddleName = "" Then
-                    strFullName &= strMiddleName
+                    strFullName &= " " & strMiddleName
                 End If
             ElseIf Not IsDBNull(dr("Name1")) AndAlso Not IsDBNull(dr("OrganizationID")) Then
                 If Not OrganizationID = "" Then
-                    If InStr(OrganizationID, ",") <> -1 Then
+                    If InStr(OrganizationID, ",") > 0 Then
                         If Not CStr(dr("Name1")) = "" Then
                             strFullName = strFullName & " (" & dr("Name1") & ")"
                         End If
@@ -263,8 +264,10 @@ Public Class ContactSelection
 
             iCount = iCount + 1
         Loop
+        Finally
         dr.Close()
         dr = Nothing
+        End Try
     End Sub
 
     ''' <summary>
