@@ -226,10 +226,9 @@ Public Class ContactsImport
                         Case "Username"
                             _objDBContact.Username = (sdi)
                         Case "CID"
-                            ' The cell must hold a whole number. CInt of empty or non-numeric text
-                            ' throws here, outside the row's Try, and the method ends without
-                            ' logging completion or raising ShowComplete.
-                            _objDBContact.CID = CInt(sdi)
+                            ' The cell must hold a number. An empty or non-numeric cell leaves
+                            ' CID unset.
+                            If IsNumeric(sdi) Then _objDBContact.CID = CInt(sdi)
                         Case "BDivision"
                             _objDBContact.Division = (sdi)
                         Case "BDepartment"
@@ -291,8 +290,7 @@ Public Class ContactsImport
                             '####################################################################
                         Case "bCustom1"
                             ' CBool accepts "True", "False" or a number, where 0 gives False. An
-                            ' empty cell or text such as "yes" throws outside the row's Try, as
-                            ' with CID above.
+                            ' empty cell or text such as "yes" throws outside the row's Try.
                             _objDBContact.BCustom1 = CBool(sdi)
                         Case "bCustom2"
                             _objDBContact.BCustom2 = CBool(sdi)
@@ -318,7 +316,11 @@ Public Class ContactsImport
                 ' VB converts it into the Integer intImportCount, and 0 tests False in the If
                 ' statements below. So 0 means insert, and any other value means update of that
                 ' record.
+                Dim intLookupErrors As Integer = intErrorCount
                 intImportCount = LookupSRSContactName(_objDBContact.FirstName, _objDBContact.Surname, _objDBContact.MiddleName, _objDBContact.Email, _objDBContact.Username)
+                If intErrorCount > intLookupErrors Then
+                    Throw New Exception("Contact lookup failed for " & _objDBContact.FirstName & " " & _objDBContact.Surname)
+                End If
                 If intImportCount Then
                     _objDBContact.ID = intImportCount
                     _objDBContact.Get_ContactDetails()
@@ -378,8 +380,8 @@ Public Class ContactsImport
                 ' Only exceptions not caught by the inner Catch land here, such as a failing
                 ' record load or a malformed ID string. They end the whole import. A failed save
                 ' is logged by the inner Catch and the loop moves on. Lookups catch their own
-                ' database errors and return 0 or an empty string, which this code treats as no
-                ' match.
+                ' database errors and return 0 or an empty string, but a failed contact lookup
+                ' is raised here instead of being treated as no match.
                 blnError = True
                 Logging.WriteToLogFile(_strDebugLogFileName, Now() & " >> " & "Import Error:  - " & ex.Message)
                 Exit For
@@ -519,7 +521,7 @@ Public Class ContactsImport
                             objBusinessDetail.OrganizationLevel2 = (sdi)
                         Case "OrganizationLevel3"
                             objBusinessDetail.OrganizationLevel3 = (sdi)
-                        Case "OrganizationLevel14"
+                        Case "OrganizationLevel4"
                             objBusinessDetail.OrganizationLevel4 = (sdi)
                         Case "AssistantName"
                             objBusinessDetail.AssistantName = (sdi)
@@ -1002,8 +1004,10 @@ Public Class ContactsImport
                         _objDBOrganization.CreatedBy = 1
                         _objDBOrganization.LastUpdatedBy = 1
 
+                        Dim blnOrganizationSaved As Boolean = False
                         Try
                             _objDBOrganization.Set_OrganizationDetails()
+                            blnOrganizationSaved = True
 
                             If strOrganizationID <> "" Then
                                 Logging.WriteToLogFile(_strDebugLogFileName, Now() & " >> " & strOrganizationName1 & " updated successfully!")
@@ -1021,19 +1025,22 @@ Public Class ContactsImport
                         ' account save goes to the outer Catch and stops the import, while a
                         ' failed organization save is only logged. Both rows are parented on
                         ' OrganizationID as the object holds it after the save. ParentTypeID 1
-                        ' marks an organization, and contact addresses use 2.
-                        objAddress.ParentID = _objDBOrganization.OrganizationID
-                        objAddress.ParentTypeID = 1
-                        objAddress.AddressTypeID = 1
-                        objAddress.AddressNumber = 1
-                        objAddress.AddressName = _objDBOrganization.Name1
-                        objAddress.CreatedBy = 1
-                        objAddress.LastUpdatedBy = 1
-                        objAddress.IsMailingAddress = True
-                        objAddress.Set_AddressDetails()
+                        ' marks an organization, and contact addresses use 2. For a new
+                        ' organization whose save failed, both rows are skipped.
+                        If blnOrganizationSaved Or strOrganizationID <> "" Then
+                            objAddress.ParentID = _objDBOrganization.OrganizationID
+                            objAddress.ParentTypeID = 1
+                            objAddress.AddressTypeID = 1
+                            objAddress.AddressNumber = 1
+                            objAddress.AddressName = _objDBOrganization.Name1
+                            objAddress.CreatedBy = 1
+                            objAddress.LastUpdatedBy = 1
+                            objAddress.IsMailingAddress = True
+                            objAddress.Set_AddressDetails()
 
-                        objAccount.OrganizationID = _objDBOrganization.OrganizationID
-                        objAccount.Set_AccountInfo()
+                            objAccount.OrganizationID = _objDBOrganization.OrganizationID
+                            objAccount.Set_AccountInfo()
+                        End If
 
                     End If
 
