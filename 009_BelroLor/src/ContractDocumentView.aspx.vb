@@ -62,8 +62,6 @@ Public Class ContractDocumentView
 
                 strSQL = "Select FileName, FileSize, FileObject From tbl_VCRMAttachments Where RecordID = " & CStr(intRecordID) & " And SeqNum = " & CStr(intSeqNum)
 
-            End If
-
             Dim db As Database
             db = New SqlDatabase(strConnect)
             sqlRet = CType(db.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
@@ -95,6 +93,8 @@ Public Class ContractDocumentView
             db = Nothing
             sqlRet = Nothing
 
+            End If
+
         Else
             Server.Transfer("crm_denied.aspx")
         End If
@@ -112,7 +112,7 @@ Public Class ContractDocumentView
 
         If Len(strFileName) <> 0 Then
 
-            strExtension = Mid(strFileName, Len(strFileName) - 2, 3)
+            strExtension = Mid(strFileName, InStrRev(strFileName, ".") + 1)
 
             If hshFileTypes.ContainsKey(UCase(strExtension)) Then
                 strTemp = CStr(hshFileTypes(UCase(strExtension)))
