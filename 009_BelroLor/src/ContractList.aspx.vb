@@ -259,7 +259,7 @@ Partial Class ContractList
         strModKeywords = Replace(Keywords, "'", "''")
         arrKeywords = Split(strModKeywords, " ")
 
-        strSQL = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 7 AND FieldTypeID = 1 ORDER BY SearchWithinID"
+        strSQL = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 7 AND FieldTypeID IN (1, 3) ORDER BY SearchWithinID, SearchOrder"
 
         Dim objDB As Database = New SqlDatabase(strConnect)
         Dim dsFields As DataSet = objDB.ExecuteDataSet(CommandType.Text, strSQL)
@@ -371,6 +371,10 @@ Partial Class ContractList
         End If
 
         dsFields = Nothing
+
+        If strOutput = "" Then
+            strOutput = "1=0"
+        End If
 
         strOutput = "(" & strOutput & ") "
 
