@@ -381,7 +381,7 @@ Namespace Controllers
                             objCustCol.ColumnWidths.Add("0")
                             ' Display Due Date 
                             Dim gridDueDate As String = String.Empty
-                            If IsDate(dtDueDate) = True Then
+                            If IsDBNull(dr1("DueDate")) = False Then
                                 gridDueDate = Replace(objTZConverter.DisplayFormat(dtDueDate, True), " ", "<br />", 1, 1)
                                 ' setup background color
                                 intAlertIndex = 0
@@ -1056,8 +1056,17 @@ Namespace Controllers
                     Dim SecCheck As New SecurityCheck
                     SecCheck.ConnectionString = strConnect
                     If SecCheck.CheckSecurityToken(SecurityToken) = True Then
-                        blnTokenOK = True
                         intUserID = SecCheck.UserID
+                        Dim intAuditRecordID As Integer = 0
+                        Dim objAuditDB As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
+                        Dim cmdAudit As DbCommand = objAuditDB.GetSqlStringCommand("SELECT ChangeRequestID FROM tbl_ChangeRequestAudit WHERE ActionCount = @ActionCount")
+                        objAuditDB.AddInParameter(cmdAudit, "ActionCount", SqlDbType.Int, intActionCount)
+                        Dim drAudit As SqlDataReader = objAuditDB.ExecuteReader(cmdAudit)
+                        If drAudit.Read AndAlso IsDBNull(drAudit("ChangeRequestID")) = False Then intAuditRecordID = CInt(drAudit("ChangeRequestID"))
+                        drAudit.Close()
+                        If SecCheck.CheckChangeRequest(intAuditRecordID, intUserID) <> 0 Then
+                            blnTokenOK = True
+                        End If
                     End If
                     SecCheck = Nothing
                 End If
@@ -1077,7 +1086,7 @@ Namespace Controllers
                                 objUtils.ConnectionString = strConnect
                                 Dim objClass As New AlreRen.belroLor.Library.ChangeRequestActionDetails
                                 objClass.ConnectionString = strConnect
-                                objClass.Region = intResponse
+                                objClass.Region = oGlobalSettings.Region
                                 If objClass.Get_ActionDetails(intActionCount) = True Then
                                     If objClass.ActionID = 237 Or objClass.ActionID = 238 Or objClass.ActionID = 243 Or objClass.ActionID = 244 Or objClass.ActionID = 248 Or objClass.ActionID = 255 Then
                                         ' clone attachments if any
@@ -1177,7 +1186,9 @@ Namespace Controllers
                                 Dim intI As Integer = 0
                                 If InStr(strRecordID, ",") = 0 Then
                                     Dim strSysMsg As String = String.Empty
-                                    Call MarkBulkDead(CInt(strRecordID), intUserID, strUserTimezone, strUserCulture, strSysMsg, strGeoLocation)
+                                    If SecCheck.CheckChangeRequest(CInt(strRecordID), intUserID) <> 0 Then
+                                        Call MarkBulkDead(CInt(strRecordID), intUserID, strUserTimezone, strUserCulture, strSysMsg, strGeoLocation)
+                                    End If
                                     If strSysMsg <> "" Then
                                         arrResponse.Add(strSysMsg)
                                     End If
@@ -1382,7 +1393,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
 
             Dim strDataSQL As String
             Dim intPageStart As Integer = 0
-            intPageStart = (intPageNum - 1) * intPageSize
+            intPageStart = (If(intPageNum = 0, 1, intPageNum) - 1) * intPageSize
 
             Dim intSQLVersion As Integer = AppConfiguration.SQLVersion
 
@@ -1391,15 +1402,15 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
             If intPageMode = 0 Then
 
                 If intActionCount <> 0 Then
-                    strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ChangeRequestAuditAttach WHERE ActionCount = " + intActionCount.ToString
+                    strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ChangeRequestAuditAttach WHERE ActionCount = " + intActionCount.ToString + " AND ChangeRequestID = @ChangeRequestID"
                     If intSQLVersion > -1 And intSQLVersion < 2012 Then
                         strDataSQL = "WITH AUDIT_CTE As (SELECT tbl_ChangeRequestAuditAttach.SiteID, tbl_ChangeRequestAuditAttach.ChangeRequestID As RecordID, 8 AS RecordTypeID, tbl_ChangeRequestAuditAttach.ActionCount, tbl_ChangeRequestAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ChangeRequestAuditAttach.FileName, tbl_ChangeRequestAuditAttach.FileSize, tbl_ChangeRequestAuditAttach.FileObject," +
                             " [ROWNUMBER] FROM tbl_ChangeRequestAuditAttach LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 3) Or tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 4))" +
-                            " WHERE tbl_ChangeRequestAuditAttach.ActionCount = " + intActionCount.ToString + ")"
+                            " WHERE tbl_ChangeRequestAuditAttach.ActionCount = " + intActionCount.ToString + " AND tbl_ChangeRequestAuditAttach.ChangeRequestID = @ChangeRequestID)"
                     Else
                         strDataSQL = "SELECT tbl_ChangeRequestAuditAttach.SiteID, tbl_ChangeRequestAuditAttach.ChangeRequestID As RecordID, 8 AS RecordTypeID, tbl_ChangeRequestAuditAttach.ActionCount, tbl_ChangeRequestAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ChangeRequestAuditAttach.FileName, tbl_ChangeRequestAuditAttach.FileSize, tbl_ChangeRequestAuditAttach.FileObject" +
                             " FROM tbl_ChangeRequestAuditAttach LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 3) Or tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 4))" +
-                            " WHERE tbl_ChangeRequestAuditAttach.ActionCount = " + intActionCount.ToString
+                            " WHERE tbl_ChangeRequestAuditAttach.ActionCount = " + intActionCount.ToString + " AND tbl_ChangeRequestAuditAttach.ChangeRequestID = @ChangeRequestID"
                     End If
                 Else
                     If strUpdateGUID <> "" And strUpdateGUID <> "''" Then
@@ -1491,6 +1502,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
             Dim objDB As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
             Dim cmdCount As DbCommand = objDB.GetSqlStringCommand(strSQL)
             objDB.AddInParameter(cmdCount, "UpdateGUID", SqlDbType.NVarChar, If(strUpdateGUID, String.Empty))
+            objDB.AddInParameter(cmdCount, "ChangeRequestID", SqlDbType.Int, intRecordID)
             Dim dr As SqlDataReader = objDB.ExecuteReader(cmdCount)
             If dr.Read Then
                 If IsDBNull(dr("TotalRecs")) = False Then
@@ -1502,6 +1514,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
             ' get data
             Dim cmdData As DbCommand = objDB.GetSqlStringCommand(strDataSQL)
             objDB.AddInParameter(cmdData, "UpdateGUID", SqlDbType.NVarChar, If(strUpdateGUID, String.Empty))
+            objDB.AddInParameter(cmdData, "ChangeRequestID", SqlDbType.Int, intRecordID)
             Return objDB.ExecuteDataSet(cmdData)
         End Function
 #End Region
@@ -1581,7 +1594,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
                         objCRDetails.ConnectionString = strConnect
                         Dim strSQL2 As String = String.Empty
                         Dim strSearched As String = String.Empty
-                        Dim intSiteID As Integer
+                        Dim intSiteID As Integer = oGlobalSettings.SiteID
                         Dim intSysReplication As Integer
                         intSysReplication = CInt(2 ^ intSiteID)
                         strSQL = "SELECT tbl_ChangeRequests.ChangeRequestID, tbl_ChangeRequests.ChangeRequestPID, tbl_ChangeRequests.Subject, tbl_ChangeRequests.DateEntered" +
@@ -1608,7 +1621,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
                             strSubject = CStr(dr("Subject"))
                             strEntered = objTZConverter.DisplayFormat(CDate(dr("DateEntered")), True)
 
-                            If intChangeRequestPID = 0 And InStr(strSearched, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
+                            If intChangeRequestPID = 0 And InStr(";" + strSearched, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 Then
 
                                 strSQL2 = "UPDATE tbl_ChangeRequests Set SysReplication = " + intSysReplication.ToString + ", ChangeRequestStatusID = 6, PerformedOn = '" + Format(Now, "yyyy/MM/dd HH:mm:ss") + "' WHERE ChangeRequestID = " + intChangeRequestID.ToString
                                 objDB.ExecuteNonQuery(CommandType.Text, strSQL2)
@@ -1619,14 +1632,16 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
 
                                 strSysMsg = strSysMsg + CStr(oGlobalSettings.SysLabels("SysLabel42")) + ": " + intChangeRequestID.ToString + "<br />Status: " + strStatus + "<br />Subject: " + strSubject + "<br />Logged Date: " + strEntered + "<br /><br />"
                             Else
-                                If InStr(strSearched, intChangeRequestID.ToString, CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
+                                If InStr(";" + strSearched, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                                     strSearched = strSearched + intChangeRequestID.ToString + ";"
                                 End If
-                                If InStr(strSearched, intChangeRequestPID.ToString, CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
+                                If InStr(";" + strSearched, ";" + intChangeRequestPID.ToString + ";", CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
                                     strSearched = strSearched + intChangeRequestPID.ToString + ";"
                                 End If
                             End If
                         End While
+                        dr.Close()
+                        dr = Nothing
 
                         If strSysMsg <> "" Or strSearched <> "" Then
                             strSysMsg = "<b>The " + CStr(oGlobalSettings.SysLabels("SysLabel44")).ToLower + " below have successfully been updated as " + CStr(oGlobalSettings.SysChangeRequestStatus(6)) + "</b><br /><br />" + strSysMsg
