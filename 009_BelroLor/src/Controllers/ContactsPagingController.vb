@@ -357,7 +357,7 @@ Namespace Controllers
       Dim intPageNum As Integer = oRequest.Form("PageNum")
       Dim intOrderByID As Integer = oRequest.Form("OrderByID")
       Dim strBeginsWith As String = oRequest.Form("AlphaFilter")
-      Dim strKeywords As String = Replace(oRequest.Form("Keywords"), "'", "''", 1, -1, CompareMethod.Text)
+      Dim strKeywords As String = oRequest.Form("Keywords")
       Dim intSearching As Integer = 0
       Dim strSearchWithin As String = Replace(oRequest.Form("SearchWithin"), "'", "''", 1, -1, CompareMethod.Text)
       Dim strSearchType As String = ""
@@ -615,7 +615,7 @@ Namespace Controllers
 
                   Dim dataType As String
                   strData = Trim(strDataItems(0))
-                  dataType = oRecordData(strData).GetType.ToString
+                  dataType = oRecordData.Table.Columns(strData).DataType.ToString
                   Select Case dataType
 
                     Case "System.Guid"
