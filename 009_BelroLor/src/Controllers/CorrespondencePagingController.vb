@@ -29,7 +29,7 @@ Namespace Controllers
 
             Dim strRecordType As String = Replace(request.Form("RecordType"), "'", "''", 1, -1, CompareMethod.Text)
 
-            Dim strKeywords As String = Replace(request.Form("Keywords"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strKeywords As String = request.Form("Keywords")
             Dim MySearchCriteria As String = ""
 
             Dim strSearchWithin As String = Replace(request.Form("SearchWithin"), "'", "''", 1, -1, CompareMethod.Text)
@@ -77,6 +77,11 @@ Namespace Controllers
                     Dim dsCorrespondenceItems As New DataSet
                     Dim strCusMessage As String = String.Empty
 
+                    oTimezoneFormatTools.Culture = strUserCulture
+                    oTimezoneFormatTools.Region = oGlobalSettings.Region
+                    oTimezoneFormatTools.Timezone = strUserTimezone
+                    oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
+
                     If strCustomField <> "" Then
                         MySearchCriteria = Get_SearchCriteria(strKeywords, strCustomField, strSearchWithin, strDateField, strStartDate, strEndDate, strPrimaryCategory, CStr(strSecondaryCategory))
                     End If
@@ -103,11 +108,6 @@ Namespace Controllers
                     oVersaPagingData.versaPagingHeader.PageNumber = intPageNum
                     oVersaPagingData.versaPagingHeader.CustomView = CType(oGlobalSettings.EnableCustomViews.ToString, Boolean)
                     oVersaPagingData.versaPagingHeader.SystemMessage = strCusMessage
-
-                    oTimezoneFormatTools.Culture = strUserCulture
-                    oTimezoneFormatTools.Region = oGlobalSettings.Region
-                    oTimezoneFormatTools.Timezone = strUserTimezone
-                    oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
 
                     If dsCorrespondenceItems.Tables(0).Rows.Count > 0 Then
                         Dim strResult As String = String.Empty
@@ -160,6 +160,9 @@ Namespace Controllers
                                             oCustomColumns.DisplayValues.Add("images/email2.png")
                                             oCustomColumns.ColumnWidths.Add("20")
                                         End If
+                                    Else
+                                        oCustomColumns.DisplayValues.Add("")
+                                        oCustomColumns.ColumnWidths.Add("20")
                                     End If
                                 ElseIf CType(r("ActionID"), Integer) = 1 And CType(r("SendMail"), Boolean) Then
                                     oCustomColumns.DisplayValues.Add("images/sendemail.png")
@@ -372,6 +375,7 @@ Namespace Controllers
                         strSQL = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 4 AND FieldTypeID = 2  AND SearchWithinID = " & strDateField & " Order By SearchWithinID"
 
                         taskDB = oSqlDatabase.ExecuteReader(CommandType.Text, CStr(strSQL))
+                        Try
                         If taskDB.Read Then
                             If strStartDate <> "" And strEndDate <> "" Then
                                 strStartDate = oTimezoneFormatTools.CorrectFormat(strStartDate, True)
@@ -388,7 +392,9 @@ Namespace Controllers
 
                             End If
                         End If
-                        taskDB.Close()
+                        Finally
+                            taskDB.Close()
+                        End Try
                         taskDB = Nothing
                         oSqlDatabase = Nothing
                     End If
@@ -422,7 +428,7 @@ Namespace Controllers
             Dim strKeyWord As String
             Dim strKeywords As String = Replace(Keywords, "'", "''")
             Dim str_Split() As String = Split(strKeywords, " ")
-            Dim strSearchText As Object = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 4 AND FieldTypeID = 1 ORDER BY SearchWithinID"
+            Dim strSearchText As Object = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 4 AND FieldTypeID IN (1,3) ORDER BY SearchWithinID, SearchOrder"
             Dim oSqlDatabase As New SqlDatabase(strConnect)
             Dim FieldsDB As DataSet
             FieldsDB = oSqlDatabase.ExecuteDataSet(CommandType.Text, CStr(strSearchText))
@@ -542,6 +548,9 @@ Namespace Controllers
             FieldsDB = Nothing
             oSqlDatabase = Nothing
 
+            If strSQL = "" Then
+                strSQL = "1=0"
+            End If
             strSQL = "(" & strSQL & ") "
 
             GetKeywords = strSQL
