@@ -90,6 +90,7 @@ Public Class NavbarController
                         strSQL = "SELECT tbl_Queues.QueueID, tbl_Queues.QueueName FROM tbl_QueueUsers INNER JOIN tbl_Queues ON tbl_Queues.QueueID = tbl_QueueUsers.QueueID " &
                                     "WHERE tbl_QueueUsers.UserID = " & intUserID.ToString & " AND tbl_Queues.QueueStatus = 1  ORDER BY tbl_Queues.QueueName "
                         Dim rdData As SqlClient.SqlDataReader = CType(oDb.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
+                        Try
                         Do While rdData.Read()
                             oMenuItem = New NavbarMenu.NavbarMenuItem
                             oMenuItem.MenuText = XMLSafe(rdData("QueueName"))
@@ -101,7 +102,9 @@ Public Class NavbarController
                             End If
                             oNavbar.NavbarData.Add(oMenuItem)
                         Loop
+                        Finally
                         rdData.Close()
+                        End Try
                         rdData = Nothing
                     ElseIf String.Compare(node.Attributes("text").InnerText, "[VERSABOARDMENU]") = 0 Then
                         ' DISTINCT is needed because a board linked to several of the user's
@@ -111,6 +114,7 @@ Public Class NavbarController
                                     " WHERE tbl_versaBoard.Status = 1  ORDER BY BoardName"
                         Dim blnListed As Boolean = False
                         Dim rdData As SqlClient.SqlDataReader = CType(oDb.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
+                        Try
                         Do While rdData.Read()
                             blnListed = True
                             oMenuItem = New NavbarMenu.NavbarMenuItem
@@ -129,7 +133,9 @@ Public Class NavbarController
                             End If
                             oNavbar.NavbarData.Add(oMenuItem)
                         Loop
+                        Finally
                         rdData.Close()
+                        End Try
                         rdData = Nothing
                         ' A user with no boards still gets one generic entry, which calls
                         ' cmdVersaBoard without an ID.
@@ -236,7 +242,7 @@ Public Class NavbarController
         Catch ex As Exception
             ' Any failure still returns 200 OK. Entries added before the failure stay in the list,
             ' and this message is added to them.
-            oNavbar.SystemMessage = "<span class=""comp1"">An error occurred with ""DisplayNavbar"".<br />Source: " & ex.Source & "<br />Message: " & ex.Message & "<br />Stack Trace: " & ex.StackTrace & "<br /></span>"
+            oNavbar.SystemMessage = "<span class=""comp1"">An error occurred with ""DisplayNavbar"".<br /></span>"
 
         End Try
         Return Ok(oNavbar)
@@ -276,9 +282,9 @@ Public Class NavbarController
             ' Store the values of each button in the grid in the collection
 
             If ButtonNode.Name = "ButtonText" Then
-                ' InnerXml returns the content as written, so entity references such as &amp;
-                ' arrive still escaped.
-                newCustomButton.ButtonText = ButtonNode.InnerXml
+                ' InnerText returns the content with entity references such as &amp; already
+                ' resolved, so it is escaped only once when the menu is built.
+                newCustomButton.ButtonText = ButtonNode.InnerText
             End If
 
             If ButtonNode.Name = "ImageURL" Then
