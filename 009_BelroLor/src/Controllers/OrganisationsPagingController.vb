@@ -181,7 +181,7 @@ Namespace Controllers
             Dim intPageNum As Integer = CInt(x.Form("PageNum"))
             Dim intOrderByID As Integer = CInt(x.Form("OrderByID"))
             Dim strAlphaFilter As String = Replace(x.Form("AlphaFilter"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim strKeywords As String = Replace(x.Form("Keywords"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strKeywords As String = x.Form("Keywords")
             Dim strSearchCriteria As String = ""
             Dim strSearchWithin As String = Replace(x.Form("SearchWithin"), "'", "''", 1, -1, CompareMethod.Text)
             Dim strUsing As String = ""
@@ -679,6 +679,7 @@ Namespace Controllers
                             " AND SearchWithinID = " & CInt(strDateField).ToString() & " Order By SearchWithinID"
 
                         v_iSqlData = DirectCast((New SqlDatabase(strConnect)).ExecuteReader(CommandType.Text, v_Sql), SqlDataReader)
+                        Try
                         If v_iSqlData.Read() = True Then
                             If strStartDate <> "" And strEndDate <> "" Then
                                 strStartDate = Replace(oTimezoneFormatTools.CorrectFormat(strStartDate, True), "'", "''")
@@ -694,7 +695,9 @@ Namespace Controllers
                             End If
                         End If
 
+                        Finally
                         v_iSqlData.Close()
+                        End Try
 
                         v_iSqlData = Nothing
                     End If
