@@ -74,6 +74,14 @@ Namespace Controllers
                         ' do nothing, as these types are not supported
                 End Select
 
+                If String.IsNullOrEmpty(strSQL) Then
+                    ocv = New versaColumnValue.ColumnValue
+                    ocv.ColumnName = "NotFound"
+                    ocv.ColumnData = "No data to display"
+                    objvcv.aw.Add(ocv)
+                    Return Ok(objvcv)
+                End If
+
                 Dim g_oSqlD As New SqlDatabase(strConnect)
                 Dim ds As New DataSet()
 
@@ -385,18 +393,18 @@ Namespace Controllers
                             ElseIf strActionType = "UPDATE_PAGE" Then
                                 ' update the current page properties
                                 If Not IsNothing(ele.Attributes("header")) Then
-                                    ele.Attributes("header").InnerXml = strPageHeader
+                                    ele.Attributes("header").Value = HttpUtility.HtmlDecode(strPageHeader)
                                 Else
                                     Dim attPageHeader As Xml.XmlAttribute = xd.CreateAttribute("header")
-                                    attPageHeader.InnerXml = strPageHeader
+                                    attPageHeader.Value = HttpUtility.HtmlDecode(strPageHeader)
                                     ele.Attributes.Append(attPageHeader)
                                 End If
 
                                 If Not IsNothing(ele.Attributes("footer")) Then
-                                    ele.Attributes("footer").InnerXml = strPageFooter
+                                    ele.Attributes("footer").Value = HttpUtility.HtmlDecode(strPageFooter)
                                 Else
                                     Dim attPageFooter As Xml.XmlAttribute = xd.CreateAttribute("footer")
-                                    attPageFooter.InnerXml = strPageFooter
+                                    attPageFooter.Value = HttpUtility.HtmlDecode(strPageFooter)
                                     ele.Attributes.Append(attPageFooter)
                                 End If
 
@@ -655,6 +663,7 @@ Namespace Controllers
 
                                                 Exit For
                                             End If
+                                            intThisReportID = 0
                                         End If
                                     Next
                                 End If
@@ -690,6 +699,7 @@ Namespace Controllers
                     strReportBoard &= " chartwidth=" & Chr(34) & XmlAttributeText(strChartWidth) & Chr(34)
                     strReportBoard &= " chartheight=" & Chr(34) & XmlAttributeText(strChartHeight) & Chr(34)
                     strReportBoard &= " showtitle=" & Chr(34) & XmlAttributeText(strShowTitle) & Chr(34)
+                    strReportBoard &= " showheading=" & Chr(34) & XmlAttributeText(strShowHeading) & Chr(34)
                     strReportBoard &= " showheader=" & Chr(34) & XmlAttributeText(strShowHeader) & Chr(34)
                     strReportBoard &= " showdescription=" & Chr(34) & XmlAttributeText(strShowDescription) & Chr(34)
                     strReportBoard &= " showtable=" & Chr(34) & XmlAttributeText(strShowTable) & Chr(34)
@@ -714,6 +724,9 @@ Namespace Controllers
                             intBoardID = CInt(oDataReader("versaBoardID"))
                         End If
                     End If
+
+                    oDataReader.Close()
+                    oDataReader = Nothing
 
                     lstReturn.Add("OK," & intBoardID.ToString)
                 End If
