@@ -191,7 +191,7 @@ Namespace Controllers
                                                 If PageMode = 2 Then
                                                     oCounter.CounterMode = "-1"
                                                 Else
-                                                    oCounter.CounterMode = "-1,11"
+                                                    oCounter.CounterMode = "-1,10"
                                                 End If
                                             End If
                                         Case 6 ' Personal Watch List
