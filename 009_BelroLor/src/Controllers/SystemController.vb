@@ -67,8 +67,12 @@ Namespace Controllers
                     myReq.Proxy = proxy
                 End If
 
-                Dim myResp As HttpWebResponse = _
-                    CType(myReq.GetResponse(), HttpWebResponse)
+                Dim myResp As HttpWebResponse = Nothing
+                Try
+                    myResp = CType(myReq.GetResponse(), HttpWebResponse)
+                Catch ex As WebException
+                    Continue For
+                End Try
 
                 Dim sr As New _
                     StreamReader(myResp.GetResponseStream(), _
@@ -127,8 +131,10 @@ Namespace Controllers
                             End If
 
                         Next
-                        strResult.Add(curURL & intNumber)
-                        strResult.Add(strHeading)
+                        If strResult.Count = 0 Then
+                            strResult.Add(curURL & intNumber)
+                            strResult.Add(strHeading)
+                        End If
                         strResult.Add(strContent)
                         Exit For
                     End If
@@ -209,7 +215,7 @@ Namespace Controllers
                                 strResult.Add("You do not have permission to unlock this record.")
                             End If
                         Else
-                            strSQL = "UPDATE tbl_Calls SET CallLocked = 0 WHERE CallID = " & strRecordID & _
+                            strSQL = "UPDATE tbl_Calls SET CallLocked = 0 WHERE CallID = " & CInt(strRecordID).ToString & _
                                 " AND CallLocked = " & intResult.ToString
                         End If
                     Case 4 ' Problem
@@ -416,6 +422,9 @@ Namespace Controllers
                             End Try
                     End Select
 
+                    objPop3Mail.Dispose()
+                    objImapMail.Dispose()
+
                     If blnResult Then
                         strResult.Add("Success")
                         strResult.Add("<span class=""heading3b"">Connecting to incoming mail server successfully.<br /></span><span class=""style1"">" & Replace(strDebugMsg, vbCrLf, "<br />") & "</span>")
@@ -559,8 +568,9 @@ Namespace Controllers
                         End Try
                     Else    ' SMTP
                         strDebugMsg &= ">> Send 'Test Email' using SMTP" & vbCrLf
+                        Dim objSMTP As MailBee.SmtpMail.Smtp = Nothing
                         Try
-                            Dim objSMTP As New MailBee.SmtpMail.Smtp
+                            objSMTP = New MailBee.SmtpMail.Smtp
                             Dim objSmtpServer As MailBee.SmtpMail.SmtpServer = _
                                     objSMTP.SmtpServers.Add(strSMTPServer, strSMTPUsername, strConPWD)
 
@@ -627,6 +637,9 @@ Namespace Controllers
                         Catch ex As Exception
                             blnResult = False
                             strDebugMsg &= ">> Unable to logon to SMTP server: " & ex.Source & " - " & ex.Message & vbCrLf
+                            If objSMTP IsNot Nothing Then
+                                objSMTP.Dispose()
+                            End If
                         End Try
                     End If
 
@@ -695,6 +708,7 @@ Namespace Controllers
                 If Not strSQL = "" Then
                     Dim objSqlDatabase As Database = New SqlDatabase(strConnect)
                     Dim dr As SqlDataReader = objSqlDatabase.ExecuteReader(CommandType.Text, strSQL)
+                    Try
                     If dr.Read Then
                         If Not IsDBNull(dr("FileObject")) Then
                             Dim pdfDoc As EvoPdf.PdfToText.PdfToTextConverter = New EvoPdf.PdfToText.PdfToTextConverter()
@@ -709,15 +723,17 @@ Namespace Controllers
                             dr.GetBytes(1, 0, FileData, 0, intFileSize)
 
                             Dim strTextContent As String = String.Empty
-                            strTextContent = pdfDoc.ConvertToText(FileData)
+                            strTextContent = HttpUtility.HtmlEncode(pdfDoc.ConvertToText(FileData))
                             strTextContent = Replace(strTextContent, vbCr, "<br />")
                             strTextContent = Replace(strTextContent, vbLf, "<br />")
 
-                            strResult.Add("<p class=""heading3"">" & CStr(dr("Filename")) & "</p>" & _
+                            strResult.Add("<p class=""heading3"">" & HttpUtility.HtmlEncode(CStr(dr("Filename"))) & "</p>" & _
                             "<span class=""style1""><br /><br />" & strTextContent & "<br /></span>")
                         End If
                     End If
-                    dr.Close()
+                    Finally
+                        dr.Close()
+                    End Try
                 End If
             Else
                 strResult.Add("Permission denied!")
