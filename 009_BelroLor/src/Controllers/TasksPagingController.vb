@@ -287,12 +287,12 @@ Namespace Controllers
                                 "<tr>" &
                                     "<td align=left valign=top nowrap=nowrap>Subject:</td>" &
                                     "<td width=10 nowrap=nowrap>&nbsp;</td>" &
-                                    "<td align=left valign=top width=100%>" & Replace(strTitle, "'", "\'") & "</td>" &
+                                    "<td align=left valign=top width=100%>" & HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(strTitle)) & "</td>" &
                                 "</tr>" &
                                 "<tr>" &
                                     "<td align=left valign=top nowrap=nowrap>Requestor:</td>" &
                                     "<td width=10 nowrap=nowrap>&nbsp;</td>" &
-                                    "<td align=left valign=top width=100%>" & Replace(strReq, "'", "\'") & "</td>" &
+                                    "<td align=left valign=top width=100%>" & HttpUtility.JavaScriptStringEncode(HttpUtility.HtmlEncode(strReq)) & "</td>" &
                                 "</tr>" &
                                 "<tr>" &
                                     "<td align=left valign=top nowrap=nowrap>Status:</td>" &
@@ -805,6 +805,14 @@ Namespace Controllers
                     If oSec.CheckSecurityToken(SecurityToken) Then
                         blnPermission = True
                         intUserID = oSec.UserID
+                        Dim intTaskID As Integer = 0
+                        Dim oTaskSD As New SqlDatabase(strConnect)
+                        Dim oTaskCmd As DbCommand = oTaskSD.GetSqlStringCommand("SELECT TaskID FROM tbl_ActionAudit WHERE ActionCount = @ActionCount")
+                        oTaskSD.AddInParameter(oTaskCmd, "ActionCount", SqlDbType.Int, intActionCount)
+                        Dim oTaskDR As SqlDataReader = oTaskSD.ExecuteReader(oTaskCmd)
+                        If oTaskDR.Read AndAlso Not IsDBNull(oTaskDR("TaskID")) Then intTaskID = CInt(oTaskDR("TaskID"))
+                        oTaskDR.Close()
+                        If oSec.CheckTask(intTaskID, intUserID) = 0 Then blnPermission = False
                     End If
                     oSec = Nothing
                 End If
@@ -905,6 +913,7 @@ Namespace Controllers
                         strUserCulture = oSec.UserDetails.UserRegion
 
                         blnPermission = True
+                        If oSec.CheckTask(intRecordID, intUserID) = 0 Then blnPermission = False
                     End If
                 End If
                 If blnPermission Then
@@ -1068,7 +1077,7 @@ Namespace Controllers
         ByVal strUpdateGUID As String, ByVal intOrderByID As Integer, ByVal intPageNum As Integer, ByVal intPageSize As Integer, _
                                                 ByRef intTotalRecords As Integer, ByRef strSysMsg As String) As DataSet
             Dim intStartRowIndex As Integer = 0
-            intStartRowIndex = CInt((intPageNum - 1) * intPageSize)
+            intStartRowIndex = CInt((If(intPageNum = 0, 1, intPageNum) - 1) * intPageSize)
             Dim intSQLVer As Integer = AppConfiguration.SQLVersion
             Dim strSQL, strSQL1 As String
             strSQL = String.Empty
@@ -1078,48 +1087,49 @@ Namespace Controllers
             If intPageMode = 0 Then
                 If intActionCount <> 0 Then
                     'If an ActionCount is specified
-                    strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ActionAuditAttach WHERE ActionCount = " & intActionCount.ToString
+                    strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ActionAuditAttach WHERE ActionCount = " & intActionCount.ToString & " AND TaskID = @TaskID"
 
                     If (intSQLVer > -1) And (intSQLVer < 2012) Then
                         strSQL1 = "WITH AUDIT_CTE As (" &
                                     "SELECT tbl_ActionAuditAttach.SiteID, tbl_ActionAuditAttach.TaskID As RecordID, 2 AS RecordTypeID, tbl_ActionAuditAttach.ActionCount, " &
                                     "tbl_ActionAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ActionAuditAttach.FileName, tbl_ActionAuditAttach.FileSize, " &
-                                    "tbl_ActionAuditAttach.FileObject, [ROWNUMBER] " &
+                                    "tbl_ActionAuditAttach.FileObject, (SELECT ActionDate FROM tbl_ActionAudit WHERE ActionCount = tbl_ActionAuditAttach.ActionCount) AS ActionDate, [ROWNUMBER] " &
                                     "FROM tbl_ActionAuditAttach " &
                                     "LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 3) " &
                                     "Or tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 4)) " &
-                                    "WHERE tbl_ActionAuditAttach.ActionCount = " & intActionCount.ToString & ")"
+                                    "WHERE tbl_ActionAuditAttach.ActionCount = " & intActionCount.ToString & " AND tbl_ActionAuditAttach.TaskID = @TaskID)"
                     Else
                         strSQL1 = "SELECT tbl_ActionAuditAttach.SiteID, tbl_ActionAuditAttach.TaskID As RecordID, 2 AS RecordTypeID, tbl_ActionAuditAttach.ActionCount, " &
                                     "tbl_ActionAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ActionAuditAttach.FileName, tbl_ActionAuditAttach.FileSize, " &
-                                    "tbl_ActionAuditAttach.FileObject " &
+                                    "tbl_ActionAuditAttach.FileObject, (SELECT ActionDate FROM tbl_ActionAudit WHERE ActionCount = tbl_ActionAuditAttach.ActionCount) AS ActionDate " &
                                     "FROM tbl_ActionAuditAttach " &
                                     "LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 3) " &
                                     "Or tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 4)) " &
-                                    "WHERE ActionCount = " & intActionCount.ToString
+                                    "WHERE ActionCount = " & intActionCount.ToString & " AND TaskID = @TaskID"
                     End If
                 Else
                     If strUpdateGUID <> "" And strUpdateGUID <> "''" Then
                         'If an ActionCount is not yet known
-                        strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ActionAuditAttach WHERE UpdateGUID = '" & strSafeGUID & "'"
+                        strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ActionAuditAttach WHERE UpdateGUID = '" & strSafeGUID & "' AND TaskID = @TaskID"
 
                         If (intSQLVer > -1) And (intSQLVer < 2012) Then
                             strSQL1 = "WITH AUDIT_CTE As (" &
                                     "SELECT tbl_ActionAuditAttach.SiteID, tbl_ActionAuditAttach.TaskID As RecordID, 2 AS RecordTypeID, tbl_ActionAuditAttach.ActionCount, " &
                                         "tbl_ActionAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ActionAuditAttach.FileName, tbl_ActionAuditAttach.FileSize, " &
-                                        "tbl_ActionAuditAttach.FileObject, [ROWNUMBER] " &
+                                        "tbl_ActionAuditAttach.FileObject, tbl_ActionAudit.ActionDate, [ROWNUMBER] " &
                                     "FROM tbl_ActionAuditAttach " &
+                                    "LEFT OUTER JOIN tbl_ActionAudit ON tbl_ActionAudit.ActionCount = tbl_ActionAuditAttach.ActionCount " &
                                     "LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 3) " &
                                         "Or tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 4)) " &
-                                    "WHERE tbl_ActionAuditAttach.UpdateGUID = '" & strSafeGUID & "')"
+                                    "WHERE tbl_ActionAuditAttach.UpdateGUID = '" & strSafeGUID & "' AND tbl_ActionAuditAttach.TaskID = @TaskID)"
                         Else
                             strSQL1 = "SELECT tbl_ActionAuditAttach.SiteID, tbl_ActionAuditAttach.TaskID As RecordID, 2 AS RecordTypeID, tbl_ActionAuditAttach.ActionCount, " &
                                         "tbl_ActionAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ActionAuditAttach.FileName, tbl_ActionAuditAttach.FileSize, " &
-                                        "tbl_ActionAuditAttach.FileObject " &
+                                        "tbl_ActionAuditAttach.FileObject, (SELECT ActionDate FROM tbl_ActionAudit WHERE ActionCount = tbl_ActionAuditAttach.ActionCount) AS ActionDate " &
                                     "FROM tbl_ActionAuditAttach " &
                                     "LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 3) " &
                                         "Or tbl_FileTypes.FileExtension = RIGHT(tbl_ActionAuditAttach.Filename, 4)) " &
-                                    "WHERE UpdateGUID = '" & strSafeGUID & "'"
+                                    "WHERE UpdateGUID = '" & strSafeGUID & "' AND TaskID = @TaskID"
                         End If
                     End If
 
@@ -1196,6 +1206,8 @@ Namespace Controllers
                             strOrderBy = strOrderBy & " ORDER BY FileSize "
                             If intOrderByID < 0 Then strOrderBy = strOrderBy & " DESC"
                             strOrderBy = strOrderBy & ", SeqNum "
+                        Case Else
+                            strOrderBy = " ORDER BY SeqNum "
                     End Select
                 Else
                     strOrderBy = strOrderBy & " ORDER BY SeqNum "
@@ -1203,7 +1215,7 @@ Namespace Controllers
 
                 If (intSQLVer > -1) And (intSQLVer < 2012) Then
                     strSQL1 = Replace(strSQL1, "[ROWNUMBER]", "ROW_NUMBER() OVER (" & strOrderBy & ") As RowNum", 1, -1, CompareMethod.Text)
-                    strSQL1 = strSQL1 & "SELECT * FROM AUDIT_CTE WHERE RowNum >= " & intStartRowIndex.ToString & " And RowNum <= " & (intStartRowIndex + intPageSize).ToString
+                    strSQL1 = strSQL1 & "SELECT * FROM AUDIT_CTE WHERE RowNum > " & intStartRowIndex.ToString & " And RowNum <= " & (intStartRowIndex + intPageSize).ToString
                 Else
                     strSQL1 = strSQL1 & strOrderBy
                     strSQL1 = strSQL1 & " OFFSET " & intStartRowIndex.ToString & " ROWS FETCH NEXT " & intPageSize.ToString & " ROWS ONLY "
@@ -1213,7 +1225,9 @@ Namespace Controllers
             Dim oDR As SqlDataReader
             Dim oSD As New SqlDatabase(strConnect)
 
-            oDR = oSD.ExecuteReader(CommandType.Text, strSQL)
+            Dim oCmdCount As DbCommand = oSD.GetSqlStringCommand(strSQL)
+            oSD.AddInParameter(oCmdCount, "TaskID", SqlDbType.Int, intRecordID)
+            oDR = oSD.ExecuteReader(oCmdCount)
             If oDR.Read Then
                 If Not IsDBNull(oDR("TotalRecs")) Then intTotalRecords = CInt(oDR("TotalRecs"))
             End If
@@ -1221,7 +1235,9 @@ Namespace Controllers
             oDR = Nothing
 
             Dim oDSet As New DataSet
-            oDSet = oSD.ExecuteDataSet(CommandType.Text, strSQL1)
+            Dim oCmdData As DbCommand = oSD.GetSqlStringCommand(strSQL1)
+            oSD.AddInParameter(oCmdData, "TaskID", SqlDbType.Int, intRecordID)
+            oDSet = oSD.ExecuteDataSet(oCmdData)
 
             Return oDSet
         End Function
