@@ -150,6 +150,10 @@ Partial Class CorrespondenceAttachments
                          "WHERE UpdateGUID = @UpdateGUID " &
                          "Order By ABS(SeqNum)"
                 strGuidValue = UpdateGUID
+            Else
+                strSQL = "SELECT UpdateGUID, SeqNum, FileName, FileSize  " &
+                         "FROM tbl_VCRMCorrespondenceAttachmentTemp  " &
+                         "WHERE 1 = 0"
             End If
         End If
 
@@ -239,7 +243,7 @@ Partial Class CorrespondenceAttachments
             End If
 
             Dim objGuid As Guid = Guid.Empty
-            If Not Guid.TryParse(strCorrespondenceID, objGuid) Then
+            If Guid.TryParse(strCorrespondenceID, objGuid) Then
                 'Edit Mode with modified attachments
                 lnkDelete.HRef = "getcrmattachment.aspx?CorrespondenceID=" & strCorrespondenceID & "&updateGUID=" & drvResults("UpdateGUID").ToString & "&SeqNum=" & CStr(drvResults("SeqNum"))
             Else
