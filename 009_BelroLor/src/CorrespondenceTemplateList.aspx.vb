@@ -151,7 +151,12 @@ Public Class CorrespondenceTemplateList
             If Not (IsDBNull(drvRow("TemplateID"))) Then lngTemplateID = drvRow("TemplateID")
             If Not (IsDBNull(drvRow("TemplateName"))) Then
                 strTemplateName = drvRow("TemplateName")
-                strTemplateName = Replace(strTemplateName, "'", "\'")
+                strTemplateName = Replace(strTemplateName, "\", "\\")
+                strTemplateName = Replace(strTemplateName, "'", "\x27")
+                strTemplateName = Replace(strTemplateName, """", "\x22")
+                strTemplateName = Replace(strTemplateName, "<", "\x3C")
+                strTemplateName = Replace(strTemplateName, ">", "\x3E")
+                strTemplateName = Replace(strTemplateName, "&", "\x26")
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & lngTemplateID.ToString & "', '" & strTemplateName & "');"
