@@ -395,7 +395,7 @@ Public Class Correspondences
                 If CInt(strSearchWithin) = 0 Then
                     For intCounter = 0 To intRecordCount - 1
                         strField = rsResult.Tables(0).Rows(intCounter).Item("FieldName")
-                        strWhereClause &= strField & " LIKE '" & strKeywords & "' "
+                        strWhereClause &= strField & " LIKE '%" & strKeywords & "%' "
                         If intCounter < intRecordCount - 1 Then strWhereClause &= " Or "
                     Next
                 Else
@@ -405,10 +405,10 @@ Public Class Correspondences
                         strField = rsResult.Tables(0).Rows(intCounter).Item("FieldName")
                         If CInt(strSearchWithin) = intSearchWithinID Then
                             If strSameFieldAdd = "" Then
-                                strSameFieldAdd = strField & " LIKE '" & strKeywords & "' "
+                                strSameFieldAdd = strField & " LIKE '%" & strKeywords & "%' "
                             Else
                                 strSameFieldAdd &= " Or "
-                                strSameFieldAdd &= strField & " LIKE '" & strKeywords & "' "
+                                strSameFieldAdd &= strField & " LIKE '%" & strKeywords & "%' "
                             End If
                         End If
                     Next
@@ -438,9 +438,9 @@ Public Class Correspondences
         If hdnContactID.Value <> "" Then
             Dim strMailAddresses As String() = GetContactEmailAddresses(hdnContactID.Value)
             If Criteria = "" Then
-                Criteria = " WHERE (tbl_VCRMCorrespondence.ContactID = '" & Replace(hdnContactID.Value, "'", "''") & "') "
+                Criteria = " WHERE ((tbl_VCRMCorrespondence.ContactID = '" & Replace(hdnContactID.Value, "'", "''") & "') "
             Else
-                Criteria &= " AND (tbl_VCRMCorrespondence.ContactID = '" & Replace(hdnContactID.Value, "'", "''") & "') "
+                Criteria &= " AND ((tbl_VCRMCorrespondence.ContactID = '" & Replace(hdnContactID.Value, "'", "''") & "') "
             End If
             intCounter = 0
             While intCounter <= UBound(strMailAddresses)
@@ -452,11 +452,12 @@ Public Class Correspondences
                 End If
                 intCounter = intCounter + 1
             End While
+            Criteria &= ") "
         ElseIf hdnOrganizationID.Value <> "" Then
             If Criteria = "" Then
-                Criteria = " WHERE (tbl_VCRMCorrespondence.OrganizationID = '" & Replace(hdnOrganizationID.Value, "'", "''") & "') "
+                Criteria = " WHERE ((tbl_VCRMCorrespondence.OrganizationID = '" & Replace(hdnOrganizationID.Value, "'", "''") & "') "
             Else
-                Criteria &= " AND (tbl_VCRMCorrespondence.OrganizationID = '" & Replace(hdnOrganizationID.Value, "'", "''") & "') "
+                Criteria &= " AND ((tbl_VCRMCorrespondence.OrganizationID = '" & Replace(hdnOrganizationID.Value, "'", "''") & "') "
             End If
 
             Dim strMailAddresses As String() = GetOrgEmailAddresses(hdnOrganizationID.Value)
@@ -470,6 +471,7 @@ Public Class Correspondences
                 End If
                 intCounter = intCounter + 1
             End While
+            Criteria &= ") "
         End If
 
         If Criteria <> "" Then
@@ -620,12 +622,12 @@ End Function
 
             objArgs.Row.Attributes("oncontextmenu") = "goContext(this, '" & drw("CorrespondenceID").ToString() & "'); return false;"
 
-            If Not IsDBNull(drw("Subject")) Then lblSubject.Text = drw("Subject")
+            If Not IsDBNull(drw("Subject")) Then lblSubject.Text = HttpUtility.HtmlEncode(CStr(drw("Subject")))
 
             If Not IsDBNull(drw("ActionID")) Then
                 Select Case CInt(drw("ActionID"))
                     Case 2
-                        If Not IsDBNull(drw("FullName")) Then lblFullName.Text = drw("FullName") Else lblFullName.Text = drw("MailFrom")
+                        If Not IsDBNull(drw("FullName")) Then lblFullName.Text = HttpUtility.HtmlEncode(CStr(drw("FullName"))) Else lblFullName.Text = HttpUtility.HtmlEncode(CStr(drw("MailFrom")))
                     Case Else
                         If Not IsDBNull(drw("FullName")) Then
                             lblFullName.Text = drw("FullName")
