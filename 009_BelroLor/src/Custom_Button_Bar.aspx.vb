@@ -79,6 +79,7 @@ Public Class Custom_Button_Bar
             imgButton = FindControl("imgCB" & intProperty.ToString)
             Dim ltrText As System.Web.UI.WebControls.Literal = FindControl("ltCB" & intProperty.ToString)
             ltrButtonCommand = FindControl("ltCBCommand" & intProperty.ToString)
+            If imgButton Is Nothing OrElse ltrText Is Nothing OrElse ltrButtonCommand Is Nothing Then Exit For
 
             If oCustombutton.ImageURL = "" Then
                 imgButton.Visible = False
