@@ -1200,7 +1200,7 @@ Public Class Dashboard
 
         ' set the page mode and heading as appropriate
         Select Case intPageMode
-            ' Each case only hides the panels it doesn't use and never sets one visible. After the
+            ' Each case shows the panel it uses and hides the panels it doesn't use. After the
             ' Select, the chosen mode is written back to hdnPageMode so the next postback keeps
             ' it.
             Case 1
@@ -1208,6 +1208,7 @@ Public Class Dashboard
                 strPageHeading = "My Summary"
 
                 ' make sure globals and queue summary div are invisible
+                divMySummary.Visible = True
                 divGlobalSummary.Visible = False
                 divMyQueueSummary.Visible = False
 
@@ -1216,6 +1217,7 @@ Public Class Dashboard
                 strPageHeading = "Global Summary"
 
                 ' make sure my and queue summary div are invisible
+                divGlobalSummary.Visible = True
                 divMySummary.Visible = False
                 divMyQueueSummary.Visible = False
 
@@ -1227,6 +1229,7 @@ Public Class Dashboard
                 strPageHeading = CStr(oGlobalSettings.SysLabels("SysLabel22")) & " Summary"
 
                 ' make sure my and global summary div are invisible
+                divMyQueueSummary.Visible = True
                 divMySummary.Visible = False
                 divGlobalSummary.Visible = False
 
