@@ -100,6 +100,7 @@ Partial Class Dashboard_ChangeRequest_Load
         strSQL = "SELECT QueueID, QueueName FROM tbl_Queues ORDER BY QueueName"
 
         drQueues = oDB.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
         'Clear the queue list
         Me.lstQueues.Items.Clear()
@@ -125,8 +126,10 @@ Partial Class Dashboard_ChangeRequest_Load
             End If
         End If
 
+        Finally
         drQueues.Close()
         drQueues = Nothing
+        End Try
 
         Set_Queues = True
 
