@@ -164,7 +164,7 @@ Partial Public Class Dashboard_Records
             Case Else
                 blnGetIssues = False
         End Select
-        If blnGetIssues Then
+        If blnGetIssues AndAlso (intRecordTypeID = 1 OrElse intRecordTypeID = 4 OrElse intRecordTypeID = 8) Then
             Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
             Dim ds As DataSet = New DataSet
             Dim dbCommand As System.Data.Common.DbCommand = Nothing
@@ -283,6 +283,10 @@ Partial Public Class Dashboard_Records
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
             tblPager.Visible = False
             dgRecords.Visible = False
+        Else
+            ltSysMsg.Text = ""
+            tblPager.Visible = True
+            dgRecords.Visible = True
         End If
 
         dgRecords.DataBind()
