@@ -290,7 +290,8 @@ Partial Public Class reporting_dashboard
                 ' current date. With a start of 04-01 and an end of 03-31, a date in June 2024
                 ' gives 2024-04-01 to 2025-03-31, and a date in February 2024 gives 2023-04-01
                 ' to 2024-03-31.
-                If Now.Month >= startMonth Then
+                Dim endYearOffset As Integer = If(endMonth < startMonth Or (endMonth = startMonth And endDay < startDay), 1, 0)
+                If Now.Month > startMonth Or (Now.Month = startMonth And Now.Day >= startDay) Then
                     'current fiscal year starts this calendar year 
                     'so this year
                     If position = 0 Then
@@ -298,21 +299,21 @@ Partial Public Class reporting_dashboard
                         ' a separator that CDate accepts in a date.
                         calcDate = CDate(Now.Year & strDelimiter & startMonth.ToString() & strDelimiter & startDay.ToString()) '2021-01-30
                     Else
-                        calcDate = CDate(Now.AddYears(1).Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
+                        calcDate = CDate(Now.AddYears(endYearOffset).Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
                     End If
-                ElseIf Now.Month = startMonth And Now.Day <= endDay Then
+                ElseIf Now.Month = startMonth And Now.Day < startDay Then
                     'current fiscal year start last calendar year 
                     If position = 0 Then
                         calcDate = CDate(Now.AddYears(-1).Year & strDelimiter & startMonth.ToString() & strDelimiter & startDay.ToString())
                     Else
-                        calcDate = CDate(Now.Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
+                        calcDate = CDate(Now.AddYears(endYearOffset - 1).Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
                     End If
                 ElseIf Now.Month < startMonth Then
                     'current fiscal year start last calendar year 
                     If position = 0 Then
                         calcDate = CDate(Now.AddYears(-1).Year & strDelimiter & startMonth.ToString() & strDelimiter & startDay.ToString())
                     Else
-                        calcDate = CDate(Now.Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
+                        calcDate = CDate(Now.AddYears(endYearOffset - 1).Year & strDelimiter & endMonth.ToString() & strDelimiter & endDay.ToString())
                     End If
                 End If
                 ' LASTFISCALYEAR arrives as "THISFISCALYEAR -1", so parameter 1 moves both
