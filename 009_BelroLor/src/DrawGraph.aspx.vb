@@ -87,6 +87,7 @@ Public Class DrawGraph
         Dim intSweepAngle As Integer
 
         Dim objFont As New System.Drawing.Font("Tahoma", 10, Drawing.FontStyle.Bold)
+        Try
 
         For intLoopCounter = 0 To UBound(strSplitQuery)
 
@@ -127,8 +128,11 @@ Public Class DrawGraph
 
         objGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
         objBitmap.Save(Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif)
+        Finally
         objGraphics.Dispose()
         objBitmap.Dispose()
+        objFont.Dispose()
+        End Try
 
     End Sub
 
