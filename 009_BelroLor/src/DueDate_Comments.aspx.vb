@@ -39,7 +39,7 @@ Partial Class DueDate_Comments
 #End Region
 
     ''' <summary>
-    ''' intCallID stays 0 on postback and when callid is missing or not numeric, so the check then
+    ''' intCallID stays 0 when callid is missing or not numeric, so the check then
     ''' runs for CallPID 0.
     ''' </summary>
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
@@ -51,6 +51,9 @@ Partial Class DueDate_Comments
             If IsNumeric(Request.QueryString("callid")) Then                    ' Get the Value from the Query String
                 intCallID = CInt(Request.QueryString("callid"))
             End If
+            ViewState("CallID") = intCallID
+        Else
+            intCallID = CInt(ViewState("CallID"))
         End If
 
         ' Always recheck for children
