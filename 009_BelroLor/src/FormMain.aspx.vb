@@ -56,7 +56,7 @@ Public Class FormMain
             btnApply.Visible = False
 
             ' With dmode 1, the buttons are hidden, the frame takes both columns and Apply is
-            ' shown. Any other number requires an administrator.
+            ' shown. Any other value requires an administrator.
             If IsNumeric(Request.QueryString("dmode")) Then
                 If CInt(Request.QueryString("dmode")) = 1 Then
                     cellButtons.Visible = False
@@ -67,6 +67,8 @@ Public Class FormMain
                         Response.Redirect("../../denied.aspx")
                     End If
                 End If
+            ElseIf Not blnIsAdministrator Then
+                Response.Redirect("../../denied.aspx")
             End If
 
         Else
