@@ -86,7 +86,9 @@ Public Class FormResponses
         Else
 
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then
+                intPageNum = CInt(txtPageNum.Value)
+            End If
 
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)
@@ -95,7 +97,7 @@ Public Class FormResponses
             ' The new page is the current page plus the direction. For example, page 3 with a
             ' direction of 1 gives 4. It is raised to 1, then capped at the page count, so a page
             ' count of 0 gives page 0.
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
             If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
 
