@@ -331,11 +331,13 @@ Public Class FunctionList
                         'compare the searchwithinID to get the fieldname
                         If CType(JoinOperator, Integer) = SearchWithinID1 Then
 
-                            If Criteria1 = "" Then
-                                Criteria1 = fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
-                            Else
-                                Criteria1 &= " Or " & fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
-                            End If
+                            For j = 0 To Count
+                                If Criteria1 = "" Then
+                                    Criteria1 = fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
+                                Else
+                                    Criteria1 &= " Or " & fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
+                                End If
+                            Next
                         End If
 
                     Next
