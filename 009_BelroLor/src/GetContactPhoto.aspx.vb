@@ -53,6 +53,7 @@ Public Class GetContactPhoto
 
         Dim readerImage As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
 
+        Try
         If readerImage.Read Then
             If Not IsDBNull(readerImage("ImageFileName1")) Then
                 strFileName = CType(readerImage("ImageFileName1"), String)
@@ -109,10 +110,13 @@ Public Class GetContactPhoto
                         Dim stmResized As New MemoryStream()
                         bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
                         stmResized.WriteTo(Response.OutputStream)
+                        stmResized.Dispose()
                     Else
                         bmpTmp.Save(Response.OutputStream, img.RawFormat)
                     End If
                     bmpTmp.Dispose()
+                    img.Dispose()
+                    stmBLOBData.Dispose()
 
                 Else
 
@@ -121,9 +125,11 @@ Public Class GetContactPhoto
                 End If
 
             End If
+            Response.End()
         End If
-
+        Finally
         readerImage.Close()
+        End Try
 
         readerImage = Nothing
     End Sub
