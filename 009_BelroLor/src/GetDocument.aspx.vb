@@ -79,12 +79,13 @@ Public Class GetDocument
                 '---------------------------------------------------------------------
                 Load_FileTypes(objFTDataSet)
 
+                Dim dr As SqlClient.SqlDataReader = Nothing
                 Try
 
                     Dim db As New SqlDatabase(strConnect)
                     strSQL = "Select Filename, FileSize, FileObject From tbl_Documents Where DocumentID=" & intDocumentID.ToString()
 
-                    Dim dr As SqlClient.SqlDataReader = CType(db.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
+                    dr = CType(db.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
 
                     If dr.Read() Then
 
@@ -119,6 +120,10 @@ Public Class GetDocument
 
                 Catch ex As Exception
                     Server.Transfer("~/SystemError.aspx")
+                Finally
+                    If dr IsNot Nothing AndAlso Not dr.IsClosed Then
+                        dr.Close()
+                    End If
                 End Try
 
             End If
