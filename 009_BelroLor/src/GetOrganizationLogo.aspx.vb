@@ -52,6 +52,7 @@ Public Class GetOrganizationLogo
 
         Dim readerImage As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
 
+        Try
         If readerImage.Read Then
             If Not IsDBNull(readerImage("LogoFilename")) Then
                 strLogoFileName = CType(readerImage("LogoFilename"), String)
@@ -107,22 +108,32 @@ Public Class GetOrganizationLogo
                     If strContentType = "image/gif" Then
                         Dim stmResized As New MemoryStream()
                         bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
+                        Response.ContentType = "image/png"
                         stmResized.WriteTo(Response.OutputStream)
+                        stmResized.Dispose()
                     Else
-                        bmpTmp.Save(Response.OutputStream, img.RawFormat)
+                        Dim stmOut As New MemoryStream()
+                        bmpTmp.Save(stmOut, img.RawFormat)
+                        stmOut.WriteTo(Response.OutputStream)
+                        stmOut.Dispose()
                     End If
                     bmpTmp.Dispose()
+                    img.Dispose()
+                    stmBLOBData.Dispose()
 
                 Else
 
                     Response.BinaryWrite(CType(LogoData, Byte()))
 
                 End If
+                Response.End()
 
             End If
         End If
 
+        Finally
         readerImage.Close()
+        End Try
 
         readerImage = Nothing
     End Sub
