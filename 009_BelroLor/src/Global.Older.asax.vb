@@ -50,7 +50,8 @@ Public Class [Global]
             Application.Lock()
             Application.Item("sc") = sc
             Application.UnLock()
-        Catch
+        Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
         objGlobalSettings = Nothing
     End Sub
