@@ -24,7 +24,7 @@ Public Class MvcApplication
         BundleConfig.RegisterBundles(BundleTable.Bundles)
 
         oGlobalSettings.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString
-        ' Any failure in here is swallowed. The site still starts, but Application("sc") may be
+        ' Any failure in here is logged. The site still starts, but Application("sc") may be
         ' unset.
         Try
             ' Initialise license keys
@@ -42,7 +42,8 @@ Public Class MvcApplication
             Application("sc") = sc
             Application.UnLock()
 
-        Catch
+        Catch ex As Exception
+            System.Diagnostics.Trace.TraceError(ex.ToString())
         End Try
     End Sub
 
@@ -108,8 +109,8 @@ Public Class MvcApplication
                 db.ExecuteNonQuery(CommandType.Text, strSQL)
                 strSQL = "UPDATE tbl_VCRMOrganization SET RecordLockedBy = 0 WHERE RecordLockedBy = " & CType(Session("HD_USER"), UserDetails).UserID.ToString
                 db.ExecuteNonQuery(CommandType.Text, strSQL)
-                oGlobalSettings = Nothing
             Catch ex As Exception
+                System.Diagnostics.Trace.TraceError(ex.ToString())
             End Try
         End If
     End Sub
