@@ -79,6 +79,7 @@ Public Class HDKeys
         Select Case intKeyLevel
             Case 1
                 Do While dbReader.Read
+                    strDescription = ""
                     If Not IsDBNull(dbReader("PrimaryKey")) Then
                         strDescription = dbReader("PrimaryKey")
                         strDescription = XMLSafe(strDescription)
@@ -91,6 +92,7 @@ Public Class HDKeys
 
             Case 2
                 Do While dbReader.Read
+                    strDescription = ""
                     If Not IsDBNull(dbReader("SecondaryKey")) Then
                         strDescription = dbReader("SecondaryKey")
                         strDescription = XMLSafe(strDescription)
@@ -103,6 +105,7 @@ Public Class HDKeys
 
             Case 3
                 Do While dbReader.Read
+                    strDescription = ""
                     If Not IsDBNull(dbReader("TertiaryKey")) Then
                         strDescription = dbReader("TertiaryKey")
                         strDescription = XMLSafe(strDescription)
