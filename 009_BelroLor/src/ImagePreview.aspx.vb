@@ -75,6 +75,7 @@ Public Class ImagePreview
 
         strSQL = "Select ImageID, ImageName, ImageFile, ImageWidth, ImageHeight, ImageSize, LastWidth, LastHeight From tbl_Images Where ImageID = " & ImageID
         rdr1 = db1.ExecuteReader(CommandType.Text, strSQL)
+        Try
         ' If no row matches the ID, the controls are left unset.
         If rdr1.Read() = True Then
             If IsDBNull(rdr1!ImageName) = False Then
@@ -135,9 +136,9 @@ Public Class ImagePreview
                 Dim imageBytes As Byte() = DirectCast(bytes_Image, Byte())
 
                 Dim ms As New MemoryStream()
-                ' Only the first ImageSize bytes are copied, so ImageSize must match the stored
-                ' file length. If ImageSize is null it stays 0 and nothing is copied.
-                ms.Write(imageBytes, 0, ImageSize)
+                ' The whole stored file is copied, then the stream is rewound for reading.
+                ms.Write(imageBytes, 0, imageBytes.Length)
+                ms.Position = 0
                 Dim format As System.Drawing.Imaging.ImageFormat
                 Using bmp As New System.Drawing.Bitmap(ms)
                     format = bmp.RawFormat
@@ -158,8 +159,10 @@ Public Class ImagePreview
 
             End If
         End If
-        rdr1.Close()
-        rdr1 = Nothing
+        Finally
+            rdr1.Close()
+            rdr1 = Nothing
+        End Try
 
     End Sub
 
