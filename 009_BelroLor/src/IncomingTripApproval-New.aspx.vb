@@ -141,11 +141,11 @@ Partial Class JourneyManagementTrips
             'Determine the required pagenum.
             intPageNum = intPageNum + intDirection
 
-            'Don't let the new pagenum go below 1.
-            If intPageNum < 1 Then intPageNum = 1
-
             'Don't let the new pagenum go higher than the total number of pages.
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
+
+            'Don't let the new pagenum go below 1.
+            If intPageNum < 1 Then intPageNum = 1
 
         End If
 
