@@ -55,12 +55,12 @@ Public Class IxvadorAssetmain
         Page.DataBind()
 
         ' *** Load Asset Status List ***
-        Call Set_AssetStatus(0)
+        If Not Page.IsPostBack Then Call Set_AssetStatus(0)
 
     End Sub
 
     ''' <summary>
-    ''' Refills the status list on every load, postbacks included, after Page.DataBind. A nonzero
+    ''' Fills the status list on first load, after Page.DataBind. A nonzero
     ''' intListValue selects the matching item; an unknown value leaves the selection unchanged.
     ''' </summary>
     Public Function Set_AssetStatus(ByVal intListValue As Integer) As Boolean
