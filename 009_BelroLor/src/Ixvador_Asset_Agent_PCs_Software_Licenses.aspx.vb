@@ -97,7 +97,7 @@ Public Class IxvadorAsset_Agent_PC_Software_Licenses
             If intPageNum < 1 Then intPageNum = 1
             ' The lower bound is applied first, then the upper bound from the previous render's
             ' page count.
-            If intPageNum > intMaxPages Then intPageNum = intMaxPages
+            If intMaxPages > 0 AndAlso intPageNum > intMaxPages Then intPageNum = intMaxPages
 
         End If
 
