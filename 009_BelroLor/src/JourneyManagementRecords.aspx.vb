@@ -127,11 +127,11 @@ Public Class JourneyManagementRecords : Inherits System.Web.UI.Page
             End If
 
             ' The direction is -1, 0 or +1 from the pager buttons. The result is clamped to the
-            ' last known page count. When that count is 0, the page ends as 0.
+            ' last known page count. When that count is 0, the page ends as 1.
             intPageNum = intPageNum + intDirection
 
-            If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
+            If intPageNum < 1 Then intPageNum = 1
 
         End If
 
@@ -190,6 +190,9 @@ Public Class JourneyManagementRecords : Inherits System.Web.UI.Page
             intPageNum = 0
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
             dgRecords.Visible = False
+        Else
+            ltSysMsg.Text = String.Empty
+            dgRecords.Visible = True
         End If
 
         lblPageNum.Text = intPageNum.ToString
@@ -422,7 +425,7 @@ Public Class JourneyManagementRecords : Inherits System.Web.UI.Page
                                 ' In minutes mode, an alert is reached when fewer minutes than the
                                 ' threshold remain before the due date. For example, due in 30
                                 ' minutes with a threshold of 60 means the alert is reached.
-                                If DateDiff(DateInterval.Minute, DateTime.Now, dtDueDate) >= intThreshold Then
+                                If IsDBNull(DataItem.Item("DueDate")) OrElse DateDiff(DateInterval.Minute, DateTime.Now, dtDueDate) >= intThreshold Then
 
                                     '//No Action - Alert Threshold Has Not Been Reached
 
@@ -480,7 +483,7 @@ Public Class JourneyManagementRecords : Inherits System.Web.UI.Page
             End If
 
             '//Add Overdue Prefix To Text If Overdue
-            If DateDiff(DateInterval.Minute, DateTime.Now, dtDueDate) < 0 And Not intStatusID = 3 And Not intStatusID = 5 And Not intStatusID = 6 Then
+            If Not IsDBNull(DataItem.Item("DueDate")) AndAlso DateDiff(DateInterval.Minute, DateTime.Now, dtDueDate) < 0 And Not intStatusID = 3 And Not intStatusID = 5 And Not intStatusID = 6 Then
                 ' oLabel still refers to the DueDate label found earlier. Statuses 3, 5 and 6 are
                 ' never marked overdue.
                 oLabel.Text = strDueDate & "<br /><b><font color=""#FF0000"">Overdue</font></b>"
