@@ -92,6 +92,14 @@ Public Class ManageContactOrganization
             If hdnOrganizationID.Value <> "" Then guidOrganizationID = New Guid(hdnOrganizationID.Value)
             If hdnAddressID.Value <> "" Then guidAddressID = New Guid(hdnAddressID.Value)
             If IsNumeric(hdnSave.Value) Then
+                hdnReadonly.Value = ""
+                If CInt(hdnOrganizationNumber.Value) > 0 Then
+                    If Not CheckValidContact() Then Response.Redirect("crm_denied.aspx")
+                    If StoredRecordIsPrivate() AndAlso Not objSecurityProfile.CanViewPrivate Then Response.Redirect("crm_denied.aspx")
+                    hdnGroupOwnerIDList.Value = objSecurityProfile.GetCRMRecordSecurityProfiles(2, guidContactID)
+                End If
+                SecurityChecking()
+                CheckRecordLocked()
                 If hdnReadonly.Value <> "1" Then
                     ' Update Address Info (If Changed)
                     Save_AddressDetails()
@@ -202,6 +210,21 @@ Public Class ManageContactOrganization
             End If
         End If
     End Sub
+    Private Function StoredRecordIsPrivate() As Boolean
+        Dim objStoredBusiness As New BusinessDetails
+        objStoredBusiness.ConnectionString = strConnect
+        objStoredBusiness.ContactID = guidContactID
+        objStoredBusiness.OrganizationNumber = CInt(hdnOrganizationNumber.Value)
+        objStoredBusiness.GetContactOrganization()
+        If objStoredBusiness.AddressID = Guid.Empty Then Return False
+        Dim objStoredAddress As New AddressDetails
+        objStoredAddress.ConnectionString = strConnect
+        objStoredAddress.ParentID = guidContactID
+        objStoredAddress.ParentTypeID = 2
+        objStoredAddress.AddressID = objStoredBusiness.AddressID
+        objStoredAddress.Get_AddressDetails()
+        Return objStoredAddress.IsPrivate
+    End Function
     Public Function CheckValidContact() As Boolean
         CheckValidContact = False
 
