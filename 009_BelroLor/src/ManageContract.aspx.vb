@@ -74,7 +74,26 @@ Public Class ManageContract
             Call CheckRecordLocked()
 
         Else
-            Call Save_ContractDetails()
+            hdnReadonly.Value = "0"
+            Dim objStoredContract As New ContractDetails
+            objStoredContract.ConnectionString = strConnect
+            objStoredContract.ContractID = hdnContractID.Value
+            If objStoredContract.Get_ContractDetails(1) = True Then
+                Dim strOwnerGroups As String = ""
+                If Not objStoredContract.OrganizationID.Equals(Guid.Empty) Then
+                    strOwnerGroups = objSecurityProfile.GetCRMRecordSecurityProfiles(1, objStoredContract.OrganizationID)
+                ElseIf Not objStoredContract.ContactID.Equals(Guid.Empty) Then
+                    strOwnerGroups = objSecurityProfile.GetCRMRecordSecurityProfiles(2, objStoredContract.ContactID)
+                End If
+                If objSecurityProfile.UserInSecurityGroup(strOwnerGroups) = False OrElse objSecurityProfile.CanViewContracts = False OrElse objSecurityProfile.CanEditContracts = False Then hdnReadonly.Value = "1"
+            Else
+                If objSecurityProfile.UserInSecurityGroup(objSecurityProfile.UserHasSecurityGroup()) = False OrElse objSecurityProfile.CanEditRecords = False Then hdnReadonly.Value = "1"
+            End If
+            objStoredContract = Nothing
+            Call CheckRecordLocked()
+            If hdnReadonly.Value <> "1" Then
+                Call Save_ContractDetails()
+            End If
             If hdnSave.Value = "2" Then
                 Response.Redirect("close.htm")
             End If
@@ -211,8 +230,12 @@ Public Class ManageContract
 
         objContractDetails.ContractID = hdnContractID.Value
         objContractDetails.ContractTitle = txtContractTitle.Value
-        objContractDetails.ContactID = New Guid(selContact.Items(selContact.SelectedIndex).Value)
-        hdnContactID.Value = selContact.Items(selContact.SelectedIndex).Value
+        If selContact.Items(selContact.SelectedIndex).Value = "0" Then
+            objContractDetails.ContactID = Guid.Empty
+        Else
+            objContractDetails.ContactID = New Guid(selContact.Items(selContact.SelectedIndex).Value)
+        End If
+        hdnContactID.Value = objContractDetails.ContactID.ToString
         objContractDetails.OrganizationID = New Guid(selOrganization.Items(selOrganization.SelectedIndex).Value)
         hdnOrganizationID.Value = selOrganization.Items(selOrganization.SelectedIndex).Value
         If IsNumeric(hdnOwnerID.Value) Then
@@ -300,14 +323,17 @@ Public Class ManageContract
         db.AddInParameter(cmd, "@RecordID", DbType.String, strRecordID)
         Dim dr As SqlDataReader = db.ExecuteReader(cmd)
 
-        While dr.Read
-            selContact.Items.Add(New ListItem(CType(dr("FullName"), String), CType(dr("ContactID"), Guid).ToString))
-            If hdnContactID.Value = CType(dr("ContactID"), Guid).ToString Then
-                selContact.Items(intCount).Selected = True
-            End If
-            intCount += 1
-        End While
-        dr.Close()
+        Try
+            While dr.Read
+                selContact.Items.Add(New ListItem(CType(dr("FullName"), String), CType(dr("ContactID"), Guid).ToString))
+                If hdnContactID.Value = CType(dr("ContactID"), Guid).ToString Then
+                    selContact.Items(intCount).Selected = True
+                End If
+                intCount += 1
+            End While
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         selContact.Items.Insert(0, New ListItem("{ Select Below }", "0"))
@@ -320,7 +346,7 @@ Public Class ManageContract
         selOrganization.Items.Clear()
         strSQL = "SELECT DISTINCT tbl_VCRMOrganization.OrganizationID, tbl_VCRMOrganization.Name1 FROM tbl_VCRMOrganization INNER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.OrganizationID = tbl_VCRMOrganization.OrganizationID "
         Dim strRecordID As String
-        If hdnContactID.Value <> "" Then
+        If hdnContactID.Value <> "" AndAlso hdnContactID.Value <> Guid.Empty.ToString Then
             strSQL &= "WHERE tbl_VCRMContactOrganization.ContactID = @RecordID"
             strRecordID = hdnContactID.Value
         Else
@@ -335,14 +361,17 @@ Public Class ManageContract
         db.AddInParameter(cmd, "@RecordID", DbType.String, strRecordID)
         Dim dr As SqlDataReader = db.ExecuteReader(cmd)
 
-        While dr.Read
-            selOrganization.Items.Add(New ListItem(CType(dr("Name1"), String), CType(dr("OrganizationID"), Guid).ToString))
-            If hdnOrganizationID.Value = CType(dr("OrganizationID"), Guid).ToString Then
-                selOrganization.Items(intCount).Selected = True
-            End If
-            intCount += 1
-        End While
-        dr.Close()
+        Try
+            While dr.Read
+                selOrganization.Items.Add(New ListItem(CType(dr("Name1"), String), CType(dr("OrganizationID"), Guid).ToString))
+                If hdnOrganizationID.Value = CType(dr("OrganizationID"), Guid).ToString Then
+                    selOrganization.Items(intCount).Selected = True
+                End If
+                intCount += 1
+            End While
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         selOrganization.Items.Insert(0, New ListItem("{ Select Below }", "0"))
