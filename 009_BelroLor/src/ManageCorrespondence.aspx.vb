@@ -132,10 +132,14 @@ Partial Class ManageCorrespondence
             ' Every postback is handled as a save. A numeric hdnTemplateID, including -99, routes
             ' to the template save, so correspondence pages must keep it non-numeric.
             If IsNumeric(hdnTemplateID.Value) = True Then
+                blnIsNew = True
+                CheckSecurityProfile()
                 SaveTemplateDetails()
             Else
                 'Save correspondence
                 If CInt(hdnReadonly.Value) <> 1 Then
+                    blnIsNew = True
+                    CheckSecurityProfile()
                     ' Existing correspondence opened by CorrespondenceID sets hdnReadonly to 1, so
                     ' its postbacks save nothing.
                     SaveCorrespondence()
@@ -209,8 +213,8 @@ Partial Class ManageCorrespondence
     ''' <summary>
     ''' With an owner group list, the user must belong to it and then needs view rights for existing
     ''' records or edit rights for new ones. Without a list, the user's own group is used and edit
-    ''' rights are always required. Every failure redirects with errorid 1002. This runs only on the
-    ''' first load of a correspondence page; template pages and postbacks don't reach it.
+    ''' rights are always required. Every failure redirects with errorid 1002. This runs on the first
+    ''' load of a correspondence page and before each postback save; template first loads don't reach it.
     ''' </summary>
     Sub CheckSecurityProfile()
 
@@ -388,7 +392,7 @@ Partial Class ManageCorrespondence
 
             'Read record
             If cmd.Read Then
-                strEmail = cmd("EmailAddress1")
+                If IsDBNull(cmd("EmailAddress1")) = False Then strEmail = cmd("EmailAddress1")
                 If IsDBNull(cmd("PrimaryContactID")) = False Then hdnContactID.Value = CType(cmd("PrimaryContactID"), Guid).ToString
             End If
 
@@ -642,10 +646,10 @@ Partial Class ManageCorrespondence
             ' A bracketed entry names a distribution target. For "Sales [12]", "[" is at 7, so
             ' intStart is 8; "]" is at 10, giving a Mid length of 2 and the text "12". A number
             ' selects distribution group members; any other text is taken as an OrganizationID.
-            ' Without a closing "]" the length is negative and Mid throws ArgumentException.
-            If intStart > 0 Then
+            ' An entry without a closing "]" after the "[" is handled as a plain address.
+            If intStart > 0 AndAlso InStr(intStart, strEmailAddress, "]", CompareMethod.Text) > 0 Then
                 intStart += 1
-                intEnd = InStr(strEmailAddress, "]", CompareMethod.Text)
+                intEnd = InStr(intStart, strEmailAddress, "]", CompareMethod.Text)
                 strDistGroupID = Mid(strEmailAddress, intStart, (intEnd - intStart))
 
                 'If strDistGroupID is a number, send to distribution group
@@ -717,8 +721,8 @@ Partial Class ManageCorrespondence
                         objCorrespondence.UpdateGUID = hdnUpdateGuid.Value
                         ' The subject and body are merged per recipient, so tags resolve to that
                         ' recipient's contact and organization.
-                        objCorrespondence.Subject = ParseCRMTags(txtSubject.Value, hdnContactID.Value, hdnOrganizationID.Value)
-                        objCorrespondence.Message = ParseCRMTags(txtHTMLDocument.Value, hdnContactID.Value, hdnOrganizationID.Value)
+                        objCorrespondence.Subject = ParseCRMTags(txtSubject.Value, hdnContactID.Value, objCorrespondence.OrganizationID.ToString)
+                        objCorrespondence.Message = ParseCRMTags(txtHTMLDocument.Value, hdnContactID.Value, objCorrespondence.OrganizationID.ToString)
                         objCorrespondence.SetCorrepondenceDetails()
 
                         'Preset fields
@@ -936,15 +940,14 @@ Partial Class ManageCorrespondence
         Dim intTemplateID As Integer = 0
         If IsNumeric(hdnTemplateID.Value) = True Then intTemplateID = CInt(hdnTemplateID.Value)
 
-        ' Source precedence: an existing correspondence reads the permanent rows for its ID and
-        ' this UpdateGUID. A new template (-99) reads this session's uncommitted template rows,
+        ' Source precedence: an existing correspondence reads the permanent rows for its ID.
+        ' A new template (-99) reads this session's uncommitted template rows,
         ' and a saved template reads all its rows. Otherwise the temp table for this UpdateGUID is
         ' read. Both parameters are always added, even when the chosen query uses one or none.
         If hdnUpdateGuid.Value <> "" And hdnCorrespondenceID.Value <> "" Then
             strSQL = "SELECT FileName " _
                    & "FROM tbl_VCRMCorrespondenceAttachments " _
                    & " WHERE CorrespondenceID = @CorrespondenceID " _
-                   & " AND UpdateGUID = @UpdateGUID " _
                    & "ORDER BY ABS(SeqNum)"
         ElseIf intTemplateID <> 0 Then
             If intTemplateID = -99 Then
@@ -1031,15 +1034,16 @@ Partial Class ManageCorrespondence
         Dim dbCmd As DbCommand
 
         If DeleteAll = True Then
-            ' This runs on each first load. Rows in both tables whose DateEntered is more than 14
-            ' days back are removed, whatever their UpdateGUID. DATEDIFF(DAY) counts date
+            ' This runs on each first load. Temp rows, and template rows not yet committed
+            ' (negative SeqNum), whose DateEntered is more than 14 days back are removed,
+            ' whatever their UpdateGUID. DATEDIFF(DAY) counts date
             ' boundaries crossed, so a row entered 15 calendar days ago qualifies.
             strSQL = "DELETE FROM tbl_VCRMCorrespondenceAttachmentTemp " _
                    & "WHERE DATEDIFF(DAY, DateEntered, GETDATE()) > 14"
             DB.ExecuteNonQuery(CommandType.Text, strSQL)
 
             strSQL = "DELETE FROM tbl_VCRMTemplateAttachments " _
-                   & "WHERE DATEDIFF(DAY, DateEntered, GETDATE()) > 14"
+                   & "WHERE SeqNum < 0 AND DATEDIFF(DAY, DateEntered, GETDATE()) > 14"
             DB.ExecuteNonQuery(CommandType.Text, strSQL)
         Else
             ' Only rows with a negative SeqNum for this UpdateGUID are removed here. Rows with
