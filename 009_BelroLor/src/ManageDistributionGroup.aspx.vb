@@ -102,16 +102,16 @@ Public Class ManageDistributionGroup
         Dim strMemberList As String = String.Empty
 
 
-        ' Only contacts with an address row where AddressNumber is 1 and ParentTypeID is 2 are
-        ' returned.
+        ' Address data comes from the row where AddressNumber is 1 and ParentTypeID is 2, when
+        ' one exists.
         strSQL = "SELECT C.ContactID, " &
                 "(CASE WHEN MiddleName = '' OR MiddleName IS NULL THEN CONVERT(nvarchar(255), FirstName + ' ' + LastName) " &
                 "ELSE CONVERT(nvarchar(255), FirstName + ' ' + MiddleName + ' ' + LastName) END) As FullName, " &
                 "EmailAddress1, DG.DistributionGroup, DG.DistributionGroupID " &
                 "FROM tbl_VCRMDistributionGroups DG " &
                 "LEFT OUTER JOIN tbl_VCRMDistributionGroupMembers DGM ON DGM.DistributionGroupID = DG.DistributionGroupID " &
-                "INNER JOIN tbl_VCRMContact C ON C.ContactID = DGM.ContactID " &
-                "INNER JOIN tbl_VCRMAddresses A ON A.AddressNumber = 1 AND A.ParentTypeID = 2 AND A.ParentID = C.ContactID " &
+                "LEFT OUTER JOIN tbl_VCRMContact C ON C.ContactID = DGM.ContactID " &
+                "LEFT OUTER JOIN tbl_VCRMAddresses A ON A.AddressNumber = 1 AND A.ParentTypeID = 2 AND A.ParentID = C.ContactID " &
                 "WHERE DG.DistributionGroupID = @DistributionGroupID"
         Dim strOrdered As String = String.Empty
         Dim dsGroup As New DataSet
@@ -129,7 +129,9 @@ Public Class ManageDistributionGroup
             For intCounter = 0 To dsGroup.Tables(0).Rows.Count - 1
                 ' The IDs are joined with ";" after each one, e.g. "a;b;", and the trailing
                 ' separator is cut below to give "a;b".
-                strMemberList &= CType(dsGroup.Tables(0).Rows(intCounter)("ContactID"), Guid).ToString & ";"
+                If Not IsDBNull(dsGroup.Tables(0).Rows(intCounter)("ContactID")) Then
+                    strMemberList &= CType(dsGroup.Tables(0).Rows(intCounter)("ContactID"), Guid).ToString & ";"
+                End If
             Next
         End If
 
@@ -140,6 +142,7 @@ Public Class ManageDistributionGroup
         End If
 
         ' Binding happens later, in Page.DataBind in Page_Load.
+        dsGroup.Tables(0).DefaultView.RowFilter = "ContactID IS NOT NULL"
         gvGroupMembers.DataSource = dsGroup.Tables(0).DefaultView
         dsGroup.Dispose()
         dsGroup = Nothing
