@@ -41,6 +41,7 @@ Public Class ManageItem
         Dim db As Database = New SqlDatabase(strConnect)
         strSelect = "SELECT Quantity, Code, Description, UnitCost, PriceModifier, TaxRate, UnitPrice FROM tbl_VCRMQuoteItems WHERE QuoteID=" & hdnQuoteID.Value & " AND QuoteItemID=" & hdnQuoteItemID.Value
         drQuoteItem = db.ExecuteReader(CommandType.Text, strSelect)
+        Try
         While drQuoteItem.Read
             txtQuantity.Value = CInt(drQuoteItem("Quantity")).ToString
             txtCode.Value = CStr(drQuoteItem("Code"))
@@ -50,7 +51,9 @@ Public Class ManageItem
             txtTaxRate.Value = FormatNumber(CDbl(drQuoteItem("TaxRate")), 2)
             txtUnitPrice.Value = FormatNumber(CDbl(drQuoteItem("UnitPrice")), 2)
         End While
+        Finally
         drQuoteItem.Close()
+        End Try
         drQuoteItem = Nothing
     End Sub
     Protected Sub btnUpdate_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
