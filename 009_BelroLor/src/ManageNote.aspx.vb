@@ -178,7 +178,10 @@ Public Class ManageNote
             Else
 
                 'User Is In Security Group, Lets Check Permissions
-                If Not objSecurityProfile.UserInSecurityGroup(strGroupOwnerID) Then
+                ' A record with no owner groups belongs to the default profile, as on its own page.
+                Dim strOwnerIDList As String = hdnGroupOwnerIDList.Value
+                If strOwnerIDList = "" Or strOwnerIDList = "0" Then strOwnerIDList = CStr(oGlobalSettings.DefaultCRMSecurityProfileID)
+                If Not objSecurityProfile.UserInSecurityGroup(strOwnerIDList) Then
                     'We're dealing with a record that is in a team we aren't a part of.
                     Response.Redirect("crm_denied.aspx?errorid=1002")
                     Exit Sub
