@@ -171,6 +171,7 @@ Public Class ManageOrganization
                 End If
                 intCounter = intCounter + 1
             Loop
+            objDataReader.Close()
         End If
 
         'Add spacer and non-clickable tab
@@ -242,7 +243,7 @@ Public Class ManageOrganization
             If oGlobalSettings.UserAccessAudit = True Then
                 'Record when the user accessed this record.
                 Dim strObjectData As String = String.Empty
-                strObjectData = "velveRex " & oGlobalSettings.SysLabels("101") & " Viewing" & vbCr & "OrganizationID: " & objOrganizationDetails.OrganizationID.ToString & vbCr & "Name 1: " & objOrganizationDetails.Name1 & vbCr & "Name 2: " & objOrganizationDetails.Name2 & vbCr & "Primary Contact: " & objOrganizationDetails.PrimaryContact & vbCr
+                strObjectData = "velveRex " & oGlobalSettings.SysLabels("SysLabel101") & " Viewing" & vbCr & "OrganizationID: " & objOrganizationDetails.OrganizationID.ToString & vbCr & "Name 1: " & objOrganizationDetails.Name1 & vbCr & "Name 2: " & objOrganizationDetails.Name2 & vbCr & "Primary Contact: " & objOrganizationDetails.PrimaryContact & vbCr
                 objSecurityCheck.SetUserAccessAudit(objSecurityCheck.UserID, -1, 10, 0, 0, strObjectData)
             End If
 
@@ -281,7 +282,7 @@ Public Class ManageOrganization
                 If oGlobalSettings.UserAccessAudit = True Then
                     'Record when the user accessed this record.
                     Dim strObjectData As String = String.Empty
-                    strObjectData = "velveRex " & oGlobalSettings.SysLabels("101") & " Saved" & vbCr & "OrganizationID: " & objOrganizationDetails.OrganizationID.ToString & vbCr & "Name 1: " & objOrganizationDetails.Name1 & vbCr & "Name 2: " & objOrganizationDetails.Name2 & vbCr & "Primary Contact: " & objOrganizationDetails.PrimaryContact & vbCr
+                    strObjectData = "velveRex " & oGlobalSettings.SysLabels("SysLabel101") & " Saved" & vbCr & "OrganizationID: " & objOrganizationDetails.OrganizationID.ToString & vbCr & "Name 1: " & objOrganizationDetails.Name1 & vbCr & "Name 2: " & objOrganizationDetails.Name2 & vbCr & "Primary Contact: " & objOrganizationDetails.PrimaryContact & vbCr
                     objSecurityCheck.SetUserAccessAudit(objSecurityCheck.UserID, -1, 10, 0, 0, strObjectData)
                 End If
 
@@ -443,10 +444,10 @@ Public Class ManageOrganization
         objAddressDetails.IsMailingAddress = True
         objAddressDetails.Get_AddressDetails()
         strSQL = "Select CorrespondenceID From tbl_VCRMCorrespondence WHERE (OrganizationID = @OrganizationID)" & _
-        " OR (MailFrom LIKE '%" & Replace(objAddressDetails.EmailAddress1, "'", "''") & "%') OR (MailFrom LIKE '%" & Replace(objAddressDetails.EmailAddress2, "'", "''") & "%') OR (MailFrom LIKE '%" & Replace(objAddressDetails.EmailAddress3, "'", "''") & "%')" & _
-        " OR (MailTo LIKE '%" & Replace(objAddressDetails.EmailAddress1, "'", "''") & "%') OR (MailTo LIKE '%" & Replace(objAddressDetails.EmailAddress2, "'", "''") & "%') OR (MailTo LIKE '%" & Replace(objAddressDetails.EmailAddress3, "'", "''") & "%')" & _
-        " OR (MailCc LIKE '%" & Replace(objAddressDetails.EmailAddress1, "'", "''") & "%') OR (MailCc LIKE '%" & Replace(objAddressDetails.EmailAddress2, "'", "''") & "%') OR (MailCc LIKE '%" & Replace(objAddressDetails.EmailAddress3, "'", "''") & "%')" & _
-        " OR (MailBcc LIKE '%" & Replace(objAddressDetails.EmailAddress1, "'", "''") & "%') OR (MailBcc LIKE '%" & Replace(objAddressDetails.EmailAddress2, "'", "''") & "%') OR (MailBcc LIKE '%" & Replace(objAddressDetails.EmailAddress3, "'", "''") & "%')"
+        EmailLikeClause("MailFrom", objAddressDetails.EmailAddress1) & EmailLikeClause("MailFrom", objAddressDetails.EmailAddress2) & EmailLikeClause("MailFrom", objAddressDetails.EmailAddress3) & _
+        EmailLikeClause("MailTo", objAddressDetails.EmailAddress1) & EmailLikeClause("MailTo", objAddressDetails.EmailAddress2) & EmailLikeClause("MailTo", objAddressDetails.EmailAddress3) & _
+        EmailLikeClause("MailCc", objAddressDetails.EmailAddress1) & EmailLikeClause("MailCc", objAddressDetails.EmailAddress2) & EmailLikeClause("MailCc", objAddressDetails.EmailAddress3) & _
+        EmailLikeClause("MailBcc", objAddressDetails.EmailAddress1) & EmailLikeClause("MailBcc", objAddressDetails.EmailAddress2) & EmailLikeClause("MailBcc", objAddressDetails.EmailAddress3)
         dbCommandWrapper = objSqlConnection.GetSqlStringCommand(strSQL)
         objSqlConnection.AddInParameter(dbCommandWrapper, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
         objDataReader = objSqlConnection.ExecuteReader(dbCommandWrapper)
@@ -506,6 +507,12 @@ Public Class ManageOrganization
         objSqlConnection.AddInParameter(dbCommandWrapper, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
         gvDocuments.DataSource = objSqlConnection.ExecuteDataSet(dbCommandWrapper)
     End Sub
+
+    Private Function EmailLikeClause(ByVal strColumn As String, ByVal strEmail As String) As String
+        'Builds an OR LIKE condition for the column, or nothing when the address is blank
+        If strEmail = "" Then Return ""
+        Return " OR (" & strColumn & " LIKE '%" & Replace(strEmail, "'", "''") & "%')"
+    End Function
 
     Sub CheckSecurityProfile()
         'If an organization ID is available then the record can be edited
@@ -946,7 +953,11 @@ Public Class ManageOrganization
         objAcctDetail.BusinessNumber = txtBusinessNo.Value
         objAcctDetail.AccountStatusID = CInt(selAccountStatus.Items(selAccountStatus.SelectedIndex).Value)
         objAcctDetail.CreditTermID = CInt(selCreditTerms.Items(selCreditTerms.SelectedIndex).Value)
-        objAcctDetail.CreditLimit = CDbl(Replace(txtCreditLimit.Value, "$", ""))
+        If Trim(txtCreditLimit.Value) = "" Then
+            objAcctDetail.CreditLimit = 0
+        Else
+            objAcctDetail.CreditLimit = Double.Parse(Replace(txtCreditLimit.Value, "$", ""), System.Globalization.NumberStyles.Currency)
+        End If
         objAcctDetail.Discount = CInt(selDiscount.Items(selDiscount.SelectedIndex).Value)
 
         objAcctDetail.TaxCodeID = CInt(selTaxCode.Items(selTaxCode.SelectedIndex).Value)
@@ -1362,7 +1373,7 @@ Public Class ManageOrganization
             Select Case contentType
                 Case "image/gif", "image/pjpeg", "image/jpeg", "image/png", "image/x-png"
                     length = UploadedFile.ContentLength
-                    ReDim byImageContent(length)
+                    ReDim byImageContent(length - 1)
                     fileName = UploadedFile.FileName
                     intLen = Len(fileName)
                     intPos = InStrRev(fileName, "\")
@@ -1372,13 +1383,15 @@ Public Class ManageOrganization
 
                     Try
                         fileStream.Position = 0
-                        Dim objTexture As System.Drawing.Image = System.Drawing.Image.FromStream(fileStream)
+                        Using objTexture As System.Drawing.Image = System.Drawing.Image.FromStream(fileStream)
 
-                        intImageWidth = objTexture.Width
-                        intImageHeight = objTexture.Height
+                            intImageWidth = objTexture.Width
+                            intImageHeight = objTexture.Height
+                        End Using
 
                     Catch objException As Exception
                         Response.Write(objException.Message)
+                        Continue For
                     End Try
 
                     Dim dbCommandWrapper As DbCommand
