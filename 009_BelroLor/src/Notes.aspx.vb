@@ -96,6 +96,10 @@ Partial Public Class Notes
             End If
 
             Show_Notes_ByPage(intSortBy)
+            If intTotalRecords > 0 AndAlso intPageNum > Math.Ceiling(intTotalRecords / intCRMPageSize) Then
+                intPageNum = Math.Ceiling(intTotalRecords / intCRMPageSize)
+                Show_Notes_ByPage(intSortBy)
+            End If
 
         End If
 
