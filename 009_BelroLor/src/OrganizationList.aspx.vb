@@ -618,7 +618,7 @@ Partial Public Class OrganizationList
             hdnOrganizationID.Value = drvDataRow("OrganizationID").ToString
 
             If Not IsDBNull(drvDataRow("Name1")) Then
-                lblOrganization.Text = CStr(drvDataRow("Name1"))
+                lblOrganization.Text = Server.HtmlEncode(CStr(drvDataRow("Name1")))
             Else
                 lblOrganization.Text = ""
             End If
@@ -627,18 +627,18 @@ Partial Public Class OrganizationList
                 strTelephone = CStr(drvDataRow("Telephone1"))
                 If Not String.IsNullOrEmpty(strTelephone) And AppConfiguration.Enable3CXIntegration Then
                     lblTelephone.Text = "<img title=""click to dial"" src=""../../images/makecall.png"" hspace=""4"" vspace=""0"" border=""0"" style=""cursor:pointer"" " _
-                        & "onclick=""javascript:void(window.open('../../phone_dialer.aspx?telephone=" & strTelephone & "', 'PhoneDialer', 'width=400,height=320,left=100,top=100'))""/>" _
-                        & strTelephone
+                        & "onclick=""javascript:void(window.open('../../phone_dialer.aspx?telephone=" & Replace(Server.UrlEncode(strTelephone), "'", "%27") & "', 'PhoneDialer', 'width=400,height=320,left=100,top=100'))""/>" _
+                        & Server.HtmlEncode(strTelephone)
 
                 Else
-                    lblTelephone.Text = strTelephone
+                    lblTelephone.Text = Server.HtmlEncode(strTelephone)
                 End If
             Else
                 lblTelephone.Text = strTelephone
             End If
 
             If Not IsDBNull(drvDataRow("Fax1")) Then
-                lblFax.Text = CStr(drvDataRow("Fax1"))
+                lblFax.Text = Server.HtmlEncode(CStr(drvDataRow("Fax1")))
             Else
                 lblFax.Text = ""
             End If
@@ -656,7 +656,7 @@ Partial Public Class OrganizationList
                 strWebSite = CStr(drvDataRow("WebSiteURL"))
                 strWebSiteDisp = strWebSite
                 If strWebSite <> "" Then
-                    If InStr(strWebSite, "http://") = 0 Then
+                    If InStr(strWebSite, "http://") = 0 AndAlso InStr(strWebSite, "https://") = 0 Then
                         strWebSite = "http://" & CStr(drvDataRow("WebSiteURL"))
                     End If
                 End If
@@ -680,7 +680,7 @@ Partial Public Class OrganizationList
                 Dim PrimaryContactId As Guid = drvDataRow("PrimaryContactID")
                 If Not PrimaryContactId.Equals(Guid.Empty) Then
                     If Not IsDBNull(drvDataRow("PrimaryContact")) Then
-                        lblPrimaryContact.Text = CStr(drvDataRow("PrimaryContact"))
+                        lblPrimaryContact.Text = Server.HtmlEncode(CStr(drvDataRow("PrimaryContact")))
                     End If
                 End If
             End If
