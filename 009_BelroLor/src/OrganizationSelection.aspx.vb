@@ -98,6 +98,7 @@ Public Class OrganizationSelection
             db.AddInParameter(cmd, "@ContactID", DbType.String, ContactID)
         End If
         objResults = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
 
         While objResults.Read
             ' CStr throws on a DBNull name.
@@ -105,7 +106,9 @@ Public Class OrganizationSelection
             strOrg = objResults("OrganizationID").ToString
             selOrganizations.Items.Add(New ListItem(strName, strOrg))
         End While
-        objResults.Close()
+        Finally
+            objResults.Close()
+        End Try
         objResults = Nothing
     End Sub
 
