@@ -193,9 +193,11 @@ Partial Public Class ProblemReadingPane
                     strNotes = Replace(strNotes, Chr(13), "<br>")
                 Else
                     strFormatType = "HTML"
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             Else
                 strFormatType = "HTML"
+                strNotes = ClientUtils.CheckForScript(strNotes)
             End If
 
             strLinkHTML = ""
