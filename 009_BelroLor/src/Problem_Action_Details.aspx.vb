@@ -123,15 +123,15 @@ Partial Class Problem_Action_Details
                     If Not oUtils1.HTMLCheck(oProblemActionDetails1.Description) Then
                         divDescription.InnerHtml = Replace(HttpUtility.HtmlEncode(oProblemActionDetails1.Description), Chr(13), "<br>")
                     Else
-                        divDescription.InnerHtml = oProblemActionDetails1.Description
+                        divDescription.InnerHtml = ClientUtils.CheckForScript(oProblemActionDetails1.Description)
                     End If
                 Else
-                    divDescription.InnerHtml = oProblemActionDetails1.Description
+                    divDescription.InnerHtml = ClientUtils.CheckForScript(oProblemActionDetails1.Description)
                 End If
 
                 If AppConfiguration.CheckBodyForHTML Then
                     If Not oUtils1.HTMLCheck(oProblemActionDetails1.Message) Then
-                        hdnMessage.Value = Replace(oProblemActionDetails1.Message, Chr(13), "<br>")
+                        hdnMessage.Value = Replace(HttpUtility.HtmlEncode(oProblemActionDetails1.Message), Chr(13), "<br>")
                     Else
                         hdnMessage.Value = oProblemActionDetails1.Message
                     End If
@@ -149,6 +149,7 @@ Partial Class Problem_Action_Details
                             Case 1 : txtTo.Text = "<Primary Requestor>; " & oProblemActionDetails1.MailTo
                             Case 2 : txtTo.Text = "<Secondary Requestor>; " & oProblemActionDetails1.MailTo
                             Case 3 : txtTo.Text = "<Primary Requestor>; <Secondary Requestor>; " & oProblemActionDetails1.MailTo
+                            Case Else : txtTo.Text = oProblemActionDetails1.MailTo
                         End Select
                     Case 129
                         Select Case blnEmailResolveAndClose
