@@ -465,7 +465,7 @@ Public Class Problem_Action_Log
                 oUtils.ToggleForReview(intActionCount, 3, 1)
 
             Case 16
-                strSQL = "UPDATE tbl_CallAudit SET IsUnRead = 0 WHERE ActionCount = " & intActionCount.ToString
+                strSQL = "UPDATE tbl_ProblemAudit SET IsUnRead = 0 WHERE ActionCount = " & intActionCount.ToString
         End Select
 
         ' An empty statement means the case did its own work, or the code was not recognised.
