@@ -27,7 +27,11 @@ Public Class VersaAsset_SMS_PC_Software_Product_Components_Panels
         If Not Page.IsPostBack Then
 
             If IsNumeric(Request.QueryString("productid")) Then
-                intProductID = CInt(Request.QueryString("productid"))
+                Try
+                    intProductID = CInt(Request.QueryString("productid"))
+                Catch ex As OverflowException
+                    intProductID = 0
+                End Try
             Else
                 intProductID = 0
             End If
