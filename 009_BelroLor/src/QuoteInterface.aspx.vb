@@ -206,6 +206,7 @@ Partial Public Class QuoteInterface
 
         oDR = New SqlDatabase(strConnect).ExecuteReader(System.Data.CommandType.Text, strSQL)
 
+        Try
         While oDR.Read
             ' Category 1 fills the sender fields, 2 the recipient fields and 3 the hidden default
             ' fields. If a quote has two rows of one category, the later row overwrites the
@@ -240,7 +241,7 @@ Partial Public Class QuoteInterface
                     End If
 
                     If Not IsDBNull(oDR("CountryName")) Then
-                        If CType(oDR("CountryName"), String) <> "" Then
+                        If CType(oDR("CountryName"), String) <> "" AndAlso Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
                             ' The stored country name must match a list item's text exactly.
                             ' FindByText returns Nothing when no item matches.
                             Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
@@ -283,7 +284,7 @@ Partial Public Class QuoteInterface
                     End If
 
                     If Not IsDBNull(oDR("CountryName")) Then
-                        If CType(oDR("CountryName"), String) <> "" Then
+                        If CType(oDR("CountryName"), String) <> "" AndAlso Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
                             Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
                         End If
                     End If
@@ -336,7 +337,9 @@ Partial Public Class QuoteInterface
 
             End Select
         End While
+        Finally
         oDR.Close()
+        End Try
         oDR = Nothing
     End Sub
     Sub SetCRMAddress()
