@@ -239,7 +239,7 @@ Public Class QuoteItemDetails
         '-- Create SQL String
         strFields = "(QuoteID, Quantity, Code, Description, UnitCost, PriceModifier, TaxRate, UnitPrice)"
         strValues = "(@QuoteID, @Quantity, @Code, @Description, @UnitCost, @PriceModifier, @TaxRate, @UnitPrice)"
-        strSQL = "INSERT INTO tbl_VCRMQuoteItems " & strFields & " VALUES " & strValues
+        strSQL = "INSERT INTO tbl_VCRMQuoteItems " & strFields & " VALUES " & strValues & "; SELECT CAST(SCOPE_IDENTITY() AS int)"
         cmdTMP = db.GetSqlStringCommand(strSQL)
         db.AddInParameter(cmdTMP, "QuoteID", SqlDbType.Int, _intQuoteID)
         ' The Double values are converted to the Decimal and Money parameter types when the
@@ -251,7 +251,7 @@ Public Class QuoteItemDetails
         db.AddInParameter(cmdTMP, "PriceModifier", SqlDbType.Decimal, _dblPriceModifier)
         db.AddInParameter(cmdTMP, "TaxRate", SqlDbType.Decimal, _dblTaxRate)
         db.AddInParameter(cmdTMP, "UnitPrice", SqlDbType.Money, _dblUnitPrice)
-        db.ExecuteNonQuery(cmdTMP)
+        _intItemID = CInt(db.ExecuteDataSet(cmdTMP).Tables(0).Rows(0)(0))
     End Sub
 
 #End Region
