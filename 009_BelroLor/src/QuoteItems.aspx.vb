@@ -115,7 +115,7 @@ Public Class QuoteItems
 
         Dim dblQuoteTotal As Double = 0.00
 
-        strSQL = "SELECT SUM(((UnitPrice * Quantity) / 100) * TaxRate) As [Tax], SUM(UnitPrice * Quantity) As [SubTotal], SUM(Quantity * UnitPrice) AS [Total] FROM tbl_VCRMQuoteItems WHERE QuoteID=" & quoteID
+        strSQL = "SELECT SUM(((UnitPrice * Quantity) / 100) * TaxRate) As [Tax], SUM(UnitPrice * Quantity) As [SubTotal], SUM((Quantity * UnitPrice) + (((UnitPrice * Quantity) / 100) * TaxRate)) AS [Total] FROM tbl_VCRMQuoteItems WHERE QuoteID=" & quoteID
 
         sStore = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
         sReader = CType(sStore.ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
@@ -141,11 +141,11 @@ Public Class QuoteItems
 
             ' Quote Total
             If sReader("Total") IsNot System.DBNull.Value Then
-                dblQuoteTotal = CDbl(sReader("Total"))
+                dblQuoteTotal = CDbl(sReader("SubTotal"))
                 hdnTotal.Value = FormatNumber(CDbl(sReader("Total")) + CDbl(hdnShipping.Value), 2)
             Else
                 dblQuoteTotal = CDbl("0.00")
-                hdnTotal.Value = FormatNumber(CDbl("0.00"), 2)
+                hdnTotal.Value = FormatNumber(CDbl(hdnShipping.Value), 2)
             End If
         End If
 
