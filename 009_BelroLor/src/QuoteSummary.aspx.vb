@@ -229,7 +229,7 @@ Public Class QuoteSummary
         Dim dr As SqlDataReader = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, strSQL)
         Do While dr.Read
             If Not IsDBNull(dr("FooterText")) Then
-                SetFooter.Text = dr("FooterText")
+                SetFooter.Text = Server.HtmlEncode(dr("FooterText").ToString)
             End If
         Loop
 
