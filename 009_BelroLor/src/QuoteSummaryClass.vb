@@ -381,6 +381,7 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
         ' Only the first row is read; any further items are ignored here.
         If dr.Read() Then
             If Not IsDBNull(dr("Quantity")) Then Quantity = dr("Quantity")
@@ -392,7 +393,9 @@ Public Class QuoteSummaryClass
         End If
         ' LineTotal multiplies the two string properties as numbers. For example, Quantity "3" and
         ' UnitPrice "12.50" give 37.5.
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
         'end results
 
@@ -423,13 +426,15 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
-
+        Try
         If dr.Read() Then
             ' SUM returns NULL when the quote has no items. SubTotal then keeps its previous value
             ' rather than becoming 0.
             If Not IsDBNull(dr("SubTotal")) Then SubTotal = dr("SubTotal")
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         Return True
@@ -453,10 +458,13 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
         If dr.Read() Then
             If Not IsDBNull(dr("Tax")) Then Tax = dr("Tax")
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         Return True
@@ -480,6 +488,7 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
         If dr.Read() Then
             If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
             If Not IsDBNull(dr("QuoteID")) Then Me.QuoteID = (dr("QuoteID"))
@@ -492,7 +501,9 @@ Public Class QuoteSummaryClass
             If Not IsDBNull(dr("StateName")) Then State = (dr("StateName"))
             If Not IsDBNull(dr("Zip")) Then Zip = (dr("Zip"))
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         Return True
@@ -513,6 +524,7 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
         If dr.Read() Then
             ' Overwrites CurrentDate and QuoteID already set by SetAddress.
             If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
@@ -526,7 +538,9 @@ Public Class QuoteSummaryClass
             If Not IsDBNull(dr("StateName")) Then FromState = (dr("StateName"))
             If Not IsDBNull(dr("Zip")) Then FromZip = (dr("Zip"))
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         Return True
@@ -550,6 +564,7 @@ Public Class QuoteSummaryClass
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSql)
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
+        Try
         ' When no row comes back, these fields stay Nothing.
         If dr.Read() Then
             If Not IsDBNull(dr("CurrencyCode")) Then CurrencyCode = (dr("CurrencyCode"))
@@ -558,7 +573,9 @@ Public Class QuoteSummaryClass
             If Not IsDBNull(dr("Phone")) Then Phone = (dr("Phone"))
             If Not IsDBNull(dr("Email")) Then Email = (dr("Email"))
         End If
-        dr.Close()
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
         Return True
