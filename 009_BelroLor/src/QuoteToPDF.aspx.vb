@@ -79,6 +79,8 @@ Public Class QuoteToPDF
 				Response.BinaryWrite(outPdfBuffer)
 		End Select
 
+		Response.Flush()
+		Response.SuppressContent = True
 		HttpContext.Current.ApplicationInstance.CompleteRequest()
 	End Sub
 
