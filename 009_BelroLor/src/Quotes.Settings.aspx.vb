@@ -138,6 +138,7 @@ Public Class QuoteSettings
 
         Dim db As Database = New SqlDatabase(strConnect)
         Dim sqlDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
         While sqlDR.Read
             If IsDBNull(sqlDR("AddressTypeID")) = False Then
@@ -178,8 +179,10 @@ Public Class QuoteSettings
             End If
 
         End While
+        Finally
         sqlDR.Close()
         sqlDR = Nothing
+        End Try
     End Sub
 
     ''' <summary>
@@ -328,8 +331,8 @@ Public Class QuoteSettings
 
         MyFile.InputStream.Read(FileData, 0, nFileLen)
 
-        ' Deleting every TypeID 1 row before the insert leaves exactly one header image row.
-        strSQL = "DELETE FROM tbl_VCRMQuoteAttachments WHERE TypeID=1" &
+        ' Deleting the default TypeID 1 row before the insert leaves exactly one default header image row.
+        strSQL = "DELETE FROM tbl_VCRMQuoteAttachments WHERE QuoteID=0 AND TypeID=1 " &
                         "INSERT INTO tbl_VCRMQuoteAttachments (QuoteID, TypeID, EnableStatus, ContentType, FileName, FileSize, FileObject) " &
                         "VALUES (0, @TypeID, 1, @ContentType, @FileName, @FileSize, @FileObject)"
 
@@ -364,8 +367,8 @@ Public Class QuoteSettings
 
         MyFile.InputStream.Read(FileData, 0, nFileLen)
 
-        ' Deleting every TypeID 2 row before the insert leaves exactly one footer image row.
-        strSQL = "DELETE FROM tbl_VCRMQuoteAttachments WHERE TypeID=2" &
+        ' Deleting the default TypeID 2 row before the insert leaves exactly one default footer image row.
+        strSQL = "DELETE FROM tbl_VCRMQuoteAttachments WHERE QuoteID=0 AND TypeID=2 " &
                         "INSERT INTO tbl_VCRMQuoteAttachments (QuoteID, TypeID, EnableStatus, ContentType, FileName, FileSize, FileObject) " &
                         "VALUES (0, @TypeID, 1, @ContentType, @FileName, @FileSize, @FileObject)"
 
