@@ -48,10 +48,10 @@ Public Class RDPConnection
 
                 ' With no template on the server, no file is sent.
                 If File.Exists(Server.MapPath("rdpsettings.ini")) Then
-                    Dim stream As New StreamReader(Server.MapPath("rdpsettings.ini"))
-
                     Dim sTemplate As String = String.Empty
-                    sTemplate = stream.ReadToEnd()
+                    Using stream As New StreamReader(Server.MapPath("rdpsettings.ini"))
+                        sTemplate = stream.ReadToEnd()
+                    End Using
 
                     ' Text comparison replaces every placeholder regardless of case.
                     sTemplate = Replace(sTemplate, "[COMPUTERNAME]", computerName, , , CompareMethod.Text)
