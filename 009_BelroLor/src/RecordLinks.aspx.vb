@@ -339,6 +339,7 @@ Partial Public Class RecordLinks
             ' isNotReadonly() returns false, the browser cancels the postback.
             Dim aButton As Button = CType(objArgs.Item.Cells(6).Controls(0), Button)
             aButton.Attributes("onclick") = "return isNotReadonly();"
+            aButton.Visible = Not blnArchived
         End If
     End Sub
 
@@ -400,7 +401,9 @@ Partial Public Class RecordLinks
                         Case Else
                     End Select
 
-                    If blnValid Then
+                    If blnValid Then blnValid = RecordExists(intRecordLinkID, intRecordLinkTypeID)
+
+                    If blnValid And Not blnArchived Then
                         Dim objData As New SqlDatabase(strConnect)
 
                         'Remove the Cross Link if exists
@@ -426,6 +429,32 @@ Partial Public Class RecordLinks
         ' from the query string, which resets the grid to page 1.
         Server.Transfer("RecordLinks.aspx?recordid=" + intRecordID.ToString + "&recordtypeid=" + intRecordTypeID.ToString)
     End Sub
+
+    Private Function RecordExists(ByVal intID As Integer, ByVal intTypeID As Integer) As Boolean
+        Dim blnFound As Boolean = False
+        Select Case intTypeID
+            Case 1 'CALL
+                Dim oCall As New CallDetails()
+                oCall.ConnectionString = strConnect
+                oCall.CallID = intID
+                blnFound = oCall.GetCallDetails()
+                oCall = Nothing
+            Case 4 'PROBLEM
+                Dim oProblem As New ProblemDetails()
+                oProblem.ConnectionString = strConnect
+                oProblem.ProblemID = intID
+                blnFound = oProblem.GetProblemDetails()
+                oProblem = Nothing
+            Case 8 'CHANGE
+                Dim oCR As New ChangeRequestDetails()
+                oCR.ConnectionString = strConnect
+                oCR.ChangeRequestID = intID
+                blnFound = oCR.GetChangeRequestDetails()
+                oCR = Nothing
+            Case Else
+        End Select
+        Return blnFound
+    End Function
 
 #End Region
 
@@ -462,7 +491,7 @@ Partial Public Class RecordLinks
                         intRecordLinkTypeID = CInt(RecordLinkTypeID.Value)
                     End If
 
-                    If (intRecordLinkID > 0 And intRecordLinkTypeID > 0) Then
+                    If (intRecordLinkID > 0 And intRecordLinkTypeID > 0) And Not blnArchived Then
                         ' Remove the Link
 
                         Dim db As New SqlDatabase(strConnect)
