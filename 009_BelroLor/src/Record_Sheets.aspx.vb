@@ -349,7 +349,7 @@ Public Class Record_Sheets
             End If
             If IsDBNull(drv("SheetName")) = False Then
                 strSheetName = CStr(drv("SheetName"))
-                strSheetName = Replace(strSheetName, "'", "\'")
+                strSheetName = System.Web.HttpUtility.JavaScriptStringEncode(strSheetName)
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intSheetID.ToString & "', '" & intInstanceID.ToString & "', '" & strSheetName & "');"
