@@ -136,8 +136,11 @@ Public Class RecordsKnown
         End If
 
         Set_KeyList(intQueueID, 1, 0, 0, intKey1)
+        If lstKey1.Items.FindByValue(intKey1.ToString) Is Nothing Then intKey1 = 0
         Set_KeyList(intQueueID, 2, intKey1, 0, intKey2)
+        If lstKey2.Items.FindByValue(intKey2.ToString) Is Nothing Then intKey2 = 0
         Set_KeyList(intQueueID, 3, intKey1, intKey2, intKey3)
+        If lstKey3.Items.FindByValue(intKey3.ToString) Is Nothing Then intKey3 = 0
 
         Set_ProductType(intProductTypeID)
         Set_Product(intProductID)
@@ -524,9 +527,6 @@ Public Class RecordsKnown
                 objButton.Attributes.Add("data-recordtypeid", intRecordTypeID.ToString)
 
             End If
-
-            objImg.Dispose()
-            objButton.Dispose()
 
             objImg = Nothing
             objButton = Nothing
