@@ -148,7 +148,7 @@ Public Class Report1
                         strSQL = "SELECT CAST(tbl_VCRMOrganization.OrganizationID As varchar(50)) As Value, tbl_VCRMOrganization.Name1 As Text From tbl_VCRMOrganization ORDER BY Name1"
                     Case 102 ''//Contacts
                         strListName = "Contacts"
-                        strSQL = "SELECT CAST(tbl_VCRMContact.ContactID As varchar(50)) As Value, CAST(tbl_VCRMContacts.FirstName + ' ' + tbl_VCRMContacts.LastName As nvarchar(500)) As Text From tbl_VCRMContacts ORDER BY FirstName, LastName"
+                        strSQL = "SELECT CAST(tbl_VCRMContact.ContactID As varchar(50)) As Value, CAST(tbl_VCRMContact.FirstName + ' ' + tbl_VCRMContact.LastName As nvarchar(500)) As Text From tbl_VCRMContact ORDER BY FirstName, LastName"
                     Case Else
                 End Select
             Case 4
@@ -373,20 +373,23 @@ Public Class Report1
         End If
         If blnDefined Then
             Dim drQuery As SqlDataReader = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, strQuery)
-            While drQuery.Read
-                strText = String.Empty
-                strValue = String.Empty
-                If Not IsDBNull(drQuery("Key")) Then
-                    strText = drQuery("Key")
-                End If
-                If Not IsDBNull(drQuery("Value")) Then
-                    strValue = drQuery("Value")
-                End If
-                strText = XMLSafe(strText)
-                strValue = XMLSafe(strValue)
-                strReturnXml = strReturnXml & "<Data><key>" & strText & "</key><value>" & strValue & "</value></Data>"
-            End While
-            drQuery.Close()
+            Try
+                While drQuery.Read
+                    strText = String.Empty
+                    strValue = String.Empty
+                    If Not IsDBNull(drQuery("Key")) Then
+                        strText = drQuery("Key")
+                    End If
+                    If Not IsDBNull(drQuery("Value")) Then
+                        strValue = drQuery("Value")
+                    End If
+                    strText = XMLSafe(strText)
+                    strValue = XMLSafe(strValue)
+                    strReturnXml = strReturnXml & "<Data><key>" & strText & "</key><value>" & strValue & "</value></Data>"
+                End While
+            Finally
+                drQuery.Close()
+            End Try
             drQuery = Nothing
         End If
 
