@@ -450,10 +450,16 @@ Public Class RoutingRule
             End If
         End If
         ' Extra data entries are read one query per RuleTypeID, 1 to 3, into the matching Rule1 to
-        ' Rule3 properties. An entry with no row, or with a RecID of 0, leaves that property's
-        ' previous value in place.
+        ' Rule3 properties. An entry with no row, or with a RecID of 0, loads as RecID 0 and
+        ' data "".
         If returnValue = True Then
             'Get This Also!
+            _intRule1RecID = 0
+            _strRule1Data = ""
+            _intRule2RecID = 0
+            _strRule2Data = ""
+            _intRule3RecID = 0
+            _strRule3Data = ""
             Dim intRecCtr As Integer = 0
             Dim intThisRecID As Integer = 0
             Dim strThisData As String = ""
