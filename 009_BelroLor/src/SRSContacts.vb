@@ -820,7 +820,7 @@ Public Class SRSContacts
                 "tCustom1 = @tCustom1, " & _
                 "tCustom2 = @tCustom2, " & _
                 "tCustom3 = @tCustom3, " & _
-                "LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "' " & _
+                "LastUpdated = @LastUpdated " & _
                 "WHERE RecNum = " & intID.ToString
 
             ' SqlClient binds parameters by name, so the order of these calls need not follow the
@@ -853,6 +853,7 @@ Public Class SRSContacts
             Database.AddInParameter(Cmd, "@tCustom1", DbType.String, "" & strTCustom1)
             Database.AddInParameter(Cmd, "@tCustom2", DbType.String, "" & strTCustom2)
             Database.AddInParameter(Cmd, "@tCustom3", DbType.String, "" & strTCustom3)
+            Database.AddInParameter(Cmd, "@LastUpdated", DbType.DateTime, Now())
 
             ReturnVal = Database.ExecuteNonQuery(Cmd)
 
@@ -862,12 +863,15 @@ Public Class SRSContacts
         Else
 
             ' start with zero for unmanaged records and use next number
-            SQLstmt = "SELECT UnmanagedContacts From tbl_Counters Where RecID=1"
+            SQLstmt = "BEGIN TRANSACTION; " & _
+                "UPDATE tbl_Counters SET UnmanagedContacts = UnmanagedContacts - 1 Where RecID=1; " & _
+                "SELECT UnmanagedContacts + 1 AS UnmanagedContacts From tbl_Counters Where RecID=1; " & _
+                "COMMIT TRANSACTION"
 
             DR = Database.ExecuteReader(CommandType.Text, SQLstmt)
 
-            ' The counter counts downward. The stored value minus one becomes the new RecNum and
-            ' is written back, so a counter of 0 gives -1, and a counter of -6 gives -7. If
+            ' The counter counts downward. It is decremented and read in one transaction; the stored
+            ' value minus one becomes the new RecNum, so a counter of 0 gives -1, and -6 gives -7. If
             ' tbl_Counters has no row with RecID 1, intNextNum stays 0. The new record then gets
             ' RecNum 0 and the counter update changes no row.
             If DR.Read() Then
@@ -882,7 +886,7 @@ Public Class SRSContacts
             SQLstmt = "UPDATE tbl_Counters " & _
                     "SET " & _
                     "UnmanagedContacts = " & intNextNum.ToString & " " & _
-                    "Where RecID=1"
+                    "Where RecID=1 AND UnmanagedContacts > " & intNextNum.ToString
 
             ReturnVal = Database.ExecuteNonQuery(CommandType.Text, SQLstmt)
 
