@@ -501,8 +501,8 @@ Public Class ST_JourneyManagementRecord
                             objGS.SysLabels("SysLabel19") & ": " & objCall.ReqUsername & vbNewLine
 
                         ' This first audit entry stores the full call summary built above.
-                        intLogResult = objItnAction.Update_AuditLog(intRecordID, 0, 1, 20,
-                                                      1, strMessage, "", "", "", "",
+                        intLogResult = objItnAction.Update_AuditLog(intRecordID, 0, intSiteID, 20,
+                                                      intHDUserID, strMessage, "", "", "", "",
                                                       objCall.Problem, "", "", 0, 0, 1, 1)
 
                         ' Open Confirmation
@@ -944,9 +944,9 @@ Public Class ST_JourneyManagementRecord
         strSQL = "UPDATE tbl_Calls Set SysReplication = " & intReplication.ToString & _
             ", CallStatusID = " & intCallStatusID.ToString
         If intCallStatusID = 3 Then
-            ' Closed is stamped with local time. In this custom format the slashes and colons are
-            ' the current culture's separators, not literal characters.
-            strSQL = strSQL & ", Closed = '" & Format(Date.Now(), "yyyy/MM/dd HH:mm:ss") & "'"
+            ' Closed is stamped with local time. The invariant culture keeps the slashes and colons
+            ' as written, whatever the current culture.
+            strSQL = strSQL & ", Closed = '" & Date.Now().ToString("yyyy/MM/dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture) & "'"
         End If
         strSQL = strSQL & " WHERE CallID = " & intCallID.ToString
 
