@@ -469,7 +469,7 @@ Public Class ST_JourneyManagementRecordTrip
                     oTaskDetails.AssignedToPhone = oActionTemplateDetails.AssignedToPhone
                     oTaskDetails.AssignedToUsername = oActionTemplateDetails.AssignedToUsername
                     ' DateEntered is set to now here, and ChangeTaskLoggedDate below replaces it
-                    ' with the departure time once the row exists.
+                    ' with the departure time, when one is set, once the row exists.
                     oTaskDetails.DateEntered = Now()
                     ' The task falls due when the leg is due to arrive, and the escalation trigger
                     ' below uses the same time.
@@ -586,6 +586,7 @@ Public Class ST_JourneyManagementRecordTrip
                         Else
                             strTrigger5Recipients = ""
                         End If
+                        oDataReader.Close()
 
                         ' set trigger values
                         datTrigger1 = datDestinationTime
@@ -631,7 +632,9 @@ Public Class ST_JourneyManagementRecordTrip
                         ' This must follow SetTaskDetails, because ChangeTaskLoggedDate updates
                         ' tbl_Actions by TaskID. Before the save there is no row to change, and so
                         ' no audit entry is written either.
-                        ChangeTaskLoggedDate(oTaskDetails, datDepartureTime, False, intHDUserID)
+                        If datDepartureTime <> #12:00:00 AM# Then
+                            ChangeTaskLoggedDate(oTaskDetails, datDepartureTime, False, intHDUserID)
+                        End If
                     End If
                 Else
                     ErrorMsg = ErrorMsg & "Failed to load Task template" & vbNewLine
@@ -680,7 +683,7 @@ Public Class ST_JourneyManagementRecordTrip
                 End If
 
                 ' also update logged date
-                If oTaskDetailsBefore.DateEntered <> datDepartureTime Then
+                If datDepartureTime <> #12:00:00 AM# And oTaskDetailsBefore.DateEntered <> datDepartureTime Then
                     ' The after copy still holds the original DateEntered, which
                     ' ChangeTaskLoggedDate uses as the "from" value in its audit message.
                     ChangeTaskLoggedDate(oTaskDetailsAfter, datDepartureTime, False, intHDUserID)
