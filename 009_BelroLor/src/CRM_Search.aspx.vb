@@ -244,7 +244,7 @@ Public Class CRM_Search
     End Sub
 
     ''' <summary>
-    ''' A missing or malformed file ends in the empty Catch. All labels then stay empty, so
+    ''' A missing or malformed file ends in the Catch, which traces the error. All labels then stay empty, so
     ''' Page_Load hides every checkbox and leaves it unchecked.
     ''' </summary>
     Function Get_Settings()
@@ -279,7 +279,9 @@ Public Class CRM_Search
                     ' The label row follows the child's position across all CheckBoxes elements,
                     ' while the checked state follows its id attribute. For example, the third
                     ' child with id="5" labels row 3 but checks box 5. A row above 12 throws out
-                    ' of range, and the empty Catch then drops every later entry.
+                    ' of range, and the Catch then drops every later entry.
+                    ' A comment or text node has no attributes and takes no row.
+                    If innerNode.Attributes Is Nothing Then Continue For
                     inti = inti + 1
                     strcb = ""
                     ' Each child node still takes the next row, even when it is not a CheckBox.
@@ -323,7 +325,7 @@ Public Class CRM_Search
             Next
 
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("CRM_Search settings could not be read: " & ex.ToString())
         End Try
 
     End Function
