@@ -271,8 +271,8 @@ Public Class SecurityCheck
         Dim objDR As SqlDataReader = objDB.ExecuteReader(CommandType.Text, strSQL)
         If objDR.Read = True Then
             blnCallValid = True
-            ' Unlike CheckCallXML, a null QueueID makes CInt throw here.
-            intQueueID = CInt(objDR("QueueID"))
+            ' As in CheckCallXML, a null QueueID becomes 0.
+            If Not IsDBNull(objDR("QueueID")) Then intQueueID = CInt(objDR("QueueID")) Else intQueueID = 0
             If Not IsDBNull(objDR("GroupID")) Then intSkillGroupID = CInt(objDR("GroupID"))
             If Not IsDBNull(objDR("CallStatusID")) Then
                 _intCallStatusID = CInt(objDR("CallStatusID"))
@@ -339,7 +339,7 @@ Public Class SecurityCheck
         Dim objDR As SqlDataReader = objDB.ExecuteReader(CommandType.Text, strSQL)
         If objDR.Read = True Then
             blnProblemValid = True
-            intQueueID = CInt(objDR("QueueID"))
+            If Not IsDBNull(objDR("QueueID")) Then intQueueID = CInt(objDR("QueueID")) Else intQueueID = 0
             If Not IsDBNull(objDR("GroupID")) Then intSkillGroupID = CInt(objDR("GroupID"))
             If Not IsDBNull(objDR("ProblemStatusID")) Then
                 _intProblemStatusID = CInt(objDR("ProblemStatusID"))
@@ -541,9 +541,9 @@ Public Class SecurityCheck
         End If
         objUser = Nothing
         ' Trimmed, case-insensitive match on the assigned email. It grants access without any
-        ' queue check. When both sides are blank they match, so the next line stops an empty
-        ' address from granting access.
-        If strAssignedToEmail.ToUpper.Trim = strUserEmail.ToUpper.Trim Then
+        ' queue check. A blank assigned email never matches, so such tasks go on to the queue
+        ' check.
+        If strAssignedToEmail.Trim <> "" And strAssignedToEmail.ToUpper.Trim = strUserEmail.ToUpper.Trim Then
             If strAssignedToEmail.Trim <> "" Then
                 blnUserValid = True
             End If
@@ -620,8 +620,8 @@ Public Class SecurityCheck
                     ' result is False.
                     _intUserID = CInt(objDR("UserID"))
                     ' Valid only when LogonStatus is true and Archived is not true. A null
-                    ' LogonStatus makes CBool throw, which the Catch turns into False.
-                    If CBool(objDR("LogonStatus")) Then blnUserValid = True
+                    ' LogonStatus counts as not valid.
+                    If Not IsDBNull(objDR("LogonStatus")) AndAlso CBool(objDR("LogonStatus")) Then blnUserValid = True
                     If Not IsDBNull(objDR("Archived")) Then
                         If CBool(objDR("Archived")) Then
                             blnUserValid = False
