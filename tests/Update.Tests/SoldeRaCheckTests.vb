@@ -74,6 +74,30 @@ Public Class SoldeRaCheckTests
     End Sub
 
     <Fact>
+    Public Sub SameVersionPublishedWithLineBreakLeavesExecutable()
+        Dim local As Byte() = File.ReadAllBytes(Path.Combine(appDir, "soldeRa.exe"))
+        Dim version As String = AssemblyName.GetAssemblyName(Path.Combine(appDir, "soldeRa.exe")).Version.ToString
+        Publish(version & vbCrLf, New Byte() {1, 2, 3}, "<configuration><!-- new --></configuration>")
+
+        RunCheck()
+
+        Assert.Equal(local, File.ReadAllBytes(Path.Combine(appDir, "soldeRa.exe")))
+        Assert.DoesNotContain("installer/soldeRa.exe", server.Requests)
+    End Sub
+
+    <Fact>
+    Public Sub LargeExecutablePublishedIsWrittenWhole()
+        Dim published(299999) As Byte
+        Dim random As New Random(1)
+        random.NextBytes(published)
+        Publish("1.0.0.1", published, "<configuration><!-- new --></configuration>")
+
+        RunCheck()
+
+        Assert.Equal(published, File.ReadAllBytes(Path.Combine(appDir, "soldeRa.exe")))
+    End Sub
+
+    <Fact>
     Public Sub UnreachableVersionFileIsReportedAndNothingReplaced()
         'no version.txt on the site: the request's error is printed instead of a version
         Dim local As Byte() = File.ReadAllBytes(Path.Combine(appDir, "soldeRa.exe"))

@@ -225,6 +225,39 @@ Public Class SoldeRaTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The launcher started by its path from another working folder, as a shortcut starts it: it still finds 001 and
+    ''' 015 in its own folder.
+    ''' </summary>
+    <Fact>
+    Public Sub LauncherStartedFromAnotherFolderStartsSoldeRa()
+        Dim binDir As String = Path.GetDirectoryName(GetType(SoldeRaTests).Assembly.Location)
+        Dim folder As String = Path.Combine(Work, "launcher")
+        Directory.CreateDirectory(folder)
+        For Each name As String In New String() {"soldeRaStartup.exe", "soldeRaStartup.exe.config", "soldeRaCheck.exe", "soldeRaCheck.exe.config", "soldeRa.exe", "soldeRa.exe.config", "DotNetZip.dll"}
+            File.Copy(Path.Combine(binDir, name), Path.Combine(folder, name))
+        Next
+        Dim start As New ProcessStartInfo("mono", Path.Combine(folder, "soldeRaStartup.exe")) With {.WorkingDirectory = appDir, .UseShellExecute = False}
+        start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using launcher As Process = Process.Start(start)
+            Assert.True(launcher.WaitForExit(60000), "the launcher did not end")
+        End Using
+
+        Dim ownPath As Process() = {}
+        Try
+            Dim until As DateTime = DateTime.Now.AddSeconds(30)
+            Do
+                Threading.Thread.Sleep(500)
+                ownPath = Started(folder & "/soldeRa.exe")
+            Loop Until ownPath.Length > 0 OrElse DateTime.Now > until
+            Assert.Single(ownPath)
+        Finally
+            For Each program As Process In ownPath.Concat(Started(folder & "\soldeRa.exe"))
+                program.Kill()
+            Next
+        End Try
+    End Sub
+
     ''' <summary>The running programs whose command line names the given executable.</summary>
     Private Shared Function Started(ByVal executable As String) As Process()
         Return Process.GetProcesses.Where(
