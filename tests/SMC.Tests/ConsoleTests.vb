@@ -161,6 +161,27 @@ Public Class ConsoleTests
     End Sub
 
     <Fact>
+    Public Sub PasswordSettingIsNotWrittenToTheKeyLog()
+        Execute(Database, "UPDATE tbl_ApplicationSettings SET Value1 = N'Proxy-pass-1' WHERE Name = 'ProxyPassword' AND Status = 1")
+        Try
+            Dim console As belroLor_SMC.Console = Open(installation.Screen)
+            ClickLink(console, "lblConfig")
+            Find(Of TextBox)(console, "txtDatabase").Text = Installation.DatabaseName
+            Connect(console, "StandIn#1433")
+            Dim tabs As TabControl = Find(Of TabControl)(console, "TabControl1")
+            tabs.SelectedTab = tabs.TabPages.Cast(Of TabPage).Single(Function(p) p.Name = "TabApplication")
+            Application.DoEvents()
+            console.Close()
+
+            Dim log As String = File.ReadAllText(Path.Combine(Folder, "DBKeyValues.txt"))
+            Assert.Contains("ProxyPassword: ", log)
+            Assert.DoesNotContain("Proxy-pass-1", log)
+        Finally
+            Execute(Database, "UPDATE tbl_ApplicationSettings SET Value1 = N'' WHERE Name = 'ProxyPassword' AND Status = 1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WrongPasswordIsRefusedAtConnect()
         Dim console As belroLor_SMC.Console = Open(installation.Screen)
         ClickLink(console, "lblConfig")
