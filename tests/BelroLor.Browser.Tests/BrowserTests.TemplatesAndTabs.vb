@@ -138,6 +138,28 @@ Partial Public Class BrowserTests
         CheckBoxFieldSavedAndUnticked("N'Email;Phone', N'', N'', N''", "chkVia" & _strName & "_Phone", "chkVia" & _strName & "_Email")
     End Sub
 
+    ' Two check-box fields of a contact's custom tab with the same typed choices: each box is its own, its label ticks
+    ' it, and the choice ticked in the one field is saved to that field alone.
+    <Fact>
+    Public Sub ContactsCustomTab_TwoCheckBoxFieldsWithTheSameChoices_KeepTheirOwnTicks()
+        WithContactCustomTab("INSERT INTO tbl_CustomControlFields (ControlID, ParentTypeID, CustomTabID, FieldType, FieldName, FieldLabel, FieldSeqOrder, FieldStatus, TableLookup, FieldChoices, LookupTable, LookupFieldID, LookupFieldName) " &
+                "SELECT ControlID, 2, @p0, 5, N'Via' + @p1, N'Contact by', 1, 1, 1, N'Email;Phone', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0 UNION ALL " &
+                "SELECT ControlID, 2, @p0, 5, N'Bill' + @p1, N'Bill by', 2, 1, 1, N'Email;Phone', N'', N'', N'' FROM tbl_CustomControls WHERE TabID = @p0",
+            Sub(gContact)
+                Dim openTab = Sub()
+                                  Go("ManageContact.aspx?ContactID=" & gContact.ToString)
+                                  Find("td[title='" & _strName & "']").Click()
+                              End Sub
+                openTab()
+                Find("label[for$='chkVia" & _strName & "_Phone']").Click()
+                Post(Sub() Find("input[value='Save']").Click())
+                openTab()
+                Assert.True(Find("input[id$='chkVia" & _strName & "_Phone']").Selected)
+                Assert.False(Find("input[id$='chkBill" & _strName & "_Phone']").Selected)
+                NoScriptErrors()
+            End Sub)
+    End Sub
+
     ' The same with the field's choices from the list tbl_Urgency (a box per urgency, its value the row's id).
     <Fact>
     Public Sub ContactsCustomTab_LookupCheckBox_SavedAndUnticked()
