@@ -178,7 +178,12 @@ Partial Public Class MailOutUtils
             End If
             strOut = strIn
         Else
-            strOut = ""
+            iIndex = InStr(strIn, "<")
+            If iIndex > 1 Then
+                strOut = Trim(Left(strIn, iIndex - 1))
+            Else
+                strOut = ""
+            End If
         End If
 
         ' At this point strIn holds the quoted name if there was one, otherwise the whole
@@ -507,6 +512,7 @@ Partial Public Class MailOutUtils
         Next
 
         If Not blnSuccess Then
+            objSMTP.Dispose()
             Return SendEmailObject
         End If
 
