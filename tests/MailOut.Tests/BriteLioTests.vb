@@ -66,6 +66,30 @@ Public Class BriteLioTests
     End Sub
 
     <Fact>
+    Public Sub CorrespondenceRow_ToAnUnquotedNameAndAddress_IsMailedWithTheName()
+        Dim strSubject = Unique("Quote ready")
+        NewCorrespondence(strSubject, 1, "Cora Client <" & MailOutHost.Address("customer") & ">", "")
+        MailOutHost.Licensed(True)
+
+        _svc.Tick()
+
+        Dim mails = MailOutHost.Mails("customer", strSubject)
+        Assert.Equal(1, mails.Count)
+        Assert.Equal("Cora Client", mails(0).To.Mailboxes.First().Name)
+    End Sub
+
+    ' The connection string file as the console writes it: a comment among the entries, a password with an ampersand.
+    <Fact>
+    Public Sub ConnectionStringXml_WithACommentAndAnAmpersand_GivesTheConnectionString()
+        ' a bare name is looked up beside the service
+        Dim strName = Guid.NewGuid().ToString("N") & ".xml"
+        File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, strName), "<?xml version=""1.0"" encoding=""utf-8""?><configuration><connectionStrings><!-- CRM database -->" &
+                          "<add name=""SqlServerConnectionString"" connectionString=""Data Source=db;Password=a&amp;b;"" /></connectionStrings></configuration>")
+        Assert.Equal("Data Source=db;Password=a&b;", _svc.Service.GetXMLConnectionString(strName))
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, strName))
+    End Sub
+
+    <Fact>
     Public Sub CorrespondenceRow_OfAnotherAction_IsOnlyMarkedSent()
         Dim strSubject = Unique("Logged phone call")
         Dim id = NewCorrespondence(strSubject, 3, MailOutHost.Address("customer"), "")
