@@ -26,6 +26,13 @@ Public Class MenuTests
         Assert.Contains(">Calls</div></td>", body)
     End Sub
 
+    ' An item after one with a sub-menu still names its own group (the menubar) and its own sub-menu.
+    <Fact>
+    Public Sub ItemAfterASubMenuNamesItsOwnGroup()
+        Dim body = WebHostFixture.Send(WebHostFixture.Url("004", "versamenu-sample2.aspx")).Body
+        Assert.Contains("vm_menuItemOver('MB1_Item6', 'MB1_Group1', 'MB1_Group3', 1, 'bl')", body)
+    End Sub
+
     <Fact>
     Public Sub ItemsForAnotherRoleAreLeftOut()
         Dim admin = WebHostFixture.Send(WebHostFixture.Url("004", "versamenu-sample2.aspx")).Body
