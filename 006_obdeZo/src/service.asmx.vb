@@ -98,7 +98,7 @@ Public Class IxvadorAssets
                                      ByVal SerialNumber As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -110,6 +110,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -123,7 +124,7 @@ Public Class IxvadorAssets
                                          ByVal TotalVirtualMemory As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -136,6 +137,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -156,7 +158,7 @@ Public Class IxvadorAssets
                                               ByVal DHCPServer As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -175,6 +177,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -196,7 +199,7 @@ Public Class IxvadorAssets
                                      ByVal Revision As Integer) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -217,6 +220,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -237,7 +241,7 @@ Public Class IxvadorAssets
                                           ByVal OSName As String) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -257,6 +261,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -281,7 +286,7 @@ Public Class IxvadorAssets
                                           ByVal CurrentRefreshRate As Integer) As Boolean
         Try
 
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -305,6 +310,7 @@ Public Class IxvadorAssets
             cmd.ExecuteNonQuery()
             cn.Dispose()
             cmd.Dispose()
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -431,7 +437,7 @@ Public Class IxvadorAssets
                                                 ByVal ProductLanguage As String) As Integer
         Try
             Dim intAssetID As Integer
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -444,6 +450,7 @@ Public Class IxvadorAssets
             cn.Open()
             intAssetID = CInt(cmd.ExecuteScalar())
             cn.Dispose()
+            End Using
             Return intAssetID
         Catch ex As Exception
             Throw ex
@@ -511,7 +518,7 @@ Public Class IxvadorAssets
                                     ByVal ProductLanguage As String) As Integer
         Try
             Dim intAssetID As Integer
-            Dim cn As New SqlClient.SqlConnection(connectionString)
+            Using cn As New SqlClient.SqlConnection(connectionString)
             Dim cmd As New SqlClient.SqlCommand()
             cmd.Connection = cn
             cmd.CommandType = CommandType.StoredProcedure
@@ -524,6 +531,7 @@ Public Class IxvadorAssets
             cn.Open()
             intAssetID = CInt(cmd.ExecuteScalar())
             cn.Dispose()
+            End Using
             Return intAssetID
         Catch ex As Exception
             Throw ex
