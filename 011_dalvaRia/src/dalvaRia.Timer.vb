@@ -149,7 +149,7 @@ Partial Public Class dalvaRia
 
             For i = 0 To -1 + objService.Length
                 'look for this one
-                If objService(i).DisplayName.ToUpper = Me.ServiceName.ToUpper Then
+                If objService(i).ServiceName.ToUpper = Me.ServiceName.ToUpper Then
 
                     objService(i).Stop()
 

@@ -608,10 +608,9 @@ Partial Public Class obnoTia
                 svcctl = ServiceProcess.ServiceController.GetServices()
                 i = 0
                 For i = 0 To svcctl.Length - 1
-                    ' The service's display name is compared case-insensitively with ServiceName;
-                    ' when the two differ, nothing is stopped and the service stays running with
-                    ' its timer disabled.
-                    If svcctl(i).DisplayName.ToUpper = ServiceName.ToUpper Then
+                    ' The installed service's name is compared case-insensitively with
+                    ' ServiceName.
+                    If svcctl(i).ServiceName.ToUpper = ServiceName.ToUpper Then
                         svcctl(i).Stop()
                     End If
                 Next

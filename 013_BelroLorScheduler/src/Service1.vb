@@ -504,12 +504,11 @@ Public Class Service1
                 Dim i As Integer = 0
                 Dim ctls As ServiceProcess.ServiceController() = Nothing
 
-                ' The match is DisplayName against ServiceName, so the stop request finds this
-                ' service only when both names are equal. Errors while stopping are ignored; the
-                ' timer stays disabled either way.
+                ' The match is the installed service's name against ServiceName. Errors while
+                ' stopping are ignored; the timer stays disabled either way.
                 ctls = ServiceController.GetServices()
                 For i = 0 To ctls.Length - 1
-                    If ctls(i).DisplayName.ToUpper = Me.ServiceName.ToUpper Then
+                    If ctls(i).ServiceName.ToUpper = Me.ServiceName.ToUpper Then
                         ctls(i).Stop()
                     End If
                 Next
