@@ -219,22 +219,21 @@ Partial Public Class dalvaRia
             strConnect = String.Empty
 
             ' The name match ignores case, and the last matching entry wins. Attribute names must
-            ' match case exactly. A comment node has no attributes, and it ends the scan through
-            ' the Catch.
+            ' match case exactly. A comment node has no attributes and is passed over.
             For Each objChild In objChildList
                 strConnectionName = String.Empty
                 strConnect = String.Empty
                 attrColl = objChild.Attributes
+                If attrColl IsNot Nothing Then
                 For Each attrChild In attrColl
                     If 0 = String.Compare(attrChild.Name, "name") Then
-                        ' InnerXml keeps entity escapes, so "&amp;" in the file is returned as
-                        ' written.
                         strConnectionName = attrChild.InnerXml.ToString
                     End If
                     If 0 = String.Compare(attrChild.Name, "connectionString") Then
-                        strConnect = attrChild.InnerXml.ToString
+                        strConnect = attrChild.Value
                     End If
                 Next
+                End If
                 If strConnectionName.ToLower = "sqlserverconnectionstring" Then
                     GetXMLConnectionString = strConnect
                 End If

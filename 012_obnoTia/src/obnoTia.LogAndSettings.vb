@@ -179,15 +179,17 @@ Partial Public Class obnoTia
                 strValue = String.Empty
                 objAttributeCollection = xNode.Attributes
 
+                If objAttributeCollection IsNot Nothing Then
                 For Each objAttribute In objAttributeCollection
                     If 0 = String.Compare(objAttribute.Name, "name") Then
                         strName = objAttribute.InnerXml.ToString()
                     End If
 
                     If 0 = String.Compare(objAttribute.Name, "connectionString") Then
-                        strValue = objAttribute.InnerXml.ToString()
+                        strValue = objAttribute.Value
                     End If
                 Next
+                End If
 
                 ' The entry name is matched case-insensitively, but attribute names must match
                 ' exactly. If several entries match, the last one wins.

@@ -2965,6 +2965,7 @@ Public Class Service1
                 x_Name = String.Empty
                 x_ConnectionString = String.Empty
                 xmlAtts = xmlChild.Attributes
+                If xmlAtts IsNot Nothing Then
                 For Each xmlAttr In xmlAtts
                     ' process the name attribute
                     If String.Compare(xmlAttr.Name, "name") = 0 Then
@@ -2973,11 +2974,12 @@ Public Class Service1
                     End If
 
                     If String.Compare(xmlAttr.Name, "connectionString") = 0 Then
-                        x_ConnectionString = xmlAttr.InnerXml.ToString()
+                        x_ConnectionString = xmlAttr.Value
 
                     End If
 
                 Next
+                End If
 
                 ' The Named DSN that's used by all BelroLor Services will be "sqlserverconnectionstring"
                 If x_Name.ToLower = "sqlserverconnectionstring" Then
