@@ -954,8 +954,8 @@ Public Class SRSContacts
                 ", @tCustom1" & _
                 ", @tCustom2" & _
                 ", @tCustom3" & _
-                ", '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & _
-                "', '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "')"
+                ", @DateEntered" & _
+                ", @LastUpdated)"
 
             SQLstmt = "INSERT INTO tbl_Contacts " & fldList & " VALUES " & fldVals
 
@@ -988,6 +988,8 @@ Public Class SRSContacts
             Database.AddInParameter(Cmd, "@tCustom1", DbType.String, "" & strTCustom1)
             Database.AddInParameter(Cmd, "@tCustom2", DbType.String, "" & strTCustom2)
             Database.AddInParameter(Cmd, "@tCustom3", DbType.String, "" & strTCustom3)
+            Database.AddInParameter(Cmd, "@DateEntered", DbType.DateTime, Now())
+            Database.AddInParameter(Cmd, "@LastUpdated", DbType.DateTime, Now())
 
             ReturnVal = Database.ExecuteNonQuery(Cmd)
 
