@@ -688,7 +688,7 @@ GetCategory:
             lblName.Text = Server.HtmlEncode(drv("FullName").ToString)
 
             If Not IsDBNull(drv("Name1")) Then
-                lblOrganization.Text = drv("Name1").ToString
+                lblOrganization.Text = Server.HtmlEncode(drv("Name1").ToString)
             End If
 
             Dim strPhone As String = String.Empty
@@ -698,7 +698,7 @@ GetCategory:
                 If Not String.IsNullOrEmpty(strPhone) And AppConfiguration.Enable3CXIntegration Then
                     lblPhone.Text = "<img title=""click to dial"" src=""../../images/makecall.png"" hspace=""4"" vspace=""0"" border=""0"" style=""cursor:pointer"" onclick=""javascript:void(window.open('../../phone_dialer.aspx?telephone=" & Server.HtmlEncode(Replace(Server.UrlEncode(strPhone), "'", "%27")) & "', 'PhoneDialer', 'width=400,height=320,left=100,top=100'))""/>" & Server.HtmlEncode(strPhone)
                 Else
-                    lblPhone.Text = strPhone
+                    lblPhone.Text = Server.HtmlEncode(strPhone)
                 End If
             Else
                 lblPhone.Text = strPhone
