@@ -109,6 +109,7 @@ Public Class GetContactPhoto
                     If strContentType = "image/gif" Or strContentType = "image/png" Then
                         Dim stmResized As New MemoryStream()
                         bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
+                        Response.ContentType = "image/png"
                         stmResized.WriteTo(Response.OutputStream)
                         stmResized.Dispose()
                     Else
