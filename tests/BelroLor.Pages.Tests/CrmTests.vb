@@ -51,6 +51,28 @@ Public Class CrmTests
         End Try
     End Sub
     <Fact>
+    Public Sub Organisation_WithMarkupInItsName_ListedAsText()
+        Dim u = CrmUser()
+        Dim strName = "Bits & <Bytes> " & u.Username
+        Try
+            Dim page = PagesUser.Ok(u.Session.Get("ManageOrganization.aspx"))
+            PagesUser.Ok(u.Session.Follow(u.Session.PostBack(page, New Dictionary(Of String, String) From {
+                {"txtOrganization", strName}, {"hdnContactName", "Ann Example"}})))
+            Dim strID = CStr(BelroLorFixture.Scalar("SELECT CONVERT(nvarchar(36), OrganizationID) FROM tbl_VCRMOrganization WHERE Name1 = @p0", strName))
+
+            ' The organisation list and its contacts' list show the name as text.
+            Dim strShown = Net.WebUtility.HtmlEncode(strName)
+            Dim list = PagesUser.Ok(u.Session.Get("OrganizationList.aspx?afilter=B"))
+            Assert.Contains(strShown, list.Body)
+            Assert.DoesNotContain("<Bytes>", list.Body)
+            list = PagesUser.Ok(u.Session.Get("ContactList.aspx?OrganizationID=" & strID))
+            Assert.Contains(strShown, list.Body)
+            Assert.DoesNotContain("<Bytes>", list.Body)
+        Finally
+            RemoveCrmUser(u)
+        End Try
+    End Sub
+    <Fact>
     Public Sub Contact_CreatedOnItsPage_SavedWithOrganisationAndListed()
         Dim u = CrmUser()
         Dim strLast = "Contact" & u.Username
