@@ -62,6 +62,8 @@ Public Class CrmLookupTests
     End Sub
     ' A 1x1 PNG, as an uploaded photo or logo is stored.
     Private Shared ReadOnly Png As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mP8z8BQDwAEhQGAhKmMIQAAAABJRU5ErkJggg==")
+    ' A 1x1 GIF.
+    Private Shared ReadOnly Gif As Byte() = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==")
 
     ' A page's reply as bytes (an image), in the user's session.
     Private Shared Function Bytes(u As CrmUser, strPage As String) As Byte()
@@ -92,6 +94,13 @@ Public Class CrmLookupTests
                 BelroLorFixture.Scalar("UPDATE tbl_VCRMOrganization SET LogoFilename = N'logo.png', LogoWidth = 1, LogoHeight = 1, LogoSize = @p1, LogoImage = @p2 WHERE OrganizationID = @p0", u.OrganizationID, Png.Length, Png)
                 Dim logo = Bytes(u, "GetOrganizationLogo.aspx?OrganizationID=" & u.OrganizationID.ToString & "&iWidth=170")
                 Assert.Equal(Png, logo)
+                ' A GIF logo wider than iWidth is scaled down and sent as the PNG it becomes.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMOrganization SET LogoFilename = N'logo.gif', LogoWidth = 200, LogoHeight = 100, LogoSize = @p1, LogoImage = @p2 WHERE OrganizationID = @p0", u.OrganizationID, Gif.Length, Gif)
+                Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("GetOrganizationLogo.aspx?OrganizationID=" & u.OrganizationID.ToString & "&iWidth=170")), Net.HttpWebRequest)
+                req.CookieContainer = u.Session.Cookies
+                Using resp = req.GetResponse()
+                    Assert.Equal("image/png", resp.ContentType)
+                End Using
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", u.OrganizationID)
             End Try
