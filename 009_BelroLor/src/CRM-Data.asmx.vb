@@ -231,10 +231,6 @@ Public Class contact_service
     Public Function ContactAlreadyExists(ByVal FirstName As String, ByVal MiddleName As String, ByVal LastName As String, ByVal Email As String) As XmlDocument
 
         Dim oDoc As New XmlDocument
-        FirstName = Replace(FirstName, "&", "&amp;")
-        MiddleName = Replace(MiddleName, "&", "&amp;")
-        LastName = Replace(LastName, "&", "&amp;")
-        Email = Replace(Email, "&", "&amp;")
 
         Dim strBuild As String = "<NewDataSet><NotFound /></NewDataSet>"
 
