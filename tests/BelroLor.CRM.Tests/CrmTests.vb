@@ -134,6 +134,8 @@ Public Class CrmTests
                     For Each strPage In {"getcrmattachment.aspx", "getcrmstream.aspx"}
                         Assert.Equal("Terms: thirty days.", CrmUser.Ok(u.Session.Get(strPage & "?CorrespondenceID=" & strID & "&SeqNum=1")).Body)
                     Next
+                    ' Opened again (read-only), the mail lists its file.
+                    Assert.Equal("terms.txt", CrmUser.Field(CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?CorrespondenceID=" & strID)), "lblAttachments"))
                     ' No file named: refused.
                     Assert.Contains("crm_denied", CrmUser.Ok(u.Session.Get("getcrmattachment.aspx?CorrespondenceID=" & strID)).Body.ToLower)
                 Next
@@ -470,6 +472,15 @@ Public Class CrmTests
                 Dim intGroupID = CInt(CrmUser.Field(page, "hdnDistGroupID"))
                 Assert.Equal(strGroup, CStr(BelroLorFixture.Scalar("SELECT DistributionGroup FROM tbl_VCRMDistributionGroups WHERE DistributionGroupID = @p0", intGroupID)))
                 Assert.Contains(u.Email, page.Body)
+                ' A member with no address of its own is kept in the list the page saves back.
+                Dim guidNoAddress = Guid.NewGuid
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, CreatedBy, FirstName, LastName, IsDisabled, ToBeDeleted) VALUES (@p0, @p1, N'Nell', @p2, 0, 0)", guidNoAddress, u.UserID, u.Username)
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMDistributionGroupMembers (ContactID, DistributionGroupID) VALUES (@p0, @p1)", guidNoAddress, intGroupID)
+                Dim strMembers = CrmUser.Field(CrmUser.Ok(u.Session.Get("ManageDistributionGroup.aspx?dgroupid=" & intGroupID.ToString)), "hdnMemberList")
+                Assert.Contains(guidNoAddress.ToString, strMembers)
+                Assert.Contains(u.ContactID.ToString, strMembers)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMDistributionGroupMembers WHERE ContactID = @p0", guidNoAddress)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", guidNoAddress)
 
                 ' An e-mail to the group ("Name [id]") is one correspondence row per member, left for 008.
                 Dim mail = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx"))
@@ -495,6 +506,11 @@ Public Class CrmTests
                 Dim intID = CInt(CrmUser.Field(page, "hdnTemplateID"))
                 Assert.Equal("Welcome, [FIRSTNAME]", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0 AND TemplateName = @p1", intID, strName)))
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?alpha=23")).Body)
+                ' A file of the saved template, stored weeks ago, is still the template's when it opens again.
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMTemplateAttachments (TemplateTypeID, DateEntered, FileName, FileSize, SeqNum, TemplateID, UpdateGUID) VALUES (4, @p0, N'terms.txt', 0, 1, @p1, @p2)",
+                    Now.AddDays(-30), intID, Guid.NewGuid.ToString)
+                Assert.Equal("terms.txt", CrmUser.Field(CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?TemplateID=" & intID.ToString)), "lblAttachments"))
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMTemplateAttachments WHERE TemplateID = @p0", intID)
                 ' Chosen in the template chooser, whose Apply reads it through CRM-Correspondence.asmx (none: NotFound).
                 Assert.Contains("CorrespondenceTemplateList.aspx", CrmUser.Ok(u.Session.Get("CorrespondenceTemplateMain.aspx?dmode=1")).Body)
                 Assert.Contains("<TemplateName>" & strName & "</TemplateName>", CrmUser.Ok(u.Session.Get("CRM-Correspondence.asmx/GetCorrespondenceTemplate?TemplateID=" & intID.ToString)).Body)
@@ -502,6 +518,7 @@ Public Class CrmTests
                 CrmUser.Ok(u.Session.Get("CorrespondenceTemplateList.aspx?del=1&alpha=27&templateid=" & intID.ToString))
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateID = @p0", intID)))
             Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMTemplateAttachments WHERE TemplateID IN (SELECT TemplateID FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateName = @p0)", strName)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondenceTemplates WHERE TemplateName = @p0", strName)
             End Try
         End Using
