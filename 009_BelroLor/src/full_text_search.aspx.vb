@@ -173,7 +173,7 @@ Public Class full_text_search
                     ' A prefixed term wrapped in double quotes loses the quotes and switches to
                     ' Exact Phrase (2): call: "disk full" becomes disk full in mode 2. Unprefixed
                     ' terms keep any quotes and the Any Words default.
-                    If Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
+                    If Len(strKeywords) > 1 And Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
 
                         strKeywords = Mid(strKeywords, 2, Len(strKeywords) - 2)
                         Me.txtKeywords.Text = strKeywords

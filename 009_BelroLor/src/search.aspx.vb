@@ -345,7 +345,7 @@ Public Class search
 
                 strKeywords = Trim(aryKeywords(1))
 
-                If Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
+                If Len(strKeywords) > 1 And Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
                     strKeywords = Mid(strKeywords, 2, Len(strKeywords) - 2)
                     txtKeywords.Text = strKeywords
                     txtFTKeywords.Text = strKeywords
