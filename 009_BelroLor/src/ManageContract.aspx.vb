@@ -236,8 +236,12 @@ Public Class ManageContract
             objContractDetails.ContactID = New Guid(selContact.Items(selContact.SelectedIndex).Value)
         End If
         hdnContactID.Value = objContractDetails.ContactID.ToString
-        objContractDetails.OrganizationID = New Guid(selOrganization.Items(selOrganization.SelectedIndex).Value)
-        hdnOrganizationID.Value = selOrganization.Items(selOrganization.SelectedIndex).Value
+        If selOrganization.Items(selOrganization.SelectedIndex).Value = "0" Then
+            objContractDetails.OrganizationID = Guid.Empty
+        Else
+            objContractDetails.OrganizationID = New Guid(selOrganization.Items(selOrganization.SelectedIndex).Value)
+        End If
+        hdnOrganizationID.Value = objContractDetails.OrganizationID.ToString
         If IsNumeric(hdnOwnerID.Value) Then
             objContractDetails.OwnerID = hdnOwnerID.Value
         End If
@@ -308,7 +312,7 @@ Public Class ManageContract
         selContact.Items.Clear()
         strSQL = "SELECT DISTINCT tbl_VCRMContact.ContactID, LastName + ', ' + FirstName As FullName FROM tbl_VCRMContact INNER JOIN tbl_VCRMContactOrganization ON tbl_VCRMContactOrganization.ContactID = tbl_VCRMContact.ContactID "
         Dim strRecordID As String
-        If hdnOrganizationID.Value <> "" Then
+        If hdnOrganizationID.Value <> "" AndAlso hdnOrganizationID.Value <> Guid.Empty.ToString Then
             strSQL &= "WHERE tbl_VCRMContactOrganization.OrganizationID = @RecordID"
             strRecordID = hdnOrganizationID.Value
         Else
