@@ -161,7 +161,7 @@ Public Class QuoteSettings
             End If
 
             If IsDBNull(sqlDR("CountryName")) = False Then
-                If CStr(sqlDR("CountryName")) <> "" Then
+                If CStr(sqlDR("CountryName")) <> "" AndAlso selCountries.Items.FindByText(CStr(sqlDR("CountryName"))) IsNot Nothing Then
                     ' FindByText returns Nothing when no item has that exact text, so a stored
                     ' country name must match a list entry.
                     selCountries.Items.FindByText(CStr(sqlDR("CountryName"))).Selected = True
