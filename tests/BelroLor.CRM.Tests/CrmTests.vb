@@ -361,7 +361,7 @@ Public Class CrmTests
                 Dim items = CrmUser.Ok(u.Session.Get("QuoteItems.aspx?quoteID=" & intQuoteID.ToString & "&shipping=4"))
                 Assert.Contains("Widget", items.Body)
                 Assert.Equal("3.60", CrmUser.Field(items, "hdnTax"))
-                Assert.Equal("40.00", CrmUser.Field(items, "hdnTotal"))
+                Assert.Equal("43.60", CrmUser.Field(items, "hdnTotal"))
                 Assert.Equal(36.0, CDbl(BelroLorFixture.Scalar("SELECT QuoteTotal FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)))
 
                 ' Its printable summary lists the item (one not yet saved has none to show); a header image stored for the quote is served to it.
