@@ -308,6 +308,11 @@ Partial Class ScheduledMaintenance
         End If
 
         oData = Nothing
+
+        If strSearchWords = "" Then
+            strSearchWords = "1=0"
+        End If
+
         strSearchWords = "(" & strSearchWords & ") "
         strResult = strSearchWords
         Return strResult
