@@ -106,7 +106,7 @@ Public Class getcrmstream
         Dim strExt As String = ""
         SetContentType = ""
         If Len(strFileName) Then
-            strExt = Mid(strFileName, Len(strFileName) - 2, 3)
+            strExt = Mid(strFileName, InStrRev(strFileName, ".") + 1)
             'Look up mime data based on
             'file extension
             If hshFileTypes.ContainsKey(UCase(strExt)) Then
