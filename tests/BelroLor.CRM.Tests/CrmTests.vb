@@ -259,7 +259,11 @@ Public Class CrmTests
                 Assert.EndsWith("close.htm", r.Location)
                 Assert.Equal("PO-7", CStr(BelroLorFixture.Scalar("SELECT PONumber FROM tbl_VCRMContracts WHERE ContractID = @p0 AND ContactID = @p1 AND OrganizationID = @p2", intID, u.ContactID, u.OrganizationID)))
                 Assert.Equal(1200.5D, CDec(BelroLorFixture.Scalar("SELECT ContractAmount FROM tbl_VCRMContracts WHERE ContractID = @p0", intID)))
-                Assert.Contains("Support " & u.Username, CrmUser.Ok(u.Session.Get("ContractList.aspx?ContactID=" & u.ContactID.ToString)).Body)
+                Dim list = CrmUser.Ok(u.Session.Get("ContractList.aspx?ContactID=" & u.ContactID.ToString))
+                Assert.Contains("Support " & u.Username, list.Body)
+                ' A keyword search while no text field of contracts is searchable: the list shows none.
+                Assert.DoesNotContain("Support " & u.Username, CrmUser.Ok(u.Post(list, New Dictionary(Of String, String) From {
+                    {"hdnKeywords", "Support"}, {"hdnUsing", "0"}, {"hdnSearchWithin", "0"}})).Body)
 
                 ' Its money: a transaction saved on the contract's transactions page is listed there.
                 page = CrmUser.Ok(u.Session.Get("ManageTransaction.aspx?ContractID=" & intID.ToString))
@@ -282,6 +286,22 @@ Public Class CrmTests
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAttachments WHERE RecordID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContractFinancials WHERE ContractID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Contract_NotSavedWhileItsContactIsLockedByAnother()
+        Using u As New CrmUser
+            Try
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET RecordLockedBy = @p1 WHERE ContactID = @p0", u.ContactID, u.UserID + 1)
+                Dim page = CrmUser.Ok(u.Session.Get("ManageContract.aspx?ParentTypeID=2&ContactID=" & u.ContactID.ToString))
+                Assert.Equal("1", CrmUser.Field(page, "hdnReadonly"))
+                u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "2"}, {"txtContractTitle", "Support " & u.Username}, {"selContact", u.ContactID.ToString}, {"selOrganization", u.OrganizationID.ToString}})
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)))
+            Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
             End Try
         End Using
@@ -351,6 +371,9 @@ Public Class CrmTests
                 quote = CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
                 Assert.Equal("Quote", CrmUser.Field(quote, "txtName"))
                 Assert.Equal("01482 1", CrmUser.Field(quote, "txtPhone"))
+                ' A stored country name that is not in the list leaves the country unchosen.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMQuoteAddresses SET CountryName = N'Atlantis' WHERE QuoteID = @p0", intQuoteID)
+                Assert.Equal("Quote", CrmUser.Field(CrmUser.Ok(u.Session.Get("QuoteInterface.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString)), "txtName"))
                 Dim page = CrmUser.Ok(u.Session.Get("ManageItemCatalog.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
                     {"btnUpdate", "Save"}, {"txtQuantity", "3"}, {"txtCode", "W-1"}, {"txtDescription", "Widget"},
