@@ -285,6 +285,10 @@ Partial Public Class RecordsTests
         Assert.True(pv.Status = 200, pv.Body)
         Assert.Contains(strImage, pv.Body)
         Assert.Equal("40", Field(pv, "txtOWidth"))
+        ' With no size stored, the preview still reads the picture.
+        BelroLorFixture.Scalar("UPDATE tbl_Images SET ImageSize = NULL WHERE ImageID = @p0", intImageID)
+        Dim pvNoSize = s.Get("ImagePreview.aspx?ImageID=" & intImageID.ToString)
+        Assert.True(pvNoSize.Status = 200, pvNoSize.Body)
         Dim resized = Submit(s, pv, New Dictionary(Of String, String) From {{"txtWidth", "30"}, {"txtHeight", "15"}})
         Assert.True(resized.Status = 200, resized.Body)
         Assert.Equal("30", CStr(BelroLorFixture.Scalar("SELECT LastWidth FROM tbl_Images WHERE ImageID = @p0", intImageID)))
