@@ -82,11 +82,11 @@ Public Class CreatedForms
             End If
 
             intMaxPages = hdnMaxPages.Value
-            intPageNum = txtPageNum.Value
+            If IsNumeric(txtPageNum.Value) Then intPageNum = txtPageNum.Value
             If IsNumeric(hdnDir.Value) = True Then intDirection = hdnDir.Value
             ' hdnDir holds the step to the next page and is reset to "0" after each request. A
             ' postback without paging therefore keeps the current page.
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
             If intPageNum < 1 Then intPageNum = 1
             ' When the previous total was zero, intMaxPages is 0 and this clamp sets page 0 after
             ' the first clamp set 1.
