@@ -214,7 +214,7 @@ Public Class Problems
         txtUnlockProblemID.Value = intUnlockProblemID.ToString
 
         'Get Visual Alerts
-        If IsNumeric(intQueueID) Then
+        If intQueueID <> 0 Then
             oVisualAlerts.QueueID = intQueueID
             oVisualAlerts.GetVisualAlerts()
             strAlerts(1, 1) = oVisualAlerts.Alert1.ToString
@@ -488,7 +488,7 @@ Public Class Problems
                     strSubject = CStr(dr("Subject"))
                     strDateEntered = odtf.DisplayFormat(CDate(dr("DateEntered")), True)
 
-                    If intProblemPID = 0 And InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 Then
+                    If intProblemPID = 0 And InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 Then
                         strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 6, PerformedOn = '" & strPerformedOn & "' "
 
                         strReplicateSQL += "WHERE ProblemID = " + intProblemID.ToString
@@ -501,8 +501,8 @@ Public Class Problems
 
                         hdnBulkDead.Value = hdnBulkDead.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else
-                        If InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
-                        If InStr(strLinkTable, intProblemPID.ToString, CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
+                        If InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
+                        If InStr(";" + strLinkTable, ";" + intProblemPID.ToString + ";", CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
                     End If
                 Loop
 
@@ -595,7 +595,7 @@ Public Class Problems
                     strSubject = CStr(dr("Subject"))
                     strDateEntered = odtf.DisplayFormat(CDate(dr("DateEntered")), True)
 
-                    If intProblemPID = 0 And InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 Then
+                    If intProblemPID = 0 And InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 Then
                         strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 6, Closed = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE ProblemID = " + intProblemID.ToString
                         oDatabase.ExecuteNonQuery(CommandType.Text, strReplicateSQL)
 
@@ -638,8 +638,8 @@ Public Class Problems
 
                         hdnBulkClose.Value = hdnBulkClose.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else
-                        If InStr(strLinkTable, intProblemID.ToString, CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
-                        If InStr(strLinkTable, intProblemPID.ToString, CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
+                        If InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
+                        If InStr(";" + strLinkTable, ";" + intProblemPID.ToString + ";", CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
                     End If
                 Loop
 
