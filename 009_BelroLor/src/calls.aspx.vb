@@ -505,7 +505,7 @@ Public Class calls
                 strSubject = rdo("Subject")
                 strDateEntered = oDateFormatTools.DisplayFormat(rdo("DateEntered"), True)
 
-                If intCallPID = 0 And (InStr(strActionUIDs, intBulkDead.ToString, CompareMethod.Text) = 0) Then
+                If intCallPID = 0 And (InStr(";" & strActionUIDs, ";" & intBulkDead.ToString & ";", CompareMethod.Text) = 0) Then
                     strSQL2 = "UPDATE tbl_Calls Set "
                     strSQL2 = strSQL2 & "SysReplication = " & intSysReplication.ToString & ", "
                     strSQL2 = strSQL2 & "CallStatusID = 6, "
@@ -519,8 +519,8 @@ Public Class calls
                     hdnBulkDead.Value = hdnBulkDead.Value & "Subject: " & strSubject & "<br />"
                     hdnBulkDead.Value = hdnBulkDead.Value & "Logged Date: " & strDateEntered & "<br /><br />"
                 Else
-                    If (InStr(strActionUIDs, intBulkDead.ToString, CompareMethod.Text) = 0) And intBulkDead > 0 Then strActionUIDs = strActionUIDs & intBulkDead.ToString & ";"
-                    If (InStr(strActionUIDs, intCallPID.ToString, CompareMethod.Text) = 0) And intCallPID > 0 Then strActionUIDs = strActionUIDs & intCallPID.ToString & ";"
+                    If (InStr(";" & strActionUIDs, ";" & intBulkDead.ToString & ";", CompareMethod.Text) = 0) And intBulkDead > 0 Then strActionUIDs = strActionUIDs & intBulkDead.ToString & ";"
+                    If (InStr(";" & strActionUIDs, ";" & intCallPID.ToString & ";", CompareMethod.Text) = 0) And intCallPID > 0 Then strActionUIDs = strActionUIDs & intCallPID.ToString & ";"
                 End If
             End While
             rdo.Close()
@@ -614,7 +614,7 @@ Public Class calls
                 strDescription = rdo("Description")
                 strDateEntered = oDateFormatTools.DisplayFormat(rdo("DateEntered"), True)
 
-                If intCallPID = 0 And (InStr(strActionUIDs, intBulkClose.ToString, CompareMethod.Text) = 0) Then
+                If intCallPID = 0 And (InStr(";" & strActionUIDs, ";" & intBulkClose.ToString & ";", CompareMethod.Text) = 0) Then
                     strSQL2 = "UPDATE tbl_Calls Set "
                     strSQL2 = strSQL2 & "SysReplication = " & intSysReplication.ToString & ", "
                     strSQL2 = strSQL2 & "CallStatusID = 3, "
@@ -652,8 +652,8 @@ Public Class calls
                     hdnBulkClose.Value = hdnBulkClose.Value & "Subject: " & strSubject & "<br />"
                     hdnBulkClose.Value = hdnBulkClose.Value & "Logged Date: " & strDateEntered & "<br /><br />"
                 Else
-                    If (InStr(strActionUIDs, intBulkClose.ToString, CompareMethod.Text) = 0) And intBulkClose > 0 Then strActionUIDs = strActionUIDs & intBulkClose.ToString & ";"
-                    If (InStr(strActionUIDs, intCallPID.ToString, CompareMethod.Text) = 0) And intCallPID > 0 Then strActionUIDs = strActionUIDs & intCallPID.ToString & ";"
+                    If (InStr(";" & strActionUIDs, ";" & intBulkClose.ToString & ";", CompareMethod.Text) = 0) And intBulkClose > 0 Then strActionUIDs = strActionUIDs & intBulkClose.ToString & ";"
+                    If (InStr(";" & strActionUIDs, ";" & intCallPID.ToString & ";", CompareMethod.Text) = 0) And intCallPID > 0 Then strActionUIDs = strActionUIDs & intCallPID.ToString & ";"
                 End If
             End While
             rdo.Close()
