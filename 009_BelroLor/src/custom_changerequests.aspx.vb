@@ -247,7 +247,7 @@ Partial Public Class custom_changerequests
         txtOrderByID.Value = intOrderByID.ToString
         txtUnlockChangeRequestID.Value = intUnlockChangeRequestID.ToString
 
-        If IsNumeric(intQueueID) = True Then
+        If intQueueID <> 0 Then
             oVisualAlerts.QueueID = intQueueID
 
             oVisualAlerts.GetVisualAlerts()
@@ -667,7 +667,7 @@ Partial Public Class custom_changerequests
                     strSubject = myReader("Subject")
                     strDateEntered = oDateFormatTools.DisplayFormat(CType(myReader("DateEntered"), Date), True)
 
-                    If intChangeRequestPID = 0 And InStr(strChildChangeRequests, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
+                    If intChangeRequestPID = 0 And InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 Then
                         strSQL_update = "UPDATE tbl_ChangeRequests Set SysReplication = " & intReplication.ToString & ", ChangeRequestStatusID = 6, PerformedOn = '" &
                                         Format(Now, "yyyy/MM/dd HH:mm:ss") & "' " &
                                         "WHERE ChangeRequestID = " & intChangeRequestID.ToString
@@ -679,10 +679,10 @@ Partial Public Class custom_changerequests
 
                         hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else
-                        If InStr(strChildChangeRequests, intChangeRequestID.ToString, CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
+                        If InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestID.ToString & ";"
                         End If
-                        If InStr(strChildChangeRequests, intChangeRequestPID.ToString, CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
+                        If InStr(";" & strChildChangeRequests, ";" & intChangeRequestPID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestPID.ToString & ";"
                         End If
                     End If
@@ -731,6 +731,10 @@ Partial Public Class custom_changerequests
             If myReader.Read = True Then
                 If IsDBNull(myReader("ChangeRequestID")) = False Then
                     intChangeRequestID = CType(myReader("ChangeRequestID"), Integer)
+                End If
+
+                If IsDBNull(myReader("ChangeRequestPID")) = False Then
+                    intChangeRequestPID = CType(myReader("ChangeRequestPID"), Integer)
                 End If
 
                 If IsDBNull(myReader("ChangeRequestStatusID")) = False Then
@@ -804,7 +808,7 @@ Partial Public Class custom_changerequests
                     strSubject = myReader("Subject")
                     strDateEntered = oDateFormatTools.DisplayFormat(CType(myReader("DateEntered"), Date), True)
 
-                    If intChangeRequestPID = 0 And InStr(strChildChangeRequests, intChangeRequestID.ToString, CompareMethod.Text) = 0 Then
+                    If intChangeRequestPID = 0 And InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 Then
                         strSQL_update = "UPDATE tbl_ChangeRequests Set SysReplication = " & intReplication.ToString & ", ChangeRequestStatusID = 3, Closed = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', PerformedOn = '" &
                                         Format(Now, "yyyy/MM/dd HH:mm:ss") & "', ResUserID = " & CStr(oSecurityCheck.UserID) &
                                         "WHERE ChangeRequestID = " & intChangeRequestID.ToString
@@ -840,10 +844,10 @@ Partial Public Class custom_changerequests
 
                         hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else
-                        If InStr(strChildChangeRequests, intChangeRequestID.ToString, CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
+                        If InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestID.ToString & ";"
                         End If
-                        If InStr(strChildChangeRequests, intChangeRequestPID.ToString, CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
+                        If InStr(";" & strChildChangeRequests, ";" & intChangeRequestPID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestPID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestPID.ToString & ";"
                         End If
 
