@@ -175,7 +175,7 @@ Partial Class custom_problems
         txtProblemStatusID.Value = intProblemStatusID.ToString
         txtOrderByID.Value = intOrderByID.ToString
         txtUnlockProblemID.Value = intUnlockProblemID.ToString
-        If IsNumeric(intQueueID) = True Then
+        If intQueueID <> 0 Then
             oVisualAlerts.QueueID = intQueueID
             oVisualAlerts.GetVisualAlerts()
             strAlerts(1, 1) = oVisualAlerts.Alert1.ToString
