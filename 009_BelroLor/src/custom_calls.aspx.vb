@@ -278,7 +278,7 @@ Public Class custom_calls
         txtOrderByID.Value = intOrderByID.ToString
         txtUnlockCallID.Value = intUnlockCallID.ToString
 
-        If IsNumeric(intQueueID) Then
+        If intQueueID <> 0 Then
 
             oVisualAlerts.QueueID = intQueueID
 
