@@ -499,7 +499,7 @@ Public Class Call_IxvadorAssets
         objIxvadorAssetDetails = Nothing
 
         'Transfer back to the page with no query strings so it doesn't keep adding the product
-        Server.Transfer("Call_IxvadorAssets.aspx?callid=" & intCallID.ToString)
+        Response.Redirect("Call_IxvadorAssets.aspx?callid=" & intCallID.ToString)
 
     End Sub
 
@@ -524,7 +524,7 @@ Public Class Call_IxvadorAssets
             objIxvadorAssetDetails = Nothing
 
             'Transfer back to the page with no query strings so it doesn't keep adding the product
-            Server.Transfer("Call_IxvadorAssets.aspx?callid=" & intCallID.ToString)
+            Response.Redirect("Call_IxvadorAssets.aspx?callid=" & intCallID.ToString)
 
         End If
     End Sub
