@@ -593,7 +593,7 @@ Partial Class Record_VersaAssets
         End If
         oAsset = Nothing
 
-        Server.Transfer("Record_VersaAssets.aspx?recordid=" & intRecordID.ToString & "&recordtypeid=" & intRecordTypeID.ToString & "&templateid=" & intTemplateID.ToString)
+        Response.Redirect("Record_VersaAssets.aspx?recordid=" & intRecordID.ToString & "&recordtypeid=" & intRecordTypeID.ToString & "&templateid=" & intTemplateID.ToString)
 
     End Sub
 
@@ -624,7 +624,7 @@ Partial Class Record_VersaAssets
                 End If
             End If
             oAsset = Nothing
-            Server.Transfer("Record_VersaAssets.aspx?recordid=" & intRecordID.ToString & "&recordtypeid=" & intRecordTypeID.ToString & "&templateid=" & intTemplateID.ToString)
+            Response.Redirect("Record_VersaAssets.aspx?recordid=" & intRecordID.ToString & "&recordtypeid=" & intRecordTypeID.ToString & "&templateid=" & intTemplateID.ToString)
         End If
     End Sub
 
