@@ -232,4 +232,29 @@ Public Class ProblemsTests
         Assert.Equal(0, ApplyPolicy(intUnmatched))
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ChangeRequestApprovalLog WHERE ChangeRequestID = @p0", intUnmatched)))
     End Sub
+
+    ' Two stored policies that both match a change request: neither is applied, and the match gives minus their count.
+    <Fact>
+    Public Sub ChangeApproval_TwoMatchingPolicies_NeitherApplied()
+        Dim intActionCount As Integer
+        Dim intChangeRequestID = LogChangeRequest("Two policies " & Guid.NewGuid.ToString("N").Substring(0, 8), 2, intActionCount)
+        Dim oChange As New ChangeRequestDetails With {.ConnectionString = BelroLorFixture.ConnectionString, .ChangeRequestID = intChangeRequestID}
+        Assert.True(oChange.GetChangeRequestDetails())
+        Dim strName = "Twin " & intChangeRequestID.ToString
+        BelroLorFixture.Scalar("DELETE FROM tbl_ChangeRequestPolicies WHERE ChangeRequestTypeID = 1 AND QueueID = 1 AND PriorityID = 2")
+        Try
+            For Each strSuffix In {" a", " b"}
+                Dim oPolicy As New ChangeRequestPolicy With {.ConnectionString = BelroLorFixture.ConnectionString, .PolicyName = strName & strSuffix, .PolicyType = 1, .IsActive = True,
+                    .ChangeRequestTypeID = oChange.ChangeRequestTypeID, .QueueID = oChange.QueueID, .GroupID = oChange.SkillGroupID, .PriorityID = oChange.PriorityID,
+                    .Key1 = oChange.Key1, .Key2 = oChange.Key2, .Key3 = oChange.Key3, .ProductTypeID = oChange.ProductTypeID, .ProductID = oChange.ProductID,
+                    .ServiceAreaID = oChange.ServiceAreaID, .SymptomCodeID = oChange.SymptomCodeID}
+                Assert.True(oPolicy.Save_ChangeRequestPolicy() > 0)
+            Next
+            Assert.Equal(-2, ApplyPolicy(intChangeRequestID))
+            oChange.GetChangeRequestDetails()
+            Assert.Equal(0, oChange.PolicyID)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ChangeRequestPolicies WHERE PolicyName LIKE @p0", strName & "%")
+        End Try
+    End Sub
 End Class
