@@ -335,6 +335,14 @@ Public Class ReportsTests
         Assert.True(g.Status = 200, g.Body)
         Dim intLoad = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 5, 7)", _intAdminID))
         Assert.Matches("<td>System Administrator</td>\s*<td>" & intLoad.ToString & "</td>", g.Body)
+        ' Back to my summary from the global one (the mode posted back): my calls show again.
+        Dim back = s.PostBack(g, New Dictionary(Of String, String) From {{"hdnPageMode", "1"}})
+        Assert.True(back.Status = 200, back.Body)
+        Assert.Contains(strSubject, back.Body)
+        ' A record type the summary does not list: no records, and the page shows.
+        Dim other = s.Get("Dashboard.aspx?pagemode=1&recordtypeid=3")
+        Assert.True(other.Status = 200, other.Body)
+        Assert.Contains("No Records To Display", other.Body)
 
         ' The global summary chart's data (dashboardchart.asmx, JSON): the current calls of the active queues.
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("dashboardchart.asmx/GlobalSummaryCount")), Net.HttpWebRequest)
