@@ -42,6 +42,13 @@ Partial Public Class RecordsTests
             Dim responses = s.Get("FormResponses.aspx?formid=" & intFormID)
             Assert.True(responses.Status = 200, responses.Body)
             Assert.Contains("No Records To Display", responses.Body)
+            ' One response: its page posted back with the page number box cleared shows again.
+            BelroLorFixture.Scalar("INSERT INTO tbl_VFCTFormStatus (DateEntered, FormID, InstanceID, LastUpdated, ResponseID) VALUES (GETDATE(), @p0, 1, GETDATE(), 1)", intFormID)
+            responses = s.Get("FormResponses.aspx?formid=" & intFormID)
+            Assert.True(responses.Status = 200, responses.Body)
+            Dim paged = s.PostBack(responses, New Dictionary(Of String, String) From {{"txtPageNum", ""}})
+            Assert.True(paged.Status = 200, paged.Body)
+            Assert.DoesNotContain("No Records To Display", paged.Body)
         Next
         ' A form that is not there says so.
         Assert.Contains("Error retrieving form details", s.Get("formedit.aspx?FormID=999999").Body)
