@@ -207,6 +207,9 @@ Partial Class JourneyManagementTrips
             intPageNum = 0
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
             dgRecords.Visible = False
+        Else
+            ltSysMsg.Text = String.Empty
+            dgRecords.Visible = True
         End If
 
         lblPageNum.Text = intPageNum.ToString
@@ -430,7 +433,7 @@ Partial Class JourneyManagementTrips
             lblLabel = objArgs.Item.FindControl("DueDate")
             If Not IsDBNull(drvRecord("DueDate")) Then
                 ' If DueDate is null, datDueDate keeps the default, earliest Date. The minutes
-                ' test and the overdue test then treat the row as past due.
+                ' test and the overdue test then skip the row.
                 datDueDate = drvRecord("DueDate")
                 Select Case intRegion
                     Case -1
@@ -466,7 +469,7 @@ Partial Class JourneyManagementTrips
 
                                 ' If the time left before the due date is less than the alert time,
                                 ' set the Row Colour.
-                                If DateDiff(DateInterval.Minute, Date.Now(), datDueDate) < intDiff2 Then
+                                If Not IsDBNull(drvRecord("DueDate")) AndAlso DateDiff(DateInterval.Minute, Date.Now(), datDueDate) < intDiff2 Then
                                     intRowColour = intRowColourLoop
                                 End If
 
@@ -521,7 +524,7 @@ Partial Class JourneyManagementTrips
             End If
 
             'Set mandatory workflow features:
-            If DateDiff(DateInterval.Minute, Date.Now(), datDueDate) < 0 And intActionStatusID <> 1 And intActionStatusID <> 6 And intActionStatusID <> 7 And intActionStatusID <> 8 And intActionStatusID <> 9 Then
+            If Not IsDBNull(drvRecord("DueDate")) AndAlso DateDiff(DateInterval.Minute, Date.Now(), datDueDate) < 0 And intActionStatusID <> 1 And intActionStatusID <> 6 And intActionStatusID <> 7 And intActionStatusID <> 8 And intActionStatusID <> 9 Then
                 lblLabel.Text = strDueDate & "<br /><b><font color=""#FF0000"">Overdue</font></b>"
             Else
                 lblLabel.Text = strDueDate
