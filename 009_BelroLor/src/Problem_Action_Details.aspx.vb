@@ -159,6 +159,7 @@ Partial Class Problem_Action_Details
                                     Case 1 : txtTo.Text = "<Primary Requestor>; " & oProblemActionDetails1.MailTo
                                     Case 2 : txtTo.Text = "<Secondary Requestor>; " & oProblemActionDetails1.MailTo
                                     Case 3 : txtTo.Text = "<Primary Requestor>; <Secondary Requestor>; " & oProblemActionDetails1.MailTo
+                                    Case Else : txtTo.Text = oProblemActionDetails1.MailTo
                                 End Select
 
                         End Select
