@@ -524,7 +524,7 @@ Public Class JourneyManagementRecord
 
         oST_JourneyManagementRecord.ConnectionString = strConnect
         oST_JourneyManagementRecord.RecordID = intRecordID
-        oST_JourneyManagementRecord.HDUserID = 1
+        oST_JourneyManagementRecord.HDUserID = intHDUserID
         dtFinalTripDestinationTime = oST_JourneyManagementRecord.GetFinalDestinationTime
 
         If dtFinalTripDestinationTime <> Nothing Then

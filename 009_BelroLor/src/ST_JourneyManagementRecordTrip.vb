@@ -706,7 +706,7 @@ Public Class ST_JourneyManagementRecordTrip
         oJMRecord = New ST_JourneyManagementRecord()
         oJMRecord.ConnectionString = strConnectionString
         oJMRecord.RecordID = intRecordID
-        oJMRecord.HDUserID = 1
+        oJMRecord.HDUserID = intHDUserID
 
         ' The journey record's due date is taken from its legs after this leg has been written, so
         ' the value includes the change just made.
