@@ -124,10 +124,10 @@ Partial Public Class RecordLinks
             'Adjust page number up or down
             intPageNum = intPageNum + intDirection
 
-            ' The upper clamp runs last. If the previous render had 0 pages, the page number ends
-            ' at 0.
-            If intPageNum < 1 Then intPageNum = 1
+            ' The lower clamp runs last. If the previous render had 0 pages, the page number ends
+            ' at 1.
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
+            If intPageNum < 1 Then intPageNum = 1
         End If
 
         'check if record is archived, if so do not display add button and delete icon
