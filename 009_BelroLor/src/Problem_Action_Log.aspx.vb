@@ -109,8 +109,8 @@ Public Class Problem_Action_Log
             ' txtDir carries the prev/next step (for example -1 or 1). Adding it to the posted
             ' page and clamping gives the page to fetch. With 3 pages, page 3 plus 1 stays 3.
             intPageNum = intPageNum + intDirection
-            If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
+            If intPageNum < 1 Then intPageNum = 1
         End If
 
         ' Requires a UserDetails object in Session("HD_USER"). A result of 0 blocks the page even
