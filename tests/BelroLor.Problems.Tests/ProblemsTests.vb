@@ -87,6 +87,12 @@ Public Class ProblemsTests
             Dim log = s.Get("Problem_Action_Log.aspx?problemid=" & intProblemID)
             Assert.True(log.Status = 200, log.Body)
             Assert.Contains("cmdRecordDblClick(this, &#39;" & intActionCount & "&#39;)", log.Body)
+            ' Marked unread, then read, from the log's menu.
+            For Each kv In {New With {.MarkAs = "9", .Unread = True}, New With {.MarkAs = "16", .Unread = False}}
+                log = s.PostBack(log, New Dictionary(Of String, String) From {{"hdnActionCount", intActionCount.ToString}, {"hdnMarkAs", kv.MarkAs}})
+                Assert.True(log.Status = 200, log.Body)
+                Assert.Equal(kv.Unread, CBool(BelroLorFixture.Scalar("SELECT IsUnRead FROM tbl_ProblemAudit WHERE ActionCount = @p0", intActionCount)))
+            Next
             Dim details = s.Get("Problem_Action_Details.aspx?problemid=" & intProblemID & "&actioncount=" & intActionCount)
             Assert.True(details.Status = 200, details.Body)
             Assert.Contains("Spooler restarted.", details.Body)

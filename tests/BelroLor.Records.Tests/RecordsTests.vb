@@ -348,6 +348,11 @@ Partial Public Class RecordsTests
         Dim removed = Submit(s, other, New Dictionary(Of String, String) From {{strButton, "Remove"}})
         Assert.True(removed.Status = 200, removed.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar(strCount, intCallA, intCallB)))
+
+        ' A number that is no call is not linked.
+        Dim intMissing = CInt(BelroLorFixture.Scalar("SELECT MAX(CallID) + 1000 FROM tbl_Calls"))
+        Assert.Equal(200, Submit(s, s.Get("RecordLinks.aspx?recordtypeid=1&recordid=" & intCallA.ToString), New Dictionary(Of String, String) From {{"lstRecordType", "1"}, {"txtRecordNumber", intMissing.ToString}, {"btnAdd", "Add"}}).Status)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar(strCount, intCallA, intMissing)))
     End Sub
 
     <Theory>

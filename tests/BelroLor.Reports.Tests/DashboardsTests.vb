@@ -42,5 +42,16 @@ Public Class DashboardsTests
         fields("txtReport") = "<Report><Title>Bad</Title><Query>DELETE FROM tbl_Calls</Query></Report>"
         Assert.Contains("Invalid Report", s.PostBack(s.Get("reporting_dashboard_generic.aspx"), fields).Body)
         Assert.Equal(intOpen, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)")))
+
+        ' The report service's contacts list (by library item) names the contacts.
+        Dim gContact = Guid.NewGuid
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName) VALUES (@p0, @p1, N'Lookup')", gContact, "Ann " & strTag)
+        Try
+            Dim l = s.Send("Report1.asmx/GetLookupList", New Dictionary(Of String, String) From {{"LookupMode", "3"}, {"RecordTypeID", "102"}})
+            Assert.True(l.Status = 200, l.Body)
+            Assert.Matches("(?i)<text>Ann " & strTag & " Lookup</text>\s*<value>" & gContact.ToString & "</value>", l.Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
+        End Try
     End Sub
 End Class

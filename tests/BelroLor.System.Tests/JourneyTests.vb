@@ -56,6 +56,12 @@ Public Class JourneyTests
                 ' The journey is listed among the current ones with its traveller and vehicle.
                 Dim list = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx"))
                 Assert.Matches("cmdRecordDblClick\(this, &#39;" & intRecordID.ToString & "&#39;\)[\s\S]*?Acme " & strTag & "[\s\S]*?Jo Driver[\s\S]*?1ABC234", list.Body)
+                ' A status without journeys, then all of them again: the journey is listed on page 1.
+                Dim none = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx?recordstatusid=9"))
+                Assert.Contains("<b>No Records To Display</b>", none.Body)
+                Dim all = PagesUser.Ok(u.Session.PostBack(none, New Dictionary(Of String, String) From {{"txtRecordStatusID", "101"}, {"txtPageNum", "1"}}))
+                Assert.Contains("cmdRecordDblClick(this, &#39;" & intRecordID.ToString & "&#39;)", all.Body)
+                Assert.DoesNotContain("No Records To Display", all.Body)
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally

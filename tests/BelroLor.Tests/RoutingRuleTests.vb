@@ -34,6 +34,11 @@ Public Class RoutingRuleTests
         Dim oBare As New BelroLor.RoutingRule With {.ConnectionString = WebDatabase.ConnectionString, .RuleID = 0, .RuleName = "No conditions", .QueueID = 1, .RouteStatus = True}
         Dim intBareID = oBare.Set_RouteDetails()
         Assert.False(CBool(WebDatabase.Scalar("SELECT Status FROM tbl_RoutingRules WHERE RuleID = @p0", intBareID)))
+        ' read into the object that held the first rule: none of its conditions is left
+        oStored.RuleID = intBareID
+        Assert.True(oStored.Get_RouteDetails())
+        Assert.Equal("", oStored.Rule2Data)
+        Assert.Equal(0, oStored.Rule2RecID)
     End Sub
 
 End Class
