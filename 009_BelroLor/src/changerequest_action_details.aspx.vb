@@ -131,10 +131,10 @@ Partial Class changerequest_action_details
                     If Not oUtils1.HTMLCheck(oChangeRequestActionDetails1.Description) Then
                         divDescription.InnerHtml = Replace(Server.HtmlEncode(oChangeRequestActionDetails1.Description), Chr(13), "<br>")
                     Else
-                        divDescription.InnerHtml = oChangeRequestActionDetails1.Description
+                        divDescription.InnerHtml = ClientUtils.CheckForScript(oChangeRequestActionDetails1.Description)
                     End If
                 Else
-                    divDescription.InnerHtml = oChangeRequestActionDetails1.Description
+                    divDescription.InnerHtml = ClientUtils.CheckForScript(oChangeRequestActionDetails1.Description)
                 End If
 
                 If AppConfiguration.CheckBodyForHTML Then
@@ -159,6 +159,8 @@ Partial Class changerequest_action_details
                                 txtTo.Text = "<Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
                             Case 3
                                 txtTo.Text = "<Primary Requestor>; <Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
+                            Case Else
+                                txtTo.Text = oChangeRequestActionDetails1.MailTo
                         End Select
 
                     Case ActionID.EmailResolveAndClose
@@ -170,6 +172,8 @@ Partial Class changerequest_action_details
                                     txtTo.Text = "<Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
                                 Case 3
                                     txtTo.Text = "<Primary Requestor>; <Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
+                                Case Else
+                                    txtTo.Text = oChangeRequestActionDetails1.MailTo
                             End Select
                         End If
 
@@ -181,6 +185,8 @@ Partial Class changerequest_action_details
                                 txtTo.Text = "<Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
                             Case 3
                                 txtTo.Text = "<Primary Requestor>; <Secondary Requestor>; " & oChangeRequestActionDetails1.MailTo
+                            Case Else
+                                txtTo.Text = oChangeRequestActionDetails1.MailTo
                         End Select
                     Case Else
                         txtTo.Text = oChangeRequestActionDetails1.MailTo
