@@ -92,6 +92,8 @@ Public Class JourneyTests
                     {"txtVehicleRego", "2XYZ345"}, {"txtUnitNumber", "U8"}, {"txtDepartureTime", ""}, {"txtArrivalTime", ""},
                     {"lstDepartureLocation", "0"}, {"lstDestinationLocation", "0"}, {"btnSave", "Save"}}))
                 Assert.True(1 = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallID = @p0 AND QueueID = 1 AND FirstName = N'Jo'", intRecordID)), Regex.Match(r.Body, "id=""lblErrorMsg""[^>]*>[^<]*").Value)
+                ' The call's first entry (its summary) is the saving user's.
+                Assert.Equal(u.UserID, CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intRecordID)))
 
                 r = PagesUser.Ok(u.Session.PostBack(r, New Dictionary(Of String, String) From {
                     {"txtCompany", "Acme " & strTag}, {"txtFirstName", "Jo"}, {"txtLastName", "Driver"}, {"txtState", "WA"},
