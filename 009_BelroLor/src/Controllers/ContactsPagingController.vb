@@ -411,6 +411,11 @@ Namespace Controllers
           Dim strSysMsg As String = String.Empty
           Dim strContactCriteria As String = ""
 
+          oTimezoneFormatTools.Culture = strUserCulture
+          oTimezoneFormatTools.Region = oGlobalSettings.Region
+          oTimezoneFormatTools.Timezone = strUserTimezone
+          oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
+
           If strSearchType <> "" Then
             strContactCriteria = Get_SearchCriteria(strKeywords, strSearchType, strSearchWithin, strDateField, strStartDate, strEndDate, strPrimaryCategory, strSecondaryCategory)
           End If
@@ -459,11 +464,6 @@ Namespace Controllers
           objReturnData.ixvadorPagingHeader.PageNumber = intPageNum
           objReturnData.ixvadorPagingHeader.CustomView = CBool(oGlobalSettings.EnableCustomViews.ToString)
           objReturnData.ixvadorPagingHeader.SystemMessage = strSysMsg
-
-          oTimezoneFormatTools.Culture = strUserCulture
-          oTimezoneFormatTools.Region = oGlobalSettings.Region
-          oTimezoneFormatTools.Timezone = strUserTimezone
-          oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
 
           Dim oRecordData As DataRow
 
