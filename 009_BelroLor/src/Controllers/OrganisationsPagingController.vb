@@ -237,6 +237,11 @@ Namespace Controllers
                     Dim oDS As New DataSet
                     Dim strSystemMessage As String = String.Empty
 
+                    oTimezoneFormatTools.Culture = strUserCulture
+                    oTimezoneFormatTools.Region = oGlobalSettings.Region
+                    oTimezoneFormatTools.Timezone = strUserTimezone
+                    oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
+
                     ' Gather the search criteria
                     If strUsing <> "" Then
                         strSearchCriteria = Get_SearchCriteria(strKeywords, strUsing, strSearchWithin, strDateField, strStartDate, strEndDate, strPrimaryCategory, strSecondaryCategory)
@@ -288,11 +293,6 @@ Namespace Controllers
                     oPaging.versaPagingHeader.PageNumber = intPageNum
                     oPaging.versaPagingHeader.CustomView = oGlobalSettings.EnableCustomViews.ToString()
                     oPaging.versaPagingHeader.SystemMessage = strSystemMessage
-
-                    oTimezoneFormatTools.Culture = strUserCulture
-                    oTimezoneFormatTools.Region = oGlobalSettings.Region
-                    oTimezoneFormatTools.Timezone = strUserTimezone
-                    oTimezoneFormatTools.DatabaseTimezone = oGlobalSettings.DatabaseTimezone
 
                     If oDS.Tables(0).Rows.Count > 0 Then
                         ' Get the column layout
