@@ -831,7 +831,7 @@ Namespace Controllers
 
                                 Dim oTAD As New TaskActionDetails
                                 oTAD.ConnectionString = strConnect
-                                oTAD.Region = objRegion
+                                oTAD.Region = oGlobalSettings.Region
                                 If oTAD.Get_ActionDetails(intActionCount) AndAlso _
                                 (oTAD.ActionID = 86 Or oTAD.ActionID = 87 Or oTAD.ActionID = 74 Or oTAD.ActionID = 262 Or oTAD.ActionID = 266 Or oTAD.ActionID = 269 Or oTAD.ActionID = 270) Then
                                     strTempGUID = oUtils.GUIDGen
