@@ -1178,10 +1178,12 @@ Namespace Controllers
                     Try
                         Select Case intContextItem
                             Case 14
+                                If SecCheck.CheckChangeRequest(Integer.Parse(strRecordID), intUserID) <> 0 Then
                                 strSQL = "UPDATE tbl_ChangeRequestAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ChangeRequestID = @ChangeRequestID"
                                 Dim cmdUpdate As DbCommand = objDB.GetSqlStringCommand(strSQL)
                                 objDB.AddInParameter(cmdUpdate, "ChangeRequestID", SqlDbType.Int, Integer.Parse(strRecordID))
                                 objDB.ExecuteNonQuery(cmdUpdate)
+                                End If
                             Case 16
                                 Dim intI As Integer = 0
                                 If InStr(strRecordID, ",") = 0 Then
