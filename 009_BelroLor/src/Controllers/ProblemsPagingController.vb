@@ -960,8 +960,15 @@ Namespace Controllers
                     Dim oSecurityCheck As New SecurityCheck
                     oSecurityCheck.ConnectionString = strConnect
                     If oSecurityCheck.CheckSecurityToken(SecurityToken) Then
-                        permProceed = True
                         intHDUserID = oSecurityCheck.UserID
+                        Dim intAuditProblemID As Integer = 0
+                        Dim auditDB As New SqlDatabase(strConnect)
+                        Dim auditCommand As System.Data.Common.DbCommand = auditDB.GetSqlStringCommand("SELECT ProblemID FROM tbl_ProblemAudit WHERE ActionCount = @ActionCount")
+                        auditDB.AddInParameter(auditCommand, "ActionCount", SqlDbType.Int, intActionCount)
+                        Dim auditReader As System.Data.SqlClient.SqlDataReader = auditDB.ExecuteReader(auditCommand)
+                        If auditReader.Read AndAlso Not IsDBNull(auditReader("ProblemID")) Then intAuditProblemID = CInt(auditReader("ProblemID"))
+                        auditReader.Close()
+                        If oSecurityCheck.CheckProblem(intAuditProblemID, intHDUserID) <> 0 Then permProceed = True
                     End If
                     oSecurityCheck = Nothing
                 End If
@@ -1084,15 +1091,17 @@ Namespace Controllers
                     Try
                         Select Case reqContextItem
                             Case 14 'Unread
+                                If oSecurityCheck.CheckProblem(CInt(intRecordID), intUserID) <> 0 Then
                                 strUpdate = "UPDATE tbl_ProblemAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ProblemID = @ProblemID"
                                 Dim unreadCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strUpdate)
                                 db.AddInParameter(unreadCommand, "ProblemID", SqlDbType.NVarChar, If(intRecordID, String.Empty))
                                 db.ExecuteNonQuery(unreadCommand)
+                                End If
                             Case 16 'Read
                                 Dim intRec As Integer = 0
                                 If InStr(intRecordID, ",") = 0 Then
                                     Dim strMsg As String = String.Empty
-                                    MarkBulkDead(intRecordID, intUserID, strUserTimezone, strUserCulture, strMsg, strGeoLocation)
+                                    If oSecurityCheck.CheckProblem(CInt(intRecordID), intUserID) <> 0 Then MarkBulkDead(intRecordID, intUserID, strUserTimezone, strUserCulture, strMsg, strGeoLocation)
                                     If strMsg <> "" Then strResults.Add(strMsg)
                                 Else
                                     Dim arrRecords As String() = Split(intRecordID, ",")
