@@ -178,6 +178,25 @@ Public Class PagingTests
     End Sub
 
     <Fact>
+    Public Sub KeywordSearch_SurnameWithAnApostrophe_FindsTheContact()
+        Dim strSurname As String = "O'Zk" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim gContact As Guid = Guid.NewGuid
+        ContentDatabase.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, ToBeDeleted) VALUES (@p0, N'Ann', @p1, 0)", gContact, strSurname)
+        ContentDatabase.Scalar("INSERT INTO tbl_VCRMAddresses (ParentID, AddressNumber, EmailAddress1, Telephone1) VALUES (@p0, 1, N'ann@example.org', N'555')", gContact)
+        ContentDatabase.Scalar("INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationNumber, IsPrimaryOrganization) VALUES (@p0, 1, 1)", gContact)
+        ' all of the words, within the name fields (SearchWithinID 1)
+        HttpContext.Current = New HttpContext(New FormPost("PageNum=1&OrderByID=1&AlphaFilter=All&Keywords=" & Uri.EscapeDataString(strSurname) &
+            "&SearchWithin=0%7C1&DateField=&StartDate=&EndDate=&PrimaryCategory=&SecondaryCategory=&ShowArchive=False"))
+        Try
+            Dim objPage = CType(New ContactsPagingController().GetRecordsByPage(Token), OkNegotiatedContentResult(Of ixvadorPagingData)).Content
+            ' the count of the contacts found (the search's rows want LastName, which the list's procedure does not return)
+            Assert.Equal(1, objPage.ixvadorPagingHeader.TotalRecords)
+        Finally
+            HttpContext.Current = Nothing
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub UnknownToken_IsRefusedWithAnEmptyPage()
         Dim objPage = PostList(1, "Z", "no-such-token")
         Assert.Contains("Permission Denied", objPage.ixvadorPagingHeader.SystemMessage)
