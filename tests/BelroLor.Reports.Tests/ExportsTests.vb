@@ -36,6 +36,7 @@ Public Class ExportsTests
         ' The menu page: the bar's top items, and each list (hidden until its item is pointed at) with its items.
         Dim m = s.Get("BuildMenu.aspx")
         Assert.True(m.Status = 200, m.Body)
+        Assert.DoesNotContain("Num Items", m.Body)
         Assert.Matches("<td[^>]*id=""MB1_item_\d+""[^>]*>New</td>", Regex.Replace(m.Body, "\s+", " "))
         Dim strList = Regex.Match(m.Body, "<table[^>]*class=""MenuList""[^>]*>.*?Change Request.*?</table>\s*</td>\s*</tr>\s*</table>", RegexOptions.Singleline).Value
         Assert.True(strList.Contains(">Call<") AndAlso strList.Contains(">Problem<"), m.Body)

@@ -13,11 +13,12 @@ Public Class VersaBoardTests
     End Sub
 
     ' A tile's report as the designer's drop sends it from the signed-in browser (form field versaBoardData, JSON); the service's answer.
-    Private Shared Function AddTile(s As BelroLorSession, strToken As String, intBoardID As Integer, intReportID As Integer, strPosition As String) As String
-        Dim strJson = "{""ActionType"":""ADD_REPORT"",""BoardID"":" & intBoardID & ",""PageID"":1,""ReportID"":" & intReportID & ",""OldPosition"":"""",""NewPosition"":""" & strPosition & """," &
+    Private Shared Function AddTile(s As BelroLorSession, strToken As String, intBoardID As Integer, intReportID As Integer, strPosition As String,
+                                    Optional strActionType As String = "ADD_REPORT", Optional strPageHeader As String = "") As String
+        Dim strJson = "{""ActionType"":""" & strActionType & """,""BoardID"":" & intBoardID & ",""PageID"":1,""ReportID"":" & intReportID & ",""OldPosition"":"""",""NewPosition"":""" & strPosition & """," &
             """BorderStyle"":"""",""ChartWidth"":""400"",""ChartHeight"":""300"",""ChartEngine"":2,""ChartType"":"""",""ChartSeriesColours"":"""",""ChartSettings"":"""",""Enable3D"":""false""," &
             """StartDate"":""THISMONTH-3"",""EndDate"":""TODAY"",""ShowTable"":""below"",""ShowHeader"":""false"",""ShowFooter"":""false"",""ShowTitle"":""true"",""ShowHeading"":""true""," &
-            """ShowDescription"":""false"",""Parameters"":""1"",""PageHeader"":"""",""PageFooter"":""""}"
+            """ShowDescription"":""false"",""Parameters"":""1"",""PageHeader"":""" & strPageHeader & """,""PageFooter"":""""}"
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("api/Report/UpdateVersaBoard/" & Uri.EscapeDataString(strToken))), Net.HttpWebRequest)
         req.CookieContainer = s.Cookies
         req.Method = "POST"
@@ -56,11 +57,14 @@ Public Class VersaBoardTests
         Dim intBoardID = CInt(Regex.Match(strFirst, """OK,(\d+)""").Groups(1).Value)
         Assert.Contains("""OK""", AddTile(s, strToken, intBoardID, intReports(1), "430,20"))
         Assert.Contains("Permission Denied", AddTile(s, "not-a-token", intBoardID, intReports(1), "0,0"))
+        ' The page's header as the designer's EditHTML sends it (< and > as &lt; and &gt;), with an ampersand in its text.
+        Assert.Contains("""OK""", AddTile(s, strToken, intBoardID, 0, "", "UPDATE_PAGE", "&lt;b&gt;Tom & Jerry&lt;/b&gt;"))
 
         ' The board draws both tiles, each a frame of its report whose table holds the count of the open calls.
         Dim intOpen = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)"))
         Dim v = s.Get("modules/versaBoard/versaBoard.aspx?versaboardid=" & intBoardID & "&pageid=1")
         Assert.True(v.Status = 200, v.Body)
+        Assert.Contains("<b>Tom &amp; Jerry</b></div>", v.Body)
         For i = 0 To 1
             Assert.Contains(">Tile " & i & " " & strTag & "<", v.Body)
             Dim strSrc = Net.WebUtility.HtmlDecode(Regex.Match(v.Body, "<iframe src=""/?(reporting_dashboard\.aspx\?reportid=" & intReports(i) & "&[^""]*)""").Groups(1).Value)
