@@ -429,6 +429,9 @@ GetCategory:
             End If
         End If
         dstSearchFields = Nothing
+        If strKeywords = "" Then
+            strKeywords = "1=0"
+        End If
         strKeywords = "(" & strKeywords & ") "
 
         GetKeywords = strKeywords

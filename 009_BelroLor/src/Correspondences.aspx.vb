@@ -418,6 +418,10 @@ Public Class Correspondences
         End If
         rsResult = Nothing
 
+        If strWhereClause = "" Then
+            strWhereClause = "1=0"
+        End If
+
         GetKeywords = "(" & strWhereClause & ") "
 	End Function
 	

@@ -390,6 +390,10 @@ Public Class FunctionList
 
         ds = Nothing
 
+        If msg = "" Then
+            msg = "1=0"
+        End If
+
         msg = "(" & msg & ") "
 
         GetKeywords = msg

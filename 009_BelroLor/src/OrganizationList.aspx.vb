@@ -390,6 +390,9 @@ Partial Public Class OrganizationList
         End If
 
         dsSearchFields = Nothing
+        If ReqCriteria = "" Then
+            ReqCriteria = "1=0"
+        End If
         ReqCriteria = "(" & ReqCriteria & ") "
 
         Return ReqCriteria
