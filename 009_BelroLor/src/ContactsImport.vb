@@ -670,7 +670,11 @@ Public Class ContactsImport
                 ' The e-mail used for matching comes from PrimaryEmail1. That is the value stored
                 ' on address number 1, the address the e-mail lookup joins on. An empty result
                 ' means insert.
+                Dim intLookupErrors As Integer = intErrorCount
                 strContactID = LookupCRMContactName(_objDBContact.FirstName, _objDBContact.LastName, _objDBContact.MiddleName, objPrimaryAddress.EmailAddress1, _objDBContact.Username)
+                If intErrorCount > intLookupErrors Then
+                    Throw New Exception("Contact lookup failed for " & _objDBContact.FirstName & " " & _objDBContact.LastName)
+                End If
                 If strContactID <> "" Then
                     _objDBContact.ContactID = New Guid(strContactID)
                     _objDBContact.Get_ContactDetails()
@@ -976,7 +980,11 @@ Public Class ContactsImport
                 ' setting blnError.
                 If _objDBOrganization.Name1 <> "" Then
 
+                    Dim intLookupErrors As Integer = intErrorCount
                     strOrganizationID = LookupOrganizationName(_objDBOrganization.Name1)
+                    If intErrorCount > intLookupErrors Then
+                        Throw New Exception("Organization lookup failed for " & _objDBOrganization.Name1)
+                    End If
                     If strOrganizationID <> "" Then
                         _objDBOrganization.OrganizationID = New Guid(strOrganizationID)
                         _objDBOrganization.Get_OrganizationDetails(1)
