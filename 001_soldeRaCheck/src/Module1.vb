@@ -85,31 +85,31 @@ Module Module1
         Try
             Dim request As HttpWebRequest = CType(WebRequest.Create(InstallerSite & VersionFile), HttpWebRequest)
             Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-            Using s As Stream = response.GetResponseStream()
+                Using s As Stream = response.GetResponseStream()
 
-            Dim buffer As [Byte]()
-            buffer = New [Byte](10) {}
-            '
-            ' Checking to see how many bytes are copied in every iteration of the Read call.
+                    Dim buffer As [Byte]()
+                    buffer = New [Byte](10) {}
+                    '
+                    ' Checking to see how many bytes are copied in every iteration of the Read call.
 
-            Dim bytesToRead As Integer = buffer.Length
-            Dim bytesAlreadyRead As Integer = 0
-            Dim bytesInOneRead As Integer
+                    Dim bytesToRead As Integer = buffer.Length
+                    Dim bytesAlreadyRead As Integer = 0
+                    Dim bytesInOneRead As Integer
 
-            While bytesToRead > 0
-                bytesInOneRead = s.Read(buffer, bytesAlreadyRead, bytesToRead)
+                    While bytesToRead > 0
+                        bytesInOneRead = s.Read(buffer, bytesAlreadyRead, bytesToRead)
 
-                If bytesInOneRead = 0 Then
-                    Exit While
-                End If
+                        If bytesInOneRead = 0 Then
+                            Exit While
+                        End If
 
-                bytesAlreadyRead += bytesInOneRead
-                bytesToRead -= bytesInOneRead
-            End While
+                        bytesAlreadyRead += bytesInOneRead
+                        bytesToRead -= bytesInOneRead
+                    End While
 
-            tmpInstaller = New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead)) & New StreamReader(s, Encoding.ASCII).ReadToEnd()
-            fullInstaller = tmpInstaller.Trim()
-            End Using
+                    tmpInstaller = New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead)) & New StreamReader(s, Encoding.ASCII).ReadToEnd()
+                    fullInstaller = tmpInstaller.Trim()
+                End Using
             End Using
 
         Catch ex As Exception
@@ -122,42 +122,42 @@ Module Module1
         'update the installer with the new capabilities
         Dim request As HttpWebRequest = CType(WebRequest.Create(InstallerSite & file), HttpWebRequest)
         Using response As HttpWebResponse = CType(request.GetResponse(), HttpWebResponse)
-        Using networkStream As Stream = response.GetResponseStream()
+            Using networkStream As Stream = response.GetResponseStream()
 
-        ' We are getting the data from the networkStream in blocks of up to 200001 bytes.
-        Dim buffer As [Byte]()
-        buffer = New [Byte](200000) {}
-        '
-        ' Checking to see how many bytes are copied in every iteration of the Read call.
-        Dim bytesToRead As Integer
-        Dim bytesAlreadyRead As Integer
-        Dim bytesInOneRead As Integer
-        bytesToRead = buffer.Length
-        bytesAlreadyRead = 0
-        While bytesToRead > 0
-            bytesInOneRead = networkStream.Read(buffer, bytesAlreadyRead, bytesToRead)
+                ' We are getting the data from the networkStream in blocks of up to 200001 bytes.
+                Dim buffer As [Byte]()
+                buffer = New [Byte](200000) {}
+                '
+                ' Checking to see how many bytes are copied in every iteration of the Read call.
+                Dim bytesToRead As Integer
+                Dim bytesAlreadyRead As Integer
+                Dim bytesInOneRead As Integer
+                bytesToRead = buffer.Length
+                bytesAlreadyRead = 0
+                While bytesToRead > 0
+                    bytesInOneRead = networkStream.Read(buffer, bytesAlreadyRead, bytesToRead)
 
-            If bytesInOneRead = 0 Then
-                Exit While
-            End If
+                    If bytesInOneRead = 0 Then
+                        Exit While
+                    End If
 
-            bytesAlreadyRead += bytesInOneRead
-            bytesToRead = bytesToRead - bytesInOneRead
-        End While
+                    bytesAlreadyRead += bytesInOneRead
+                    bytesToRead = bytesToRead - bytesInOneRead
+                End While
 
-        'Write the updated file in the local process directory
-        Using localfile As New FileStream(CurrentDirectory & file, FileMode.Create)
-        localfile.Write(buffer, 0, bytesAlreadyRead)
-        bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
-        While bytesInOneRead > 0
-            localfile.Write(buffer, 0, bytesInOneRead)
-            bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
-        End While
+                'Write the updated file in the local process directory
+                Using localfile As New FileStream(CurrentDirectory & file, FileMode.Create)
+                    localfile.Write(buffer, 0, bytesAlreadyRead)
+                    bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
+                    While bytesInOneRead > 0
+                        localfile.Write(buffer, 0, bytesInOneRead)
+                        bytesInOneRead = networkStream.Read(buffer, 0, buffer.Length)
+                    End While
 
-        networkStream.Close()
-        localfile.Close()
-        End Using
-        End Using
+                    networkStream.Close()
+                    localfile.Close()
+                End Using
+            End Using
         End Using
     End Sub
 End Module

@@ -81,45 +81,45 @@ Public Class kb_getattachment
                     ' Execute the SQL command as text
                     Using dr As SqlDataReader = dbkbAttach.ExecuteReader(System.Data.CommandType.Text, sSQL)
 
-                    ' Read the Data into the Reader object
-                    If dr.Read() Then
-                        ' From the Reader object read the column value
-                        If Not IsDBNull(dr("FileName")) Then
-                            sFileName = CType(dr("FileName"), String)
+                        ' Read the Data into the Reader object
+                        If dr.Read() Then
+                            ' From the Reader object read the column value
+                            If Not IsDBNull(dr("FileName")) Then
+                                sFileName = CType(dr("FileName"), String)
+                            End If
+                            If Not IsDBNull(dr("FileSize")) Then
+                                ' Declare a Byte[] to read the info from the Reader
+                                intFileLength = CType(dr("FileSize"), Integer)
+                            End If
+                            ' The buffer is sized from FileSize, not from the stored object. A null
+                            ' FileSize gives an empty array, and a FileSize smaller than the object
+                            ' cuts the output short.
+                            Dim binTypeData(intFileLength - 1) As Byte
+                            ' Ordinal 2 is FileObject in the select list above.
+                            dr.GetBytes(2, 0, binTypeData, 0, binTypeData.Length)
+
+                            ' With no extension match, the content type stays empty and the file is
+                            ' sent inline.
+                            Get_FileTypeProperties(objDSFileTypes, sFileName, sContentType, blnSendAsAttachment)
+
+                            ' Discards any buffered page output so only the file bytes are sent.
+                            Response.Clear()
+                            Response.ContentType = sContentType
+                            If blnSendAsAttachment Then
+                                Response.AddHeader("Content-Disposition", "attachment;filename=" & sFileName)
+                            Else
+                                ' Without "attachment", the browser may show the file in place. The
+                                ' name is only a hint.
+                                Response.AddHeader("Content-Disposition", "filename=" & sFileName)
+                            End If
+
+
+                            Response.BinaryWrite(binTypeData)
+                            Response.Flush()
+                            Response.Close()
                         End If
-                        If Not IsDBNull(dr("FileSize")) Then
-                            ' Declare a Byte[] to read the info from the Reader
-                            intFileLength = CType(dr("FileSize"), Integer)
-                        End If
-                        ' The buffer is sized from FileSize, not from the stored object. A null
-                        ' FileSize gives an empty array, and a FileSize smaller than the object
-                        ' cuts the output short.
-                        Dim binTypeData(intFileLength - 1) As Byte
-                        ' Ordinal 2 is FileObject in the select list above.
-                        dr.GetBytes(2, 0, binTypeData, 0, binTypeData.Length)
 
-                        ' With no extension match, the content type stays empty and the file is
-                        ' sent inline.
-                        Get_FileTypeProperties(objDSFileTypes, sFileName, sContentType, blnSendAsAttachment)
-
-                        ' Discards any buffered page output so only the file bytes are sent.
-                        Response.Clear()
-                        Response.ContentType = sContentType
-                        If blnSendAsAttachment Then
-                            Response.AddHeader("Content-Disposition", "attachment;filename=" & sFileName)
-                        Else
-                            ' Without "attachment", the browser may show the file in place. The
-                            ' name is only a hint.
-                            Response.AddHeader("Content-Disposition", "filename=" & sFileName)
-                        End If
-
-
-                        Response.BinaryWrite(binTypeData)
-                        Response.Flush()
-                        Response.Close()
-                    End If
-
-                    ' Close the Reader object after use
+                        ' Close the Reader object after use
                     End Using
                     dbkbAttach = Nothing
                 Catch ex As Exception

@@ -16,15 +16,15 @@ Public Class IxvadorAssets
         Try
             Dim intResponse As Integer
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_GetAssetIDBySerialNumber"
-            cmd.Parameters.AddWithValue("@SerialNumber", SerialNumber)
-            cn.Open()
-            intResponse = Integer.Parse(cmd.ExecuteScalar.ToString)
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_GetAssetIDBySerialNumber"
+                cmd.Parameters.AddWithValue("@SerialNumber", SerialNumber)
+                cn.Open()
+                intResponse = Integer.Parse(cmd.ExecuteScalar.ToString)
+                cn.Dispose()
+                cmd.Dispose()
             End Using
             Return intResponse
         Catch ex As Exception
@@ -37,15 +37,15 @@ Public Class IxvadorAssets
     Public Function SaveAgentScans(ByVal AssetID As Integer) As Boolean
         Try
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveAgentScans"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveAgentScans"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -67,24 +67,24 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveDisk"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
-            cmd.Parameters.AddWithValue("@Description", Description)
-            cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
-            cmd.Parameters.AddWithValue("@Index", Index)
-            cmd.Parameters.AddWithValue("@InterfaceType", InterfaceType)
-            cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
-            cmd.Parameters.AddWithValue("@MediaType", MediaType)
-            cmd.Parameters.AddWithValue("@Partitions", Partitions)
-            cmd.Parameters.AddWithValue("@Size", Size)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveDisk"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
+                cmd.Parameters.AddWithValue("@Description", Description)
+                cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                cmd.Parameters.AddWithValue("@Index", Index)
+                cmd.Parameters.AddWithValue("@InterfaceType", InterfaceType)
+                cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
+                cmd.Parameters.AddWithValue("@MediaType", MediaType)
+                cmd.Parameters.AddWithValue("@Partitions", Partitions)
+                cmd.Parameters.AddWithValue("@Size", Size)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -99,17 +99,17 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveEnclosure"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
-            cmd.Parameters.AddWithValue("@SerialNumber", SerialNumber)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveEnclosure"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
+                cmd.Parameters.AddWithValue("@SerialNumber", SerialNumber)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -125,18 +125,18 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveMemory"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@TotalPageFileSpace", TotalPageFileSpace)
-            cmd.Parameters.AddWithValue("@TotalPhysicalMemory", TotalPhysicalMemory)
-            cmd.Parameters.AddWithValue("@TotalVirtualMemory", TotalVirtualMemory)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveMemory"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@TotalPageFileSpace", TotalPageFileSpace)
+                cmd.Parameters.AddWithValue("@TotalPhysicalMemory", TotalPhysicalMemory)
+                cmd.Parameters.AddWithValue("@TotalVirtualMemory", TotalVirtualMemory)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -159,24 +159,24 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveNetwork"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
-            cmd.Parameters.AddWithValue("@DefaultIPGateway", DefaultIPGateway)
-            cmd.Parameters.AddWithValue("@DHCPEnabled", DHCPEnabled)
-            cmd.Parameters.AddWithValue("@Index", Index)
-            cmd.Parameters.AddWithValue("@IPAddress", IPAddress)
-            cmd.Parameters.AddWithValue("@IPSubnet", IPSubnet)
-            cmd.Parameters.AddWithValue("@MACAddress", MACAddress)
-            cmd.Parameters.AddWithValue("@ServiceName", ServiceName)
-            cmd.Parameters.AddWithValue("@DHCPServer", DHCPServer)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveNetwork"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
+                cmd.Parameters.AddWithValue("@DefaultIPGateway", DefaultIPGateway)
+                cmd.Parameters.AddWithValue("@DHCPEnabled", DHCPEnabled)
+                cmd.Parameters.AddWithValue("@Index", Index)
+                cmd.Parameters.AddWithValue("@IPAddress", IPAddress)
+                cmd.Parameters.AddWithValue("@IPSubnet", IPSubnet)
+                cmd.Parameters.AddWithValue("@MACAddress", MACAddress)
+                cmd.Parameters.AddWithValue("@ServiceName", ServiceName)
+                cmd.Parameters.AddWithValue("@DHCPServer", DHCPServer)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -200,26 +200,26 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveProcessor"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
-            cmd.Parameters.AddWithValue("@CurrentClockSpeed", CurrentClockSpeed)
-            cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
-            cmd.Parameters.AddWithValue("@Family", Family)
-            cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
-            cmd.Parameters.AddWithValue("@MaxClockSpeed", MaxClockSpeed)
-            cmd.Parameters.AddWithValue("@Name", Name)
-            cmd.Parameters.AddWithValue("@Version", Version)
-            cmd.Parameters.AddWithValue("@ProcessorID", ProcessorID)
-            cmd.Parameters.AddWithValue("@ProcessorType", ProcessorType)
-            cmd.Parameters.AddWithValue("@Revision", Revision)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveProcessor"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
+                cmd.Parameters.AddWithValue("@CurrentClockSpeed", CurrentClockSpeed)
+                cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                cmd.Parameters.AddWithValue("@Family", Family)
+                cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
+                cmd.Parameters.AddWithValue("@MaxClockSpeed", MaxClockSpeed)
+                cmd.Parameters.AddWithValue("@Name", Name)
+                cmd.Parameters.AddWithValue("@Version", Version)
+                cmd.Parameters.AddWithValue("@ProcessorID", ProcessorID)
+                cmd.Parameters.AddWithValue("@ProcessorType", ProcessorType)
+                cmd.Parameters.AddWithValue("@Revision", Revision)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -242,25 +242,25 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveComputerSystem"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@Description", Description)
-            cmd.Parameters.AddWithValue("@Domain", Domain)
-            cmd.Parameters.AddWithValue("@Model", Model)
-            cmd.Parameters.AddWithValue("@Name", Name)
-            cmd.Parameters.AddWithValue("@Roles", Roles)
-            cmd.Parameters.AddWithValue("@UserName", UserName)
-            cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
-            cmd.Parameters.AddWithValue("@NumberOfProcessors", NumberOfProcessors)
-            cmd.Parameters.AddWithValue("@SystemType", SystemType)
-            cmd.Parameters.AddWithValue("@OSName", OSName)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveComputerSystem"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@Description", Description)
+                cmd.Parameters.AddWithValue("@Domain", Domain)
+                cmd.Parameters.AddWithValue("@Model", Model)
+                cmd.Parameters.AddWithValue("@Name", Name)
+                cmd.Parameters.AddWithValue("@Roles", Roles)
+                cmd.Parameters.AddWithValue("@UserName", UserName)
+                cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
+                cmd.Parameters.AddWithValue("@NumberOfProcessors", NumberOfProcessors)
+                cmd.Parameters.AddWithValue("@SystemType", SystemType)
+                cmd.Parameters.AddWithValue("@OSName", OSName)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -287,29 +287,29 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveVideo"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
-            cmd.Parameters.AddWithValue("@VideoProcessor", VideoProcessor)
-            cmd.Parameters.AddWithValue("@AdapterRAM", AdapterRAM)
-            cmd.Parameters.AddWithValue("@Description", Description)
-            cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
-            cmd.Parameters.AddWithValue("@DriverDate", DriverDate)
-            cmd.Parameters.AddWithValue("@DriverVersion", DriverVersion)
-            cmd.Parameters.AddWithValue("@InstalledDisplayDrivers", InstalledDisplayDrivers)
-            cmd.Parameters.AddWithValue("@Name", Name)
-            cmd.Parameters.AddWithValue("@VideoModeDescription", VideoModeDescription)
-            cmd.Parameters.AddWithValue("@CurrentBitsPerPixel", CurrentBitsPerPixel)
-            cmd.Parameters.AddWithValue("@CurrentHorizontalResolution", CurrentHorizontalResolution)
-            cmd.Parameters.AddWithValue("@CurrentVerticalResolution", CurrentVerticalResolution)
-            cmd.Parameters.AddWithValue("@CurrentRefreshRate", CurrentRefreshRate)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            cmd.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveVideo"
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
+                cmd.Parameters.AddWithValue("@VideoProcessor", VideoProcessor)
+                cmd.Parameters.AddWithValue("@AdapterRAM", AdapterRAM)
+                cmd.Parameters.AddWithValue("@Description", Description)
+                cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                cmd.Parameters.AddWithValue("@DriverDate", DriverDate)
+                cmd.Parameters.AddWithValue("@DriverVersion", DriverVersion)
+                cmd.Parameters.AddWithValue("@InstalledDisplayDrivers", InstalledDisplayDrivers)
+                cmd.Parameters.AddWithValue("@Name", Name)
+                cmd.Parameters.AddWithValue("@VideoModeDescription", VideoModeDescription)
+                cmd.Parameters.AddWithValue("@CurrentBitsPerPixel", CurrentBitsPerPixel)
+                cmd.Parameters.AddWithValue("@CurrentHorizontalResolution", CurrentHorizontalResolution)
+                cmd.Parameters.AddWithValue("@CurrentVerticalResolution", CurrentVerticalResolution)
+                cmd.Parameters.AddWithValue("@CurrentRefreshRate", CurrentRefreshRate)
+                cn.Open()
+                cmd.ExecuteNonQuery()
+                cn.Dispose()
+                cmd.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -332,25 +332,25 @@ Public Class IxvadorAssets
         Try
 
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Using cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveSound"
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
-            cmd.Parameters.AddWithValue("@Availability", Availability)
-            cmd.Parameters.AddWithValue("@Description", Description)
-            cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
-            cmd.Parameters.AddWithValue("@InstallDate", InstallDate)
-            cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
-            cmd.Parameters.AddWithValue("@Name", Name)
-            cmd.Parameters.AddWithValue("@PNPDeviceID", PNPDeviceID)
-            cmd.Parameters.AddWithValue("@ProductName", ProductName)
-            cmd.Parameters.AddWithValue("@Status", Status)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-            cn.Dispose()
-            End Using
+                Using cmd As New SqlClient.SqlCommand()
+                    cmd.Connection = cn
+                    cmd.CommandType = CommandType.StoredProcedure
+                    cmd.CommandText = "dbo.sp_versaAssets_SaveSound"
+                    cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                    cmd.Parameters.AddWithValue("@SeqNum", SeqNum)
+                    cmd.Parameters.AddWithValue("@Availability", Availability)
+                    cmd.Parameters.AddWithValue("@Description", Description)
+                    cmd.Parameters.AddWithValue("@DeviceID", DeviceID)
+                    cmd.Parameters.AddWithValue("@InstallDate", InstallDate)
+                    cmd.Parameters.AddWithValue("@Manufacturer", Manufacturer)
+                    cmd.Parameters.AddWithValue("@Name", Name)
+                    cmd.Parameters.AddWithValue("@PNPDeviceID", PNPDeviceID)
+                    cmd.Parameters.AddWithValue("@ProductName", ProductName)
+                    cmd.Parameters.AddWithValue("@Status", Status)
+                    cn.Open()
+                    cmd.ExecuteNonQuery()
+                    cn.Dispose()
+                End Using
             End Using
         Catch ex As Exception
             Throw ex
@@ -438,18 +438,18 @@ Public Class IxvadorAssets
         Try
             Dim intAssetID As Integer
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareProduct"
-            cmd.Parameters.AddWithValue("@CompanyName", CompanyName)
-            cmd.Parameters.AddWithValue("@ProductName", ProductName)
-            cmd.Parameters.AddWithValue("@ProductVersion", ProductVersion)
-            cmd.Parameters.AddWithValue("@ProductLanguage", ProductLanguage)
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareProduct"
+                cmd.Parameters.AddWithValue("@CompanyName", CompanyName)
+                cmd.Parameters.AddWithValue("@ProductName", ProductName)
+                cmd.Parameters.AddWithValue("@ProductVersion", ProductVersion)
+                cmd.Parameters.AddWithValue("@ProductLanguage", ProductLanguage)
 
-            cn.Open()
-            intAssetID = CInt(cmd.ExecuteScalar())
-            cn.Dispose()
+                cn.Open()
+                intAssetID = CInt(cmd.ExecuteScalar())
+                cn.Dispose()
             End Using
             Return intAssetID
         Catch ex As Exception
@@ -466,19 +466,19 @@ Public Class IxvadorAssets
                                                ByVal FileSize As Integer) As Boolean
         Try
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareFile"
-            cmd.Parameters.AddWithValue("@FileID", FileID)
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@FileName", FileName)
-            cmd.Parameters.AddWithValue("@FileDescription", FileDescription)
-            cmd.Parameters.AddWithValue("@FileVersion", FileVersion)
-            cmd.Parameters.AddWithValue("@FileSize", FileSize)
-            cn.Open()
-            AssetID = CInt(cmd.ExecuteScalar())
-            cn.Dispose()
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareFile"
+                cmd.Parameters.AddWithValue("@FileID", FileID)
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@FileName", FileName)
+                cmd.Parameters.AddWithValue("@FileDescription", FileDescription)
+                cmd.Parameters.AddWithValue("@FileVersion", FileVersion)
+                cmd.Parameters.AddWithValue("@FileSize", FileSize)
+                cn.Open()
+                AssetID = CInt(cmd.ExecuteScalar())
+                cn.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -492,18 +492,18 @@ Public Class IxvadorAssets
                                                ByVal FileModifiedDate As String) As Boolean
         Try
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareInventory"
-            cmd.Parameters.AddWithValue("@ClientID", ClientID)
-            cmd.Parameters.AddWithValue("@AssetID", AssetID)
-            cmd.Parameters.AddWithValue("@FileID", FileID)
-            cmd.Parameters.AddWithValue("@FileModifiedDate", Date.Parse(FileModifiedDate))
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_SaveSoftwareInventory"
+                cmd.Parameters.AddWithValue("@ClientID", ClientID)
+                cmd.Parameters.AddWithValue("@AssetID", AssetID)
+                cmd.Parameters.AddWithValue("@FileID", FileID)
+                cmd.Parameters.AddWithValue("@FileModifiedDate", Date.Parse(FileModifiedDate))
 
-            cn.Open()
-            AssetID = CInt(cmd.ExecuteScalar())
-            cn.Dispose()
+                cn.Open()
+                AssetID = CInt(cmd.ExecuteScalar())
+                cn.Dispose()
             End Using
         Catch ex As Exception
             Throw ex
@@ -519,18 +519,18 @@ Public Class IxvadorAssets
         Try
             Dim intAssetID As Integer
             Using cn As New SqlClient.SqlConnection(connectionString)
-            Dim cmd As New SqlClient.SqlCommand()
-            cmd.Connection = cn
-            cmd.CommandType = CommandType.StoredProcedure
-            cmd.CommandText = "dbo.sp_versaAssets_GetSoftwareAssetID"
-            cmd.Parameters.AddWithValue("@CompanyName", CompanyName)
-            cmd.Parameters.AddWithValue("@ProductName", ProductName)
-            cmd.Parameters.AddWithValue("@ProductVersion", ProductVersion)
-            cmd.Parameters.AddWithValue("@Productlanguage", ProductLanguage)
+                Dim cmd As New SqlClient.SqlCommand()
+                cmd.Connection = cn
+                cmd.CommandType = CommandType.StoredProcedure
+                cmd.CommandText = "dbo.sp_versaAssets_GetSoftwareAssetID"
+                cmd.Parameters.AddWithValue("@CompanyName", CompanyName)
+                cmd.Parameters.AddWithValue("@ProductName", ProductName)
+                cmd.Parameters.AddWithValue("@ProductVersion", ProductVersion)
+                cmd.Parameters.AddWithValue("@Productlanguage", ProductLanguage)
 
-            cn.Open()
-            intAssetID = CInt(cmd.ExecuteScalar())
-            cn.Dispose()
+                cn.Open()
+                intAssetID = CInt(cmd.ExecuteScalar())
+                cn.Dispose()
             End Using
             Return intAssetID
         Catch ex As Exception

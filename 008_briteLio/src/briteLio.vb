@@ -999,41 +999,41 @@ Public Class briteLio
             rdrData = CType(SqlGetReader.ExecuteReader(cmd), SqlDataReader)
             Try
 
-            Do While rdrData.Read
-                strFileName = rdrData.GetString(0)
-                strExtension = ".tmp"
-                ' Each file is written as CRM_<CorrespondenceID>_<SeqNum>.tmp, so SeqNum 2 gives
-                ' CRM_<id>_2.tmp. The stored FileName is returned separately in strFileName.
-                strSafeFileName = "CRM_" & strCorrespondenceID & "_" & intSeqNum.ToString & strExtension
+                Do While rdrData.Read
+                    strFileName = rdrData.GetString(0)
+                    strExtension = ".tmp"
+                    ' Each file is written as CRM_<CorrespondenceID>_<SeqNum>.tmp, so SeqNum 2 gives
+                    ' CRM_<id>_2.tmp. The stored FileName is returned separately in strFileName.
+                    strSafeFileName = "CRM_" & strCorrespondenceID & "_" & intSeqNum.ToString & strExtension
 
-                ' the safe file name becomes the full path to the file we are writing
-                strSafeFileName = strTempAttachFolder & "\" & strSafeFileName
+                    ' the safe file name becomes the full path to the file we are writing
+                    strSafeFileName = strTempAttachFolder & "\" & strSafeFileName
 
-                fs = New System.IO.FileStream(strSafeFileName, FileMode.OpenOrCreate, FileAccess.Write) 'create a filestream instance for the file we are going to write to
-                Try
+                    fs = New System.IO.FileStream(strSafeFileName, FileMode.OpenOrCreate, FileAccess.Write) 'create a filestream instance for the file we are going to write to
+                    Try
 
-                bw = New System.IO.BinaryWriter(fs) 'instantiate a binarywriter instance. use the filestream instance we created in the last line as the parameter
+                        bw = New System.IO.BinaryWriter(fs) 'instantiate a binarywriter instance. use the filestream instance we created in the last line as the parameter
 
-                ' With a Nothing buffer, GetBytes reads no data and returns the full length of the
-                ' FileObject value, which sizes the array below.
-                blockSize = rdrData.GetBytes(rdrData.GetOrdinal("FileObject"), 0, Nothing, 0, 0) ' get the size of the current data
-                ' VB array bounds are upper bounds, so this allocates blockSize + 1 bytes while
-                ' only blockSize are read and written. For example, a 1000-byte file gives a
-                ' 1001-element array and a 1000-byte write.
-                byteArray = New Byte(CInt(blockSize)) {} 'instantiate an array of bytes to hold the data that we will get from the DataStream in the next line of code
+                        ' With a Nothing buffer, GetBytes reads no data and returns the full length of the
+                        ' FileObject value, which sizes the array below.
+                        blockSize = rdrData.GetBytes(rdrData.GetOrdinal("FileObject"), 0, Nothing, 0, 0) ' get the size of the current data
+                        ' VB array bounds are upper bounds, so this allocates blockSize + 1 bytes while
+                        ' only blockSize are read and written. For example, a 1000-byte file gives a
+                        ' 1001-element array and a 1000-byte write.
+                        byteArray = New Byte(CInt(blockSize)) {} 'instantiate an array of bytes to hold the data that we will get from the DataStream in the next line of code
 
-                rdrData.GetBytes(rdrData.GetOrdinal("FileObject"), 0, byteArray, 0, CInt(blockSize)) ' call GetBytes, passing the array to hold the data in datastream
+                        rdrData.GetBytes(rdrData.GetOrdinal("FileObject"), 0, byteArray, 0, CInt(blockSize)) ' call GetBytes, passing the array to hold the data in datastream
 
-                bw.Write(byteArray, 0, CInt(blockSize)) ' write to file the number of bytes that we just read from the Datastream
+                        bw.Write(byteArray, 0, CInt(blockSize)) ' write to file the number of bytes that we just read from the Datastream
 
-                bw.Flush() ' flush the buffer
-                Finally
-                If bw IsNot Nothing Then bw.Close() ' close the file
-                fs.Close() ' Once the file is written and closed, you can move on to the next record
-                End Try
-            Loop
+                        bw.Flush() ' flush the buffer
+                    Finally
+                        If bw IsNot Nothing Then bw.Close() ' close the file
+                        fs.Close() ' Once the file is written and closed, you can move on to the next record
+                    End Try
+                Loop
             Finally
-            rdrData.Close()
+                rdrData.Close()
             End Try
             rdrData = Nothing
             SqlGetReader = Nothing
@@ -1118,14 +1118,14 @@ Public Class briteLio
                 strCS = String.Empty
 
                 If xnl.Attributes IsNot Nothing Then
-                For Each xmlAtrrb As XmlAttribute In xnl.Attributes
-                    If (0 = String.Compare(xmlAtrrb.Name, "name")) Then
-                        strCSName = xmlAtrrb.InnerXml.ToString
-                    End If
-                    If (0 = String.Compare(xmlAtrrb.Name, "connectionString")) Then
-                        strCS = xmlAtrrb.Value
-                    End If
-                Next
+                    For Each xmlAtrrb As XmlAttribute In xnl.Attributes
+                        If (0 = String.Compare(xmlAtrrb.Name, "name")) Then
+                            strCSName = xmlAtrrb.InnerXml.ToString
+                        End If
+                        If (0 = String.Compare(xmlAtrrb.Name, "connectionString")) Then
+                            strCS = xmlAtrrb.Value
+                        End If
+                    Next
                 End If
 
                 ' Extract the required connection string

@@ -318,39 +318,39 @@ Public Class BuildMenu
             ' loop through and make sure we properly  create our MENUBAR ITEM...
             Dim a As XmlAttribute
             If Not attrs Is Nothing Then
-            For Each a In attrs
+                For Each a In attrs
 
-                ' ************************************************************************
-                ' THESE ARE ALL REQ'D VALUES WHICH WILL BE REQ'D IN EACH OF THE MENU ITEMS
-                ' ************************************************************************
+                    ' ************************************************************************
+                    ' THESE ARE ALL REQ'D VALUES WHICH WILL BE REQ'D IN EACH OF THE MENU ITEMS
+                    ' ************************************************************************
 
-                ' Is this a Menu BAR item?
-                If (0 = String.Compare(a.Name, "CssClass")) Then
+                    ' Is this a Menu BAR item?
+                    If (0 = String.Compare(a.Name, "CssClass")) Then
 
-                    If (a.InnerXml.ToString = "TopMenuItem") Then
-                        blnMenuItem = True
+                        If (a.InnerXml.ToString = "TopMenuItem") Then
+                            blnMenuItem = True
 
-                        ' ADD ONTO THE NUMBER OF MENUBAR ITEMS
-                        intMenuBarItems += 1
+                            ' ADD ONTO THE NUMBER OF MENUBAR ITEMS
+                            intMenuBarItems += 1
+                        End If
+
                     End If
 
-                End If
+                    ' ASSIGN ALL REQ'D VALUES HERE
+                    If (0 = String.Compare(a.Name, "Label")) Then
+                        strLabel = a.InnerXml.ToString()
+                    End If
 
-                ' ASSIGN ALL REQ'D VALUES HERE
-                If (0 = String.Compare(a.Name, "Label")) Then
-                    strLabel = a.InnerXml.ToString()
-                End If
+                    If (0 = String.Compare(a.Name, "LeftIcon")) Then
+                        strLeftIcon = a.InnerXml.ToString()
+                        strLeftIcon = "images/menus/" & strLeftIcon
+                    End If
+                    If (0 = String.Compare(a.Name, "LeftIconOver")) Then
+                        strLeftIconOver = a.InnerXml.ToString()
+                        strLeftIconOver = "images/menus/" & strLeftIconOver
+                    End If
 
-                If (0 = String.Compare(a.Name, "LeftIcon")) Then
-                    strLeftIcon = a.InnerXml.ToString()
-                    strLeftIcon = "images/menus/" & strLeftIcon
-                End If
-                If (0 = String.Compare(a.Name, "LeftIconOver")) Then
-                    strLeftIconOver = a.InnerXml.ToString()
-                    strLeftIconOver = "images/menus/" & strLeftIconOver
-                End If
-
-            Next
+                Next
             End If
 
 

@@ -143,18 +143,18 @@ Public Class CRM_Contact
         sqlState = "SELECT DISTINCT SLA FROM tbl_SLAMapping ORDER BY SLA"
         Reader = CType(sdpSQL.ExecuteReader(CommandType.Text, sqlState), SqlClient.SqlDataReader)
         Try
-        lstTCustom1.Items.Add(New ListItem("{ Select Below }", ""))
-        Do While Reader.Read
-            If Not IsDBNull(Reader.Item("SLA")) Then
-                strSLADesc = CStr(Reader.Item("SLA"))
-                lstTCustom1.Items.Add(New ListItem(strSLADesc, strSLADesc))
-            End If
-        Loop
+            lstTCustom1.Items.Add(New ListItem("{ Select Below }", ""))
+            Do While Reader.Read
+                If Not IsDBNull(Reader.Item("SLA")) Then
+                    strSLADesc = CStr(Reader.Item("SLA"))
+                    lstTCustom1.Items.Add(New ListItem(strSLADesc, strSLADesc))
+                End If
+            Loop
 
-        If strSLA <> "" Then
-            intItem = lstTCustom1.Items.IndexOf(lstTCustom1.Items.FindByValue(strSLA))
-            If intItem <> -1 Then lstTCustom1.SelectedIndex = intItem
-        End If
+            If strSLA <> "" Then
+                intItem = lstTCustom1.Items.IndexOf(lstTCustom1.Items.FindByValue(strSLA))
+                If intItem <> -1 Then lstTCustom1.SelectedIndex = intItem
+            End If
 
         Finally
             Reader.Close()

@@ -168,105 +168,105 @@ Public Class ContactSelection
         Dim db As Database = New SqlDatabase(strConnect)
         dr = db.ExecuteReader(CommandType.Text, strSQL)
         Try
-        Do While dr.Read
-            'Set Full Name For Display
-            strFirstName = dr("FirstName")
-            If Not IsDBNull(dr("MiddleName")) Then
-                strMiddleName = dr("MiddleName")
-            Else
-                strMiddleName = ""
-            End If
-            strLastName = dr("LastName")
-            If Not IsDBNull(dr("EmailAddress1")) Then
-                strEmailAddress = dr("EmailAddress1")
-            Else
-                strEmailAddress = ""
-            End If
-
-            ' Display form is "Last, First Middle".
-            strFullName = strLastName & ", " & strFirstName
-
-            If Not strMiddleName = "" Then
-                strFullName = strFullName & " " & strMiddleName
-            End If
-
-            ' Primary-contact picks get no organisation suffix and no colouring.
-            If strUpdateField = "txtPrimaryContact" Then
-                strFullName = strLastName & ", " & strFirstName
-                If Not strMiddleName = "" Then
-                    strFullName &= " " & strMiddleName
-                End If
-            ElseIf Not IsDBNull(dr("Name1")) AndAlso Not IsDBNull(dr("OrganizationID")) Then
-                If Not OrganizationID = "" Then
-                    If InStr(OrganizationID, ",") > 0 Then
-                        If Not CStr(dr("Name1")) = "" Then
-                            strFullName = strFullName & " (" & dr("Name1") & ")"
-                        End If
-                    End If
+            Do While dr.Read
+                'Set Full Name For Display
+                strFirstName = dr("FirstName")
+                If Not IsDBNull(dr("MiddleName")) Then
+                    strMiddleName = dr("MiddleName")
                 Else
-                    If intParentTypeID = 1 Then
-                        If Not CStr(dr("Name1")) = "" Then
-                            strFullName = strFullName & " (" & dr("Name1") & ")"
+                    strMiddleName = ""
+                End If
+                strLastName = dr("LastName")
+                If Not IsDBNull(dr("EmailAddress1")) Then
+                    strEmailAddress = dr("EmailAddress1")
+                Else
+                    strEmailAddress = ""
+                End If
+
+                ' Display form is "Last, First Middle".
+                strFullName = strLastName & ", " & strFirstName
+
+                If Not strMiddleName = "" Then
+                    strFullName = strFullName & " " & strMiddleName
+                End If
+
+                ' Primary-contact picks get no organisation suffix and no colouring.
+                If strUpdateField = "txtPrimaryContact" Then
+                    strFullName = strLastName & ", " & strFirstName
+                    If Not strMiddleName = "" Then
+                        strFullName &= " " & strMiddleName
+                    End If
+                ElseIf Not IsDBNull(dr("Name1")) AndAlso Not IsDBNull(dr("OrganizationID")) Then
+                    If Not OrganizationID = "" Then
+                        If InStr(OrganizationID, ",") > 0 Then
+                            If Not CStr(dr("Name1")) = "" Then
+                                strFullName = strFullName & " (" & dr("Name1") & ")"
+                            End If
                         End If
                     Else
-                        If Not CStr(dr("Name1")) = "" Then
-                            strFullName = strFullName & " (" & dr("Name1") & ")"
+                        If intParentTypeID = 1 Then
+                            If Not CStr(dr("Name1")) = "" Then
+                                strFullName = strFullName & " (" & dr("Name1") & ")"
+                            End If
+                        Else
+                            If Not CStr(dr("Name1")) = "" Then
+                                strFullName = strFullName & " (" & dr("Name1") & ")"
+                            End If
                         End If
                     End If
                 End If
-            End If
 
-            ' The item value is positional: OrgID,Name1,ContactID,GroupID,First,Middle,Last,Email,
-            ' with -1 for a missing ID. For example, a contact with no organisation gives
-            ' "-1,,<contact guid>,-1,First,,Last,mail".
-            strCleanFullName = ""
+                ' The item value is positional: OrgID,Name1,ContactID,GroupID,First,Middle,Last,Email,
+                ' with -1 for a missing ID. For example, a contact with no organisation gives
+                ' "-1,,<contact guid>,-1,First,,Last,mail".
+                strCleanFullName = ""
 
-            'Create ContactID&OrgID
-            Dim gGOrganizationID As Guid
-            If Not IsDBNull(dr("OrganizationID")) Then
-                gGOrganizationID = CType(dr("OrganizationID"), Guid)
-                strCleanFullName = gGOrganizationID.ToString
-            Else
-                strCleanFullName = "-1"
-            End If
-
-            If Not IsDBNull(dr("Name1")) Then
-                strCleanFullName += "," & CStr(dr("Name1"))
-            Else
-                strCleanFullName += ","
-            End If
-
-            Dim gGContactID As Guid
-            If Not IsDBNull(dr("ContactID")) Then
-                gGContactID = CType(dr("ContactID"), Guid)
-                strCleanFullName += "," & gGContactID.ToString
-            Else
-                strCleanFullName += ",-1"
-            End If
-
-            If Not IsDBNull(dr("DistributionGroupID")) Then
-                strCleanFullName += "," & CInt(dr("DistributionGroupID")).ToString
-            Else
-                strCleanFullName += ",-1"
-            End If
-
-            strCleanFullName += "," & strFirstName & "," & strMiddleName & "," & strLastName & "," & strEmailAddress
-
-            ' Items were cleared on entry, so iCount is the index of the item just added.
-            selContacts.Items.Add(New ListItem(strFullName, strCleanFullName))
-
-            If strUpdateField <> "txtPrimaryContact" Then
-                If Not IsDBNull(dr("OrganizationNumber")) AndAlso CInt(dr("OrganizationNumber")) <> 1 Then
-                    ' Links to an organisation other than the first one are shown in green.
-                    selContacts.Items(iCount).Attributes("style") = "color:#74B71B"
+                'Create ContactID&OrgID
+                Dim gGOrganizationID As Guid
+                If Not IsDBNull(dr("OrganizationID")) Then
+                    gGOrganizationID = CType(dr("OrganizationID"), Guid)
+                    strCleanFullName = gGOrganizationID.ToString
+                Else
+                    strCleanFullName = "-1"
                 End If
-            End If
 
-            iCount = iCount + 1
-        Loop
+                If Not IsDBNull(dr("Name1")) Then
+                    strCleanFullName += "," & CStr(dr("Name1"))
+                Else
+                    strCleanFullName += ","
+                End If
+
+                Dim gGContactID As Guid
+                If Not IsDBNull(dr("ContactID")) Then
+                    gGContactID = CType(dr("ContactID"), Guid)
+                    strCleanFullName += "," & gGContactID.ToString
+                Else
+                    strCleanFullName += ",-1"
+                End If
+
+                If Not IsDBNull(dr("DistributionGroupID")) Then
+                    strCleanFullName += "," & CInt(dr("DistributionGroupID")).ToString
+                Else
+                    strCleanFullName += ",-1"
+                End If
+
+                strCleanFullName += "," & strFirstName & "," & strMiddleName & "," & strLastName & "," & strEmailAddress
+
+                ' Items were cleared on entry, so iCount is the index of the item just added.
+                selContacts.Items.Add(New ListItem(strFullName, strCleanFullName))
+
+                If strUpdateField <> "txtPrimaryContact" Then
+                    If Not IsDBNull(dr("OrganizationNumber")) AndAlso CInt(dr("OrganizationNumber")) <> 1 Then
+                        ' Links to an organisation other than the first one are shown in green.
+                        selContacts.Items(iCount).Attributes("style") = "color:#74B71B"
+                    End If
+                End If
+
+                iCount = iCount + 1
+            Loop
         Finally
-        dr.Close()
-        dr = Nothing
+            dr.Close()
+            dr = Nothing
         End Try
     End Sub
 

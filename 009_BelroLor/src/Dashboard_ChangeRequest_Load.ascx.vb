@@ -102,33 +102,33 @@ Partial Class Dashboard_ChangeRequest_Load
         drQueues = oDB.ExecuteReader(CommandType.Text, strSQL)
         Try
 
-        'Clear the queue list
-        Me.lstQueues.Items.Clear()
-        ' The value "0" lines up with the queue number meaning all queues.
-        Me.lstQueues.Items.Add(New ListItem("{ All }", "0"))
+            'Clear the queue list
+            Me.lstQueues.Items.Clear()
+            ' The value "0" lines up with the queue number meaning all queues.
+            Me.lstQueues.Items.Add(New ListItem("{ All }", "0"))
 
-        While drQueues.Read()
-            ' Integer text values let FindByValue match intListValue.ToString() below.
-            Me.lstQueues.Items.Add(New ListItem(CStr(drQueues("QueueName")), CInt(drQueues("QueueID")).ToString()))
-        End While
+            While drQueues.Read()
+                ' Integer text values let FindByValue match intListValue.ToString() below.
+                Me.lstQueues.Items.Add(New ListItem(CStr(drQueues("QueueName")), CInt(drQueues("QueueID")).ToString()))
+            End While
 
-        Me.lstQueues.DataBind()
+            Me.lstQueues.DataBind()
 
-        'if lstValue is equal to zero then do not try and select an item
-        If intListValue Then
-            'select item in list with the value passed in
-            intIndex = Me.lstQueues.Items.IndexOf(Me.lstQueues.Items.FindByValue(intListValue.ToString()))
+            'if lstValue is equal to zero then do not try and select an item
+            If intListValue Then
+                'select item in list with the value passed in
+                intIndex = Me.lstQueues.Items.IndexOf(Me.lstQueues.Items.FindByValue(intListValue.ToString()))
 
-            'if index is anything but negative 1 then the value is in the list
-            If Not (intIndex = -1) Then
-                'set selected index to the index of the item corresponding to the one passed in
-                Me.lstQueues.SelectedIndex = intIndex
+                'if index is anything but negative 1 then the value is in the list
+                If Not (intIndex = -1) Then
+                    'set selected index to the index of the item corresponding to the one passed in
+                    Me.lstQueues.SelectedIndex = intIndex
+                End If
             End If
-        End If
 
         Finally
-        drQueues.Close()
-        drQueues = Nothing
+            drQueues.Close()
+            drQueues = Nothing
         End Try
 
         Set_Queues = True

@@ -89,49 +89,49 @@ Public Class DrawGraph
         Dim objFont As New System.Drawing.Font("Tahoma", 10, Drawing.FontStyle.Bold)
         Try
 
-        For intLoopCounter = 0 To UBound(strSplitQuery)
+            For intLoopCounter = 0 To UBound(strSplitQuery)
 
-            ' The name ends at the first hyphen. An entry with no hyphen makes Left get -1 and
-            ' throw.
-            strLegendName = Left(strSplitQuery(intLoopCounter), InStr(strSplitQuery(intLoopCounter), "-") - 1)
+                ' The name ends at the first hyphen. An entry with no hyphen makes Left get -1 and
+                ' throw.
+                strLegendName = Left(strSplitQuery(intLoopCounter), InStr(strSplitQuery(intLoopCounter), "-") - 1)
 
-            If intLoopCounter > 0 Then
-                ' Values are read as cumulative angles in descending order, each slice running
-                ' from its own value up to the previous one. For "A-360,B-240,C-100", B starts at
-                ' 240 and sweeps 120, and C starts at 100 and sweeps 140.
-                Dim strStartAngle As String = Right(strSplitQuery(intLoopCounter - 1), Len(strSplitQuery(intLoopCounter - 1)) - InStrRev(strSplitQuery(intLoopCounter - 1), "-"))
-                ' The value is the text after the last hyphen and must convert to an integer, or
-                ' CInt throws.
-                strValue = Right(strSplitQuery(intLoopCounter), Len(strSplitQuery(intLoopCounter)) - InStrRev(strSplitQuery(intLoopCounter), "-"))
-                intSweepAngle = CInt(strStartAngle) - CInt(strValue)
-                intStartAngle = CInt(strValue)
-            Else
-                ' The first slice starts at 0 and sweeps its full value. Later slices are painted
-                ' over it.
-                strValue = Right(strSplitQuery(intLoopCounter), Len(strSplitQuery(intLoopCounter)) - InStrRev(strSplitQuery(intLoopCounter), "-"))
-                intSweepAngle = CInt(strValue)
-                intStartAngle = 0
-            End If
+                If intLoopCounter > 0 Then
+                    ' Values are read as cumulative angles in descending order, each slice running
+                    ' from its own value up to the previous one. For "A-360,B-240,C-100", B starts at
+                    ' 240 and sweeps 120, and C starts at 100 and sweeps 140.
+                    Dim strStartAngle As String = Right(strSplitQuery(intLoopCounter - 1), Len(strSplitQuery(intLoopCounter - 1)) - InStrRev(strSplitQuery(intLoopCounter - 1), "-"))
+                    ' The value is the text after the last hyphen and must convert to an integer, or
+                    ' CInt throws.
+                    strValue = Right(strSplitQuery(intLoopCounter), Len(strSplitQuery(intLoopCounter)) - InStrRev(strSplitQuery(intLoopCounter), "-"))
+                    intSweepAngle = CInt(strStartAngle) - CInt(strValue)
+                    intStartAngle = CInt(strValue)
+                Else
+                    ' The first slice starts at 0 and sweeps its full value. Later slices are painted
+                    ' over it.
+                    strValue = Right(strSplitQuery(intLoopCounter), Len(strSplitQuery(intLoopCounter)) - InStrRev(strSplitQuery(intLoopCounter), "-"))
+                    intSweepAngle = CInt(strValue)
+                    intStartAngle = 0
+                End If
 
-            intLegendX = 220
-            intLegendY = 10 + (intLoopCounter * 20)
+                intLegendX = 220
+                intLegendY = 10 + (intLoopCounter * 20)
 
-            objGraphics.FillPie(oBrush(intLoopCounter), 10, 10, 200, 200, intStartAngle, intSweepAngle)
+                objGraphics.FillPie(oBrush(intLoopCounter), 10, 10, 200, 200, intStartAngle, intSweepAngle)
 
-            objGraphics.FillRectangle(oBrush(intLoopCounter), intLegendX, intLegendY, 15, 15)
+                objGraphics.FillRectangle(oBrush(intLoopCounter), intLegendX, intLegendY, 15, 15)
 
-            ' Shown as a percent of a full turn, rounded, so a 120-degree sweep shows 33%. Abs
-            ' keeps ascending values from showing a negative percent.
-            objGraphics.DrawString(strLegendName & ": " & CInt(System.Math.Abs(intSweepAngle) / 360 * 100) & "%", objFont, SystemBrushes.WindowText, New PointF(intLegendX + 20, intLegendY))
+                ' Shown as a percent of a full turn, rounded, so a 120-degree sweep shows 33%. Abs
+                ' keeps ascending values from showing a negative percent.
+                objGraphics.DrawString(strLegendName & ": " & CInt(System.Math.Abs(intSweepAngle) / 360 * 100) & "%", objFont, SystemBrushes.WindowText, New PointF(intLegendX + 20, intLegendY))
 
-        Next
+            Next
 
-        objGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
-        objBitmap.Save(Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif)
+            objGraphics.SmoothingMode = Drawing2D.SmoothingMode.HighSpeed
+            objBitmap.Save(Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif)
         Finally
-        objGraphics.Dispose()
-        objBitmap.Dispose()
-        objFont.Dispose()
+            objGraphics.Dispose()
+            objBitmap.Dispose()
+            objFont.Dispose()
         End Try
 
     End Sub

@@ -54,82 +54,82 @@ Public Class GetContactPhoto
         Dim readerImage As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
 
         Try
-        If readerImage.Read Then
-            If Not IsDBNull(readerImage("ImageFileName1")) Then
-                strFileName = CType(readerImage("ImageFileName1"), String)
-            End If
-
-            strContentType = SetContentType(strFileName)
-
-            Response.Clear()
-            Response.ContentType = strContentType
-            Response.AddHeader("Content-Disposition", "filename=" & strFileName)
-
-            If Not IsDBNull(readerImage("ImageWidth1")) Then
-                ImageWidth = CType(readerImage("ImageWidth1"), Integer)
-                Resize = ImageWidth
-            End If
-
-            If IsNumeric(Request.QueryString("iWidth")) Then
-                Resize = CType(Request.QueryString("iWidth"), Integer)
-            End If
-
-            If Not IsDBNull(readerImage("ImageHeight1")) Then
-                ImageHeight = CType(readerImage("ImageHeight1"), Integer)
-            End If
-
-            If Not IsDBNull(readerImage("ImageBinary1")) Then
-
-                If ImageWidth > Resize Or ImageHeight > Resize Then
-                    If ImageWidth > ImageHeight Then
-                        ImageHeight = CInt(Math.Round(ImageHeight * (Resize / ImageWidth)))
-                        ImageWidth = Resize
-                    Else
-                        ImageWidth = CInt(Math.Round(ImageWidth * (Resize / ImageHeight)))
-                        ImageHeight = Resize
-                    End If
-                Else
-                    Resize = 0
+            If readerImage.Read Then
+                If Not IsDBNull(readerImage("ImageFileName1")) Then
+                    strFileName = CType(readerImage("ImageFileName1"), String)
                 End If
 
-                BinaryData = readerImage("ImageBinary1")
+                strContentType = SetContentType(strFileName)
 
-                BinaryLength = CType(readerImage("ImageSize1"), Integer)
+                Response.Clear()
+                Response.ContentType = strContentType
+                Response.AddHeader("Content-Disposition", "filename=" & strFileName)
 
-                If Resize <> 0 Then
-
-                    Dim arrTemp As Byte() = CType(BinaryData, Byte())
-                    Dim stmBLOBData As New MemoryStream()
-                    stmBLOBData.Write(arrTemp, 0, BinaryLength)
-
-                    Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(stmBLOBData)
-
-                    Dim bmpTmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(img, ImageWidth, ImageHeight)
-
-                    If strContentType = "image/gif" Or strContentType = "image/png" Then
-                        Dim stmResized As New MemoryStream()
-                        bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
-                        Response.ContentType = "image/png"
-                        stmResized.WriteTo(Response.OutputStream)
-                        stmResized.Dispose()
-                    Else
-                        bmpTmp.Save(Response.OutputStream, img.RawFormat)
-                    End If
-                    bmpTmp.Dispose()
-                    img.Dispose()
-                    stmBLOBData.Dispose()
-
-                Else
-
-                    Response.BinaryWrite(CType(BinaryData, Byte()))
-
+                If Not IsDBNull(readerImage("ImageWidth1")) Then
+                    ImageWidth = CType(readerImage("ImageWidth1"), Integer)
+                    Resize = ImageWidth
                 End If
 
+                If IsNumeric(Request.QueryString("iWidth")) Then
+                    Resize = CType(Request.QueryString("iWidth"), Integer)
+                End If
+
+                If Not IsDBNull(readerImage("ImageHeight1")) Then
+                    ImageHeight = CType(readerImage("ImageHeight1"), Integer)
+                End If
+
+                If Not IsDBNull(readerImage("ImageBinary1")) Then
+
+                    If ImageWidth > Resize Or ImageHeight > Resize Then
+                        If ImageWidth > ImageHeight Then
+                            ImageHeight = CInt(Math.Round(ImageHeight * (Resize / ImageWidth)))
+                            ImageWidth = Resize
+                        Else
+                            ImageWidth = CInt(Math.Round(ImageWidth * (Resize / ImageHeight)))
+                            ImageHeight = Resize
+                        End If
+                    Else
+                        Resize = 0
+                    End If
+
+                    BinaryData = readerImage("ImageBinary1")
+
+                    BinaryLength = CType(readerImage("ImageSize1"), Integer)
+
+                    If Resize <> 0 Then
+
+                        Dim arrTemp As Byte() = CType(BinaryData, Byte())
+                        Dim stmBLOBData As New MemoryStream()
+                        stmBLOBData.Write(arrTemp, 0, BinaryLength)
+
+                        Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(stmBLOBData)
+
+                        Dim bmpTmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(img, ImageWidth, ImageHeight)
+
+                        If strContentType = "image/gif" Or strContentType = "image/png" Then
+                            Dim stmResized As New MemoryStream()
+                            bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
+                            Response.ContentType = "image/png"
+                            stmResized.WriteTo(Response.OutputStream)
+                            stmResized.Dispose()
+                        Else
+                            bmpTmp.Save(Response.OutputStream, img.RawFormat)
+                        End If
+                        bmpTmp.Dispose()
+                        img.Dispose()
+                        stmBLOBData.Dispose()
+
+                    Else
+
+                        Response.BinaryWrite(CType(BinaryData, Byte()))
+
+                    End If
+
+                End If
+                Response.End()
             End If
-            Response.End()
-        End If
         Finally
-        readerImage.Close()
+            readerImage.Close()
         End Try
 
         readerImage = Nothing

@@ -53,86 +53,86 @@ Public Class GetOrganizationLogo
         Dim readerImage As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
 
         Try
-        If readerImage.Read Then
-            If Not IsDBNull(readerImage("LogoFilename")) Then
-                strLogoFileName = CType(readerImage("LogoFilename"), String)
-            End If
-
-            strContentType = SetContentType(strLogoFileName)
-
-            Response.Clear()
-            Response.ContentType = strContentType
-            Response.AddHeader("Content-Disposition", "filename=" & strLogoFileName)
-
-            If Not IsDBNull(readerImage("LogoWidth")) Then
-                LogoWidth = CType(readerImage("LogoWidth"), Integer)
-                Resize = LogoWidth
-            End If
-
-            If IsNumeric(Request.QueryString("iWidth")) Then
-                Resize = CType(Request.QueryString("iWidth"), Integer)
-            End If
-
-            If Not IsDBNull(readerImage("LogoHeight")) Then
-                LogoHeight = CType(readerImage("LogoHeight"), Integer)
-            End If
-
-            If Not IsDBNull(readerImage("LogoImage")) Then
-
-                If LogoWidth > Resize Or LogoHeight > Resize Then
-                    If LogoWidth > LogoHeight Then
-                        LogoHeight = CInt(Math.Round(LogoHeight * (Resize / LogoWidth)))
-                        LogoWidth = Resize
-                    Else
-                        LogoWidth = CInt(Math.Round(LogoWidth * (Resize / LogoHeight)))
-                        LogoHeight = Resize
-                    End If
-                Else
-                    Resize = 0
+            If readerImage.Read Then
+                If Not IsDBNull(readerImage("LogoFilename")) Then
+                    strLogoFileName = CType(readerImage("LogoFilename"), String)
                 End If
 
-                LogoData = readerImage("LogoImage")
+                strContentType = SetContentType(strLogoFileName)
 
-                LogoLength = CType(readerImage("LogoSize"), Integer)
+                Response.Clear()
+                Response.ContentType = strContentType
+                Response.AddHeader("Content-Disposition", "filename=" & strLogoFileName)
 
-                If Resize <> 0 Then
+                If Not IsDBNull(readerImage("LogoWidth")) Then
+                    LogoWidth = CType(readerImage("LogoWidth"), Integer)
+                    Resize = LogoWidth
+                End If
 
-                    Dim arrTemp As Byte() = CType(LogoData, Byte())
-                    Dim stmBLOBData As New MemoryStream()
-                    stmBLOBData.Write(arrTemp, 0, LogoLength)
+                If IsNumeric(Request.QueryString("iWidth")) Then
+                    Resize = CType(Request.QueryString("iWidth"), Integer)
+                End If
 
-                    Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(stmBLOBData)
+                If Not IsDBNull(readerImage("LogoHeight")) Then
+                    LogoHeight = CType(readerImage("LogoHeight"), Integer)
+                End If
 
-                    Dim bmpTmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(img, LogoWidth, LogoHeight)
+                If Not IsDBNull(readerImage("LogoImage")) Then
 
-                    If strContentType = "image/gif" Then
-                        Dim stmResized As New MemoryStream()
-                        bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
-                        Response.ContentType = "image/png"
-                        stmResized.WriteTo(Response.OutputStream)
-                        stmResized.Dispose()
+                    If LogoWidth > Resize Or LogoHeight > Resize Then
+                        If LogoWidth > LogoHeight Then
+                            LogoHeight = CInt(Math.Round(LogoHeight * (Resize / LogoWidth)))
+                            LogoWidth = Resize
+                        Else
+                            LogoWidth = CInt(Math.Round(LogoWidth * (Resize / LogoHeight)))
+                            LogoHeight = Resize
+                        End If
                     Else
-                        Dim stmOut As New MemoryStream()
-                        bmpTmp.Save(stmOut, img.RawFormat)
-                        stmOut.WriteTo(Response.OutputStream)
-                        stmOut.Dispose()
+                        Resize = 0
                     End If
-                    bmpTmp.Dispose()
-                    img.Dispose()
-                    stmBLOBData.Dispose()
 
-                Else
+                    LogoData = readerImage("LogoImage")
 
-                    Response.BinaryWrite(CType(LogoData, Byte()))
+                    LogoLength = CType(readerImage("LogoSize"), Integer)
+
+                    If Resize <> 0 Then
+
+                        Dim arrTemp As Byte() = CType(LogoData, Byte())
+                        Dim stmBLOBData As New MemoryStream()
+                        stmBLOBData.Write(arrTemp, 0, LogoLength)
+
+                        Dim img As System.Drawing.Image = System.Drawing.Image.FromStream(stmBLOBData)
+
+                        Dim bmpTmp As System.Drawing.Bitmap = New System.Drawing.Bitmap(img, LogoWidth, LogoHeight)
+
+                        If strContentType = "image/gif" Then
+                            Dim stmResized As New MemoryStream()
+                            bmpTmp.Save(stmResized, System.Drawing.Imaging.ImageFormat.Png)
+                            Response.ContentType = "image/png"
+                            stmResized.WriteTo(Response.OutputStream)
+                            stmResized.Dispose()
+                        Else
+                            Dim stmOut As New MemoryStream()
+                            bmpTmp.Save(stmOut, img.RawFormat)
+                            stmOut.WriteTo(Response.OutputStream)
+                            stmOut.Dispose()
+                        End If
+                        bmpTmp.Dispose()
+                        img.Dispose()
+                        stmBLOBData.Dispose()
+
+                    Else
+
+                        Response.BinaryWrite(CType(LogoData, Byte()))
+
+                    End If
+                    Response.End()
 
                 End If
-                Response.End()
-
             End If
-        End If
 
         Finally
-        readerImage.Close()
+            readerImage.Close()
         End Try
 
         readerImage = Nothing

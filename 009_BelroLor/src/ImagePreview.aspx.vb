@@ -76,89 +76,89 @@ Public Class ImagePreview
         strSQL = "Select ImageID, ImageName, ImageFile, ImageWidth, ImageHeight, ImageSize, LastWidth, LastHeight From tbl_Images Where ImageID = " & ImageID
         rdr1 = db1.ExecuteReader(CommandType.Text, strSQL)
         Try
-        ' If no row matches the ID, the controls are left unset.
-        If rdr1.Read() = True Then
-            If IsDBNull(rdr1!ImageName) = False Then
-                lblPreview.Text = CStr(rdr1!ImageName)
-            End If
-            If IsDBNull(rdr1!ImageSize) = False Then
-                ImageSize = CInt(rdr1!ImageSize)
-                ' The division is floating point and CInt rounds to the nearest whole number,
-                ' halves to even, so 1536 bytes shows as 2 KB.
-                lblPreview.Text = lblPreview.Text & " (" & CInt(ImageSize / 1024) & " KB)"
-            End If
-            If IsDBNull(rdr1!ImageWidth) = False Then
-                txtOWidth.Value = CStr(rdr1!ImageWidth)
-                OWidth = CInt(txtOWidth.Value)
-            End If
-            If IsDBNull(rdr1!ImageHeight) = False Then
-                txtOHeight.Value = CStr(rdr1!ImageHeight)
-                OHeight = CInt(txtOHeight.Value)
-            End If
+            ' If no row matches the ID, the controls are left unset.
+            If rdr1.Read() = True Then
+                If IsDBNull(rdr1!ImageName) = False Then
+                    lblPreview.Text = CStr(rdr1!ImageName)
+                End If
+                If IsDBNull(rdr1!ImageSize) = False Then
+                    ImageSize = CInt(rdr1!ImageSize)
+                    ' The division is floating point and CInt rounds to the nearest whole number,
+                    ' halves to even, so 1536 bytes shows as 2 KB.
+                    lblPreview.Text = lblPreview.Text & " (" & CInt(ImageSize / 1024) & " KB)"
+                End If
+                If IsDBNull(rdr1!ImageWidth) = False Then
+                    txtOWidth.Value = CStr(rdr1!ImageWidth)
+                    OWidth = CInt(txtOWidth.Value)
+                End If
+                If IsDBNull(rdr1!ImageHeight) = False Then
+                    txtOHeight.Value = CStr(rdr1!ImageHeight)
+                    OHeight = CInt(txtOHeight.Value)
+                End If
 
-            'handle the preview so to display on 180x180 frame
-            If OWidth > MaxSide Or OHeight > MaxSide Then
-                If OWidth > OHeight Then
-                    ' Worked example: a 400x300 image gives 300 * (180 / 400) = 135, so the
-                    ' preview is 180x135. The Double result is rounded when stored back in the
-                    ' Integer.
-                    OHeight = OHeight * (MaxSide / OWidth)
-                    OWidth = MaxSide
-                Else
-                    OWidth = OWidth * (MaxSide / OHeight)
-                    OHeight = MaxSide
+                'handle the preview so to display on 180x180 frame
+                If OWidth > MaxSide Or OHeight > MaxSide Then
+                    If OWidth > OHeight Then
+                        ' Worked example: a 400x300 image gives 300 * (180 / 400) = 135, so the
+                        ' preview is 180x135. The Double result is rounded when stored back in the
+                        ' Integer.
+                        OHeight = OHeight * (MaxSide / OWidth)
+                        OWidth = MaxSide
+                    Else
+                        OWidth = OWidth * (MaxSide / OHeight)
+                        OHeight = MaxSide
+                    End If
+                End If
+
+                If IsDBNull(rdr1!LastWidth) = False Then
+                    txtWidth.Value = CStr(rdr1!LastWidth)
+                End If
+                If IsDBNull(rdr1!LastHeight) = False Then
+                    txtHeight.Value = CStr(rdr1!LastHeight)
+                End If
+
+                ' If a dimension column is null, its value stays 0 here.
+                imgPreview.Width = Unit.Pixel(OWidth)
+                imgPreview.Height = Unit.Pixel(OHeight)
+
+                imgPreview.ImageAlign = ImageAlign.Middle
+                imgPreview.ImageUrl = "getimagestream.aspx?ImageID=" & rdr1!ImageID & "&iWidth=" & MaxSide
+
+                'handle the main image
+                'get the formatted so the image is shown in gif, jpeg, bmp
+
+                If IsDBNull(rdr1!ImageFile) = False Then
+
+                    Dim bytes_Image As Object = DirectCast(rdr1!ImageFile, Object)
+                    Dim firstNumber As String = String.Empty
+                    Dim secondNumber As String = String.Empty
+                    Dim result As Integer = 0
+                    Dim imageBytes As Byte() = DirectCast(bytes_Image, Byte())
+
+                    Dim ms As New MemoryStream()
+                    ' The whole stored file is copied, then the stream is rewound for reading.
+                    ms.Write(imageBytes, 0, imageBytes.Length)
+                    ms.Position = 0
+                    Dim format As System.Drawing.Imaging.ImageFormat
+                    Using bmp As New System.Drawing.Bitmap(ms)
+                        format = bmp.RawFormat
+                    End Using
+
+                    Select Case format.Guid
+                        Case System.Drawing.Imaging.ImageFormat.Bmp.Guid
+                            'image is bmp
+                        Case System.Drawing.Imaging.ImageFormat.Jpeg.Guid
+                            'image is jpeg
+                        Case System.Drawing.Imaging.ImageFormat.Gif.Guid
+                            'image is gif
+                        Case System.Drawing.Imaging.ImageFormat.Png.Guid
+                            'image is png
+                        Case System.Drawing.Imaging.ImageFormat.Tiff.Guid
+                            'image is tiff
+                    End Select
+
                 End If
             End If
-
-            If IsDBNull(rdr1!LastWidth) = False Then
-                txtWidth.Value = CStr(rdr1!LastWidth)
-            End If
-            If IsDBNull(rdr1!LastHeight) = False Then
-                txtHeight.Value = CStr(rdr1!LastHeight)
-            End If
-
-            ' If a dimension column is null, its value stays 0 here.
-            imgPreview.Width = Unit.Pixel(OWidth)
-            imgPreview.Height = Unit.Pixel(OHeight)
-
-            imgPreview.ImageAlign = ImageAlign.Middle
-            imgPreview.ImageUrl = "getimagestream.aspx?ImageID=" & rdr1!ImageID & "&iWidth=" & MaxSide
-
-            'handle the main image
-            'get the formatted so the image is shown in gif, jpeg, bmp
-
-            If IsDBNull(rdr1!ImageFile) = False Then
-
-                Dim bytes_Image As Object = DirectCast(rdr1!ImageFile, Object)
-                Dim firstNumber As String = String.Empty
-                Dim secondNumber As String = String.Empty
-                Dim result As Integer = 0
-                Dim imageBytes As Byte() = DirectCast(bytes_Image, Byte())
-
-                Dim ms As New MemoryStream()
-                ' The whole stored file is copied, then the stream is rewound for reading.
-                ms.Write(imageBytes, 0, imageBytes.Length)
-                ms.Position = 0
-                Dim format As System.Drawing.Imaging.ImageFormat
-                Using bmp As New System.Drawing.Bitmap(ms)
-                    format = bmp.RawFormat
-                End Using
-
-                Select Case format.Guid
-                    Case System.Drawing.Imaging.ImageFormat.Bmp.Guid
-                        'image is bmp
-                    Case System.Drawing.Imaging.ImageFormat.Jpeg.Guid
-                        'image is jpeg
-                    Case System.Drawing.Imaging.ImageFormat.Gif.Guid
-                        'image is gif
-                    Case System.Drawing.Imaging.ImageFormat.Png.Guid
-                        'image is png
-                    Case System.Drawing.Imaging.ImageFormat.Tiff.Guid
-                        'image is tiff
-                End Select
-
-            End If
-        End If
         Finally
             rdr1.Close()
             rdr1 = Nothing

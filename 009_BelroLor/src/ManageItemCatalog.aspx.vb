@@ -42,17 +42,17 @@ Public Class ManageItem
         strSelect = "SELECT Quantity, Code, Description, UnitCost, PriceModifier, TaxRate, UnitPrice FROM tbl_VCRMQuoteItems WHERE QuoteID=" & hdnQuoteID.Value & " AND QuoteItemID=" & hdnQuoteItemID.Value
         drQuoteItem = db.ExecuteReader(CommandType.Text, strSelect)
         Try
-        While drQuoteItem.Read
-            txtQuantity.Value = CInt(drQuoteItem("Quantity")).ToString
-            txtCode.Value = CStr(drQuoteItem("Code"))
-            txtDescription.Value = CStr(drQuoteItem("Description"))
-            txtUnitCost.Value = FormatNumber(CDbl(drQuoteItem("UnitCost")), 2)
-            txtPriceModifier.Value = FormatNumber(CDbl(drQuoteItem("PriceModifier")), 2)
-            txtTaxRate.Value = FormatNumber(CDbl(drQuoteItem("TaxRate")), 2)
-            txtUnitPrice.Value = FormatNumber(CDbl(drQuoteItem("UnitPrice")), 2)
-        End While
+            While drQuoteItem.Read
+                txtQuantity.Value = CInt(drQuoteItem("Quantity")).ToString
+                txtCode.Value = CStr(drQuoteItem("Code"))
+                txtDescription.Value = CStr(drQuoteItem("Description"))
+                txtUnitCost.Value = FormatNumber(CDbl(drQuoteItem("UnitCost")), 2)
+                txtPriceModifier.Value = FormatNumber(CDbl(drQuoteItem("PriceModifier")), 2)
+                txtTaxRate.Value = FormatNumber(CDbl(drQuoteItem("TaxRate")), 2)
+                txtUnitPrice.Value = FormatNumber(CDbl(drQuoteItem("UnitPrice")), 2)
+            End While
         Finally
-        drQuoteItem.Close()
+            drQuoteItem.Close()
         End Try
         drQuoteItem = Nothing
     End Sub

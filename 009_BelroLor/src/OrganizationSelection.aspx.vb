@@ -100,12 +100,12 @@ Public Class OrganizationSelection
         objResults = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
 
-        While objResults.Read
-            ' CStr throws on a DBNull name.
-            strName = CStr(objResults("Name1"))
-            strOrg = objResults("OrganizationID").ToString
-            selOrganizations.Items.Add(New ListItem(strName, strOrg))
-        End While
+            While objResults.Read
+                ' CStr throws on a DBNull name.
+                strName = CStr(objResults("Name1"))
+                strOrg = objResults("OrganizationID").ToString
+                selOrganizations.Items.Add(New ListItem(strName, strOrg))
+            End While
         Finally
             objResults.Close()
         End Try

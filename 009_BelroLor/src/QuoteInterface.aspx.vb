@@ -207,138 +207,138 @@ Partial Public Class QuoteInterface
         oDR = New SqlDatabase(strConnect).ExecuteReader(System.Data.CommandType.Text, strSQL)
 
         Try
-        While oDR.Read
-            ' Category 1 fills the sender fields, 2 the recipient fields and 3 the hidden default
-            ' fields. If a quote has two rows of one category, the later row overwrites the
-            ' earlier one.
-            Select Case CType(oDR("AddressCategory"), Integer)
-                Case 1 'FROM Address
+            While oDR.Read
+                ' Category 1 fills the sender fields, 2 the recipient fields and 3 the hidden default
+                ' fields. If a quote has two rows of one category, the later row overwrites the
+                ' earlier one.
+                Select Case CType(oDR("AddressCategory"), Integer)
+                    Case 1 'FROM Address
 
-                    If Not IsDBNull(oDR("AddressTypeID")) Then
-                        ' SelectedValue throws if the stored AddressTypeID is not among the bound
-                        ' items.
-                        Me.ddlFromAddressType.SelectedValue = CType(oDR("AddressTypeID"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("AddressName")) Then
-                        Me.txtFromAddressName.Text = CType(oDR("AddressName"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Name")) Then
-                        Me.txtFromName.Text = CType(oDR("Name"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Address1")) Then
-                        Me.txtFromAddress.Text = CType(oDR("Address1"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Address2")) Then
-                        Me.txtFromAddress2.Text = CType(oDR("Address2"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("City")) Then
-                        Me.txtFromCity.Text = CType(oDR("City"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("CountryName")) Then
-                        If CType(oDR("CountryName"), String) <> "" AndAlso Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
-                            ' The stored country name must match a list item's text exactly.
-                            ' FindByText returns Nothing when no item matches.
-                            Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
+                        If Not IsDBNull(oDR("AddressTypeID")) Then
+                            ' SelectedValue throws if the stored AddressTypeID is not among the bound
+                            ' items.
+                            Me.ddlFromAddressType.SelectedValue = CType(oDR("AddressTypeID"), String)
                         End If
-                    End If
-                    ' States are not selected here. Only the state name is passed on, through a
-                    ' hidden field.
-                    If Not IsDBNull(oDR("StateName")) Then
-                        hdnFromStateName.Value = CType(oDR("StateName"), String)
-                    End If
 
-                    If Not IsDBNull(oDR("Zip")) Then
-                        txtFromZip.Text = CType(oDR("Zip"), String)
-                    End If
-
-                Case 2
-
-                    If Not IsDBNull(oDR("AddressTypeID")) Then
-                        Me.ddlAddressType.SelectedValue = CType(oDR("AddressTypeID"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("AddressName")) Then
-                        Me.txtAddressName.Text = CType(oDR("AddressName"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Name")) Then
-                        Me.txtCRMName.Text = CType(oDR("Name"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Address1")) Then
-                        Me.txtAddress.Text = CType(oDR("Address1"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("Address2")) Then
-                        Me.txtAddress2.Text = CType(oDR("Address2"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("City")) Then
-                        Me.txtCity.Text = CType(oDR("City"), String)
-                    End If
-
-                    If Not IsDBNull(oDR("CountryName")) Then
-                        If CType(oDR("CountryName"), String) <> "" AndAlso Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
-                            Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
+                        If Not IsDBNull(oDR("AddressName")) Then
+                            Me.txtFromAddressName.Text = CType(oDR("AddressName"), String)
                         End If
-                    End If
 
-                    If Not IsDBNull(oDR("StateName")) Then
-                        hdnSetState.Value = CType(oDR("StateName"), String)
-                    End If
+                        If Not IsDBNull(oDR("Name")) Then
+                            Me.txtFromName.Text = CType(oDR("Name"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("Zip")) Then
-                        txtZip.Text = CType(oDR("Zip"), String)
-                    End If
+                        If Not IsDBNull(oDR("Address1")) Then
+                            Me.txtFromAddress.Text = CType(oDR("Address1"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Address2")) Then
+                            Me.txtFromAddress2.Text = CType(oDR("Address2"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("City")) Then
+                            Me.txtFromCity.Text = CType(oDR("City"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("CountryName")) Then
+                            If CType(oDR("CountryName"), String) <> "" AndAlso Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
+                                ' The stored country name must match a list item's text exactly.
+                                ' FindByText returns Nothing when no item matches.
+                                Me.selFromCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
+                            End If
+                        End If
+                        ' States are not selected here. Only the state name is passed on, through a
+                        ' hidden field.
+                        If Not IsDBNull(oDR("StateName")) Then
+                            hdnFromStateName.Value = CType(oDR("StateName"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Zip")) Then
+                            txtFromZip.Text = CType(oDR("Zip"), String)
+                        End If
+
+                    Case 2
+
+                        If Not IsDBNull(oDR("AddressTypeID")) Then
+                            Me.ddlAddressType.SelectedValue = CType(oDR("AddressTypeID"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("AddressName")) Then
+                            Me.txtAddressName.Text = CType(oDR("AddressName"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Name")) Then
+                            Me.txtCRMName.Text = CType(oDR("Name"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Address1")) Then
+                            Me.txtAddress.Text = CType(oDR("Address1"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Address2")) Then
+                            Me.txtAddress2.Text = CType(oDR("Address2"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("City")) Then
+                            Me.txtCity.Text = CType(oDR("City"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("CountryName")) Then
+                            If CType(oDR("CountryName"), String) <> "" AndAlso Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)) IsNot Nothing Then
+                                Me.selCountries.Items.FindByText(CType(oDR("CountryName"), String)).Selected = True
+                            End If
+                        End If
+
+                        If Not IsDBNull(oDR("StateName")) Then
+                            hdnSetState.Value = CType(oDR("StateName"), String)
+                        End If
+
+                        If Not IsDBNull(oDR("Zip")) Then
+                            txtZip.Text = CType(oDR("Zip"), String)
+                        End If
 
 
-                Case 3
-                    If Not IsDBNull(oDR("AddressName")) Then
-                        hdnDefaultAddressName.Value = CType(oDR("AddressName"), String)
-                    End If
+                    Case 3
+                        If Not IsDBNull(oDR("AddressName")) Then
+                            hdnDefaultAddressName.Value = CType(oDR("AddressName"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("Name")) Then
-                        hdnDefaultName.Value = CType(oDR("Name"), String)
-                    End If
+                        If Not IsDBNull(oDR("Name")) Then
+                            hdnDefaultName.Value = CType(oDR("Name"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("AddressType")) Then
-                        hdnDefaultAddressType.Value = CType(oDR("AddressType"), String)
-                    End If
+                        If Not IsDBNull(oDR("AddressType")) Then
+                            hdnDefaultAddressType.Value = CType(oDR("AddressType"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("Address1")) Then
-                        hdnDefaultAddress.Value = CType(oDR("Address1"), String)
-                    End If
+                        If Not IsDBNull(oDR("Address1")) Then
+                            hdnDefaultAddress.Value = CType(oDR("Address1"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("Address2")) Then
-                        hdnDefaultAddress2.Value = CType(oDR("Address2"), String)
-                    End If
+                        If Not IsDBNull(oDR("Address2")) Then
+                            hdnDefaultAddress2.Value = CType(oDR("Address2"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("City")) Then
-                        hdnDefaultCity.Value = CType(oDR("City"), String)
-                    End If
+                        If Not IsDBNull(oDR("City")) Then
+                            hdnDefaultCity.Value = CType(oDR("City"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("CountryName")) Then
-                        hdnDefaultCountry.Value = CType(oDR("CountryName"), String)
-                    End If
+                        If Not IsDBNull(oDR("CountryName")) Then
+                            hdnDefaultCountry.Value = CType(oDR("CountryName"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("StateName")) Then
-                        hdnDefaultState.Value = CType(oDR("StateName"), String)
-                    End If
+                        If Not IsDBNull(oDR("StateName")) Then
+                            hdnDefaultState.Value = CType(oDR("StateName"), String)
+                        End If
 
-                    If Not IsDBNull(oDR("Zip")) Then
-                        hdnDefaultZip.Value = CType(oDR("Zip"), String)
-                    End If
+                        If Not IsDBNull(oDR("Zip")) Then
+                            hdnDefaultZip.Value = CType(oDR("Zip"), String)
+                        End If
 
-            End Select
-        End While
+                End Select
+            End While
         Finally
-        oDR.Close()
+            oDR.Close()
         End Try
         oDR = Nothing
     End Sub

@@ -382,17 +382,17 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        ' Only the first row is read; any further items are ignored here.
-        If dr.Read() Then
-            If Not IsDBNull(dr("Quantity")) Then Quantity = dr("Quantity")
-            If Not IsDBNull(dr("Code")) Then Code = dr("Code")
-            If Not IsDBNull(dr("Description")) Then Description = dr("Description")
-            If Not IsDBNull(dr("UnitPrice")) Then UnitPrice = dr("UnitPrice")
-            If Not IsDBNull(dr("QuoteTotal")) Then Total = dr("QuoteTotal")
-            If Not IsDBNull(dr("Shipping")) Then Shipping = dr("Shipping")
-        End If
-        ' LineTotal multiplies the two string properties as numbers. For example, Quantity "3" and
-        ' UnitPrice "12.50" give 37.5.
+            ' Only the first row is read; any further items are ignored here.
+            If dr.Read() Then
+                If Not IsDBNull(dr("Quantity")) Then Quantity = dr("Quantity")
+                If Not IsDBNull(dr("Code")) Then Code = dr("Code")
+                If Not IsDBNull(dr("Description")) Then Description = dr("Description")
+                If Not IsDBNull(dr("UnitPrice")) Then UnitPrice = dr("UnitPrice")
+                If Not IsDBNull(dr("QuoteTotal")) Then Total = dr("QuoteTotal")
+                If Not IsDBNull(dr("Shipping")) Then Shipping = dr("Shipping")
+            End If
+            ' LineTotal multiplies the two string properties as numbers. For example, Quantity "3" and
+            ' UnitPrice "12.50" give 37.5.
         Finally
             dr.Close()
         End Try
@@ -427,11 +427,11 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        If dr.Read() Then
-            ' SUM returns NULL when the quote has no items. SubTotal then keeps its previous value
-            ' rather than becoming 0.
-            If Not IsDBNull(dr("SubTotal")) Then SubTotal = dr("SubTotal")
-        End If
+            If dr.Read() Then
+                ' SUM returns NULL when the quote has no items. SubTotal then keeps its previous value
+                ' rather than becoming 0.
+                If Not IsDBNull(dr("SubTotal")) Then SubTotal = dr("SubTotal")
+            End If
         Finally
             dr.Close()
         End Try
@@ -459,9 +459,9 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        If dr.Read() Then
-            If Not IsDBNull(dr("Tax")) Then Tax = dr("Tax")
-        End If
+            If dr.Read() Then
+                If Not IsDBNull(dr("Tax")) Then Tax = dr("Tax")
+            End If
         Finally
             dr.Close()
         End Try
@@ -489,18 +489,18 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        If dr.Read() Then
-            If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
-            If Not IsDBNull(dr("QuoteID")) Then Me.QuoteID = (dr("QuoteID"))
-            If Not IsDBNull(dr("AddressName")) Then AddressName = (dr("AddressName"))
-            If Not IsDBNull(dr("Name")) Then Name = (dr("Name"))
-            If Not IsDBNull(dr("Address")) Then Address = (dr("Address"))
-            If Not IsDBNull(dr("Address2")) Then Address2 = (dr("Address2"))
-            If Not IsDBNull(dr("CountryName")) Then Country = (dr("CountryName"))
-            If Not IsDBNull(dr("City")) Then City = (dr("City"))
-            If Not IsDBNull(dr("StateName")) Then State = (dr("StateName"))
-            If Not IsDBNull(dr("Zip")) Then Zip = (dr("Zip"))
-        End If
+            If dr.Read() Then
+                If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
+                If Not IsDBNull(dr("QuoteID")) Then Me.QuoteID = (dr("QuoteID"))
+                If Not IsDBNull(dr("AddressName")) Then AddressName = (dr("AddressName"))
+                If Not IsDBNull(dr("Name")) Then Name = (dr("Name"))
+                If Not IsDBNull(dr("Address")) Then Address = (dr("Address"))
+                If Not IsDBNull(dr("Address2")) Then Address2 = (dr("Address2"))
+                If Not IsDBNull(dr("CountryName")) Then Country = (dr("CountryName"))
+                If Not IsDBNull(dr("City")) Then City = (dr("City"))
+                If Not IsDBNull(dr("StateName")) Then State = (dr("StateName"))
+                If Not IsDBNull(dr("Zip")) Then Zip = (dr("Zip"))
+            End If
         Finally
             dr.Close()
         End Try
@@ -525,19 +525,19 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        If dr.Read() Then
-            ' Overwrites CurrentDate and QuoteID already set by SetAddress.
-            If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
-            If Not IsDBNull(dr("QuoteID")) Then Me.QuoteID = (dr("QuoteID"))
-            If Not IsDBNull(dr("AddressName")) Then FromAddressName = (dr("AddressName"))
-            If Not IsDBNull(dr("Name")) Then FromName = (dr("Name"))
-            If Not IsDBNull(dr("Address")) Then FromAddress = (dr("Address"))
-            If Not IsDBNull(dr("Address2")) Then FromAddress2 = (dr("Address2"))
-            If Not IsDBNull(dr("CountryName")) Then FromCountry = (dr("CountryName"))
-            If Not IsDBNull(dr("City")) Then FromCity = (dr("City"))
-            If Not IsDBNull(dr("StateName")) Then FromState = (dr("StateName"))
-            If Not IsDBNull(dr("Zip")) Then FromZip = (dr("Zip"))
-        End If
+            If dr.Read() Then
+                ' Overwrites CurrentDate and QuoteID already set by SetAddress.
+                If Not IsDBNull(dr("Date")) Then CurrentDate = dr("Date")
+                If Not IsDBNull(dr("QuoteID")) Then Me.QuoteID = (dr("QuoteID"))
+                If Not IsDBNull(dr("AddressName")) Then FromAddressName = (dr("AddressName"))
+                If Not IsDBNull(dr("Name")) Then FromName = (dr("Name"))
+                If Not IsDBNull(dr("Address")) Then FromAddress = (dr("Address"))
+                If Not IsDBNull(dr("Address2")) Then FromAddress2 = (dr("Address2"))
+                If Not IsDBNull(dr("CountryName")) Then FromCountry = (dr("CountryName"))
+                If Not IsDBNull(dr("City")) Then FromCity = (dr("City"))
+                If Not IsDBNull(dr("StateName")) Then FromState = (dr("StateName"))
+                If Not IsDBNull(dr("Zip")) Then FromZip = (dr("Zip"))
+            End If
         Finally
             dr.Close()
         End Try
@@ -565,14 +565,14 @@ Public Class QuoteSummaryClass
         db.AddInParameter(cmd, "@QuoteID", DbType.String, quoteID)
         Dim dr As SqlDataReader = CType(db.ExecuteReader(cmd), SqlDataReader)
         Try
-        ' When no row comes back, these fields stay Nothing.
-        If dr.Read() Then
-            If Not IsDBNull(dr("CurrencyCode")) Then CurrencyCode = (dr("CurrencyCode"))
-            If Not IsDBNull(dr("ValidFor")) Then ValidFor = (dr("ValidFor"))
-            If Not IsDBNull(dr("OrganisationNumber")) Then OrganisationNumber = (dr("OrganisationNumber"))
-            If Not IsDBNull(dr("Phone")) Then Phone = (dr("Phone"))
-            If Not IsDBNull(dr("Email")) Then Email = (dr("Email"))
-        End If
+            ' When no row comes back, these fields stay Nothing.
+            If dr.Read() Then
+                If Not IsDBNull(dr("CurrencyCode")) Then CurrencyCode = (dr("CurrencyCode"))
+                If Not IsDBNull(dr("ValidFor")) Then ValidFor = (dr("ValidFor"))
+                If Not IsDBNull(dr("OrganisationNumber")) Then OrganisationNumber = (dr("OrganisationNumber"))
+                If Not IsDBNull(dr("Phone")) Then Phone = (dr("Phone"))
+                If Not IsDBNull(dr("Email")) Then Email = (dr("Email"))
+            End If
         Finally
             dr.Close()
         End Try

@@ -140,48 +140,48 @@ Public Class QuoteSettings
         Dim sqlDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
         Try
 
-        While sqlDR.Read
-            If IsDBNull(sqlDR("AddressTypeID")) = False Then
-                ddlAddressType.SelectedValue = CStr(sqlDR("AddressTypeID"))
-            End If
-            If IsDBNull(sqlDR("AddressName")) = False Then
-                txtAddressName.Text = CStr(sqlDR("AddressName"))
-            End If
-            If IsDBNull(sqlDR("Name")) = False Then
-                txtName.Text = CStr(sqlDR("Name"))
-            End If
-            If IsDBNull(sqlDR("Address")) = False Then
-                txtAddress.Text = CStr(sqlDR("Address"))
-            End If
-            If IsDBNull(sqlDR("Address2")) = False Then
-                txtAddress2.Text = CStr(sqlDR("Address2"))
-            End If
-            If IsDBNull(sqlDR("City")) = False Then
-                txtCity.Text = CStr(sqlDR("City"))
-            End If
-
-            If IsDBNull(sqlDR("CountryName")) = False Then
-                If CStr(sqlDR("CountryName")) <> "" AndAlso selCountries.Items.FindByText(CStr(sqlDR("CountryName"))) IsNot Nothing Then
-                    ' FindByText returns Nothing when no item has that exact text, so a stored
-                    ' country name must match a list entry.
-                    selCountries.Items.FindByText(CStr(sqlDR("CountryName"))).Selected = True
+            While sqlDR.Read
+                If IsDBNull(sqlDR("AddressTypeID")) = False Then
+                    ddlAddressType.SelectedValue = CStr(sqlDR("AddressTypeID"))
                 End If
-            End If
+                If IsDBNull(sqlDR("AddressName")) = False Then
+                    txtAddressName.Text = CStr(sqlDR("AddressName"))
+                End If
+                If IsDBNull(sqlDR("Name")) = False Then
+                    txtName.Text = CStr(sqlDR("Name"))
+                End If
+                If IsDBNull(sqlDR("Address")) = False Then
+                    txtAddress.Text = CStr(sqlDR("Address"))
+                End If
+                If IsDBNull(sqlDR("Address2")) = False Then
+                    txtAddress2.Text = CStr(sqlDR("Address2"))
+                End If
+                If IsDBNull(sqlDR("City")) = False Then
+                    txtCity.Text = CStr(sqlDR("City"))
+                End If
 
-            If IsDBNull(sqlDR("StateName")) = False Then
-                ' The stored state goes to hdnSetState, while SaveForm reads the state from
-                ' hdnStateName.
-                hdnSetState.Value = CStr(sqlDR("StateName"))
-            End If
+                If IsDBNull(sqlDR("CountryName")) = False Then
+                    If CStr(sqlDR("CountryName")) <> "" AndAlso selCountries.Items.FindByText(CStr(sqlDR("CountryName"))) IsNot Nothing Then
+                        ' FindByText returns Nothing when no item has that exact text, so a stored
+                        ' country name must match a list entry.
+                        selCountries.Items.FindByText(CStr(sqlDR("CountryName"))).Selected = True
+                    End If
+                End If
 
-            If IsDBNull(sqlDR("Zip")) = False Then
-                txtZip.Text = CStr(sqlDR("Zip"))
-            End If
+                If IsDBNull(sqlDR("StateName")) = False Then
+                    ' The stored state goes to hdnSetState, while SaveForm reads the state from
+                    ' hdnStateName.
+                    hdnSetState.Value = CStr(sqlDR("StateName"))
+                End If
 
-        End While
+                If IsDBNull(sqlDR("Zip")) = False Then
+                    txtZip.Text = CStr(sqlDR("Zip"))
+                End If
+
+            End While
         Finally
-        sqlDR.Close()
-        sqlDR = Nothing
+            sqlDR.Close()
+            sqlDR = Nothing
         End Try
     End Sub
 

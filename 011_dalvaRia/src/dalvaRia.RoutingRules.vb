@@ -225,14 +225,14 @@ Partial Public Class dalvaRia
                 strConnect = String.Empty
                 attrColl = objChild.Attributes
                 If attrColl IsNot Nothing Then
-                For Each attrChild In attrColl
-                    If 0 = String.Compare(attrChild.Name, "name") Then
-                        strConnectionName = attrChild.InnerXml.ToString
-                    End If
-                    If 0 = String.Compare(attrChild.Name, "connectionString") Then
-                        strConnect = attrChild.Value
-                    End If
-                Next
+                    For Each attrChild In attrColl
+                        If 0 = String.Compare(attrChild.Name, "name") Then
+                            strConnectionName = attrChild.InnerXml.ToString
+                        End If
+                        If 0 = String.Compare(attrChild.Name, "connectionString") Then
+                            strConnect = attrChild.Value
+                        End If
+                    Next
                 End If
                 If strConnectionName.ToLower = "sqlserverconnectionstring" Then
                     GetXMLConnectionString = strConnect

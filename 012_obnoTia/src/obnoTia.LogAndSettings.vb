@@ -180,15 +180,15 @@ Partial Public Class obnoTia
                 objAttributeCollection = xNode.Attributes
 
                 If objAttributeCollection IsNot Nothing Then
-                For Each objAttribute In objAttributeCollection
-                    If 0 = String.Compare(objAttribute.Name, "name") Then
-                        strName = objAttribute.InnerXml.ToString()
-                    End If
+                    For Each objAttribute In objAttributeCollection
+                        If 0 = String.Compare(objAttribute.Name, "name") Then
+                            strName = objAttribute.InnerXml.ToString()
+                        End If
 
-                    If 0 = String.Compare(objAttribute.Name, "connectionString") Then
-                        strValue = objAttribute.Value
-                    End If
-                Next
+                        If 0 = String.Compare(objAttribute.Name, "connectionString") Then
+                            strValue = objAttribute.Value
+                        End If
+                    Next
                 End If
 
                 ' The entry name is matched case-insensitively, but attribute names must match

@@ -2966,19 +2966,19 @@ Public Class Service1
                 x_ConnectionString = String.Empty
                 xmlAtts = xmlChild.Attributes
                 If xmlAtts IsNot Nothing Then
-                For Each xmlAttr In xmlAtts
-                    ' process the name attribute
-                    If String.Compare(xmlAttr.Name, "name") = 0 Then
-                        x_Name = xmlAttr.InnerXml.ToString()
+                    For Each xmlAttr In xmlAtts
+                        ' process the name attribute
+                        If String.Compare(xmlAttr.Name, "name") = 0 Then
+                            x_Name = xmlAttr.InnerXml.ToString()
 
-                    End If
+                        End If
 
-                    If String.Compare(xmlAttr.Name, "connectionString") = 0 Then
-                        x_ConnectionString = xmlAttr.Value
+                        If String.Compare(xmlAttr.Name, "connectionString") = 0 Then
+                            x_ConnectionString = xmlAttr.Value
 
-                    End If
+                        End If
 
-                Next
+                    Next
                 End If
 
                 ' The Named DSN that's used by all BelroLor Services will be "sqlserverconnectionstring"

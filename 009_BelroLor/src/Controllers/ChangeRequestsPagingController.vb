@@ -1179,10 +1179,10 @@ Namespace Controllers
                         Select Case intContextItem
                             Case 14
                                 If SecCheck.CheckChangeRequest(Integer.Parse(strRecordID), intUserID) <> 0 Then
-                                strSQL = "UPDATE tbl_ChangeRequestAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ChangeRequestID = @ChangeRequestID"
-                                Dim cmdUpdate As DbCommand = objDB.GetSqlStringCommand(strSQL)
-                                objDB.AddInParameter(cmdUpdate, "ChangeRequestID", SqlDbType.Int, Integer.Parse(strRecordID))
-                                objDB.ExecuteNonQuery(cmdUpdate)
+                                    strSQL = "UPDATE tbl_ChangeRequestAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ChangeRequestID = @ChangeRequestID"
+                                    Dim cmdUpdate As DbCommand = objDB.GetSqlStringCommand(strSQL)
+                                    objDB.AddInParameter(cmdUpdate, "ChangeRequestID", SqlDbType.Int, Integer.Parse(strRecordID))
+                                    objDB.ExecuteNonQuery(cmdUpdate)
                                 End If
                             Case 16
                                 Dim intI As Integer = 0

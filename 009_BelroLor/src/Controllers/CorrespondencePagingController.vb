@@ -376,22 +376,22 @@ Namespace Controllers
 
                         taskDB = oSqlDatabase.ExecuteReader(CommandType.Text, CStr(strSQL))
                         Try
-                        If taskDB.Read Then
-                            If strStartDate <> "" And strEndDate <> "" Then
-                                strStartDate = oTimezoneFormatTools.CorrectFormat(strStartDate, True)
-                                strEndDate = oTimezoneFormatTools.CorrectFormat(strEndDate, True)
-                                strSearchString = " WHERE (DateDiff(d, '" & strStartDate & "', " & CType(taskDB("FieldName"), String) & ") >=0 AND DateDiff(d, '" & strEndDate & "', " & CType(taskDB("FieldName"), String) & ") <=0 ) "
+                            If taskDB.Read Then
+                                If strStartDate <> "" And strEndDate <> "" Then
+                                    strStartDate = oTimezoneFormatTools.CorrectFormat(strStartDate, True)
+                                    strEndDate = oTimezoneFormatTools.CorrectFormat(strEndDate, True)
+                                    strSearchString = " WHERE (DateDiff(d, '" & strStartDate & "', " & CType(taskDB("FieldName"), String) & ") >=0 AND DateDiff(d, '" & strEndDate & "', " & CType(taskDB("FieldName"), String) & ") <=0 ) "
 
-                            ElseIf strStartDate <> "" Then
-                                strStartDate = oTimezoneFormatTools.CorrectFormat(strStartDate, True)
-                                strSearchString = " WHERE (DateDiff(d, '" & strStartDate & "', " & CType(taskDB("FieldName"), String) & ") >=0) "
+                                ElseIf strStartDate <> "" Then
+                                    strStartDate = oTimezoneFormatTools.CorrectFormat(strStartDate, True)
+                                    strSearchString = " WHERE (DateDiff(d, '" & strStartDate & "', " & CType(taskDB("FieldName"), String) & ") >=0) "
 
-                            ElseIf strEndDate <> "" Then
-                                strEndDate = oTimezoneFormatTools.CorrectFormat(strEndDate, True)
-                                strSearchString = " WHERE (DateDiff(d, '" & strEndDate & "', " & CType(taskDB("FieldName"), String) & ") <=0 ) "
+                                ElseIf strEndDate <> "" Then
+                                    strEndDate = oTimezoneFormatTools.CorrectFormat(strEndDate, True)
+                                    strSearchString = " WHERE (DateDiff(d, '" & strEndDate & "', " & CType(taskDB("FieldName"), String) & ") <=0 ) "
 
+                                End If
                             End If
-                        End If
                         Finally
                             taskDB.Close()
                         End Try

@@ -91,19 +91,19 @@ Public Class NavbarController
                                     "WHERE tbl_QueueUsers.UserID = " & intUserID.ToString & " AND tbl_Queues.QueueStatus = 1  ORDER BY tbl_Queues.QueueName "
                         Dim rdData As SqlClient.SqlDataReader = CType(oDb.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
                         Try
-                        Do While rdData.Read()
-                            oMenuItem = New NavbarMenu.NavbarMenuItem
-                            oMenuItem.MenuText = XMLSafe(rdData("QueueName"))
-                            oMenuItem.MenuClick = "cmdUpdateQueue(" & CInt(rdData("QueueID")).ToString & ");"
-                            If String.Compare(node.ParentNode.Name, "SubMenu") = 0 Then
-                                oMenuItem.SubMenu = True
-                                oMenuItem.SubMenuWidth = node.ParentNode.Attributes("width").InnerText
-                                oMenuItem.SubMenuHeight = node.ParentNode.Attributes("height").InnerText
-                            End If
-                            oNavbar.NavbarData.Add(oMenuItem)
-                        Loop
+                            Do While rdData.Read()
+                                oMenuItem = New NavbarMenu.NavbarMenuItem
+                                oMenuItem.MenuText = XMLSafe(rdData("QueueName"))
+                                oMenuItem.MenuClick = "cmdUpdateQueue(" & CInt(rdData("QueueID")).ToString & ");"
+                                If String.Compare(node.ParentNode.Name, "SubMenu") = 0 Then
+                                    oMenuItem.SubMenu = True
+                                    oMenuItem.SubMenuWidth = node.ParentNode.Attributes("width").InnerText
+                                    oMenuItem.SubMenuHeight = node.ParentNode.Attributes("height").InnerText
+                                End If
+                                oNavbar.NavbarData.Add(oMenuItem)
+                            Loop
                         Finally
-                        rdData.Close()
+                            rdData.Close()
                         End Try
                         rdData = Nothing
                     ElseIf String.Compare(node.Attributes("text").InnerText, "[VERSABOARDMENU]") = 0 Then
@@ -115,26 +115,26 @@ Public Class NavbarController
                         Dim blnListed As Boolean = False
                         Dim rdData As SqlClient.SqlDataReader = CType(oDb.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
                         Try
-                        Do While rdData.Read()
-                            blnListed = True
-                            oMenuItem = New NavbarMenu.NavbarMenuItem
-                            If Not IsDBNull(rdData("BoardName")) Then
-                                oMenuItem.MenuText = XMLSafe(rdData("BoardName"))
-                            Else
-                                ' A board with a NULL name gets a label built from its ID, for
-                                ' example "versaBoard - 7". Digits need no escaping.
-                                oMenuItem.MenuText = "versaBoard - " & rdData("versaBoardID")
-                            End If
-                            oMenuItem.MenuClick = "cmdVersaBoard(" & CInt(rdData("versaBoardID")).ToString & ");"
-                            If String.Compare(node.ParentNode.Name, "SubMenu") = 0 Then
-                                oMenuItem.SubMenu = True
-                                oMenuItem.SubMenuWidth = node.ParentNode.Attributes("width").InnerText
-                                oMenuItem.SubMenuHeight = node.ParentNode.Attributes("height").InnerText
-                            End If
-                            oNavbar.NavbarData.Add(oMenuItem)
-                        Loop
+                            Do While rdData.Read()
+                                blnListed = True
+                                oMenuItem = New NavbarMenu.NavbarMenuItem
+                                If Not IsDBNull(rdData("BoardName")) Then
+                                    oMenuItem.MenuText = XMLSafe(rdData("BoardName"))
+                                Else
+                                    ' A board with a NULL name gets a label built from its ID, for
+                                    ' example "versaBoard - 7". Digits need no escaping.
+                                    oMenuItem.MenuText = "versaBoard - " & rdData("versaBoardID")
+                                End If
+                                oMenuItem.MenuClick = "cmdVersaBoard(" & CInt(rdData("versaBoardID")).ToString & ");"
+                                If String.Compare(node.ParentNode.Name, "SubMenu") = 0 Then
+                                    oMenuItem.SubMenu = True
+                                    oMenuItem.SubMenuWidth = node.ParentNode.Attributes("width").InnerText
+                                    oMenuItem.SubMenuHeight = node.ParentNode.Attributes("height").InnerText
+                                End If
+                                oNavbar.NavbarData.Add(oMenuItem)
+                            Loop
                         Finally
-                        rdData.Close()
+                            rdData.Close()
                         End Try
                         rdData = Nothing
                         ' A user with no boards still gets one generic entry, which calls

@@ -680,23 +680,23 @@ Namespace Controllers
 
                         v_iSqlData = DirectCast((New SqlDatabase(strConnect)).ExecuteReader(CommandType.Text, v_Sql), SqlDataReader)
                         Try
-                        If v_iSqlData.Read() = True Then
-                            If strStartDate <> "" And strEndDate <> "" Then
-                                strStartDate = Replace(oTimezoneFormatTools.CorrectFormat(strStartDate, True), "'", "''")
-                                strEndDate = Replace(oTimezoneFormatTools.CorrectFormat(strEndDate, True), "'", "''")
+                            If v_iSqlData.Read() = True Then
+                                If strStartDate <> "" And strEndDate <> "" Then
+                                    strStartDate = Replace(oTimezoneFormatTools.CorrectFormat(strStartDate, True), "'", "''")
+                                    strEndDate = Replace(oTimezoneFormatTools.CorrectFormat(strEndDate, True), "'", "''")
 
-                                strSearchCriteria = " WHERE (DateDiff(d, '" & strStartDate & "', " & CStr(v_iSqlData("FieldName")) & ") >=0 AND DateDiff(d, '" & strEndDate & "', " & CStr(v_iSqlData("FieldName")) & ") <=0 ) "
-                            ElseIf strStartDate <> "" Then
-                                strStartDate = Replace(oTimezoneFormatTools.CorrectFormat(strStartDate, True), "'", "''")
-                                strSearchCriteria = " WHERE (DateDiff(d, '" & strStartDate & "', " & CStr(v_iSqlData("FieldName")) & ") >=0) "
-                            ElseIf strEndDate <> "" Then
-                                strEndDate = Replace(oTimezoneFormatTools.CorrectFormat(strEndDate, True), "'", "''")
-                                strSearchCriteria = " WHERE (DateDiff(d, '" & strEndDate & "', " & CStr(v_iSqlData("FieldName")) & ") <=0 ) "
+                                    strSearchCriteria = " WHERE (DateDiff(d, '" & strStartDate & "', " & CStr(v_iSqlData("FieldName")) & ") >=0 AND DateDiff(d, '" & strEndDate & "', " & CStr(v_iSqlData("FieldName")) & ") <=0 ) "
+                                ElseIf strStartDate <> "" Then
+                                    strStartDate = Replace(oTimezoneFormatTools.CorrectFormat(strStartDate, True), "'", "''")
+                                    strSearchCriteria = " WHERE (DateDiff(d, '" & strStartDate & "', " & CStr(v_iSqlData("FieldName")) & ") >=0) "
+                                ElseIf strEndDate <> "" Then
+                                    strEndDate = Replace(oTimezoneFormatTools.CorrectFormat(strEndDate, True), "'", "''")
+                                    strSearchCriteria = " WHERE (DateDiff(d, '" & strEndDate & "', " & CStr(v_iSqlData("FieldName")) & ") <=0 ) "
+                                End If
                             End If
-                        End If
 
                         Finally
-                        v_iSqlData.Close()
+                            v_iSqlData.Close()
                         End Try
 
                         v_iSqlData = Nothing

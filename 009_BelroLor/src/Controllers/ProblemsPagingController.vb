@@ -1092,10 +1092,10 @@ Namespace Controllers
                         Select Case reqContextItem
                             Case 14 'Unread
                                 If oSecurityCheck.CheckProblem(CInt(intRecordID), intUserID) <> 0 Then
-                                strUpdate = "UPDATE tbl_ProblemAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ProblemID = @ProblemID"
-                                Dim unreadCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strUpdate)
-                                db.AddInParameter(unreadCommand, "ProblemID", SqlDbType.NVarChar, If(intRecordID, String.Empty))
-                                db.ExecuteNonQuery(unreadCommand)
+                                    strUpdate = "UPDATE tbl_ProblemAudit SET IsUnread = 0 WHERE IsUnread = 1 AND ProblemID = @ProblemID"
+                                    Dim unreadCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strUpdate)
+                                    db.AddInParameter(unreadCommand, "ProblemID", SqlDbType.NVarChar, If(intRecordID, String.Empty))
+                                    db.ExecuteNonQuery(unreadCommand)
                                 End If
                             Case 16 'Read
                                 Dim intRec As Integer = 0

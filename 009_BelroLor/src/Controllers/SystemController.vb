@@ -709,28 +709,28 @@ Namespace Controllers
                     Dim objSqlDatabase As Database = New SqlDatabase(strConnect)
                     Dim dr As SqlDataReader = objSqlDatabase.ExecuteReader(CommandType.Text, strSQL)
                     Try
-                    If dr.Read Then
-                        If Not IsDBNull(dr("FileObject")) Then
-                            Dim pdfDoc As EvoPdf.PdfToText.PdfToTextConverter = New EvoPdf.PdfToText.PdfToTextConverter()
-                            pdfDoc.LicenseKey = "YOUR_EVOPDF_LICENSE_KEY"
-                            pdfDoc.Layout = CType(Layout, EvoPdf.PdfToText.TextLayout)
-                            pdfDoc.MarkPageBreaks = MarkPageBreaks
+                        If dr.Read Then
+                            If Not IsDBNull(dr("FileObject")) Then
+                                Dim pdfDoc As EvoPdf.PdfToText.PdfToTextConverter = New EvoPdf.PdfToText.PdfToTextConverter()
+                                pdfDoc.LicenseKey = "YOUR_EVOPDF_LICENSE_KEY"
+                                pdfDoc.Layout = CType(Layout, EvoPdf.PdfToText.TextLayout)
+                                pdfDoc.MarkPageBreaks = MarkPageBreaks
 
-                            Dim intFileSize As Integer = 0
-                            Dim FileData() As Byte
-                            intFileSize = dr.GetBytes(1, 0, Nothing, 0, 0)
-                            ReDim FileData(intFileSize - 1)
-                            dr.GetBytes(1, 0, FileData, 0, intFileSize)
+                                Dim intFileSize As Integer = 0
+                                Dim FileData() As Byte
+                                intFileSize = dr.GetBytes(1, 0, Nothing, 0, 0)
+                                ReDim FileData(intFileSize - 1)
+                                dr.GetBytes(1, 0, FileData, 0, intFileSize)
 
-                            Dim strTextContent As String = String.Empty
-                            strTextContent = HttpUtility.HtmlEncode(pdfDoc.ConvertToText(FileData))
-                            strTextContent = Replace(strTextContent, vbCr, "<br />")
-                            strTextContent = Replace(strTextContent, vbLf, "<br />")
+                                Dim strTextContent As String = String.Empty
+                                strTextContent = HttpUtility.HtmlEncode(pdfDoc.ConvertToText(FileData))
+                                strTextContent = Replace(strTextContent, vbCr, "<br />")
+                                strTextContent = Replace(strTextContent, vbLf, "<br />")
 
-                            strResult.Add("<p class=""heading3"">" & HttpUtility.HtmlEncode(CStr(dr("Filename"))) & "</p>" & _
-                            "<span class=""style1""><br /><br />" & strTextContent & "<br /></span>")
+                                strResult.Add("<p class=""heading3"">" & HttpUtility.HtmlEncode(CStr(dr("Filename"))) & "</p>" & _
+                                "<span class=""style1""><br /><br />" & strTextContent & "<br /></span>")
+                            End If
                         End If
-                    End If
                     Finally
                         dr.Close()
                     End Try
