@@ -370,38 +370,9 @@ Partial Public Class RecordLinks
                 ' A link to itself is refused only when both the number and the type match. The
                 ' same number with another type is allowed.
                 If Not ((intRecordID = intRecordLinkID) And (intRecordTypeID = intRecordLinkTypeID)) Then
-                    Dim blnValid As Boolean = False
-                    ' blnValid stays False for any type other than 1, 4 or 8, so nothing is
-                    ' written.
-                    Select Case intRecordTypeID
-                        Case 1 'CALL
-                            Dim oCall As New CallDetails()
-                            oCall.ConnectionString = strConnect
-                            oCall.CallID = intRecordID
-                            If oCall.GetCallDetails() Then
-                                blnValid = True
-                            End If
-                            oCall = Nothing
-                        Case 4 'PROBLEM
-                            Dim oProblem As New ProblemDetails()
-                            oProblem.ConnectionString = strConnect
-                            oProblem.ProblemID = intRecordID
-                            If oProblem.GetProblemDetails() Then
-                                blnValid = True
-                            End If
-                            oProblem = Nothing
-                        Case 8 'CHANGE
-                            Dim oCR As New ChangeRequestDetails()
-                            oCR.ConnectionString = strConnect
-                            oCR.ChangeRequestID = intRecordID
-                            If oCR.GetChangeRequestDetails() Then
-                                blnValid = True
-                            End If
-                            oCR = Nothing
-                        Case Else
-                    End Select
-
-                    If blnValid Then blnValid = RecordExists(intRecordLinkID, intRecordLinkTypeID)
+                    ' Both records must exist. blnValid stays False for any type other than 1, 4
+                    ' or 8, so nothing is written.
+                    Dim blnValid As Boolean = RecordExists(intRecordID, intRecordTypeID) AndAlso RecordExists(intRecordLinkID, intRecordLinkTypeID)
 
                     If blnValid And Not blnArchived Then
                         Dim objData As New SqlDatabase(strConnect)
