@@ -132,7 +132,7 @@ Public Class ShowMessage
                             'Read bytes into buffer
                             dr.GetBytes(dr.GetOrdinal("FileObject"), 0, buffer, 0, retval)
                             'Write buffer to memory stream
-                            MyBinaryWriter.Write(buffer, 0, (retval - 1))
+                            MyBinaryWriter.Write(buffer, 0, retval)
                             MyBinaryWriter.Flush()
                         End If
 
@@ -281,6 +281,10 @@ Public Class ShowMessage
                 'Don't bother
 
         End Select
+
+        If strSQL = String.Empty Then
+            Return intRecordID
+        End If
 
         dr = db.ExecuteReader(CommandType.Text, strSQL)
 
