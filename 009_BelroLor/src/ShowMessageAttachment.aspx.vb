@@ -139,20 +139,23 @@ Public Class ShowMessageAttachment
 
                         Dim dr As SqlClient.SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
 
-                        If dr.Read = True Then
-                            MyMemoryStream = New MemoryStream()
-                            MyBinaryWriter = New BinaryWriter(MyMemoryStream)
+                        Try
+                            If dr.Read = True Then
+                                MyMemoryStream = New MemoryStream()
+                                MyBinaryWriter = New BinaryWriter(MyMemoryStream)
 
-                            Dim retval As Long = dr.GetBytes(dr.GetOrdinal("FileObject"), 0, Nothing, 0, 0)
-                            Dim buffer As Byte() = New [Byte](retval) {}
-                            'Read bytes into buffer
-                            dr.GetBytes(dr.GetOrdinal("FileObject"), 0, buffer, 0, retval)
-                            'Write buffer to memory stream
-                            MyBinaryWriter.Write(buffer, 0, (retval - 1))
-                            MyBinaryWriter.Flush()
-                        End If
+                                Dim retval As Long = dr.GetBytes(dr.GetOrdinal("FileObject"), 0, Nothing, 0, 0)
+                                Dim buffer As Byte() = New [Byte](retval) {}
+                                'Read bytes into buffer
+                                dr.GetBytes(dr.GetOrdinal("FileObject"), 0, buffer, 0, retval)
+                                'Write buffer to memory stream
+                                MyBinaryWriter.Write(buffer, 0, retval)
+                                MyBinaryWriter.Flush()
+                            End If
+                        Finally
+                            dr.Close()
+                        End Try
 
-                        dr.Close()
                         dr = Nothing
                         db = Nothing
 
@@ -238,7 +241,9 @@ Public Class ShowMessageAttachment
                 strSQL = "SELECT ChangeRequestID AS RecordID FROM tbl_ChangeRequestAudit WHERE ActionCount = " & intActionCount.ToString
             Case 3 'Call Type
                 'Don't bother
-
+                Return intRecordID
+            Case Else
+                Return intRecordID
         End Select
 
         dr = db.ExecuteReader(CommandType.Text, strSQL)
