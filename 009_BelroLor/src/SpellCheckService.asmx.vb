@@ -77,7 +77,7 @@ Public Class SpellCheckService
             xmlx = xmlx & "</err_words>"
 
         Catch ex As Exception
-            xmlx = ex.Source & " - " & ex.Message
+            xmlx = "<err_words><error>" & System.Security.SecurityElement.Escape(ex.Source & " - " & ex.Message) & "</error></err_words>"
         End Try
         xml.LoadXml(xmlx)
 
