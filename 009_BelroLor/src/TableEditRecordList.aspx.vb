@@ -170,7 +170,7 @@ Public Class TableEditRecordList
                     strSQL = "INSERT INTO " & strTableName & " (" & strFieldName & ") VALUES (@ListItem)"
                 Else
                     'Not Identity Key, Insert Next Value
-                    strSQL = "INSERT INTO " & strTableName & " (" & strTableID & ", " & strFieldName & ") VALUES ((SELECT MAX(" & strTableID & ") + 1 FROM " & strTableName & "), @ListItem)"
+                    strSQL = "INSERT INTO " & strTableName & " (" & strTableID & ", " & strFieldName & ") VALUES ((SELECT ISNULL(MAX(" & strTableID & "), 0) + 1 FROM " & strTableName & "), @ListItem)"
                 End If
 
                 objCmd = objDB.GetSqlStringCommand(strSQL)
