@@ -129,10 +129,10 @@ Partial Public Class Task_Action_Details
                     If Not (oUtils1.HTMLCheck(oTaskActionDetails1.Description)) Then
                         divDescription.InnerHtml = Replace(System.Web.HttpUtility.HtmlEncode(oTaskActionDetails1.Description), Chr(13), "<br>")
                     Else
-                        divDescription.InnerHtml = oTaskActionDetails1.Description
+                        divDescription.InnerHtml = ClientUtils.CheckForScript(oTaskActionDetails1.Description)
                     End If
                 Else
-                    divDescription.InnerHtml = oTaskActionDetails1.Description
+                    divDescription.InnerHtml = ClientUtils.CheckForScript(oTaskActionDetails1.Description)
                 End If
 
                 If AppConfiguration.CheckBodyForHTML Then
