@@ -113,12 +113,14 @@ Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs
                 intSortBy = hdnSortBy.Value
             End If
 
-            ' The profile check runs only on first load. Postbacks rely on that earlier check.
+            ' The profile check runs on first load and again on every postback.
             CheckSecurityProfile()
 
             Show_Venues_ByPage(intSortBy)
 
         Else        ' For all postbacks
+
+            CheckSecurityProfile()
 
             intSortBy = hdnSortBy.Value
             ' hdnMaxPages holds the page count written by the previous render, so the clamp below
@@ -348,13 +350,13 @@ Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs
 
             ' A NULL column shows as empty text instead of failing the conversion.
             If Not IsDBNull(drvVenues.Item("VenueName1")) Then
-                lblShowVenue_Title.Text = drvVenues.Item("VenueName1")
+                lblShowVenue_Title.Text = Server.HtmlEncode(drvVenues.Item("VenueName1").ToString)
             Else
                 lblShowVenue_Title.Text = ""
             End If
 
             If Not IsDBNull(drvVenues.Item("VenueLocation1")) Then
-                lblLocation_Title.Text = drvVenues.Item("VenueLocation1")
+                lblLocation_Title.Text = Server.HtmlEncode(drvVenues.Item("VenueLocation1").ToString)
             Else
                 lblLocation_Title.Text = ""
             End If
