@@ -122,13 +122,15 @@ Public Class VenueSelection
 
         Dim dtr As SqlDataReader = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, strSQL)
 
-        While dtr.Read
-            strVenueName = dtr("VenueName1")
-            strVenueID = dtr("VenueID").ToString
-            selVenues.Items.Add(New ListItem(strVenueName, strVenueID))
-        End While
-
-        dtr.Close()
+        Try
+            While dtr.Read
+                strVenueName = dtr("VenueName1")
+                strVenueID = dtr("VenueID").ToString
+                selVenues.Items.Add(New ListItem(strVenueName, strVenueID))
+            End While
+        Finally
+            dtr.Close()
+        End Try
 
         dtr = Nothing
 
