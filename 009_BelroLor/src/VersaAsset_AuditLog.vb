@@ -198,45 +198,48 @@ Public Class VersaAsset_AuditLog
         myCommand = myCommand & " FROM dbo.tbl_VersaAssetAuditLog LEFT OUTER JOIN dbo.tbl_VersaAssetActions ON dbo.tbl_VersaAssetAuditLog.ActionID = dbo.tbl_VersaAssetActions.ActionID LEFT OUTER JOIN dbo.tbl_Users ON dbo.tbl_VersaAssetAuditLog.LoggedByID = dbo.tbl_Users.UserID"
         myCommand = myCommand & " WHERE AssetActionCount = " & CStr(intAssetActionCount)
         myDataReader = myDatabase.ExecuteReader(CommandType.Text, myCommand)
-        If myDataReader.Read Then
-            result = True
-            ' AssetID, ActionID and LoggedByID are read without a NULL check, so a NULL in any of
-            ' them raises an InvalidCastException.
-            _intAssetID = CInt(myDataReader("AssetID"))
-            If Not IsDBNull((myDataReader("SiteID"))) Then
-                _intSiteID = CInt(myDataReader("SiteID"))
-            Else
-                _intSiteID = 0
+        Try
+            If myDataReader.Read Then
+                result = True
+                ' AssetID, ActionID and LoggedByID are read without a NULL check, so a NULL in any of
+                ' them raises an InvalidCastException.
+                _intAssetID = CInt(myDataReader("AssetID"))
+                If Not IsDBNull((myDataReader("SiteID"))) Then
+                    _intSiteID = CInt(myDataReader("SiteID"))
+                Else
+                    _intSiteID = 0
+                End If
+                _intActionID = CInt(myDataReader("ActionID"))
+                ' A NULL date leaves ActionDate at its previous value, unlike the other nullable
+                ' columns, which are reset to "".
+                If Not IsDBNull((myDataReader("ActionDate"))) Then
+                    _strActionDate = myDateFormatTools.DisplayFormat(CDate(myDataReader("ActionDate")))
+                End If
+                _intLoggedByID = CInt(myDataReader("LoggedByID"))
+                If Not IsDBNull((myDataReader("FirstName"))) Then
+                    _strLoggedByFirstName = CStr(myDataReader("FirstName"))
+                Else
+                    _strLoggedByFirstName = ""
+                End If
+                If Not IsDBNull((myDataReader("LastName"))) Then
+                    _strLoggedByLastName = CStr(myDataReader("LastName"))
+                Else
+                    _strLoggedByLastName = ""
+                End If
+                If Not IsDBNull((myDataReader("ActionName"))) Then
+                    _strActionName = CStr(myDataReader("ActionName"))
+                Else
+                    _strActionName = ""
+                End If
+                If Not IsDBNull((myDataReader("Description"))) Then
+                    _strDescription = CStr(myDataReader("Description"))
+                Else
+                    _strDescription = ""
+                End If
             End If
-            _intActionID = CInt(myDataReader("ActionID"))
-            ' A NULL date leaves ActionDate at its previous value, unlike the other nullable
-            ' columns, which are reset to "".
-            If Not IsDBNull((myDataReader("ActionDate"))) Then
-                _strActionDate = myDateFormatTools.DisplayFormat(CDate(myDataReader("ActionDate")))
-            End If
-            _intLoggedByID = CInt(myDataReader("LoggedByID"))
-            If Not IsDBNull((myDataReader("FirstName"))) Then
-                _strLoggedByFirstName = CStr(myDataReader("FirstName"))
-            Else
-                _strLoggedByFirstName = ""
-            End If
-            If Not IsDBNull((myDataReader("LastName"))) Then
-                _strLoggedByLastName = CStr(myDataReader("LastName"))
-            Else
-                _strLoggedByLastName = ""
-            End If
-            If Not IsDBNull((myDataReader("ActionName"))) Then
-                _strActionName = CStr(myDataReader("ActionName"))
-            Else
-                _strActionName = ""
-            End If
-            If Not IsDBNull((myDataReader("Description"))) Then
-                _strDescription = CStr(myDataReader("Description"))
-            Else
-                _strDescription = ""
-            End If
-        End If
-        myDataReader.Close()
+        Finally
+            myDataReader.Close()
+        End Try
         myDataReader = Nothing
         myDatabase = Nothing
 
