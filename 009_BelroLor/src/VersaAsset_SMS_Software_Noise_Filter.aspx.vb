@@ -402,8 +402,10 @@ Public Class VersaAsset_SMS_Software_Noise_Filter
                     objSQLDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
 
                     'Now insert selection
-                    strSQL = "INSERT INTO tbl_VersaAsset_SMS_Software_Noise (AssetID, NoiseFilterID) VALUES (" & intAssetID.ToString & ", " & intNoiseFilterID.ToString & ")"
-                    objSQLDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
+                    If intNoiseFilterID <> 0 Then
+                        strSQL = "INSERT INTO tbl_VersaAsset_SMS_Software_Noise (AssetID, NoiseFilterID) VALUES (" & intAssetID.ToString & ", " & intNoiseFilterID.ToString & ")"
+                        objSQLDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
+                    End If
                     objSQLDatabase = Nothing
                 End If
 
