@@ -106,6 +106,7 @@ Public Class VersaAsset_links
                 End If
             Catch ex As System.Exception
                 'catch exceptions early in dev.
+                Throw
             End Try
         End If
 
@@ -128,6 +129,7 @@ Public Class VersaAsset_links
             End If
         Catch ex As System.Exception
             'catch exceptions early in dev.
+            Throw
         End Try
 
         Return blnOK
