@@ -40,11 +40,12 @@ Public Class VersaAssetsManagerSystemTools
         Dim myReturn As New Hashtable
 
         Dim strSQL As String = "SELECT SystemLabel, CustomLabel FROM tbl_SystemLabels"
+        Dim dr As SqlClient.SqlDataReader = Nothing
 
         Try
 
             Dim oData As New SqlDatabase(Me._strConnectionString)
-            Dim dr As SqlClient.SqlDataReader = CType(oData.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
+            dr = CType(oData.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
 
             While dr.Read
                 If IsDBNull(dr("SystemLabel")) = False AndAlso IsDBNull(dr("CustomLabel")) = False Then
@@ -57,6 +58,10 @@ Public Class VersaAssetsManagerSystemTools
 
         Catch ex As Exception
 
+        Finally
+            If dr IsNot Nothing Then
+                dr.Close()
+            End If
         End Try
 
         Return myReturn
