@@ -140,11 +140,14 @@ Partial Class VersaCAT_Contact
 
         oVersaCATContacts.CID = intContactID
         oVersaCATContacts.ID = lRecNum
-        oVersaCATContacts.Username = txtUsername.Text
+        oVersaCATContacts.Username = strUserName
         If CInt(pwdupdate.Value) = 1 Then
-            oVersaCATContacts.Password = txtPassword.Text
+            oVersaCATContacts.Password = strPassword
         Else
             oVersaCATContacts.Password = GetStoredPassword(lRecNum)
+            If blnUNPWDEncryption Then
+                oVersaCATContacts.Password = oUtils.EncryptString(oVersaCATContacts.Password)
+            End If
         End If
 
         oVersaCATContacts.Title = txtTitle.Text
