@@ -166,8 +166,10 @@ Partial Class versaCAT_Search
 
             For Each node In nodes
                 For Each subNode In node.ChildNodes
+                    If subNode.Attributes Is Nothing Then Continue For
                     intMenuNumber = intMenuNumber + 1
                     strSetting = ""
+                    sMenuItem = 0
                     If String.Compare(subNode.Name, "CheckBox") = 0 Then
                         sChecked = subNode.InnerText
                     Else
@@ -190,7 +192,7 @@ Partial Class versaCAT_Search
                             If UCase(sChecked) = "TRUE" Then
                                 blnSearchAreaStatus(sMenuItem) = True
                             End If
-                            strSearchAreas(intMenuNumber, 1) = strSetting
+                            strSearchAreas(sMenuItem, 1) = strSetting
                         End If
                         
 
@@ -199,6 +201,7 @@ Partial Class versaCAT_Search
             Next
 
         Catch Ex As Exception
+            Return False
         End Try
         Return True
     End Function
