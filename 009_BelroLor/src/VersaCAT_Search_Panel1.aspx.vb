@@ -224,7 +224,7 @@ Partial Class versaCAT_Search_Panel1
 
             If Not IsDBNull(rowView("Company")) Then strOwner = strOwner & " (" & CStr(rowView("Company")) & ")"
 
-            labelToFill.Text = strOwner
+            labelToFill.Text = Server.HtmlEncode(strOwner)
 
             If Not IsDBNull(rowView("RecNum")) Then intRec = CInt(rowView("RecNum"))
 
