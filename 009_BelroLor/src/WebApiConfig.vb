@@ -45,7 +45,7 @@ Public Module WebApiConfig
         config.Routes.MapHttpRoute(
             name:="GetSummaryCounters",
             routeTemplate:="api/{controller}/GetSummaryCounters/{securitytoken}/{recordtypeid}/{pagemode}",
-            defaults:=New With {.securitytoken = "", .recordtypeid = 1, .mode = 2}
+            defaults:=New With {.securitytoken = "", .recordtypeid = 1, .pagemode = 2}
         )
 
         config.Routes.MapHttpRoute(
