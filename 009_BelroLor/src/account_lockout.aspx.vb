@@ -40,7 +40,7 @@ Public Class account_lockout
                     LockoutTimer = 0
                 End If
             Else
-                intLockoutTimer = CInt(intLockoutTimer - DateDiff(DateInterval.Minute, dteLastAccessDate, Now))
+                intLockoutTimer = CInt(Math.Ceiling((LockoutTimer - intLockoutTimeWithoutAttempt) / 60))
 
                 If intLockoutTimeWithoutAttempt < LockoutTimer Then
                     LockoutTimer = (LockoutTimer - intLockoutTimeWithoutAttempt)
