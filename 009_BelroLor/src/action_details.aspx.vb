@@ -156,10 +156,10 @@ Public Class action_details
                     If oUtils1.HTMLCheck(oActionDetails1.Description) = False Then
                         divDescription.InnerHtml = Replace(Server.HtmlEncode(oActionDetails1.Description), vbCr, "<br />")
                     Else
-                        divDescription.InnerHtml = oActionDetails1.Description
+                        divDescription.InnerHtml = ClientUtils.CheckForScript(oActionDetails1.Description)
                     End If
                 Else
-                    divDescription.InnerHtml = oActionDetails1.Description
+                    divDescription.InnerHtml = ClientUtils.CheckForScript(oActionDetails1.Description)
                 End If
 
                 If AppConfiguration.CheckBodyForHTML = True Then
