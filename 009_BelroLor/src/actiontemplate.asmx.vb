@@ -75,7 +75,7 @@ Public Class actiontemplate
         strXMLDoc = "<TemplateData>" & _
             "<TemplateName>" & oActionTemplateDetails.TemplateName & "</TemplateName>" & _
             "<HDUserID>" & oActionTemplateDetails.HDUserID.ToString & "</HDUserID>" & _
-            "<ActionTitle>" & oActionTemplateDetails.ActionTitle & "</ActionTitle>" & _
+            "<ActionTitle>" & XMLSafe(oActionTemplateDetails.ActionTitle) & "</ActionTitle>" & _
             "<ActionDescription><![CDATA[" & oActionTemplateDetails.ActionDescription & "]]></ActionDescription>" & _
             "<Notes><![CDATA[" & oActionTemplateDetails.Notes & "]]></Notes>" & _
             "<Resolution><![CDATA[" & oActionTemplateDetails.Resolution & "]]></Resolution>" & _
