@@ -83,13 +83,16 @@ Public Class AddressSelection
         Database.AddInParameter(cmd, "@ContactID", DbType.String, ContactID)
         dr = Database.ExecuteReader(cmd)
 
-        Do While dr.Read()
-            strAddress = CType(dr.Item("AddressName"), String)
-            strAddressID = CType(dr.Item("AddressID"), Guid).ToString
-            Me.selAddresses.Items.Add(New WebControls.ListItem(strAddress, strAddressID))
-        Loop
-        dr.Close()
-        dr = Nothing
+        Try
+            Do While dr.Read()
+                strAddress = CType(dr.Item("AddressName"), String)
+                strAddressID = CType(dr.Item("AddressID"), Guid).ToString
+                Me.selAddresses.Items.Add(New WebControls.ListItem(strAddress, strAddressID))
+            Loop
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
     End Sub
 
 End Class
