@@ -58,6 +58,9 @@ Imports System.Web.Security
             strSQL = "Select A.*, O.Name1 As CompanyName From tbl_VCRMAddresses A INNER JOIN tbl_VCRMOrganization O ON O.OrganizationID = A.ParentID AND A.ParentTypeID = 1 Where ParentID = @ParentID And ParentTypeID = " & ParentType & " And AddressNumber = " & AddressNum
         ElseIf ParentType = NameType.Person Then
             strSQL = "Select A.*, C.FirstName, C.MiddleName, C.LastName From tbl_VCRMAddresses A INNER JOIN tbl_VCRMContact C ON C.ContactID = A.ParentID AND A.ParentTypeID = 2 Where ParentID = @ParentID And ParentTypeID = " & ParentType & " And AddressNumber = " & AddressNum
+        Else
+            xmlDoc.LoadXml(strXML)
+            Return xmlDoc
         End If
 
         Dim oSQLDB As Database = New SqlDatabase(strConnect)
@@ -207,8 +210,8 @@ Imports System.Web.Security
     <WebMethod()> _
     Public Function LookupEmailAddress(ByVal EmailAddress As String) As XmlDocument
         Dim xmlDoc As New XmlDocument
-        Dim strKeyword As String = Replace(EmailAddress, "'", "''")
-        Dim strXML As String = "<NewDataSet><NotFound /><SearchData>" & strKeyword & "</SearchData></NewDataSet>"
+        Dim strKeyword As String = EmailAddress & ""
+        Dim strXML As String = "<NewDataSet><NotFound /><SearchData>" & HttpUtility.HtmlEncode(strKeyword) & "</SearchData></NewDataSet>"
 
         strSQL = "SELECT DISTINCT @Keyword As SearchData, " &
                  "tbl_VCRMContact.FirstName, " &
@@ -254,21 +257,25 @@ Imports System.Web.Security
             Dim oUtils As New utils1
 
             For intCount = 0 To dsInfo.Tables(0).Rows.Count - 1
-                strKeyword = dsInfo.Tables(0).Rows(intCount).Item("SearchData")
-                strFirstName = dsInfo.Tables(0).Rows(intCount).Item("FirstName")
-                strMiddleName = dsInfo.Tables(0).Rows(intCount).Item("MiddleName")
-                strLastName = dsInfo.Tables(0).Rows(intCount).Item("LastName")
-                strOrganizationName = Replace(dsInfo.Tables(0).Rows(intCount).Item("OrganizationName"), "&", "&amp;")
-                strEmail1 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress1")
-                strEmail2 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress2")
-                strEmail3 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress3")
-                strXML = strXML & "<Table><SearchData><![CDATA[" & strKeyword & "]]></SearchData><FirstName><![CDATA[" & strFirstName & "]]></FirstName><MiddleName><![CDATA[" & strMiddleName & "]]></MiddleName><LastName><![CDATA[" & strLastName & "]]></LastName><OrganizationName><![CDATA[" & strOrganizationName & "]]></OrganizationName><EmailAddress1>" & strEmail1 & "</EmailAddress1><EmailAddress2>" & strEmail2 & "</EmailAddress2><EmailAddress3>" & strEmail3 & "</EmailAddress3></Table>"
+                strKeyword = dsInfo.Tables(0).Rows(intCount).Item("SearchData").ToString()
+                strFirstName = dsInfo.Tables(0).Rows(intCount).Item("FirstName").ToString()
+                strMiddleName = dsInfo.Tables(0).Rows(intCount).Item("MiddleName").ToString()
+                strLastName = dsInfo.Tables(0).Rows(intCount).Item("LastName").ToString()
+                strOrganizationName = dsInfo.Tables(0).Rows(intCount).Item("OrganizationName").ToString()
+                strEmail1 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress1").ToString()
+                strEmail2 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress2").ToString()
+                strEmail3 = dsInfo.Tables(0).Rows(intCount).Item("EmailAddress3").ToString()
+                strXML = strXML & "<Table><SearchData><![CDATA[" & CDataSafe(strKeyword) & "]]></SearchData><FirstName><![CDATA[" & CDataSafe(strFirstName) & "]]></FirstName><MiddleName><![CDATA[" & CDataSafe(strMiddleName) & "]]></MiddleName><LastName><![CDATA[" & CDataSafe(strLastName) & "]]></LastName><OrganizationName><![CDATA[" & CDataSafe(strOrganizationName) & "]]></OrganizationName><EmailAddress1>" & HttpUtility.HtmlEncode(strEmail1) & "</EmailAddress1><EmailAddress2>" & HttpUtility.HtmlEncode(strEmail2) & "</EmailAddress2><EmailAddress3>" & HttpUtility.HtmlEncode(strEmail3) & "</EmailAddress3></Table>"
             Next
             strXML = "<NewDataSet>" & strXML & "</NewDataSet>"
         End If
         xmlDoc.LoadXml(strXML)
         Return xmlDoc
 
+    End Function
+
+    Private Function CDataSafe(ByVal Value As String) As String
+        Return Replace(Value & "", "]]>", "]]]]><![CDATA[>")
     End Function
 
 End Class
