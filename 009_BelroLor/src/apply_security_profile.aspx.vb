@@ -56,7 +56,8 @@ Public Class apply_security_profile
 
             memberlist = Me.memlist.Value
 
-            If IsNumeric(hdnUserID.Value) Then
+            objSecurityCheck.ConnectionString = strConnect
+            If IsNumeric(hdnUserID.Value) AndAlso objSecurityCheck.RunCheck AndAlso objSecurityCheck.IsAdministrator Then
                 If memberlist <> "" Then
                     aryMemList = Split(memberlist, ",")
                     Delete_UserSecurityProfiles()
