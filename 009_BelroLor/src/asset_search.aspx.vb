@@ -247,7 +247,8 @@ Public Class asset_search
         End Select
 
         If blnAnyWords Then
-            strKeywordsArr = Split(strKeywords, " ")
+            strKeywordsArr = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If strKeywordsArr.Length = 0 Then strKeywordsArr = New String() {""}
             intKeywordsCnt = UBound(strKeywordsArr)
         Else
             intKeywordsCnt = 0
