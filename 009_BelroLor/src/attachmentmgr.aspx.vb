@@ -79,6 +79,11 @@ Public Class AttachmentMgr
             If strUpdateGUID Is Nothing Then
                 strUpdateGUID = ""
             End If
+        Else
+            Integer.TryParse(hdnrecordid.Value, intRecordID)
+            Integer.TryParse(hdnrecordtypeid.Value, intRecordTypeID)
+            Integer.TryParse(hdnattactioncount.Value, intAttActionCount)
+            strUpdateGUID = hdnupdateguid.Value
         End If
 
         ' Type 13 reuses the type 1 label but disables the tab; 3 and unlisted types keep the
