@@ -185,7 +185,7 @@ Public Class attachments
 
                 If intSeqNum <> -1 Then
                     If IsDBNull(objDS.Tables(0).Rows(i)("Filename")) = False Then
-                        strAttachmentList &= "<li><img src=""images/attach1.png"" width=""16"" height=""16"" border=""0"" alt="""" hspace=""0"" vspace=""0"" style=""position: relative; top: 3px; margin: 0 3px 0 3px;"" /><span class=""style1"">" & CStr(objDS.Tables(0).Rows(i)("Filename")) & "&nbsp;" & strFileSize & "</span></li>"
+                        strAttachmentList &= "<li><img src=""images/attach1.png"" width=""16"" height=""16"" border=""0"" alt="""" hspace=""0"" vspace=""0"" style=""position: relative; top: 3px; margin: 0 3px 0 3px;"" /><span class=""style1"">" & Server.HtmlEncode(CStr(objDS.Tables(0).Rows(i)("Filename"))) & "&nbsp;" & strFileSize & "</span></li>"
                         intCount = intCount + 1
                     End If
                 End If
@@ -239,6 +239,11 @@ Public Class attachments
                 strSQL = "SELECT SeqNum, FileName, FileSize, SiteID FROM tbl_TemplateAttachments WHERE TemplateID = " & _intRecordID.ToString & " AND TemplateTypeID = 13 ORDER BY SeqNum"
             Case 3
         End Select
+
+        If strSQL = "" Then
+            objDS.Tables.Add()
+            Return objDS
+        End If
 
         Dim objCmd As DbCommand = objDB.GetSqlStringCommand(strSQL)
         If _strUpdateGUID <> "" Then
@@ -532,6 +537,11 @@ Public Class attachments
             dgAttachments.Columns(2).Visible = False
         End If
         Dim objDB As SqlDatabase = New SqlDatabase(strConnect)
+        If strSQL = "" Then
+            dgAttachments.DataSource = Nothing
+            dgAttachments.DataBind()
+            Return True
+        End If
         Dim objCmd As DbCommand = objDB.GetSqlStringCommand(strSQL)
         If _strUpdateGUID <> "" Then
             objDB.AddInParameter(objCmd, "UpdateGUID", DbType.String, _strUpdateGUID)
