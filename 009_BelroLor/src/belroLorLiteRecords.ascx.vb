@@ -44,7 +44,7 @@ Partial Public Class belroLorLiteRecords
         End If
 
         If Request.QueryString.Get("queueid") IsNot Nothing Then
-            intQueueID = Convert.ToInt32(Request.QueryString.Get("queueid"))
+            If Microsoft.VisualBasic.IsNumeric(Request.QueryString.Get("queueid")) Then intQueueID = Convert.ToInt32(Request.QueryString.Get("queueid"))
 
             If Microsoft.VisualBasic.IsNumeric(Request.QueryString.Get("statusid")) Then
                 intCallStatusID = Convert.ToInt32(Request.QueryString.Get("statusid"))
@@ -184,7 +184,7 @@ Partial Public Class belroLorLiteRecords
             End If
         End If
 
-        If strResult.Trim <> "" Then
+        If strResult.Trim <> "" And Len(strResult) < Len(strText) Then
             strResult += "..."
         End If
 
@@ -197,19 +197,19 @@ Partial Public Class belroLorLiteRecords
 
         intLoc = strResult.IndexOf("</style>")
         Do While intLoc > -1
-            strResult = Mid(strResult, intLoc + 9, Len(strResult))
+            strResult = Left(strResult, Math.Max(0, strResult.LastIndexOf("<style", intLoc))) & Mid(strResult, intLoc + 9, Len(strResult))
             intLoc = strResult.IndexOf("</style>")
         Loop
 
         intLoc = strResult.IndexOf("</noscript>")
         Do While intLoc > -1
-            strResult = Mid(strResult, intLoc + 12, Len(strResult))
+            strResult = Left(strResult, Math.Max(0, strResult.LastIndexOf("<noscript", intLoc))) & Mid(strResult, intLoc + 12, Len(strResult))
             intLoc = strResult.IndexOf("</noscript>")
         Loop
 
         intLoc = strResult.IndexOf("</script>")
         Do While intLoc > -1
-            strResult = Mid(strResult, intLoc + 10, Len(strResult))
+            strResult = Left(strResult, Math.Max(0, strResult.LastIndexOf("<script", intLoc))) & Mid(strResult, intLoc + 10, Len(strResult))
             intLoc = strResult.IndexOf("</script>")
         Loop
 
