@@ -32,6 +32,7 @@ Partial Class belroLorLiteRecordsFilter
             If Not Request.QueryString.[Get]("endDate") Is Nothing Then
                 'Get the end date
                 dtEnd = Convert.ToDateTime(Request.QueryString.[Get]("endDate"))
+                If Request.QueryString.[Get]("startDate") Is Nothing Then dtStart = dtEnd
             Else
                 'Set the end date to the same as start
                 dtEnd = dtStart
@@ -138,7 +139,7 @@ Partial Class belroLorLiteRecordsFilter
                 strQuery = strQuery.Replace("queueid=" & Request.QueryString.[Get]("queueid"), "queueid=" & QueueID.ToString)
             Else
                 'Add the queue param to the end of the string
-                strQuery &= "&queueid=" & intDefQueueID.ToString
+                strQuery &= "&queueid=" & QueueID.ToString
             End If
 
             'Strip out any date params
@@ -163,7 +164,7 @@ Partial Class belroLorLiteRecordsFilter
         Else
             'Create a query string from scratch
             strQuery = "statusid=" & 100
-            strQuery &= "&" & String.Format("queueid={0}", intDefQueueID.ToString)
+            strQuery &= "&" & String.Format("queueid={0}", QueueID.ToString)
         End If
 
         ' CurrentExecutionFilePath has no query part, so the link returns to this page with only
