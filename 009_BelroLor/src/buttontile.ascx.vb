@@ -242,13 +242,16 @@ Public Class buttontile
         End Select
 
         dataReader = db.ExecuteReader(CommandType.Text, strSQL)
-        If dataReader.Read Then
-            If Not IsDBNull(dataReader("Counter")) Then
-                intRetVal = CInt(dataReader("Counter"))
+        Try
+            If dataReader.Read Then
+                If Not IsDBNull(dataReader("Counter")) Then
+                    intRetVal = CInt(dataReader("Counter"))
+                End If
             End If
-        End If
-        dataReader.Close()
-        dataReader = Nothing
+        Finally
+            dataReader.Close()
+            dataReader = Nothing
+        End Try
 
         Return intRetVal
     End Function
