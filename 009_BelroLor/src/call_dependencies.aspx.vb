@@ -101,7 +101,10 @@ Public Class call_dependencies
         End If
 
         'break link
-        If intBreakLinkCallID > 0 Then BreakCallLink(intBreakLinkCallID)
+        If intBreakLinkCallID > 0 Then
+            BreakCallLink(intBreakLinkCallID)
+            oCallDetails.GetCallDetails()
+        End If
 
         'display resolution
         intResolution = 1
@@ -322,6 +325,7 @@ Public Class call_dependencies
             strFilter = ""
             strFilter = "CallID = " & intChildCallID.ToString
 
+            blnHasChildren = False
             If dsCalls.Tables(0).Select(strFilter).Length <> 0 Then
                 blnHasChildren = True
             End If
