@@ -123,10 +123,10 @@ Public Class calltemplate
         strXML = "<TemplateData>" & _
                  "<TemplateName>" & oCTD.TemplateName & "</TemplateName>" & _
                  "<Problem>" & oCTD.Problem & "</Problem>" & _
-                 "<Description><![CDATA[" & oCTD.Description & "]]></Description>" & _
+                 "<Description><![CDATA[" & Replace(oCTD.Description, "]]>", "]]]]><![CDATA[>") & "]]></Description>" & _
                  "<CallTypeID>" & oCTD.CallTypeID.ToString & "</CallTypeID>" & _
                  "<ReceivedByID>" & oCTD.ReceivedByID.ToString & "</ReceivedByID>" & _
-                 "<Solution><![CDATA[" & oCTD.Solution & "]]></Solution>" & _
+                 "<Solution><![CDATA[" & Replace(oCTD.Solution, "]]>", "]]]]><![CDATA[>") & "]]></Solution>" & _
                  "<QueueID>" & oCTD.QueueID.ToString & "</QueueID>" & _
                  "<SkillGroupID>" & oCTD.SkillGroupID.ToString & "</SkillGroupID>" & _
                  "<UserID>" & oCTD.UserID.ToString & "</UserID>" & _
