@@ -1,4 +1,5 @@
 Imports System
+Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data
@@ -88,7 +89,7 @@ Public Class changerequest_dependencies
         ' -----------------------------------------------------------------------------------------
         ' Checks for link breaks
         ' -----------------------------------------------------------------------------------------
-        If intBreakLinkChangeRequestID > 0 Then
+        If intBreakLinkChangeRequestID > 0 AndAlso IsInShownTree(intBreakLinkChangeRequestID, intChangeRequestID, oChangeRequestDetails.ChangeRequestPID) Then
             BreakChangeRequestLink(intBreakLinkChangeRequestID)
         End If
 
@@ -274,6 +275,7 @@ Public Class changerequest_dependencies
 
             Dim selectExpression As String = ""
             selectExpression = "ChangeRequestID = " & intChangeRequestID2.ToString
+            bolChildrenDone = False
             If dsChangeRequests.Tables(0).Select(selectExpression).Length <> 0 Then
                 bolChildrenDone = True
             End If
@@ -453,6 +455,25 @@ Public Class changerequest_dependencies
 
         Return oRow
 
+    End Function
+
+    Private Function IsInShownTree(ByVal intID As Integer, ByVal intRootID As Integer, ByVal intRootPID As Integer) As Boolean
+        Dim oDetails As New ChangeRequestDetails
+        Dim colVisited As New List(Of Integer)
+        Dim intCurrentID As Integer = intID
+        oDetails.ConnectionString = oGlobalSettings.ConnectionString
+        If intID = intRootPID And intID <> 0 Then
+            oDetails.ChangeRequestID = intID
+            Return oDetails.GetChangeRequestDetails
+        End If
+        Do While intCurrentID <> 0 And Not colVisited.Contains(intCurrentID)
+            If intCurrentID = intRootID Then Return True
+            colVisited.Add(intCurrentID)
+            oDetails.ChangeRequestID = intCurrentID
+            If Not oDetails.GetChangeRequestDetails Then Return False
+            intCurrentID = oDetails.ChangeRequestPID
+        Loop
+        Return False
     End Function
 
     Public Function BreakChangeRequestLink(ByVal intBreakLinkChangeRequestID As Integer) As Boolean
