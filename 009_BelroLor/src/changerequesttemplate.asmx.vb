@@ -132,7 +132,7 @@ Public Class changerequesttemplate
         strXML = "<TemplateData>" & _
                  "<TemplateName>" & oCRTD.TemplateName & "</TemplateName>" & _
                  "<ChangeRequest>" & oCRTD.ChangeRequest & "</ChangeRequest>" & _
-                 "<Description><![CDATA[" & oCRTD.Description & "]]></Description>" & _
+                 "<Description><![CDATA[" & Replace(oCRTD.Description, "]]>", "]]]]><![CDATA[>") & "]]></Description>" & _
                  "<ChangeRequestTypeID>" & oCRTD.ChangeRequestTypeID.ToString & "</ChangeRequestTypeID>" & _
                  "<ReceivedByID>" & oCRTD.ReceivedByID.ToString & "</ReceivedByID>" & _
                  "<QueueID>" & oCRTD.QueueID.ToString & "</QueueID>" & _
@@ -188,12 +188,12 @@ Public Class changerequesttemplate
                  "<EstimatedCost>" & oCRTD.EstimatedCost & "</EstimatedCost>" & _
                  "<ActualTime>" & oCRTD.ActualTime & "</ActualTime>" & _
                  "<ActualCost>" & oCRTD.ActualCost & "</ActualCost>" & _
-                 "<BusinessImpactAnalysis><![CDATA[" & oCRTD.BusinessImpactAnalysis & "]]></BusinessImpactAnalysis>" & _
+                 "<BusinessImpactAnalysis><![CDATA[" & Replace(oCRTD.BusinessImpactAnalysis, "]]>", "]]]]><![CDATA[>") & "]]></BusinessImpactAnalysis>" & _
                  "<BusinessProductivityLoss>" & oCRTD.BusinessProductivityLoss & "</BusinessProductivityLoss>" & _
-                 "<TechnicalResources><![CDATA[" & oCRTD.TechnicalResources & "]]></TechnicalResources>" & _
+                 "<TechnicalResources><![CDATA[" & Replace(oCRTD.TechnicalResources, "]]>", "]]]]><![CDATA[>") & "]]></TechnicalResources>" & _
                  "<JustificationCodeID>" & oCRTD.JustificationCodeID & "</JustificationCodeID>" & _
-                 "<Justification><![CDATA[" & oCRTD.Justification & "]]></Justification>" & _
-                 "<PostImplementationReview><![CDATA[" & oCRTD.PostImplementationReview & "]]></PostImplementationReview>" & _
+                 "<Justification><![CDATA[" & Replace(oCRTD.Justification, "]]>", "]]]]><![CDATA[>") & "]]></Justification>" & _
+                 "<PostImplementationReview><![CDATA[" & Replace(oCRTD.PostImplementationReview, "]]>", "]]]]><![CDATA[>") & "]]></PostImplementationReview>" & _
                  "<PolicyName>" & oCRTD.PolicyName & "</PolicyName>" & _
                  "<PolicyType>" & oCRTD.PolicyType & "</PolicyType>" & _
                  "<ApprovalStatusID>" & oCRTD.ApprovalStatusID & "</ApprovalStatusID>" & _
