@@ -39,7 +39,7 @@ Public Class contacts_mapping_service
                     If RecCount > 1 Then
                         ret &= "," & vbCrLf
                     End If
-                    ret &= vbCrLf & "{""column"":""" & RecCount & """, ""name"":""" & node.InnerText & """}" & vbCrLf
+                    ret &= vbCrLf & "{""column"":""" & RecCount & """, ""name"":""" & System.Web.HttpUtility.JavaScriptStringEncode(node.InnerText) & """}" & vbCrLf
                     RecCount += 1
                 Next
             Next
@@ -69,27 +69,28 @@ Public Class contacts_mapping_service
             End If
             tmpfinfo = Nothing
 
-            Dim writer As New XmlTextWriter(sFilename, System.Text.Encoding.UTF8)
+            Using writer As New XmlTextWriter(sFilename, System.Text.Encoding.UTF8)
 
-            writer.WriteStartElement("mappings")
+                writer.WriteStartElement("mappings")
 
-            ' Write data to mapping file
-            Dim tmpArray() As String
-            Dim Val As String
-            Dim x As Integer
+                ' Write data to mapping file
+                Dim tmpArray() As String
+                Dim Val As String
+                Dim x As Integer
 
-            tmpArray = Split(ColumnData, ",")
+                tmpArray = Split(ColumnData, ",")
 
-            For x = 0 To tmpArray.Length - 1
-                Val = tmpArray(x)
+                For x = 0 To tmpArray.Length - 1
+                    Val = tmpArray(x)
 
-                writer.WriteString(vbCrLf & vbTab)
-                writer.WriteElementString("column" & (x + 1).ToString, Val)
-            Next
+                    writer.WriteString(vbCrLf & vbTab)
+                    writer.WriteElementString("column" & (x + 1).ToString, Val)
+                Next
 
-            writer.WriteString(vbCrLf)
-            writer.WriteEndElement()
-            writer.Close()
+                writer.WriteString(vbCrLf)
+                writer.WriteEndElement()
+                writer.Close()
+            End Using
 
             ret = "Mapping file saved!"
         Catch ex As Exception
