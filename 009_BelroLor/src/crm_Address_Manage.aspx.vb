@@ -99,6 +99,8 @@ Partial Public Class ManageAddress
             End If
 
             If IsNumeric(hdnSave.Value) Then
+                SecurityChecking()
+                CheckRecordLocked()
                 If CInt(hdnReadonly.Value) <> 1 Then
                     Save_AddressDetails()
                 End If
@@ -202,8 +204,8 @@ Partial Public Class ManageAddress
                     If Not objSecurityProfile.CanViewPrivate And chkPrivate.Checked = True Then
                         Response.Redirect("crm_denied.aspx")
                     Else
-                        If Not objSecurityProfile.CanEditPrivate Then
-                            '//========== If is not private then get the record as ReadOnly
+                        If Not objSecurityProfile.CanEditRecords Or (chkPrivate.Checked = True And Not objSecurityProfile.CanEditPrivate) Then
+                            '//========== If the user cannot edit this record then get the record as ReadOnly
                             hdnReadonly.Value = "1"
                         End If
                     End If
