@@ -56,12 +56,15 @@ Public Class crm_GetDocument
             End If
             If intDocumentID <> 0 Then
                 'Get the defined contenttypes and extensions
-                Load_FileTypes(objFTDataSet)
+                If Not Load_FileTypes(objFTDataSet) Then
+                    Server.Transfer("~/SystemError.aspx")
+                End If
+                Dim drReader As SqlClient.SqlDataReader = Nothing
                 Try
                     Dim objDB As New SqlDatabase(strConnect)
 
                     strSQL = "Select Filename, FileSize, FileObject From tbl_VCRMDocuments Where DocumentID=" & intDocumentID.ToString()
-                    Dim drReader As SqlClient.SqlDataReader = objDB.ExecuteReader(CommandType.Text, strSQL)
+                    drReader = objDB.ExecuteReader(CommandType.Text, strSQL)
 
                     If drReader.Read Then
                         If Not IsDBNull(drReader("Filename")) Then
@@ -91,6 +94,7 @@ Public Class crm_GetDocument
                     drReader.Close()
                     drReader = Nothing
                 Catch objException As Exception
+                    If drReader IsNot Nothing AndAlso Not drReader.IsClosed Then drReader.Close()
                     Server.Transfer("~/SystemError.aspx")
                 End Try
             End If
