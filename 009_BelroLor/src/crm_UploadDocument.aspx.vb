@@ -60,6 +60,9 @@ Partial Class crm_UploadDocument
                 hdnOrganizationID.Value = Request.QueryString("OrganizationID")
                 intParentTypeID = 1
             End If
+            If IsNumeric(hdnDocumentID.Value) Then
+                LoadDocumentOwner()
+            End If
             CheckSecurityProfile()
             hdnparentid.Value = intParentID.ToString
             Setup_Releases()
@@ -175,7 +178,7 @@ Partial Class crm_UploadDocument
         Dim oFile As HttpPostedFile = Request.Files(0)
         Dim intFileSize As Integer = oFile.ContentLength
         Dim strFileName As String
-        Dim yData(intFileSize) As Byte
+        Dim yData(intFileSize - 1) As Byte
         Dim intLen As Integer
         Dim intPos As Integer
 
