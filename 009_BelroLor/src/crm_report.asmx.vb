@@ -56,8 +56,8 @@ Public Class crm_report
         objReportDetails.GetReportDetails()
 
         ' *** Need to encode certain characters
-        objReportDetails.Name = Replace(objReportDetails.Name, "&", "&amp;")
-        objReportDetails.Description = Replace(objReportDetails.Description, "&", "&amp;")
+        objReportDetails.Name = System.Security.SecurityElement.Escape(objReportDetails.Name)
+        objReportDetails.Description = System.Security.SecurityElement.Escape(objReportDetails.Description)
 
         ' *** Begin generating the xml document
         Dim strXML As String = "<ReportDetails>" & _
