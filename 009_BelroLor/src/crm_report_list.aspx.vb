@@ -245,7 +245,12 @@ Public Class crm_report_list
                 strReportName = CType(objDRV("ReportName"), String)
 
                 ' *** Replace any invalid characters
+                strReportName = Replace(strReportName, "\", "\\")
                 strReportName = Replace(strReportName, "'", "\'")
+                strReportName = Replace(strReportName, vbCr, "\r")
+                strReportName = Replace(strReportName, vbLf, "\n")
+                strReportName = Replace(strReportName, ChrW(&H2028), "\u2028")
+                strReportName = Replace(strReportName, ChrW(&H2029), "\u2029")
             End If
 
             ' *** Add JavaScript Attributes for Report Select
