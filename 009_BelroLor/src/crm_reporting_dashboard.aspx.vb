@@ -42,7 +42,7 @@ Partial Public Class crm_reporting_dashboard
     Dim blnChartData As Boolean = False
     Dim blnPrint As Boolean = False
     Public hshSystemLabels As New Hashtable
-    Dim intMaxParameters As Integer = 9
+    Dim intMaxParameters As Integer = 11
     Dim arrChartXData As New ArrayList()
     Dim arrChartYData As New ArrayList()
     Dim intNumData As Integer = 0
@@ -425,6 +425,11 @@ Partial Public Class crm_reporting_dashboard
         intNumReports = 1
         blnAvailableParametersQuery = False
         If strParametersQuery <> "" Then
+            If QueryCheck(strParametersQuery) = True Then
+                'Incorrect command check
+                blnSuccess = False
+                Return blnSuccess
+            End If
             objQueryParameters = GetQueryParameters(strParametersQuery)
             intNumReports = objQueryParameters.Tables(0).Rows.Count
             If intNumReports = 0 Then
@@ -594,10 +599,11 @@ Partial Public Class crm_reporting_dashboard
                             strQuery = hshQueries(intRow)
                             'Replace Query Paramaters
                             strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, intQ - 1, strQuery)
-                            objResultsDataSet = objDB.ExecuteDataSet(CommandType.Text, strQuery)
+                            objResultsDataSet.Merge(objDB.ExecuteDataSet(CommandType.Text, strQuery))
                         Next
                     End If
                 Catch ex As Exception
+                    blnSuccess = False
                     Return blnSuccess
                 End Try
 
@@ -753,7 +759,9 @@ Partial Public Class crm_reporting_dashboard
 
                 If IsDBNull(objResultsDataSet.Tables(0).Rows(intRow - 1)(intColumn - 1)) = False Then
                     strTemp = CType(objResultsDataSet.Tables(0).Rows(intRow - 1)(intColumn - 1), String)
-                    tcCell.InnerHtml = strTemp
+                    tcCell.InnerHtml = ClientUtils.CheckForScript(strTemp)
+                Else
+                    strTemp = ""
                 End If
 
                 trRow.Cells.Add(tcCell)
@@ -1233,6 +1241,22 @@ Partial Public Class crm_reporting_dashboard
         End If
 
         If (Regex.IsMatch(strQuery, "\bAPPEND\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) Then
+            blnResult = True
+        End If
+
+        If (Regex.IsMatch(strQuery, "\bDROP\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) Then
+            blnResult = True
+        End If
+
+        If (Regex.IsMatch(strQuery, "\bTRUNCATE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) Then
+            blnResult = True
+        End If
+
+        If (Regex.IsMatch(strQuery, "\bEXEC(UTE)?\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) Then
+            blnResult = True
+        End If
+
+        If (Regex.IsMatch(strQuery, "\bMERGE\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)) Then
             blnResult = True
         End If
 
