@@ -82,7 +82,7 @@ Partial Class ScheduledMaintenance
             If intPageNum < 1 Then
                 intPageNum = 1
             End If
-            If intPageNum > intMaxPages Then
+            If intMaxPages > 0 And intPageNum > intMaxPages Then
                 intPageNum = intMaxPages
             End If
             If IsNumeric(hdnSortBy.Value) Then
@@ -91,6 +91,11 @@ Partial Class ScheduledMaintenance
         End If
 
         Call Show_ScheduledMaintenance_ByPage(intSortBy)
+        intMaxPages = CInt(Math.Ceiling(intTotalRecords / intCRMPageSize))
+        If intMaxPages > 0 And intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            Call Show_ScheduledMaintenance_ByPage(intSortBy)
+        End If
 
         lblPageNum.Text = intPageNum.ToString
         intMaxPages = CInt(Math.Ceiling(intTotalRecords / intCRMPageSize))
@@ -406,7 +411,7 @@ Partial Class ScheduledMaintenance
             objArgs.Row.Attributes("ondblclick") = "CmdViewDetails(" & CInt(dvPageItem("ParentTypeID")) & ", '" & dvPageItem("ParentID").ToString & "');"
 
             If Not IsDBNull(dvPageItem("Title")) Then
-                lblTitle.Text = CStr(dvPageItem("Title"))
+                lblTitle.Text = Server.HtmlEncode(CStr(dvPageItem("Title")))
             Else
                 lblTitle.Text = ""
             End If
