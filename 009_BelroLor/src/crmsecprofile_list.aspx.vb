@@ -87,7 +87,7 @@ Public Class CRMSecProfile_List
 
         While dtrMSDR.Read
             intCtr += 1
-            strProfileName = dtrMSDR("ProfileName")
+            strProfileName = HttpUtility.HtmlEncode(Convert.ToString(dtrMSDR("ProfileName")))
 
             strClientBlock2 = "<tr class=""datagridRow"" onclick=""cmdShowPermissions(this, '" & dtrMSDR("SecProfileID") & "');"">" _
             & vbNewLine & "<td width=""20"" valign=""middle"" align=""left"">" _
