@@ -92,7 +92,9 @@ Public Class CRMSecProfile_Settings
                 SecProfileState(intCtr) = False
             Next
 
-            intProfileID = Request.QueryString("spid")
+            If IsNumeric(Request.QueryString("spid")) = True Then
+                intProfileID = CInt(Request.QueryString("spid"))
+            End If
 
             If IsNumeric(intProfileID) = True Then
                 strSecProfileID = CStr(intProfileID)
@@ -179,7 +181,9 @@ Public Class CRMSecProfile_Settings
 
         Else
 
-            intProfileID = Request.Form("spid")
+            If IsNumeric(Request.Form("spid")) = True Then
+                intProfileID = CInt(Request.Form("spid"))
+            End If
 
             If IsNumeric(intProfileID) = True And intProfileID <> 0 Then
 
