@@ -257,6 +257,7 @@ Public Class custom_calls
             End If
         End If
         If intQueueID = 0 And intUserID = 0 And intCustomMode = 0 Then Response.Redirect("denied.aspx")
+        If intQueueID = 0 And intUserID <> 0 And intUserID <> intLoggedInUserID And intCustomMode < 50 And oSecurityCheck.IsAdministrator = False Then Response.Redirect("denied.aspx")
 
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intSysUpdateID = CInt(txtMarkAsRead.Value)
@@ -352,6 +353,16 @@ Public Class custom_calls
                            intKey2ID, intKey3ID, intCallStatusID, intOrderByID, intPageNum, intPageSize, _
                            intTotalRecords)
         intMaxPages = CInt(Math.Ceiling(intTotalRecords / intPageSize))
+        If intMaxPages > 0 And intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            While gvCalls.Columns.Count > 7
+                gvCalls.Columns.RemoveAt(7)
+            End While
+            Show_Calls_By_Page(intCustomMode, strReqContactEmail, intQueueID, intGroupID, intUserID, intKey1ID, _
+                               intKey2ID, intKey3ID, intCallStatusID, intOrderByID, intPageNum, intPageSize, _
+                               intTotalRecords)
+            intMaxPages = CInt(Math.Ceiling(intTotalRecords / intPageSize))
+        End If
         If intPageNum > intMaxPages Then intPageNum = intMaxPages
 
         If intMaxPages = 0 Then
@@ -467,7 +478,7 @@ Public Class custom_calls
 
                 bc.HeaderStyle.CssClass = "datagridHeader"
                 bc.HeaderStyle.Wrap = False
-                bc.HtmlEncode = False
+                bc.HtmlEncode = True
 
                 gvCalls.Columns.Add(bc)
             Else
@@ -704,7 +715,7 @@ Public Class custom_calls
                 hdnBulkDead.Value = ""
 
 
-                strSQL = "SELECT tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.DateEntered FROM tbl_Calls with (NOLOCK) " _
+                strSQL = "SELECT tbl_Calls.QueueID, tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.DateEntered FROM tbl_Calls with (NOLOCK) " _
                     & " WHERE tbl_Calls.CallStatusID = " + intCallStatusID.ToString + " And CONVERT(nvarchar(10), tbl_Calls.DateEntered, 111) = @DateEntered " _
                     & " AND tbl_Calls.Subject LIKE '%' + @Subject + '%' AND CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) LIKE @PRequestorName AND Email LIKE @PRequestorEmail ORDER BY CallPID DESC"
 
@@ -719,6 +730,7 @@ Public Class custom_calls
                 While reader.Read
 
                     intCallID = CInt(reader("CallID"))
+                    If oSecurityCheck.IsQueueMember(CInt(reader("QueueID"))) = False Then Continue While
 
                     If IsDBNull(reader("CallPID")) = False Then
                         intParentCallID = CInt(reader("CallPID"))
@@ -759,6 +771,8 @@ Public Class custom_calls
                     End If
 
                 End While
+                reader.Close()
+                reader = Nothing
 
                 If hdnBulkDead.Value <> "" Or failedCallIDs <> "" Then
 
@@ -868,6 +882,7 @@ Public Class custom_calls
 
                     intQueueID = CInt(reader("QueueID"))
                     intCallID = CInt(reader("CallID"))
+                    If oSecurityCheck.IsQueueMember(intQueueID) = False Then Continue While
 
                     If IsDBNull(reader("CallPID")) = False Then
                         intParentCallID = CInt(reader("CallPID"))
@@ -934,6 +949,8 @@ Public Class custom_calls
                     End If
 
                 End While
+                reader.Close()
+                reader = Nothing
 
                 If hdnBulkClose.Value <> "" Or failedCallIDs <> "" Then
 
@@ -1266,7 +1283,7 @@ Public Class custom_calls
                         For intI = 0 To UBound(strColumns)
                             If strColumns(intI) <> "' '" Then
                                 If IsDBNull(drv.Item(strColumns(intI))) = False Then
-                                    lblCol.Text += CStr(drv.Item(strColumns(intI)))
+                                    lblCol.Text += HttpUtility.HtmlEncode(CStr(drv.Item(strColumns(intI))))
                                 End If
                             Else
                                 lblCol.Text += " "
@@ -1309,7 +1326,7 @@ Public Class custom_calls
                 End If
 
                 For intI = 10 To 1 Step -1
-                    If IsNumeric(strAlerts(intI, 1)) = True And strAlerts(intI, 2) <> "" Then
+                    If IsNumeric(strAlerts(intI, 1)) = True And strAlerts(intI, 2) <> "" And DueDate <> Date.MinValue Then
                         intAlertID = CInt(strAlerts(intI, 1))
                         Select Case intAlertUnits
                             Case 0
