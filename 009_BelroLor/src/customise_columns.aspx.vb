@@ -126,8 +126,8 @@ Public Class customise_columns
     End Sub
 
     ''' <summary>
-    ''' Returns True only when the user's stored Customisation XML has an element for the current
-    ''' record type. Page_Load falls back to the XML default file when this returns False, including
+    ''' Returns True only when the user's stored Customisation XML has a non-empty element for the
+    ''' current record type. Page_Load falls back to the XML default file when this returns False, including
     ''' when the user row is missing or the column is NULL or empty.
     ''' </summary>
     Public Function GetDBCustomisedColumns() As Boolean
@@ -165,21 +165,27 @@ Public Class customise_columns
             ' type.
             Select Case intRecordTypeID
                 Case RecordTypeEnum.Task
+                    CustomiseTitle = "Customising " & oGlobalSettings.SysLabels("SysLabel32") & " Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyTaskColumns")
                 Case RecordTypeEnum.Incident
+                    CustomiseTitle = "Customising " & oGlobalSettings.SysLabels("SysLabel33") & " Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyProblemColumns")
                 Case RecordTypeEnum.ChangeRequest
+                    CustomiseTitle = "Customising " & oGlobalSettings.SysLabels("SysLabel41") & " Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyChangeRequestColumns")
                 Case -101 ' Organisations ...
+                    CustomiseTitle = "Customising " & oGlobalSettings.SysLabels("SysLabel100") & " Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyOrganisationColumns")
                 Case -102 ' Contacts ...
+                    CustomiseTitle = "Customising Contacts Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyContactColumns")
                 Case RecordTypeEnum.Call ' Calls ...
+                    CustomiseTitle = "Customising " & oGlobalSettings.SysLabels("SysLabel1") & " Columns"
                     xmlNodeList = xmlDoc.GetElementsByTagName("MyCallColumns")
             End Select
 
             ' *** Does a custom view exist ...
-            If xmlNodeList.Count > 0 Then
+            If xmlNodeList.Count > 0 AndAlso xmlNodeList.Item(0).HasChildNodes Then
                 blnSuccess = True
 
                 ' *** Get column settings for this view ...
@@ -543,8 +549,8 @@ Public Class customise_columns
 
     ''' <summary>
     ''' Loads the default layout for the current record type from an XML file and builds the same
-    ''' drop-area and source-area controls as the database path. This is the only method that sets
-    ''' CustomiseTitle.
+    ''' drop-area and source-area controls as the database path. It also sets CustomiseTitle, as
+    ''' the database path does.
     ''' </summary>
     Public Sub GetCustomisedColumns()
         ' ********************************************************************************
