@@ -483,9 +483,9 @@ Partial Public Class reporting_dashboard
                     field3.SelectedIndex = intF
                 End If
 
-                ' Only 2000 to 2020 are offered. A year outside that range leaves the default
-                ' selection.
-                For intF = 2000 To 2020
+                ' Only 2000 to the current year are offered. A year outside that range leaves the
+                ' default selection.
+                For intF = 2000 To Year(Now())
                     strID = intF.ToString
                     field4.Items.Add(New ListItem(strID, strID))
                 Next
@@ -532,7 +532,7 @@ Partial Public Class reporting_dashboard
                     field6.SelectedIndex = intF
                 End If
 
-                For intF = 2000 To 2020
+                For intF = 2000 To Year(Now())
                     strID = intF.ToString
                     field7.Items.Add(New ListItem(strID, strID))
                 Next
