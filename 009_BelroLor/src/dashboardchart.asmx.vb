@@ -32,57 +32,59 @@ Public Class dashboardchart
     Public Function GetUserAllocation(QueueID As String, RecordTypeID As String) As List(Of UserAllocation)
 
         Dim info As New List(Of UserAllocation)
-        Dim conn As New SqlConnection(strConnect)
-        Dim cmd As New SqlCommand
+        Using conn As New SqlConnection(strConnect)
+            Dim cmd As New SqlCommand
 
-        cmd.Connection = conn
-        cmd.CommandText = "sp_Chart_GetCurrentAssignee_By_Queue"
-        cmd.CommandType = CommandType.StoredProcedure
-        cmd.Parameters.AddWithValue("QueueID", QueueID)
-        cmd.Parameters.AddWithValue("RecordTypeID", RecordTypeID)
+            cmd.Connection = conn
+            cmd.CommandText = "sp_Chart_GetCurrentAssignee_By_Queue"
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("QueueID", QueueID)
+            cmd.Parameters.AddWithValue("RecordTypeID", RecordTypeID)
 
-        conn.Open()
-        Dim reader As SqlDataReader = cmd.ExecuteReader
-        While reader.Read()
-            Dim item As New UserAllocation
-            item.Label = reader(0)
-            item.Value = reader(1)
-            info.Add(item)
-        End While
-        reader.Close()
-        cmd.Dispose()
+            conn.Open()
+            Dim reader As SqlDataReader = cmd.ExecuteReader
+            While reader.Read()
+                Dim item As New UserAllocation
+                item.Label = reader(0)
+                item.Value = reader(1)
+                info.Add(item)
+            End While
+            reader.Close()
+            cmd.Dispose()
 
-        Return info
+            Return info
+        End Using
     End Function
 
     Public Function GetQueue(intUserID As Integer) As List(Of versaQueue)
         Dim info As New List(Of versaQueue)
-        Dim conn As New SqlConnection(strConnect)
-        Dim cmd As New SqlCommand
-        Dim strSQLQuery As String
+        Using conn As New SqlConnection(strConnect)
+            Dim cmd As New SqlCommand
+            Dim strSQLQuery As String
 
-        cmd.Connection = conn
-        strSQLQuery = "SELECT tbl_Queues.QueueID, tbl_Queues.QueueName " & _
-            "FROM tbl_Queues " & _
-            "INNER JOIN tbl_QueueUsers ON tbl_QueueUsers.QueueID = tbl_Queues.QueueID " & _
-            "WHERE tbl_QueueUsers.UserID = @UserID " & _
-            "ORDER BY tbl_Queues.QueueName"
-        cmd.CommandText = strSQLQuery
-        cmd.CommandType = CommandType.Text
-        cmd.Parameters.AddWithValue("@UserID", intUserID)
+            cmd.Connection = conn
+            strSQLQuery = "SELECT tbl_Queues.QueueID, tbl_Queues.QueueName " & _
+                "FROM tbl_Queues " & _
+                "INNER JOIN tbl_QueueUsers ON tbl_QueueUsers.QueueID = tbl_Queues.QueueID " & _
+                "WHERE tbl_QueueUsers.UserID = @UserID " & _
+                "ORDER BY tbl_Queues.QueueName"
+            cmd.CommandText = strSQLQuery
+            cmd.CommandType = CommandType.Text
+            cmd.Parameters.AddWithValue("@UserID", intUserID)
 
-        conn.Open()
-        Dim reader As SqlDataReader = cmd.ExecuteReader
-        While reader.Read()
-            Dim item As New versaQueue
-            item.QueueName = reader(1)
-            item.QueueID = reader(0)
-            info.Add(item)
-        End While
-        reader.Close()
-        cmd.Dispose()
+            conn.Open()
+            Dim reader As SqlDataReader = cmd.ExecuteReader
+            While reader.Read()
+                Dim item As New versaQueue
+                item.QueueName = reader(1)
+                item.QueueID = reader(0)
+                info.Add(item)
+            End While
+            reader.Close()
+            cmd.Dispose()
 
-        Return info
+            Return info
+        End Using
     End Function
 
     <WebMethod()>
@@ -93,46 +95,47 @@ Public Class dashboardchart
     Public Function GetRecordStatistics(QueueID As Integer, RecordTypeID As Integer, DateType As Integer, StartDate As String, EndDate As String) As List(Of RecordStatistics)
 
         Dim stats As New List(Of RecordStatistics)
-        Dim conn As New SqlConnection(strConnect)
-        Dim cmd As New SqlCommand
+        Using conn As New SqlConnection(strConnect)
+            Dim cmd As New SqlCommand
 
-        cmd.Connection = conn
-        cmd.CommandText = "sp_Chart_RecordHistoryCount"
-        cmd.CommandType = CommandType.StoredProcedure
-        cmd.Parameters.AddWithValue("QueueID", QueueID)
-        cmd.Parameters.AddWithValue("RecordTypeID", RecordTypeID)
-        cmd.Parameters.AddWithValue("DateType", DateType)
-        cmd.Parameters.AddWithValue("StartDate", StartDate)
-        cmd.Parameters.AddWithValue("EndDate", EndDate)
+            cmd.Connection = conn
+            cmd.CommandText = "sp_Chart_RecordHistoryCount"
+            cmd.CommandType = CommandType.StoredProcedure
+            cmd.Parameters.AddWithValue("QueueID", QueueID)
+            cmd.Parameters.AddWithValue("RecordTypeID", RecordTypeID)
+            cmd.Parameters.AddWithValue("DateType", DateType)
+            cmd.Parameters.AddWithValue("StartDate", StartDate)
+            cmd.Parameters.AddWithValue("EndDate", EndDate)
 
-        conn.Open()
-        Dim reader As SqlDataReader = cmd.ExecuteReader
-        While reader.Read()
-            Dim stat As New RecordStatistics
-            stat.RecordTypeID = reader(0)
-            stat.TheDate = reader(1)
-            stat.NewCalls = reader(2)
-            stat.UpdatedCalls = reader(3)
-            stat.ClosedCalls = reader(4)
+            conn.Open()
+            Dim reader As SqlDataReader = cmd.ExecuteReader
+            While reader.Read()
+                Dim stat As New RecordStatistics
+                stat.RecordTypeID = reader(0)
+                stat.TheDate = reader(1)
+                stat.NewCalls = reader(2)
+                stat.UpdatedCalls = reader(3)
+                stat.ClosedCalls = reader(4)
 
-            Select Case RecordTypeID
-                Case 1
-                    stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel1")
-                    stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel21")
-                Case 4
-                    stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel33")
-                    stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel36")
-                Case 8
-                    stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel41")
-                    stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel44")
-            End Select
+                Select Case RecordTypeID
+                    Case 1
+                        stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel1")
+                        stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel21")
+                    Case 4
+                        stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel33")
+                        stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel36")
+                    Case 8
+                        stat.SingleRecordLabel = oGlobalSettings.SysLabels("SysLabel41")
+                        stat.MultiRecordLabel = oGlobalSettings.SysLabels("SysLabel44")
+                End Select
 
-            stats.Add(stat)
-        End While
-        reader.Close()
-        cmd.Dispose()
+                stats.Add(stat)
+            End While
+            reader.Close()
+            cmd.Dispose()
 
-        Return stats
+            Return stats
+        End Using
     End Function
 
     <WebMethod()>
