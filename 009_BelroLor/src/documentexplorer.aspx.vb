@@ -229,6 +229,9 @@ Partial Public Class DocumentExplorer
         If intParentID = 0 Then
             divUpFolder.Visible = False
             divUpFolderSpacer.Visible = False
+        Else
+            divUpFolder.Visible = True
+            divUpFolderSpacer.Visible = True
         End If
 
         Show_Documents_By_Page(intParentID, _intOrderByID, intPageNum, intPageSize, intTotalRecords)
