@@ -81,7 +81,7 @@ Public Class downloadfile
                     ' Unbuffered, so the bytes go to the client as they are written.
                     Response.Buffer = False     ' Set the response Buffer properties
                     Response.ContentType = "application/zip" ' Setting the content type to zip file .
-                    Response.AddHeader("content-disposition", "filename=" & strDownloadName)  ' Adding the filename to the header section of the response
+                    Response.AddHeader("content-disposition", "filename=""" & strDownloadName & """")  ' Adding the filename to the header section of the response
                     Response.BinaryWrite(fdata) ' Write the byte array using the BinaryWrite method to the client browser.
                     ' Response.End stops page processing so no page markup is appended to the zip
                     ' bytes.
