@@ -44,6 +44,11 @@ Public Class events_category
                 GetCategoryDetails()
             End If
         Else : SetCategoryDetails()
+            ' Keep the posted choices so the rebuilt lists show what was just saved.
+            intTwitterSubject = CInt(lstTwitterSubject.Value)
+            intTwitterBody = CInt(lstTwitterBody.Value)
+            intFacebookSubject = CInt(lstFacebookSubject.Value)
+            intFacebookBody = CInt(lstFacebookBody.Value)
         End If
 
         ' These must run after SetCategoryDetails, because they clear the lists that the save
