@@ -616,40 +616,43 @@ Public Class FileProperties
         ' number. ExecuteReader returns an IDataReader, and the cast relies on SqlDatabase
         ' producing a SqlDataReader.
         dr = CType(dbsql.ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
+        Try
 
-        If dr.Read Then
+            If dr.Read Then
 
-            ' TypeID 1 is shown as a folder and 2 as a document. Any other value leaves the icon
-            ' and title from the markup, while the name and date labels are still filled.
-            If CInt(dr("TypeID")) = 1 Then
-                imgIcon.ImageUrl = "../../images/folder.png"
-                lblFilename.Text = "Folder - " & Server.HtmlEncode(CStr(dr("Title")))
-            ElseIf CInt(dr("TypeID")) = 2 Then
-                imgIcon.ImageUrl = "../../images/documents1.png"
-                imgIcon.ImageAlign = WebControls.ImageAlign.Top
-                ' lblFilename carries HTML line breaks here, which the Label renders as markup.
-                ' Only the stored parts are encoded.
-                lblFilename.Text = "Document - " & Server.HtmlEncode(CStr(dr("Title"))) & "<br /><br />"
-                lblFilename.Text = lblFilename.Text & "File Name: " & Server.HtmlEncode(CStr(dr("Filename"))) & "<br />"
-                ' FileSize in bytes is divided by 1024 and formatted with no decimals and the
-                ' culture's group separator. 3000 bytes gives 2.93, shown as "3 KB". 2048000 bytes
-                ' gives "2,000 KB" in an English culture.
-                lblFilename.Text = lblFilename.Text & "File Size: " & FormatNumber((CInt(dr("FileSize")) / 1024), 0).ToString & " KB <br />"
+                ' TypeID 1 is shown as a folder and 2 as a document. Any other value leaves the icon
+                ' and title from the markup, while the name and date labels are still filled.
+                If CInt(dr("TypeID")) = 1 Then
+                    imgIcon.ImageUrl = "../../images/folder.png"
+                    lblFilename.Text = "Folder - " & Server.HtmlEncode(CStr(dr("Title")))
+                ElseIf CInt(dr("TypeID")) = 2 Then
+                    imgIcon.ImageUrl = "../../images/documents1.png"
+                    imgIcon.ImageAlign = WebControls.ImageAlign.Top
+                    ' lblFilename carries HTML line breaks here, which the Label renders as markup.
+                    ' Only the stored parts are encoded.
+                    lblFilename.Text = "Document - " & Server.HtmlEncode(CStr(dr("Title"))) & "<br /><br />"
+                    lblFilename.Text = lblFilename.Text & "File Name: " & Server.HtmlEncode(CStr(dr("Filename"))) & "<br />"
+                    ' FileSize in bytes is divided by 1024 and formatted with no decimals and the
+                    ' culture's group separator. 3000 bytes gives 2.93, shown as "3 KB". 2048000 bytes
+                    ' gives "2,000 KB" in an English culture.
+                    lblFilename.Text = lblFilename.Text & "File Size: " & FormatNumber((CInt(dr("FileSize")) / 1024), 0).ToString & " KB <br />"
+                End If
+
+                ' In SQL Server, FirstName + ' ' + LastName is NULL by default when either part is
+                ' NULL or no user row matches. ToString on the resulting DBNull gives an empty
+                ' string.
+                lblCreatedBy.Text = Server.HtmlEncode(dr("CreatedByName").ToString)
+                lblModifiedBy.Text = Server.HtmlEncode(dr("LastUpdatedByName").ToString)
+                lblDateEntered.Text = oDateFormatTools.DisplayExtendedFormat(CDate(dr("DateEntered")), True) & " " & oDateFormatTools.DisplayExtendedFormat(CDate(dr("DateEntered")), True)
+                lblLastUpdated.Text = oDateFormatTools.DisplayExtendedFormat(CDate(dr("LastUpdated")), True) & " " & oDateFormatTools.DisplayExtendedFormat(CDate(dr("LastUpdated")), True)
+
             End If
 
-            ' In SQL Server, FirstName + ' ' + LastName is NULL by default when either part is
-            ' NULL or no user row matches. CStr on the resulting DBNull throws
-            ' InvalidCastException.
-            lblCreatedBy.Text = Server.HtmlEncode(CStr(dr("CreatedByName")))
-            lblModifiedBy.Text = Server.HtmlEncode(CStr(dr("LastUpdatedByName")))
-            lblDateEntered.Text = oDateFormatTools.DisplayExtendedFormat(CDate(dr("DateEntered")), True) & " " & oDateFormatTools.DisplayExtendedFormat(CDate(dr("DateEntered")), True)
-            lblLastUpdated.Text = oDateFormatTools.DisplayExtendedFormat(CDate(dr("LastUpdated")), True) & " " & oDateFormatTools.DisplayExtendedFormat(CDate(dr("LastUpdated")), True)
-
-        End If
-
-        ' Closing the reader also closes the connection the Data Access block opened for it.
-        dr.Close()
-        dr = Nothing
+        Finally
+            ' Closing the reader also closes the connection the Data Access block opened for it.
+            dr.Close()
+            dr = Nothing
+        End Try
 
     End Sub
 
