@@ -57,6 +57,7 @@ Partial Public Class NewForm
             If objSecurityCheck.IsAdministrator() = False Then    'only the administrator can view the event
                 Response.Redirect("../../denied.aspx")
             End If
+            oUserDetails.UserID = objSecurityCheck.UserID
         Else
             Response.Redirect("../../denied.aspx")
         End If
@@ -386,7 +387,7 @@ Partial Public Class NewForm
                 db.AddInParameter(dbCommandWrapper, "@FormDescription", SqlDbType.NVarChar, txtDescription.Value)
                 ' Date parameters are passed as text in yyyy/MM/dd HH:mm:ss form.
                 db.AddInParameter(dbCommandWrapper, "@LastUpdated", SqlDbType.DateTime, Format(Now(), "yyyy/MM/dd HH:mm:ss"))
-                db.AddInParameter(dbCommandWrapper, "@UpdatedBy", SqlDbType.Int, 1)
+                db.AddInParameter(dbCommandWrapper, "@UpdatedBy", SqlDbType.Int, oUserDetails.UserID)
                 db.AddInParameter(dbCommandWrapper, "@ShowUser", SqlDbType.Bit, False) 'Not implemented
                 db.AddInParameter(dbCommandWrapper, "@MultipleResponse", SqlDbType.Bit, False) 'Not implemented
                 db.AddInParameter(dbCommandWrapper, "@Publish", SqlDbType.Bit, chkPublish.Checked)
@@ -411,8 +412,8 @@ Partial Public Class NewForm
                 ' first loaded, not the time of the save.
                 db.AddInParameter(dbCommandWrapper, "@DateEntered", SqlDbType.DateTime, objDateFormat.CorrectFormat(txtCreated.Value, True))
                 db.AddInParameter(dbCommandWrapper, "@LastUpdated", SqlDbType.DateTime, Format(Now(), "yyyy/MM/dd HH:mm:ss"))
-                db.AddInParameter(dbCommandWrapper, "@CreatedBy", SqlDbType.Int, 1)
-                db.AddInParameter(dbCommandWrapper, "@UpdatedBy", SqlDbType.Int, 1)
+                db.AddInParameter(dbCommandWrapper, "@CreatedBy", SqlDbType.Int, oUserDetails.UserID)
+                db.AddInParameter(dbCommandWrapper, "@UpdatedBy", SqlDbType.Int, oUserDetails.UserID)
                 db.AddInParameter(dbCommandWrapper, "@ShowUser", SqlDbType.Bit, False) 'Not implemented
                 db.AddInParameter(dbCommandWrapper, "@MultipleResponse", SqlDbType.Bit, False) 'Not implemented
                 db.AddInParameter(dbCommandWrapper, "@Publish", SqlDbType.Bit, chkPublish.Checked)
