@@ -89,7 +89,7 @@ Partial Class getarchivedattachment
                     blnGetRecord = True
                     Select Case intRecordTypeID
                         Case 1
-                            If 0 = oSecurityCheck.CheckCall(intRecordID, CType(Session("HD_USER"), UserDetails).UserID) Then
+                            If Session("HD_USER") Is Nothing OrElse 0 = oSecurityCheck.CheckCall(intRecordID, CType(Session("HD_USER"), UserDetails).UserID) Then
                                 blnGetRecord = False
                             Else
 
@@ -99,7 +99,7 @@ Partial Class getarchivedattachment
                                 End If
                             End If
                         Case 2
-                            If 0 = oSecurityCheck.CheckTask(intRecordID, CType(Session("HD_USER"), UserDetails).UserID) Then
+                            If Session("HD_USER") Is Nothing OrElse 0 = oSecurityCheck.CheckTask(intRecordID, CType(Session("HD_USER"), UserDetails).UserID) Then
                                 blnGetRecord = False
                             Else
                                 obelroLorArchiveViewerTools.ConnectionString = strConnect
@@ -152,6 +152,8 @@ Partial Class getarchivedattachment
                     Else
                         Server.Transfer("denied.aspx")
                     End If
+                Catch ex As System.Threading.ThreadAbortException
+                    Throw
                 Catch ex As Exception
                     Server.Transfer("~/SystemError.aspx")
                 End Try
