@@ -84,6 +84,7 @@ Partial Class getarchivedstream
                         End Select
                     End If
 
+                    Dim rdr As SqlDataReader = Nothing
                     Try
                         If Not blnGetRecord Then
                             Exit Try
@@ -95,7 +96,6 @@ Partial Class getarchivedstream
                             Case 2
                                 strSQL = "Select FileName, FileSize, FileObject From tbl_ActionAuditAttach Where ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
                         End Select
-                        Dim rdr As SqlDataReader
                         rdr = db.ExecuteReader(System.Data.CommandType.Text, strSQL)
                         If rdr.Read() Then
                             If Not IsDBNull(rdr.Item("FileName")) Then
@@ -107,8 +107,12 @@ Partial Class getarchivedstream
                             End If
                             Dim arrFile As Byte() = New Byte(intFileSize - 1) {}
                             rdr.GetBytes(2, 0, arrFile, 0, arrFile.Length)
-                            SetContentType(strFileName)
                             Response.Clear()
+                            Dim strContentType As String = SetContentType(strFileName)
+                            If strContentType <> String.Empty Then
+                                Response.ContentType = strContentType
+                            End If
+                            Response.AddHeader("Content-Disposition", "filename=""" & strFileName.Replace("""", "") & """")
                             Response.Buffer = False
                             Response.BinaryWrite(CType(arrFile, Byte()))
                             HttpContext.Current.ApplicationInstance.CompleteRequest()
@@ -117,6 +121,10 @@ Partial Class getarchivedstream
                         rdr = Nothing
                         db = Nothing
                     Catch ex As Exception
+                    Finally
+                        If rdr IsNot Nothing Then
+                            rdr.Close()
+                        End If
                     End Try
 
                 End If
