@@ -124,11 +124,11 @@ Public Class getattachment : Inherits System.Web.UI.Page
                         End Select
                     End If
 
+                    Dim myReader As SqlClient.SqlDataReader = Nothing
                     Try
                         If blnAuth = True Then
                             Dim oDatabase As Database
                             oDatabase = New SqlDatabase(strConnect)
-                            Dim myReader As SqlClient.SqlDataReader
                             Select Case intRecordTypeID
                                 Case RecordTypeEnum.Calls
                                     strSQL = "Select FileName, FileSize, FileObject From tbl_CallAuditAttach" _
@@ -188,7 +188,10 @@ Public Class getattachment : Inherits System.Web.UI.Page
                         Else
                             Server.Transfer("denied.aspx")
                         End If
+                    Catch ex As System.Threading.ThreadAbortException
+                        Throw
                     Catch ex As Exception
+                        If myReader IsNot Nothing Then myReader.Close()
                         Server.Transfer("~/SystemError.aspx")
                     End Try
                 End If
@@ -227,6 +230,9 @@ Public Class getattachment : Inherits System.Web.UI.Page
             & " FROM tbl_ChangeRequestAudit WHERE ActionCount = " & intActionCount.ToString
             Case RecordTypeEnum.Requests
                 'requests
+                Return intRecordID
+            Case Else
+                Return intRecordID
         End Select
         myReader = CType(oDatabase.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
         If myReader.Read() Then
