@@ -68,38 +68,41 @@ Public Class getcrmattachment
                 End If
 
                 Dim objReader As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
+                Try
 
-                If objReader.Read Then
-                    If Not IsDBNull(objReader("FileName")) Then
-                        strFileName = CType(objReader("FileName"), String)
+                    If objReader.Read Then
+                        If Not IsDBNull(objReader("FileName")) Then
+                            strFileName = CType(objReader("FileName"), String)
+                        End If
+
+                        If Not IsDBNull(objReader("FileSize")) Then
+                            intFileSize = CType(objReader("FileSize"), Integer)
+                        End If
+
+                        Dim fData(intFileSize - 1) As Byte
+
+                        'Retrieve the actual binary data
+                        objReader.GetBytes(2, 0, fData, 0, fData.Length)
+
+                        Get_FileTypeProperties(dstFileTypes, strFileName, strContentType, blnSendAsAttachment)
+
+                        Response.Clear()
+                        Response.ContentType = strContentType
+
+                        If blnSendAsAttachment = True Then
+                            Response.AddHeader("Content-Disposition", "attachment;filename=""" & strFileName & """")
+                        Else
+                            Response.AddHeader("Content-Disposition", "filename=""" & strFileName & """")
+
+                        End If
+
+                        Response.BinaryWrite(fData)
+
                     End If
 
-                    If Not IsDBNull(objReader("FileSize")) Then
-                        intFileSize = CType(objReader("FileSize"), Integer)
-                    End If
-
-                    Dim fData(intFileSize - 1) As Byte
-
-                    'Retrieve the actual binary data
-                    objReader.GetBytes(2, 0, fData, 0, fData.Length)
-
-                    Get_FileTypeProperties(dstFileTypes, strFileName, strContentType, blnSendAsAttachment)
-
-                    Response.Clear()
-                    Response.ContentType = strContentType
-
-                    If blnSendAsAttachment = True Then
-                        Response.AddHeader("Content-Disposition", "attachment;filename=" & strFileName)
-                    Else
-                        Response.AddHeader("Content-Disposition", "filename=" & strFileName)
-
-                    End If
-
-                    Response.BinaryWrite(fData)
-
-                End If
-
-                objReader.Close()
+                Finally
+                    objReader.Close()
+                End Try
 
                 objReader = Nothing
 
@@ -136,7 +139,7 @@ Public Class getcrmattachment
             Dim drsFiles() As DataRow
             Dim dr As DataRow
 
-            strRowFilter = "FileExtension = '" & strExtension & "'"
+            strRowFilter = "FileExtension = '" & strExtension.Replace("'", "''") & "'"
 
             drsFiles = objFTDataSet.Tables(0).Select(strRowFilter)
 
