@@ -40,12 +40,12 @@ Partial Public Class getgeolocation : Inherits System.Web.UI.Page
         Me.Page.DataBind()
     End Sub
     Sub GetImageLocation(ActionCount As Integer, RecordTypeID As Integer, SeqNum As Integer)
+        Dim myReader As SqlClient.SqlDataReader = Nothing
         Try
 
             Dim strSQL As String = String.Empty
             Dim oDatabase As Database
             oDatabase = New SqlDatabase(strConnect)
-            Dim myReader As SqlClient.SqlDataReader
             Select Case RecordTypeID
                 Case RecordTypeEnum.Calls
                     strSQL = "Select FileSize, FileName, FileObject From tbl_CallAuditAttach" _
@@ -99,57 +99,57 @@ Partial Public Class getgeolocation : Inherits System.Web.UI.Page
                         'image attachment
                         'image to stream 
                         Dim StreamBytes As Byte() = CType(FileData, Byte())
-                        Dim stream As New MemoryStream
-                        stream.Write(StreamBytes, 0, StreamBytes.Length)
-                        Dim bitmap1 As Bitmap = New Bitmap(stream)
-                        Dim AllExifData As PropertyItem()
-                        AllExifData = bitmap1.PropertyItems
+                        Using stream As New MemoryStream
+                            stream.Write(StreamBytes, 0, StreamBytes.Length)
+                            Using bitmap1 As Bitmap = New Bitmap(stream)
+                                Dim AllExifData As PropertyItem()
+                                AllExifData = bitmap1.PropertyItems
 
-                        'loop through the exif data for location tags
-                        Dim oProperty As PropertyItem
-                        Dim strLatitudeRef As String = String.Empty
-                        Dim strLongitudeRef As String = String.Empty
-                        Dim dLat As Double = 0
-                        Dim dLong As Double = 0
-                        Dim dDiv As Double = 0
-                        For Each oProperty In AllExifData
-                            Dim encode As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
-                            Select Case oProperty.Id
-                                Case &H1 '1
-                                    strLatitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
-                                Case &H2 '2
-                                    dLat = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
-                                    dLat += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
-                                    dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
-                                    dLat += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
-                                    hdnLatitude.Value = FormatNumber(dLat, 7)
-                                Case &H3 '3
-                                    strLongitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
-                                Case &H4 '4
-                                    dLong = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
-                                    dLong += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
-                                    dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
-                                    dLong += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
-                                    hdnLongitude.Value = FormatNumber(dLong, 7)
-                            End Select
-                        Next
-                        bitmap1.Dispose()
-                        stream.Dispose()
+                                'loop through the exif data for location tags
+                                Dim oProperty As PropertyItem
+                                Dim strLatitudeRef As String = String.Empty
+                                Dim strLongitudeRef As String = String.Empty
+                                Dim dLat As Double = 0
+                                Dim dLong As Double = 0
+                                Dim dDiv As Double = 0
+                                For Each oProperty In AllExifData
+                                    Dim encode As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding()
+                                    Select Case oProperty.Id
+                                        Case &H1 '1
+                                            strLatitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
+                                        Case &H2 '2
+                                            dLat = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
+                                            dLat += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
+                                            dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
+                                            dLat += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
+                                            hdnLatitude.Value = FormatNumber(dLat, 7)
+                                        Case &H3 '3
+                                            strLongitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
+                                        Case &H4 '4
+                                            dLong = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
+                                            dLong += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
+                                            dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
+                                            dLong += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
+                                            hdnLongitude.Value = FormatNumber(dLong, 7)
+                                    End Select
+                                Next
 
-                        If IsNumeric(hdnLongitude.Value) And IsNumeric(hdnLatitude.Value) Then
-                            lblMsg.Text = hdnLatitude.Value & strLatitudeRef & ", " & hdnLongitude.Value & strLongitudeRef & "<br />"
-                            If strLatitudeRef.ToUpper = "S" Then
-                                hdnLatitude.Value = CStr(0 - CDbl(hdnLatitude.Value))
-                            End If
-                            If strLongitudeRef.ToUpper = "W" Then
-                                hdnLongitude.Value = CStr(0 - CDbl(hdnLongitude.Value))
-                            End If
-                        Else
-                            lblMsg.Text = "Cannot find location information in attachment!"
-                        End If
+                                If IsNumeric(hdnLongitude.Value) And IsNumeric(hdnLatitude.Value) Then
+                                    lblMsg.Text = hdnLatitude.Value & Server.HtmlEncode(strLatitudeRef) & ", " & hdnLongitude.Value & Server.HtmlEncode(strLongitudeRef) & "<br />"
+                                    If strLatitudeRef.ToUpper = "S" Then
+                                        hdnLatitude.Value = CStr(0 - CDbl(hdnLatitude.Value))
+                                    End If
+                                    If strLongitudeRef.ToUpper = "W" Then
+                                        hdnLongitude.Value = CStr(0 - CDbl(hdnLongitude.Value))
+                                    End If
+                                Else
+                                    lblMsg.Text = "Cannot find location information in attachment!"
+                                End If
+                            End Using
+                        End Using
+                    Else
+                        lblMsg.Text = "Unsupported file type!"
                     End If
-                Else
-                    lblMsg.Text = "Unsupported file type!"
                 End If
             End If
             myReader.Close()
@@ -162,6 +162,8 @@ Partial Public Class getgeolocation : Inherits System.Web.UI.Page
                 lblMsg.Text = ex.Source & "<br />" & ex.Message
                 lblMsg.Text &= "<br />" & ex.StackTrace
             End If
+        Finally
+            If myReader IsNot Nothing Then myReader.Close()
         End Try
     End Sub
 End Class
