@@ -120,30 +120,33 @@ Public Class getstream
                                 Case 3
                             End Select
                             Dim drRecord As SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
-                            ' Only the first matching row is sent. With no row the response stays
-                            ' empty.
-                            If drRecord.Read Then
-                                If Not IsDBNull(drRecord.Item("FileName")) Then strFilename = drRecord.Item("FileName")
-                                If Not IsDBNull(drRecord.Item("FileSize")) Then intSize = drRecord.Item("FileSize")
-                                Dim contentLength As Integer = intSize
-                                ' The buffer is sized from the stored FileSize, not from the blob.
-                                ' A size of 0 or null gives an upper bound of -1, an empty array,
-                                ' so GetBytes copies nothing. A FileSize of 2048 gives indices 0
-                                ' to 2047.
-                                Dim imageBytes(Math.Max(contentLength, 0) - 1) As Byte
-                                drRecord.GetBytes(drRecord.GetOrdinal("FileObject"), 0, imageBytes, 0, imageBytes.Length)
-                                ' An unknown or missing extension gives an empty content type.
-                                strMimeType = SetContentType(strFilename)
-                                ' Clear drops buffered page output so the body holds only the file
-                                ' bytes. With Buffer False they are sent as written.
-                                Response.Clear()
-                                Response.Buffer = False
-                                Response.ContentType = strMimeType
-                                Response.AddHeader("Content-Disposition", "filename=" & strFilename)
-                                Response.BinaryWrite(imageBytes)
+                            Try
+                                ' Only the first matching row is sent. With no row the response stays
+                                ' empty.
+                                If drRecord.Read Then
+                                    If Not IsDBNull(drRecord.Item("FileName")) Then strFilename = drRecord.Item("FileName")
+                                    If Not IsDBNull(drRecord.Item("FileSize")) Then intSize = drRecord.Item("FileSize")
+                                    Dim contentLength As Integer = intSize
+                                    ' The buffer is sized from the stored FileSize, not from the blob.
+                                    ' A size of 0 or null gives an upper bound of -1, an empty array,
+                                    ' so GetBytes copies nothing. A FileSize of 2048 gives indices 0
+                                    ' to 2047.
+                                    Dim imageBytes(Math.Max(contentLength, 0) - 1) As Byte
+                                    drRecord.GetBytes(drRecord.GetOrdinal("FileObject"), 0, imageBytes, 0, imageBytes.Length)
+                                    ' An unknown or missing extension gives an empty content type.
+                                    strMimeType = SetContentType(strFilename)
+                                    ' Clear drops buffered page output so the body holds only the file
+                                    ' bytes. With Buffer False they are sent as written.
+                                    Response.Clear()
+                                    Response.Buffer = False
+                                    Response.ContentType = strMimeType
+                                    Response.AddHeader("Content-Disposition", "filename=" & strFilename)
+                                    Response.BinaryWrite(imageBytes)
 
-                            End If
-                            drRecord.Close()
+                                End If
+                            Finally
+                                drRecord.Close()
+                            End Try
                             drRecord = Nothing
                             db = Nothing
                         End If
