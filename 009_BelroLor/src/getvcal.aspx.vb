@@ -83,6 +83,7 @@ Public Class getvcal
                         Case 3
                             ' Global Library - no call required
                     End Select
+                    Dim drRecord As SqlDataReader = Nothing
                     Try
                         If blnValidCheck Then
                             Dim db As SqlDatabase = New SqlDatabase(strConnect)
@@ -101,7 +102,7 @@ Public Class getvcal
                                 Case 3
                                     ' Global Library - no call required.
                             End Select
-                            Dim drRecord As SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
+                            drRecord = db.ExecuteReader(CommandType.Text, strSQL)
                             ' Null columns keep their defaults: empty text, priority 1, and the
                             ' zero Date value for both times.
                             If drRecord.Read Then
@@ -120,10 +121,10 @@ Public Class getvcal
                                 ' written as the date followed by T143005.
                                 strVcal = strVcal & "DTSTART:" & Format(dtStart, "yyyyMMddTHHmmss") + vbCrLf
                                 strVcal = strVcal & "DTEND:" & Format(dtDue, "yyyyMMddTHHmmss") + vbCrLf
-                                ' Values are inserted as read, with no further encoding.
-                                strVcal = strVcal & "SUMMARY;ENCODING=QUOTED-PRINTABLE:" + strSummary + vbCrLf
-                                strVcal = strVcal & "DESCRIPTION;ENCODING=QUOTED-PRINTABLE:" + strDescription + vbCrLf
-                                strVcal = strVcal & "LOCATION;ENCODING=QUOTED-PRINTABLE:" + strLocation + vbCrLf
+                                ' Values are quoted-printable encoded as the property declares.
+                                strVcal = strVcal & "SUMMARY;ENCODING=QUOTED-PRINTABLE:" + QuotedPrintable(strSummary) + vbCrLf
+                                strVcal = strVcal & "DESCRIPTION;ENCODING=QUOTED-PRINTABLE:" + QuotedPrintable(strDescription) + vbCrLf
+                                strVcal = strVcal & "LOCATION;ENCODING=QUOTED-PRINTABLE:" + QuotedPrintable(strLocation) + vbCrLf
                                 strVcal = strVcal & "PRIORITY:" & intPriority.ToString + vbCrLf
                                 strVcal = strVcal & "END:VEVENT" + vbCrLf
                                 strVcal = strVcal & "END:VCALENDAR"
@@ -146,6 +147,7 @@ Public Class getvcal
                             db = Nothing
                         End If
                     Catch ex As Exception
+                        If drRecord IsNot Nothing Then drRecord.Close()
                         Server.Transfer("~/SystemError.aspx")
                     End Try
                 End If
@@ -188,6 +190,20 @@ Public Class getvcal
         HTMLToPlainText = Regex.Replace(HTMLToPlainText, strGT, strRightAngle, RegexOptions.IgnoreCase)
         HTMLToPlainText = Regex.Replace(HTMLToPlainText, strLT, strLeftAngle, RegexOptions.IgnoreCase)
         Return HTMLToPlainText
+    End Function
+
+    Private Function QuotedPrintable(ByVal strIn As String) As String
+        Dim sb As New System.Text.StringBuilder
+        Dim bytes As Byte() = System.Text.Encoding.Default.GetBytes(strIn)
+        For i As Integer = 0 To bytes.Length - 1
+            Dim b As Byte = bytes(i)
+            If (b >= 33 AndAlso b <= 126 AndAlso b <> 61) OrElse (b = 32 AndAlso i < bytes.Length - 1) Then
+                sb.Append(Chr(b))
+            Else
+                sb.Append("=" & b.ToString("X2"))
+            End If
+        Next
+        Return sb.ToString
     End Function
 
 End Class
