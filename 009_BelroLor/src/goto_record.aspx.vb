@@ -61,32 +61,36 @@ Public Class goto_record
         db.AddInParameter(oCommand, "@RecordID", DbType.String, Me.hdnRecordID.Value)
 
         oData = CType(db.ExecuteReader(oCommand), SqlClient.SqlDataReader)
+        Try
 
-        While oData.Read()
-            intRecordCount += 1
-            Me.lblRecordNo.Text = Me.hdnRecordID.Value
-            Me.hdnRecordTypeID.Value = CInt(oData("RecordTypeID")).ToString
-            Select Case CInt(oData("RecordTypeID"))
+            While oData.Read()
+                intRecordCount += 1
+                Me.lblRecordNo.Text = Me.hdnRecordID.Value
+                Me.hdnRecordTypeID.Value = CInt(oData("RecordTypeID")).ToString
+                Select Case CInt(oData("RecordTypeID"))
 
-                Case 1
-                    Me.ltrGotoCall.Visible = True
-                    Me.ltrGotoCall.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 1);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel1")) & "<br /><br /></span>"
+                    Case 1
+                        Me.ltrGotoCall.Visible = True
+                        Me.ltrGotoCall.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 1);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel1")) & "<br /><br /></span>"
 
-                Case 4
-                    Me.ltrGotoProblem.Visible = True
-                    Me.ltrGotoProblem.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 4);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel33")) & "<br /><br /></span>"
+                    Case 4
+                        Me.ltrGotoProblem.Visible = True
+                        Me.ltrGotoProblem.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 4);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel33")) & "<br /><br /></span>"
 
-                Case 8
-                    Me.ltrGotoRFC.Visible = True
-                    Me.ltrGotoRFC.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 8);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel41")) & "<br /><br /></span>"
+                    Case 8
+                        Me.ltrGotoRFC.Visible = True
+                        Me.ltrGotoRFC.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 8);"">Goto " & CStr(oGlobalSettings.SysLabels.Item("SysLabel41")) & "<br /><br /></span>"
 
 
-                Case 99
-                    Me.ltrGotoTask.Visible = True
-                    Me.ltrGotoTask.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 99);"">Goto Task<br /><br /></span>"
-            End Select
+                    Case 99
+                        Me.ltrGotoTask.Visible = True
+                        Me.ltrGotoTask.Text = "<span class=""bold1"" onclick=""cmdGotoRecord(" & hdnRecordID.Value & ", 99);"">Goto Task<br /><br /></span>"
+                End Select
 
-        End While
+            End While
+        Finally
+            oData.Close()
+        End Try
 
     End Sub
 
