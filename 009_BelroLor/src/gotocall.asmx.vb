@@ -118,7 +118,7 @@ Public Class GotoCall
                     "<uservalid>" & strUserValid.ToLower & "</uservalid>" & _
                     "<fmode>" & intFMode.ToString & "</fmode>" & _
                     "<calllocked>" & intCallLocked.ToString & "</calllocked>" & _
-                    "<lockedby>" & strLockedBy & "</lockedby>" & _
+                    "<lockedby>" & System.Security.SecurityElement.Escape(strLockedBy) & "</lockedby>" & _
                     "</calldata></checkcall>"
 
         objXMLDoc.LoadXml(strPayLoad)
