@@ -53,7 +53,7 @@ Public Class gotochangerequest
                 intChangeRequestLocked = 0
             End If
             If Not IsDBNull(dtrChangeRequest("LockedBy")) Then
-                strLockedBy = CType(dtrChangeRequest("LockedBy"), String)
+                strLockedBy = System.Security.SecurityElement.Escape(CType(dtrChangeRequest("LockedBy"), String))
             End If
         Else
             strChangeRequestValid = "False"
