@@ -81,7 +81,7 @@ Public Class gotoproblem
         dtrProblem = Nothing
         db = Nothing
 
-        strPayLoad = "<checkproblem><problemdata><problemid>" & intProblemID.ToString & "</problemid><problemstatusid>" & intProblemStatusID.ToString & "</problemstatusid><problemvalid>" & strProblemValid.ToLower & "</problemvalid><uservalid>" & strUserValid.ToLower & "</uservalid><fmode>" & intFMode.ToString & "</fmode><problemlocked>" & intProblemLocked.ToString & "</problemlocked><lockedby>" & strLockedBy & "</lockedby></problemdata></checkproblem>"
+        strPayLoad = "<checkproblem><problemdata><problemid>" & intProblemID.ToString & "</problemid><problemstatusid>" & intProblemStatusID.ToString & "</problemstatusid><problemvalid>" & strProblemValid.ToLower & "</problemvalid><uservalid>" & strUserValid.ToLower & "</uservalid><fmode>" & intFMode.ToString & "</fmode><problemlocked>" & intProblemLocked.ToString & "</problemlocked><lockedby>" & System.Security.SecurityElement.Escape(strLockedBy) & "</lockedby></problemdata></checkproblem>"
 
         objXmlDoc.LoadXml(strPayLoad)
         Return objXmlDoc
