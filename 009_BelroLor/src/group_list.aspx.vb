@@ -111,9 +111,11 @@ Public Class group_list
             Else
                 strGroupName = ""
             End If
-            strGroupNameJS      = Replace(strGroupName, "'", "\'")
+            strGroupNameJS      = Replace(Replace(strGroupName, "\", "\\"), "'", "\'")
+            strGroupNameJS      = Replace(Replace(strGroupNameJS, vbCr, "\r"), vbLf, "\n")
+            strGroupNameJS      = Replace(Replace(strGroupNameJS, ChrW(&H2028), "\u2028"), ChrW(&H2029), "\u2029")
 
-            dglabel.Text = strGroupName
+            dglabel.Text = Server.HtmlEncode(strGroupName)
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & _
                     intGroupID.ToString & "', '" & _
