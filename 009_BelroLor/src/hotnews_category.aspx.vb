@@ -22,8 +22,8 @@ Partial Public Class hotnews_category
     Dim oSecurityCheck As New SecurityCheck
 
     ''' <summary>
-    ''' Stored option codes for the Twitter subject and body. Only GetCategoryDetails changes these;
-    ''' on every other request they stay 0, so the dropdowns show option 0.
+    ''' Stored option codes for the Twitter subject and body. GetCategoryDetails fills these on a first
+    ''' load, and a save copies in the posted choices; otherwise they stay 0, so the dropdowns show option 0.
     ''' </summary>
     Dim intTwitterSubject As Integer = 0
     Dim intTwitterBody As Integer = 0
@@ -68,6 +68,11 @@ Partial Public Class hotnews_category
             ' this is a postback from the same page, so save the category details.           
 
             SetCategoryDetails()
+
+            intTwitterSubject = CInt(lstTwitterSubject.Value)
+            intTwitterBody = CInt(lstTwitterBody.Value)
+            intFacebookSubject = CInt(lstFacebookSubject.Value)
+            intFacebookBody = CInt(lstFacebookBody.Value)
 
         End If
 
