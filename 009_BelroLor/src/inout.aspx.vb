@@ -540,6 +540,9 @@ Public Class inout
                         If oNewCall.DueDate <> oOldCall.DueDate Then
                             strUpdateMessage = "Due Date updated from " & oOldCall.DueDate.ToString & " to " & oNewCall.DueDate.ToString
                             intActionCount = oAction.Update_AuditLog(intCallID, 0, intSiteID, 5, intReqUserID, strUpdateMessage, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        Else
+                            strUpdateMessage = "Due Date confirmed as " & oNewCall.DueDate.ToString
+                            intActionCount = oAction.Update_AuditLog(intCallID, 0, intSiteID, 5, intReqUserID, strUpdateMessage, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                         End If
                     End If
                     If Not oNewCall.EstSolDate = Nothing Then
@@ -774,7 +777,7 @@ Public Class inout
         Dim intStartMin As Integer = -1
         Dim intEndHour As Integer = -1
         Dim intEndMin As Integer = -1
-        Dim blnOnlyWeekdays As Boolean = Nothing
+        Dim blnOnlyWeekdays As Boolean = True
         Dim intDurationMins As Integer = -1
 
         Dim db As SqlDatabase = New SqlDatabase(strConnectionString)
@@ -814,7 +817,7 @@ Public Class inout
             NewDay = Weekday(DefaultDate)
             If SLA > 0 Then
                 StartCountAt = 0
-                If NewDay >= 2 And NewDay <= 6 Then
+                If (Not blnOnlyWeekdays) Or (NewDay >= 2 And NewDay <= 6) Then
                     DateHours = Hour(DefaultDate)
                     DateMins = Minute(DefaultDate)
                     DatePeriod = 0
@@ -838,7 +841,7 @@ Public Class inout
                     strDueDate = Year(DefaultDate) & "-" & Month(DefaultDate).ToString("00") & "-" & Day(DefaultDate).ToString("00") & " " & MinsToTime(dMyNewTime, intRegion)
                 End If
 
-                If RunningMins > 0 Then
+                If RunningMins > 0 AndAlso numMins > 0 Then
                     found = False
                     DayCount = 0
                     Do
@@ -847,7 +850,7 @@ Public Class inout
                         If NewDay = 8 Then
                             NewDay = 1
                         End If
-                        If (NewDay >= 2 And NewDay <= 6) Then
+                        If (Not blnOnlyWeekdays) Or (NewDay >= 2 And NewDay <= 6) Then
                             RunningMins -= numMins
                             If RunningMins <= 0 Then
                                 RunningMins += numMins
@@ -858,6 +861,8 @@ Public Class inout
                     Dim dMyNewTime As Integer = (StartTime + RunningMins)
                     NewDefaultDate = DateAdd("d", DayCount, DefaultDate)
                     strDueDate = Year(NewDefaultDate) & "-" & Month(NewDefaultDate).ToString("00") & "-" & Day(NewDefaultDate).ToString("00") & " " & MinsToTime(dMyNewTime, intRegion)
+                ElseIf RunningMins > 0 Then
+                    strDueDate = DefaultDate.AddMinutes(SLA).ToString("yyyy-MM-dd HH:mm:ss")
                 End If
             End If
         End If
