@@ -156,7 +156,6 @@ Partial Class inout_settings
             'No saved records in settings of call template names
             strSQL = "SELECT TemplateID, TemplateName FROM tbl_CallTemplates ORDER BY TemplateName "
         End If
-        Dim oData As SqlDataReader = db.ExecuteReader(CommandType.Text, strSQL)
         Dim oDataSet As DataSet = New DataSet
         oDataSet = db.ExecuteDataSet(CommandType.Text, strSQL)
         lstTemplateName.DataSource = oDataSet.Tables(0).DefaultView
@@ -174,6 +173,9 @@ Partial Class inout_settings
         Dim intTemplateID As Integer = 0
         intTemplateID = lstTemplateName.SelectedValue
         intTemplateType = lstTemplateType.Value
+        If intTemplateID = 0 Then
+            Exit Sub
+        End If
 
         Dim oXMLOverallConfig As System.Xml.XmlDocument = New System.Xml.XmlDocument
         oXMLOverallConfig.Load(Server.MapPath("inout_settings.xml"))
