@@ -80,6 +80,9 @@ Public Class ixvadorAssets_service
         strNodes = strNodes & "]"
         'JSON for links
         Dim j As Integer = 0
+        If mylist.Count = 0 Then
+            Return (strModel & strNodes & "}")
+        End If
         ' This first link, from the requested asset to the bar, is opened here. If no other item
         ' links, it is thrown away with the rest of linkDataArray at the end.
         strLinks = strLinks & ",  ""linkDataArray"": [" & _
@@ -133,8 +136,7 @@ Public Class ixvadorAssets_service
         End If
         strNodes = strNodes & "]"
         Dim j As Integer = 0
-        strLinks = strLinks & System.Environment.NewLine & ", ""linkDataArray"": [" & System.Environment.NewLine & _
-        "{""from"":""" & mylist(0).ID & """, ""to"":""1""}," & System.Environment.NewLine
+        strLinks = strLinks & System.Environment.NewLine & ", ""linkDataArray"": [" & System.Environment.NewLine
         ' Starts at 0, so every server and PC, the first included, gets a link to the bar node
         ' with key "1".
         For k = 0 To mylist.Count - 1
@@ -182,143 +184,144 @@ Public Class ixvadorAssets_service
                     "ON vAssetStatus.AssetStatusID = tbl_ixvadorAssets.AssetStatusID " & _
                     " INNER JOIN tbl_IxvadorAssets_Agent_Software_Inventory vAssetSoftware ON vAssetSoftware.ClientID = tbl_ixvadorAssets.AssetID " & _
                     " WHERE vAssetSoftware.AssetID = " & AssetID.ToString
-        Dim dr As SqlDataReader = CType(db.ExecuteReader(CommandType.Text, strQuery), SqlDataReader)
-        Dim asset As GOJSAssetDetails
-        Dim AssetDisplayID As String = ""
-        Dim AssetPID As Integer = 0
-        Dim AssetType As String = ""
-        Dim SystemRoles As String = ""
-        Dim strModel As String = ""
-        Dim strIconFile As String = ""
-        Dim IsDC As Boolean = False
-        Dim AssetComponentsCount As Integer = 0
-        Dim RecordCount = 0
-        Dim isComputer As Boolean = False
+        Using dr As SqlDataReader = CType(db.ExecuteReader(CommandType.Text, strQuery), SqlDataReader)
+            Dim asset As GOJSAssetDetails
+            Dim AssetDisplayID As String = ""
+            Dim AssetPID As Integer = 0
+            Dim AssetType As String = ""
+            Dim SystemRoles As String = ""
+            Dim strModel As String = ""
+            Dim strIconFile As String = ""
+            Dim IsDC As Boolean = False
+            Dim AssetComponentsCount As Integer = 0
+            Dim RecordCount = 0
+            Dim isComputer As Boolean = False
 
-        While dr.Read
-            RecordCount = RecordCount + 1
-            ' Label falls back to the numeric AssetID when column 1 is null or empty, converted to
-            ' a string implicitly.
-            If Not (IsDBNull(dr(1))) Then
-                strModel = dr.GetString(1)
-                If strModel = "" Then
+            While dr.Read
+                RecordCount = RecordCount + 1
+                ' Label falls back to the numeric AssetID when column 1 is null or empty, converted to
+                ' a string implicitly.
+                If Not (IsDBNull(dr(1))) Then
+                    strModel = dr.GetString(1)
+                    If strModel = "" Then
+                        strModel = dr.GetInt32(0)
+                    End If
+                Else
                     strModel = dr.GetInt32(0)
                 End If
-            Else
-                strModel = dr.GetInt32(0)
-            End If
-            If Not (IsDBNull(dr(4))) Then
-                AssetDisplayID = dr.GetString(4)
-            Else
-                AssetDisplayID = ""
-            End If
-            If Not (IsDBNull(dr(5))) Then
-                AssetType = dr.GetString(5)
-            Else
-                AssetType = ""
-            End If
-
-            If Not (IsDBNull(dr(6))) Then
-                SystemRoles = dr.GetString(6)
-            Else
-                SystemRoles = ""
-            End If
-
-
-            ' Column 7 of this query is vAssetTypes.AssetTypeID. Only the first row's value
-            ' decides whether the hardware components are loaded below.
-            If Not (IsDBNull(dr(7))) Then
-                AssetPID = dr.GetInt32(7)
-            Else
-                AssetPID = 0
-            End If
-            If Not (IsDBNull(dr(8))) Then
-                strIconFile = dr.GetString(8)
-            Else
-                strIconFile = "unknown.png"
-            End If
-
-            asset = New GOJSAssetDetails()
-            asset.ID = dr.GetInt32(0)
-            asset.PID = dr.GetInt32(2)
-            asset.StatusID = dr.GetInt32(9)
-            asset.StatusText = dr.GetString(10)
-            asset.PCComponents = False
-            asset.IconFile = strIconFile
-            asset.ClickFunc = "cmdGotoAsset"
-            ' Primary and secondary are exclusive here. GetServersAndPCs can append both suffixes.
-            If InStr(AssetType, "Primary_Domain_Controller") > 0 Then
-                IsDC = True
-                strModel = strModel & vbLf & " (Primary Domain Controller)"
-                asset.Category = "Server"
-            ElseIf InStr(AssetType, "Secondary_Domain_Controller") > 0 Then
-                IsDC = True
-                strModel = strModel & vbLf & " (Secondar Domain Controller)"
-                asset.Category = "Server"
-            Else
-                IsDC = False
-                strModel = strModel
-                ' This Laptop check must come before the VM suffix is appended, because after that
-                ' the category no longer equals "Laptop".
-                asset.Category = GetCategory(dr.GetString(3), AssetDisplayID)
-                If asset.Category = "Laptop" Then
-                    asset.IconFile = "laptop.png"
-                End If
-            End If
-
-            'Change Icon for VM
-            If InStr(SystemRoles, "Virtual Machine") > 0 Then
-                If asset.Category = "Server" Then
-                    asset.IconFile = "vm_server.png"
+                If Not (IsDBNull(dr(4))) Then
+                    AssetDisplayID = dr.GetString(4)
                 Else
-                    asset.IconFile = "vm_pc.png"
+                    AssetDisplayID = ""
                 End If
-                ' The " (Virtual)" suffix keeps "Server" inside the text, so InStr-based checks
-                ' elsewhere still treat a virtual server as a server.
-                asset.Category = asset.Category & " (Virtual)"
+                If Not (IsDBNull(dr(5))) Then
+                    AssetType = dr.GetString(5)
+                Else
+                    AssetType = ""
+                End If
+
+                If Not (IsDBNull(dr(6))) Then
+                    SystemRoles = dr.GetString(6)
+                Else
+                    SystemRoles = ""
+                End If
+
+
+                ' Column 7 of this query is vAssetTypes.AssetTypeID. Only the requested asset's row
+                ' decides whether the hardware components are loaded below.
+                If Not (IsDBNull(dr(7))) Then
+                    AssetPID = dr.GetInt32(7)
+                Else
+                    AssetPID = 0
+                End If
+                If Not (IsDBNull(dr(8))) Then
+                    strIconFile = dr.GetString(8)
+                Else
+                    strIconFile = "unknown.png"
+                End If
+
+                asset = New GOJSAssetDetails()
+                asset.ID = dr.GetInt32(0)
+                asset.PID = dr.GetInt32(2)
+                asset.StatusID = dr.GetInt32(9)
+                asset.StatusText = dr.GetString(10)
+                asset.PCComponents = False
+                asset.IconFile = strIconFile
+                asset.ClickFunc = "cmdGotoAsset"
+                ' Primary and secondary are exclusive here. GetServersAndPCs can append both suffixes.
+                If InStr(AssetType, "Primary_Domain_Controller") > 0 Then
+                    IsDC = True
+                    strModel = strModel & vbLf & " (Primary Domain Controller)"
+                    asset.Category = "Server"
+                ElseIf InStr(AssetType, "Secondary_Domain_Controller") > 0 Then
+                    IsDC = True
+                    strModel = strModel & vbLf & " (Secondar Domain Controller)"
+                    asset.Category = "Server"
+                Else
+                    IsDC = False
+                    strModel = strModel
+                    ' This Laptop check must come before the VM suffix is appended, because after that
+                    ' the category no longer equals "Laptop".
+                    asset.Category = GetCategory(dr.GetString(3), AssetDisplayID)
+                    If asset.Category = "Laptop" Then
+                        asset.IconFile = "laptop.png"
+                    End If
+                End If
+
+                'Change Icon for VM
+                If InStr(SystemRoles, "Virtual Machine") > 0 Then
+                    If asset.Category = "Server" Then
+                        asset.IconFile = "vm_server.png"
+                    Else
+                        asset.IconFile = "vm_pc.png"
+                    End If
+                    ' The " (Virtual)" suffix keeps "Server" inside the text, so InStr-based checks
+                    ' elsewhere still treat a virtual server as a server.
+                    asset.Category = asset.Category & " (Virtual)"
+                End If
+
+                asset.Name = strModel
+                asset.IsDomainController = IsDC
+                assets.Add(asset)
+                ' -32 is also one of the type IDs GetServersAndPCs treats as a server.
+                If asset.ID = AssetID AndAlso (AssetPID = -31 Or AssetPID = -32) Then
+                    isComputer = True
+                End If
+
+            End While
+            If isComputer Then
+                ' Appends component entries to assets, which is passed ByRef, and returns how many
+                ' were read, plus one for the Software node.
+                AssetComponentsCount = GetAssetComponents(AssetID, assets)
             End If
 
-            asset.Name = strModel
-            asset.IsDomainController = IsDC
-            assets.Add(asset)
-            ' -32 is also one of the type IDs GetServersAndPCs treats as a server.
-            If RecordCount = 1 AndAlso (AssetPID = -31 Or AssetPID = -32) Then
-                isComputer = True
+            'Put the asset in the first spot in the list at index 0
+            assetList = OrderAssetList(AssetID, assets)
+
+            ' Indexes 0..RecordCount-1 hold the database assets after ordering. For example, with
+            ' XLength 900 and 4 records, they land at x = 225, 450, 675 and 900.
+            For i As Integer = 0 To RecordCount - 1
+                If assetList(i).PCComponents = False Then
+                    assetList(i).loc = GetAssetChildLocation(i, RecordCount, assetList(i).IsDomainController)
+                End If
+            Next
+            For i As Integer = RecordCount To assetList.Count - 1
+                If assetList(i).PCComponents = True Then
+                    ' The divisor is one less than the component count, so the first component sits at
+                    ' x=0 and the last at XLength. For example, 10 components give a step of 100, at x
+                    ' = 0..900.
+                    assetList(i).loc = GetPCComponentsLocations(i - RecordCount, assetList.Count - RecordCount - 1)
+                End If
+            Next
+
+            dr.Close()
+            db = Nothing
+            If RecordCount > 1 Then
+                ' Only X moves: the requested asset is shifted to the bar's left end, and its Y of
+                ' -162 stays.
+                assetList(0).loc.XLoc = HBarStart
             End If
-
-        End While
-        If isComputer Then
-            ' Appends component entries to assets, which is passed ByRef, and returns how many
-            ' were read, plus one for the Software node.
-            AssetComponentsCount = GetAssetComponents(AssetID, assets)
-        End If
-
-        'Put the asset in the first spot in the list at index 0
-        assetList = OrderAssetList(AssetID, assets)
-
-        ' Indexes 0..RecordCount-1 hold the database assets after ordering. For example, with
-        ' XLength 900 and 4 records, they land at x = 225, 450, 675 and 900.
-        For i As Integer = 0 To RecordCount - 1
-            If assetList(i).PCComponents = False Then
-                assetList(i).loc = GetAssetChildLocation(i, RecordCount, assetList(i).IsDomainController)
-            End If
-        Next
-        For i As Integer = RecordCount To RecordCount + AssetComponentsCount - 1
-            If assetList(i).PCComponents = True Then
-                ' The divisor is one less than the component count, so the first component sits at
-                ' x=0 and the last at XLength. For example, 10 components give a step of 100, at x
-                ' = 0..900.
-                assetList(i).loc = GetPCComponentsLocations(i - RecordCount, AssetComponentsCount - 1)
-            End If
-        Next
-
-        dr.Close()
-        db = Nothing
-        If RecordCount > 1 Then
-            ' Only X moves: the requested asset is shifted to the bar's left end, and its Y of
-            ' -162 stays.
-            assetList(0).loc.XLoc = HBarStart
-        End If
+        End Using
         Return assetList
     End Function
 
@@ -609,7 +612,7 @@ Public Class ixvadorAssets_service
         ' Keeps at least 45 units per node. For example, a 900-wide client with 30 assets gives 30
         ' < 45, so XLength becomes 1350. The division is floating point and CType rounds to the
         ' nearest integer.
-        If CType(iClientWidth / assets.Count, Integer) < 45 Then
+        If assets.Count > 0 AndAlso CType(iClientWidth / assets.Count, Integer) < 45 Then
             XLength = assets.Count * 45
         Else
             XLength = iClientWidth
