@@ -94,6 +94,12 @@ Partial Public Class ixvadorContaxImport
             Dim intStart As Integer = InStrRev(strFileName, "\")
             strFileName = Mid(strFileName, intStart + 1, intL - intStart)
             strFileName = Path.GetFileName(strFileName)
+            Dim strExtension As String = Path.GetExtension(strFileName).ToLower()
+            If strExtension <> ".xls" AndAlso strExtension <> ".xlsx" Then
+                hdnSysMsg.Value = "Only Excel files (.xls, .xlsx) can be uploaded."
+                hdnExcelFilename.Value = ""
+                Return ""
+            End If
             If Not (System.IO.Directory.Exists(strUploadDirectory)) Then
 
                 '// Create a directory because it does not exist.
@@ -300,6 +306,7 @@ Partial Public Class ixvadorContaxImport
                 Next
             Next
         Catch objException As Exception
+            Throw
         End Try
 
         '// Set Destination fields.
