@@ -113,8 +113,8 @@ Public Class ixvadorContax_Search
         Dim blnEnabled As Boolean = False
         Dim xmlE As New Xml.XmlDocument
         Dim intNumColumns As Integer = 2
-        ' Any exception jumps to the empty Catch, so every later step, including the list
-        ' selections, is skipped without notice.
+        ' Any exception jumps to the Catch, so every later step, including the list
+        ' selections, is skipped and the error is written to the trace log.
         Try
 
             Dim strAppPath As String = Request.PhysicalApplicationPath
@@ -242,7 +242,7 @@ Public Class ixvadorContax_Search
             lstSearchMode.SelectedIndex = intSearchMode
             lstUsing.SelectedIndex = intSearchUsing
         Catch ex As Exception
-
+            System.Diagnostics.Trace.TraceError("Get_Settings: " & ex.ToString())
         End Try
 
     End Sub
