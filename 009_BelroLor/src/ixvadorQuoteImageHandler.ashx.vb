@@ -13,24 +13,31 @@ Public Class ixvadorQuoteImageHandler
 	Sub ProcessRequest(ByVal context As HttpContext) Implements IHttpHandler.ProcessRequest
 
 		Dim objConnect As SqlConnection = New SqlConnection(strConnect)
-		objConnect.Open()
+		Dim objReader As SqlDataReader = Nothing
+		Try
+			objConnect.Open()
 
-		strSQL = "SELECT ContentType, FileSize, FileObject " & _
-		 "FROM tbl_VCRMQuoteAttachments " & _
-		 "WHERE QuoteID = @QuoteID AND TypeID = @TypeID"
+			strSQL = "SELECT ContentType, FileSize, FileObject " & _
+			 "FROM tbl_VCRMQuoteAttachments " & _
+			 "WHERE QuoteID = @QuoteID AND TypeID = @TypeID"
 
-		Dim objCommand As SqlCommand = New SqlCommand(strSQL, objConnect)
-		objCommand.Parameters.Add("@TypeID", SqlDbType.Int).Value = context.Request.QueryString("TypeID")
-		objCommand.Parameters.Add("@QuoteID", SqlDbType.Int).Value = context.Request.QueryString("QuoteID")
-		objCommand.Prepare()
+			Dim objCommand As SqlCommand = New SqlCommand(strSQL, objConnect)
+			objCommand.Parameters.Add("@TypeID", SqlDbType.Int).Value = context.Request.QueryString("TypeID")
+			objCommand.Parameters.Add("@QuoteID", SqlDbType.Int).Value = context.Request.QueryString("QuoteID")
+			objCommand.Prepare()
 
-		Dim objReader As SqlDataReader = objCommand.ExecuteReader()
-		objReader.Read()
-		context.Response.ContentType = objReader.Item("ContentType").ToString()
-		context.Response.BinaryWrite(CType(objReader.Item("FileObject"), Byte()))
-		objReader.Close()
-		objConnect.Close()
-		objConnect.Dispose()
+			objReader = objCommand.ExecuteReader()
+			If objReader.Read() Then
+				context.Response.ContentType = objReader.Item("ContentType").ToString()
+				context.Response.BinaryWrite(CType(objReader.Item("FileObject"), Byte()))
+			Else
+				context.Response.StatusCode = 404
+			End If
+		Finally
+			If objReader IsNot Nothing Then objReader.Close()
+			objConnect.Close()
+			objConnect.Dispose()
+		End Try
 
 	End Sub
 
