@@ -293,10 +293,10 @@ Public Class ixvadorReportBuilder
                         If boolPrint = True Then
                             'Send entire PlaceHolder contents
                             Dim content As String = String.Empty
-                            Dim wRequest As System.Net.HttpWebRequest
+                            Dim wRequest As System.Net.WebRequest
 
                             ' Pull in the reporting.css for styling
-                            wRequest = DirectCast(System.Net.HttpWebRequest.Create(urlString & "/css/reporting.css"), System.Net.HttpWebRequest)
+                            wRequest = System.Net.WebRequest.Create(New Uri(Server.MapPath("../../css/reporting.css")))
                             wRequest.Credentials = System.Net.CredentialCache.DefaultCredentials
                             Dim cssString As String = String.Empty
                             Using wResponse As System.Net.WebResponse = wRequest.GetResponse()
@@ -417,7 +417,7 @@ Public Class ixvadorReportBuilder
 
             Dim intUserID As Integer = oDataRow("CreatedByID")
             Dim intReportID As Integer = oDataRow("ReportID")
-            Dim strReportName As String = oDataRow("ReportName")
+            Dim strReportName As String = HttpUtility.JavaScriptStringEncode(CStr(oDataRow("ReportName")))
 
             e.Row.Attributes("onclick") = "CmdRecordClick(this); CmdRowSelected(" & intReportID.ToString & ");"
             e.Row.Attributes("ondblclick") = "CmdEditRecord();"
@@ -446,7 +446,7 @@ Public Class ixvadorReportBuilder
 
                 imgTrash.Visible = False
 
-                If oSecurityCheck.UserID = intUserID Or intReportID > 0 Then
+                If oSecurityCheck.UserID = intUserID And intReportID > 0 Then
 
                     imgTrash.ImageUrl = "../../images/trash1.png"
                     imgTrash.ToolTip = "Delete Report"
@@ -491,6 +491,7 @@ Public Class ixvadorReportBuilder
             If intReportID > 0 Then
 
                 strSQL = "DELETE FROM tbl_ixvadorReports WHERE ReportID = " & intReportID.ToString
+                If Not oSecurityCheck.IsAdministrator Then strSQL = strSQL & " AND CreatedBy = " & oSecurityCheck.UserID
                 db = New SqlDatabase(strConnect)
                 db.ExecuteNonQuery(CommandType.Text, strSQL)
 
@@ -521,20 +522,18 @@ Public Class ixvadorReportBuilder
 
             strReportData = "<ReportData>" _
                 & "<TemplateID>" & TemplateID.ToString & "</TemplateID>" _
-                & "<ReportCategory>" & strReportCategory & "</ReportCategory>" _
-                & "<ReportChart>" & strReportChart & "</ReportChart>" _
+                & "<ReportCategory>" & System.Security.SecurityElement.Escape(strReportCategory) & "</ReportCategory>" _
+                & "<ReportChart>" & System.Security.SecurityElement.Escape(strReportChart) & "</ReportChart>" _
                 & "<ShowTop>" & intTop.ToString & "</ShowTop>" _
                 & "<ShowTable>" & CStr(cboxShowTable.Checked) & "</ShowTable>" _
                 & "<DateFilter>" _
-                & "<DateField>" & strDateField & "</DateField>" _
-                & "<StartDate>" & strStartDate & "</StartDate>" _
-                & "<EndDate>" & strEndDate & "</EndDate>" _
+                & "<DateField>" & System.Security.SecurityElement.Escape(strDateField) & "</DateField>" _
+                & "<StartDate>" & System.Security.SecurityElement.Escape(strStartDate) & "</StartDate>" _
+                & "<EndDate>" & System.Security.SecurityElement.Escape(strEndDate) & "</EndDate>" _
                 & "</DateFilter>" _
-                & "<Filters>" & strAppliedFilters & "</Filters>" _
-                & "<Fields>" & strReportFields & "</Fields>" _
+                & "<Filters>" & System.Security.SecurityElement.Escape(strAppliedFilters) & "</Filters>" _
+                & "<Fields>" & System.Security.SecurityElement.Escape(strReportFields) & "</Fields>" _
                 & "</ReportData>"
-
-            strReportData = Replace(strReportData, "&", "&amp;")
 
             Dim db As New SqlDatabase(strConnect)
             Dim cmdSave As New SqlCommand()
@@ -1124,7 +1123,7 @@ Public Class ixvadorReportBuilder
         ElseIf inputString.Contains("+") Then
             partThree = inputString.Split("+")
             partOne = partThree(0).Trim
-            partTwo = CInt(partThree(1).Trim)
+            partTwo = -CInt(partThree(1).Trim)
         Else
             partOne = inputString
             partTwo = 0
@@ -1187,7 +1186,7 @@ Public Class ixvadorReportBuilder
                         If position = 0 Then
                             tempDate = CDate(DateAndTime.Now.Year.ToString & strDelimiter & startMonth.ToString & strDelimiter & startDay.ToString)
                         Else
-                            tempDate = CDate(DateAndTime.Now.AddYears(1).Year.ToString & strDelimiter & endMonth.ToString & strDelimiter & endDay.ToString)
+                            tempDate = CDate(DateAndTime.Now.AddYears(If(endMonth < startMonth Or (endMonth = startMonth And endDay < startDay), 1, 0)).Year.ToString & strDelimiter & endMonth.ToString & strDelimiter & endDay.ToString)
                         End If
                     Else
                         If DateAndTime.Now.Month = startMonth And DateAndTime.Now.Day <= endDay Then
