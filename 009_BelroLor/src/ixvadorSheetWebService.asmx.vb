@@ -23,7 +23,7 @@ Public Class ixvadorSheetWebService
         Try
             strResult = AlreRen.belroLor.Library.ixvadorSheetXMLHelperMethods.OWCGetSheetXML(RecordID, RecordTypeID, OrganizationID, ContactID, SheetID, InstanceID)
         Catch ex As Exception
-            Return ex.Message
+            Throw New SoapException("Unable to load the sheet.", SoapException.ServerFaultCode)
         End Try
 
         Return strResult
@@ -47,7 +47,7 @@ Public Class ixvadorSheetWebService
         Try
             strResult = AlreRen.belroLor.Library.ixvadorSheetXMLHelperMethods.OWCSaveSheetXML(UserID, RecordID, RecordTypeID, OrganizationID, ContactID, SheetID, InstanceID, SheetName, XMLData)
         Catch ex As Exception
-            Return ex.Message
+            Return "Unable to save the sheet."
         End Try
 
         Return strResult
