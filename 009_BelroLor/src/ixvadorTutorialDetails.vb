@@ -363,14 +363,17 @@ Public Class ixvadorTutorialDetails
             ' When the tutorial has no slides left there is nothing to renumber, so the UPDATE
             ' is skipped.
             If intNumRecords > 0 Then
-                ' The offset is the slide count minus the highest order, and it is added to
-                ' every row ordered above the new count. For example, with 4 slides left and a
-                ' highest order of 5, the offset is -1 and the slide at order 5 moves to 4.
-                ' When the highest order equals the count, the offset is 0 and no row changes.
+                ' The remaining slides are renumbered 1 to the slide count, keeping their
+                ' current order. For example, orders 1, 2, 4 and 5 left after deleting order 3
+                ' become 1, 2, 3 and 4. When the orders already run 1 to the count, no value changes.
                 intOrderOffset = intNumRecords - intLastDetailOrder
-                strSQL = "UPDATE tbl_ixvadorTutorialSlides SET tbl_ixvadorTutorialSlides.SlideOrder = tbl_ixvadorTutorialSlides.SlideOrder + " & intOrderOffset.ToString & " " &
-                    "WHERE TutorialID = " & intTutorialID.ToString & " AND SlideOrder > " & intNumRecords.ToString
-                sqlDB.ExecuteNonQuery(CommandType.Text, strSQL)
+                strSQL = "UPDATE tbl_ixvadorTutorialSlides SET SlideOrder = (SELECT COUNT(*) FROM tbl_ixvadorTutorialSlides S2 " &
+                    "WHERE S2.TutorialID = tbl_ixvadorTutorialSlides.TutorialID AND (S2.SlideOrder < tbl_ixvadorTutorialSlides.SlideOrder " &
+                    "OR (S2.SlideOrder = tbl_ixvadorTutorialSlides.SlideOrder AND S2.SlideID <= tbl_ixvadorTutorialSlides.SlideID))) " &
+                    "WHERE TutorialID = @TutorialID"
+                Dim sqlCmd As DbCommand = sqlDB.GetSqlStringCommand(strSQL)
+                sqlDB.AddInParameter(sqlCmd, "@TutorialID", DbType.Int32, intTutorialID)
+                sqlDB.ExecuteNonQuery(sqlCmd)
             End If
 
             sqlDB = Nothing
