@@ -93,11 +93,12 @@ Partial Public Class kb_getattachment
 
                 Call Load_FileTypes(objFTDataSet)
 
+                Dim objDR As SqlClient.SqlDataReader = Nothing
                 Try
                     Dim db As New SqlDatabase(strConnect)
                     'First, get the filename and the filesize.
                     strSQL = "Select FileName, FileSize, FileObject From tbl_kbarticlesattach Where ArticleID=" + intArticleID.ToString + " AND SeqNum=" + intSeqNum.ToString
-                    Dim objDR As SqlClient.SqlDataReader = CType(db.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
+                    objDR = CType(db.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
                     If (objDR.Read()) Then
                         If (Not IsDBNull(objDR("FileName"))) Then
                             strFileName = CStr(objDR("FileName"))
@@ -113,9 +114,9 @@ Partial Public Class kb_getattachment
                         Response.ContentType = strContentType  'Set the content type on the response stream.
 
                         If (blnSendAsAttachment) Then
-                            Response.AddHeader("Content-Disposition", "attachment;filename=" + strFileName)
+                            Response.AddHeader("Content-Disposition", "attachment;filename=""" + strFileName + """")
                         Else
-                            Response.AddHeader("Content-Disposition", "filename=" + strFileName)
+                            Response.AddHeader("Content-Disposition", "filename=""" + strFileName + """")
                         End If
                         Response.BinaryWrite(bytFileData)
                     End If
@@ -123,6 +124,10 @@ Partial Public Class kb_getattachment
                     objDR = Nothing
                 Catch exAny As Exception
                     Server.Transfer("~/SystemError.aspx")
+                Finally
+                    If (objDR IsNot Nothing) Then
+                        objDR.Close()
+                    End If
                 End Try
             End If
         End If
