@@ -94,9 +94,12 @@ Partial Public Class kb_keysetssearch
 
         ' The key lists cascade. Level 2 is filtered by key1, and level 3 by key1 and key2.
         Set_KeyList(lngQueueID, 1, 0, 0, lngKey1)
+        If lstKey1.Items.FindByValue(lngKey1.ToString) Is Nothing Then lngKey1 = 0
 
         Set_KeyList(lngQueueID, 2, lngKey1, 0, lngKey2)
+        If lstKey2.Items.FindByValue(lngKey2.ToString) Is Nothing Then lngKey2 = 0
         Set_KeyList(lngQueueID, 3, lngKey1, lngKey2, lngKey3)
+        If lstKey3.Items.FindByValue(lngKey3.ToString) Is Nothing Then lngKey3 = 0
 
         ' A search needs both a queue and a primary key. The queue placeholder -1 and key
         ' placeholder 0 both fail this test.
