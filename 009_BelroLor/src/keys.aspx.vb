@@ -125,9 +125,9 @@ Public Class key_list
 				strKeyName = ""
 			End If
 
-			strKeyNameSafe = Replace(strKeyName, "'", "\'")
+			strKeyNameSafe = Replace(Replace(Replace(Replace(Replace(Replace(strKeyName, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n"), ChrW(&H2028), "\u2028"), ChrW(&H2029), "\u2029")
 
-			lblKeyName.Text = strKeyName
+			lblKeyName.Text = Server.HtmlEncode(strKeyName)
 
 			objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intKeyID.ToString & "', '" & strKeyNameSafe & "');"
 		End If
