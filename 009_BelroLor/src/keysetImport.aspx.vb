@@ -37,12 +37,14 @@ Public Class KeysetImport
 
             Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Setup new session and upload directory """ & strUploadDirectory & """")
         Else
+            Dim gUpload As System.Guid
+            If Not System.Guid.TryParse(hdnUpdateGUID.Value, gUpload) Then hdnUpdateGUID.Value = System.Guid.NewGuid.ToString
             strUploadDirectory = Server.MapPath("upload\" & hdnUpdateGUID.Value)
 
             If (IsNumeric(hdnPreview.Value) AndAlso CType(hdnPreview.Value, Integer) = 1) Then
-                Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Upload Excel File: " & _strMSExcelFilename)
-
                 _strMSExcelFilename = UploadExcel()
+
+                Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Upload Excel File: " & _strMSExcelFilename)
 
                 If (_strMSExcelFilename <> "") Then
                     Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Load Excel Sheet: " & _strMSExcelSheetName)
@@ -51,7 +53,7 @@ Public Class KeysetImport
                 End If
             End If
 
-            If (IsNumeric(hdnDoImport.Value) AndAlso CType(hdnDoImport.Value, Integer) = 1) Then
+            If (IsNumeric(hdnDoImport.Value) AndAlso CType(hdnDoImport.Value, Integer) = 1 AndAlso IsUploadedFile(hdnExcelFilename.Value)) Then
                 _strMSExcelFilename = hdnExcelFilename.Value
                 Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Start Importing...")
 
@@ -84,7 +86,11 @@ Public Class KeysetImport
 
             strFilename = strUploadDirectory & "\" & strFilename
 
-            file.SaveAs(strFilename)
+            If IsUploadedFile(strFilename) Then
+                file.SaveAs(strFilename)
+            Else
+                strFilename = ""
+            End If
         Else
             strFilename = ""
         End If
@@ -92,6 +98,13 @@ Public Class KeysetImport
         hdnExcelFilename.Value = strFilename
 
         Return strFilename
+    End Function
+    Private Function IsUploadedFile(ByVal strFile As String) As Boolean
+        Dim strPrefix As String = strUploadDirectory & "\"
+        If (strFile Is Nothing OrElse Not strFile.StartsWith(strPrefix, StringComparison.OrdinalIgnoreCase)) Then Return False
+        Dim strName As String = strFile.Substring(strPrefix.Length)
+        If (strName.IndexOfAny(New Char() {"\"c, "/"c, ":"c, ";"c, """"c}) <> -1) Then Return False
+        Return strName.EndsWith(".xls", StringComparison.OrdinalIgnoreCase) OrElse strName.EndsWith(".xlsx", StringComparison.OrdinalIgnoreCase)
     End Function
     Sub LoadExcel(ByVal strExcelFile As String, Optional ByVal initialise As Boolean = True)
         Dim da As System.Data.OleDb.OleDbConnection
@@ -280,6 +293,7 @@ Public Class KeysetImport
                     If (Not IsDBNull(objValue)) Then
                         If (Not IsNumeric(objValue)) Then
                             oQueueKeySetDetails.QueueID = GetQueueIDByName(CType(objValue, String))
+                            If (oQueueKeySetDetails.QueueID = 0) Then oQueueKeySetDetails.QueueID = -1
                         Else
                             oQueueKeySetDetails.QueueID = CType(objValue, Integer)
                         End If
@@ -556,6 +570,7 @@ Public Class KeysetImport
         Dim strQueueKeySet As String = String.Empty
         Dim strError As String = String.Empty
         Dim strNewKeysetInfo As String = String.Empty
+        Dim blnRowErrors As Boolean = False
 
         Try
             strFieldMappings = Split(CStr(hdnMappingFields.Value), ",")
@@ -581,7 +596,10 @@ Public Class KeysetImport
                     End If
                 Next
 
-                If (oQueueKeySetDetails.QueueID <> -1) Then
+                If (strQueueKeySet <> "") Then
+                    Logging.WriteToLogFile(_strDebugLogFileName, Now & " >> " & "Row " & (intRow + 1).ToString & " skipped" & strQueueKeySet)
+                    blnRowErrors = True
+                ElseIf (oQueueKeySetDetails.QueueID <> -1) Then
                     If (oQueueKeySetDetails.GetQueueKeysetDetails() = False) Then
                         oQueueKeySetDetails.SetQueyeKeysetDetails(_strDebugLogFileName, blnDebug)
 
@@ -603,7 +621,7 @@ Public Class KeysetImport
             dsData.Dispose()
             dsData = Nothing
 
-            hdnSysMsg.Value = "Import Completed!"
+            hdnSysMsg.Value = If(blnRowErrors, "Import Completed! Some rows were skipped, see the log file.", "Import Completed!")
         Catch ex As Exception
             hdnSysMsg.Value = "An error has occurred during importing.\n\nSource: " & _
                 ex.Source & "\nMessage: " & ex.Message
