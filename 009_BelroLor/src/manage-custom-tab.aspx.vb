@@ -1133,8 +1133,8 @@ Public Class manage_custom_tab
             objCFD.DataSource = strTable
             ' Right after the rebind, no option is marked selected. For a single-row select, these
             ' values therefore take the first field name and the first TableID.
-            objCFD.DataMember = lstFSMember.Items(lstFSMember.SelectedIndex).Value
-            objCFD.DataValue = lstFSValue.Items(lstFSValue.SelectedIndex).Value
+            objCFD.DataMember = If(lstFSMember.Items.Count > 0, lstFSMember.Items(lstFSMember.SelectedIndex).Value, "")
+            objCFD.DataValue = If(lstFSValue.Items.Count > 0, lstFSValue.Items(lstFSValue.SelectedIndex).Value, "")
             strJSONData = SerializeToJsonString(objCFD)
             objCFD = Nothing
 
