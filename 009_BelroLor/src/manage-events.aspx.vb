@@ -588,7 +588,11 @@ Public Class manage_events
                 ' QueueID and QueueName.
                 For intI = 0 To MemList.Length - 1
                     strExpression = "QueueID = " & MemList(intI)
-                    oDataRowCol = oDataSet.Tables(0).Select(strExpression)
+                    If CStr(MemList(intI)) <> "" Then
+                        oDataRowCol = oDataSet.Tables(0).Select(strExpression)
+                    Else
+                        oDataRowCol = New DataRow() {}
+                    End If
                     If oDataRowCol.Length <> 0 Then
                         oDataRow = oDataRowCol.GetValue(0)
                         If Not IsDBNull(oDataRow.Item(0)) Then
