@@ -215,9 +215,8 @@ Public Class manage_survey
         Select Case intResponseTypeID
             Case 2
                 strTextStyle = txtStyle2.Value
-                ' Unlike the number fields below, this value has no IsNumeric check. Any text
-                ' entered here must be a whole number.
-                If txtMaxChars2.Value <> "" Then intMaxChars = CType(txtMaxChars2.Value, Integer)
+                ' A maximum that is empty or not numeric is stored as 0.
+                If IsNumeric(txtMaxChars2.Value) Then intMaxChars = CType(txtMaxChars2.Value, Integer)
                 strDefault = txtDefault2.Value
             Case 3
                 strTextStyle = txtStyle3.Value
@@ -319,6 +318,10 @@ Public Class manage_survey
                     txtChoices4.Value = ""
                     chkOptional4.Checked = False
                     chkHorizontal.Checked = False
+                    txtOtherText4.Value = ""
+                    radCheck.Checked = False
+                    radRadio.Checked = False
+                    radSelect.Checked = False
                 Case 5
                     txtStyle5.Value = ""
                     txtMin5.Value = ""
