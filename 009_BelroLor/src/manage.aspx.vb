@@ -117,8 +117,10 @@ Public Class ManageTransaction
 
 
         ' Setup dropdowns
-        Setup_AccountCodes()
-        Setup_TaxCodes()
+        If Page.IsPostBack = False OrElse IsNothing(objTransactionDetails) Then
+            Setup_AccountCodes()
+            Setup_TaxCodes()
+        End If
 
         ' Display page info 
         lblPageNum.Text = intPageNum.ToString
@@ -267,7 +269,7 @@ Public Class ManageTransaction
         hdnSave.Value = ""
         hdnDelete.Value = ""
 
-        hdnDelete.Visible = False
+        btnDelete.Visible = False
 
     End Sub
 
