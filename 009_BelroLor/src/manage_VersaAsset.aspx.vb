@@ -384,10 +384,17 @@ Public Class manage_VersaAsset
         txtAssetPID.Value = oVersaAssetDetails.AssetPID.ToString
         txtSMSID.Value = oVersaAssetDetails.SMSID.ToString
 
-        txtCompanyID.Value = oVersaAssetDetails.CompanyID.ToString
-        txtContactID.Value = oVersaAssetDetails.ContactID.ToString
-        txtCompanyIDGUID.Value = oVersaAssetDetails.CompanyIDGUID
-        txtContactIDGUID.Value = oVersaAssetDetails.ContactIDGUID
+        If blnCloneMode = False Then
+            txtCompanyID.Value = oVersaAssetDetails.CompanyID.ToString
+            txtContactID.Value = oVersaAssetDetails.ContactID.ToString
+            txtCompanyIDGUID.Value = oVersaAssetDetails.CompanyIDGUID
+            txtContactIDGUID.Value = oVersaAssetDetails.ContactIDGUID
+        Else
+            txtCompanyID.Value = "0"
+            txtContactID.Value = "0"
+            txtCompanyIDGUID.Value = ""
+            txtContactIDGUID.Value = ""
+        End If
 
 
     End Sub
