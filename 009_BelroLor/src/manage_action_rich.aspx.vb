@@ -66,6 +66,8 @@ Partial Class manage_action_rich
         Dim blnDenied As Boolean = False
         Dim blnNewTask As Boolean = False
         Dim blnUseActionTitle As Boolean = False
+        Dim intSourceRecordID As Integer = 0
+        Dim intSourceRecordTypeID As Integer = 0
 
         intRegionID = oGlobalSettings.Region()
         intSiteID = oGlobalSettings.SiteID()
@@ -164,6 +166,8 @@ Partial Class manage_action_rich
                     If oGlobalSettings.UserAccessAudit = True Then oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intTaskID, 2, 0, 0, "")
                 ElseIf IsNumeric(Request.QueryString("reqactioncount")) Then
                     intReqActionCount = Request.QueryString("reqactioncount")
+                    intSourceRecordID = intRecordID
+                    intSourceRecordTypeID = intRecordTypeID
                     'get action title and description from action
                     Select Case intRecordTypeID
                         Case 1
@@ -280,7 +284,7 @@ Partial Class manage_action_rich
                 intAttActionCount = oTaskDetails1.IsActionAttachmentsLog(intTaskID, intRecordID, intRecordTypeID)
                 If blnUseActionTitle And Not blnDenied Then
                     'copy audit attach records from original action to the new task
-                    CopyAuditAttachments(intRecordID, intRecordTypeID, intReqActionCount, intTaskID, ActionTypes.Tasks, intAttActionCount, "ActionAttachment")
+                    CopyAuditAttachments(intSourceRecordID, intSourceRecordTypeID, intReqActionCount, intTaskID, ActionTypes.Tasks, intAttActionCount, "ActionAttachment")
                 End If
             End If
             'check if sla lookups are allowed
@@ -388,19 +392,25 @@ Partial Class manage_action_rich
             'check record access
             Select Case oTaskDetails2.RecordTypeID
                 Case RecordTypes.Calls
-                    If oSecurityCheck.CheckCall(oTaskDetails1.RecordID, intHDUserID) = 0 Then
+                    If oSecurityCheck.CheckCall(oTaskDetails2.RecordID, intHDUserID) = 0 Then
                         If oSecurityCheck.CheckTask(oTaskDetails2.TaskID, intHDUserID) = 0 Then
                             DenyUser()
                         End If
                     End If
                 Case RecordTypes.Problems
-                    If oSecurityCheck.CheckProblem(oTaskDetails1.RecordID, intHDUserID) = 0 Then
+                    If oSecurityCheck.CheckProblem(oTaskDetails2.RecordID, intHDUserID) = 0 Then
                         If oSecurityCheck.CheckTask(oTaskDetails2.TaskID, intHDUserID) = 0 Then
                             DenyUser()
                         End If
                     End If
                 Case RecordTypes.ChangeRequests
-                    If oSecurityCheck.CheckChangeRequest(oTaskDetails1.RecordID, intHDUserID) = 0 Then
+                    If oSecurityCheck.CheckChangeRequest(oTaskDetails2.RecordID, intHDUserID) = 0 Then
+                        If oSecurityCheck.CheckTask(oTaskDetails2.TaskID, intHDUserID) = 0 Then
+                            DenyUser()
+                        End If
+                    End If
+                Case Else
+                    If Not blnNewTask Then
                         If oSecurityCheck.CheckTask(oTaskDetails2.TaskID, intHDUserID) = 0 Then
                             DenyUser()
                         End If
