@@ -273,7 +273,11 @@ Partial Class manage_article
                 oKnowledgeBase.ArticleGroup3 = txtAppliesTo3.Text
                 oKnowledgeBase.ArticleGroup4 = txtAppliesTo4.Text
                 oKnowledgeBase.ArticleGroup5 = txtAppliesTo5.Text
-                oKnowledgeBase.QueueID = CInt(lstQueueOwner.Value)
+                If blnAdmin Then
+                    oKnowledgeBase.QueueID = CInt(lstQueueOwner.Value)
+                Else
+                    oKnowledgeBase.QueueID = intQueueID
+                End If
                 oKnowledgeBase.CategoryID = CInt(lstCategory.Value)
 
                 ' Remove the inappropriate tags from the KB article
