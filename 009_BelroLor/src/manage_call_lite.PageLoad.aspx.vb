@@ -168,7 +168,7 @@ Partial Public Class manage_call_lite
                 ' reqcontactmode replaces userentrymode on the next lines.
                 If IsNumeric(Request.QueryString("userentrymode")) Or IsNumeric(Request.QueryString("reqcontactmode")) Then
                     blnPhoneRoute = True
-                    intUserEntryMode = CInt(Request.QueryString("userentrymode"))
+                    If IsNumeric(Request.QueryString("userentrymode")) Then intUserEntryMode = CInt(Request.QueryString("userentrymode"))
                     If IsNumeric(Request.QueryString("reqcontactmode")) Then intUserEntryMode = CInt(Request.QueryString("reqcontactmode"))
                     strUserEntry = Request.QueryString("userentry")
                     strCallerID = Request.QueryString("callerid")
