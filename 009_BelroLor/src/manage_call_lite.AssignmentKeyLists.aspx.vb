@@ -256,35 +256,37 @@ Partial Public Class manage_call_lite
 
         oDataReader = objDB.ExecuteReader(CommandType.Text, strSQL)
 
-        intCounter = 0
-        Do While oDataReader.Read()
-            ' The counter is raised before use, so entries start at index 1 and slot 0 of each
-            ' array is left unused.
-            intCounter = intCounter + 1
+        Try
+            intCounter = 0
+            Do While oDataReader.Read()
+                ' The counter is raised before use, so entries start at index 1 and slot 0 of each
+                ' array is left unused.
+                intCounter = intCounter + 1
 
-            intTemp = CInt(oDataReader.Item("UserID"))
+                intTemp = CInt(oDataReader.Item("UserID"))
 
-            strTempFN = CStr(oDataReader.Item("FirstName"))
-            strTempLN = CStr(oDataReader.Item("LastName"))
-            strTemp = strTempFN & " " & strTempLN
+                strTempFN = oDataReader.Item("FirstName").ToString
+                strTempLN = oDataReader.Item("LastName").ToString
+                strTemp = strTempFN & " " & strTempLN
 
-            ' Single quotes in names are escaped because each value sits inside a single-quoted
-            ' script literal. For example, with ii=2 and jj=3, the first user with ID 17 gives
-            ' SubSubCats1_2_3[1] = '17'.
-            strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & intCounter.ToString & "] = '" & intTemp.ToString & "';" & vbCrLf & _
-                                      "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intCounter.ToString & "] = '" & _
-                                      Replace(strTemp, "'", "\'") & "';" & vbCrLf & vbCrLf
+                ' Single quotes in names are escaped because each value sits inside a single-quoted
+                ' script literal. For example, with ii=2 and jj=3, the first user with ID 17 gives
+                ' SubSubCats1_2_3[1] = '17'.
+                strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & intCounter.ToString & "] = '" & intTemp.ToString & "';" & vbCrLf & _
+                                          "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intCounter.ToString & "] = '" & _
+                                          Replace(Replace(Replace(Replace(Replace(strTemp, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n"), "</", "<\/") & "';" & vbCrLf & vbCrLf
 
-            ' This is set only for the current category pair and only on a matching user.
-            ' Otherwise the ByRef value is left as passed, so the caller must initialise it.
-            If intCatIndex = ii AndAlso intSubCatIndex = jj Then
-                If intTemp = intUserID Then
-                    intSubSubCatIndex = intCounter
+                ' This is set only for the current category pair and only on a matching user.
+                ' Otherwise the ByRef value is left as passed, so the caller must initialise it.
+                If intCatIndex = ii AndAlso intSubCatIndex = jj Then
+                    If intTemp = intUserID Then
+                        intSubSubCatIndex = intCounter
+                    End If
                 End If
-            End If
-        Loop
-
-        oDataReader.Close()
+            Loop
+        Finally
+            oDataReader.Close()
+        End Try
         oDataReader = Nothing
 
         objDB = Nothing
