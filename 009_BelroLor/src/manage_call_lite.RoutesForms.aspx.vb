@@ -119,6 +119,7 @@ Partial Public Class manage_call_lite
         Dim strShowContacts As String = String.Empty
         Dim strShowKBKeySets As String = String.Empty
         Dim strNoCall As String = String.Empty
+        Dim intParsed As Integer = 0
 
         For Each xNode1 In objNodeList
             If xNode1.Name = "key" Then strKey = xNode1.InnerXml
@@ -135,27 +136,27 @@ Partial Public Class manage_call_lite
             drPhoneRoute("key") = strKey
             ' Each numeric field defaults to 0 when missing or non-numeric, e.g. template "abc" is
             ' stored as 0.
-            If IsNumeric(strTemplate) Then
+            If Integer.TryParse(strTemplate, intParsed) Then
                 drPhoneRoute("template") = Convert.ToInt32(strTemplate)
             Else
                 drPhoneRoute("template") = 0
             End If
-            If IsNumeric(strUserEntryType) Then
+            If Integer.TryParse(strUserEntryType, intParsed) Then
                 drPhoneRoute("userentrytype") = Convert.ToInt32(strUserEntryType)
             Else
                 drPhoneRoute("userentrytype") = 0
             End If
-            If IsNumeric(strShowContacts) Then
+            If Integer.TryParse(strShowContacts, intParsed) Then
                 drPhoneRoute("showcontacts") = Convert.ToInt32(strShowContacts)
             Else
                 drPhoneRoute("showcontacts") = 0
             End If
-            If IsNumeric(strShowKBKeySets) Then
+            If Integer.TryParse(strShowKBKeySets, intParsed) Then
                 drPhoneRoute("showkbkeysets") = Convert.ToInt32(strShowKBKeySets)
             Else
                 drPhoneRoute("showkbkeysets") = 0
             End If
-            If IsNumeric(strNoCall) Then
+            If Integer.TryParse(strNoCall, intParsed) Then
                 drPhoneRoute("nocall") = Convert.ToInt32(strNoCall)
             Else
                 drPhoneRoute("nocall") = 0
