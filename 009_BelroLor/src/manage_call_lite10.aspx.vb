@@ -59,6 +59,9 @@ Public Class manage_call_lite10
                         intDefaultGroup = If(IsNumeric(hdnGroupID.Value), CInt(hdnGroupID.Value), 0)
                         intDefaultUser = If(IsNumeric(hdnUserID.Value), CInt(hdnUserID.Value), 0)
                         intDefaultPriority = If(IsNumeric(hdnPriorityID.Value), CInt(hdnPriorityID.Value), 0)
+                        intDefaultKey1 = If(IsNumeric(hdnKey1ID.Value), CInt(hdnKey1ID.Value), 0)
+                        intDefaultKey2 = If(IsNumeric(hdnKey2ID.Value), CInt(hdnKey2ID.Value), 0)
+                        intDefaultKey3 = If(IsNumeric(hdnKey3ID.Value), CInt(hdnKey3ID.Value), 0)
 
                     Else
                         headerText.InnerText = "Invalid Record"
