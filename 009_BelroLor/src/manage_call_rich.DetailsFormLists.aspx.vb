@@ -465,27 +465,30 @@ Partial Public Class manage_call_rich
 
         strSQL = "SELECT CallTypeID, CallTypeTitle From tbl_CallType Order By CallTypeTitle"
         oSQLDataReader = CType(oSqlDatabase.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
-        i = 0
-        Me.lstCallType.Items.Clear()
-        ' The placeholder's value is "0". The same value means "no call type chosen" when read
-        ' back and "no preselection" when passed in.
-        Me.lstCallType.Items.Add(New ListItem("{ Select Below }", "0"))
-        While oSQLDataReader.Read()
-            i = i + 1
-            Me.lstCallType.Items.Add(New ListItem(CStr(oSQLDataReader("CallTypeTitle")), CInt(oSQLDataReader("CallTypeID")).ToString))
-        End While
-        Me.lstCallType.DataBind()
-        If Not intListValue = 0 Then
-            ' A value of 0, or one not in the list, leaves the existing selection untouched after
-            ' the rebuild.
-            intItem = Me.lstCallType.Items.IndexOf(Me.lstCallType.Items.FindByValue(intListValue.ToString))
-            If Not intItem = -1 Then
-                Me.lstCallType.SelectedIndex = intItem
+        Try
+            i = 0
+            Me.lstCallType.Items.Clear()
+            ' The placeholder's value is "0". The same value means "no call type chosen" when read
+            ' back and "no preselection" when passed in.
+            Me.lstCallType.Items.Add(New ListItem("{ Select Below }", "0"))
+            While oSQLDataReader.Read()
+                i = i + 1
+                Me.lstCallType.Items.Add(New ListItem(CStr(oSQLDataReader("CallTypeTitle")), CInt(oSQLDataReader("CallTypeID")).ToString))
+            End While
+            Me.lstCallType.DataBind()
+            If Not intListValue = 0 Then
+                ' A value of 0, or one not in the list, leaves the existing selection untouched after
+                ' the rebuild.
+                intItem = Me.lstCallType.Items.IndexOf(Me.lstCallType.Items.FindByValue(intListValue.ToString))
+                If Not intItem = -1 Then
+                    Me.lstCallType.SelectedIndex = intItem
+                End If
             End If
-        End If
 
-        oSQLDataReader.Close()
-        oSQLDataReader = Nothing
+        Finally
+            oSQLDataReader.Close()
+            oSQLDataReader = Nothing
+        End Try
 
 
         Set_CallTypes = True
@@ -570,30 +573,33 @@ Partial Public Class manage_call_rich
         strSQL = "SELECT tbl_Priority.PriorityID, tbl_Priority.PriorityDesc, (Select tbl_QueueDueDates.DisplayLabel From tbl_QueueDueDates Where QueueID = " & intQueueID.ToString & " And PriorityID = tbl_Priority.PriorityID) AS DisplayLabel From tbl_Priority Order By tbl_Priority.PriorityID"
 
         oSQLDataReader = CType(oSqlDatabase.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
-        Me.lstPriority.Items.Clear()
+        Try
+            Me.lstPriority.Items.Clear()
 
-        'Loop through the datareader and add the items to our selection list
-        While oSQLDataReader.Read()
-            intPriorityID = CInt(oSQLDataReader("PriorityID"))
-            If Not IsDBNull(oSQLDataReader("DisplayLabel")) Then
-                strLabel = intPriorityID.ToString & " " & CStr(oSQLDataReader("DisplayLabel"))
-            Else
-                strLabel = intPriorityID.ToString
+            'Loop through the datareader and add the items to our selection list
+            While oSQLDataReader.Read()
+                intPriorityID = CInt(oSQLDataReader("PriorityID"))
+                If Not IsDBNull(oSQLDataReader("DisplayLabel")) Then
+                    strLabel = intPriorityID.ToString & " " & CStr(oSQLDataReader("DisplayLabel"))
+                Else
+                    strLabel = intPriorityID.ToString
+                End If
+                Me.lstPriority.Items.Add(New ListItem(strLabel, intPriorityID.ToString))
+
+            End While
+            Me.lstPriority.DataBind()
+            ' With no placeholder row, 0 or an unknown value leaves the select on its default option.
+            If Not intListValue = 0 Then
+                intItem = Me.lstPriority.Items.IndexOf(Me.lstPriority.Items.FindByValue(intListValue.ToString))
+                If Not intItem = -1 Then
+                    Me.lstPriority.SelectedIndex = intItem
+                End If
             End If
-            Me.lstPriority.Items.Add(New ListItem(strLabel, intPriorityID.ToString))
 
-        End While
-        Me.lstPriority.DataBind()
-        ' With no placeholder row, 0 or an unknown value leaves the select on its default option.
-        If Not intListValue = 0 Then
-            intItem = Me.lstPriority.Items.IndexOf(Me.lstPriority.Items.FindByValue(intListValue.ToString))
-            If Not intItem = -1 Then
-                Me.lstPriority.SelectedIndex = intItem
-            End If
-        End If
-
-        oSQLDataReader.Close()
-        oSQLDataReader = Nothing
+        Finally
+            oSQLDataReader.Close()
+            oSQLDataReader = Nothing
+        End Try
 
 
         Set_Priority = True
