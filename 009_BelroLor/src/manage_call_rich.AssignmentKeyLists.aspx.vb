@@ -95,88 +95,91 @@ Partial Public Class manage_call_rich
         ' item has been restored.
         Dim sqlDatabase As New SqlDatabase(strConnect)
         dr = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
-        intCounter = 0
+            intCounter = 0
 
-        'Define the JS arrays in the header
-        Select Case intAssignmentLevel
+            'Define the JS arrays in the header
+            Select Case intAssignmentLevel
 
-            Case 1 'Queue
-                Me.lstQueue.Items.Clear()
-                ' Index 0 is always the "{ Select Below }" placeholder with value "0". The
-                ' real rows follow in query order.
-                Me.lstQueue.Items.Add(New ListItem("{ Select Below }", "0"))
+                Case 1 'Queue
+                    Me.lstQueue.Items.Clear()
+                    ' Index 0 is always the "{ Select Below }" placeholder with value "0". The
+                    ' real rows follow in query order.
+                    Me.lstQueue.Items.Add(New ListItem("{ Select Below }", "0"))
 
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    Me.lstQueue.Items.Add(New ListItem(dr.Item(strDescField1), dr.Item(strIDField)))
-                Loop
-                Me.lstQueue.DataBind()
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        Me.lstQueue.Items.Add(New ListItem(dr.Item(strDescField1), dr.Item(strIDField)))
+                    Loop
+                    Me.lstQueue.DataBind()
 
-                ' A value of 0 means no preselection. A value not found in the list leaves the
-                ' selection unchanged instead of raising an error.
-                If intAssignmentValue <> 0 Then
-                    intIndex = Me.lstQueue.Items.IndexOf(Me.lstQueue.Items.FindByValue(intAssignmentValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstQueue.SelectedIndex = intIndex
-                    End If
-                End If
-
-
-            Case 2 'SkillGroup
-                Me.lstSkillGroup.Items.Clear()
-                Me.lstSkillGroup.Items.Add(New ListItem("{ Select Below }", "0"))
-
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    Me.lstSkillGroup.Items.Add(New ListItem(dr.Item(strDescField1), dr.Item(strIDField)))
-                Loop
-
-                If intAssignmentValue <> 0 Then
-                    intIndex = Me.lstSkillGroup.Items.IndexOf(Me.lstSkillGroup.Items.FindByValue(intAssignmentValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstSkillGroup.SelectedIndex = intIndex
-                    End If
-                End If
-
-
-            Case 3 'User
-                Me.lstUser.Items.Clear()
-                Me.lstUser.Items.Add(New ListItem("{ Select Below }", "0"))
-
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    strDescField = ""
-                    ' The label is built as "First Last", plus " (Archived)" when the Archived
-                    ' bit is set. If FirstName is null, the label starts with a space.
-                    If Not IsDBNull(dr.Item(strDescField1)) Then
-                        strDescField = dr.Item(strDescField1)
-                    End If
-
-                    If Not IsDBNull(dr.Item(strDescField2)) Then
-                        strDescField = strDescField & " " & dr.Item(strDescField2)
-                    End If
-                    If Not IsDBNull(dr.Item("Archived")) Then
-                        If dr.Item("Archived") Then
-                            strDescField = strDescField & " (Archived)"
+                    ' A value of 0 means no preselection. A value not found in the list leaves the
+                    ' selection unchanged instead of raising an error.
+                    If intAssignmentValue <> 0 Then
+                        intIndex = Me.lstQueue.Items.IndexOf(Me.lstQueue.Items.FindByValue(intAssignmentValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstQueue.SelectedIndex = intIndex
                         End If
                     End If
 
-                    Me.lstUser.Items.Add(New ListItem(strDescField, dr.Item(strIDField)))
-                Loop
 
-                If intAssignmentValue <> 0 Then
-                    intIndex = Me.lstUser.Items.IndexOf(Me.lstUser.Items.FindByValue(intAssignmentValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstUser.SelectedIndex = intIndex
+                Case 2 'SkillGroup
+                    Me.lstSkillGroup.Items.Clear()
+                    Me.lstSkillGroup.Items.Add(New ListItem("{ Select Below }", "0"))
+
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        Me.lstSkillGroup.Items.Add(New ListItem(dr.Item(strDescField1), dr.Item(strIDField)))
+                    Loop
+
+                    If intAssignmentValue <> 0 Then
+                        intIndex = Me.lstSkillGroup.Items.IndexOf(Me.lstSkillGroup.Items.FindByValue(intAssignmentValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstSkillGroup.SelectedIndex = intIndex
+                        End If
                     End If
-                End If
 
 
-        End Select
+                Case 3 'User
+                    Me.lstUser.Items.Clear()
+                    Me.lstUser.Items.Add(New ListItem("{ Select Below }", "0"))
 
-        dr.Close()
-        dr = Nothing
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        strDescField = ""
+                        ' The label is built as "First Last", plus " (Archived)" when the Archived
+                        ' bit is set. If FirstName is null, the label starts with a space.
+                        If Not IsDBNull(dr.Item(strDescField1)) Then
+                            strDescField = dr.Item(strDescField1)
+                        End If
+
+                        If Not IsDBNull(dr.Item(strDescField2)) Then
+                            strDescField = strDescField & " " & dr.Item(strDescField2)
+                        End If
+                        If Not IsDBNull(dr.Item("Archived")) Then
+                            If dr.Item("Archived") Then
+                                strDescField = strDescField & " (Archived)"
+                            End If
+                        End If
+
+                        Me.lstUser.Items.Add(New ListItem(strDescField, dr.Item(strIDField)))
+                    Loop
+
+                    If intAssignmentValue <> 0 Then
+                        intIndex = Me.lstUser.Items.IndexOf(Me.lstUser.Items.FindByValue(intAssignmentValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstUser.SelectedIndex = intIndex
+                        End If
+                    End If
+
+
+            End Select
+
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
 
         Return True
 
@@ -195,58 +198,61 @@ Partial Public Class manage_call_rich
                  "tbl_Users ON tbl_Calls.UserID = tbl_Users.UserID " & _
                  "WHERE CallID = " & intCallID.ToString
         Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
-        i = 0
-        ' Cleared here so that a missing call yields an empty name rather than "Not Assigned".
-        strUserFullName = ""
+            i = 0
+            ' Cleared here so that a missing call yields an empty name rather than "Not Assigned".
+            strUserFullName = ""
 
-        ' If no call row matches, only strUserFullName is reset; the other ByRef values keep
-        ' whatever the caller passed in. If more than one row comes back, the last one read
-        ' wins.
-        Do While dr.Read() = True
-            i = i + 1
-            ' Null IDs become 0 and null names become "Not Assigned", because the LEFT OUTER
-            ' JOINs return nulls for a call that has no queue, group or user.
-            If Not IsDBNull(dr.Item("QueueID")) Then
-                intQueueID = dr.Item("QueueID")
-            Else
-                intQueueID = 0
-            End If
-            If Not IsDBNull(dr.Item("GroupID")) Then
-                intSkillGroupID = dr.Item("GroupID")
-            Else
-                intSkillGroupID = 0
-            End If
-            If Not IsDBNull(dr.Item("UserID")) Then
-                intUserID = dr.Item("UserID")
-            Else
-                intUserID = 0
-            End If
-
-            If Not IsDBNull(dr.Item("QueueName")) Then
-                strQueueName = dr.Item("QueueName")
-            Else
-                strQueueName = "Not Assigned"
-            End If
-            If Not IsDBNull(dr.Item("GroupName")) Then
-                strSkillGroupName = dr.Item("GroupName")
-            Else
-                strSkillGroupName = "Not Assigned"
-            End If
-            If Not IsDBNull(dr.Item("FirstName")) Then
-                ' The last name is appended only when a first name exists. A call with only a
-                ' last name shows "Not Assigned".
-                strUserFullName = dr.Item("FirstName")
-                If Not IsDBNull(dr.Item("LastName")) Then
-                    strUserFullName = strUserFullName & " " & dr.Item("LastName")
+            ' If no call row matches, only strUserFullName is reset; the other ByRef values keep
+            ' whatever the caller passed in. If more than one row comes back, the last one read
+            ' wins.
+            Do While dr.Read() = True
+                i = i + 1
+                ' Null IDs become 0 and null names become "Not Assigned", because the LEFT OUTER
+                ' JOINs return nulls for a call that has no queue, group or user.
+                If Not IsDBNull(dr.Item("QueueID")) Then
+                    intQueueID = dr.Item("QueueID")
+                Else
+                    intQueueID = 0
                 End If
-            Else
-                strUserFullName = "Not Assigned"
-            End If
-        Loop
+                If Not IsDBNull(dr.Item("GroupID")) Then
+                    intSkillGroupID = dr.Item("GroupID")
+                Else
+                    intSkillGroupID = 0
+                End If
+                If Not IsDBNull(dr.Item("UserID")) Then
+                    intUserID = dr.Item("UserID")
+                Else
+                    intUserID = 0
+                End If
 
-        dr.Close()
-        dr = Nothing
+                If Not IsDBNull(dr.Item("QueueName")) Then
+                    strQueueName = dr.Item("QueueName")
+                Else
+                    strQueueName = "Not Assigned"
+                End If
+                If Not IsDBNull(dr.Item("GroupName")) Then
+                    strSkillGroupName = dr.Item("GroupName")
+                Else
+                    strSkillGroupName = "Not Assigned"
+                End If
+                If Not IsDBNull(dr.Item("FirstName")) Then
+                    ' The last name is appended only when a first name exists. A call with only a
+                    ' last name shows "Not Assigned".
+                    strUserFullName = dr.Item("FirstName")
+                    If Not IsDBNull(dr.Item("LastName")) Then
+                        strUserFullName = strUserFullName & " " & dr.Item("LastName")
+                    End If
+                Else
+                    strUserFullName = "Not Assigned"
+                End If
+            Loop
+
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
     End Sub
 
     ''' <summary>
@@ -273,31 +279,34 @@ Partial Public Class manage_call_rich
             "WHERE QueueID = " & intHDQueueID.ToString & " AND GroupID = " & intHDGroupID.ToString & " AND CanBeAssignedJobs = 1 " & _
             "ORDER BY LastName"
         dr = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
-        i = 0
-        Do While dr.Read() = True
-            i = i + 1
-            intUserID1 = dr.Item("UserID")
-            strFirstName = dr.Item("FirstName")
-            strLastName = dr.Item("LastName")
-            strFullName = strFirstName & " " & strLastName
-            ' SubSubCats1 holds user IDs and SubSubCats2 holds display names, with the same
-            ' index in each. Single quotes in names are escaped so they cannot close the
-            ' script string literal.
-            strJSText3 = strJSText3 & _
-                            "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & intUserID1.ToString & "';" & vbCrLf & _
-                            "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & Replace(strFullName, "'", "\'") & "';" & _
-                            vbCrLf & vbCrLf
+            i = 0
+            Do While dr.Read() = True
+                i = i + 1
+                intUserID1 = dr.Item("UserID")
+                strFirstName = dr.Item("FirstName").ToString()
+                strLastName = dr.Item("LastName").ToString()
+                strFullName = strFirstName & " " & strLastName
+                ' SubSubCats1 holds user IDs and SubSubCats2 holds display names, with the same
+                ' index in each. Single quotes in names are escaped so they cannot close the
+                ' script string literal.
+                strJSText3 = strJSText3 & _
+                                "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & intUserID1.ToString & "';" & vbCrLf & _
+                                "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & Replace(strFullName, "'", "\'") & "';" & _
+                                vbCrLf & vbCrLf
 
-            ' The 1-based position is reported only when both category indexes and the user
-            ' all match. Otherwise intSubSubCatIndex keeps the value the caller passed in.
-            If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intUserID1 = intUserID Then
-                intSubSubCatIndex = i
-            End If
-        Loop
+                ' The 1-based position is reported only when both category indexes and the user
+                ' all match. Otherwise intSubSubCatIndex keeps the value the caller passed in.
+                If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intUserID1 = intUserID Then
+                    intSubSubCatIndex = i
+                End If
+            Loop
 
-        dr.Close()
-        dr = Nothing
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
         sqlDatabase = Nothing
 
         intNumUsers = i
@@ -326,14 +335,17 @@ Partial Public Class manage_call_rich
             "WHERE QueueID = " & intQueueID.ToString
         intQueuePriority = 0
         Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, s)
-        If dr.Read() = True Then
-            If Not IsDBNull(dr.Item("PriorityStart")) Then
-                intQueuePriority = dr.Item("PriorityStart")
+        Try
+            If dr.Read() = True Then
+                If Not IsDBNull(dr.Item("PriorityStart")) Then
+                    intQueuePriority = dr.Item("PriorityStart")
+                End If
             End If
-        End If
 
-        dr.Close()
-        dr = Nothing
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
 
         Return intQueuePriority
     End Function
@@ -379,67 +391,70 @@ Partial Public Class manage_call_rich
 
         Dim sqlDatabase As New SqlDatabase(strConnect)
         Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
-        intCounter = 0
+            intCounter = 0
 
-        Select Case intKeyLevel
+            Select Case intKeyLevel
 
-            Case 1
-                Me.lstKey1.Items.Clear()
-                Me.lstKey1.Items.Add(New ListItem("{ Select Below }", "0"))
+                Case 1
+                    Me.lstKey1.Items.Clear()
+                    Me.lstKey1.Items.Add(New ListItem("{ Select Below }", "0"))
 
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    Me.lstKey1.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
-                Loop
-                Me.lstKey1.DataBind()
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        Me.lstKey1.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
+                    Loop
+                    Me.lstKey1.DataBind()
 
-                ' As with the assignment lists, 0 skips preselection and an unknown value
-                ' leaves the selection unchanged.
-                If intKeyValue <> 0 Then
-                    intIndex = Me.lstKey1.Items.IndexOf(Me.lstKey1.Items.FindByValue(intKeyValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstKey1.SelectedIndex = intIndex
+                    ' As with the assignment lists, 0 skips preselection and an unknown value
+                    ' leaves the selection unchanged.
+                    If intKeyValue <> 0 Then
+                        intIndex = Me.lstKey1.Items.IndexOf(Me.lstKey1.Items.FindByValue(intKeyValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstKey1.SelectedIndex = intIndex
+                        End If
                     End If
-                End If
 
 
-            Case 2
-                Me.lstKey2.Items.Clear()
-                Me.lstKey2.Items.Add(New ListItem("{ Select Below }", "0"))
+                Case 2
+                    Me.lstKey2.Items.Clear()
+                    Me.lstKey2.Items.Add(New ListItem("{ Select Below }", "0"))
 
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    Me.lstKey2.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
-                Loop
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        Me.lstKey2.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
+                    Loop
 
-                If intKeyValue <> 0 Then
-                    intIndex = Me.lstKey2.Items.IndexOf(Me.lstKey2.Items.FindByValue(intKeyValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstKey2.SelectedIndex = intIndex
+                    If intKeyValue <> 0 Then
+                        intIndex = Me.lstKey2.Items.IndexOf(Me.lstKey2.Items.FindByValue(intKeyValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstKey2.SelectedIndex = intIndex
+                        End If
                     End If
-                End If
 
-            Case 3
-                Me.lstKey3.Items.Clear()
-                Me.lstKey3.Items.Add(New ListItem("{ Select Below }", "0"))
+                Case 3
+                    Me.lstKey3.Items.Clear()
+                    Me.lstKey3.Items.Add(New ListItem("{ Select Below }", "0"))
 
-                Do While dr.Read() = True
-                    intCounter = intCounter + 1
-                    Me.lstKey3.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
-                Loop
+                    Do While dr.Read() = True
+                        intCounter = intCounter + 1
+                        Me.lstKey3.Items.Add(New ListItem(dr.Item(strDescField), dr.Item(strIDField)))
+                    Loop
 
-                If intKeyValue <> 0 Then
-                    intIndex = Me.lstKey3.Items.IndexOf(Me.lstKey3.Items.FindByValue(intKeyValue.ToString))
-                    If intIndex <> -1 Then
-                        Me.lstKey3.SelectedIndex = intIndex
+                    If intKeyValue <> 0 Then
+                        intIndex = Me.lstKey3.Items.IndexOf(Me.lstKey3.Items.FindByValue(intKeyValue.ToString))
+                        If intIndex <> -1 Then
+                            Me.lstKey3.SelectedIndex = intIndex
+                        End If
                     End If
-                End If
 
-        End Select
+            End Select
 
-        dr.Close()
-        dr = Nothing
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
 
         Return True
     End Function
@@ -471,13 +486,16 @@ Partial Public Class manage_call_rich
 
         Dim sqlDatabase As New SqlDatabase(strConnect)
         dr = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
-        ' "Unassigned" is also returned when no row matches the ID.
-        If dr.Read() = True Then
-            strKey = dr.Item(strDescField)
-        End If
+        Try
+            ' "Unassigned" is also returned when no row matches the ID.
+            If dr.Read() = True Then
+                strKey = dr.Item(strDescField)
+            End If
 
-        dr.Close()
-        dr = Nothing
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
 
         Return strKey
     End Function
@@ -494,12 +512,15 @@ Partial Public Class manage_call_rich
         strSQL = "SELECT SolutionTypeText FROM tbl_SolutionTypes " & _
             "WHERE SolutionTypeID = " & intSolutionTypeID.ToString
         Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, strSQL)
-        If dr.Read() = True Then
-            strSolType = dr.Item("SolutionTypeText")
-        End If
+        Try
+            If dr.Read() = True Then
+                strSolType = dr.Item("SolutionTypeText")
+            End If
 
-        dr.Close()
-        dr = Nothing
+        Finally
+            dr.Close()
+            dr = Nothing
+        End Try
 
         Return strSolType
     End Function
