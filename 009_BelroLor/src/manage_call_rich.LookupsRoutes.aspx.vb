@@ -205,27 +205,27 @@ Partial Class manage_call_rich
             objRow = dsPhoneRoutes.Tables(0).NewRow
             objRow.Item("key") = strKey
             If IsNumeric(strTemplate) Then
-                objRow.Item("template") = Convert.ToInt32(strTemplate)
+                objRow.Item("template") = CInt(strTemplate)
             Else
                 objRow.Item("template") = 0
             End If
             If IsNumeric(strUserEntryType) Then
-                objRow.Item("userentrytype") = Convert.ToInt32(strUserEntryType)
+                objRow.Item("userentrytype") = CInt(strUserEntryType)
             Else
                 objRow.Item("userentrytype") = 0
             End If
             If IsNumeric(strShowContacts) Then
-                objRow.Item("showcontacts") = Convert.ToInt32(strShowContacts)
+                objRow.Item("showcontacts") = CInt(strShowContacts)
             Else
                 objRow.Item("showcontacts") = 0
             End If
             If IsNumeric(strShowKBKeySets) Then
-                objRow.Item("showkbkeysets") = Convert.ToInt32(strShowKBKeySets)
+                objRow.Item("showkbkeysets") = CInt(strShowKBKeySets)
             Else
                 objRow.Item("showkbkeysets") = 0
             End If
             If IsNumeric(strNoCall) Then
-                objRow.Item("nocall") = Convert.ToInt32(strNoCall)
+                objRow.Item("nocall") = CInt(strNoCall)
             Else
                 objRow.Item("nocall") = 0
             End If
