@@ -2,6 +2,8 @@ Imports System
 Imports System.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
+Imports System.Collections.Generic
+Imports System.Security
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
@@ -146,13 +148,13 @@ Partial Class manage_campaign
         Dim strSQL As String = String.Empty
         If IsNumeric(hdnCampaignID.Value) Then
             strCampaignData = "<CampaignData><TemplateID>" & TemplateID.ToString & "</TemplateID>" &
-                    "<ReportCategory>" & strReportCategory & "</ReportCategory>" &
-                    "<ReportChart>" & strReportChart & "</ReportChart>" &
+                    "<ReportCategory>" & SecurityElement.Escape(strReportCategory) & "</ReportCategory>" &
+                    "<ReportChart>" & SecurityElement.Escape(strReportChart) & "</ReportChart>" &
                     "<ShowTop>" & intTop.ToString & "</ShowTop>" &
                     "<ShowTable>" & cboxShowTable.Checked & "</ShowTable>" &
-                    "<DateFilter><DateField>" & strDateField & "</DateField><StartDate>" & strStartDate & "</StartDate><EndDate>" & strEndDate & "</EndDate></DateFilter>" &
-                    "<Filters>" & strAppliedFilters & "</Filters>" &
-                    "<Fields>" & strReportFields & "</Fields>" &
+                    "<DateFilter><DateField>" & SecurityElement.Escape(strDateField) & "</DateField><StartDate>" & SecurityElement.Escape(strStartDate) & "</StartDate><EndDate>" & SecurityElement.Escape(strEndDate) & "</EndDate></DateFilter>" &
+                    "<Filters>" & SecurityElement.Escape(strAppliedFilters) & "</Filters>" &
+                    "<Fields>" & SecurityElement.Escape(strReportFields) & "</Fields>" &
                     "</CampaignData>"
 
             'get database instance
@@ -192,6 +194,7 @@ Partial Class manage_campaign
         Dim row() As String
         Dim strField As String = String.Empty, strFieldAlias As String = String.Empty, strFieldCast As String = String.Empty, strWhere As String = String.Empty, strOrder As String = String.Empty, strLimit As String = String.Empty
         Dim strFilterField As String = String.Empty, strFilterOperator As String = String.Empty, strFilterOperatorValue As String = String.Empty, strFilterValue As String = String.Empty
+        Dim lstFilterValues As New List(Of String)
 
         'retrieve selected fields
         If strReportFields <> "" Then
@@ -259,6 +262,9 @@ Partial Class manage_campaign
                         strFilterOperator = ""
                     End If
                     strFilterValue = strFIdx(3)
+                    If strFilterValue.Length >= 2 AndAlso strFilterValue.StartsWith("'") AndAlso strFilterValue.EndsWith("'") Then
+                        strFilterValue = strFilterValue.Substring(1, strFilterValue.Length - 2).Replace("''", "'")
+                    End If
                 End If
 
                 If strFilterField <> "" And strFilterOperator <> "" Then
@@ -267,7 +273,8 @@ Partial Class manage_campaign
                     Else
                         strWhere = strWhere & " AND "
                     End If
-                    strWhere = strWhere & strFilterField & strFilterOperator & strFilterValue
+                    strWhere = strWhere & strFilterField & strFilterOperator & "@FilterValue" & lstFilterValues.Count.ToString
+                    lstFilterValues.Add(strFilterValue)
                 End If
             Next
         End If
@@ -284,7 +291,7 @@ Partial Class manage_campaign
                 Else
                     strSQL = strSQL & " WHERE "
                 End If
-                strSQL = strSQL & "(" & strBaseTable & "." & strDateField & " BETWEEN '" & strStartDate & " 0:00:00' AND ' " & strEndDate & " 23:59:59')"
+                strSQL = strSQL & "(" & strBaseTable & ".[" & strDateField.Replace("]", "]]") & "] BETWEEN @StartDate AND @EndDate)"
             End If
 
             If strOrder <> "" Then
@@ -295,7 +302,15 @@ Partial Class manage_campaign
             Dim db As New SqlDatabase(strConnect)
             Dim ds As New DataSet
             Try
-                ds = db.ExecuteDataSet(CommandType.Text, strSQL)
+                Dim cmdReport As DbCommand = db.GetSqlStringCommand(strSQL)
+                For intCnt = 0 To lstFilterValues.Count - 1
+                    db.AddInParameter(cmdReport, "@FilterValue" & intCnt.ToString, DbType.String, lstFilterValues(intCnt))
+                Next
+                If strDateField <> "0" Then
+                    db.AddInParameter(cmdReport, "@StartDate", DbType.String, strStartDate & " 0:00:00")
+                    db.AddInParameter(cmdReport, "@EndDate", DbType.String, strEndDate & " 23:59:59")
+                End If
+                ds = db.ExecuteDataSet(cmdReport)
                 gvReportResults.DataSource = ds.Tables(0).DefaultView
                 gvReportResults.DataBind()
                 gvReportResults.Visible = True
