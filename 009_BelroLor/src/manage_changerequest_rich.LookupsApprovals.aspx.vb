@@ -415,7 +415,8 @@ Partial Public Class manage_changerequest_rich
 
         If oChangeRequest.GetChangeRequestDetails Then
 
-            oChangeRequestUpdate = oChangeRequest
+            oChangeRequestUpdate.ChangeRequestID = oChangeRequest.ChangeRequestID
+            oChangeRequestUpdate.GetChangeRequestDetails()
             oChangeRequestUpdate.ApprovalStatusID = 2
             oChangeRequestUpdate.SetChangeRequestDetails()
 
