@@ -501,23 +501,25 @@ Partial Public Class manage_changerequest_rich
     dbRecordSet = db.ExecuteReader(CommandType.Text, strSQL)
 
     intRecordCount = 0
-    While dbRecordSet.Read()
-      intRecordCount += 1
-      intSubSubCatID = CInt(dbRecordSet.Item("UserID"))
-      Dim strFirstName As String = CStr(dbRecordSet.Item("FirstName"))
-      strSubSubCatName = CStr(dbRecordSet.Item("LastName"))
-      strCatName = strFirstName & " " & strSubSubCatName
-      ' Entries start at index 1, leaving slot 0 unused. For example, 3 users fill [1] to [3] of
-      ' arrays declared with length 4.
-      strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & intSubSubCatID.ToString & "';" & vbCrLf
-      ' Escapes single quotes so the name cannot end the JavaScript string literal early.
-      strJSText3 = strJSText3 & "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & Replace(strCatName, "'", "\'") & "';" & vbCrLf & vbCrLf
-      ' Set only for the selected queue and group when the user matches. Otherwise the caller's
-      ' ByRef value is left unchanged.
-      If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intSubSubCatID = intUserID Then intSubSubCatIndex = intRecordCount
-    End While
-
-    dbRecordSet.Close()
+    Try
+      While dbRecordSet.Read()
+        intRecordCount += 1
+        intSubSubCatID = CInt(dbRecordSet.Item("UserID"))
+        Dim strFirstName As String = If(IsDBNull(dbRecordSet.Item("FirstName")), "", CStr(dbRecordSet.Item("FirstName")))
+        strSubSubCatName = If(IsDBNull(dbRecordSet.Item("LastName")), "", CStr(dbRecordSet.Item("LastName")))
+        strCatName = strFirstName & " " & strSubSubCatName
+        ' Entries start at index 1, leaving slot 0 unused. For example, 3 users fill [1] to [3] of
+        ' arrays declared with length 4.
+        strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & intSubSubCatID.ToString & "';" & vbCrLf
+        ' Escapes single quotes so the name cannot end the JavaScript string literal early.
+        strJSText3 = strJSText3 & "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & Replace(strCatName, "'", "\'") & "';" & vbCrLf & vbCrLf
+        ' Set only for the selected queue and group when the user matches. Otherwise the caller's
+        ' ByRef value is left unchanged.
+        If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intSubSubCatID = intUserID Then intSubSubCatIndex = intRecordCount
+      End While
+    Finally
+      dbRecordSet.Close()
+    End Try
     dbRecordSet = Nothing
 
     db = Nothing
