@@ -191,106 +191,106 @@ Partial Class manage_changerequest_rich
                 ' of -1 replaces every occurrence.
                 strSQL = Replace(strSQL, "[COMPANYID]", Replace(strCompanyIDGUID, "'", "''"), 1, -1, CompareMethod.Text)
                 strSQL = Replace(strSQL, "[CONTACTID]", Replace(strContactIDGUID, "'", "''"), 1, -1, CompareMethod.Text)
-            End If
 
-            ' strSQL is assigned above only when blnVelveRexLookup is True.
-            dtrData = dbsVelveRex.ExecuteReader(CommandType.Text, strSQL)
-            If dtrData.Read Then
-                blnFound = True
+                ' strSQL is assigned above only when blnVelveRexLookup is True.
+                dtrData = dbsVelveRex.ExecuteReader(CommandType.Text, strSQL)
+                If dtrData.Read Then
+                    blnFound = True
 
-                ' Each field is read in its own Try. A missing column or a failed conversion
-                ' leaves only that field empty, and the other fields still load.
-                Try
-                    If IsDBNull(dtrData.Item("CField1")) = False Then
-                        strCompanyName = CStr(dtrData.Item("CField1"))
-                    Else
-                        strCompanyName = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField2")) = False Then
-                        strFirstName = CStr(dtrData.Item("CField2"))
-                    Else
-                        strFirstName = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField3")) = False Then
-                        strLastName = CStr(dtrData.Item("CField3"))
-                    Else
-                        strLastName = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField4")) = False Then
-                        strEmail = CStr(dtrData.Item("CField4"))
-                    Else
-                        strEmail = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField5")) = False Then
-                        strPhoneNumber = CStr(dtrData.Item("CField5"))
-                    Else
-                        strPhoneNumber = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField6")) = False Then
-                        strDivision = CStr(dtrData.Item("CField6"))
-                    Else
-                        strDivision = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField7")) = False Then
-                        strDepartment = CStr(dtrData.Item("CField7"))
-                    Else
-                        strDepartment = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField8")) = False Then
-                        strLocation = CStr(dtrData.Item("CField8"))
-                    Else
-                        strLocation = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField9")) = False Then
-                        strComputer = CStr(dtrData.Item("CField9"))
-                    Else
-                        strComputer = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField10")) = False Then
-                        strUsername = CStr(dtrData.Item("CField10"))
-                    Else
-                        strUsername = ""
-                    End If
-                Catch ex As Exception
-                End Try
-                Try
-                    If IsDBNull(dtrData.Item("CField11")) = False Then
-                        strJobTitle = CStr(dtrData.Item("CField11"))
-                    Else
-                        strJobTitle = ""
-                    End If
-                Catch ex As Exception
-                End Try
+                    ' Each field is read in its own Try. A missing column or a failed conversion
+                    ' leaves only that field empty, and the other fields still load.
+                    Try
+                        If IsDBNull(dtrData.Item("CField1")) = False Then
+                            strCompanyName = CStr(dtrData.Item("CField1"))
+                        Else
+                            strCompanyName = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField2")) = False Then
+                            strFirstName = CStr(dtrData.Item("CField2"))
+                        Else
+                            strFirstName = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField3")) = False Then
+                            strLastName = CStr(dtrData.Item("CField3"))
+                        Else
+                            strLastName = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField4")) = False Then
+                            strEmail = CStr(dtrData.Item("CField4"))
+                        Else
+                            strEmail = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField5")) = False Then
+                            strPhoneNumber = CStr(dtrData.Item("CField5"))
+                        Else
+                            strPhoneNumber = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField6")) = False Then
+                            strDivision = CStr(dtrData.Item("CField6"))
+                        Else
+                            strDivision = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField7")) = False Then
+                            strDepartment = CStr(dtrData.Item("CField7"))
+                        Else
+                            strDepartment = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField8")) = False Then
+                            strLocation = CStr(dtrData.Item("CField8"))
+                        Else
+                            strLocation = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField9")) = False Then
+                            strComputer = CStr(dtrData.Item("CField9"))
+                        Else
+                            strComputer = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField10")) = False Then
+                            strUsername = CStr(dtrData.Item("CField10"))
+                        Else
+                            strUsername = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                    Try
+                        If IsDBNull(dtrData.Item("CField11")) = False Then
+                            strJobTitle = CStr(dtrData.Item("CField11"))
+                        Else
+                            strJobTitle = ""
+                        End If
+                    Catch ex As Exception
+                    End Try
+                End If
+                dtrData.Close()
+                dtrData = Nothing
             End If
-            dtrData.Close()
-            dtrData = Nothing
 
             ' The GUID hidden fields are set only when the lookup finishes without an exception.
             txtCompanyIDGUID.Value = strCompanyIDGUID
