@@ -504,7 +504,7 @@ Public Class manage_global_settings
                         ' Example: current "Server=a;Database=b;Integrated Security=SSPI;Connect
                         ' Timeout=30" with the same server and database leaves "Connect
                         ' Timeout=30" to append.
-                        objRegEx = New Regex(strTEMPConnect, RegexOptions.IgnoreCase)
+                        objRegEx = New Regex(Regex.Escape(strTEMPConnect), RegexOptions.IgnoreCase)
                         strTEMPConnect = strTEMPConnect & objRegEx.Replace(strConnect, "")
 
                         dr("ConnectionString") = oUtils.EncryptString(strTEMPConnect.ToLower, "")
@@ -693,12 +693,13 @@ Public Class manage_global_settings
                                     dbErr.AddInParameter(cmdUser, "@UserID", DbType.Int32, intUserID)
                                     dbErr.ExecuteNonQuery(cmdUser)
                                 Loop
+                                dbReaders.Close()
                             End If
 
                             strSQL = "UPDATE tbl_ApplicationSettings SET Name = @Name, TypeID = @TypeID, Value1 = @Value1 WHERE ID = @ID"
                         Else
                             ' *** If password is a password field type and their password is set to not encrypted the encrypt the new password
-                            If (hdnPropertyDisplayType.Value = "password") AndAlso (oGlobalSettings.UNPWDEncryption = 1 Or oGlobalSettings.UNPWDEncryption = 2) Then
+                            If (hdnPropertyDataType.Value <> "2") AndAlso (hdnPropertyDisplayType.Value = "password") AndAlso (oGlobalSettings.UNPWDEncryption = 1 Or oGlobalSettings.UNPWDEncryption = 2) Then
                                 strValues(1) = oUtils.EncryptString(strValues(1), "")
                             End If
 
