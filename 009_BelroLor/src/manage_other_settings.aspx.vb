@@ -270,7 +270,7 @@ Public Class manage_other_settings
                         End If
                         If s("Name") = "MailboxProtocol" Then
                             hdnMailboxProtocol.Value = CStr(dr.Item("Value1"))
-                        Else
+                        ElseIf hdnMailboxProtocol.Value = "" Then
                             hdnMailboxProtocol.Value = "1"
                         End If
                     Case 2
