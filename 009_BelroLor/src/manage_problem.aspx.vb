@@ -214,6 +214,8 @@ Partial Public Class manage_problem_rich
                 strSQL = oGlobalSettings.VelveRexContactLookupQuery
                 strSQL = BindPlaceholder(strSQL, "[COMPANYID]", "@CompanyIDGUID")
                 strSQL = BindPlaceholder(strSQL, "[CONTACTID]", "@ContactIDGUID")
+            Else
+                strSQL = "SELECT NULL WHERE 1 = 0"
             End If
 
             Dim cmdData As System.Data.Common.DbCommand = db2.GetSqlStringCommand(strSQL)
