@@ -453,12 +453,12 @@ Partial Public Class manage_problem_rich
         Do While oSubSubCatReader.Read()
             intSSCount = intSSCount + 1
             intSSSID = oSubSubCatReader("UserID")
-            strFirstName = oSubSubCatReader("FirstName")
-            strLastName = oSubSubCatReader("LastName")
+            strFirstName = oSubSubCatReader("FirstName").ToString()
+            strLastName = oSubSubCatReader("LastName").ToString()
             strSSSFullName = strFirstName & " " & strLastName
 
             strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString() & "_" & jj.ToString() & "[" & intSSCount.ToString & "] = '" & intSSSID.ToString() & "';" & vbCrLf & _
-            "SubSubCats2_" & ii.ToString() & "_" & jj.ToString() & "[" & intSSCount.ToString & "] = '" & Replace(strSSSFullName, "'", "\'") & "';" & vbCrLf & vbCrLf
+            "SubSubCats2_" & ii.ToString() & "_" & jj.ToString() & "[" & intSSCount.ToString & "] = '" & System.Web.HttpUtility.JavaScriptStringEncode(strSSSFullName) & "';" & vbCrLf & vbCrLf
 
             If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intSSSID = intUserID Then
                 intSubSubCatIndex = intSSCount
