@@ -450,69 +450,72 @@ Partial Class manage_queue
         Dim objDB As Database = New SqlDatabase(strConnect)
 
         objDataReader = objDB.ExecuteReader(System.Data.CommandType.Text, strSQL)
+        Try
 
 
-        intCount = 0
+            intCount = 0
 
-        Select Case intAssignmentLevel
-            Case 2
-                ' The list is cleared first, so repeated calls never pile up items. The
-                ' placeholder always sits at index 0 with value "0".
-                lstSkillGroup.Items.Clear()
-                lstSkillGroup.Items.Add(New ListItem("{ Select Below }", "0"))
-                Do While objDataReader.Read()
-                    intCount = intCount + 1
+            Select Case intAssignmentLevel
+                Case 2
+                    ' The list is cleared first, so repeated calls never pile up items. The
+                    ' placeholder always sits at index 0 with value "0".
+                    lstSkillGroup.Items.Clear()
+                    lstSkillGroup.Items.Add(New ListItem("{ Select Below }", "0"))
+                    Do While objDataReader.Read()
+                        intCount = intCount + 1
 
-                    lstItem = New ListItem(objDataReader.Item(strData1Field), objDataReader.Item(strIDField))
+                        lstItem = New ListItem(objDataReader.Item(strData1Field), objDataReader.Item(strIDField))
 
 
-                    lstSkillGroup.Items.Add(lstItem)
+                        lstSkillGroup.Items.Add(lstItem)
 
-                Loop
+                    Loop
 
-                ' An assignment value of 0 keeps the placeholder selected. A value with no
-                ' matching item also leaves the placeholder selected.
-                If intAssignmentValue <> 0 Then
-                    intLoop = lstSkillGroup.Items.IndexOf(lstSkillGroup.Items.FindByValue(intAssignmentValue.ToString()))
-                    If intLoop <> -1 Then lstSkillGroup.SelectedIndex = intLoop
-                End If
-
-            Case 3
-
-                lstUser.Items.Clear()
-                lstUser.Items.Add(New ListItem("{ Select Below }", "0"))
-                Do While objDataReader.Read()
-
-                    intCount = intCount + 1
-
-                    ' The text is reset for each row so that a null first name does not carry over
-                    ' the previous user's name.
-                    strUserTemp = ""
-
-                    If Not IsDBNull(objDataReader.Item(strData1Field)) Then
-                        strUserTemp = objDataReader.Item(strData1Field)
+                    ' An assignment value of 0 keeps the placeholder selected. A value with no
+                    ' matching item also leaves the placeholder selected.
+                    If intAssignmentValue <> 0 Then
+                        intLoop = lstSkillGroup.Items.IndexOf(lstSkillGroup.Items.FindByValue(intAssignmentValue.ToString()))
+                        If intLoop <> -1 Then lstSkillGroup.SelectedIndex = intLoop
                     End If
 
-                    ' The last name is always joined with a leading space. With a null first name
-                    ' the text begins with a space, and with both names null it is empty.
-                    If Not IsDBNull(objDataReader.Item(strData2Field)) Then
-                        strUserTemp = strUserTemp & " " & objDataReader.Item(strData2Field)
+                Case 3
+
+                    lstUser.Items.Clear()
+                    lstUser.Items.Add(New ListItem("{ Select Below }", "0"))
+                    Do While objDataReader.Read()
+
+                        intCount = intCount + 1
+
+                        ' The text is reset for each row so that a null first name does not carry over
+                        ' the previous user's name.
+                        strUserTemp = ""
+
+                        If Not IsDBNull(objDataReader.Item(strData1Field)) Then
+                            strUserTemp = objDataReader.Item(strData1Field)
+                        End If
+
+                        ' The last name is always joined with a leading space. With a null first name
+                        ' the text begins with a space, and with both names null it is empty.
+                        If Not IsDBNull(objDataReader.Item(strData2Field)) Then
+                            strUserTemp = strUserTemp & " " & objDataReader.Item(strData2Field)
+                        End If
+
+                        lstItem = New ListItem(strUserTemp, objDataReader.Item(strIDField))
+
+                        lstUser.Items.Add(lstItem)
+
+                    Loop
+
+                    If intAssignmentValue <> 0 Then
+                        intLoop = lstUser.Items.IndexOf(lstUser.Items.FindByValue(intAssignmentValue.ToString()))
+                        If intLoop <> -1 Then lstUser.SelectedIndex = intLoop
                     End If
-
-                    lstItem = New ListItem(strUserTemp, objDataReader.Item(strIDField))
-
-                    lstUser.Items.Add(lstItem)
-
-                Loop
-
-                If intAssignmentValue <> 0 Then
-                    intLoop = lstUser.Items.IndexOf(lstUser.Items.FindByValue(intAssignmentValue.ToString()))
-                    If intLoop <> -1 Then lstUser.SelectedIndex = intLoop
-                End If
-        End Select
-        ' The reader is closed only after the loop finishes.
-        objDataReader.Close()
-        objDataReader = Nothing
+            End Select
+        Finally
+            ' The reader is closed whether the list is filled or filling fails.
+            objDataReader.Close()
+            objDataReader = Nothing
+        End Try
 
         Return True
     End Function
