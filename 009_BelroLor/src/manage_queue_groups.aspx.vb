@@ -63,7 +63,7 @@ Partial Class manage_queue_groups
             Dim intQueueID As Int32 = CInt(txtQueueID.Value)
             Dim strList As String = Request.Form("memlist")
 
-            If IsNumeric(intQueueID) Then
+            If IsNumeric(intQueueID) AndAlso oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator() Then
                 'Delete any exisiting 
                 '   team staff records for this 
                 '   queue id
