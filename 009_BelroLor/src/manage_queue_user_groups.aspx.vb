@@ -313,7 +313,7 @@ Partial Public Class manage_queue_user_groups
             ds = db.ExecuteDataSet(CommandType.Text, strAuditSQL)
 
             strMessage = String.Empty
-            strMessage = "The following " & oGlobalSettings.SysLabels("SysLabel23") & " for " & oGlobalSettings.SysLabels("SysLabel8") & ": ""[QUEUENAME]"" were added for user [USERFULLNAME] ([USERNAME])" & vbCr & vbCr
+            strMessage = "The following " & oGlobalSettings.SysLabels("SysLabel23") & " for " & oGlobalSettings.SysLabels("SysLabel8") & ": ""[QUEUENAME]"" were removed from user [USERFULLNAME] ([USERNAME])" & vbCr & vbCr
             strQueueName = String.Empty
             strFirstLastName = String.Empty
             strUsername = String.Empty
