@@ -77,7 +77,7 @@ Public Class manage_queue_users
             intQueueID = Request.Form("queueid")
             Dim lstCurrent As String = Request.Form("memlist")
 
-            If IsNumeric(intQueueID) Then
+            If IsNumeric(intQueueID) AndAlso oSecurityCheck.RunCheck AndAlso oSecurityCheck.IsAdministrator Then
 
                 If lstCurrent <> "" Then
                     MemList = Split(lstCurrent, ",")
@@ -88,6 +88,7 @@ Public Class manage_queue_users
                     Assign_QueueUsers(intQueueID, MemList, SecList)
                 Else
                     Delete_QueueUsers(intQueueID)
+                    Assign_QueueUsers(intQueueID, New String() {}, SecList)
                 End If
 
                 Set_QueueUsers(intQueueID)
@@ -174,7 +175,7 @@ Public Class manage_queue_users
                     strTempDetails &= dsTemp.Tables(0).Rows(i).Item("FirstName")
                 End If
                 If (Not IsDBNull(dsTemp.Tables(0).Rows(i).Item("LastName"))) Then
-                    strTempDetails &= dsTemp.Tables(0).Rows(i).Item("LastName")
+                    strTempDetails &= " " & dsTemp.Tables(0).Rows(i).Item("LastName")
                 End If
                 If (Not IsDBNull(dsTemp.Tables(0).Rows(i).Item("Username"))) Then
                     strTempDetails &= " (" & dsTemp.Tables(0).Rows(i).Item("Username") & ")"
