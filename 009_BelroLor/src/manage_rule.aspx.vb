@@ -116,6 +116,10 @@ Public Class manage_rule
             End If
 
         Else
+            If oSecurityCheck.RunCheck = False OrElse oSecurityCheck.IsAdministrator = False Then
+                Response.Redirect("../../close.htm")
+            End If
+
             If IsNumeric(hdnRuleID.Value) Then
                 intRuleID = hdnRuleID.Value
             Else
