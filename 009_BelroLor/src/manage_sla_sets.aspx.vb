@@ -90,7 +90,7 @@ Partial Public Class manage_sla_sets
                     'Set SLA.
                     strReqSLA = lstSLA.SelectedItem.Value
 
-                    If strReqSLA <> "" Then
+                    If strReqSLA <> "" AndAlso btnSet.Disabled = False Then
                         Lookup_SLA(intSLAID, strSLA)
 
                         Call Set_SLA(intSLAID, strReqSLA)
