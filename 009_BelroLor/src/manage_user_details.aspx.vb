@@ -80,6 +80,14 @@ Partial Public Class manage_user_details
             End If
 
             If intEditUserID > 0 Then
+                If oSecurityCheck.RunCheck = True Then
+                    If oSecurityCheck.IsAdministrator() = False And intEditUserID <> oSecurityCheck.UserID Then
+                        intEditUserID = oSecurityCheck.UserID 'Non-administrators can only view their own details
+                    End If
+                End If
+            End If
+
+            If intEditUserID > 0 Then
                 strTitle = ""
                 intUserType = 0
 
@@ -268,7 +276,20 @@ Partial Public Class manage_user_details
                     intErrCode = 1 'Username is not unique - exists twice
                 End If
 
+                If intEditUserID > 0 Then
+                    If oSecurityCheck.RunCheck = True Then
+                        If oSecurityCheck.IsAdministrator() = False And intEditUserID <> oSecurityCheck.UserID Then
+                            blnProceed = True 'Non-administrators can only update their own details
+                        End If
+                    End If
+                End If
+
                 If blnProceed = False Then
+                    If intEditUserID > 0 Then
+                        'Load the existing details so the current user code is kept
+                        oUserDetails.UserID = intEditUserID
+                        oUserDetails.GetUserDetails()
+                    End If
                     Update_Click()
                 End If
             End If
