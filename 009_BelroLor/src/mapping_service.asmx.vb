@@ -37,7 +37,7 @@ Public Class assets_mapping_service
                     If i > 1 Then
                         myReturnValue += "," & vbCrLf
                     End If
-                    myReturnValue += vbCrLf & "{""column"":""" & i & """, ""name"":""" & xNode.InnerText & """}" & vbCrLf
+                    myReturnValue += vbCrLf & "{""column"":""" & i & """, ""name"":""" & System.Web.HttpUtility.JavaScriptStringEncode(xNode.InnerText) & """}" & vbCrLf
 
                     i += 1
                 Next
