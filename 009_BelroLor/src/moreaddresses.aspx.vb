@@ -191,7 +191,7 @@ Public Class MoreAddresses
         Dim strHeader(4) As String
 
         ' --- Specify selection criteria
-        If CInt(hdnParentTypeID.Value) = 1 Then
+        If IsNumeric(hdnParentTypeID.Value) AndAlso CInt(hdnParentTypeID.Value) = 1 Then
             strCriteria = " Where AddressNumber > 1 "
         Else
             strCriteria = " Where AddressNumber > 2 "
