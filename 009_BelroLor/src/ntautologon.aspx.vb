@@ -71,7 +71,7 @@ Partial Class ntautologon
                 remoteURL = Mid(strStartURL, startIndx, lenVal)
             End If
 
-            If remoteURL = "" Then
+            If remoteURL = "" OrElse Not Uri.IsWellFormedUriString(remoteURL, UriKind.Relative) OrElse remoteURL.StartsWith("//") OrElse remoteURL.StartsWith("/\") OrElse remoteURL.StartsWith("\") Then
                 remoteURL = "default.aspx"
             End If
 
@@ -79,6 +79,7 @@ Partial Class ntautologon
                 Response.Redirect(remoteURL)
                 Exit Sub
             Else
+                If Response.StatusCode = 401 Then Exit Sub
                 If oGlobalSettings.AzureClientID = "" And oGlobalSettings.AzureTenantID = "" And oGlobalSettings.AzureADInstance = "" Then
                     Response.Redirect("logon2.aspx")
                     Exit Sub
@@ -108,6 +109,7 @@ Partial Class ntautologon
                         Dim prop As Microsoft.Owin.Security.AuthenticationProperties = New Microsoft.Owin.Security.AuthenticationProperties()
                         prop.RedirectUri = oGlobalSettings.belroLorURL & "/default.aspx"
                         Context.Request.GetOwinContext().Authentication.Challenge(prop, "OpenIdConnect")
+                        Exit Function
                     Else
                         sWindowsUser = System.Threading.Thread.CurrentPrincipal.Identity.Name
                         bADLogin = True
