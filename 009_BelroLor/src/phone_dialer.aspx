@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="phone_dialer.aspx.vb" Inherits="BelroLor.phone_dialer" %>
 <%@ Register TagPrefix="bl" Namespace="System.Web.UI.HtmlControls" Assembly="BelroLor" %>
 <%-- Click to dial (?telephone; opened by the phone icons of the organisation and contact lists): with 3CX
-     integration on (web.config), CallingFrame sends the make-call request of the user's 3CX extension to the 3CX
+     integration on (web.config), the web server sends the make-call request of the user's 3CX extension to the 3CX
      server web.config names; otherwise the message says why nothing is dialled. --%>
 <!DOCTYPE html>
 <html lang="en">

@@ -85,8 +85,14 @@ Partial Class phone_dialer
                         End If
 
                         Dim dialUrl As String = Replace(str3CXDialUrl, "[CALLTONUMBER]", externalNumber)
-                        CallingFrame.Attributes("src") = dialUrl
-                        lblMessage.Text = "Dialing " & Server.HtmlEncode(telephone) & "..."
+                        Try
+                            Using client As New System.Net.WebClient()
+                                client.DownloadString(dialUrl)
+                            End Using
+                            lblMessage.Text = "Dialing " & Server.HtmlEncode(telephone) & "..."
+                        Catch ex As System.Net.WebException
+                            lblMessage.Text = "Unable to place the call. Please try again."
+                        End Try
                         hdnTelephone.Value = telephone
 
                     Else

@@ -40,7 +40,7 @@ Partial Public Class BrowserTests
         Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 84 AND Notes = @p1", intTaskID, "Glass cleaned."))
         NoScriptErrors()
     End Sub
-    ' Click to dial: with 3CX integration off (web.config) the dialler says so; on, its frame sends the
+    ' Click to dial: with 3CX integration off (web.config) the dialler says so; on, the web server sends the
     ' make-call request of the user's extension (the txt3CX fields of the contact under the user's e-mail) to the
     ' 3CX server web.config names, here a listener on this machine; a number without digits is refused.
     <Fact>
@@ -61,7 +61,7 @@ Partial Public Class BrowserTests
             Restart009("Enable3CXIntegration=true;ServerPort3CX=" & CType(listener.LocalEndpoint, Net.IPEndPoint).Port)
             _driver.Manage().Cookies.DeleteAllCookies()
             SignInTyped()
-            ' The 3CX server: answers the one request it gets (the frame's load waits for it) and keeps its request line.
+            ' The 3CX server: answers the one request it gets (the page waits for it) and keeps its request line.
             Dim request = Task.Run(Function()
                                        Using client = listener.AcceptTcpClient(), reader As New StreamReader(client.GetStream())
                                            Dim strLine = reader.ReadLine()
