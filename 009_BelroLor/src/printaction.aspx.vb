@@ -475,7 +475,7 @@ Public Class printaction
             If strExportFolder <> "" Then
                 If Directory.Exists(strExportFolder) Then
                     Dim strPDFFile As String = strExportFolder & "\Task - " & intTaskID.ToString & ".pdf"
-                    Dim oFileStream As FileStream = New FileStream(strPDFFile, FileMode.OpenOrCreate, FileAccess.Write)
+                    Dim oFileStream As FileStream = New FileStream(strPDFFile, FileMode.Create, FileAccess.Write)
                     Dim oBinaryWriter As BinaryWriter = New BinaryWriter(oFileStream)
                     oBinaryWriter.Write(pdfBytes, 0, pdfBytes.Length)
                     oBinaryWriter.Flush()
@@ -674,13 +674,13 @@ Public Class printaction
                 "<span class=bold1>Attachments:</span> " & strActivityDetails & "<br />"
 
             If intLogType = 2 Then
-                strOutput &= "<span class=bold1>From:</span> " & strMailFrom & "<br />" & _
-                    "<span class=bold1>To:</span> " & strMailTo & "<br />" & _
-                    "<span class=bold1>Cc:</span> " & strMailCc & "<br />" & _
-                    "<span class=bold1>Bcc:</span> " & strMailBcc & "<br />"
+                strOutput &= "<span class=bold1>From:</span> " & HttpUtility.HtmlEncode(strMailFrom) & "<br />" & _
+                    "<span class=bold1>To:</span> " & HttpUtility.HtmlEncode(strMailTo) & "<br />" & _
+                    "<span class=bold1>Cc:</span> " & HttpUtility.HtmlEncode(strMailCc) & "<br />" & _
+                    "<span class=bold1>Bcc:</span> " & HttpUtility.HtmlEncode(strMailBcc) & "<br />"
             End If
 
-            strOutput &= "<span class=bold1>Subject:</span> " & strSubject & "<br />" & _
+            strOutput &= "<span class=bold1>Subject:</span> " & HttpUtility.HtmlEncode(strSubject) & "<br />" & _
                 "<span class=bold1>Message:</span><br /><br />" & strNotes & "<br />" & _
                 "</div>" & _
                 "<hr />"
@@ -768,7 +768,7 @@ Public Class printaction
                 If intSeqNum <> -1 Then
                     If Not IsDBNull(ds.Tables(0).Rows(i).Item("Filename")) Then
                         strFileName = CStr(ds.Tables(0).Rows(i).Item("Filename"))
-                        strOutput &= ("<img src='images/attach1.png' width='15' height='16' border='0' alt='Click to view attachment, right-click to save' hspace='2' vspace='0'/><a href='getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=2&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & "' target='_blank'>" & strFileName & "&nbsp;" & strFileSize & "</a>&nbsp;")
+                        strOutput &= ("<img src='images/attach1.png' width='15' height='16' border='0' alt='Click to view attachment, right-click to save' hspace='2' vspace='0'/><a href='getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=2&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & "' target='_blank'>" & HttpUtility.HtmlEncode(strFileName).Replace("'", "&#39;") & "&nbsp;" & strFileSize & "</a>&nbsp;")
                         intTotalCount += 1
 
                         If blnExportZip Then
@@ -790,14 +790,17 @@ Public Class printaction
 
                                 Dim oFileStream As FileStream = New FileStream(strFileName, FileMode.OpenOrCreate, FileAccess.Write)
                                 Dim oBinaryWriter As BinaryWriter = New BinaryWriter(oFileStream)
-                                Dim longFileSize As Long
-                                longFileSize = intFileSize
-                                Dim strTempBuff() As Byte
-                                strTempBuff = ds.Tables(0).Rows(i).Item("FileObject")
-                                oBinaryWriter.Write(strTempBuff, 0, longFileSize)
-                                oBinaryWriter.Flush()
-                                oBinaryWriter.Close()
-                                oFileStream.Close()
+                                Try
+                                    Dim longFileSize As Long
+                                    longFileSize = intFileSize
+                                    Dim strTempBuff() As Byte
+                                    strTempBuff = ds.Tables(0).Rows(i).Item("FileObject")
+                                    oBinaryWriter.Write(strTempBuff, 0, longFileSize)
+                                    oBinaryWriter.Flush()
+                                Finally
+                                    oBinaryWriter.Close()
+                                    oFileStream.Close()
+                                End Try
                             End If
                         End If
                     End If
