@@ -357,6 +357,7 @@ Partial Public Class printcall
                 fs.Close()
 
                 Dim strZipFile As String = CStr(oGlobalSettings.TempFolder & If(oGlobalSettings.TempFolder.LastIndexOf("\") = (Len(oGlobalSettings.TempFolder) - 1), "", "\") & oGlobalSettings.SysLabels("SysLabel1") & " - " & intCallID.ToString & ".zip")
+                If File.Exists(strZipFile) Then File.Delete(strZipFile)
                 Using zip As ZipFile = New ZipFile(strZipFile)
 
                     Dim iFile As Object
@@ -512,10 +513,10 @@ Partial Public Class printcall
             strHTMLTemp = strHTMLTemp & "<span class=bold1>Date / Time:</span> " & strActionDate & "<br /><span class=bold1>Action By:</span> " & strActionBy & "<br /><span class=bold1>When:</span> " & strPerformedDate & "<br /><span class=bold1>Duration:</span> " & HHMMSS(intTimeWorked) & "<br /><span class=bold1>Format:</span> " & strFormat & "<br /><span class=bold1>Attachments:</span> " & strAttach & "<br />"
 
             If intLogType = 2 Then
-                strHTMLTemp = strHTMLTemp & "<span class=bold1>From:</span> " & strFrom & "<br /><span class=bold1>To:</span> " & strTo & "<br /><span class=bold1>Cc:</span> " & strCc & "<br /><span class=bold1>Bcc:</span> " & strBcc & "<br />"
+                strHTMLTemp = strHTMLTemp & "<span class=bold1>From:</span> " & HttpUtility.HtmlEncode(strFrom) & "<br /><span class=bold1>To:</span> " & HttpUtility.HtmlEncode(strTo) & "<br /><span class=bold1>Cc:</span> " & HttpUtility.HtmlEncode(strCc) & "<br /><span class=bold1>Bcc:</span> " & HttpUtility.HtmlEncode(strBcc) & "<br />"
             End If
 
-            strHTMLTemp = strHTMLTemp & "<span class=bold1>Subject:</span> " & strSubject & "<br /><span class=bold1>Message:</span><br /><br />" & strNotes & "<br /></div><hr />"
+            strHTMLTemp = strHTMLTemp & "<span class=bold1>Subject:</span> " & HttpUtility.HtmlEncode(strSubject) & "<br /><span class=bold1>Message:</span><br /><br />" & strNotes & "<br /></div><hr />"
 
             strHTML = strHTML & strHTMLTemp
         Next
@@ -584,7 +585,7 @@ Partial Public Class printcall
                 If intSeqNum <> -1 AndAlso Not IsDBNull(dsTemp.Tables(0).Rows(intCount)("Filename")) Then
                     strFileName = CStr(dsTemp.Tables(0).Rows(intCount)("Filename"))
 
-                    strReturn = strReturn + "<img src=""images/attach1.png"" width=""15"" height=""16"" border=""0"" alt=""Click to view attachment, right-click to save"" hspace=""2"" vspace=""0""/><a href=""getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=1&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & """ target=""_blank"">" & strFileName & "&nbsp;" & strFileSize & "</a>&nbsp;"
+                    strReturn = strReturn + "<img src=""images/attach1.png"" width=""15"" height=""16"" border=""0"" alt=""Click to view attachment, right-click to save"" hspace=""2"" vspace=""0""/><a href=""getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=1&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & """ target=""_blank"">" & HttpUtility.HtmlEncode(strFileName) & "&nbsp;" & strFileSize & "</a>&nbsp;"
 
                     intNoOfAttach = intNoOfAttach + 1
 
