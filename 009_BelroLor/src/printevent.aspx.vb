@@ -46,8 +46,11 @@ Public Class printevent
 
             If IsNumeric(Request.QueryString("eventid")) = True Then
                 ' IsNumeric also accepts decimals, and the conversion rounds to even, so "2.5"
-                ' gives 2 and "3.5" gives 4. A value beyond the Integer range throws.
-                intEventID = CType(Request.QueryString("eventid"),Int32)
+                ' gives 2 and "3.5" gives 4. A value beyond the Integer range leaves it at zero.
+                Try
+                    intEventID = CType(Request.QueryString("eventid"),Int32)
+                Catch ex As OverflowException
+                End Try
             End If
             If intEventID <> 0 Then
                 oEventDetails.EventID = intEventID
@@ -114,7 +117,7 @@ Public Class printevent
     End Sub
 
     ''' <summary>
-    ''' Query errors are swallowed, and the caller then gets a DataSet with no tables.
+    ''' Query errors are swallowed, and the caller then gets a DataSet with one empty table.
     ''' </summary>
     Function Get_UserQueues(ByVal intHDUserID As Integer) As DataSet
         Dim dsQueues As New DataSet
@@ -125,6 +128,7 @@ Public Class printevent
             Dim data As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
             dsQueues = data.ExecuteDataSet(CommandType.Text, strSQL)
         Catch
+            dsQueues.Tables.Add()
         End Try
         Return dsQueues
     End Function
@@ -137,6 +141,7 @@ Public Class printevent
             Dim data As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
             dsQueues = data.ExecuteDataSet(CommandType.Text, strSQL)
         Catch
+            dsQueues.Tables.Add()
         End Try
         Return dsQueues
     End Function
