@@ -360,6 +360,9 @@ Public Class printproblem
             oStream.Close()
 
             Dim zipFileName As String = oGlobalSettings.TempFolder & If(oGlobalSettings.TempFolder.LastIndexOf("\") = Len(oGlobalSettings.TempFolder) - 1, "", "\") & oGlobalSettings.SysLabels("SysLabel33") & " - " & intProblemID.ToString & ".zip"
+            If File.Exists(zipFileName) Then
+              File.Delete(zipFileName)
+            End If
             Using oZip As New ZipFile(zipFileName)
 
               For Each counter As Object In Directory.GetDirectories(strExportFolder)
@@ -566,14 +569,14 @@ Public Class printproblem
 
         If intLogType = 2 Then
           strContent = strContent _
-            & "<span class=bold1>From:</span> " & strMailFrom _
-            & "<br /><span class=bold1>To:</span> " & strMailTo _
-            & "<br /><span class=bold1>Cc:</span> " & strMailCc _
-            & "<br /><span class=bold1>Bcc:</span> " & strMailBcc & "<br />"
+            & "<span class=bold1>From:</span> " & HttpUtility.HtmlEncode(strMailFrom) _
+            & "<br /><span class=bold1>To:</span> " & HttpUtility.HtmlEncode(strMailTo) _
+            & "<br /><span class=bold1>Cc:</span> " & HttpUtility.HtmlEncode(strMailCc) _
+            & "<br /><span class=bold1>Bcc:</span> " & HttpUtility.HtmlEncode(strMailBcc) & "<br />"
         End If
 
         strContent = strContent _
-          & "<span class=bold1>Subject:</span> " & strSubject _
+          & "<span class=bold1>Subject:</span> " & HttpUtility.HtmlEncode(strSubject) _
           & "<br /><span class=bold1>Message:</span><br /><br />" & strNotes & "<br /></div><hr />"
       Next
 
@@ -656,7 +659,7 @@ Public Class printproblem
           If Not intSeqNum = -1 Then
             If Not IsDBNull(oDataSet.Tables(0).Rows(y).Item("Filename")) Then
               strFilename = oDataSet.Tables(0).Rows(y).Item("Filename")
-              strContent = strContent & "<img src='images/attach1.png' width='15' height='16' border='0' alt='Click to view attachment, right-click to save' hspace='2' vspace='0'/><a href='getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=4&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & "' target='_blank'>" & strFilename & "&nbsp;" & strFileSize & "</a>&nbsp;"
+              strContent = strContent & "<img src='images/attach1.png' width='15' height='16' border='0' alt='Click to view attachment, right-click to save' hspace='2' vspace='0'/><a href='getattachment.aspx?siteid=" & strSiteID & "&recordtypeid=4&actioncount=" & intActionCount.ToString & "&seqnum=" & intSeqNum.ToString & "' target='_blank'>" & HttpUtility.HtmlEncode(strFilename) & "&nbsp;" & strFileSize & "</a>&nbsp;"
               intAttachmentCount = intAttachmentCount + 1
 
               If blnExportZip = True Then
