@@ -299,27 +299,31 @@ Public Class problem_dependencies
         strSQL = "SELECT ProblemID FROM tbl_Problems WHERE ProblemPID = " & intProblemID.ToString & ""
 
         dr = db.ExecuteReader(CommandType.Text, strSQL)
-        While dr.Read()
+        Try
+            While dr.Read()
 
-            intChildProblemID = dr("ProblemID")
+                intChildProblemID = dr("ProblemID")
 
-            oProblemDetails.ProblemID = intChildProblemID
+                oProblemDetails.ProblemID = intChildProblemID
 
-            Dim filterPRID As String = ""
-            filterPRID = "ProblemID = " & intChildProblemID.ToString
-            If Me.dsProblems.Tables(0).Select(filterPRID).Length Then
-                blnProblemExists = True
-            End If
-
-            If Not blnProblemExists Then
-                If oProblemDetails.GetProblemDetails Then
-                    Call AddRowToDataTable(oProblemDetails, dt)
-                    Call GetChildProblems(intChildProblemID, dt)
+                Dim filterPRID As String = ""
+                filterPRID = "ProblemID = " & intChildProblemID.ToString
+                blnProblemExists = False
+                If Me.dsProblems.Tables(0).Select(filterPRID).Length Then
+                    blnProblemExists = True
                 End If
-            End If
 
-        End While
-        dr.Close()
+                If Not blnProblemExists Then
+                    If oProblemDetails.GetProblemDetails Then
+                        Call AddRowToDataTable(oProblemDetails, dt)
+                        Call GetChildProblems(intChildProblemID, dt)
+                    End If
+                End If
+
+            End While
+        Finally
+            dr.Close()
+        End Try
         dr = Nothing
 
     End Sub
