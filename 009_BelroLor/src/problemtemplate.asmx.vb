@@ -89,7 +89,7 @@ Public Class problemtemplate
 
         strTemplate = "<TemplateData><TemplateName>" + objTemplate.TemplateName _
             & "</TemplateName><Problem>" + objTemplate.Problem _
-            & "</Problem><Description><![CDATA[" + objTemplate.Description _
+            & "</Problem><Description><![CDATA[" + CDataSafe(objTemplate.Description) _
             & "]]></Description><ProblemTypeID>" + objTemplate.ProblemTypeID.ToString _
             & "</ProblemTypeID><ReceivedByID>" + objTemplate.ReceivedByID.ToString _
             & "</ReceivedByID><QueueID>" + objTemplate.QueueID.ToString _
@@ -137,9 +137,9 @@ Public Class problemtemplate
             & "</ReqDepartment><ReqLocation>" + objTemplate.ReqLocation _
             & "</ReqLocation><ReqComputer>" + objTemplate.ReqComputer _
             & "</ReqComputer><ReqUsername>" + objTemplate.ReqUsername _
-            & "</ReqUsername><BusinessImpactAnalysis><![CDATA[" + objTemplate.BusinessImpactAnalysis _
+            & "</ReqUsername><BusinessImpactAnalysis><![CDATA[" + CDataSafe(objTemplate.BusinessImpactAnalysis) _
             & "]]></BusinessImpactAnalysis><BusinessProductivityLoss>" + objTemplate.BusinessProductivityLoss _
-            & "</BusinessProductivityLoss><TechnicalResources><![CDATA[" + objTemplate.TechnicalResources _
+            & "</BusinessProductivityLoss><TechnicalResources><![CDATA[" + CDataSafe(objTemplate.TechnicalResources) _
             & "]]></TechnicalResources></TemplateData>"
         strTemplate = "<ProblemTemplate>" + strTemplate + "</ProblemTemplate>"
         template.LoadXml(strTemplate)
@@ -151,6 +151,10 @@ Public Class problemtemplate
         strTextData = Replace(strTextData, ">", "&gt;")
         strTextData = Replace(strTextData, "<", "&lt;")
         Return strTextData
+    End Function
+
+    Private Function CDataSafe(ByVal strTextData As String) As String
+        Return Replace(strTextData, "]]>", "]]]]><![CDATA[>")
     End Function
 
 End Class
