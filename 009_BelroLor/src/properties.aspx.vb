@@ -206,7 +206,8 @@ Partial Public Class Properties
                         & "FROM dbo.tbl_CallAudit LEFT OUTER JOIN " _
                         & "dbo.tbl_Users ON dbo.tbl_CallAudit.UserID = dbo.tbl_Users.UserID " _
                         & "WHERE(dbo.tbl_CallAudit.CallID = " & intRecordID.ToString & ") " _
-                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName"
+                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName " _
+                        & "ORDER BY LastUpdated DESC"
                     dr = db.ExecuteReader(CommandType.Text, strSQL)
                     If dr.Read Then
                         If IsDBNull(dr("LastUpdated")) = False Then
@@ -273,7 +274,8 @@ Partial Public Class Properties
                         & "FROM dbo.tbl_ActionAudit LEFT OUTER JOIN " _
                         & "dbo.tbl_Users ON dbo.tbl_ActionAudit.UserID = dbo.tbl_Users.UserID " _
                         & "WHERE(dbo.tbl_ActionAudit.TaskID = " & intRecordID.ToString & ") " _
-                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName"
+                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName " _
+                        & "ORDER BY LastUpdated DESC"
                     dr = db.ExecuteReader(CommandType.Text, strSQL)
                     If dr.Read Then
                         If IsDBNull(dr("LastUpdated")) = False Then
@@ -322,7 +324,8 @@ Partial Public Class Properties
                         & "FROM dbo.tbl_ProblemAudit LEFT OUTER JOIN " _
                         & "dbo.tbl_Users ON dbo.tbl_ProblemAudit.UserID = dbo.tbl_Users.UserID " _
                         & "WHERE(dbo.tbl_ProblemAudit.ProblemID = " & intRecordID.ToString & ") " _
-                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName"
+                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName " _
+                        & "ORDER BY LastUpdated DESC"
                     dr = db.ExecuteReader(CommandType.Text, strSQL)
                     If dr.Read Then
                         If IsDBNull(dr("LastUpdated")) = False Then
@@ -372,7 +375,8 @@ Partial Public Class Properties
                         & "FROM dbo.tbl_ChangeRequestAudit LEFT OUTER JOIN " _
                         & "dbo.tbl_Users ON dbo.tbl_ChangeRequestAudit.UserID = dbo.tbl_Users.UserID " _
                         & "WHERE(dbo.tbl_ChangeRequestAudit.ChangeRequestID = " & intRecordID.ToString & ") " _
-                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName"
+                        & "GROUP BY dbo.tbl_Users.FirstName, dbo.tbl_Users.LastName " _
+                        & "ORDER BY LastUpdated DESC"
                     dr = db.ExecuteReader(CommandType.Text, strSQL)
                     If dr.Read Then
                         If IsDBNull(dr("LastUpdated")) = False Then
