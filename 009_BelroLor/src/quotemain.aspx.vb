@@ -78,6 +78,10 @@ Public Class QuoteMain
             hdnContactIDGUID.Value = ContactIDGuid.ToString
         End If
 
+        If IsNumeric(Request.QueryString("orderbyid")) Then
+            orderbyid = CInt(Request.QueryString("orderbyid"))
+        End If
+
         If Not Page.IsPostBack Then
 
             lstPageNum.Value = "1"
@@ -86,9 +90,6 @@ Public Class QuoteMain
             hdnQuoteID.Value = 0
 
             'First time page load
-            If IsNumeric(Request.QueryString("orderbyid")) Then
-                orderbyid = CInt(Request.QueryString("orderbyid"))
-            End If
 
 
         Else 'This is not the first time page loads.
