@@ -187,7 +187,7 @@ Public Class reassign_rich
                                 Else
                                     oCallDetails.CallID = intRecordID
                                     If oCallDetails.GetCallDetails Then
-                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel2") & " " & Request.QueryString("bulkids").ToString & " ]"
+                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel2") & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) & " ]"
                                         blnRecordIsValid = True
                                         If oCallDetails.CallStatusID = 9 Then
                                             '******
@@ -203,7 +203,7 @@ Public Class reassign_rich
                                 Else
                                     oProblemDetails.ProblemID = intRecordID
                                     If oProblemDetails.GetProblemDetails Then
-                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel33") & " " & Request.QueryString("bulkids").ToString & " ]"
+                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel33") & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) & " ]"
                                         blnRecordIsValid = True
                                         If oProblemDetails.ProblemStatusID = 9 Then
                                             '******
@@ -219,7 +219,7 @@ Public Class reassign_rich
                                 Else
                                     oChangeRequestDetails.ChangeRequestID = intRecordID
                                     If oChangeRequestDetails.GetChangeRequestDetails Then
-                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel41") & " " & Request.QueryString("bulkids").ToString & " ]"
+                                        LiteralTitle.Text = "Bulk [ " & oGlobalSettings.SysLabels("SysLabel41") & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) & " ]"
                                         blnRecordIsValid = True
                                         If oChangeRequestDetails.ChangeRequestStatusID = 9 Then
                                             '******
@@ -406,10 +406,7 @@ Public Class reassign_rich
                     End If
             End Select
 
-            strAssignedTo = String.Empty
-
-
-            lblAssignedTo.Text = strAssignedTo
+            lblAssignedTo.Text = HttpUtility.HtmlEncode(strAssignedTo)
 
             If hdnBulkIDs.Value = "" Then
                 Select Case intRecordTypeID
