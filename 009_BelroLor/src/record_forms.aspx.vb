@@ -302,6 +302,19 @@ Partial Public Class Record_Forms
                   & "dbo.tbl_RecordForms.FormID = dbo.tbl_VFCTForms.FormID " _
                   & "WHERE(dbo.tbl_RecordForms.RecordTypeID = " & intRecordTypeID.ToString _
                   & ") AND (dbo.tbl_RecordForms.ContactID = @ContactID) ORDER BY dbo.tbl_VFCTFormStatus.LastUpdated DESC"
+                Case Else
+                    strSQL = "SELECT dbo.tbl_RecordForms.RecordID, dbo.tbl_RecordForms.RecordTypeID, " _
+                    & "dbo.tbl_RecordForms.FormID, dbo.tbl_RecordForms.InstanceID, dbo.tbl_VFCTForms.FormName, dbo.tbl_VFCTFormStatus.LastUpdated " _
+                    & "FROM dbo.tbl_RecordForms INNER JOIN " _
+                    & "dbo.tbl_VFCTFormStatus ON " _
+                    & "dbo.tbl_RecordForms.FormID = dbo.tbl_VFCTFormStatus.FormID AND " _
+                    & "dbo.tbl_RecordForms.RecordID = dbo.tbl_VFCTFormStatus.ResponseID AND " _
+                    & "dbo.tbl_RecordForms.InstanceID = dbo.tbl_VFCTFormStatus.InstanceID " _
+                    & "INNER JOIN " _
+                    & "dbo.tbl_VFCTForms ON " _
+                    & "dbo.tbl_RecordForms.FormID = dbo.tbl_VFCTForms.FormID " _
+                    & "WHERE(dbo.tbl_RecordForms.RecordTypeID = " & intRecordTypeID.ToString & ") AND (dbo.tbl_RecordForms.RecordID = " & intRecordID.ToString & ") " _
+                    & "ORDER BY dbo.tbl_VFCTFormStatus.LastUpdated DESC"
             End Select
             Dim cmdData As DbCommand = db.GetSqlStringCommand(strSQL)
             db.AddInParameter(cmdData, "@OrganizationID", DbType.String, "{" & strOrganizationID & "}")
