@@ -280,7 +280,10 @@ Public Class calls
         Show_Calls_By_Page(intNewCustomMode, strNewReqContactEmail, intNewQueueID, intNewGroupID, intNewUserID, intNewKey1ID, intNewKey2ID, intNewKey3ID, intNewCallStatusID, intNewOrderByID, intPageNum, intPageSize, intTotalRecords)
 
         intMaxPages = Math.Ceiling(intTotalRecords / intPageSize)
-        If intPageNum > intMaxPages Then intPageNum = intMaxPages
+        If intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            If intPageNum > 0 Then Show_Calls_By_Page(intNewCustomMode, strNewReqContactEmail, intNewQueueID, intNewGroupID, intNewUserID, intNewKey1ID, intNewKey2ID, intNewKey3ID, intNewCallStatusID, intNewOrderByID, intPageNum, intPageSize, intTotalRecords)
+        End If
         If intMaxPages = 0 Then
             intPageNum = 0
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
@@ -481,7 +484,7 @@ Public Class calls
             intSysReplication = CInt(2 ^ intSiteID)
 
             hdnBulkDead.Value = ""
-            strSQL = "SELECT tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.DateEntered"
+            strSQL = "SELECT tbl_Calls.QueueID, tbl_Calls.CallID, tbl_Calls.CallPID, tbl_Calls.Subject, tbl_Calls.DateEntered"
             strSQL = strSQL & " FROM tbl_Calls with (NOLOCK) "
             strSQL = strSQL & " WHERE tbl_Calls.CallStatusID = " & intCallStatusID.ToString
             strSQL = strSQL & " And CONVERT(nvarchar(10), tbl_Calls.DateEntered, 111) = @DateEntered "
@@ -497,6 +500,7 @@ Public Class calls
             rdo = dbApp.ExecuteReader(dbCommand)
             While rdo.Read
                 intBulkDead = rdo("CallID")
+                If Not oSecurityCheck.IsQueueMember(CInt(rdo("QueueID"))) Then Continue While
                 If Not IsDBNull(rdo("CallPID")) Then
                     intCallPID = rdo("CallPID")
                 Else
@@ -605,6 +609,7 @@ Public Class calls
             While rdo.Read
                 intQueueID = rdo("QueueID")
                 intBulkClose = rdo("CallID")
+                If Not oSecurityCheck.IsQueueMember(intQueueID) Then Continue While
                 If Not IsDBNull(rdo("CallPID")) Then
                     intCallPID = rdo("CallPID")
                 Else
@@ -888,7 +893,7 @@ Public Class calls
                 End While
                 strDesc = Mid(strDesc, 1, intCharMark) & vbCrLf & vbCrLf & "more..."
             End If
-            objLabel.Text = strSubject
+            objLabel.Text = Server.HtmlEncode(strSubject)
 
             objLabel = objArgs.Item.FindControl("dateEntered")
             If Not IsDBNull(objDataView("DateEntered")) Then
@@ -985,15 +990,15 @@ Public Class calls
             objLabel = objArgs.Item.FindControl("requestors")
             strFirstNames = ""
             strSurnames = ""
-            If Not IsDBNull(objDataView("CFN")) Then strFirstNames = strFirstNames & objDataView("CFN")
-            If Not IsDBNull(objDataView("CLN")) Then strFirstNames = strFirstNames & "&nbsp;" & objDataView("CLN")
-            If Not IsDBNull(objDataView("RFN")) Then strSurnames = strSurnames & objDataView("RFN")
-            If Not IsDBNull(objDataView("RLN")) Then strSurnames = strSurnames & "&nbsp;" & objDataView("RLN")
+            If Not IsDBNull(objDataView("CFN")) Then strFirstNames = strFirstNames & Server.HtmlEncode(CStr(objDataView("CFN")))
+            If Not IsDBNull(objDataView("CLN")) Then strFirstNames = strFirstNames & "&nbsp;" & Server.HtmlEncode(CStr(objDataView("CLN")))
+            If Not IsDBNull(objDataView("RFN")) Then strSurnames = strSurnames & Server.HtmlEncode(CStr(objDataView("RFN")))
+            If Not IsDBNull(objDataView("RLN")) Then strSurnames = strSurnames & "&nbsp;" & Server.HtmlEncode(CStr(objDataView("RLN")))
             If Not IsDBNull(objDataView("CUsername")) Then
-                If InStr(CType(objDataView("CUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then strFirstNames = "<FONT COLOR=""" & strVIPColor & """><b>" & strFirstNames & "</b></FONT>"
+                If strVIPTag.Trim <> "" AndAlso InStr(CType(objDataView("CUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then strFirstNames = "<FONT COLOR=""" & strVIPColor & """><b>" & strFirstNames & "</b></FONT>"
             End If
             If Not IsDBNull(objDataView("RUsername")) Then
-                If InStr(CType(objDataView("RUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then strSurnames = "<FONT COLOR=""" & strVIPColor & """><b>" & strSurnames & "</b></FONT>"
+                If strVIPTag.Trim <> "" AndAlso InStr(CType(objDataView("RUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then strSurnames = "<FONT COLOR=""" & strVIPColor & """><b>" & strSurnames & "</b></FONT>"
             End If
             objLabel.Text = strFirstNames & "<br />" & strSurnames
 
