@@ -520,7 +520,7 @@ Public Class calls
                     objActions.Update_AuditLog(intBulkDead, 0, intSiteID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
                     hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel2") & ": " & intBulkDead.ToString & "<br />"
                     hdnBulkDead.Value = hdnBulkDead.Value & "Status: " & strCallStatus & "<br />"
-                    hdnBulkDead.Value = hdnBulkDead.Value & "Subject: " & strSubject & "<br />"
+                    hdnBulkDead.Value = hdnBulkDead.Value & "Subject: " & Server.HtmlEncode(strSubject) & "<br />"
                     hdnBulkDead.Value = hdnBulkDead.Value & "Logged Date: " & strDateEntered & "<br /><br />"
                 Else
                     If (InStr(";" & strActionUIDs, ";" & intBulkDead.ToString & ";", CompareMethod.Text) = 0) And intBulkDead > 0 Then strActionUIDs = strActionUIDs & intBulkDead.ToString & ";"
@@ -654,7 +654,7 @@ Public Class calls
                     objActions.Update_AuditLog(intBulkClose, 0, intSiteID, 17, oSecurityCheck.UserID, strContext, "", "", "", "", strSubject, strDescription, "", 0, 0, 1, 1, strGeoLocation)
                     hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel2") & ": " & intBulkClose.ToString & "<br />"
                     hdnBulkClose.Value = hdnBulkClose.Value & "Status: " & strCallStatus & "<br />"
-                    hdnBulkClose.Value = hdnBulkClose.Value & "Subject: " & strSubject & "<br />"
+                    hdnBulkClose.Value = hdnBulkClose.Value & "Subject: " & Server.HtmlEncode(strSubject) & "<br />"
                     hdnBulkClose.Value = hdnBulkClose.Value & "Logged Date: " & strDateEntered & "<br /><br />"
                 Else
                     If (InStr(";" & strActionUIDs, ";" & intBulkClose.ToString & ";", CompareMethod.Text) = 0) And intBulkClose > 0 Then strActionUIDs = strActionUIDs & intBulkClose.ToString & ";"
