@@ -294,7 +294,7 @@ Partial Class changerequest_action_details
 
         Dim intCount As Integer = 0
 
-        strSQL = "SELECT ActionCount FROM tbl_ChangeRequestAudit WHERE ActionID IN (241, 265) AND IsUnread = 1 AND ChangeRequestID = @ChangeRequestID"
+        strSQL = "SELECT ActionCount FROM tbl_ChangeRequestAudit WHERE ActionID IN (241, 265) AND IsUnread = 1 AND ChangeRequestID = @ChangeRequestID ORDER BY ActionCount DESC"
 
         Dim db As Database = New SqlDatabase(strConnect)
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSQL)
