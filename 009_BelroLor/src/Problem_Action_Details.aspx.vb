@@ -282,7 +282,7 @@ Partial Class Problem_Action_Details
     Public Function GetLastUnreadEmail(ByVal intProblemID As Integer, ByRef intActionCount As Integer) As Integer
         Dim intOut As Integer = 0
         strSQL = "SELECT ActionCount FROM tbl_ProblemAudit " &
-            "WHERE ActionID IN (132, 264) AND IsUnread = 1 AND ProblemID = " & intProblemID.ToString
+            "WHERE ActionID IN (132, 264) AND IsUnread = 1 AND ProblemID = " & intProblemID.ToString & " ORDER BY ActionCount DESC"
         Dim oReader As SqlDataReader
         Dim db As Database = New SqlDatabase(strConnect)
         oReader = db.ExecuteReader(CommandType.Text, strSQL)
