@@ -80,7 +80,7 @@ Public Class updatetemplate
                                                     "<MailCc>" & XMLSafe(oTemplate.MailCc) & "</MailCc>" & _
                                                     "<MailBcc>" & XMLSafe(oTemplate.MailBcc) & "</MailBcc>" & _
                                                     "<Subject>" & XMLSafe(oTemplate.Subject) & "</Subject>" & _
-                                                    "<Body><![CDATA[" & oTemplate.Body & "]]></Body>" & _
+                                                    "<Body><![CDATA[" & Replace(oTemplate.Body, "]]>", "]]]]><![CDATA[>") & "]]></Body>" & _
                                                     "<SignatureID>" & oTemplate.SignatureID.ToString & "</SignatureID>" & _
                                                     "<CommentsToSolution>" & intCommentsToSolution.ToString & "</CommentsToSolution>" & _
                                                     "<ClosedConfirmation>" & intClosedConfirmation.ToString & "</ClosedConfirmation>" & _
