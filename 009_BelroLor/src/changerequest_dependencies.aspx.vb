@@ -91,6 +91,7 @@ Public Class changerequest_dependencies
         ' -----------------------------------------------------------------------------------------
         If intBreakLinkChangeRequestID > 0 AndAlso IsInShownTree(intBreakLinkChangeRequestID, intChangeRequestID, oChangeRequestDetails.ChangeRequestPID) Then
             BreakChangeRequestLink(intBreakLinkChangeRequestID)
+            oChangeRequestDetails.GetChangeRequestDetails()
         End If
 
         ' -----------------------------------------------------------------------------------------
