@@ -101,7 +101,7 @@ Public Class call_dependencies
         End If
 
         'break link
-        If intBreakLinkCallID > 0 Then
+        If intBreakLinkCallID > 0 AndAlso IsInShownTree(intBreakLinkCallID) Then
             BreakCallLink(intBreakLinkCallID)
             oCallDetails.GetCallDetails()
         End If
@@ -510,6 +510,22 @@ Public Class call_dependencies
 
         Return oHtmlTableRow
 
+    End Function
+
+    Private Function IsInShownTree(ByVal intID As Int32) As Boolean
+        ' The chart shows the call's parent, the call and its descendants.
+        Dim oCD As New CallDetails
+        Dim colVisited As New Collections.Generic.List(Of Int32)
+        oCD.ConnectionString = oGlobalSettings.ConnectionString
+        If intID = oCallDetails.CallPID Then Return True
+        Do While intID <> 0 And Not colVisited.Contains(intID)
+            If intID = oCallDetails.CallID Then Return True
+            colVisited.Add(intID)
+            oCD.CallID = intID
+            If Not oCD.GetCallDetails Then Return False
+            intID = oCD.CallPID
+        Loop
+        Return False
     End Function
 
     Public Function BreakCallLink(ByVal intBreakLinkCallID As Int32) As Boolean
