@@ -199,13 +199,30 @@ Partial Public Class CallsTests
     Public Sub WorkQueue_BulkStatus_ReachesTheDuplicates(strField As String, intStatusID As Integer)
         Dim s = SignedIn()
         Dim strSubject = "Duplicate " & Guid.NewGuid.ToString("N").Substring(0, 8)
-        Dim intFirst = LogCall(s, strSubject), intSecond = LogCall(s, strSubject)
+        Dim intFirst = LogCall(s, strSubject), intSecond = LogCall(s, strSubject), intForeign = LogCall(s, strSubject)
+        ' A duplicate moved to a queue the user is not a member of is left as it is.
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET QueueID = 987654 WHERE CallID = @p0", intForeign)
         Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10")
         Dim r = Submit(s, list, New Dictionary(Of String, String) From {{strField, intFirst.ToString}})
         Assert.True(r.Status = 200, r.Body)
         For Each intCallID In {intFirst, intSecond}
             Assert.Equal(intStatusID, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
         Next
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intForeign)))
+    End Sub
+
+    ' A subject and a requester name holding markup characters are shown as text in the queue's list.
+    <Fact>
+    Public Sub WorkQueue_SubjectAndRequesterName_ShownAsText()
+        Dim s = SignedIn()
+        Dim strTag = Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intCallID = LogCall(s, "Bits & <Bytes> " & strTag)
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET FirstName = @p1 WHERE CallID = @p0", intCallID, "Ann <" & strTag & ">")
+        Dim list = s.Get("calls.aspx?queueid=1&orderbyid=-10")
+        Assert.True(list.Status = 200, list.Body)
+        Assert.Contains("Bits &amp; &lt;Bytes&gt; " & strTag, list.Body)
+        Assert.Contains("Ann &lt;" & strTag & "&gt;", list.Body)
+        Assert.DoesNotContain("<" & strTag & ">", list.Body)
     End Sub
 
     <Fact>
