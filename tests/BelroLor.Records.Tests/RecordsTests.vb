@@ -146,6 +146,11 @@ Partial Public Class RecordsTests
         Dim broken = Submit(s, chart, New Dictionary(Of String, String) From {{"hdnBreakLinkCallID", intChild.ToString}})
         Assert.True(broken.Status = 200, broken.Body)
         Assert.Equal(0, CInt(CallValue("CallPID", intChild)))
+        ' Once the child of another call, outside this chart, its link stays when its number is posted here.
+        Dim intOther = LogCall(s, Unique("Other parent"), _intAdminID)
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallPID = @p1 WHERE CallID = @p0", intChild, intOther)
+        Submit(s, s.Get("call_dependencies.aspx?callid=" & intParent.ToString), New Dictionary(Of String, String) From {{"hdnBreakLinkCallID", intChild.ToString}})
+        Assert.Equal(intOther, CInt(CallValue("CallPID", intChild)))
     End Sub
 
     <Fact>
