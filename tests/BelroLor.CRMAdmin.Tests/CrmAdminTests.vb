@@ -126,6 +126,7 @@ Public Class CrmAdminTests
                 CrmUser.Ok(u.PostFile(WithField(page, "txtTitle", "March invoice"), "txtFilename", "march.txt", bytFile))
                 Dim intDocID = CInt(BelroLorFixture.Scalar("SELECT DocumentID FROM tbl_VCRMDocuments WHERE ContactID = @p0 AND ParentID = @p1 AND Filename = N'march.txt'", u.ContactID, intID))
                 Assert.Equal(bytFile.Length, CInt(BelroLorFixture.Scalar("SELECT FileSize FROM tbl_VCRMDocuments WHERE DocumentID = @p0", intDocID)))
+                Assert.Equal(bytFile.Length, CInt(BelroLorFixture.Scalar("SELECT DATALENGTH(FileObject) FROM tbl_VCRMDocuments WHERE DocumentID = @p0", intDocID)))
                 Dim doc = u.Session.Get("crm_GetDocument.aspx?documentid=" & intDocID.ToString)
                 Assert.Equal(200, doc.Status)
                 Assert.Equal("Invoice 42: paid", doc.Body)
