@@ -130,6 +130,13 @@ Public Class TasksTests
             Assert.Contains("<PriorityID>3</PriorityID>", xml.Body)
             Assert.Contains("<Email>ann@example.com</Email>", xml.Body)
         Next
+        ' A description holding the CDATA closing sequence (a pasted code line) is given whole.
+        Dim strCode = "CDATA " & Guid.NewGuid.ToString("N").Substring(0, 6)
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallTemplates (TemplateName, Subject, Description, QueueID, PriorityID, FirstName, Email) VALUES (@p0, N'Script fault', N'if (a[b[0]]>1) stop', 1, 3, N'Ann', N'ann@example.com')", strCode)
+        Dim intCodeID = CInt(BelroLorFixture.Scalar("SELECT TemplateID FROM tbl_CallTemplates WHERE TemplateName = @p0", strCode))
+        Dim code = s.Send("calltemplate.asmx/CallTemplate", New Dictionary(Of String, String) From {{"intTemplateID", intCodeID.ToString}})
+        Assert.True(code.Status = 200, code.Body)
+        Assert.Contains("<Description><![CDATA[if (a[b[0]]]]><![CDATA[>1) stop]]></Description>", code.Body)
         ' A template that is not there fills nothing.
         Assert.Matches("<Problem>\s*</Problem>", s.Send("calltemplate.asmx/CallTemplate", New Dictionary(Of String, String) From {{"intTemplateID", "999999"}}).Body)
 
