@@ -568,6 +568,8 @@ Public Class CrmTests
                 Dim xml = CrmUser.Ok(ss.Get("crm_report.asmx/GetReportByID?intReportID=" & intID.ToString)).Body
                 Assert.Contains("<ReportName>" & strName & "</ReportName>", xml)
                 Assert.Contains("<Description>Calls &amp; contacts</Description>", xml)
+                ' The report's own XML is given as elements.
+                Assert.Matches("<ReportData>\s*<Report />\s*</ReportData>", xml)
                 ' Removed from the list by an administrator.
                 Assert.DoesNotContain(strName, CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&del=1&reportid=" & intID.ToString)).Body)
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = @p0", intID)))
