@@ -413,7 +413,7 @@ Partial Public Class custom_changerequests
                 bCol.Visible = CType(objNode.Attributes("visible").InnerText, Boolean)
                 bCol.HeaderStyle.CssClass = "datagridHeader"
                 bCol.HeaderStyle.Wrap = False
-                bCol.HtmlEncode = False
+                bCol.HtmlEncode = True
 
                 gvChangeRequests.Columns.Add(bCol)
             Else
@@ -1130,7 +1130,7 @@ Partial Public Class custom_changerequests
                         If IsDBNull(objRowView("Subject")) = False Then
                             strSubject = objRowView("Subject")
                         End If
-                        oLabel.Text = strSubject
+                        oLabel.Text = HttpUtility.HtmlEncode(strSubject)
                         objArgs.Row.Cells.Item(intX).Controls.Add(oLabel)
 
                     Case 5 '----Requestors-----------------------------------------------------------------------------------------------
