@@ -217,6 +217,9 @@ Partial Public Class custom_changerequests
                 Response.Redirect("denied.aspx")
             End If
         End If
+        If intQueueID = 0 And intUserID_f <> 0 And intUserID_f <> intUserID And intCustomMode < 50 And oSecurityCheck.IsAdministrator = False Then
+            Response.Redirect("denied.aspx")
+        End If
 
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intMarkAsRead = CType(txtMarkAsRead.Value, Integer)
@@ -643,7 +646,7 @@ Partial Public Class custom_changerequests
                 intReplication = CInt(2 ^ intSiteID)
                 hdnBulkDead.Value = ""
 
-                strSQL = "SELECT tbl_ChangeRequests.ChangeRequestID, tbl_ChangeRequests.ChangeRequestPID, tbl_ChangeRequests.Subject, tbl_ChangeRequests.DateEntered FROM tbl_ChangeRequests with (NOLOCK) " &
+                strSQL = "SELECT tbl_ChangeRequests.QueueID, tbl_ChangeRequests.ChangeRequestID, tbl_ChangeRequests.ChangeRequestPID, tbl_ChangeRequests.Subject, tbl_ChangeRequests.DateEntered FROM tbl_ChangeRequests with (NOLOCK) " &
                          " WHERE tbl_ChangeRequests.ChangeRequestStatusID = " & intChangeRequestStatusID.ToString &
                          " AND CONVERT(nvarchar(10), tbl_ChangeRequests.DateEntered, 111) = '" & strDateEntered & "' " &
                          " AND tbl_ChangeRequests.Subject LIKE '%' + @Subject + '%'" &
@@ -657,6 +660,7 @@ Partial Public Class custom_changerequests
                 myReader = oDatabase.ExecuteReader(oCMDSelect)
                 While myReader.Read() = True
                     intChangeRequestID = CType(myReader("ChangeRequestID"), Integer)
+                    If oSecurityCheck.IsQueueMember(CType(myReader("QueueID"), Integer)) = False Then Continue While
 
                     If IsDBNull(myReader("ChangeRequestPID")) = False Then
                         intChangeRequestPID = CType(myReader("ChangeRequestPID"), Integer)
@@ -798,6 +802,7 @@ Partial Public Class custom_changerequests
                     intQueueID = myReader("QueueID")
 
                     intChangeRequestID = CType(myReader("ChangeRequestID"), Integer)
+                    If oSecurityCheck.IsQueueMember(intQueueID) = False Then Continue While
 
                     If IsDBNull(myReader("ChangeRequestPID")) = False Then
                         intChangeRequestPID = CType(myReader("ChangeRequestPID"), Integer)
