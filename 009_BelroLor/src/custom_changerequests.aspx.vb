@@ -681,7 +681,7 @@ Partial Public Class custom_changerequests
                         Dim intAction As Integer = 239
                         oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(intSiteID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
-                        hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
+                        hdnBulkDead.Value = hdnBulkDead.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & HttpUtility.HtmlEncode(strSubject) & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else
                         If InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestID.ToString & ";"
@@ -847,7 +847,7 @@ Partial Public Class custom_changerequests
                         Dim intAction As Integer = 239
                         oChangeRequestActionDetails.Update_AuditLog(intChangeRequestID, 0, CInt(intSiteID), intAction, oSecurityCheck.UserID, strActionDetails, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
-                        hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
+                        hdnBulkClose.Value = hdnBulkClose.Value & oGlobalSettings.SysLabels("SysLabel42") & ": " & intChangeRequestID.ToString & "<br />" & "Status: " & strChangeRequestStatusTitle & "<br />" & "Subject: " & HttpUtility.HtmlEncode(strSubject) & "<br />" & "Logged Date: " & strDateEntered & "<br /><br />"
                     Else
                         If InStr(";" & strChildChangeRequests, ";" & intChangeRequestID.ToString & ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                             strChildChangeRequests = strChildChangeRequests & intChangeRequestID.ToString & ";"
@@ -1144,16 +1144,16 @@ Partial Public Class custom_changerequests
                         Dim strCorpRequestor As String = ""
                         Dim strRegRequestor As String = ""
                         If IsDBNull(objRowView("CFN")) = False Then
-                            strCorpRequestor = strCorpRequestor & CType(objRowView("CFN"), String)
+                            strCorpRequestor = strCorpRequestor & HttpUtility.HtmlEncode(CType(objRowView("CFN"), String))
                         End If
                         If IsDBNull(objRowView("CLN")) = False Then
-                            strCorpRequestor = strCorpRequestor & "&nbsp;" & CType(objRowView("CLN"), String)
+                            strCorpRequestor = strCorpRequestor & "&nbsp;" & HttpUtility.HtmlEncode(CType(objRowView("CLN"), String))
                         End If
                         If IsDBNull(objRowView("RFN")) = False Then
-                            strRegRequestor = strRegRequestor & CType(objRowView("RFN"), String)
+                            strRegRequestor = strRegRequestor & HttpUtility.HtmlEncode(CType(objRowView("RFN"), String))
                         End If
                         If IsDBNull(objRowView("RLN")) = False Then
-                            strRegRequestor = strRegRequestor & "&nbsp;" & CType(objRowView("RLN"), String)
+                            strRegRequestor = strRegRequestor & "&nbsp;" & HttpUtility.HtmlEncode(CType(objRowView("RLN"), String))
                         End If
                         If IsDBNull(objRowView("CUsername")) = False Then
                             If InStr(CType(objRowView("CUsername"), String).Trim(), strVIPTag.Trim(), CompareMethod.Text) > 0 Then
@@ -1175,7 +1175,7 @@ Partial Public Class custom_changerequests
                     For intY As Integer = 0 To UBound(strSplit)
                         If strSplit(intY) <> "' '" Then
                             If IsDBNull(objRowView(strSplit(intY))) = False Then
-                                oLabel.Text = oLabel.Text & CType(objRowView(strSplit(intY)), String)
+                                oLabel.Text = oLabel.Text & HttpUtility.HtmlEncode(CType(objRowView(strSplit(intY)), String))
                             End If
                         Else
                             oLabel.Text = oLabel.Text & " "
