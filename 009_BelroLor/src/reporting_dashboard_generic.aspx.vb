@@ -231,7 +231,7 @@ Partial Class reporting_dashboard_generic
             End If
 
             'Put the Years in
-            For C = 2000 To 2020
+            For C = 2000 To DateAndTime.Year(Now)
                G = C.ToString
                Me.field4.Items.Add(New ListItem(Text:=G, Value:=G))
             Next
@@ -278,7 +278,7 @@ Partial Class reporting_dashboard_generic
             End If
 
             'Put the Years in
-            For C = 2000 To 2020
+            For C = 2000 To DateAndTime.Year(Now)
                G = C.ToString
                Me.field7.Items.Add(New ListItem(Text:=G, Value:=G))
             Next
