@@ -394,6 +394,10 @@ Partial Class reporting_dashboard_generic
       blnAvailableParametersQuery = False
 
       If strParamQuery <> "" Then
+         If QueryCheck(strParamQuery) Then
+            blnQueryRun = False
+            Return blnQueryRun
+         End If
          objQueryParameters = GetQueryParameters(strParamQuery)
          intNumReports = objQueryParameters.Tables(0).Rows.Count
          If intNumReports = 0 Then
@@ -566,6 +570,7 @@ Partial Class reporting_dashboard_generic
                End If
 
             Catch ex As Exception
+               blnQueryRun = False
                Return blnQueryRun
             End Try
             Dim txtTableTitle As Label = New Label
@@ -902,7 +907,9 @@ Partial Class reporting_dashboard_generic
                strValue = objResultsDataSet.Tables(0).Rows((intR - 1)).Item(intC - 1)
                strValue = RemoveUnwantedTags(strValue)
 
-               objCustomHTMLCell.InnerHtml = strValue
+               objCustomHTMLCell.InnerHtml = ClientUtils.CheckForScript(strValue)
+            Else
+               strValue = ""
             End If
 
 
@@ -1128,6 +1135,11 @@ Partial Class reporting_dashboard_generic
       If InStr(strQuery, "UPDATE ", CompareMethod.Text) <> 0 Then blnFail = True
       If InStr(strQuery, "INSERT ", CompareMethod.Text) <> 0 Then blnFail = True
       If InStr(strQuery, "APPEND ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strQuery, "DROP ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strQuery, "TRUNCATE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strQuery, "EXEC ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strQuery, "EXECUTE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strQuery, "MERGE ", CompareMethod.Text) <> 0 Then blnFail = True
       Return blnFail
    End Function
    Public Function GetQueryParameters(ByVal strParametersQuery As String) As DataSet
