@@ -150,6 +150,7 @@ Partial Class custom_problems
                 Response.Redirect("denied.aspx")
             End If
         End If
+        If intQueueID = 0 And intUserID <> 0 And intUserID <> intSecurityUserID And intCustomMode < 50 And oSecurityCheck.IsAdministrator = False Then Response.Redirect("denied.aspx")
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intMarkAsReadID = CInt(txtMarkAsRead.Value)
             If intMarkAsReadID <> 0 Then
@@ -494,7 +495,7 @@ Partial Class custom_problems
         intSysReplication = 2 ^ intSiteID
         hdnBulkDead.Value = ""
 
-        strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered FROM tbl_Problems with (NOLOCK) " & _
+        strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered FROM tbl_Problems with (NOLOCK) " & _
         " WHERE tbl_Problems.ProblemStatusID = " & intStatusID.ToString & _
         " And CONVERT(nvarchar(10), tbl_Problems.DateEntered, 111) = @EnteredDate " & _
         " AND tbl_Problems.Subject LIKE '%' + @Subject + '%' " & _
@@ -509,6 +510,7 @@ Partial Class custom_problems
         reader = oDB.ExecuteReader(oFindCommand)
         While reader.Read = True
             intBulkDead = reader.Item("ProblemID")
+            If oSecurityCheck.IsQueueMember(CInt(reader.Item("QueueID"))) = False Then Continue While
             If IsDBNull(reader.Item("ProblemPID")) = False Then
                 intPID = reader.Item("ProblemPID")
             Else
@@ -605,6 +607,7 @@ Partial Class custom_problems
         While reader.Read = True
             intQueueID = reader.Item("QueueID")
             intBulkClose = reader.Item("ProblemID")
+            If oSecurityCheck.IsQueueMember(intQueueID) = False Then Continue While
             If IsDBNull(reader.Item("ProblemPID")) = False Then
                 intPID = reader.Item("ProblemPID")
             Else
