@@ -308,7 +308,7 @@ Partial Class custom_problems
                 bndColumn.Visible = nodeHeader.Attributes("visible").InnerText
                 bndColumn.HeaderStyle.CssClass = "datagridHeader"
                 bndColumn.HeaderStyle.Wrap = False
-                bndColumn.HtmlEncode = False
+                bndColumn.HtmlEncode = True
                 gvProblems.Columns.Add(bndColumn)
             Else
                 bndTemplateColumn = New TemplateField
@@ -528,7 +528,7 @@ Partial Class custom_problems
                 'Write action to database
                 Dim intActivity As Integer = 130 'By Status
                 oProblemActionDetails.Update_AuditLog(intBulkDead, 0, intSiteID, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
-                hdnBulkDead.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkDead.ToString & "<br />" & "Status: " & strStatus & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
+                hdnBulkDead.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkDead.ToString & "<br />" & "Status: " & strStatus & "<br />" & "Subject: " & HttpUtility.HtmlEncode(strSubject) & "<br />" & "Logged Date: " & strDate & "<br /><br />"
             Else
                 If InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 And intBulkDead > 0 Then strCheckRIDs &= intBulkDead.ToString & ";"
                 If InStr(strCheckRIDs, intPID.ToString, CompareMethod.Text) = 0 And intPID > 0 Then strCheckRIDs &= intPID.ToString & ";"
@@ -646,7 +646,7 @@ Partial Class custom_problems
                 'Write action to database
                 Dim intActivity As Integer = 130 'By Status
                 oProblemActionDetails.Update_AuditLog(intBulkClose, 0, intSiteID, intActivity, oSecurityCheck.UserID, strAuditText, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
-                hdnBulkClose.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkClose.ToString & "<br />" & "Status: " & objStatus & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDate & "<br /><br />"
+                hdnBulkClose.Value &= "" & oGlobalSettings.SysLabels.Item("SysLabel34") & ": " & intBulkClose.ToString & "<br />" & "Status: " & objStatus & "<br />" & "Subject: " & HttpUtility.HtmlEncode(strSubject) & "<br />" & "Logged Date: " & strDate & "<br /><br />"
 
             Else
 
@@ -898,17 +898,17 @@ Partial Class custom_problems
                             bndLabel = New Label
                             bndLabel.ID = "subject"
                             If IsDBNull(objRowView.Item("Subject")) = False Then strSubject = objRowView.Item("Subject")
-                            bndLabel.Text = strSubject
+                            bndLabel.Text = HttpUtility.HtmlEncode(strSubject)
                             objArgs.Row.Cells(intCount).Controls.Add(bndLabel)
                         Case 5 'Requestor
                             bndLabel = New Label
                             bndLabel.ID = "requestors"
                             Dim strRequestorName As String = ""
                             Dim strContactName As String = ""
-                            If IsDBNull(objRowView.Item("CFN")) = False Then strRequestorName = strRequestorName & objRowView.Item("CFN")
-                            If IsDBNull(objRowView.Item("CLN")) = False Then strRequestorName = strRequestorName & "&nbsp;" & objRowView.Item("CLN")
-                            If IsDBNull(objRowView.Item("RFN")) = False Then strContactName = strContactName & objRowView.Item("RFN")
-                            If IsDBNull(objRowView.Item("RLN")) = False Then strContactName = strContactName & "&nbsp;" & objRowView.Item("RLN")
+                            If IsDBNull(objRowView.Item("CFN")) = False Then strRequestorName = strRequestorName & HttpUtility.HtmlEncode(CStr(objRowView.Item("CFN")))
+                            If IsDBNull(objRowView.Item("CLN")) = False Then strRequestorName = strRequestorName & "&nbsp;" & HttpUtility.HtmlEncode(CStr(objRowView.Item("CLN")))
+                            If IsDBNull(objRowView.Item("RFN")) = False Then strContactName = strContactName & HttpUtility.HtmlEncode(CStr(objRowView.Item("RFN")))
+                            If IsDBNull(objRowView.Item("RLN")) = False Then strContactName = strContactName & "&nbsp;" & HttpUtility.HtmlEncode(CStr(objRowView.Item("RLN")))
                             If IsDBNull(objRowView.Item("CUsername")) = False Then
                                 If InStr(CStr(objRowView.Item("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                                     strRequestorName = "<FONT COLOR=""" & strVIPColor & """><b>" & strRequestorName & "</b></FONT>"
@@ -929,7 +929,7 @@ Partial Class custom_problems
                         For intQueueID = 0 To UBound(strBound)
                             If strBound(intQueueID) <> "' '" Then
                                 If IsDBNull(objRowView.Item(strBound(intQueueID))) = False Then
-                                    bndLabel.Text = bndLabel.Text & CStr(objRowView.Item(strBound(intQueueID)))
+                                    bndLabel.Text = bndLabel.Text & HttpUtility.HtmlEncode(CStr(objRowView.Item(strBound(intQueueID))))
                                 End If
                             Else
                                 bndLabel.Text = bndLabel.Text & " "
