@@ -196,7 +196,7 @@ Partial Public Class custom_changerequests
             If intPageNum < 1 Then
                 intPageNum = 1
             End If
-            If intPageNum > intMaxPages Then
+            If intMaxPages > 0 And intPageNum > intMaxPages Then
                 intPageNum = intMaxPages
             End If
 
@@ -294,6 +294,14 @@ Partial Public Class custom_changerequests
         Show_ChangeRequests_By_Page(intCustomMode, strReqContactEmail:=strReqContactEmail, intQueueID:=intQueueID, intGroupID:=intGroupID, intUserID:=intUserID_f, intKey1ID:=intKey1ID, intKey2ID:=intKey2ID, intKey3ID:=intKey3ID, intChangeRequestStatusID:=intChangeRequestStatusID, intOrderByID:=intOrderByID, intPageNum:=intPageNum, intPageSize:=intPageSize, intTotalRecords:=intTotalRecords)
 
         intMaxPages = Math.Ceiling(CType(intTotalRecords, Double) / CType(intPageSize, Double))
+        If intMaxPages > 0 And intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            While gvChangeRequests.Columns.Count > 7
+                gvChangeRequests.Columns.RemoveAt(7)
+            End While
+            Show_ChangeRequests_By_Page(intCustomMode, strReqContactEmail:=strReqContactEmail, intQueueID:=intQueueID, intGroupID:=intGroupID, intUserID:=intUserID_f, intKey1ID:=intKey1ID, intKey2ID:=intKey2ID, intKey3ID:=intKey3ID, intChangeRequestStatusID:=intChangeRequestStatusID, intOrderByID:=intOrderByID, intPageNum:=intPageNum, intPageSize:=intPageSize, intTotalRecords:=intTotalRecords)
+            intMaxPages = Math.Ceiling(CType(intTotalRecords, Double) / CType(intPageSize, Double))
+        End If
         If intMaxPages = 0 Then
             intPageNum = 0
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
