@@ -134,7 +134,7 @@ Partial Class custom_problems
             If IsNumeric(txtDir.Value) = True Then intDirection = CInt(txtDir.Value)
             intPageNum += intDirection
             If intPageNum < 1 Then intPageNum = 1
-            If intPageNum > intMaxPages Then intPageNum = intMaxPages
+            If intMaxPages > 0 And intPageNum > intMaxPages Then intPageNum = intMaxPages
             If IsNumeric(txtUnlockProblemID.Value) = True Then
                 intUnlockProblemID = CInt(txtUnlockProblemID.Value)
                 If intUnlockProblemID <> 0 Then
@@ -213,6 +213,14 @@ Partial Class custom_problems
         End If
         Show_Problems_By_Page(intCustomMode, strReqContactEmail, intQueueID, intGroupID, intUserID, intKey1ID, intKey2ID, intKey3ID, intProblemStatusID, intOrderByID, intPageNum, intPageSize, intTotalRecords)
         intMaxPages = CInt(System.Math.Ceiling(intTotalRecords / intPageSize))
+        If intMaxPages > 0 And intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            While gvProblems.Columns.Count > 7
+                gvProblems.Columns.RemoveAt(7)
+            End While
+            Show_Problems_By_Page(intCustomMode, strReqContactEmail, intQueueID, intGroupID, intUserID, intKey1ID, intKey2ID, intKey3ID, intProblemStatusID, intOrderByID, intPageNum, intPageSize, intTotalRecords)
+            intMaxPages = CInt(System.Math.Ceiling(intTotalRecords / intPageSize))
+        End If
         If intMaxPages = 0 Then
             intPageNum = 0
             ltSysMsg.Text = "<br />&nbsp;<b>No Records To Display</b>"
