@@ -1223,7 +1223,7 @@ Partial Public Class custom_changerequests
                 End If
 
                 For N As Integer = 10 To 1 Step -1
-                    If IsNumeric(strAlerts(N, 1)) = True And strAlerts(N, 2) <> "" Then
+                    If IsNumeric(strAlerts(N, 1)) = True And strAlerts(N, 2) <> "" And datDueDate <> Date.MinValue Then
                         intMinAlertID = CType(strAlerts(N, 1), Integer)
                         Select Case intAlertUnits
                             Case 0 'minutes
