@@ -981,7 +981,7 @@ Partial Class custom_problems
                 End If
                 intQueueCount = 10
                 Do While intQueueCount >= 1
-                    If IsNumeric(strAlerts(intQueueCount, 1)) = True And strAlerts(intQueueCount, 2) <> "" Then
+                    If IsNumeric(strAlerts(intQueueCount, 1)) = True And strAlerts(intQueueCount, 2) <> "" And dtmAlertDate <> Date.MinValue Then
                         intAlert = strAlerts(intQueueCount, 1)
                         Select Case intAlertUnits
                             Case 0 'minutes
