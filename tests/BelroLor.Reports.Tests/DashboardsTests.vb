@@ -54,4 +54,38 @@ Public Class DashboardsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
         End Try
     End Sub
+
+    ' The CRM dashboard substitutes the function and venue lists (its 10th and 11th parameters), shows every query of
+    ' an aggregate, and says a report is invalid when its parameters query would change data or a query fails.
+    <Fact>
+    Public Sub CrmDashboard_AllParametersAndAggregates_BadQueriesInvalid()
+        Dim s = SignedIn()
+        Dim strTag = "CRD" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim c = s.Get("crm_reporting_dashboard.aspx")
+        Assert.True(c.Status = 200, c.Body)
+        Dim fields As New Dictionary(Of String, String) From {{"txtPrint", "0"}, {"txtFreeText", ""}, {"startDate", "2020-01-01"}, {"endDate", "2030-01-01"}, {"rbExport", "rbExport1"},
+            {"lstParam10", Guid.Empty.ToString}, {"lstParam11", Guid.Empty.ToString},
+            {"txtReport", "<Report><Title>Lists</Title><Query>SELECT 'Lists " & strTag & " [PARAM10]/[PARAM11]' AS Kind, COUNT(*) AS Num FROM tbl_VCRMContact</Query></Report>"}}
+        Assert.Contains("Lists " & strTag & " " & Guid.Empty.ToString & "/" & Guid.Empty.ToString, s.PostBack(c, fields).Body)
+
+        fields("txtReport") = "<Report><Title>Both</Title><AggregateQuery><Query>SELECT 'First " & strTag & "' AS Kind, COUNT(*) AS Num FROM tbl_VCRMContact</Query>" &
+            "<Query>SELECT 'Second " & strTag & "' AS Kind, COUNT(*) AS Num FROM tbl_VCRMContact</Query></AggregateQuery></Report>"
+        Dim r = s.PostBack(c, fields)
+        Assert.Contains("First " & strTag, r.Body)
+        Assert.Contains("Second " & strTag, r.Body)
+
+        fields("txtReport") = "<Report><Title>Missing</Title><Query>SELECT Kind FROM tbl_NoSuchTable" & strTag & "</Query></Report>"
+        Assert.Contains("Invalid Report", s.PostBack(c, fields).Body)
+
+        Dim gContact = Guid.NewGuid
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName) VALUES (@p0, @p1, N'Kept')", gContact, strTag)
+        Try
+            fields("txtReport") = "<Report><ParametersQuery>DELETE FROM tbl_VCRMContact WHERE ContactID = '" & gContact.ToString & "'</ParametersQuery>" &
+                "<Title>Bad</Title><Query>SELECT 'x' AS Kind, COUNT(*) AS Num FROM tbl_VCRMContact</Query></Report>"
+            Assert.Contains("Invalid Report", s.PostBack(c, fields).Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
+        End Try
+    End Sub
 End Class
