@@ -183,4 +183,31 @@ Partial Public Class CallsTests
         Assert.True(r.Body.IndexOf("cmdRecordDblClick(this, &#39;" & intSecond.ToString & "&#39;)") < r.Body.IndexOf("cmdRecordDblClick(this, &#39;" & intFirst.ToString & "&#39;)"))
         Assert.EndsWith("denied.aspx", s.Get("custom_calls.aspx").Location)
     End Sub
+
+    ' An agent outside queue 1 is refused another user's custom view, and a bulk close it posts from its own view
+    ' leaves queue 1's call open.
+    <Fact>
+    Public Sub CustomCalls_AgentOutsideTheQueue_NoOtherUsersViewNoBulkClose()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Custom bulk " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim strUser = "cc" & Guid.NewGuid.ToString("N").Substring(0, 10)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
+            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
+            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
+            "VALUES (@p0, @p1, N'', N'Agent', N'Outside', @p2, 2, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
+            strUser, "pw-" & strUser, strUser & "@localhost")
+        Dim intAgentID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", strUser))
+        Try
+            Dim a As New BelroLorSession
+            Assert.Equal(302, a.SignIn(strUser, "pw-" & strUser).Status)
+            Assert.EndsWith("denied.aspx", If(a.Get("custom_calls.aspx?userid=" & _intAdminID.ToString).Location, ""))
+            Dim own = a.Get("custom_calls.aspx?userid=" & intAgentID.ToString)
+            Assert.True(own.Status = 200, own.Body)
+            a.PostBack(own, New Dictionary(Of String, String) From {{"hdnBulkClose", intCallID.ToString}})
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intAgentID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", intAgentID)
+        End Try
+    End Sub
 End Class
