@@ -22,6 +22,8 @@ Public Class CrmAdminTests
                 Assert.Contains(strTitle, page.Body)
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT TwitterSubject FROM tbl_EventCategories WHERE CategoryID = @p0", intID)))
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txtDescription", "Doors open at ten."}}))
+                ' The list kept the saved choice, so the second save stored it again.
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT TwitterSubject FROM tbl_EventCategories WHERE CategoryID = @p0", intID)))
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_EventCategories WHERE CategoryTitle = @p0", strTitle)))
                 Assert.Equal("Doors open at ten.", CStr(BelroLorFixture.Scalar("SELECT CategoryDesc FROM tbl_EventCategories WHERE CategoryID = @p0", intID)))
                 ' Opened again by its ID.
@@ -134,6 +136,9 @@ Public Class CrmAdminTests
                 Dim props = CrmUser.Ok(u.Session.Get("fileproperties.aspx?DocumentID=" & intDocID.ToString))
                 Assert.Contains("Document - March invoice", props.Body)
                 Assert.Contains("Crm Tester", props.Body)
+                ' A creator no longer among the users leaves the name blank.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMDocuments SET CreatedBy = -1 WHERE DocumentID = @p0", intDocID)
+                CrmUser.Ok(u.Session.Get("fileproperties.aspx?DocumentID=" & intDocID.ToString))
                 Assert.Contains("Folder - Paid invoices", CrmUser.Ok(u.Session.Get("fileproperties.aspx?DocumentID=" & intID.ToString)).Body)
                 CrmUser.Ok(u.Session.Get("crm_document_context.aspx"))
             Finally
@@ -198,9 +203,15 @@ Public Class CrmAdminTests
                 ' Listed among the profiles when the page opens again.
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("CRMSecProfile.aspx")).Body)
                 Assert.Contains(strName, CrmUser.Ok(u.Session.Get("crmsecprofile_list.aspx")).Body)
+                ' A name with markup characters is listed as typed.
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMSecurityProfiles SET ProfileName = @p0 WHERE ProfileName = @p1", "Bits & <Bytes> " & u.Username, strName)
+                Assert.Contains("Bits &amp; &lt;Bytes&gt; " & u.Username, CrmUser.Ok(u.Session.Get("crmsecprofile_list.aspx")).Body)
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMSecurityProfiles SET ProfileName = @p0 WHERE ProfileName = @p1", strName, "Bits & <Bytes> " & u.Username)
                 ' Its rights set on the settings page (a Yes/No radio pair per right).
                 Dim intSPID = CInt(BelroLorFixture.Scalar("SELECT SecProfileID FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", strName))
                 Dim settings = CrmUser.Ok(u.Session.Get("crmsecprofile_settings.aspx?spid=" & intSPID.ToString))
+                ' An id that is not a number opens the page with no profile.
+                CrmUser.Ok(u.Session.Get("crmsecprofile_settings.aspx?spid=none"))
                 Assert.Contains("Can Manage Documents", settings.Body)
                 Dim rights As New Dictionary(Of String, String) From {{"spid", intSPID.ToString}}
                 For i = 0 To 9
