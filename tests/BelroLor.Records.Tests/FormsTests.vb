@@ -54,4 +54,27 @@ Partial Public Class RecordsTests
         Assert.Contains("Error retrieving form details", s.Get("formedit.aspx?FormID=999999").Body)
     End Sub
 
+    ' A new form is recorded as created and updated by the administrator who saves it.
+    <Fact>
+    Public Sub Forms_SavedUnderTheAdministratorWhoSavesIt()
+        Dim strUser = "fa" & Guid.NewGuid.ToString("N").Substring(0, 10)
+        Dim strName = Unique("Owned")
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
+            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
+            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
+            "VALUES (@p0, @p1, N'', N'Form', N'Owner', @p2, 1, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
+            strUser, "pw-" & strUser, strUser & "@localhost")
+        Dim intUserID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", strUser))
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(strUser, "pw-" & strUser).Status)
+            Submit(s, s.Get("formedit.aspx"), New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "Whose it is."}})
+            Assert.Equal(intUserID, CInt(BelroLorFixture.Scalar("SELECT CreatedBy FROM tbl_VFCTForms WHERE FormName = @p0", strName)))
+            Assert.Equal(intUserID, CInt(BelroLorFixture.Scalar("SELECT UpdatedBy FROM tbl_VFCTForms WHERE FormName = @p0", strName)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VFCTForms WHERE FormName = @p0", strName)
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intUserID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", intUserID)
+        End Try
+    End Sub
 End Class
