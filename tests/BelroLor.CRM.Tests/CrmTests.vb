@@ -452,7 +452,10 @@ Public Class CrmTests
 
                 ' Maintenance due for the contact next week is listed among the scheduled maintenance.
                 BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = DATEADD(d, 7, GETDATE()) WHERE ContactID = @p0", u.ContactID)
-                Assert.Contains("Cora " & u.Username, CrmUser.Ok(u.Session.Get("crm_scheduledmaintenance.aspx?SortBy=-2")).Body)
+                Dim maint = CrmUser.Ok(u.Session.Get("crm_scheduledmaintenance.aspx?SortBy=-2"))
+                Assert.Contains("Cora " & u.Username, maint.Body)
+                ' Posted back as after a view with no records (no pages), it still shows the first page.
+                Assert.Contains("Cora " & u.Username, CrmUser.Ok(u.Post(maint, New Dictionary(Of String, String) From {{"hdnMaxPages", "0"}})).Body)
 
                 ' Closed calls are not "current" (the list's first choice); the status list's closed entry shows them.
                 BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 3 WHERE CallID = @p0", intCallID)
