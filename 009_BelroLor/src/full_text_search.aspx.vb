@@ -121,33 +121,6 @@ Public Class full_text_search
                 intRecordTypeID = 1
             End If
 
-            'set recordtype tabname
-            Select Case intRecordTypeID
-                Case 1
-                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel1")) & " Search"
-                Case 4
-                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel33")) & " Search"
-                Case 8
-                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel41")) & " Search"
-            End Select
-
-            ' This bind makes expressions using strTabName pick up the value just set, so it must
-            ' follow the Select Case above.
-            Page.DataBind()
-
-            ' Search Type
-            Set_SearchType(intRecordTypeID)
-
-            ' Set Call Type And Status List Box
-            Select Case intRecordTypeID
-                Case 1
-                    Set_CallStatus(intCallStatusID)
-                Case 4
-                    Set_ProblemStatus(intCallStatusID)
-                Case 8
-                    Set_ChangeRequestStatus(intCallStatusID)
-            End Select
-
             ' Query-string keywords may carry a type prefix before a colon: "call", "problem",
             ' "rfc", "changerequest" or the matching system label, compared in lower case. Only
             ' the text between the first and second colon is kept, so "call: disk: full" searches
@@ -161,11 +134,11 @@ Public Class full_text_search
 
                     searchword = Trim(searchsubs(0)).ToLower
                     If searchword = "call" OrElse searchword = CStr(oGlobalSettings.SysLabels("SysLabel1")).ToLower Then
-                        Set_SearchType(1)
+                        intRecordTypeID = 1
                     ElseIf searchword = "problem" OrElse searchword = CStr(oGlobalSettings.SysLabels("SysLabel33")).ToLower Then
-                        Set_SearchType(4)
+                        intRecordTypeID = 4
                     ElseIf searchword = "rfc" OrElse searchword = "changerequest" OrElse searchword = CStr(oGlobalSettings.SysLabels("SysLabel41")).ToLower Then
-                        Set_SearchType(8)
+                        intRecordTypeID = 8
                     End If
 
                     strKeywords = Trim(searchsubs(1))
@@ -192,6 +165,33 @@ Public Class full_text_search
                 End If
 
             End If
+
+            'set recordtype tabname
+            Select Case intRecordTypeID
+                Case 1
+                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel1")) & " Search"
+                Case 4
+                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel33")) & " Search"
+                Case 8
+                    strTabName = CStr(oGlobalSettings.SysLabels("SysLabel41")) & " Search"
+            End Select
+
+            ' This bind makes expressions using strTabName pick up the value just set, so it must
+            ' follow the Select Case above.
+            Page.DataBind()
+
+            ' Search Type
+            Set_SearchType(intRecordTypeID)
+
+            ' Set Call Type And Status List Box
+            Select Case intRecordTypeID
+                Case 1
+                    Set_CallStatus(intCallStatusID)
+                Case 4
+                    Set_ProblemStatus(intCallStatusID)
+                Case 8
+                    Set_ChangeRequestStatus(intCallStatusID)
+            End Select
 
             Set_Queues(intReqUserID, intQueueID)
             Set_SearchUsing(intSearchUsing)
