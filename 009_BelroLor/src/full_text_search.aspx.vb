@@ -296,6 +296,7 @@ Public Class full_text_search
             End Select
         Catch ex As Exception
             intTotalRecords = 0
+            Throw
         End Try
 
         lblPageNum.Text = intPageNum.ToString
