@@ -174,9 +174,9 @@ Public Class getattachment : Inherits System.Web.UI.Page
                                     Response.Clear()
                                     Response.ContentType = strContentType
                                     If blnSendAsAttachment = True Then
-                                        Response.AddHeader("Content-Disposition", "attachment;filename=" & strFileName)
+                                        Response.AddHeader("Content-Disposition", "attachment;filename=""" & strFileName & """")
                                     Else
-                                        Response.AddHeader("Content-Disposition", "filename=" & strFileName)
+                                        Response.AddHeader("Content-Disposition", "filename=""" & strFileName & """")
                                     End If
 
                                     Response.BinaryWrite(blob)
