@@ -140,9 +140,9 @@ Partial Class getarchivedattachment
                             Response.Clear()
                             Response.ContentType = strContentType
                             If blnSendAsAttachment Then
-                                Response.AddHeader("Content-Disposition", "attachment;filename=" & strFileName)
+                                Response.AddHeader("Content-Disposition", "attachment;filename=""" & strFileName & """")
                             Else
-                                Response.AddHeader("Content-Disposition", "filename=" & strFileName)
+                                Response.AddHeader("Content-Disposition", "filename=""" & strFileName & """")
                             End If
                             Response.BinaryWrite(arrFile)
                         End If
