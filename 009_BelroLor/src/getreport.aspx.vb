@@ -140,7 +140,7 @@ Public Class getstream
                                     Response.Clear()
                                     Response.Buffer = False
                                     Response.ContentType = strMimeType
-                                    Response.AddHeader("Content-Disposition", "filename=" & strFilename)
+                                    Response.AddHeader("Content-Disposition", "filename=""" & strFilename & """")
                                     Response.BinaryWrite(imageBytes)
 
                                 End If
