@@ -110,6 +110,7 @@ Partial Class getarchivedattachment
                     End Select
                 End If
 
+                Dim rdr As SqlDataReader = Nothing
                 Try
                     If blnGetRecord Then
 
@@ -121,7 +122,6 @@ Partial Class getarchivedattachment
                                 strSQL = "Select FileName, FileSize, FileObject From tbl_ActionAuditAttach Where ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
                         End Select
 
-                        Dim rdr As SqlDataReader
                         rdr = db.ExecuteReader(System.Data.CommandType.Text, strSQL)
                         If rdr.Read() Then
                             If Not IsDBNull(rdr.Item("FileName")) Then
@@ -155,6 +155,7 @@ Partial Class getarchivedattachment
                 Catch ex As System.Threading.ThreadAbortException
                     Throw
                 Catch ex As Exception
+                    If rdr IsNot Nothing Then rdr.Close()
                     Server.Transfer("~/SystemError.aspx")
                 End Try
             End If
