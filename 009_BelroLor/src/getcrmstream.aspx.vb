@@ -66,28 +66,31 @@ Public Class getcrmstream
 
                 Dim objReader As SqlDataReader = CType(objDB.ExecuteReader(objCommand), SqlDataReader)
 
-                If objReader.Read Then
-                    If Not IsDBNull(objReader("FileName")) Then
-                        strFileName = CType(objReader("FileName"), String)
+                Try
+                    If objReader.Read Then
+                        If Not IsDBNull(objReader("FileName")) Then
+                            strFileName = CType(objReader("FileName"), String)
+                        End If
+
+                        If Not IsDBNull(objReader("FileSize")) Then
+                            intFileSize = CType(objReader("FileSize"), Integer)
+                        End If
+
+                        Dim fData(intFileSize - 1) As Byte
+
+                        'Retrieve the actual binary data
+                        objReader.GetBytes(2, 0, fData, 0, fData.Length)
+
+                        Response.Clear()
+                        Response.ContentType = SetContentType(strFileName)
+                        Response.Buffer = False
+                        Response.BinaryWrite(fData)
+
                     End If
 
-                    If Not IsDBNull(objReader("FileSize")) Then
-                        intFileSize = CType(objReader("FileSize"), Integer)
-                    End If
-
-                    Dim fData(intFileSize - 1) As Byte
-
-                    'Retrieve the actual binary data
-                    objReader.GetBytes(2, 0, fData, 0, fData.Length)
-
-                    Response.Clear()
-                    Response.ContentType = SetContentType(strFileName)
-                    Response.Buffer = False
-                    Response.BinaryWrite(fData)
-
-                End If
-
-                objReader.Close()
+                Finally
+                    objReader.Close()
+                End Try
 
                 objReader = Nothing
 
