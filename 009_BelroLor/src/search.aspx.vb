@@ -158,6 +158,19 @@ Public Class search
                 intRequestTypeID = 1
             End If
 
+            ' A type prefix in the address keywords ("problem: disk") picks the record type.
+            Dim aryPrefix() As String = Split(Trim(Request.QueryString("keywords")), ":")
+            If aryPrefix.Length > 1 Then
+                Dim strSearchIn As String = Trim(aryPrefix(0)).ToLower
+                If strSearchIn = "call" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel1").ToLower Then
+                    intRequestTypeID = 1
+                ElseIf strSearchIn = "problem" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel33").ToLower Then
+                    intRequestTypeID = 4
+                ElseIf strSearchIn = "RFC" OrElse strSearchIn = "changerequest" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel41").ToLower Then
+                    intRequestTypeID = 8
+                End If
+            End If
+
             Select Case intRequestTypeID
                 Case 1
                     strTabName = oGlobalSettings.SysLabels("SysLabel1") & " Search"
@@ -334,15 +347,6 @@ Public Class search
             aryKeywords = Split(strKeywords, ":")
 
             If aryKeywords.Length > 1 Then
-                Dim strSearchIn As String = Trim(aryKeywords(0)).ToLower
-                If strSearchIn = "call" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel1").ToLower Then
-                    Set_SearchType(1)
-                ElseIf strSearchIn = "problem" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel33").ToLower Then
-                    Set_SearchType(4)
-                ElseIf strSearchIn = "RFC" OrElse strSearchIn = "changerequest" OrElse strSearchIn = oGlobalSettings.SysLabels("SysLabel41").ToLower Then
-                    Set_SearchType(8)
-                End If
-
                 strKeywords = Trim(aryKeywords(1))
 
                 If Len(strKeywords) > 1 And Left(strKeywords, 1) = """" And Right(strKeywords, 1) = """" Then
