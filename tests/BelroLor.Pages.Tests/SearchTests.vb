@@ -35,4 +35,14 @@ Public Class SearchTests
             Assert.Matches("(?s)<select name=""lstRecordType""[^>]*>\s*</select>", page.Body)
         End Using
     End Sub
+    <Fact>
+    Public Sub SearchPages_ATypePrefixInTheAddressKeywords_PicksTheRecordType()
+        Using u As New PagesUser
+            For Each strPage In {"full_text_search.aspx", "search.aspx"}
+                Dim page = PagesUser.Ok(u.Session.Get(strPage & "?recordtypeid=1&keywords=" & Uri.EscapeDataString("problem: disk full")))
+                Assert.Matches("<title>\s*Problem Search\s*</title>", page.Body)
+                Assert.Matches("<input[^>]*value=""disk full""[^>]*name=""txtKeywords""", page.Body)
+            Next
+        End Using
+    End Sub
 End Class
