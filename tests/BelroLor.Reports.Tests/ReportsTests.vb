@@ -29,6 +29,11 @@ Public Class ReportsTests
         Dim intCategoryID = CInt(BelroLorFixture.Scalar("SELECT CategoryID FROM tbl_HotNewsCategories WHERE CategoryTitle = @p0", strCategory))
         Assert.Equal(intCategoryID.ToString, Field(cs, "hdnCategoryID"))
         Assert.Contains("CmdRowSelected(" & intCategoryID.ToString & ");", cs.Body)
+        ' A subject option saved stays chosen on the reloaded form, so saving that form again keeps it.
+        Dim cs2 = Submit(s, cs, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"lstTwitterSubject", "2"}})
+        Assert.True(cs2.Status = 200, cs2.Body)
+        Assert.True(Submit(s, cs2, New Dictionary(Of String, String) From {{"hdnSave", "1"}}).Status = 200)
+        Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT TwitterSubject FROM tbl_HotNewsCategories WHERE CategoryID = @p0", intCategoryID)))
 
         ' A news item in it, published to queue 1 from today for a week.
         Dim strTitle = "Mail server move " & strTag
@@ -306,6 +311,9 @@ Public Class ReportsTests
         Assert.Contains("DESCRIPTION;ENCODING=QUOTED-PRINTABLE:Toner of printer P4 is empty.", vcal.Body)
         Assert.Contains("DTEND:" & datDue.ToString("yyyyMMdd\THHmmss"), vcal.Body)
         Assert.EndsWith("END:VCALENDAR", vcal.Body)
+        ' A description of two lines stays one property: its line break and equals sign are quoted-printable.
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET Description = @p1 WHERE CallID = @p0", intCallID, "Toner is empty.<br>Order = 2 packs")
+        Assert.Contains("DESCRIPTION;ENCODING=QUOTED-PRINTABLE:Toner is empty.=0D=0AOrder =3D 2 packs" & vbCrLf, s.Get("getvcal.aspx?recordtypeid=1&recordid=" & intCallID.ToString).Body)
     End Sub
 
     <Fact>
