@@ -21,6 +21,18 @@ Partial Public Class CallsTests
         Assert.Contains("<callvalid>false</callvalid>", s.Send("gotocall.asmx/CheckCall", New Dictionary(Of String, String) From {{"intCallID", intNone.ToString}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}}).Body)
     End Sub
 
+    ' A call locked by a user whose name holds an ampersand and angle brackets: gotocall.asmx still answers.
+    <Fact>
+    Public Sub GotoCall_LockedByANameWithAnAmpersand_Answers()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Locked by Bits")
+        Dim intUserID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, FirstName, LastName, LogonStatus, Archived) VALUES (@p0, N'Bits &', N'<Bytes>', 1, 0); SELECT CAST(SCOPE_IDENTITY() AS int)", "bits" & Guid.NewGuid.ToString("N").Substring(0, 8)))
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallLocked = @p1 WHERE CallID = @p0", intCallID, intUserID)
+        Dim check = s.Send("gotocall.asmx/CheckCall", New Dictionary(Of String, String) From {{"intCallID", intCallID.ToString}, {"intUserID", _intAdminID.ToString}, {"intFMode", "0"}})
+        Assert.True(check.Status = 200, check.Body)
+        Assert.Contains("<lockedby>Bits &amp; &lt;Bytes&gt;</lockedby>", check.Body)
+    End Sub
+
     ' properties.aspx shows a call's logged date and saves another one typed there; a date that is none changes nothing.
     <Fact>
     Public Sub Properties_LoggedDateChanged_Saved()
