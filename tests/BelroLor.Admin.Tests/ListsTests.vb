@@ -47,6 +47,18 @@ Public Class ListsTests
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_Queues WHERE QueueID = @p0", intQueueID))
     End Sub
 
+    ' A skill group named with an ampersand, angle brackets and a backslash: shown as text, and whole in the row's script.
+    <Fact>
+    Public Sub GroupList_NameWithAngleBracketsAndABackslash_ShownAsText()
+        Dim strName = _strName & " Bits & <Bytes> \ x"
+        BelroLorFixture.Scalar("INSERT INTO tbl_Groups (GroupName, GroupDesc, GroupStatus) VALUES (@p0, N'', 1)", strName)
+        Dim intGroupID = Int("SELECT GroupID FROM tbl_Groups WHERE GroupName = @p0", strName)
+        Dim strBody = Open(SignedIn(), "group_list.aspx").Body
+        BelroLorFixture.Scalar("DELETE FROM tbl_Groups WHERE GroupID = @p0", intGroupID)
+        Assert.Contains(">" & _strName & " Bits &amp; &lt;Bytes&gt; \ x<", strBody)
+        Assert.Contains("cmdSelect(this, '" & intGroupID.ToString & "', '" & _strName & " Bits & <Bytes> \\ x');", Net.WebUtility.HtmlDecode(strBody))
+    End Sub
+
     <Fact>
     Public Sub FirstStartLists_OfTheDataScript_Listed()
         Dim s = SignedIn()
