@@ -93,7 +93,7 @@ Public Class versaAssetsImport
             strFileNameOnly = Path.GetFileName(Mid(strFullName, intStartPos + 1, intLen - intStartPos))
 
             strFullName = Me.strUploadDirectory & "\" & strFileNameOnly
-            If IsWithinUploadFolder(strFullName) Then
+            If IsWithinUploadFolder(strFullName) AndAlso (Path.GetExtension(strFullName).ToLower() = ".xls" OrElse Path.GetExtension(strFullName).ToLower() = ".xlsx") Then
                 ' The folder is created only when the first file for this visit arrives.
                 If Not Directory.Exists(Me.strUploadDirectory) Then
                     Directory.CreateDirectory(Me.strUploadDirectory)
