@@ -63,7 +63,7 @@ Public Class ixvadorSheetWebService
         Try
             strResult = AlreRen.belroLor.Library.ixvadorSheetXMLHelperMethods.OWCGetSheetTemplateXML(SheetTemplateID)
         Catch ex As Exception
-            Return ex.Message
+            Throw New SoapException("Unable to load the sheet template.", SoapException.ServerFaultCode)
         End Try
 
         Return strResult
@@ -83,7 +83,7 @@ Public Class ixvadorSheetWebService
         Try
             strResult = AlreRen.belroLor.Library.ixvadorSheetXMLHelperMethods.OWCSaveSheetTemplateXML(SheetTemplateID, UserID, SheetTemplateName, XMLData)
         Catch ex As Exception
-            Return ex.Message
+            Return "Unable to save the sheet template."
         End Try
 
         Return strResult
