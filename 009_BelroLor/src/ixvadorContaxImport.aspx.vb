@@ -63,7 +63,7 @@ Partial Public Class ixvadorContaxImport
             End If
             '// Test if perform import
             If IsNumeric(hdnDoImport.Value) Then
-                If CInt(hdnDoImport.Value) = 1 Then
+                If CInt(hdnDoImport.Value) = 1 AndAlso Path.GetFileName(hdnExcelFilename.Value).IndexOfAny(New Char() {";"c, """"c}) = -1 Then
                     _strMSExcelFilename = Path.Combine(strUploadDirectory, Path.GetFileName(hdnExcelFilename.Value))
                     MSExcelImport()
                 End If
