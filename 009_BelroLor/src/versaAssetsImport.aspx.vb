@@ -1287,7 +1287,7 @@ Public Class versaAssetsImport
 
             ' The file name comes back from a hidden field, so it is checked again against the
             ' upload root before the workbook is opened.
-            If Not IsWithinUploadFolder(_strMSExcelFilename) Then
+            If Not IsWithinUploadFolder(_strMSExcelFilename) OrElse _strMSExcelFilename.IndexOfAny(New Char() {";"c, """"c}) <> -1 Then
                 strImportMessage = "Import Error: The Excel file could not be found."
                 hdnSysMsg.Value = strImportMessage
                 Exit Sub
