@@ -153,6 +153,28 @@ Public Class BuilderTests
         Assert.DoesNotContain("CmdRowSelected(" & intReportID.ToString & ");", del.Body)
     End Sub
 
+    ' A filter value with "&" and angle brackets is kept as text in the saved definition: the report reopens with it.
+    <Fact>
+    Public Sub ReportBuilder_FilterWithAngleBrackets_ReopensAsSaved()
+        Dim s = SignedIn()
+        Dim strName = "Bits report " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strPage = "modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"
+        Dim strFilters = "0,tbl_Users.Username,1,Bits & <Bytes>"
+        Dim saved = Submit(s, s.Get(strPage), New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "tbl_Users|tbl_Users.Username|Login|null||0"}, {"hdnAppliedFilters", strFilters},
+            {"hdnDateField", "0"}, {"hdnReportChart", "PIE"}, {"startDate", "2025-02-03"}, {"hdnSave", "1"}, {"hdnReportName", strName}})
+        Assert.True(saved.Status = 200, saved.Body)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("SELECT ReportID FROM tbl_ixvadorReports WHERE ReportName = @p0", strName))
+        Try
+            Dim reopened = s.Get(strPage & "?reportid=" & intReportID.ToString)
+            Assert.True(reopened.Status = 200, reopened.Body)
+            ' (Field stops at the ">" the value holds)
+            Assert.Equal(strFilters, Net.WebUtility.HtmlDecode(Regex.Match(reopened.Body, "<input[^<]*name=""hdnAppliedFilters""[^<]*?value=""([^""]*)""").Groups(1).Value))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CrmReport_SavedAndReopened_KeepsDefinition()
         Dim s = SignedIn()
