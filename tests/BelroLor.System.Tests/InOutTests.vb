@@ -24,6 +24,50 @@ Public Class InOutTests
             End Try
         End Using
     End Sub
+    ' Back in again with the due date unchanged: with the queue's working day a single minute long (00:00-00:01), "back in
+    ' 15 minutes" falls on the same due date whichever minute of the day it is asked; the new status is still recorded.
+    <Fact>
+    Public Sub InOutBoard_StatusChangedWithSameDueDate_Recorded()
+        Dim intCallID = 0
+        BelroLorFixture.Scalar("UPDATE tbl_Queues SET StartHour = 0, StartMin = 0, EndHour = 0, EndMin = 1 WHERE QueueID = 1")
+        Using u As New PagesUser
+            Try
+                Dim page = PagesUser.Ok(u.Session.Get("inout.aspx"))
+                PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstReason", "3"}, {"lstActionFor", "0"}, {"lstTime", "15"}, {"txtNotes", ""}}))
+                intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) FROM tbl_Calls WHERE UserID = @p0", u.UserID))
+                page = PagesUser.Ok(u.Session.Get("inout.aspx"))
+                Dim r = PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstReason", "2"}, {"lstActionFor", "0"}, {"lstTime", "15"}, {"txtNotes", ""}}))
+                Assert.DoesNotContain("An error has occured while saving the record", r.Body)
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_UserAvailability WHERE RecordID = @p0 AND TemplateID = 2 AND IsAvailable = 1", intCallID)))
+                Assert.Matches("Current status: <span[^>]*>Available<", PagesUser.Ok(u.Session.Get("inout.aspx")).Body)
+            Finally
+                BelroLorFixture.Scalar("UPDATE tbl_Queues SET StartHour = 8, StartMin = 0, EndHour = 17, EndMin = 0 WHERE QueueID = 1")
+                BelroLorFixture.Scalar("DELETE FROM tbl_UserAvailability WHERE RecordID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
+            End Try
+        End Using
+    End Sub
+    ' A queue whose working day ends before it starts (17:00-08:00) has no working minutes to count "back in 15 minutes"
+    ' in: the status is still recorded, due 15 minutes on.
+    <Fact>
+    Public Sub InOutBoard_QueueDayEndsBeforeItStarts_StatusRecorded()
+        Dim intCallID = 0
+        BelroLorFixture.Scalar("UPDATE tbl_Queues SET StartHour = 17, StartMin = 0, EndHour = 8, EndMin = 0 WHERE QueueID = 1")
+        Using u As New PagesUser
+            Try
+                Dim page = PagesUser.Ok(u.Session.Get("inout.aspx"))
+                PagesUser.Ok(u.Session.PostBack(page, New Dictionary(Of String, String) From {{"lstReason", "3"}, {"lstActionFor", "0"}, {"lstTime", "15"}, {"txtNotes", ""}}))
+                intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) FROM tbl_Calls WHERE UserID = @p0", u.UserID))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_UserAvailability WHERE RecordID = @p0 AND TemplateID = 3", intCallID)))
+            Finally
+                BelroLorFixture.Scalar("UPDATE tbl_Queues SET StartHour = 8, StartMin = 0, EndHour = 17, EndMin = 0 WHERE QueueID = 1")
+                BelroLorFixture.Scalar("DELETE FROM tbl_UserAvailability WHERE RecordID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intCallID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
+            End Try
+        End Using
+    End Sub
     ' The administrator adds a call template to the board's settings as an "in" status and removes it again;
     ' a user who is no administrator is sent away.
     <Fact>
