@@ -101,6 +101,10 @@ Public Class AssetsTests
             Assert.Contains("""key"":""" & kv.Name & """", Net.WebUtility.HtmlDecode(r.Body))
         Next
         Assert.False(New BelroLor.IxvadorAsset_Agent_PC_Details With {.ConnectionString = BelroLorFixture.ConnectionString, .AssetID = -7}.Get_Details())
+        ' An asset that is not there has a diagram without nodes.
+        r = s.Send("ixvadorAssets_service.asmx/GetAssetModel", New Dictionary(Of String, String) From {{"AssetID", "-7"}})
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Matches("""nodeDataArray"": \[\s*\]\}", Net.WebUtility.HtmlDecode(r.Body))
         Dim intSoftware = AgentPC(strTag & "SW", "")
         BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Inventory (AssetID, ClientID) SELECT @p0, @p1 UNION ALL SELECT @p0, @p2", intSoftware, intPC1, intPC2)
         r = s.Get("Ixvador_Asset_Agent_PCs_Software_Licenses.aspx?assetid=" & intSoftware)
