@@ -153,6 +153,30 @@ Public Class BuilderTests
         Assert.DoesNotContain("CmdRowSelected(" & intReportID.ToString & ");", del.Body)
     End Sub
 
+    ' A user who is no administrator cannot delete a report of another user's by posting its number.
+    <Fact>
+    Public Sub ReportBuilder_OtherUsersReport_NotDeletedByNonAdministrator()
+        Dim strUser = "rb" & Guid.NewGuid.ToString("N").Substring(0, 10)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_ixvadorReports (ReportName, Description, ReportData, CreatedBy, LastUpdatedBy, DateEntered, LastUpdated) " &
+            "VALUES (@p0, N'', N'<ReportData></ReportData>', @p1, @p1, GETDATE(), GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Admin's report " & strUser, _intAdminID))
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
+            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
+            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
+            "VALUES (@p0, @p1, N'', N'Report', N'Reader', @p2, 2, 1, 0, 0, 1, 0, 0, 1, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())", strUser, "pw-" & strUser, strUser & "@localhost")
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(strUser, "pw-" & strUser).Status)
+            Dim strPage = "modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"
+            Dim del = Submit(s, Ok(s.Get(strPage)), New Dictionary(Of String, String) From {{"hdnDelete", intReportID.ToString}})
+            Assert.True(del.Status = 200, del.Body)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", strUser)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", strUser)
+        End Try
+    End Sub
+
     ' A filter value with "&" and angle brackets is kept as text in the saved definition: the report reopens with it.
     <Fact>
     Public Sub ReportBuilder_FilterWithAngleBrackets_ReopensAsSaved()
