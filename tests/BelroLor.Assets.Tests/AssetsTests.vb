@@ -231,6 +231,8 @@ Public Class AssetsTests
         Next
         Threading.Thread.Sleep(2000)
         Assert.Equal(200, s.Get("keysetImport.aspx").Status)
+        ' A key set preview posted with no file chosen is answered with the page.
+        Assert.Equal(200, Upload(s, s.Get("keysetImport.aspx"), "", New Byte() {}, New Dictionary(Of String, String) From {{"hdnPreview", "1"}, {"txtSheetName", "Sheet1"}}))
     End Sub
 
     ' manage_VersaAsset's save: a new asset gets the next number; an existing one is read back first and its changes
