@@ -170,7 +170,7 @@ Partial Public Class manage_call_rich
                     blnPhoneRoute = True
                     ' If only reqcontactmode is numeric, this assignment converts a missing value
                     ' to 0, and the next lines overwrite it.
-                    intOverrideUserEntryMode = Request.QueryString("userentrymode")
+                    If IsNumeric(Request.QueryString("userentrymode")) Then intOverrideUserEntryMode = Request.QueryString("userentrymode")
                     If IsNumeric(Request.QueryString("reqcontactmode")) Then
                         intOverrideUserEntryMode = Request.QueryString("reqcontactmode")
                     End If
