@@ -48,8 +48,10 @@ Partial Public Class manage_call_rich
 
             ' The due date is taken from the queue and priority held in oCallTemplateDetails,
             ' counted from the current time.
-            txtDueDate.Text = oSystemTools.CalcDueDate(oCallTemplateDetails.QueueID, oCallTemplateDetails.PriorityID,
-                                                       Now, oGlobalSettings.Region, 0)
+            If blnPhoneTemplateFound Then
+                txtDueDate.Text = oSystemTools.CalcDueDate(oCallTemplateDetails.QueueID, oCallTemplateDetails.PriorityID,
+                                                           Now, oGlobalSettings.Region, 0)
+            End If
 
             txtDueDate.DataBind()
 
