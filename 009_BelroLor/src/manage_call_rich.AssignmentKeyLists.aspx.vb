@@ -293,7 +293,7 @@ Partial Public Class manage_call_rich
                 ' script string literal.
                 strJSText3 = strJSText3 & _
                                 "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & intUserID1.ToString & "';" & vbCrLf & _
-                                "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & Replace(strFullName, "'", "\'") & "';" & _
+                                "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & i.ToString & "] = '" & Replace(Replace(Replace(Replace(Replace(strFullName, "\", "\\"), "'", "\'"), vbCr, "\r"), vbLf, "\n"), "</", "<\/") & "';" & _
                                 vbCrLf & vbCrLf
 
                 ' The 1-based position is reported only when both category indexes and the user
