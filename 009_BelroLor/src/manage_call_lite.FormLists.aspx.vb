@@ -236,32 +236,34 @@ Partial Public Class manage_call_lite
         strSQL = "SELECT CallTypeID, CallTypeTitle From tbl_CallType Order By CallTypeTitle"
         Dim drCallTypes As SqlClient.SqlDataReader = CType(objDatabase.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
 
-        intCount = 0
-        ' Clearing first keeps repeated calls from stacking duplicate entries ahead of the
-        ' placeholder.
-        Me.lstCallType.Items.Clear()
-        ' The placeholder has value "0". If it stays selected, Get_FormCallDetails records
-        ' CallTypeID 0, meaning no type was chosen.
-        Me.lstCallType.Items.Add(New ListItem("{ Select Below }", "0"))
-        While drCallTypes.Read
-            intCount = intCount + 1
-            Me.lstCallType.Items.Add(New ListItem(CStr(drCallTypes("CallTypeTitle")), CInt(drCallTypes("CallTypeID")).ToString))
-        End While
-        Me.lstCallType.DataBind()
+        Try
+            intCount = 0
+            ' Clearing first keeps repeated calls from stacking duplicate entries ahead of the
+            ' placeholder.
+            Me.lstCallType.Items.Clear()
+            ' The placeholder has value "0". If it stays selected, Get_FormCallDetails records
+            ' CallTypeID 0, meaning no type was chosen.
+            Me.lstCallType.Items.Add(New ListItem("{ Select Below }", "0"))
+            While drCallTypes.Read
+                intCount = intCount + 1
+                Me.lstCallType.Items.Add(New ListItem(CStr(drCallTypes("CallTypeTitle")), CInt(drCallTypes("CallTypeID")).ToString))
+            End While
+            Me.lstCallType.DataBind()
 
-        ' A value of 0 means no pre-selection. A value not in the list leaves the selection as it
-        ' was.
-        If intListValue <> 0 Then
-            ' FindByValue returns Nothing when no item has that value, and IndexOf then gives -1.
-            ' The check below relies on that.
-            intSelectedIndex = Me.lstCallType.Items.IndexOf(Me.lstCallType.Items.FindByValue(intListValue.ToString))
-            If intSelectedIndex <> -1 Then
-                Me.lstCallType.SelectedIndex = intSelectedIndex
+            ' A value of 0 means no pre-selection. A value not in the list leaves the selection as it
+            ' was.
+            If intListValue <> 0 Then
+                ' FindByValue returns Nothing when no item has that value, and IndexOf then gives -1.
+                ' The check below relies on that.
+                intSelectedIndex = Me.lstCallType.Items.IndexOf(Me.lstCallType.Items.FindByValue(intListValue.ToString))
+                If intSelectedIndex <> -1 Then
+                    Me.lstCallType.SelectedIndex = intSelectedIndex
+                End If
             End If
-        End If
-
-        drCallTypes.Close()
-        drCallTypes = Nothing
+        Finally
+            drCallTypes.Close()
+            drCallTypes = Nothing
+        End Try
 
         Return True
     End Function
@@ -356,32 +358,34 @@ Partial Public Class manage_call_lite
 
         Dim drPriorityList As SqlClient.SqlDataReader = CType(objDatabase.ExecuteReader(CommandType.Text, strSQL), SqlClient.SqlDataReader)
 
-        ' Cleared before loading, so rebuilding for a different queue replaces the labels rather
-        ' than appending to them.
-        Me.lstPriority.Items.Clear()
-        While drPriorityList.Read
-            intTempID = CInt(drPriorityList("PriorityID"))
-            ' Example: priority 2 with the label "Urgent" shows "2 Urgent". Without a label it
-            ' shows "2". The item value is always the bare ID.
-            If IsDBNull(drPriorityList("DisplayLabel")) = False Then
-                strDisplayText = (intTempID.ToString & " " & CType(drPriorityList("DisplayLabel"), String))
-            Else
-                strDisplayText = intTempID.ToString
+        Try
+            ' Cleared before loading, so rebuilding for a different queue replaces the labels rather
+            ' than appending to them.
+            Me.lstPriority.Items.Clear()
+            While drPriorityList.Read
+                intTempID = CInt(drPriorityList("PriorityID"))
+                ' Example: priority 2 with the label "Urgent" shows "2 Urgent". Without a label it
+                ' shows "2". The item value is always the bare ID.
+                If IsDBNull(drPriorityList("DisplayLabel")) = False Then
+                    strDisplayText = (intTempID.ToString & " " & CType(drPriorityList("DisplayLabel"), String))
+                Else
+                    strDisplayText = intTempID.ToString
+                End If
+
+                Me.lstPriority.Items.Add(New ListItem(strDisplayText, intTempID.ToString))
+            End While
+            Me.lstPriority.DataBind()
+
+            If intListValue <> 0 Then
+                intSelectedIndex = Me.lstPriority.Items.IndexOf(Me.lstPriority.Items.FindByValue(intListValue.ToString))
+                If intSelectedIndex <> -1 Then
+                    Me.lstPriority.SelectedIndex = intSelectedIndex
+                End If
             End If
-
-            Me.lstPriority.Items.Add(New ListItem(strDisplayText, intTempID.ToString))
-        End While
-        Me.lstPriority.DataBind()
-
-        If intListValue <> 0 Then
-            intSelectedIndex = Me.lstPriority.Items.IndexOf(Me.lstPriority.Items.FindByValue(intListValue.ToString))
-            If intSelectedIndex <> -1 Then
-                Me.lstPriority.SelectedIndex = intSelectedIndex
-            End If
-        End If
-
-        drPriorityList.Close()
-        drPriorityList = Nothing
+        Finally
+            drPriorityList.Close()
+            drPriorityList = Nothing
+        End Try
 
         Return True
     End Function
