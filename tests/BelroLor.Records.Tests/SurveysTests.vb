@@ -35,4 +35,22 @@ Partial Public Class RecordsTests
         Next
     End Sub
 
+    ' A text question whose maximum is typed in words is saved without one (0); a choice question's layout and
+    ' other text are cleared once it is added, not carried into the next question.
+    <Fact>
+    Public Sub Survey_TextMaximumInWords_SavedWithNone_ChoiceLayoutCleared()
+        Dim s = SignedIn()
+        Dim strName = Unique("Floor survey")
+        Dim edit = Submit(s, Open(s, "manage-survey.aspx"), New Dictionary(Of String, String) From {{"txtName", strName}})
+        Dim intFormID = CInt(BelroLorFixture.Scalar("SELECT FormID FROM tbl_VSCTForms WHERE FormName = @p0", strName))
+        edit = Ok(Submit(s, edit, New Dictionary(Of String, String) From {{"hdnCancelQ", "1"}, {"txtQuestion", "Which floor?"}, {"selResponseType", "4"},
+            {"txtChoices4", "One" & vbLf & "Two"}, {"radChoice", "radRadio"}, {"chkOptional4", "on"}, {"txtOtherText4", "Another floor"}}))
+        Assert.Equal("", Field(edit, "txtOtherText4"))
+        Dim strRadio = Regex.Match(edit.Body, "<input[^>]*id=""radRadio""[^>]*>").Value
+        Assert.NotEqual("", strRadio)
+        Assert.DoesNotContain("checked", strRadio)
+        Ok(Submit(s, edit, New Dictionary(Of String, String) From {{"hdnCancelQ", "1"}, {"txtQuestion", "Anything else?"}, {"selResponseType", "2"}, {"txtMaxChars2", "ten"}}))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT MaxCharacters FROM tbl_VSCTQuestions WHERE FormID = @p0 AND Question = N'Anything else?'", intFormID)))
+    End Sub
+
 End Class
