@@ -462,6 +462,31 @@ Partial Public Class RecordsTests
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 3", intCallID)))
     End Sub
 
+    ' The lite reassign form opens on the call's categories: the first and second are chosen in their lists.
+    <Fact>
+    Public Sub LiteReassign_CallsCategories_ChosenAsItOpens()
+        Dim s = SignedIn()
+        Dim strKey = Unique("Lite floor")
+        BelroLorFixture.Scalar("INSERT INTO tbl_PrimaryKeys (PrimaryKey) VALUES (@p0)", strKey)
+        BelroLorFixture.Scalar("INSERT INTO tbl_SecondaryKeys (SecondaryKey) VALUES (@p0)", strKey)
+        Dim intKey1 = CInt(BelroLorFixture.Scalar("SELECT PrimaryKeyID FROM tbl_PrimaryKeys WHERE PrimaryKey = @p0", strKey))
+        Dim intKey2 = CInt(BelroLorFixture.Scalar("SELECT SecondaryKeyID FROM tbl_SecondaryKeys WHERE SecondaryKey = @p0", strKey))
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueKeySets (QueueID, PrimaryKeyID, SecondaryKeyID, TertiaryKeyID) VALUES (1, @p0, @p1, 0)", intKey1, intKey2)
+        Try
+            Dim intCallID = LogCall(s, Unique("Lite keys"), _intAdminID)
+            BelroLorFixture.Scalar("UPDATE tbl_Calls SET Key1 = @p0, Key2 = @p1 WHERE CallID = @p2", intKey1, intKey2, intCallID)
+            Dim r = Ok(s.Get("manage_call_lite10.aspx?callid=" & intCallID.ToString))
+            For Each kv In {Tuple.Create("lstKey1", intKey1), Tuple.Create("lstKey2", intKey2)}
+                Dim strList = Regex.Match(r.Body, "(?s)<select[^>]*name=""" & kv.Item1 & """.*?</select>").Value
+                Assert.Matches("<option selected=""selected"" value=""" & kv.Item2.ToString & """>", strList)
+            Next
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_QueueKeySets WHERE PrimaryKeyID = @p0", intKey1)
+            BelroLorFixture.Scalar("DELETE FROM tbl_PrimaryKeys WHERE PrimaryKeyID = @p0", intKey1)
+            BelroLorFixture.Scalar("DELETE FROM tbl_SecondaryKeys WHERE SecondaryKeyID = @p0", intKey2)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub UnlockCrmRecord_LockedContact_ListedAndReleased()
         Dim s = SignedIn()
