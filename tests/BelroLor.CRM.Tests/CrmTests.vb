@@ -271,6 +271,14 @@ Public Class CrmTests
                     {"hdnSave", "1"}, {"txtTransName", "First instalment"}, {"txtCredit", "$250.00"}, {"txtHours", "1.5"}}))
                 Assert.Equal(250.0, CDbl(BelroLorFixture.Scalar("SELECT Credit FROM tbl_VCRMContractFinancials WHERE ContractID = @p0 AND TransactionName = N'First instalment'", intID)))
                 Assert.Contains("First instalment", r.Body)
+                ' Saved again from its own form: the cleared form offers no delete and keeps the flag a delete sets.
+                Dim intTransID = CInt(BelroLorFixture.Scalar("SELECT TransactionID FROM tbl_VCRMContractFinancials WHERE ContractID = @p0 AND TransactionName = N'First instalment'", intID))
+                page = CrmUser.Ok(u.Session.Get("ManageTransaction.aspx?ContractID=" & intID.ToString & "&TransactionID=" & intTransID.ToString))
+                Assert.Matches("<input[^>]*name=""btnDelete""", page.Body)
+                r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"hdnSave", "1"}, {"txtHours", "2"}}))
+                Assert.Equal(2.0, CDbl(BelroLorFixture.Scalar("SELECT Hours FROM tbl_VCRMContractFinancials WHERE TransactionID = @p0", intTransID)))
+                Assert.Matches("<input[^>]*name=""hdnDelete""", r.Body)
+                Assert.DoesNotMatch("<input[^>]*name=""btnDelete""", r.Body)
 
                 ' Its documents: a file uploaded for the contract is listed and opened from there.
                 page = CrmUser.Ok(u.Session.Get("ContractDocumentMgr.aspx?RecordID=" & intID.ToString))
