@@ -57,6 +57,10 @@ Public Class CrmAdminTests
                     {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", intQueueID.ToString}}))
                 Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
                 Assert.Equal(strTitle, CStr(BelroLorFixture.Scalar("SELECT EventTitle FROM tbl_Events WHERE EventID = @p0", intID)))
+                ' Refused the same way with no queue chosen to publish to.
+                r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"txtTitle", "Moved"}, {"txtEndDate", "01/01/2000 09:00"}, {"hdnMemlist", ""}}))
+                Assert.NotEqual("", CrmUser.Field(r, "hdnErrorMsg"))
                 ' On the month calendar (it starts now).
                 Assert.Contains(strTitle, CrmUser.Ok(u.Session.Get("eventCalendar.aspx")).Body)
                 ' Printable for a user of a queue it is published to.
