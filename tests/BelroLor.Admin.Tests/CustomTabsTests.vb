@@ -57,6 +57,10 @@ Public Class CustomTabsTests
             Assert.Contains("<option value=""PriorityDesc"">PriorityDesc</option>", r.Body)
             Assert.Contains("updateData(", r.Body)
             Assert.Contains("\""DataSource\"":\""" & _strName & "\""", r.Body)
+            ' set back to none while the field is edited: no field or ID column, and the page still answers
+            r = Ok(Submit(s, r, New Dictionary(Of String, String) From {
+                {"lstFSource", ""}, {"hdnActiveJSONData", strActive}, {"__EVENTTARGET", "lstFSource"}, {"__EVENTARGUMENT", ""}}))
+            Assert.Contains("\""DataMember\"":\""\""", r.Body)
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_SystemTables WHERE TableName = @p0", _strName)
         End Try
