@@ -279,6 +279,11 @@ Public Class CrmTests
                 Assert.Equal(2.0, CDbl(BelroLorFixture.Scalar("SELECT Hours FROM tbl_VCRMContractFinancials WHERE TransactionID = @p0", intTransID)))
                 Assert.Matches("<input[^>]*name=""hdnDelete""", r.Body)
                 Assert.DoesNotMatch("<input[^>]*name=""btnDelete""", r.Body)
+                ' An account code chosen, then the list paged before saving: the choice stays.
+                Dim intCodeID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAccountCodes (AccountCode) VALUES (@p0); SELECT CAST(SCOPE_IDENTITY() AS int)", "Code " & u.Username))
+                page = CrmUser.Ok(u.Session.Get("ManageTransaction.aspx?ContractID=" & intID.ToString))
+                r = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"selAccountCode", intCodeID.ToString}, {"hdnDir", "1"}}))
+                Assert.Matches("<option selected=""selected"" value=""" & intCodeID.ToString & """>", r.Body)
 
                 ' Its documents: a file uploaded for the contract is listed and opened from there.
                 page = CrmUser.Ok(u.Session.Get("ContractDocumentMgr.aspx?RecordID=" & intID.ToString))
@@ -294,6 +299,7 @@ Public Class CrmTests
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAttachments WHERE RecordID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContractFinancials WHERE ContractID IN (SELECT ContractID FROM tbl_VCRMContracts WHERE ContactID = @p0)", u.ContactID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAccountCodes WHERE AccountCode = @p0", "Code " & u.Username)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContracts WHERE ContactID = @p0", u.ContactID)
             End Try
         End Using
