@@ -512,7 +512,7 @@ Partial Public Class manage_changerequest_rich
         ' arrays declared with length 4.
         strJSText3 = strJSText3 & "SubSubCats1_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & intSubSubCatID.ToString & "';" & vbCrLf
         ' Escapes single quotes so the name cannot end the JavaScript string literal early.
-        strJSText3 = strJSText3 & "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & Replace(strCatName, "'", "\'") & "';" & vbCrLf & vbCrLf
+        strJSText3 = strJSText3 & "SubSubCats2_" & ii.ToString & "_" & jj.ToString & "[" & intRecordCount.ToString & "] = '" & System.Web.HttpUtility.JavaScriptStringEncode(strCatName) & "';" & vbCrLf & vbCrLf
         ' Set only for the selected queue and group when the user matches. Otherwise the caller's
         ' ByRef value is left unchanged.
         If intCatIndex = ii AndAlso intSubCatIndex = jj AndAlso intSubSubCatID = intUserID Then intSubSubCatIndex = intRecordCount
