@@ -82,6 +82,32 @@ Public Class BuilderTests
     End Sub
 
     <Fact>
+    Public Sub Campaign_TextFilterAndAliasWithMarkup_SavedAsXmlAndRun()
+        Dim s = SignedIn()
+        Dim strName = "Autumn mailing " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim fields As New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "Username,tbl_Users.Username,Bits & <Bytes>,0"},
+            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}}
+
+        ' Saved, the target list definition is well-formed XML that holds the fields and filters as posted.
+        Dim save As New Dictionary(Of String, String)(fields)
+        save("hdnSave") = "1"
+        save("hdnCampaignName") = strName
+        Dim saved = Submit(s, s.Get("manage_campaign.aspx"), save)
+        Assert.True(saved.Status = 200, saved.Body)
+        Dim xData = Xml.Linq.XDocument.Parse(CStr(BelroLorFixture.Scalar("SELECT CampaignData FROM tbl_ixvadorCampaigns WHERE CampaignName = @p0", strName))).Root
+        Assert.Equal(fields("hdnReportFields"), xData.Element("Fields").Value)
+        Assert.Equal(fields("hdnAppliedFilters"), xData.Element("Filters").Value)
+
+        ' Run, a text filter value keeps the user of that login name.
+        Dim run As New Dictionary(Of String, String)(fields)
+        run("hdnSave") = "0"
+        Dim ran = Submit(s, saved, run)
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("<td>admin</td>", ran.Body)
+    End Sub
+
+    <Fact>
     Public Sub ReportBuilder_TypeChosenFromItsTemplate_RunsItsFields()
         Dim s = SignedIn()
         ' The builder's type and category lists come from versaReportBuilderService's templates; template 2 is the
