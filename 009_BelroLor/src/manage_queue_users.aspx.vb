@@ -223,7 +223,7 @@ Public Class manage_queue_users
                         strTempDetails &= dsTemp2.Tables(0).Rows(i).Item("FirstName")
                     End If
                     If (Not IsDBNull(dsTemp2.Tables(0).Rows(i).Item("LastName"))) Then
-                        strTempDetails &= dsTemp2.Tables(0).Rows(i).Item("LastName")
+                        strTempDetails &= " " & dsTemp2.Tables(0).Rows(i).Item("LastName")
                     End If
                     If (Not IsDBNull(dsTemp2.Tables(0).Rows(i).Item("Username"))) Then
                         strTempDetails &= " (" & dsTemp2.Tables(0).Rows(i).Item("Username") & ")"
@@ -283,7 +283,7 @@ Public Class manage_queue_users
                     strTempDetails &= dsTemp.Tables(0).Rows(i).Item("FirstName")
                 End If
                 If (Not IsDBNull(dsTemp.Tables(0).Rows(i).Item("LastName"))) Then
-                    strTempDetails &= dsTemp.Tables(0).Rows(i).Item("LastName")
+                    strTempDetails &= " " & dsTemp.Tables(0).Rows(i).Item("LastName")
                 End If
                 If (Not IsDBNull(dsTemp.Tables(0).Rows(i).Item("Username"))) Then
                     strTempDetails &= " (" & dsTemp.Tables(0).Rows(i).Item("Username") & ")"
