@@ -180,4 +180,38 @@ Public Class QueuesTests
             BelroLorFixture.Scalar("DELETE FROM tbl_MailBoxes WHERE MailboxID = @p0", intID)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub QueueEmptied_MembersAlsoLeaveItsSkillGroupsWhenAsked()
+        Dim intQueueID = NewQueue()
+        Dim intAdminID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin")
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) VALUES (@p0, @p1, 0)", intQueueID, intAdminID)
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueGroupUsers (QueueID, GroupID, UserID) VALUES (@p0, 1, @p1)", intQueueID, intAdminID)
+        Dim s = SignedIn()
+        Ok(Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", ""}, {"hdnRemove", "2"}}))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0", intQueueID))
+        Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_QueueGroupUsers WHERE QueueID = @p0", intQueueID))
+    End Sub
+
+    <Fact>
+    Public Sub QueueMembersAndSkillGroups_NotChangedByANonAdministrator()
+        Dim intQueueID = NewQueue()
+        Dim intAdminID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", "admin")
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) VALUES (@p0, @p1, 0)", intQueueID, intAdminID)
+        BelroLorFixture.Scalar("INSERT INTO tbl_QueueGroups (QueueID, GroupID) VALUES (@p0, 1)", intQueueID)
+        ' a system user (UserType 2) of the test's own
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived, PasswordNeverExpires, MustChangePassword) " &
+            "VALUES (@p0, N'pw-agent', N'', N'Agent', N'User', 2, 1, 0, 1, 0)", _strName)
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(_strName, "pw-agent").Status)
+            Submit(s, Open(s, "manage_queue_users.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", ""}})
+            Submit(s, Open(s, "manage_queue_groups.aspx?queueid=" & intQueueID.ToString), New Dictionary(Of String, String) From {{"memlist", ""}})
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueUsers WHERE QueueID = @p0", intQueueID))
+            Assert.Equal(1, Int("SELECT COUNT(*) FROM tbl_QueueGroups WHERE QueueID = @p0", intQueueID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", _strName)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", _strName)
+        End Try
+    End Sub
 End Class

@@ -119,4 +119,40 @@ Public Class UsersTests
             BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", intUserID)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub EditUser_PasswordUnchanged_KeepsUserCode()
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, " &
+            "CanBeAssignedJobs, CanRunReports, DefaultQueueID, UserTimezone, UserRegion) VALUES (@p0, N'pw', N'C0DE1234', N'Old', N'Name', N'old@localhost', 2, 1, 0, 1, 0, -1, N'', N'')", _strName)
+        Dim intUserID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName)
+        Dim s = SignedIn()
+        ' the user code is the key of an encrypted password: a save that leaves the password keeps it
+        Dim r = Ok(Submit(s, Open(s, "manage_user_details.aspx?userid=" & intUserID.ToString), New Dictionary(Of String, String) From {{"txtFirstName", "Nina"}}))
+        Assert.Equal("0", Field(r, "errorcode"))
+        Assert.Equal("Nina", Str("SELECT FirstName FROM tbl_Users WHERE UserID = @p0", intUserID))
+        Assert.Equal("C0DE1234", Str("SELECT UserCode FROM tbl_Users WHERE UserID = @p0", intUserID))
+    End Sub
+
+    <Fact>
+    Public Sub OtherUsersDetails_NeitherShownNorChangedForANonAdministrator()
+        For Each strSuffix In {"", "b"}
+            BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived, PasswordNeverExpires, MustChangePassword) " &
+                "VALUES (@p0, N'pw-agent', N'', @p1, N'User', 2, 1, 0, 1, 0)", _strName & strSuffix, If(strSuffix = "", "Agent", "Other"))
+        Next
+        Dim intAgentID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName)
+        Dim intOtherID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName & "b")
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(_strName, "pw-agent").Status)
+            ' asked for another user, the page shows the user's own details
+            Dim r = Open(s, "manage_user_details.aspx?userid=" & intOtherID.ToString)
+            Assert.Equal(intAgentID.ToString, Field(r, "userid"))
+            Assert.Equal("Agent", Field(r, "txtFirstName"))
+            ' posted with the other user's id, that user stays as it was
+            Submit(s, r, New Dictionary(Of String, String) From {{"userid", intOtherID.ToString}, {"txtFirstName", "Changed"}})
+            Assert.Equal("Other", Str("SELECT FirstName FROM tbl_Users WHERE UserID = @p0", intOtherID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intAgentID)
+        End Try
+    End Sub
 End Class
