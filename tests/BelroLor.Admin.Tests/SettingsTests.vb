@@ -91,4 +91,17 @@ Public Class SettingsTests
             BelroLorFixture.Scalar("DELETE FROM tbl_PortalSettings WHERE InstanceID = @p0", intNew)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ConnectionSetting_WithAParenthesisInItsPassword_Listed()
+        Dim strUser = Str("SELECT Value3 FROM tbl_ApplicationSettings WHERE Name = @p0", "FCTDSN")
+        Dim strPassword = Str("SELECT Value4 FROM tbl_ApplicationSettings WHERE Name = @p0", "FCTDSN")
+        Try
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value3 = N'sa', Value4 = N'pass(word' WHERE Name = @p0", "FCTDSN")
+            Dim r = Open(SignedIn(), "manage_global_settings.aspx?typeid=1")
+            RowPrefix(r, "FCTDSN")
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value3 = @p0, Value4 = @p1 WHERE Name = @p2", strUser, strPassword, "FCTDSN")
+        End Try
+    End Sub
 End Class
