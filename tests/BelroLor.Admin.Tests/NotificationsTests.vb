@@ -171,4 +171,28 @@ Public Class NotificationsTests
         Ok(Submit(s, r, keys))
         Assert.Equal(_strName & " Silver", Str("SELECT SLA FROM tbl_SLAMapping WHERE UID = @p0", intUID))
     End Sub
+
+    <Fact>
+    Public Sub SlaSet_NotSetByANonAdministrator()
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (@p0, N'HQ', N'', N'', N'', @p1)", _strName & " Ltd", _strName & " Gold")
+        BelroLorFixture.Scalar("INSERT INTO tbl_SLAMapping (Company, Site, CostCentre, BDivision, BDepartment, SLA) VALUES (N'Other', N'', N'', N'', N'', @p0)", _strName & " Silver")
+        Dim intUID = Int("SELECT UID FROM tbl_SLAMapping WHERE Company = @p0", _strName & " Ltd")
+        ' a system user (UserType 2) of the test's own
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived, PasswordNeverExpires, MustChangePassword) " &
+            "VALUES (@p0, N'pw-agent', N'', N'Agent', N'User', 2, 1, 0, 1, 0)", _strName)
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(_strName, "pw-agent").Status)
+            Dim keys As New Dictionary(Of String, String) From {
+                {"lstKey1", _strName & " Ltd"}, {"lstKey2", "HQ"}, {"lstKey3", "<EMPTY>"}, {"lstKey4", "<EMPTY>"}, {"lstKey5", "<EMPTY>"}, {"txtMode", "1"}}
+            Dim r = Ok(Submit(s, Open(s, "manage_sla_sets.aspx"), keys))
+            keys("txtMode") = "2"
+            keys("lstSLA") = _strName & " Silver"
+            Ok(Submit(s, r, keys))
+            Assert.Equal(_strName & " Gold", Str("SELECT SLA FROM tbl_SLAMapping WHERE UID = @p0", intUID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = (SELECT UserID FROM tbl_Users WHERE Username = @p0)", _strName)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", _strName)
+        End Try
+    End Sub
 End Class
