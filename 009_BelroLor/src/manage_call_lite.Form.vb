@@ -52,10 +52,11 @@ Partial Public Class manage_call_lite
         Dim strLocalJobTitle As String = ""
         Dim blnRecordExists As Boolean = False
 
+        Dim sdrContactDetail As SqlDataReader = Nothing
+
         Try
 
             Dim localDataBaseObj As New SqlDatabase(oGlobalSettings.CRMDSN)
-            Dim sdrContactDetail As SqlDataReader
 
             blnRecordExists = False
 
@@ -271,8 +272,8 @@ Partial Public Class manage_call_lite
 
             End If
 
-            ' An exception before this point skips Close and jumps to the Catch, which forces the
-            ' result to False.
+            ' An exception before this point jumps to the Catch, which closes the reader and forces
+            ' the result to False.
             sdrContactDetail.Close()
             sdrContactDetail = Nothing
             localDataBaseObj = Nothing
@@ -283,6 +284,10 @@ Partial Public Class manage_call_lite
             txtContactIDGUID.Value = strContactIDGUID
 
         Catch ex As Exception
+            If sdrContactDetail IsNot Nothing Then
+                sdrContactDetail.Close()
+                sdrContactDetail = Nothing
+            End If
             blnRecordExists = False
         End Try
 
