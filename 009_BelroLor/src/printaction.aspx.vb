@@ -483,6 +483,7 @@ Public Class printaction
                     oFileStream.Close()
 
                     Dim strZipFileName As String = oGlobalSettings.TempFolder & If(oGlobalSettings.TempFolder.LastIndexOf("\") = Len(oGlobalSettings.TempFolder) - 1, "", "\") & "Task - " & intTaskID.ToString & ".zip"
+                    If File.Exists(strZipFileName) Then File.Delete(strZipFileName)
                     Using zipper As New ZipFile(strZipFileName)
 
                         Dim strAllDirectories As String() = Directory.GetDirectories(strExportFolder)
