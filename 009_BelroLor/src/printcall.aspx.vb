@@ -349,7 +349,7 @@ Partial Public Class printcall
             If strExportFolder <> "" AndAlso Directory.Exists(strExportFolder) Then
                 Dim path As String = CStr(strExportFolder & "\" & oGlobalSettings.SysLabels("SysLabel1") & " - " & intCallID.ToString & ".pdf")
                 'Write the PDF document buffer to disk
-                Dim fs As FileStream = New FileStream(path, FileMode.OpenOrCreate, FileAccess.Write)
+                Dim fs As FileStream = New FileStream(path, FileMode.Create, FileAccess.Write)
                 Dim binaryWriter As BinaryWriter = New BinaryWriter(fs)
                 binaryWriter.Write(binaryPdf, 0, binaryPdf.Length)
                 binaryWriter.Flush()
@@ -607,15 +607,18 @@ Partial Public Class printcall
 
                             Dim fs As FileStream = New FileStream(strFileName, FileMode.OpenOrCreate, FileAccess.Write)
                             Dim binaryWriter As BinaryWriter = New BinaryWriter(fs)
+                            Try
 
-                            Dim iFileSize As Long = intFileSize
-                            Dim ByteData As Byte() = CType(dsTemp.Tables(0).Rows(intCount)("FileObject"), Byte())
+                                Dim iFileSize As Long = intFileSize
+                                Dim ByteData As Byte() = CType(dsTemp.Tables(0).Rows(intCount)("FileObject"), Byte())
 
-                            binaryWriter.Write(ByteData, 0, CInt(iFileSize))
+                                binaryWriter.Write(ByteData, 0, CInt(iFileSize))
 
-                            binaryWriter.Flush()
-                            binaryWriter.Close()
-                            fs.Close()
+                                binaryWriter.Flush()
+                            Finally
+                                binaryWriter.Close()
+                                fs.Close()
+                            End Try
                         End If
                     End If
                 End If
