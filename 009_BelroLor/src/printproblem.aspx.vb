@@ -352,7 +352,7 @@ Public Class printproblem
         If strExportFolder <> "" Then
           If Directory.Exists(strExportFolder) Then
             Dim fileName As String = strExportFolder & "\" & oGlobalSettings.SysLabels("SysLabel33") & " - " & intProblemID.ToString & ".pdf"
-            Dim oStream As New FileStream(fileName, FileMode.OpenOrCreate, FileAccess.Write)
+            Dim oStream As New FileStream(fileName, FileMode.Create, FileAccess.Write)
             Dim oWriter As New BinaryWriter(oStream)
             oWriter.Write(pdfBytes, 0, pdfBytes.Length)
             oWriter.Flush()
@@ -682,14 +682,17 @@ Public Class printproblem
 
                   Dim oStream As New FileStream(strFilename, FileMode.OpenOrCreate, FileAccess.Write)
                   Dim oWriter As New BinaryWriter(oStream)
+                  Try
 
-                  Dim intLength As Int64 = intFileSize
-                  Dim arrayImage() As Byte = CType(oDataSet.Tables(0).Rows(y).Item("FileObject"), Byte())
+                    Dim intLength As Int64 = intFileSize
+                    Dim arrayImage() As Byte = CType(oDataSet.Tables(0).Rows(y).Item("FileObject"), Byte())
 
-                  oWriter.Write(arrayImage, 0, CInt(intLength))
-                  oWriter.Flush()
-                  oWriter.Close()
-                  oStream.Close()
+                    oWriter.Write(arrayImage, 0, CInt(intLength))
+                    oWriter.Flush()
+                  Finally
+                    oWriter.Close()
+                    oStream.Close()
+                  End Try
                 End If
               End If
 
