@@ -209,6 +209,23 @@ Public Class ReportsTests
                 Assert.Contains(strSubject, New Global.EvoPdf.PdfToText.PdfToTextConverter().ConvertToText(bytes.ToArray))
             End Using
         End Using
+        ' Zipped again (its earlier zip still in the temp folder): a new zip, not the old one reopened.
+        Dim again = s.Get("printcall.aspx?exportzip=1&callid=" & intCallID.ToString)
+        Assert.True(again.Status = 200, again.Body)
+        Assert.Contains("downloadfile.aspx?recordtypeid=1&recordid=", again.Body)
+    End Sub
+
+    ' A mail in the call's history: its subject and addresses print as the text they are.
+    <Fact>
+    Public Sub PrintCall_MailInHistory_SubjectAndAddressesPrintAsText()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, "Toner order " & Guid.NewGuid.ToString("N").Substring(0, 6), "Order toner for P4.")
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallAudit (ActionCount, CallID, ActionID, ActionDate, UserID, MailFrom, MailTo, Subject, Notes, SendMail, IsUnRead, Flag) " &
+            "SELECT ISNULL(MAX(ActionCount), 0) + 1, @p0, 15, GETDATE(), @p1, N'Ann Lee <ann@example.com>', N'desk@example.com', N'Bits & <Bytes>', N'Toner is ordered.', 0, 0, 0 FROM tbl_CallAudit", intCallID, _intAdminID)
+        Dim r = s.Get("printcall.aspx?printall=1&callid=" & intCallID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("<span class=bold1>From:</span> Ann Lee &lt;ann@example.com&gt;<br />", r.Body)
+        Assert.Contains("<span class=bold1>Subject:</span> Bits &amp; &lt;Bytes&gt;<br />", r.Body)
     End Sub
 
     ' A stored report (user security, active): the calls of the given subjects counted, a table and a column chart.
