@@ -49,6 +49,7 @@ Partial Public Class RecordsTests
         ' The form shows the call's assignment and locks the call while it is open.
         Assert.Matches("<option selected=""selected"" value=""" & _intAdminID.ToString & """>", r.Body)
         Assert.Equal(_intAdminID, CInt(CallValue("CallLocked", intCallID)))
+        Assert.Contains("<span id=""lblAssignedTo"">" & Net.WebUtility.HtmlEncode(CStr(BelroLorFixture.Scalar("SELECT QueueName FROM tbl_Queues WHERE QueueID = 1"))) & " \\ ", r.Body)
 
         Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"lstUser", "0"}, {"txtComments", "Back to the group."}})
         Assert.True(saved.Status = 200, saved.Body)
