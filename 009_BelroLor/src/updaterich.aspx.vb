@@ -288,7 +288,7 @@ Partial Public Class updaterich
                             End If
                         End If
                     End If
-                    strName = "Bulk Update [ " + CStr(oGlobalSettings.SysLabels("SysLabel2")) + " " + Request.QueryString("bulkids").ToString + " ]"
+                    strName = "Bulk Update [ " + CStr(oGlobalSettings.SysLabels("SysLabel2")) + " " + HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) + " ]"
 
                 Else
                     If IsNumeric(Request.QueryString("callid")) Then
