@@ -239,13 +239,13 @@ Public Class update_action_rich
 
                     Select Case intRecordTypeID
                         Case 1
-                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel2") + " " + intRecordID.ToString + " - Task Number(s) " + Request.QueryString("bulkids").ToString + " ]"
+                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel2") + " " + intRecordID.ToString + " - Task Number(s) " + HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) + " ]"
                         Case 4
-                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel34") + " " + intRecordID.ToString + " - Task Number(s) " + Request.QueryString("bulkids").ToString + " ]"
+                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel34") + " " + intRecordID.ToString + " - Task Number(s) " + HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) + " ]"
                         Case 8
-                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel42") + " " + intRecordID.ToString + " - Task Number(s) " + Request.QueryString("bulkids").ToString + " ]"
+                            strObject = "Bulk Task Update [ " + oGlobalSettings.SysLabels("SysLabel42") + " " + intRecordID.ToString + " - Task Number(s) " + HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) + " ]"
                         Case Else
-                            strObject = "Task Update [ Task Number(s) " + Request.QueryString("bulkids").ToString + " ]"
+                            strObject = "Task Update [ Task Number(s) " + HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) + " ]"
                     End Select
 
                 Else
