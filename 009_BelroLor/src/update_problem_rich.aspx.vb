@@ -259,7 +259,7 @@ Public Class update_problem_rich
                     End If
                 End If
                 ' set window title
-                strWindowTitle = "Bulk Update [ " & CType(oGlobalSettings.SysLabels("SysLabel34"), String) & " " & Request.QueryString("bulkids").ToString() & " ]"
+                strWindowTitle = "Bulk Update [ " & CType(oGlobalSettings.SysLabels("SysLabel34"), String) & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString()) & " ]"
             ElseIf IsNumeric(Request.QueryString("problemid")) Then
                 intProblemID = CType(Request.QueryString("problemid"), Integer)
                 z2 = oSecurityCheck.CheckProblem(intProblemID, CType(Session("HD_USER"), UserDetails).UserID)
