@@ -342,7 +342,7 @@ Public Class update_changerequest_rich
                     End If
                 End If
 
-                strTitleBar = "Bulk Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & Request.QueryString("bulkids").ToString & " ]"
+                strTitleBar = "Bulk Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) & " ]"
 
             Else
                 ' process single updates
