@@ -384,6 +384,24 @@ Partial Public Class RecordsTests
         End Try
     End Sub
 
+    ' Parent links that loop (A under B, B under A) and a second child C of A: the chart of A still shows C.
+    <Fact>
+    Public Sub Dependencies_Problem_ChildAfterOneAlreadyShownStillShown()
+        Dim s = SignedIn()
+        Dim intA = New Random().Next(700000000, 800000000)
+        Dim strInsert = "INSERT INTO tbl_Problems (ProblemID, ProblemPID, ProblemStatusID, QueueID, GroupID, UserID, Subject, DateEntered, DueDate, ProblemLocked) VALUES (@p0, @p1, 1, 1, 1, @p2, @p3, GETDATE(), GETDATE() + 1, 0)"
+        BelroLorFixture.Scalar(strInsert, intA + 1, intA, _intAdminID, Unique("B"))
+        BelroLorFixture.Scalar(strInsert, intA, intA + 1, _intAdminID, Unique("A"))
+        BelroLorFixture.Scalar(strInsert, intA + 2, intA, _intAdminID, Unique("C"))
+        Try
+            Dim chart = s.Get("problem_dependencies.aspx?problemid=" & intA.ToString)
+            Assert.True(chart.Status = 200, chart.Body)
+            Assert.Contains("cmdBreakLink('" & (intA + 2).ToString & "')", chart.Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Problems WHERE ProblemID BETWEEN @p0 AND @p1", intA, intA + 2)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub LockedRecord_UnlockButton_ApiReleasesLock()
         Dim s = SignedIn()
