@@ -420,7 +420,8 @@ Partial Class VersaAsset_search
         End Select
 
         If blnAnyWords Then
-            strSearchWords = Split(strKeywords, " ")
+            strSearchWords = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If strSearchWords.Length = 0 Then strSearchWords = New String() {""}
             intMaxWords = UBound(strSearchWords)
         Else
             intMaxWords = 0
