@@ -279,7 +279,8 @@ Public Class VersaAsset_SMS_Software_Noise_Filter
         End Select
         ' Split keywords
         If bSearchAnyWords = True Then
-            strKeywordParts = Microsoft.VisualBasic.Strings.Split(strKeywords, " ")
+            strKeywordParts = Array.FindAll(Microsoft.VisualBasic.Strings.Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If strKeywordParts.Length = 0 Then strKeywordParts = New String() {""}
             intUpperBound = UBound(strKeywordParts)
         Else
             intUpperBound = 0
