@@ -99,7 +99,8 @@ Partial Class versaCAT_Search_Panel1
         End Select
 
         If blnSearchUsingAnd Then
-            strKeyWordArray = Split(strKeyWords, " ")
+            strKeyWordArray = Array.FindAll(Split(strKeyWords, " "), Function(strWord As String) strWord <> "")
+            If strKeyWordArray.Length = 0 Then strKeyWordArray = New String() {""}
             intKeyWord = UBound(strKeyWordArray)
         Else
             intKeyWord = 0
