@@ -155,4 +155,26 @@ Public Class UsersTests
             BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intAgentID)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub UserCrmSecurityProfile_NotAppliedByANonAdministrator()
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, UserType, LogonStatus, Archived) VALUES (@p0, N'pw', N'', N'Crm', N'User', 2, 1, 0)", _strName)
+        Dim intUserID = Int("SELECT UserID FROM tbl_Users WHERE Username = @p0", _strName)
+        Dim intProfileID = Int("SELECT MIN(SecProfileID) FROM tbl_VCRMSecurityProfiles")
+        ' an analyst (user type 2) who signs in and posts the form itself
+        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
+            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
+            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
+            "VALUES (@p0, N'pw-analyst', N'', N'Ann', N'Analyst', N'analyst@localhost', 2, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())", _strName & "an")
+        Try
+            Dim s As New BelroLorSession
+            Assert.Equal(302, s.SignIn(_strName & "an", "pw-analyst").Status)
+            Dim r = Open(s, "apply_security_profile.aspx?UserID=" & intUserID.ToString)
+            Dim saved = Submit(s, r, New Dictionary(Of String, String) From {{"memlist", intProfileID.ToString}})
+            Assert.Equal(302, saved.Status)
+            Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", intUserID))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMUserSecurityProfiles WHERE UserID = @p0", intUserID)
+        End Try
+    End Sub
 End Class

@@ -178,6 +178,12 @@ Public Class AssetsTests
         Assert.Equal(intNoise, CInt(BelroLorFixture.Scalar("SELECT NoiseFilterID FROM tbl_VersaAsset_SMS_Software_Noise WHERE AssetID = @p0", intB)))
         Assert.Contains(strTag & "-B<", search(intNoise.ToString).Body)
         Assert.DoesNotContain(strTag & "-B<", search("-1").Body)
+        ' The list's placeholder set: the assignment is removed, no filter 0 is stored, and the asset is unassigned again.
+        r = search(intNoise.ToString)
+        r = s.PostBack(r, New Dictionary(Of String, String) From {{Regex.Match(r.Body, "name=""([^""]*btnSetFilter)""").Groups(1).Value, "Set"}, {Regex.Match(r.Body, "name=""([^""]*lstCurrentNoiseFilter)""").Groups(1).Value, ""}})
+        Assert.True(r.Status = 200, r.Page & ": " & r.Body)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VersaAsset_SMS_Software_Noise WHERE AssetID = @p0", intB)))
+        Assert.Contains(strTag & "-B<", search("-1").Body)
 
         Dim intPC = AgentPC(strTag & "PC", "Dell 5000"), intProduct = AgentPC(strTag & "SW", "")
         BelroLorFixture.Scalar("INSERT INTO tbl_IxvadorAssets_Agent_Software_Product (AssetID, ProductName, ProductVersion) VALUES (@p0, @p1, N'2.1')", intProduct, strTag & " Office")

@@ -354,6 +354,10 @@ Public Class ReportsTests
         Dim intMine = CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE UserID = @p0 AND CallStatusID IN (1, 2, 4, 5, 7)", _intAdminID))
         Assert.Matches("\{""CounterMode"":""10,101"",""CounterLabel"":""All Assigned To"",""CounterValue"":""" & intMine.ToString("N0", Globalization.CultureInfo.InvariantCulture) & """\}", cn.Body)
         Assert.Matches("""CounterLabel"":""My Team"",", cn.Body)
+        ' Without the page mode segment the route's default (2, the global summary) is used.
+        Dim cnGlobal = s.Get("api/SummaryCounters/GetSummaryCounters/" & Uri.EscapeDataString(strToken) & "/1")
+        Assert.True(cnGlobal.Status = 200, cnGlobal.Status.ToString & ": " & cnGlobal.Body)
+        Assert.Contains("""CounterLabel"":", cnGlobal.Body)
 
         ' Global summary: the open calls per assignee of every queue.
         Dim g = s.Get("Dashboard.aspx?pagemode=2&recordtypeid=1")
