@@ -1,5 +1,4 @@
 Imports System
-Imports System.Collections.Generic
 Imports System.Data
 Imports System.Data.SqlClient
 Imports Microsoft.Practices.EnterpriseLibrary.Data

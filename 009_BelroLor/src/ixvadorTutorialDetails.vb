@@ -332,7 +332,6 @@ Public Class ixvadorTutorialDetails
         Public Sub DeleteSlide(intTutorialID As Integer, intSlideID As Integer)
             Dim strSQL As String = String.Empty
             Dim intNumRecords, intLastDetailOrder, intDetailOrder As Integer
-            Dim intOrderOffset As Integer
             intNumRecords = 0
             intLastDetailOrder = 0
             intDetailOrder = 0
@@ -366,7 +365,6 @@ Public Class ixvadorTutorialDetails
                 ' The remaining slides are renumbered 1 to the slide count, keeping their
                 ' current order. For example, orders 1, 2, 4 and 5 left after deleting order 3
                 ' become 1, 2, 3 and 4. When the orders already run 1 to the count, no value changes.
-                intOrderOffset = intNumRecords - intLastDetailOrder
                 strSQL = "UPDATE tbl_ixvadorTutorialSlides SET SlideOrder = (SELECT COUNT(*) FROM tbl_ixvadorTutorialSlides S2 " &
                     "WHERE S2.TutorialID = tbl_ixvadorTutorialSlides.TutorialID AND (S2.SlideOrder < tbl_ixvadorTutorialSlides.SlideOrder " &
                     "OR (S2.SlideOrder = tbl_ixvadorTutorialSlides.SlideOrder AND S2.SlideID <= tbl_ixvadorTutorialSlides.SlideID))) " &

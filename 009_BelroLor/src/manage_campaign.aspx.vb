@@ -2,7 +2,6 @@ Imports System
 Imports System.Data
 Imports System.Data.Common
 Imports System.Data.SqlClient
-Imports System.Collections.Generic
 Imports System.Security
 Imports System.Web
 Imports System.Web.UI
