@@ -53,11 +53,13 @@ Public Class report_download
                 oStyleRequest.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
             End If
 
-            Dim sr As New System.IO.StreamReader(oStyleRequest.GetResponse().GetResponseStream())
+            Using oStyleResponse As System.Net.WebResponse = oStyleRequest.GetResponse()
+                Using sr As New System.IO.StreamReader(oStyleResponse.GetResponseStream())
 
-            sStyles = sr.ReadToEnd()
+                    sStyles = sr.ReadToEnd()
 
-            sr.Close()
+                End Using
+            End Using
         Catch ex As Exception
             sStyles = ""
         End Try
@@ -97,6 +99,7 @@ Public Class report_download
                 pdfConverter.PdfDocumentInfo.AuthorName = "AlreRen Pty Ltd"
                 pdfConverter.PdfDocumentInfo.CreatedDate = Now()
                 pdfConverter.PdfDocumentInfo.Keywords = "belroLor, Reporting Dashboard, ixvadorBoard, belroLor Report Scheduler, AlreRen"
+                oPdf = sFileName
                 pdfConverter.PdfDocumentInfo.Subject = oPdf
                 pdfConverter.PdfDocumentInfo.Title = oPdf
 
@@ -115,18 +118,21 @@ Public Class report_download
                 Response.ContentType = "application/pdf"
                 Response.AddHeader("content-disposition", "filename=" & sFileName & "." & sReportFormat.ToLower)
             Case "doc"
-                PDF = Encoding.ASCII.GetBytes(sHTML)
+                PDF = Encoding.UTF8.GetPreamble().Concat(Encoding.UTF8.GetBytes(sHTML)).ToArray()
 
                 Response.ContentType = "application/msword"
                 Response.AddHeader("content-disposition", "filename=" & sFileName & "." & sReportFormat.ToLower)
 
             Case "xls"
-                PDF = Encoding.ASCII.GetBytes(sHTML)
+                PDF = Encoding.UTF8.GetPreamble().Concat(Encoding.UTF8.GetBytes(sHTML)).ToArray()
 
                 Response.ContentType = "application/vnd.ms-excel"
                 Response.AddHeader("content-disposition", "filename=" & sFileName & "." & sReportFormat.ToLower)
             Case Else
                 PDF = Encoding.ASCII.GetBytes(sHTML)
+
+                Response.ContentType = "application/octet-stream"
+                Response.AddHeader("content-disposition", "attachment; filename=" & sFileName & "." & sReportFormat.ToLower)
         End Select
 
         Response.Clear()
