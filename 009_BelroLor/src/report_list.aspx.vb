@@ -260,7 +260,6 @@ Public Class report_list
             Dim strDescription As String
             If Not IsDBNull(oRow("Description")) Then
                 strDescription = oRow("Description")
-                strDescription = Replace(strDescription, "'", "\'")
                 objArgs.Item.Attributes("title") = strDescription
             End If
 
