@@ -199,11 +199,11 @@ Partial Public Class reporting_dashboard
 															Case "BAR"
 																' Plain numbers are used directly as pixels, so a
 																' value of 65 gives a 65px bar.
-																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellBarChart"" style=""width: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellBarChart"" style=""width: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 															Case "COLUMN"
-																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellColumnChart"" style=""height: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellColumnChart"" style=""height: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 															Case "LINE"
-																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellLineChart"" style=""width: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellLineChart"" style=""width: " & strDataValue & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 															' Any other chart type, including an empty one, only
 															' colours the cell background.
 															Case Else
@@ -254,13 +254,13 @@ Partial Public Class reporting_dashboard
 															intMaxWidth = objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).Width
 															Select Case strChartType.ToUpper
 																Case "BAR"
-																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellBarChart"" style=""width: " & (intMaxWidth * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellBarChart"" style=""width: " & (intMaxWidth * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 																Case "COLUMN"
 																	' Column charts use a fixed full height of 50px, so
 																	' "40%" gives a 20px column.
-																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellColumnChart"" style=""height: " & (50 * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellColumnChart"" style=""height: " & (50 * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 																Case "LINE"
-																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellLineChart"" style=""width: " & (intMaxWidth * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "<div>"
+																	objCustomHTMLTable.Rows.Item(intRowCounter).Cells.Item(intColumnCounter).InnerHtml = "<div class=""datagridCellLineChart"" style=""width: " & (intMaxWidth * (sngDataValue / 100)).ToString & "px; background-color: " & strThresholdColor & ";"">" & strDataValue & "</div>"
 																Case Else
 
 															End Select
@@ -333,7 +333,7 @@ Partial Public Class reporting_dashboard
 		End If
 
 		' The hidden queue ID takes the first queue in name order, not the preselected one.
-		If Not IsDBNull(DS.Tables(0).Rows(0)("QID")) Then
+		If DS.Tables(0).Rows.Count > 0 AndAlso Not IsDBNull(DS.Tables(0).Rows(0)("QID")) Then
 			hdnQueueID.Value = DS.Tables(0).Rows(0)("QID")
 		Else
 			hdnQueueID.Value = "0"
