@@ -53,10 +53,10 @@ Partial Class reporting_dashboard
                 Case "COLUMN", "BAR" 'Cartesian
                     If blnCustomColumns = False Then
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName) & """"
                     Else
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & GetColumnName(intYColumn, intNumRows, ColumnsNodes) & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(GetColumnName(intYColumn, intNumRows, ColumnsNodes))) & """"
                     End If
 
                     If intSeriesColourID > 0 Then
@@ -71,11 +71,11 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""data"":{""x"":[""" & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", ""data"":{""x"":[""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & If(intNumChartData = 1, "]", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34) & "]"
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & "]"
                         Else
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34)
                         End If
                         intChartDataItem += 1
                     Loop
@@ -84,7 +84,7 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem)
+                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & If(intNumChartData = 1, "]}}", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
                             strChartSeriesData &= ", " & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "]}}"
                         Else
@@ -316,12 +316,17 @@ Partial Class reporting_dashboard
 
         'First Check
         'Check for the most dangerous SQL manipulation methods.
+        strQuery = System.Text.RegularExpressions.Regex.Replace(If(strQuery, ""), "\s", " ")
         If InStr(strQuery, "DELETE ", CompareMethod.Text) Then blnQueryBlacklisted = True
         If InStr(strQuery, "UPDATE ", CompareMethod.Text) Then blnQueryBlacklisted = True
         If InStr(strQuery, "INSERT ", CompareMethod.Text) Then blnQueryBlacklisted = True
         If InStr(strQuery, "APPEND ", CompareMethod.Text) Then blnQueryBlacklisted = True
         If InStr(strQuery, "ALTER ", CompareMethod.Text) Then blnQueryBlacklisted = True
         If InStr(strQuery, "CREATE ", CompareMethod.Text) Then blnQueryBlacklisted = True
+        If InStr(strQuery, "DROP ", CompareMethod.Text) Then blnQueryBlacklisted = True
+        If InStr(strQuery, "TRUNCATE ", CompareMethod.Text) Then blnQueryBlacklisted = True
+        If InStr(strQuery, "EXEC ", CompareMethod.Text) Then blnQueryBlacklisted = True
+        If InStr(strQuery, "EXECUTE ", CompareMethod.Text) Then blnQueryBlacklisted = True
 
         'There is still work to do if someone manages to insert a query using a parameter. 
         'Further work on restricting queries to SELECT only can be implemente later, 
