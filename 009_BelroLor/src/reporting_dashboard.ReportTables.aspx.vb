@@ -135,6 +135,7 @@ Partial Public Class reporting_dashboard
                 objCustomHTMLCell.Align = "left"
                 objCustomHTMLCell.VAlign = "top"
 
+                strCellData = ""
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)) Then
                     strCellData = objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)
                     ' The result goes into InnerHtml, so any markup left in it renders as
