@@ -226,7 +226,7 @@ Partial Public Class reporting_dashboard
                         strReturn = "256"
 
                     Case "BOTTOMRIGHT"
-                        strReturn = "1025"
+                        strReturn = "1024"
 
                     Case "MIDDLECENTER"
                         strReturn = "32"
@@ -291,9 +291,9 @@ Partial Public Class reporting_dashboard
                     For counter = 0 To strSplit.Length - 1
                         If InStr(strSplit(counter).ToString, "BarLabelStyle=", CompareMethod.Text) Then
                             strResult = Replace(strSplit(counter).ToString, "BarLabelStyle=", "", Compare:=CompareMethod.Text)
-                            ' Only a numeric value replaces the default. Any other text leaves
+                            ' Only a non-empty value replaces the default. An empty value leaves
                             ' "Center".
-                            If IsNumeric(strResult) = True Then
+                            If strResult.Trim <> "" Then
                                 strReturn = strResult
                             Else
                                 strReturn = "Center"
@@ -314,9 +314,9 @@ Partial Public Class reporting_dashboard
                     For counter = 0 To strSplit.Length - 1
                         If InStr(strSplit(counter).ToString, "DrawingStyle=", CompareMethod.Text) Then
                             strResult = Replace(strSplit(counter).ToString, "DrawingStyle=", "", Compare:=CompareMethod.Text)
-                            ' Only a numeric value replaces the default. Any other text leaves
+                            ' Only a non-empty value replaces the default. An empty value leaves
                             ' "Cylinder".
-                            If IsNumeric(strResult) = True Then
+                            If strResult.Trim <> "" Then
                                 strReturn = strResult
                             Else
                                 strReturn = "Cylinder"
