@@ -313,7 +313,7 @@ Public Class reporting_schedule
 
             End Select
 
-            If Not IsNothing(datStartDate) Then
+            If datStartDate <> Date.MinValue Then
                 txtStartDate.Value = oDateFormat.DisplayFormat(datStartDate, True)
             End If
 
