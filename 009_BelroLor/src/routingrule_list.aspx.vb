@@ -159,7 +159,10 @@ Public Class routingrule_list
             End If
             If Not IsDBNull(dgrows("RuleName")) Then
                 strRuleName = CStr(dgrows("RuleName"))
+                strRuleName = Replace(strRuleName, "\", "\\")
                 strRuleName = Replace(strRuleName, "'", "\'")
+                strRuleName = Replace(strRuleName, vbCr, "\r")
+                strRuleName = Replace(strRuleName, vbLf, "\n")
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" + intRuleID.ToString() + "', '" + strRuleName + "', '" + intRuleOrder.ToString() + "');"
