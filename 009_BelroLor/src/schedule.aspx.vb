@@ -148,7 +148,9 @@ Partial Class schedule
                 intScheduleID = 0
             End If
             'write schedule to db.and get id
-            Set_Schedule(intScheduleID)
+            If (oSecurityCheck.RunCheck) AndAlso (oSecurityCheck.IsAdministrator) Then
+                Set_Schedule(intScheduleID)
+            End If
             Response.Redirect("close.htm")
         End If
     End Sub
