@@ -92,10 +92,18 @@ Public Class secprofile
                 strProfileDesc = ""
             End If
 
-            ' Replace single quotes with slash quotes.
+            ' Escape backslashes, then replace single quotes with slash quotes.
+            strProfileDesc = Replace(strProfileDesc, "\", "\\")
             strProfileDesc = Replace(strProfileDesc, "'", "\'")
-            ' Replace Carriage Returns.
+            ' Replace Carriage Returns and line feeds.
             strProfileDesc = Replace(strProfileDesc, vbCrLf, "")
+            strProfileDesc = Replace(strProfileDesc, vbCr, "")
+            strProfileDesc = Replace(strProfileDesc, vbLf, "")
+            strProfileDesc = Replace(strProfileDesc, ChrW(&H2028), "\u2028")
+            strProfileDesc = Replace(strProfileDesc, ChrW(&H2029), "\u2029")
+            ' Escape angle brackets so the text cannot close the script block.
+            strProfileDesc = Replace(strProfileDesc, "<", "\x3C")
+            strProfileDesc = Replace(strProfileDesc, ">", "\x3E")
             strJS1 = strJS1 & "spDesc[" & intSPCount.ToString & "] = '" & strProfileDesc & "';" & vbCrLf
         Loop
 
