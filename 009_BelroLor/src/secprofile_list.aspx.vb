@@ -46,7 +46,7 @@ Public Class secprofile_list
         Do While objDR.Read()
             intNameCount = intNameCount + 1
             If Not IsDBNull(objDR("ProfileName")) Then
-                strName = CStr(objDR("ProfileName"))
+                strName = Server.HtmlEncode(CStr(objDR("ProfileName")))
             Else
                 strName = ""
             End If
