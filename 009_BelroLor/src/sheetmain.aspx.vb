@@ -95,6 +95,15 @@ Public Class versaSheetMain
                 End If
                 oTemplate = Nothing
             End If
+        Else
+            Integer.TryParse(Me.hdnTemplateID.Value, intTemplateID)
+            Integer.TryParse(Me.hdnRecordID.Value, intRecordID)
+            Integer.TryParse(Me.hdnRecordTypeID.Value, intRecordTypeID)
+            Integer.TryParse(Me.hdnSeqNum.Value, intSeqNum)
+            Integer.TryParse(Me.hdnSheetID.Value, intSheetID)
+            Integer.TryParse(Me.hdnInstanceID.Value, intInstanceID)
+            strOrgID = Me.hdnOrganizationID.Value
+            strContactID = Me.hdnContactID.Value
         End If
         ' Sheet ID 0 means an unsaved sheet, which gets the template bar instead of the regular
         ' button bar.
