@@ -56,7 +56,7 @@ Public Class show_announcement
         Else
             '*--- does it need to reappear?
             '*--- or did user click on OK button?
-            UpdateAnnouncementCount()
+            If IsNumeric(hdnMessageID.Value) Then UpdateAnnouncementCount()
 
         End If
 
