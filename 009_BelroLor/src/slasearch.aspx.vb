@@ -246,7 +246,10 @@ Inherits System.Web.UI.Page
                 blnIsAllKeyWords = True
         End Select
         If blnIsAllKeyWords = True Then
-            strKeyWordsArray = Split(strKeywords, " ")
+            strKeyWordsArray = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If strKeyWordsArray.Length = 0 Then
+                strKeyWordsArray = New String() {""}
+            End If
             intKeywordsCount = UBound(strKeyWordsArray)
         Else
             intKeywordsCount = 0
@@ -332,7 +335,8 @@ Inherits System.Web.UI.Page
             objSLADataSet = _
             New SqlDatabase(strConnect).ExecuteDataSet(CommandType.Text, strSQL)
         Catch
-            ' Generally indicates that no output record in the datasource
+            ' Pass the database error on to the caller.
+            Throw
         End Try
         Return objSLADataSet
     End Function
