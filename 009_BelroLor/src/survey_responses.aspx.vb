@@ -69,12 +69,12 @@ Partial Class survey_responses
             End If
         Else
             intSortBy = CType(hdnSortBy.Value, Integer)
-            intMaxPages = CType(hdnMaxPages.Value, Integer)
-            intPageNum = CType(txtPageNum.Value, Integer)
+            Integer.TryParse(hdnMaxPages.Value, intMaxPages)
+            Integer.TryParse(txtPageNum.Value, intPageNum)
             If IsNumeric(hdnDir.Value) Then intDirection = CType(hdnDir.Value, Integer)
             ' hdnDir is reset to 0 on every render, so only a nonzero value set before a postback
             ' moves the page.
-            intPageNum = CType(txtPageNum.Value, Integer) + intDirection
+            intPageNum = intPageNum + intDirection
             If intPageNum < 1 Then intPageNum = 1
             ' This clamp uses the page count from the previous render; with no records that count
             ' is 0 and the page ends at 0.
