@@ -139,12 +139,13 @@ Public Class survey_service
 
         Dim strColumns As String = String.Empty
         Dim intColID As Integer = 0
+        Try
         Do While drData.Read
             strQuestion = drData("Question")
             intQuestionID = drData("QuestionID")
             intResponseTypeID = drData("ResponseTypeID")
             intColID = intColID + 1
-            strColumns = strColumns & "<column visible=""true"" id=""" & intColID.ToString & """>" & oUtils.HTMLToPlainText(strQuestion) & "</column>"
+            strColumns = strColumns & "<column visible=""true"" id=""" & intColID.ToString & """>" & System.Security.SecurityElement.Escape(oUtils.HTMLToPlainText(strQuestion)) & "</column>"
 
             Select Case intResponseTypeID
                 Case Is = 4 'CHOICES
@@ -157,7 +158,7 @@ Public Class survey_service
                     End If
                     If String.Compare(strChoiceFormat, "CHECKBOX", True) = 0 Then
                         For intC = 0 To strChoices.Length - 1
-                            strQuery = strQuery & vbCrLf & "'" & strChoices(intC) & "'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(intC + 1) & "], (SELECT CASE WHEN POWER(2," & intC & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(intC + 1) & "], "
+                            strQuery = strQuery & vbCrLf & "'" & strChoices(intC) & "'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(intC + 1) & "], (SELECT CASE WHEN POWER(2," & intC & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(intC + 1) & "], "
                         Next
                         If blnAdditionalField Then
                             strQuery = strQuery & vbCrLf & "'Others'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], (SELECT CASE WHEN POWER(2," & strChoices.Length & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], "
@@ -177,8 +178,10 @@ Public Class survey_service
                     strQuery = strQuery & vbCrLf & "(Select CAST(Response As Nvarchar(4000)) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
             End Select
         Loop
+        Finally
         drData.Close()
         drData = Nothing
+        End Try
 
 
         Dim strQueryResult As String
@@ -198,7 +201,7 @@ Public Class survey_service
             & "<Reporting>" _
             & "<ReportTitle>ixvadorSurvey Reporting</ReportTitle>" _
             & "<Report>" _
-            & "<Title>" & FormName & "</Title>" _
+            & "<Title>" & System.Security.SecurityElement.Escape(FormName) & "</Title>" _
             & "<Query><![CDATA[" & strQuery & "]]></Query>" _
             & "<Columns>" & strColumns & "</Columns>" _
             & "</Report>" _
