@@ -415,7 +415,7 @@ Partial Class sysinfo
         End Select
 
         If strSQL <> "" Then
-            Dim db As SqlDatabase = New SqlDatabase(strConnect)
+            Dim db As SqlDatabase = New SqlDatabase(If(intService >= 5, oGlobalSettings.CRMDSN, strConnect))
             db.ExecuteNonQuery(CommandType.Text, strSQL)
         End If
 
