@@ -158,10 +158,10 @@ Partial Public Class system_report
                     strHealthSummary += "<tr><td class=""datagridRow"" align=""left"" valign=""middle"">Drive Type: </td><td class=""datagridRow"" align=""left"" valign=""middle"">" & IIf(CInt(mo("DriveType")) = 2, "Removable Disk", IIf(CInt(mo("DriveType")) = 3, "Local Disk", IIf(CInt(mo("DriveType")) = 4, "Network Drive", "Unknown"))).ToString & "</td></tr>"
                     strHealthSummary += "<tr><td class=""datagridAltRow"" align=""left"" valign=""middle"">File System: </td><td class=""datagridAltRow"" align=""left"" valign=""middle"">" & Clean(mo("FileSystem")).ToString & "</td></tr>"
                     ' This uses the same byte-to-GB conversion as memory size. A drive with only a
-                    ' few KB free gives a quotient such as 4.66E-06. Decimal.Parse does not accept
-                    ' exponent form, so the section ends in its error row and later drives are not
+                    ' few KB free gives a quotient such as 4.66E-06. Decimal.Parse is told to accept
+                    ' exponent form, so such a value still parses and later drives are still
                     ' listed.
-                    strHealthSummary += "<tr><td class=""datagridRow"" align=""left"" valign=""middle"">Free Space: </td><td class=""datagridRow"" align=""left"" valign=""middle"">" & FormatNumber(Decimal.Parse(CStr(((mo("FreeSpace") / 1024) / 1024) / 1024)), 2).ToString & " GB</td></tr>"
+                    strHealthSummary += "<tr><td class=""datagridRow"" align=""left"" valign=""middle"">Free Space: </td><td class=""datagridRow"" align=""left"" valign=""middle"">" & FormatNumber(Decimal.Parse(CStr(((mo("FreeSpace") / 1024) / 1024) / 1024), System.Globalization.NumberStyles.Float), 2).ToString & " GB</td></tr>"
                     strHealthSummary += "<tr><td class=""datagridAltRow"" align=""left"" valign=""middle"">Size: </td><td class=""datagridAltRow"" align=""left"" valign=""middle"">" & FormatNumber(Decimal.Parse(CStr(((mo("Size") / 1024) / 1024) / 1024)), 2).ToString & " GB</td></tr>"
                     strHealthSummary += "<tr><td colspan=""2"" class=""datagridHeader""><br /></td></tr>"
                 End If
@@ -199,9 +199,8 @@ Partial Public Class system_report
             Dim db As SqlDatabase = New SqlDatabase(strConnect)
 
             ' Pages are 8 KB, so pages / 1024.0 * 8 gives MB: 2560 used pages become 2.5 * 8 =
-            ' 20.00 MB. Unused space is total pages minus used pages. Grouping also by p.Rows
-            ' means a table whose partitions report different row counts comes back as more than
-            ' one row with the same name. A size above 99,999,999.99 MB does not fit decimal(10,
+            ' 20.00 MB. Unused space is total pages minus used pages. Grouping by name alone
+            ' sums all partitions of a table into a single row. A size above 99,999,999.99 MB does not fit decimal(10,
             ' 2), and the query then fails into the Catch below.
             sSQL = "" & _
                     "SELECT t.NAME AS TableName, " & _
@@ -214,7 +213,7 @@ Partial Public Class system_report
                     "WHERE t.NAME NOT LIKE 'dt%' " & _
                     "AND t.is_ms_shipped = 0 " & _
                     "AND i.OBJECT_ID > 255 " & _
-                    "Group BY t.Name, p.Rows " & _
+                    "Group BY t.Name " & _
                     "ORDER BY t.Name"
 
             ' Create a command object to execute a SQL statement
@@ -274,6 +273,7 @@ Partial Public Class system_report
             strHealthSummary += "<div id=""wijpiechart"" style=""width: 800px; min-height: 300px;""></div>"
         Catch ex As Exception
             strHealthSummary += "<tr><td Class=""datagridRow"" align=""left"" valign=""middle"" colspan=""2""><span Class=""comp1"">Error Generating Database Usage Report. <br />Source: " & ex.Source & "<br />Error: " & ex.Message & "<br /></span></td></tr>"
+            strHealthSummary += "</table>" 'end datagrid
         End Try
 
         strHealthSummary += "<br /><br /><br />"
@@ -295,8 +295,8 @@ Partial Public Class system_report
         ' against a Microsoft SQL Server database
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
 
-        ' UNION removes duplicate (CountLabel, NumRec) pairs, so if two SysLabels resolve to the
-        ' same text and their counts match, only one row is shown. There is no ORDER BY, so row
+        ' UNION ALL keeps every row, so two SysLabels that resolve to the same text still give
+        ' one row each. There is no ORDER BY, so row
         ' order is not fixed. The unfiltered counts include the rows also counted by the status 9
         ' lines. Rows with a NULL AssetTypeID fail NOT IN and appear in none of the asset counts.
         strSQL = _
@@ -304,77 +304,77 @@ Partial Public Class system_report
                     "Count(*) As NumRec " & _
             "FROM tbl_Users " & _
             "WHERE (Archived IS NULL OR Archived = 0) " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel21 As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_Calls " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel21 + ' (Archived)' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_Calls " & _
             "WHERE CallStatusID = 9 " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel1 + ' Audits' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_CallAudit " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel1 + ' Attachments' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_CallAuditAttach " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel36 As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_Problems " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel36 + ' (Archived)' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_Problems " & _
             "WHERE ProblemStatusID = 9 " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel33 + ' Audits' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ProblemAudit " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel33 + ' Audit Attachments' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ProblemAuditAttach " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel44 As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ChangeRequests " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel44 + ' (Archived)' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ChangeRequests " & _
             "WHERE ChangeRequestStatusID = 9 " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel41 + ' Audits' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ChangeRequestAudit " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of ' + @SysLabel41 + ' Audit Attachments' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_ChangeRequestAuditAttach " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of Contacts' As CountLabel, " & _
                     "Count(*) As NumRec " & _
             "FROM tbl_VCRMContact " & _
-            "UNION " & _
+            "UNION ALL " & _
             "SELECT 'No. of Servers (versaAssetsAgent)' As CountLabel, " & _
                    "Count(*) As NumRec " & _
            "FROM tbl_VersaAssets " & _
            "WHERE AssetTypeID IN (-31) " & _
-           "UNION " & _
+           "UNION ALL " & _
            "SELECT 'No. of Workstations (versaAssetsAgent)' As CountLabel, " & _
                   "Count(*) As NumRec " & _
           "FROM tbl_VersaAssets " & _
           "WHERE AssetTypeID IN (-32) " & _
-          "UNION " & _
+          "UNION ALL " & _
           "SELECT 'No. of Softwares (versaAssetsAgent)' As CountLabel, " & _
                  "Count(*) As NumRec " & _
          "FROM tbl_VersaAssets " & _
          "WHERE AssetTypeID IN (-33) " & _
-         "UNION " & _
+         "UNION ALL " & _
          "SELECT 'No. of Other Assets' As CountLabel, " & _
                 "Count(*) As NumRec " & _
         "FROM tbl_VersaAssets " & _
@@ -475,10 +475,10 @@ Partial Public Class system_report
         reader.Close()
         file.Close()
 
-        ' Multiline makes ^ match at every line start, so any line beginning with upper-case "GO"
-        ' splits the script, including words that merely start with GO. Lower-case "go" does not
+        ' Multiline makes ^ match at every line start, so any line beginning with the upper-case
+        ' word "GO" splits the script; words that merely start with GO do not. Lower-case "go" does not
         ' split.
-        Dim reg As New System.Text.RegularExpressions.Regex("^GO", RegexOptions.Multiline)
+        Dim reg As New System.Text.RegularExpressions.Regex("^GO\b", RegexOptions.Multiline)
 
         Dim commands() As String = reg.Split(text)
 
