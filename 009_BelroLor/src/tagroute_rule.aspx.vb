@@ -75,6 +75,7 @@ Partial Class manage_tagroute_rule
             Dim oCmdRule As DbCommand = oDB.GetSqlStringCommand(strSQL)
             oDB.AddInParameter(oCmdRule, "TagRoutingID", SqlDbType.Float, CDbl(hdnRuleID.Value))
             Dim oDataReader As SqlDataReader = oDB.ExecuteReader(oCmdRule)
+            Try
             If oDataReader.Read Then
                 txtName.Value = oDataReader("TagRoutingName")
                 ' A null status or confirmation flag shows as unchecked.
@@ -228,8 +229,10 @@ Partial Class manage_tagroute_rule
                 End If
 
             End If
+            Finally
             oDataReader.Close()
             oDataReader = Nothing
+            End Try
         End If
     End Sub
 
@@ -644,7 +647,7 @@ Partial Class manage_tagroute_rule
             End Select
 
             lblInfo = objArgs.Row.FindControl("lblRelativeTime")
-            lblInfo.Text = New TimeSpan(0, 0, intRelativeTime).ToString("t")
+            lblInfo.Text = New TimeSpan(0, 0, intRelativeTime).ToString()
 
             btnDelete.Attributes("onclick") = "cmdSetTaskToDelete(" & intID.ToString & ");"
         End If
