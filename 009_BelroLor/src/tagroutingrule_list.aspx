@@ -1,7 +1,7 @@
 <%@ Page Language="vb" AutoEventWireup="false" CodeBehind="tagroutingrule_list.aspx.vb" Inherits="BelroLor.tagroutingrule_list" %>
 <%-- The tag routing rules whose names start with a letter (?alpha=1..26; 27 = all, in the order they are
      applied, with the order column), listed in tagroutingrulemain.aspx; ?del=1&ruleid=N removes one, and a post
-     of ruleid/ruleorder with swapruleid/swapruleorder (cmdMove) moves the rule to swapruleorder. --%>
+     of ruleid/ruleorder with swapruleid/swapruleorder (cmdMove) swaps two rules' places (administrators only). --%>
 <!DOCTYPE html>
 <html lang="en">
 <head runat="server">

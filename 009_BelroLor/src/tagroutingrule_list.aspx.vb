@@ -42,7 +42,7 @@ Public Class tagroutingrule_list
                 End If
             End If
         Else
-            If IsNumeric(swapruleid.Value) Then
+            If IsNumeric(swapruleid.Value) AndAlso oSecurityCheck.RunCheck = True AndAlso oSecurityCheck.IsAdministrator = True Then
                 SwapRulePosition()
             End If
         End If
@@ -53,10 +53,11 @@ Public Class tagroutingrule_list
         Dim strInsert As String = ""
         Dim oDatabase As Database = New SqlDatabase(strConnect)
 
-        strInsert = "UPDATE tbl_TagRoutingRules SET TagRoutingOrder = @TagRoutingOrder WHERE TagRoutingID = @TagRoutingID"
+        strInsert = "UPDATE tbl_TagRoutingRules SET TagRoutingOrder = CASE WHEN TagRoutingID = @TagRoutingID THEN @TagRoutingOrder ELSE (SELECT TagRoutingOrder FROM tbl_TagRoutingRules WHERE TagRoutingID = @TagRoutingID) END WHERE TagRoutingID IN (@TagRoutingID, @SwapRuleID)"
         Dim oCommand As System.Data.Common.DbCommand = oDatabase.GetSqlStringCommand(strInsert)
         oDatabase.AddInParameter(oCommand, "@TagRoutingOrder", DbType.Int32, CInt(swapruleorder.Value))
         oDatabase.AddInParameter(oCommand, "@TagRoutingID", DbType.Int32, CInt(ruleid.Value))
+        oDatabase.AddInParameter(oCommand, "@SwapRuleID", DbType.Int32, CInt(swapruleid.Value))
         oDatabase.ExecuteNonQuery(oCommand)
     End Sub
     Public Function Delete_Rule(ByVal intRuleID As Integer) As Boolean
