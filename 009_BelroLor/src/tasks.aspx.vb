@@ -120,6 +120,7 @@ Public Class Tasks
         Me.btnTimeline.Visible = False
         If lngRecordID <> 0 And lngRecordTypeID <> 0 Then
             Me.Get_RecordActions(lngRecordID, lngRecordTypeID)
+            AccessCheck(lngRecordTypeID, lngRecordID)
         Else
             Me.Get_TemplateActions(lngTemplateID, lngRecordTypeID)
         End If
@@ -439,13 +440,11 @@ Public Class Tasks
     Public Function Add_ActionTemplate(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer,
         ByVal intActionTemplateID As Integer) As Integer
         Dim lngRow As Integer
-        Dim lngInstanceID As Integer = 0
 
-        lngInstanceID = GetNextTemplateActionInstanceID(intTemplateID, intRecordTypeID, intActionTemplateID)
-
-        strSQL = "INSERT INTO tbl_RecordTemplatesActions (TemplateID, RecordTypeID, ActionTemplateID, InstanceID) VALUES (" & _
+        strSQL = "INSERT INTO tbl_RecordTemplatesActions (TemplateID, RecordTypeID, ActionTemplateID, InstanceID) SELECT " & _
             intTemplateID.ToString & ", " & intRecordTypeID.ToString & ", " & _
-            intActionTemplateID.ToString & ", " & lngInstanceID.ToString & ")"
+            intActionTemplateID.ToString & ", ISNULL(MAX(InstanceID), 0) + 1 FROM tbl_RecordTemplatesActions WITH (UPDLOCK, HOLDLOCK)" & _
+            " WHERE TemplateID = " & intTemplateID.ToString & " AND RecordTypeID = " & intRecordTypeID.ToString & " AND ActionTemplateID = " & intActionTemplateID.ToString
         lngRow = CInt((New SqlDatabase(strConnect)).ExecuteNonQuery(CommandType.Text, strSQL))
 
         Return lngRow
