@@ -133,6 +133,8 @@ Partial Class template_list
         Dim intAlpha As Integer = 0
         Dim strAlpha As String = String.Empty
 
+        If intRecordTypeID <> 4 AndAlso intRecordTypeID <> 8 Then intRecordTypeID = 1
+
         hdnRecordTypeID.Value = intRecordTypeID.ToString
 
         ' alpha 1 to 26 picks a letter through Chr(n + 64): 1 gives "A" and 26 gives "Z". 27
