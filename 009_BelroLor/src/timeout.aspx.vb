@@ -42,7 +42,7 @@ Partial Public Class system_timeout
 			Dim span As New System.TimeSpan(0, 0, intTimeout * 60)
 			lblTimeoutMsg.Text = String.Concat("For security reasons and protection of your data, <br />your session timed out after ", _
 					String.Format("{0}h:{1}m", _
-							span.Hours, _
+							CInt(Math.Floor(span.TotalHours)), _
 							span.Minutes), _
 			 " of inactivity.<br /><br />Click <a href=""default.aspx"" target=""_top"">here</a> to login.")
 
