@@ -203,8 +203,8 @@ Public Class timesheet
                     "LEFT OUTER JOIN tbl_ChangeRequests ON (tbl_ChangeRequests.ChangeRequestID = tbl_Timesheet.RecordID AND tbl_Timesheet.RecordTypeID = 8) " + _
                     "WHERE (tbl_Timesheet.UserID = " & intReqUserID.ToString & ") " + _
                     "AND (tbl_Timesheet.MondayDate = '" & hdnCDate.Value & "') " + _
-                    "AND (tbl_Calls.CallStatusID IN (1, 2, 4, 5, 7)) AND (tbl_Problems.ProblemStatusID IN (1, 2, 4, 5, 7)) " + _
-                    "AND (tbl_ChangeRequests.ChangeRequestStatusID IN (1, 2, 4, 5, 7)) " + _
+                    "AND ((tbl_Calls.CallStatusID IN (1, 2, 4, 5, 7)) OR (tbl_Problems.ProblemStatusID IN (1, 2, 4, 5, 7)) " + _
+                    "OR (tbl_ChangeRequests.ChangeRequestStatusID IN (1, 2, 4, 5, 7))) " + _
                     "ORDER BY Subject, TaskName"
 
         ' Saved rows for this user and week come back with Readonly 1.
@@ -226,7 +226,7 @@ Public Class timesheet
                         "LEFT OUTER JOIN tbl_Calls ON (tbl_Calls.CallID = tbl_TimesheetUsers.RecordID AND tbl_TimesheetUsers.RecordTypeID = 1 AND tbl_Calls.CallStatusID IN (1, 2, 4, 5, 7)) " + _
                         "LEFT OUTER JOIN tbl_Problems ON (tbl_Problems.ProblemID = tbl_TimesheetUsers.RecordID AND tbl_TimesheetUsers.RecordTypeID = 4 AND tbl_Problems.ProblemStatusID IN (1, 2, 4, 5, 7)) " + _
                         "LEFT OUTER JOIN tbl_ChangeRequests ON (tbl_ChangeRequests.ChangeRequestID = tbl_TimesheetUsers.RecordID AND tbl_TimesheetUsers.RecordTypeID = 8 AND tbl_ChangeRequests.ChangeRequestStatusID IN (1, 2, 4, 5, 7)) " + _
-                        "LEFT OUTER JOIN tbl_Timesheet TS ON (TS.RecordID = tbl_TimesheetUsers.RecordID AND TS.RecordTypeID = tbl_TimesheetUsers.RecordTypeID and TS.UserID = tbl_TimesheetUsers.UserID AND (TS.TaskID = tbl_Actions.TaskID OR TS.TaskID = 0)) " + _
+                        "LEFT OUTER JOIN tbl_Timesheet TS ON (TS.RecordID = tbl_TimesheetUsers.RecordID AND TS.RecordTypeID = tbl_TimesheetUsers.RecordTypeID and TS.UserID = tbl_TimesheetUsers.UserID AND (TS.TaskID = tbl_Actions.TaskID OR TS.TaskID = 0) AND TS.MondayDate = '" & hdnCDate.Value & "') " + _
                         "WHERE (tbl_TimesheetUsers.UserID = " & intReqUserID.ToString & ") AND (TS.MondayDate IS NULL OR TS.MondayDate = '" & hdnCDate.Value & "') " + _
                         "AND ((tbl_Calls.Subject IS NOT NULL OR tbl_Problems.Subject IS NOT NULL OR tbl_ChangeRequests.Subject IS NOT NULL)) ORDER BY Subject, TaskName"
 
@@ -450,7 +450,7 @@ Public Class timesheet
                     aryTimeBoxTotals(0) = aryTimeBoxTotals(0) + CInt(drvTimesheet.Item("NumMinutes1"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes1"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes1")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime1.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime1.SetFormTime(CDate("1900/01/01 00:00"))
@@ -464,7 +464,7 @@ Public Class timesheet
                     aryTimeBoxTotals(1) = aryTimeBoxTotals(1) + CInt(drvTimesheet.Item("NumMinutes2"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes2"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes2")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime2.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime2.SetFormTime(CDate("1900/01/01 00:00"))
@@ -478,7 +478,7 @@ Public Class timesheet
                     aryTimeBoxTotals(2) = aryTimeBoxTotals(2) + CInt(drvTimesheet.Item("NumMinutes3"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes3"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes3")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime3.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime3.SetFormTime(CDate("1900/01/01 00:00"))
@@ -492,7 +492,7 @@ Public Class timesheet
                     aryTimeBoxTotals(3) = aryTimeBoxTotals(3) + CInt(drvTimesheet.Item("NumMinutes4"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes4"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes4")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime4.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime4.SetFormTime(CDate("1900/01/01 00:00"))
@@ -506,7 +506,7 @@ Public Class timesheet
                     aryTimeBoxTotals(4) = aryTimeBoxTotals(4) + CInt(drvTimesheet.Item("NumMinutes5"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes5"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes5")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime5.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime5.SetFormTime(CDate("1900/01/01 00:00"))
@@ -520,7 +520,7 @@ Public Class timesheet
                     aryTimeBoxTotals(5) = aryTimeBoxTotals(5) + CInt(drvTimesheet.Item("NumMinutes6"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes6"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes6")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime6.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime6.SetFormTime(CDate("1900/01/01 00:00"))
@@ -534,7 +534,7 @@ Public Class timesheet
                     aryTimeBoxTotals(6) = aryTimeBoxTotals(6) + CInt(drvTimesheet.Item("NumMinutes7"))
                     intRowTotal = intRowTotal + CInt(drvTimesheet.Item("NumMinutes7"))
                     timSpan = New TimeSpan(0, CInt(drvTimesheet.Item("NumMinutes7")), 0)
-                    strFormatted = timSpan.ToString("t")
+                    strFormatted = timSpan.ToString("hh\:mm")
                     vTime7.SetFormTime(CDate("1900/01/01 " & strFormatted))
                 Else
                     vTime7.SetFormTime(CDate("1900/01/01 00:00"))
@@ -543,14 +543,14 @@ Public Class timesheet
                 vTime7.SetFormTime(CDate("1900/01/01 00:00"))
             End If
 
-            lblRowTotal.Text = New TimeSpan(0, intRowTotal, 0).ToString("t")
+            lblRowTotal.Text = Format(intRowTotal \ 60, "00") & ":" & Format(intRowTotal Mod 60, "00")
 
             ' A zero window leaves every row editable, including rows with Readonly set.
             ' Otherwise, read-only rows lose their time boxes, audit buttons and save button. So
-            ' do rows whose Monday is fewer than intDaysAvailable days after today.
+            ' do rows whose Monday is more than intDaysAvailable days before today.
             If intDaysAvailable = 0 Then
                 bolReadonly = False
-            ElseIf bolReadonly Or DateDiff(DateInterval.Day, Now(), CDate(hdnCDate.Value)) < intDaysAvailable Then
+            ElseIf bolReadonly Or DateDiff(DateInterval.Day, Now(), CDate(hdnCDate.Value)) < -intDaysAvailable Then
                 bolReadonly = True
                 vTime1.Enabled = False
                 vTime2.Enabled = False
@@ -580,17 +580,17 @@ Public Class timesheet
                 imgTime1.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(CDate(hdnCDate.Value), True) + "'"
                 imgTime1.Attributes("onclick") = "CmdGetAuditTime('" & vTime1.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(CDate(hdnCDate.Value), "yyyy-MM-dd") + "');"
                 imgTime2.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 1, CDate(hdnCDate.Value)), True) + "'"
-                imgTime2.Attributes("onclick") = "CmdGetAuditTime('" & vTime2.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 1, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime2.Attributes("onclick") = "CmdGetAuditTime('" & vTime2.Controls(2).ClientID & "', '" & vTime2.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 1, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
                 imgTime3.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 2, CDate(hdnCDate.Value)), True) + "'"
-                imgTime3.Attributes("onclick") = "CmdGetAuditTime('" & vTime3.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 2, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime3.Attributes("onclick") = "CmdGetAuditTime('" & vTime3.Controls(2).ClientID & "', '" & vTime3.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 2, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
                 imgTime4.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 3, CDate(hdnCDate.Value)), True) + "'"
-                imgTime4.Attributes("onclick") = "CmdGetAuditTime('" & vTime4.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 3, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime4.Attributes("onclick") = "CmdGetAuditTime('" & vTime4.Controls(2).ClientID & "', '" & vTime4.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 3, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
                 imgTime5.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 4, CDate(hdnCDate.Value)), True) + "'"
-                imgTime5.Attributes("onclick") = "CmdGetAuditTime('" & vTime5.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 4, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime5.Attributes("onclick") = "CmdGetAuditTime('" & vTime5.Controls(2).ClientID & "', '" & vTime5.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 4, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
                 imgTime6.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 5, CDate(hdnCDate.Value)), True) + "'"
-                imgTime6.Attributes("onclick") = "CmdGetAuditTime('" & vTime6.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 5, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime6.Attributes("onclick") = "CmdGetAuditTime('" & vTime6.Controls(2).ClientID & "', '" & vTime6.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 5, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
                 imgTime7.ToolTip = "Get Audit Cumulative for '" + objDateFormatTools.DisplayShortFormat(DateAdd(DateInterval.Day, 6, CDate(hdnCDate.Value)), True) + "'"
-                imgTime7.Attributes("onclick") = "CmdGetAuditTime('" & vTime7.Controls(2).ClientID & "', '" & vTime1.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 6, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
+                imgTime7.Attributes("onclick") = "CmdGetAuditTime('" & vTime7.Controls(2).ClientID & "', '" & vTime7.Controls(3).ClientID & "', " & intRecordID.ToString & ", " & intTaskID.ToString & ", " & intRecordTypeID.ToString & ", '" + Format(DateAdd(DateInterval.Day, 6, CDate(hdnCDate.Value)), "yyyy-MM-dd") + "');"
 
 
                 ' Controls 2 and 3 of a TimeBoxes are the hours and minutes text boxes. The last
@@ -670,32 +670,32 @@ Public Class timesheet
             lblColumnTotal1.CssClass = "bold1"
             ' Totals come from aryTimeBoxTotals, which is complete only because the footer binds
             ' after every data row.
-            lblColumnTotal1.Text = New TimeSpan(0, aryTimeBoxTotals(0), 0).ToString("t")
+            lblColumnTotal1.Text = Format(aryTimeBoxTotals(0) \ 60, "00") & ":" & Format(aryTimeBoxTotals(0) Mod 60, "00")
 
             lblColumnTotal2.ID = "lblColumnTotal2"
             lblColumnTotal2.CssClass = "bold1"
-            lblColumnTotal2.Text = New TimeSpan(0, aryTimeBoxTotals(1), 0).ToString("t")
+            lblColumnTotal2.Text = Format(aryTimeBoxTotals(1) \ 60, "00") & ":" & Format(aryTimeBoxTotals(1) Mod 60, "00")
 
             lblColumnTotal3.ID = "lblColumnTotal3"
             lblColumnTotal3.CssClass = "bold1"
-            lblColumnTotal3.Text = New TimeSpan(0, aryTimeBoxTotals(2), 0).ToString("t")
+            lblColumnTotal3.Text = Format(aryTimeBoxTotals(2) \ 60, "00") & ":" & Format(aryTimeBoxTotals(2) Mod 60, "00")
 
             lblColumnTotal4.ID = "lblColumnTotal4"
             lblColumnTotal4.CssClass = "bold1"
-            lblColumnTotal4.Text = New TimeSpan(0, aryTimeBoxTotals(3), 0).ToString("t")
+            lblColumnTotal4.Text = Format(aryTimeBoxTotals(3) \ 60, "00") & ":" & Format(aryTimeBoxTotals(3) Mod 60, "00")
 
 
             lblColumnTotal5.ID = "lblColumnTotal5"
             lblColumnTotal5.CssClass = "bold1"
-            lblColumnTotal5.Text = New TimeSpan(0, aryTimeBoxTotals(4), 0).ToString("t")
+            lblColumnTotal5.Text = Format(aryTimeBoxTotals(4) \ 60, "00") & ":" & Format(aryTimeBoxTotals(4) Mod 60, "00")
 
             lblColumnTotal6.ID = "lblColumnTotal6"
             lblColumnTotal6.CssClass = "bold1"
-            lblColumnTotal6.Text = New TimeSpan(0, aryTimeBoxTotals(5), 0).ToString("t")
+            lblColumnTotal6.Text = Format(aryTimeBoxTotals(5) \ 60, "00") & ":" & Format(aryTimeBoxTotals(5) Mod 60, "00")
 
             lblColumnTotal7.ID = "lblColumnTotal7"
             lblColumnTotal7.CssClass = "bold1"
-            lblColumnTotal7.Text = New TimeSpan(0, aryTimeBoxTotals(6), 0).ToString("t")
+            lblColumnTotal7.Text = Format(aryTimeBoxTotals(6) \ 60, "00") & ":" & Format(aryTimeBoxTotals(6) Mod 60, "00")
 
             ' The label cell spans five columns, taking the place of four others. Four trailing
             ' cells are removed below so the footer stays as wide as the grid.
