@@ -26,7 +26,7 @@ Public Class ChartData
     <WebMethod()> _
     Public Function getData(ByVal DataFile As String) As XmlDocument
         Dim xmlDoc As New XmlDocument
-        DataFile = strAppPath & "\" & DataFile
+        DataFile = resolveDataFile(DataFile)
         xmlDoc.Load(DataFile)
         Return xmlDoc
     End Function
@@ -36,12 +36,22 @@ Public Class ChartData
         Return executeQuery(strQuery, strConnect)
     End Function
 
+    Private Function resolveDataFile(ByVal DataFile As String) As String
+        Dim strRoot As String = System.IO.Path.GetFullPath(strAppPath)
+        If Not strRoot.EndsWith(System.IO.Path.DirectorySeparatorChar) Then strRoot &= System.IO.Path.DirectorySeparatorChar
+        Dim strFull As String = System.IO.Path.GetFullPath(strAppPath & "\" & DataFile)
+        If Not strFull.StartsWith(strRoot, StringComparison.OrdinalIgnoreCase) Then
+            Throw New ArgumentException("Invalid data file")
+        End If
+        Return strFull
+    End Function
+
     <WebMethod()> _
     Public Function getSQLData(ByVal DataFile As String) As XmlDocument
         Dim xmlDoc As New XmlDocument
         Dim strSQL As String
         Dim strConnectFile As String
-        DataFile = strAppPath & "\" & DataFile
+        DataFile = resolveDataFile(DataFile)
         xmlDoc.Load(DataFile)
 
         strSQL = xmlDoc.GetElementsByTagName("SQLQuery").Item(0).InnerText
@@ -87,7 +97,7 @@ Public Class ChartData
         Dim xmlDoc As New XmlDocument
         Dim strSQL As String
         Dim strConnectFile As String
-        DataFile = strAppPath & "\" & DataFile
+        DataFile = resolveDataFile(DataFile)
         xmlDoc.Load(DataFile)
 
         strSQL = xmlDoc.GetElementsByTagName("SQLQuery").Item(0).InnerText
@@ -128,7 +138,7 @@ Public Class ChartData
         Dim cmd As DbCommand = db.GetSqlStringCommand(strSQL)
         db.LoadDataSet(cmd, ds, "data")
 
-        If ds.Tables(0).Rows.Count > 1 Then
+        If ds.Tables(0).Rows.Count > 0 Then
             Dim i As Integer
             Dim sDataLabel As String
             Dim sDataValue As String
