@@ -42,7 +42,7 @@ Public Class unlock_crm_record
         End If
 
         If Page.IsPostBack Then
-            If hdnUnlockAll.Value = "-1" Then
+            If hdnUnlockAll.Value = "-1" AndAlso objSecurityCheck.IsAdministrator Then
                 hdnUnlockAll.Value = UnlockAll()
             End If
         End If
