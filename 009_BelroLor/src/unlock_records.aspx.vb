@@ -283,6 +283,9 @@ Public Class unlock_records
         If objResults.Tables(0).Rows.Count = 0 Then
             gvLockedRecords.Visible = False
             lblSysMsg.Visible = True
+        Else
+            gvLockedRecords.Visible = True
+            lblSysMsg.Visible = False
         End If
     End Sub
 
