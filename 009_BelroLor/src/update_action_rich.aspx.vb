@@ -325,6 +325,7 @@ Public Class update_action_rich
                     strSubject = "RE: " + oTaskDetails.ActionTitle
                 End If
 
+                If strObject = "" Then
                 Select Case intRecordTypeID
                     Case 1
                         strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel2") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
@@ -335,6 +336,7 @@ Public Class update_action_rich
                     Case Else
                         strObject = "Task Update [ Task Number " + intTaskID.ToString + " ]"
                 End Select
+                End If
 
                 lblPerformedOn.Text = "Performed On"
                 lblHour.Text = "HH"
@@ -439,9 +441,9 @@ Public Class update_action_rich
                                     End If
 
                                     If intReqMode = 15 Then
-                                        strSubject = "FW: " + oActionDetails.Subject
+                                        strSubject = "FW: " + strSubject
                                     Else
-                                        strSubject = "RE: " + oActionDetails.Subject
+                                        strSubject = "RE: " + strSubject
                                     End If
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
@@ -532,9 +534,9 @@ Public Class update_action_rich
                                     End If
 
                                     If intReqMode = 15 Then
-                                        strSubject = "FW: " + oActionDetails.Subject
+                                        strSubject = "FW: " + strSubject
                                     Else
-                                        strSubject = "RE: " + oActionDetails.Subject
+                                        strSubject = "RE: " + strSubject
                                     End If
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
@@ -624,9 +626,9 @@ Public Class update_action_rich
                                     End If
 
                                     If intReqMode = 15 Then
-                                        strSubject = "FW: " + oActionDetails.Subject
+                                        strSubject = "FW: " + strSubject
                                     Else
-                                        strSubject = "RE: " + oActionDetails.Subject
+                                        strSubject = "RE: " + strSubject
                                     End If
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
@@ -877,6 +879,10 @@ Public Class update_action_rich
                             blnValidAccess = False
                         End If
                     Else
+                        blnValidAccess = True
+                    End If
+                Case 0
+                    If intRecordID = 0 Then
                         blnValidAccess = True
                     End If
             End Select
