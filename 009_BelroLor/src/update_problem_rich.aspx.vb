@@ -225,10 +225,11 @@ Public Class update_problem_rich
                             ' check dependencies
                             If (hdnForceProblemDependencies.Value = "" Or hdnForceProblemDependencies.Value = "0") Then
                                 If (Check_Dependencies(intProblemID) = False) Then
-                                    intForceProblemDependencies = 0
+                                    hdnForceProblemDependencies.Value = "0"
+                                Else
+                                    hdnForceProblemDependencies.Value = intForceProblemDependencies.ToString()
                                 End If
-                                hdnForceProblemDependencies.Value = intForceProblemDependencies.ToString()
-                                Select Case intForceProblemDependencies
+                                Select Case CType(hdnForceProblemDependencies.Value, Integer)
                                     Case 0 'no action
                                         ltDependenciesMsg.Text = ""
                                     Case 1 'alert
@@ -288,7 +289,7 @@ Public Class update_problem_rich
                 End If
             End If
             If (Request.QueryString("nounlock") <> "1") Then
-                If (z2 <> -1) Then
+                If (z2 <> -1 And blnProblemLocked = False) Then
                     Lock_Unlock_Problem(intProblemID, CType(Session("HD_USER"), UserDetails).UserID)
                 Else
                     blnProblemLocked = True
@@ -304,9 +305,10 @@ Public Class update_problem_rich
             intProblemStatusID = oProblemDetails.ProblemStatusID
             intProblemClosureTypeID = oProblemDetails.ClosureTypeID
 
-            strWindowTitle = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel34"), String) & " " & intProblemID.ToString() & " ]"
+            If (strWindowTitle = "") Then strWindowTitle = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel34"), String) & " " & intProblemID.ToString() & " ]"
 
             ' check dependencies
+            If (Request.QueryString("bulkids") = "") Then
             If (Check_Dependencies(intProblemID) = False) Then
                 intForceProblemDependencies = 0
             End If
@@ -319,6 +321,7 @@ Public Class update_problem_rich
                 Case 2 'alert
                     ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " has active dependencies and cannot be closed.\n\n"
             End Select
+            End If
 
             hdnForceCommentsOnClose.Value = intForceCommentsOnClose.ToString()
 
@@ -357,6 +360,7 @@ Public Class update_problem_rich
             ' set queue users base on problems queueid for resolved by
             Set_QueueUsers(intQueueID, oProblemDetails.ResUserID)
 
+            If (Request.QueryString("bulkids") = "") Then
             Select Case intEmailRequestors
                 Case 1
                     ' populate requestor's email
@@ -383,6 +387,7 @@ Public Class update_problem_rich
                         End If
                     End If
             End Select
+            End If
             txtRequestors.Enabled = False
 
             strUpdateBody = ""
@@ -468,17 +473,17 @@ Public Class update_problem_rich
                         End If
                         strUpdateBody = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                         If (oReqActionDetails.MailTo.Trim() <> "") Then
-                            strUpdateBody = strUpdateBody & "<b>From:</b> " & oReqActionDetails.MailFrom & "<br /><b>Sent:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & oReqActionDetails.MailTo & "<br />"
+                            strUpdateBody = strUpdateBody & "<b>From:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailFrom) & "<br /><b>Sent:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailTo) & "<br />"
                         Else
                             If (oReqActionDetails.MailFrom.Trim() <> "") Then
-                                strUpdateBody = strUpdateBody & "<b>Requestor:</b> " & oReqActionDetails.MailFrom & "<br />"
+                                strUpdateBody = strUpdateBody & "<b>Requestor:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailFrom) & "<br />"
                             End If
                             strUpdateBody = strUpdateBody & "<b>Date:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
                         End If
                         If (oReqActionDetails.MailCc.Trim() <> "") Then
-                            strUpdateBody = strUpdateBody & "<b>Cc:</b> " & oReqActionDetails.MailCc & "<br />"
+                            strUpdateBody = strUpdateBody & "<b>Cc:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailCc) & "<br />"
                         End If
-                        strUpdateBody = strUpdateBody & "<b>Subject:</b> " & oReqActionDetails.Subject & "<br /><br /></font></p>" & oReqActionDetails.Message
+                        strUpdateBody = strUpdateBody & "<b>Subject:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.Subject) & "<br /><br /></font></p>" & oReqActionDetails.Message
 
                     End If
                 End If
@@ -570,14 +575,14 @@ Public Class update_problem_rich
                             End If
                             strUpdateBody = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                             If (oReqActionDetails.MailTo.Trim() <> "") Then
-                                strUpdateBody = strUpdateBody & "<b>From:</b> " & oReqActionDetails.MailFrom & "<br /><b>Sent:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & oReqActionDetails.MailTo & "<br />"
+                                strUpdateBody = strUpdateBody & "<b>From:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailFrom) & "<br /><b>Sent:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailTo) & "<br />"
                             Else
-                                strUpdateBody = strUpdateBody & "<b>Requestor:</b> " & oReqActionDetails.MailFrom & "<br /><b>Date:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
+                                strUpdateBody = strUpdateBody & "<b>Requestor:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailFrom) & "<br /><b>Date:</b> " & oReqActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
                             End If
                             If (oReqActionDetails.MailCc.Trim() <> "") Then
-                                strUpdateBody = strUpdateBody & "<b>Cc:</b> " & oReqActionDetails.MailCc & "<br />"
+                                strUpdateBody = strUpdateBody & "<b>Cc:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.MailCc) & "<br />"
                             End If
-                            strUpdateBody = strUpdateBody & "<b>Subject:</b> " & oReqActionDetails.Subject & "<br /><br /></font></p>" & oReqActionDetails.Message
+                            strUpdateBody = strUpdateBody & "<b>Subject:</b> " & HttpUtility.HtmlEncode(oReqActionDetails.Subject) & "<br /><br /></font></p>" & oReqActionDetails.Message
                         End If
                         oReqActionDetails = Nothing
                     End If
@@ -1178,10 +1183,11 @@ Public Class update_problem_rich
             If intProblemStatusID = 5 Then
                 Dim datCallDueDate As Date = ReCalcDueDateFromStalledDate(intProblemID, oProblemDetails.DueDate)
                 If (datCallDueDate = Nothing) = False Then
-                    UpdateProblemDueDate(intProblemID, intSiteID, datCallDueDate)
+                    If (UpdateProblemDueDate(intProblemID, intSiteID, datCallDueDate) = True) Then
                     strSysLabel = "Due Date updated from " & oProblemDetails.DueDate.ToString() & " to " & datCallDueDate.ToString()
                     intActionID = 103
                     oActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", oProblemDetails.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
+                    End If
                 End If
             End If
             Update_ProblemStatus(intProblemID, intSiteID, intListStatusID, intResolvedByID, strNewPerformedOn)
@@ -1191,10 +1197,10 @@ Public Class update_problem_rich
             If (intProblemStatusID <> 3) Then
                 ' if notify parent on lock changes then notify parent of change
                 If (IsNumeric(hdnProblemPID.Value) = True And IsNumeric(hdnNotifyParentProblem.Value) = True) Then
-                    If (CType(hdnProblemPID.Value, Integer) > 0 And CType(hdnNotifyParentProblem.Value, Integer) > 0) Then
+                    If (CType(oProblemDetails.ProblemPID, Integer) > 0 And CType(hdnNotifyParentProblem.Value, Integer) > 0) Then
                         Dim intSendSysMail As Integer = 0
                         strSubject = "Child record has been set to " & strListText
-                        strUpdateBody = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " " & hdnProblemPID.Value.ToString() & " has been set to " & strListText
+                        strUpdateBody = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " " & intProblemID.ToString() & " has been set to " & strListText
                         strSysLabel = strUpdateBody
                         strUpdateBody = "<p><font face=""Verdana"" size=""2"">" & strUpdateBody & "</font></p>"
                         intActionID = 143
@@ -1203,7 +1209,7 @@ Public Class update_problem_rich
                         Else
                             intSendSysMail = 0
                         End If
-                        oActionDetails.Update_AuditLog(CType(hdnProblemPID.Value, Integer), 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", strSubject, strUpdateBody, "", 0, 0, 1, intSendSysMail, strGeoLocation)
+                        oActionDetails.Update_AuditLog(CType(oProblemDetails.ProblemPID, Integer), 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", strSubject, strUpdateBody, "", 0, 0, 1, intSendSysMail, strGeoLocation)
                     End If
                 End If
             End If
@@ -1298,8 +1304,8 @@ Public Class update_problem_rich
             End Try
         End If
         db = Nothing
-        ' as 2 tables are updated
-        If z = 2 Then
+        ' the due date is updated with the problem row (a problem may have no escalation row)
+        If z > 0 Then
             blnProblemUpdated = True
         End If
         Return blnProblemUpdated
