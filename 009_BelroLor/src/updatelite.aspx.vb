@@ -251,9 +251,9 @@ Partial Public Class updatelite
                             strProblem = Replace(strProblem, "FW: ", "", 1, -1, vbTextCompare)
 
                             If intReqMode = 15 Then
-                                strProblem = "FW: " & oActionDetails.Subject
+                                strProblem = "FW: " & strProblem
                             Else
-                                strProblem = "RE: " & oActionDetails.Subject
+                                strProblem = "RE: " & strProblem
                             End If
                             strBody = vbCrLf & vbCrLf
 
