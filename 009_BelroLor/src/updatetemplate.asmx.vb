@@ -69,9 +69,6 @@ Public Class updatetemplate
         If oTemplate.ClosedConfirmation Then intClosedConfirmation = 1 Else intClosedConfirmation = 0
         intClosureTypeID = oTemplate.ClosureTypeID
 
-        oTemplate.TemplateName = Replace(oTemplate.TemplateName, "&", "&amp;")
-        oTemplate.Subject = Replace(oTemplate.Subject, "&", "&amp;")
-
         strXML = "<TemplateData>" & _
                                                     "<TemplateName>" & XMLSafe(oTemplate.TemplateName) & "</TemplateName>" & _
                                                     "<UpdateTypeID>" & oTemplate.UpdateTypeID.ToString & "</UpdateTypeID>" & _
