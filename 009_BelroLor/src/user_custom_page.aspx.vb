@@ -174,11 +174,11 @@ Partial Class user_custom_page
 
     Function XmlToString(ByVal xmlString As String) As String
 
-        xmlString = Replace(xmlString, "&amp;", "&", , , CompareMethod.Text)
         xmlString = Replace(xmlString, "&quot;", Microsoft.VisualBasic.Chr(34), , , CompareMethod.Text)
         xmlString = Replace(xmlString, "&#39;", "'", , , CompareMethod.Text)
         xmlString = Replace(xmlString, "&gt;", ">", , , CompareMethod.Text)
         xmlString = Replace(xmlString, "&lt;", "<", , , CompareMethod.Text)
+        xmlString = Replace(xmlString, "&amp;", "&", , , CompareMethod.Text)
 
         Return xmlString
 
