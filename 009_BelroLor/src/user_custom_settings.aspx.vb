@@ -280,7 +280,7 @@ Public Class user_custom_settings
         strSQL = "SELECT CAST(ReportID As Varchar) + ',' + CAST(CASE WHEN ReportTypeID IS NULL THEN 1 ELSE ReportTypeID END As Varchar) As Value, ReportName As Text FROM tbl_Reports " & _
                  " WHERE Status = 1 "
         If oSecurityCheck.IsAdministrator = False Then strSQL += " AND Security = 2 "
-        strSQL += "UNION SELECT CAST(ReportID As Varchar) + ',-99' As Value, CAST(ReportName + ' (RB Report)' As Varchar) As Text FROM tbl_versaReports "
+        strSQL += "UNION SELECT CAST(ReportID As Varchar) + ',-99' As Value, CAST(ReportName + ' (RB Report)' As Varchar(max)) As Text FROM tbl_versaReports "
         If oSecurityCheck.IsAdministrator = False Then strSQL += "WHERE CreatedBy = " & oSecurityCheck.UserID.ToString
 
         strSQL += "UNION Select '0' As Value, ' { Select Below } ' As Text ORDER BY ReportName"
