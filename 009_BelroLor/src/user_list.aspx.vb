@@ -182,9 +182,9 @@ Partial Public Class user_list
                 End If
             End If
 
-            Dim strUser As String = Replace(strUserDesc, "'", "\'")
+            Dim strUser As String = System.Web.HttpUtility.JavaScriptStringEncode(strUserDesc)
 
-            lblControl.Text = strUserDesc
+            lblControl.Text = Server.HtmlEncode(strUserDesc)
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" + intUserID.ToString + "', '" + strUser + "');"
 
