@@ -184,11 +184,11 @@ Public Class velverex_action_log
 
             intPageNum = intPageNum + intDirection
 
-            If intPageNum < 1 Then
-                intPageNum = 1
-            End If
             If intPageNum > intMaxPages Then
                 intPageNum = intMaxPages
+            End If
+            If intPageNum < 1 Then
+                intPageNum = 1
             End If
 
         End If
@@ -238,6 +238,10 @@ Public Class velverex_action_log
             ltSysMsg.Text = "<br>&nbsp;<b>No Records To Display</b>"
             trPager.Visible = False
             dgCalls.Visible = False
+        Else
+            ltSysMsg.Text = ""
+            trPager.Visible = True
+            dgCalls.Visible = True
         End If
 
     End Sub
@@ -304,8 +308,12 @@ Public Class velverex_action_log
         Next
 
         dgCalls.Columns(4).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intHold(1).ToString & ");' title='Click to sort'>" & CStr(oGlobalSettings.SysLabels("SysLabel2")) & "</a>")
-        dgCalls.Columns(5).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intHold(2).ToString & ");' title='Click to sort'>" & dgCalls.Columns(5).HeaderText & "</a>")
-        dgCalls.Columns(6).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intHold(3).ToString & ");' title='Click to sort'>" & dgCalls.Columns(6).HeaderText & "</a>")
+        If ViewState("HeaderText5") Is Nothing Then
+            ViewState("HeaderText5") = dgCalls.Columns(5).HeaderText
+            ViewState("HeaderText6") = dgCalls.Columns(6).HeaderText
+        End If
+        dgCalls.Columns(5).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intHold(2).ToString & ");' title='Click to sort'>" & CStr(ViewState("HeaderText5")) & "</a>")
+        dgCalls.Columns(6).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intHold(3).ToString & ");' title='Click to sort'>" & CStr(ViewState("HeaderText6")) & "</a>")
 
         dgCalls.DataBind()
 
