@@ -187,6 +187,7 @@ Partial Class velverex_calls
       intMarkAsRead = CInt(txtMarkAsRead.Value)
       If intMarkAsRead <> 0 Then
         MarkEmailsAsRead(intMarkAsRead)
+        txtMarkAsRead.Value = "0"
       End If
     End If
     Page.DataBind()
