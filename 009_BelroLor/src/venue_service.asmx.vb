@@ -58,7 +58,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
         Dim oCmd As System.Data.Common.DbCommand
 
         strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID " & _
-                "Where ParentTypeID = 3 And VenueName1 LIKE @VenueName + '%' OR  VenueName2 LIKE @VenueName + '%'"
+                "Where ParentTypeID = 3 And (VenueName1 LIKE @VenueName + '%' OR  VenueName2 LIKE @VenueName + '%')"
         oCmd = oDB.GetSqlStringCommand(strSQL)
         oDB.AddInParameter(oCmd, "VenueName", SqlDbType.NVarChar, If(VenueName, String.Empty))
         rsXML = oDB.ExecuteDataSet(oCmd)
@@ -79,7 +79,7 @@ Imports Microsoft.Practices.EnterpriseLibrary.Data.Sql
         Dim oCmd As System.Data.Common.DbCommand
 
         strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID " & _
-                "Where ParentTypeID = 3 And VenueName1 = @VenueName OR  VenueName2 = @VenueName"
+                "Where ParentTypeID = 3 And (VenueName1 = @VenueName OR  VenueName2 = @VenueName)"
         oCmd = oDB.GetSqlStringCommand(strSQL)
         oDB.AddInParameter(oCmd, "VenueName", SqlDbType.NVarChar, If(VenueName, String.Empty))
         rsXML = oDB.ExecuteDataSet(oCmd)
