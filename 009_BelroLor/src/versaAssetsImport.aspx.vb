@@ -245,7 +245,7 @@ Public Class versaAssetsImport
     End Function
     ''' <summary>
     ''' "Auto Detect" has value 0, which MSExcelImport reads as auto-detect mode. Types with a null
-    ''' or zero ID are left out. Items are appended without clearing the list.
+    ''' or zero ID are left out. The list is cleared before the items are added.
     ''' </summary>
     Public Function SetImportAs() As Boolean
         Dim dReader As SqlClient.SqlDataReader
@@ -258,6 +258,7 @@ Public Class versaAssetsImport
 
         strSQL = "SELECT AssetTypeID, AssetType FROM tbl_VersaAssetTypes ORDER BY AssetType"
         dReader = SQLDb.ExecuteReader(CommandType.Text, strSQL)
+        Me.lstImportAs.Items.Clear()
         Me.lstImportAs.Items.Add(New WebControls.ListItem("Auto Detect", 0))
 
         While dReader.Read
@@ -1029,8 +1030,8 @@ Public Class versaAssetsImport
             End If
 
             ' The file name reaches the client handlers as a single-quoted script argument.
-            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" + strMapFilename + "');"
-            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" + strMapFilename + "');"
+            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" + Replace(strMapFilename, "'", "\'") + "');"
+            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" + Replace(strMapFilename, "'", "\'") + "');"
         End If
     End Sub
     Public Function GetAssetManufacturerID(ByVal strAssetManufacturer As String) As Integer
@@ -1050,7 +1051,7 @@ Public Class versaAssetsImport
 
         dReader.Close()
 
-        If intAssetManufacturerID = 0 Then
+        If intAssetManufacturerID = 0 AndAlso Not cboxTestOnly.Checked Then
             ' Create new Manufacturer name
             strSQL = "INSERT INTO tbl_VersaAssetManufacturer (AssetManufacturer) VALUES (@AssetManufacturer); SELECT AssetManufacturerID FROM tbl_VersaAssetManufacturer WHERE (AssetManufacturerID = @@IDENTITY)"
             oCommand = SQLDb.GetSqlStringCommand(strSQL)
@@ -1114,7 +1115,7 @@ Public Class versaAssetsImport
         End If
 
         dReader.Close()
-        If intSoldToID = 0 Then
+        If intSoldToID = 0 AndAlso Not cboxTestOnly.Checked Then
             ' Create New Sold To name
             strSQL = "INSERT INTO tbl_VersaAssetSoldTo (SoldTo) VALUES (@SoldTo); SELECT SoldToID FROM tbl_VersaAssetSoldTo WHERE (SoldToID = @@IDENTITY)"
             oCommand = SQLDb.GetSqlStringCommand(strSQL)
@@ -1153,7 +1154,7 @@ Public Class versaAssetsImport
 
         dReader.Close()
 
-        If intSupplierID = 0 Then
+        If intSupplierID = 0 AndAlso Not cboxTestOnly.Checked Then
             ' Create a new Supplier Name
             strSQL = "INSERT INTO tbl_VersaAssetSupplier (Supplier) VALUES (@Supplier); SELECT SupplierID FROM tbl_VersaAssetSupplier WHERE (SupplierID = @@IDENTITY)"
             oCommand = SQLDb.GetSqlStringCommand(strSQL)
@@ -1257,7 +1258,7 @@ Public Class versaAssetsImport
                 intAssetTypeIndex = Me.lstUsing.SelectedIndex
                 intAssetTypeIndex = intAssetTypeIndex - 1
                 ' -1 here indicates drop down list contains empty first item
-                If intAssetTypeIndex <= 0 Then
+                If intAssetTypeIndex < 0 Then
                     strImportMessage = "Import Error: You must select a value from the Using list. "
                     hdnSysMsg.Value = strImportMessage
                     Exit Sub
@@ -1320,7 +1321,7 @@ Public Class versaAssetsImport
 
                 ' Only new rows are auto-typed; a row matched to an existing asset is not given a
                 ' type here.
-                If (blnIsNewAsset And blnAssetTypeAutoDetect And intAssetTypeIndex > 0) Then
+                If (blnIsNewAsset And blnAssetTypeAutoDetect And intAssetTypeIndex >= 0) Then
                     strAssetType = String.Empty
 
                     If Not IsDBNull(ds.Tables(0).Rows(i).Item(intAssetTypeIndex)) Then
@@ -1378,8 +1379,8 @@ Public Class versaAssetsImport
                         ' Fields are applied left to right, so when two columns feed the same
                         ' property (for example "Mobile" and "BMobile") the later column wins. A
                         ' mapped AssetID column also replaces the ID chosen above. Name lookups
-                        ' inside this call can insert manufacturer, sold-to and supplier rows even
-                        ' on a test-only run, because this loop runs whatever cboxTestOnly says.
+                        ' inside this call insert missing manufacturer, sold-to and supplier rows
+                        ' only when the run is not test-only.
                         strPropertyValUpdated = SetPropertyValue(strDestinationField, objSourceValue, oVersaAssetDetails)
                         If Not strPropertyValUpdated = "" Then
                             strRowResult = strRowResult & ", " & strPropertyValUpdated
