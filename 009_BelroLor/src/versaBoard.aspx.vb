@@ -60,7 +60,7 @@ Partial Public Class versaBoard
 
         Else
 
-            If IsNumeric(hdnBoardID.Value) AndAlso hdnDelete.Value = "1" Then
+            If blnIsAdmin AndAlso IsNumeric(hdnBoardID.Value) AndAlso hdnDelete.Value = "1" Then
                 DeleteVersaBoard(CInt(hdnBoardID.Value))
                 Response.Redirect("versaBoard.aspx?versaBoardID=1&pageid=1")
             End If
@@ -127,9 +127,9 @@ Partial Public Class versaBoard
                 If CStr(dtrReader("BoardName")) <> "" Then
                     If intBoardID < 0 Then
 
-                        objDiv.InnerHtml = "<div style=""float: left; width: 192px; overflow: hidden; text-overflow: ellipsis; display: inline;"">" & CStr(dtrReader("BoardName")) & "</div><img src=""../../images/editor1.png"" alt=""Edit versaBoard"" title=""Edit versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.BoardEditMode(this, " & intBoardID.ToString & ");"" />"
+                        objDiv.InnerHtml = "<div style=""float: left; width: 192px; overflow: hidden; text-overflow: ellipsis; display: inline;"">" & Server.HtmlEncode(CStr(dtrReader("BoardName"))) & "</div><img src=""../../images/editor1.png"" alt=""Edit versaBoard"" title=""Edit versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.BoardEditMode(this, " & intBoardID.ToString & ");"" />"
                     Else
-                        objDiv.InnerHtml = "<div style=""float: left; width: 192px; overflow: hidden; text-overflow: ellipsis; display: inline;"">" & CStr(dtrReader("BoardName")) & "</div><img src=""../../images/editor1.png"" alt=""Edit versaBoard"" title=""Edit versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.BoardEditMode(this, " & intBoardID.ToString & ");"" /><img src=""../../images/trash1.png"" alt=""Delete versaBoard"" title=""Delete versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.RemoveBoard(" & intBoardID.ToString & ");"" />"
+                        objDiv.InnerHtml = "<div style=""float: left; width: 192px; overflow: hidden; text-overflow: ellipsis; display: inline;"">" & Server.HtmlEncode(CStr(dtrReader("BoardName"))) & "</div><img src=""../../images/editor1.png"" alt=""Edit versaBoard"" title=""Edit versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.BoardEditMode(this, " & intBoardID.ToString & ");"" /><img src=""../../images/trash1.png"" alt=""Delete versaBoard"" title=""Delete versaBoard"" style=""float: right; cursor: pointer;"" hspace=""4"" vspace=""3"" border=""0"" align=""absmiddle"" onclick=""versaBoard.RemoveBoard(" & intBoardID.ToString & ");"" />"
                     End If
                 Else
                     If intBoardID < 0 Then
@@ -594,8 +594,8 @@ Partial Public Class versaBoard
                                         oReportData.BoardID = CInt(hdnBoardID.Value)
                                         oReportData.PageID = j
                                         oReportData.ReportID = intReportID
-                                        oReportData.OldPosition = CStr(objNode.Attributes("position").InnerText)
-                                        oReportData.NewPosition = CStr(objNode.Attributes("position").InnerText)
+                                        oReportData.OldPosition = Join(strPosition, ",")
+                                        oReportData.NewPosition = Join(strPosition, ",")
                                         oReportData.Enable3D = strEnable3D
                                         oReportData.ChartEngine = intChartEngine
                                         oReportData.ChartType = strChartType
