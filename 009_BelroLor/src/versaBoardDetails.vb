@@ -65,6 +65,7 @@ Public Class versaBoardDetails
 		"(SELECT CAST(QueueID As varchar) + ',' As 'data()' FROM tbl_versaBoardQueues WHERE versaBoardID = " & versaBoardID.ToString & " FOR XML PATH('')) As QueueList " &
 		"FROM tbl_versaBoard WHERE versaBoardID = " & versaBoardID.ToString
 		Dim rdr As SqlDataReader = SqlDB.ExecuteReader(CommandType.Text, strSQL)
+		Try
 		If rdr.Read Then
 			GetVersaBoardDetails = True
 			_intBoardID = versaBoardID
@@ -128,8 +129,10 @@ Public Class versaBoardDetails
 				_strQueueList = ""
 			End If
 		End If
-		rdr.Close()
-		rdr = Nothing
+		Finally
+			rdr.Close()
+			rdr = Nothing
+		End Try
 		Return GetVersaBoardDetails
 	End Function
 
@@ -157,7 +160,14 @@ Public Class versaBoardDetails
 			' All links for the board are deleted first, then each listed queue is inserted
 			' with its own command. Duplicates in the list are not removed here.
 			strSQL = "DELETE FROM tbl_versaBoardQueues WHERE versaBoardID = " & _intBoardID.ToString
-			SqlDB.ExecuteNonQuery(CommandType.Text, strSQL)
+			Using conn As DbConnection = SqlDB.CreateConnection()
+			conn.Open()
+			Dim trans As DbTransaction = conn.BeginTransaction()
+			Try
+			Dim cmdDelete As DbCommand = SqlDB.GetSqlStringCommand(strSQL)
+			cmdDelete.Connection = conn
+			cmdDelete.Transaction = trans
+			cmdDelete.ExecuteNonQuery()
 			Dim aryQueueList() As String
 			aryQueueList = Split(_strQueueList, ",")
 			For intQueue As Integer = 0 To UBound(aryQueueList)
@@ -166,8 +176,16 @@ Public Class versaBoardDetails
 				' Each entry is sent as text exactly as split, including any leading space, as
 				' in " 7". SQL Server converts it to the column type.
 				SqlDB.AddInParameter(cmdQueue, "QueueID", SqlDbType.NVarChar, aryQueueList(intQueue))
-				SqlDB.ExecuteNonQuery(cmdQueue)
+				cmdQueue.Connection = conn
+				cmdQueue.Transaction = trans
+				cmdQueue.ExecuteNonQuery()
 			Next
+			trans.Commit()
+			Catch
+				trans.Rollback()
+				Throw
+			End Try
+			End Using
 		End If
 
 		Return True
