@@ -21,7 +21,7 @@ Public Class versaContaxViewLog
             Loop
             sr.Close()
         Catch ex As Exception
-
+            txtLog.Value = txtLog.Value & vbCrLf & "Unable to read the log file." & vbCrLf
         End Try
     End Sub
 
