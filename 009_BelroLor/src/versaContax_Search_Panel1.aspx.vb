@@ -260,7 +260,7 @@ Public Class versaContax_Search_Panel1
                 For IW = 0 To IMaxWord
                     StrWLocal = StrWLocal & strSearchAreas(IFeature, 2) & " Like '%" & OLocal(IW) & "%'"
                     If Not IW = IMaxWord And Not IMaxWord = 0 Then
-                        If intSearchUsing = 0 Then
+                        If blnSearchWords = True Then
                             StrWLocal = StrWLocal & " And "
                         Else
                             StrWLocal = StrWLocal & " Or "
@@ -307,7 +307,7 @@ Public Class versaContax_Search_Panel1
                     End If
 
                     If Not IW = IMaxWord And Not IMaxWord = 0 Then
-                        If intSearchUsing = 0 Then
+                        If blnSearchWords = True Then
                             StrWLocal = StrWLocal & " And "
                         Else
                             StrWLocal = StrWLocal & " Or "
@@ -353,7 +353,7 @@ Public Class versaContax_Search_Panel1
             If strFilter <> "" Then
                 strSQL = "SELECT DISTINCT TOP " & (intMaxContactsPerSearch).ToString & " tbl_Contacts.RecNum, tbl_Contacts.Title, " &
                          "tbl_Contacts.FirstName, tbl_Contacts.Surname, tbl_Contacts.KnownAs, tbl_Contacts.Company, tbl_Contacts.BEmail FROM tbl_Contacts " &
-                         "WHERE (Status IS NULL OR Status = 1) AND " & strFilter
+                         "WHERE (Status IS NULL OR Status = 1) AND (" & strFilter & ")"
             Else
                 strSQL = "SELECT DISTINCT TOP " & (intMaxContactsPerSearch).ToString & " tbl_Contacts.RecNum, tbl_Contacts.Title, " &
                         "tbl_Contacts.FirstName, tbl_Contacts.Surname, tbl_Contacts.KnownAs, tbl_Contacts.Company, tbl_Contacts.BEmail FROM tbl_Contacts " &
@@ -374,7 +374,7 @@ Public Class versaContax_Search_Panel1
                 strSQL = "SELECT DISTINCT TOP " & (intMaxContactsPerSearch).ToString & " OrganizationID, OrganizationNumber, ContactID, Salutation, FirstName, LastName, KnownAs, OrgName, EmailAddress1 " &
                          "FROM vew_VCRMCompanyAndContactDetails "
 
-                strSQL = strSQL & " INNER JOIN dbo.tbl_VCRMRecordSecurity ON dbo.tbl_VCRMRecordSecurity.ParentID = vew_VCRMCompanyAndContactDetails.ContactID AND dbo.tbl_VCRMRecordSecurity.ParentTypeID = 2 AND dbo.tbl_VCRMRecordSecurity.SecProfileID IN (SELECT dbo.tbl_VCRMUserSecurityProfiles.SecProfileID FROM dbo.tbl_VCRMUserSecurityProfiles INNER JOIN dbo.tbl_VCRMSecurityProfiles ON dbo.tbl_VCRMSecurityProfiles.SecProfileID = dbo.tbl_VCRMUserSecurityProfiles.SecProfileID AND dbo.tbl_VCRMSecurityProfiles.CanViewRecords = 1 WHERE dbo.tbl_VCRMUserSecurityProfiles.UserID = " & intUserID & ") WHERE " & strFilter
+                strSQL = strSQL & " INNER JOIN dbo.tbl_VCRMRecordSecurity ON dbo.tbl_VCRMRecordSecurity.ParentID = vew_VCRMCompanyAndContactDetails.ContactID AND dbo.tbl_VCRMRecordSecurity.ParentTypeID = 2 AND dbo.tbl_VCRMRecordSecurity.SecProfileID IN (SELECT dbo.tbl_VCRMUserSecurityProfiles.SecProfileID FROM dbo.tbl_VCRMUserSecurityProfiles INNER JOIN dbo.tbl_VCRMSecurityProfiles ON dbo.tbl_VCRMSecurityProfiles.SecProfileID = dbo.tbl_VCRMUserSecurityProfiles.SecProfileID AND dbo.tbl_VCRMSecurityProfiles.CanViewRecords = 1 WHERE dbo.tbl_VCRMUserSecurityProfiles.UserID = " & intUserID & ") WHERE (" & strFilter & ")"
 
                 If strAlpha <> "" Then
                     strSQL = strSQL & " AND (LastName LIKE '" & strAlpha & "%')"
@@ -398,7 +398,7 @@ Public Class versaContax_Search_Panel1
         If intCRMModule = 3 Then
             If strFilter <> "" Then
                 strSQL = "SELECT DISTINCT Contact.ContactID, Contact.FirstName, Contact.Surname, " &
-                         "Contact.KnownAs FROM Contact WHERE " & strFilter
+                         "Contact.KnownAs FROM Contact WHERE (" & strFilter & ")"
 
                 If strAlpha <> "" Then
                     strSQL = strSQL & " AND (Surname LIKE '" & strAlpha & "%')"
@@ -424,7 +424,7 @@ Public Class versaContax_Search_Panel1
 
             If strFilter <> "" Then
                 strSQL = "SELECT DISTINCT TOP " & (intMaxContactsPerSearch).ToString & " OrganizationID, ContactID, Salutation, FirstName, LastName, KnownAs, OrgName, EMailAddress1 " &
-                         "FROM vew_AlreRenMSCRMContactDetails WHERE " & strFilter
+                         "FROM vew_AlreRenMSCRMContactDetails WHERE (" & strFilter & ")"
                 If strAlpha <> "" Then
                     strSQL = strSQL & " AND (LastName LIKE '" & strAlpha & "%')"
                 End If
