@@ -157,9 +157,9 @@ Public Class versaContax_Search_Panel2
 
                 Case 3 ' Letter Search Panel [btnAddPrimary, btnAddSecondary, btnAddToBoth]
                     btnAddFaxTo.Visible = False
-                    btnAddPrimary.Visible = False
-                    btnAddSecondary.Visible = False
-                    btnAddToBoth.Visible = False
+                    btnAddPrimary.Visible = True
+                    btnAddSecondary.Visible = True
+                    btnAddToBoth.Visible = True
                     btnAddAsset.Visible = False
                     btnAdd.Visible = False
 
