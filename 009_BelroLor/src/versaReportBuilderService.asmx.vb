@@ -52,6 +52,7 @@ Public Class versaReportBuilderService
             Dim dbReader As SqlDataReader
 
             dbReader = db.ExecuteReader(CommandType.Text, strSQL)
+            Try
             If dbReader.Read = True Then
                 gReturn = "<versaReportBuilder><ReportName>" & CStr(dbReader("ReportName")) & "</ReportName>"
                 If IsDBNull(dbReader("ReportData")) = False Then
@@ -59,13 +60,14 @@ Public Class versaReportBuilderService
                 End If
                 gReturn &= "</versaReportBuilder>"
             End If
-
-            dbReader.Close()
+            Finally
+                dbReader.Close()
+            End Try
             dbReader = Nothing
 
             RetData.LoadXml(gReturn)
         Catch exp As Exception
-
+            Throw
         End Try
 
         Return RetData
@@ -100,7 +102,8 @@ Public Class versaReportBuilderService
             strResults.LoadXml(ds.Tables(0).DataSet.GetXml)
         Catch exp As Exception
             Dim GridStr As String = "<Error>"
-            GridStr &= "<source>" & exp.Source & "</source><message>" & exp.Source & "</message></Error>"
+            GridStr &= "<source>" & System.Security.SecurityElement.Escape(exp.Source) & "</source><message>" & System.Security.SecurityElement.Escape(exp.Message) & "</message></Error>"
+            strResults.LoadXml(GridStr)
         Finally
             ds.Dispose()
             ds = Nothing
