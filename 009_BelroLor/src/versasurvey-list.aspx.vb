@@ -135,12 +135,12 @@ Partial Public Class versasurvey_list
 
             If IsDBNull(drwParts("FormName")) = False Then
                 strFileName = CType(drwParts("FormName"), String)
-                '*** Replace apostrophes with escape character for javascript to function properly
-                strFileName = Replace(strFileName, "'", "\'")
+                '*** Escape special characters for javascript to function properly
+                strFileName = System.Web.HttpUtility.JavaScriptStringEncode(strFileName)
             End If
 
-            ' The name sits inside a single-quoted JavaScript string, which is why its apostrophes
-            ' were escaped above.
+            ' The name sits inside a single-quoted JavaScript string, which is why its special
+            ' characters were escaped above.
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intFormID.ToString & "', '" & strFileName & "');"
 
 
