@@ -66,8 +66,16 @@ Partial Public Class ViewCorrespondence
                 GetCorrespondenceDetails()
             End If
         Else
-            SaveCorrespondenceDetails()
-            GetCorrespondenceDetails()
+            If hdnCorrespondenceID.Value <> "" Then
+                hdnGroupOwnerIDList.Value = ""
+                hdnReadonly.Value = ""
+                GetCorrespondenceDetails()
+                CheckSecurityProfile()
+                If hdnReadonly.Value <> "1" Then
+                    SaveCorrespondenceDetails()
+                    GetCorrespondenceDetails()
+                End If
+            End If
         End If
 
         CheckSecurityProfile()
@@ -408,7 +416,7 @@ Partial Public Class ViewCorrespondence
         Dim strList() As String = HtmlBody.Split(Environment.NewLine.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim counter As Integer = 0
 
-        For counter = 0 To (UBound(strList) - 1)
+        For counter = 0 To UBound(strList)
             If InStr(strList(counter), "!DOCTYPE", CompareMethod.Text) = 0 And _
                 InStr(strList(counter), "<HTML>", CompareMethod.Text) = 0 And _
                 InStr(strList(counter), "</HTML>", CompareMethod.Text) = 0 And _
