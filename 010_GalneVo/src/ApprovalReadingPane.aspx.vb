@@ -220,6 +220,7 @@ Public Class ApprovalReadingPane
                 strContent = Replace(strContent, vbCr, "<br>")
             Else
                 strContentType = "HTML"
+                strContent = Replace(Replace(strContent, "<script", "&lt;script", , , CompareMethod.Text), "</script", "&lt;/script", , , CompareMethod.Text)
             End If
 
             strActionDescription = ""
