@@ -242,10 +242,14 @@ Public Class ReadingPane
 					strEstSolDate = oDateFormat.DisplayFormat(oCallDetails.EstSolDate)
 				End If
 
-				intActionCount = GetActionCount(intCallID)
-				If intActionCount <> 0 Then
-					ltCallAttachments.Text = BuildAttachmentLinks(intActionCount)
-				Else
+				ltCallAttachments.Text = ""
+				For Each intActionCount In GetActionCounts(intCallID)
+					If intActionCount <> 0 Then
+						Dim strLinks As String = BuildAttachmentLinks(intActionCount)
+						If strLinks <> "No Attachments" Then ltCallAttachments.Text = ltCallAttachments.Text & strLinks
+					End If
+				Next
+				If ltCallAttachments.Text = "" Then
 					ltCallAttachments.Text = "No Attachments"
 				End If
 
@@ -394,14 +398,12 @@ Public Class ReadingPane
 
 	End Function
 
-	Public Function GetActionCount(ByVal intCallID As Integer) As Integer
+	Public Function GetActionCounts(ByVal intCallID As Integer) As List(Of Integer)
 
 		Dim oSQL As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase
 		Dim oDR As SqlClient.SqlDataReader
 		Dim strSQL As String = String.Empty
-		Dim intActionCount As Integer = 0
-
-		intActionCount = 0
+		Dim lstActionCounts As New List(Of Integer)
 
 		oSQL = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
 
@@ -412,18 +414,18 @@ Public Class ReadingPane
 
 		oDR = CType(oSQL.ExecuteReader(oCmd), System.Data.SqlClient.SqlDataReader)
 
-		If oDR.Read Then
+		While oDR.Read
 			If Not IsDBNull(oDR.Item("ActionCount")) Then
-				intActionCount = CInt(oDR.Item("ActionCount"))
+				lstActionCounts.Add(CInt(oDR.Item("ActionCount")))
 			End If
-		End If
+		End While
 
 		oDR.Close()
 		oDR = Nothing
 
 		oSQL = Nothing
 
-		Return intActionCount
+		Return lstActionCounts
 
 	End Function
 
