@@ -201,6 +201,8 @@ Public Class sendemail
         Dim objFrom As System.Net.Mail.MailAddress
         Dim objTo As System.Net.Mail.MailAddress
         Dim objMessage As New System.Net.Mail.MailMessage()
+        Dim objSMTPClient As System.Net.Mail.SmtpClient = Nothing
+        Try
         objFrom = New System.Net.Mail.MailAddress(strPrimaryEmail)
         objTo = New System.Net.Mail.MailAddress(strBelroLorEmail)
         objMessage.From = objFrom
@@ -223,14 +225,14 @@ Public Class sendemail
             intCallID = CInt(callid.Value)
         End If
 
-        strUpdateGUID = updateguid.Value
+        strUpdateGUID = System.IO.Path.GetFileName(Replace(updateguid.Value, "\", "/"))
 
         strPath = strUploadPath & strUpdateGUID & "_" & intCallID.ToString & "\"
         Dim oClientSystemTools As New ClientSystemTools
         oClientSystemTools.AddAttachmentsToMailMessage(strPath, objMessage)
         oClientSystemTools = Nothing
 
-        Dim objSMTPClient As New System.Net.Mail.SmtpClient
+        objSMTPClient = New System.Net.Mail.SmtpClient
         objSMTPClient.Host = strMailServer
         objSMTPClient.Port = intSMTPPort
         objSMTPClient.Timeout = intSMTPTimeout
@@ -244,6 +246,10 @@ Public Class sendemail
         End If
         objSMTPClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
         objSMTPClient.Send(objMessage)
+        Finally
+            If objSMTPClient IsNot Nothing Then objSMTPClient.Dispose()
+            objMessage.Dispose()
+        End Try
         objSMTPClient = Nothing
         objFrom = Nothing
         objTo = Nothing
