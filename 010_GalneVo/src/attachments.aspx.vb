@@ -91,7 +91,9 @@ Public Class attachments
             If intPageMode = -1 Then
                 strfilename = hdnDelFilename.Value
                 If strfilename <> "" Then
-                    Delete_Attachment(_strUpdateGUID, _intCallID, strfilename)
+                    If Not Delete_Attachment(_strUpdateGUID, _intCallID, strfilename) Then
+                        ltAttachmentList.Text = "The attachment could not be deleted."
+                    End If
                 End If
                 hdnDelFilename.Value = ""
                 hdnPageMode.Value = 0
@@ -172,8 +174,9 @@ Public Class attachments
                 File.Delete(strFileName)
             End If
         Catch ex
+            Return False
         End Try
-        ' Returns True even when the path check fails or the delete throws.
+        ' Returns True even when the path check fails; False when the delete throws.
         Return True
     End Function
 
