@@ -595,7 +595,7 @@ Public Class calls
                 intGetAlert = 0
 
                 'now run the logic that will decide what to display in the table 
-                If CType(dtrSource("CallStatusID"), Integer) <> 3 And CType(dtrSource("CallStatusID"), Integer) <> 6 Then
+                If intCallStatusID <> 3 And intCallStatusID <> 6 Then
                     For intCtr = 5 To 1 Step -1
                         If IsNumeric(strAlerts(intCtr, 1)) And strAlerts(intCtr, 2) <> "" Then
                             intCrossVal = CType(strAlerts(intCtr, 1), Integer)
