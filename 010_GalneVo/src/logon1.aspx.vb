@@ -441,6 +441,7 @@ Public Class Logon1
         Dim strPasswordValue As String = String.Empty
         Dim strClientProfileDomain As String = String.Empty
         Dim intIndex As Integer = 0
+        Dim dr As System.Data.SqlClient.SqlDataReader = Nothing
         Dim strSQL As String = String.Empty
         Dim strConnect As String = String.Empty
         Dim intReturnCode As Integer = 0
@@ -456,7 +457,7 @@ Public Class Logon1
 
             ' Get a DataReader
             Dim db As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
-            Dim dr As System.Data.SqlClient.SqlDataReader = CType(db.ExecuteReader(Data.CommandType.Text, strSQL), System.Data.SqlClient.SqlDataReader)
+            dr = CType(db.ExecuteReader(Data.CommandType.Text, strSQL), System.Data.SqlClient.SqlDataReader)
 
             If dr.Read Then
 
@@ -538,6 +539,10 @@ Public Class Logon1
             lblLabel2.Text = "Error Accessing Database.<br />" & exError.Message & "<br />" & exError.Source
 
 
+        Finally
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then
+                dr.Close()
+            End If
         End Try
 
         Return strEmailAddress
