@@ -205,6 +205,7 @@ Partial Public Class managevelveRexProfile
             objAddress.Telephone3 = txtBPhone3.Value
             objAddress.Fax1 = txtBFax1.Value
             objAddress.Fax2 = txtBFax2.Value
+            objAddress.EmailAddress1 = txtBEmail1.Value
             objAddress.EmailAddress2 = txtBEmail2.Value
             objAddress.WebSiteURL = txtBWebURL.Value
             objAddress.FTPSiteURL = txtBFTP.Value
