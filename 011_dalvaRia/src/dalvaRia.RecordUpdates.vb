@@ -169,6 +169,7 @@ Partial Public Class dalvaRia
                 strSQL = "SELECT ChangeRequestStatusTitle AS RecordStatusTitle FROM tbl_ChangeRequestStatus WHERE ChangeRequestStatusID = " & intRecordStatusID.ToString
         End Select
 
+        If strSQL = String.Empty Then Return strRecordStatus
         db = New SqlDatabase(strConnect)
         objRead = db.ExecuteReader(CommandType.Text, strSQL)
         If objRead.Read Then
@@ -242,6 +243,7 @@ Partial Public Class dalvaRia
 
         'Perform Site Replication
         intSysReplication = 2 ^ intSiteID
+        strSQL = String.Empty
         Select Case intRecordTypeID
             Case 1      ' Update Call
                 strSQL = "UPDATE tbl_Calls SET DueDateNotification = 0, DueDate = '" & DBTools.DBDateWriteFormat(datDueDate) & "', SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE CallID=" & intRecordID.ToString
