@@ -3,6 +3,7 @@ Imports System.Data.SqlClient
 Imports System.Data.Common
 Imports System.IO
 Imports System.Xml
+Imports System.Text.RegularExpressions
 
 Imports Quiksoft.EasyMail.Parse
 
@@ -74,10 +75,13 @@ Partial Public Class dalvaRia
                 strXML = Mid(strBody, intStartPos, (intEndPos + 15) - intStartPos)
             End If
             If strXML <> "" Then
-                ' Every brace in the slice is converted, including any inside the Notes or
-                ' Resolution text. Those then become tags or malformed XML.
-                strXML = Replace(strXML, "{", "<")
-                strXML = Replace(strXML, "}", ">")
+                ' Only brace pairs shaped like a tag name are converted. Such a pair inside the
+                ' Notes or Resolution text still becomes a tag. An "&" that starts an XML entity
+                ' is kept, as the body arrives HTML-escaped (a text body too).
+                strXML = Regex.Replace(strXML, "&(?!(amp|lt|gt|quot|apos|#[0-9]+|#x[0-9A-Fa-f]+);)", "&amp;")
+                strXML = Replace(strXML, "<", "&lt;")
+                strXML = Replace(strXML, ">", "&gt;")
+                strXML = Regex.Replace(strXML, "\{(/?[A-Za-z][A-Za-z0-9]*)\}", "<$1>")
                 oXmlD.LoadXml(strXML)
 
                 Try
@@ -293,7 +297,7 @@ Partial Public Class dalvaRia
 
             'Unclear how the image was embedded in the email - only HTML formats apply
             'Save the embedded object to the database
-            Add_EmbeddedAttachment(intSiteID, strEmbeddedFileName, intFileLen, ms.GetBuffer, intRecordID, intRecordTypeID, intActionCount, intEmbeddedSeqNum)
+            Add_EmbeddedAttachment(intSiteID, strEmbeddedFileName, intFileLen, ms.ToArray, intRecordID, intRecordTypeID, intActionCount, intEmbeddedSeqNum)
         End If
 
         Return True
