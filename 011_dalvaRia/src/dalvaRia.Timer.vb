@@ -137,7 +137,7 @@ Partial Public Class dalvaRia
 
     Public Sub Shutdown()
 
-        ' Any failure to find or stop the service is ignored.
+        ' Any failure to find or stop the service is logged and the next tick is allowed to run.
         Try
 
             Dim i As Integer
@@ -160,6 +160,10 @@ Partial Public Class dalvaRia
 
 
         Catch ex As Exception
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Service could not be stopped")
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & ex.Source & " - " & ex.Message & vbCrLf & ex.StackTrace)
+            blnProcessing = False
+            Timer1.Enabled = True
         End Try
 
     End Sub
