@@ -94,7 +94,7 @@ Partial Public Class dalvaRia
         blnMailRunning = True
         ' Each pass connects, logs in, handles only message 1, deletes it and disconnects.
         ' Progress depends on the server removing that message. The loop ends when the count is
-        ' zero, the logon or count fails, or a download fails.
+        ' zero, the logon or count fails, a download fails, or the previous message id is seen again.
         While blnMailRunning  'loop until no more emails are waiting
             Select Case intMailProtocol
                 Case 1 'pop3
@@ -217,6 +217,7 @@ Partial Public Class dalvaRia
                 If strOldMail = strNewMail Then
                     'this is the same email as before
                     blnProcessMail = False
+                    blnMailRunning = False
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Detected previous message id: " & strOldMail)
                 Else
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Detected new message id: " & strNewMail)
@@ -246,16 +247,19 @@ Partial Public Class dalvaRia
                         strFilename = Correct_Filename("message_" & strNewMail & ".eml")
                         ' Save message to file
                         Dim stream As New System.IO.FileStream(strTempPath & strFilename, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite)
-                        ' MemoryStream.WriteTo writes the whole buffer whatever its Position, so
-                        ' the parser having read the stream does not shorten the saved file.
-                        strMemoryStream.WriteTo(stream)
-                        stream.Position = 0
                         Try
-                            stream.Close()
-                        Catch oErr As Exception
-                            Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Error trying to close file: " & oErr.Source & " - " & oErr.Message)
+                            ' MemoryStream.WriteTo writes the whole buffer whatever its Position, so
+                            ' the parser having read the stream does not shorten the saved file.
+                            strMemoryStream.WriteTo(stream)
+                            stream.Position = 0
+                        Finally
+                            Try
+                                stream.Close()
+                            Catch oErr As Exception
+                                Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Error trying to close file: " & oErr.Source & " - " & oErr.Message)
+                            End Try
+                            stream.Dispose()
                         End Try
-                        stream.Dispose()
                         stream = Nothing
                     Catch oErr As Exception
                         blnDownloaded = False
