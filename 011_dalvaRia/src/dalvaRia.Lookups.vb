@@ -54,15 +54,15 @@ Partial Public Class dalvaRia
             intInStrFound = InStr(strSubject, strCleanRFCTagPrefix, CompareMethod.Text)
             Try
                 If intInStrFound <> 0 Then
-                    ' The suffix search starts at the prefix position, so the > test rejects a
-                    ' suffix found at that same position.
-                    intInStrEndFound = InStr(intInStrFound, strSubject, strCleanRFCTagSuffix, CompareMethod.Text)
+                    ' The suffix search starts just after the prefix, so a suffix text inside the
+                    ' prefix is not matched there.
+                    intInStrEndFound = InStr(intInStrFound + strCleanRFCTagPrefix.Length, strSubject, strCleanRFCTagSuffix, CompareMethod.Text)
                     If intInStrEndFound > intInStrFound Then
                         ' Example: a 5-character prefix found at 3 and the suffix at 12 give start
                         ' 8 and length 4, so characters 8 to 11 are taken.
                         intRFCStart = CInt(intInStrFound + strCleanRFCTagPrefix.Length)
-                        ' A suffix that starts inside the prefix gives a negative length, Mid then
-                        ' throws, and the catch leaves the ID at 0.
+                        ' A suffix right after the prefix gives a length of 0, so the value is
+                        ' empty and the ID stays at 0.
                         intRFCLength = CInt(intInStrEndFound - intRFCStart)
                         strRFCTagPrefix = Mid(strSubject, intRFCStart, intRFCLength)
                         ' An empty or non-numeric value leaves the ID at 0; text such as "12.7"
@@ -433,9 +433,9 @@ Partial Public Class dalvaRia
                         'This function handles situations where the routing rule runs before/after normal working hours.
                         intWeekdayRemainderMins = 0
 
-                        ' A call on Saturday or Sunday, or after closing on a weekday, leaves the
-                        ' remainder at 0, so the count starts at the next weekday's opening.
-                        If intWeekday >= 2 And intWeekday <= 6 Then
+                        ' A call on Saturday or Sunday when only weekdays count, or after closing,
+                        ' leaves the remainder at 0, so the count starts at the next business day's opening.
+                        If bolCheckOnlyWeekDays = False Or (intWeekday >= 2 And intWeekday <= 6) Then
                             bolSkipWeekend = False
 
                             'Get the call time's hour and min and convert it to minutes
@@ -494,7 +494,7 @@ Partial Public Class dalvaRia
 
                         End If
 
-                        If (intAdjustedDueMins > 0) Then
+                        If (intAdjustedDueMins > 0) And intQueueBusiHrsInMins > 0 Then
 
                             'If minutes remain
                             ' Loop through the next x days until all minutes are finished. Adjust the minutes.
@@ -502,8 +502,8 @@ Partial Public Class dalvaRia
                             intDueDateCounter = 0
 
                             Do
-                                ' This branch always skips Saturday and Sunday whatever
-                                ' OnlyWeekdays holds. The loop has no other exit than a weekday
+                                ' This branch skips Saturday and Sunday only when
+                                ' OnlyWeekdays is set. The loop has no other exit than a business day
                                 ' using up the remainder, so it depends on the end time being
                                 ' later than the start time.
                                 intWeekday = intWeekday + 1
@@ -515,7 +515,7 @@ Partial Public Class dalvaRia
                                 End If
 
                                 'If it is Monday-Friday then check if queue minutes exceed Queue Daily Hours
-                                If intWeekday >= 2 And intWeekday <= 6 Then
+                                If bolCheckOnlyWeekDays = False Or (intWeekday >= 2 And intWeekday <= 6) Then
 
                                     'Determine if remaining minutes exceed daily business hours
                                     intAdjustedDueMins = intAdjustedDueMins - intQueueBusiHrsInMins
@@ -558,7 +558,7 @@ Partial Public Class dalvaRia
                     ' Absolute response minutes count clock time, not business hours.
                     datDueDate = DateAdd(DateInterval.Minute, intQueueDueMins, datCallDate)
 
-                    ' OnlyWeekdays is used only here. A due date on a weekend moves forward a
+                    ' With OnlyWeekdays set, a due date on a weekend moves forward a
                     ' whole day at a time and keeps its time of day.
                     If bolCheckOnlyWeekDays = True Then
 
@@ -676,7 +676,7 @@ Partial Public Class dalvaRia
 
         Dim lngAttachFileSize As Long
         Dim bytAttachFileData() As Byte
-        Dim fstAttachFileStream As System.IO.FileStream
+        Dim fstAttachFileStream As System.IO.FileStream = Nothing
         Dim brAttachReader As System.IO.BinaryReader
 
         bolAttachCopyError = False
@@ -784,6 +784,17 @@ Partial Public Class dalvaRia
                 Catch exAttachCopyError As Exception
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Process_Attachments Failed: " & exAttachCopyError.Source & " - " & exAttachCopyError.Message)
                     bolAttachCopyError = True
+                    If fstAttachFileStream IsNot Nothing Then
+                        fstAttachFileStream.Close()
+                        fstAttachFileStream = Nothing
+                    End If
+                    Try
+                        If System.IO.File.Exists(strAttachFilepath) = True Then
+                            System.IO.File.Delete(strAttachFilepath)
+                        End If
+                    Catch exDeleteError As Exception
+                        Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> File " & strAttachFilepath & " could not be deleted: " & exDeleteError.Message)
+                    End Try
                 End Try
 
             Next intLoopCount
