@@ -102,7 +102,7 @@ Partial Public Class dalvaRia
                                 Case "ServiceAreaID" : If IsNumeric(strTagValue) Then oEmailCallDetails.ServiceAreaID = CInt(strTagValue) Else oEmailCallDetails.ServiceAreaID = 0
                                 Case "ProductTypeID" : If IsNumeric(strTagValue) Then oEmailCallDetails.ProductTypeID = CInt(strTagValue) Else oEmailCallDetails.ProductTypeID = 0
                                 Case "ProductID" : If IsNumeric(strTagValue) Then oEmailCallDetails.ProductID = CInt(strTagValue) Else oEmailCallDetails.ProductID = 0
-                                Case "ImapctID" : If IsNumeric(strTagValue) Then oEmailCallDetails.ImpactID = CInt(strTagValue) Else oEmailCallDetails.ImpactID = 0
+                                Case "ImpactID", "ImapctID" : If IsNumeric(strTagValue) Then oEmailCallDetails.ImpactID = CInt(strTagValue) Else oEmailCallDetails.ImpactID = 0
                                 Case "SymptomCodeID" : If IsNumeric(strTagValue) Then oEmailCallDetails.SymptomCodeID = CInt(strTagValue) Else oEmailCallDetails.SymptomCodeID = 0
                                 Case "CauseCodeID" : If IsNumeric(strTagValue) Then oEmailCallDetails.CauseCodeID = CInt(strTagValue) Else oEmailCallDetails.CauseCodeID = 0
                                 Case "CompanyName"
