@@ -366,6 +366,11 @@ Partial Public Class MailOutUtils
             strSendMailErrorMessage = "SMTP protocol error: " & ex.Message
             Logging.WriteToLogFile(strLogFile, Now() & ">> " & strSendMailErrorMessage)
             SendFaxObject = False
+        Catch ex As Exception
+            objSSL = Nothing
+            objSMTP.Disconnect()
+            objSMTP.Dispose()
+            Throw
         End Try
 
         ' This runs whether or not Send succeeded.
@@ -622,6 +627,11 @@ Partial Public Class MailOutUtils
                 strSendMailErrorMessage = "SMTP protocol error: " & ex.Message
                 Logging.WriteToLogFile(strLogFile, Now() & ">> " & strSendMailErrorMessage)
                 SendEmailObject = False
+            Catch ex As Exception
+                objSSL = Nothing
+                objSMTP.Disconnect()
+                objSMTP.Dispose()
+                Throw
             End Try
 
             If SendEmailObject Then
