@@ -89,19 +89,17 @@ Partial Public Class obnoTia
                 strSecondaryAddress = ""
             End If
 
-            ' This runs outside the Try, so an exception from GetQueueDetails ends CheckCalls for
-            ' all remaining queues and skips the second pass.
-            Dim oQueueDetails As New QueueDetails
-            oQueueDetails.ConnectionString = strConnect
-            oQueueDetails.QueueID = intQueueID
-            oQueueDetails.GetQueueDetails()
-            strSubject = oQueueDetails.DDSubject
-            strMessageText = oQueueDetails.DDMessage
-            oQueueDetails = Nothing
-
             ' Any failure inside this block abandons the rest of this queue's calls and is only
             ' logged. The next queue is still processed.
             Try
+
+                Dim oQueueDetails As New QueueDetails
+                oQueueDetails.ConnectionString = strConnect
+                oQueueDetails.QueueID = intQueueID
+                oQueueDetails.GetQueueDetails()
+                strSubject = oQueueDetails.DDSubject
+                strMessageText = oQueueDetails.DDMessage
+                oQueueDetails = Nothing
 
                 oCalls.Clear()
                 ' DATEDIFF counts minutes from now to DueDate, so overdue calls give a negative
@@ -181,15 +179,15 @@ Partial Public Class obnoTia
                 strSecondaryAddress = ""
             End If
 
-            Dim oQueueDetails As New QueueDetails
-            oQueueDetails.ConnectionString = strConnect
-            oQueueDetails.QueueID = intQueueID
-            oQueueDetails.GetQueueDetails()
-            strSubject = oQueueDetails.ESDSubject
-            strMessageText = oQueueDetails.ESDMessage
-            oQueueDetails = Nothing
-
             Try
+
+                Dim oQueueDetails As New QueueDetails
+                oQueueDetails.ConnectionString = strConnect
+                oQueueDetails.QueueID = intQueueID
+                oQueueDetails.GetQueueDetails()
+                strSubject = oQueueDetails.ESDSubject
+                strMessageText = oQueueDetails.ESDMessage
+                oQueueDetails = Nothing
 
                 oCalls.Clear()
                 ' Same rule as the due date query, applied to EstSolDate, ESDAlert and
