@@ -499,10 +499,10 @@ Partial Public Class obnoTia
                     ' The fax body is written to a file and sent as the attachment Fax.htm.
                     ' Existing attachments are parked on objMailMessage1 and added back after it,
                     ' so Fax.htm is always the first attachment.
+                    Dim strFaxAttachmentPath As String = ""
                     If blnFaxSendAsAttachment = True Then
                         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Sending Fax As Attachment")
 
-                        Dim strFaxAttachmentPath As String = ""
                         strFaxAttachmentPath = strTempFolder & GUIDGen()
 
                         Try
@@ -564,6 +564,13 @@ Partial Public Class obnoTia
                     If blnResult = False Then
                         blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                     End If
+
+                    If strFaxAttachmentPath <> "" Then
+                        Try
+                            System.IO.Directory.Delete(strFaxAttachmentPath, True)
+                        Catch exDeleteFaxDir As Exception
+                        End Try
+                    End If
                 End If
             End If
 
@@ -577,17 +584,17 @@ Partial Public Class obnoTia
                     strFrom = ""
                 End If
 
+                If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCRt)("Subject")) Then
+                    strEmailSubject = objDataSet.Tables("AuditLog").Rows(intCRt)("Subject")
+                Else
+                    strEmailSubject = ""
+                End If
+
                 If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCRt)("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCRt)("MailTo") = "" Then
                     strEmailTo = strErrorEmail
                     strEmailSubject = "No To: Address Specified - " & strEmailSubject
                 Else
                     strEmailTo = objDataSet.Tables("AuditLog").Rows(intCRt)("MailTo")
-                End If
-
-                If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCRt)("Subject")) Then
-                    strEmailSubject = objDataSet.Tables("AuditLog").Rows(intCRt)("Subject")
-                Else
-                    strEmailSubject = ""
                 End If
 
                 If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCRt)("Notes")) Then
@@ -693,15 +700,16 @@ Partial Public Class obnoTia
 
                             objMailMessage.Subject = strEmailSubject
 
+                            Dim strWatcherNotes As String = strNotes
                             If blnCheckBodyForHTML Then
                                 If Not oUtils1.HTMLCheck((strNotes)) Then
                                     ' Watcher bodies are not passed through Branding, unlike the
                                     ' main mails.
-                                    strNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
+                                    strWatcherNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
                                 End If
                             End If
 
-                            objMailMessage.BodyParts.Add(strNotes, BodyPartFormat.HTML)
+                            objMailMessage.BodyParts.Add(strWatcherNotes, BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> New Call Queue Watcher Message about to be sent to: " & strActiveMailTo)
 
@@ -763,13 +771,14 @@ Partial Public Class obnoTia
 
                             objMailMessage.Subject = strEmailSubject
 
+                            Dim strWatcherNotes As String = strNotes
                             If blnCheckBodyForHTML Then
                                 If Not oUtils1.HTMLCheck((strNotes)) Then
-                                    strNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
+                                    strWatcherNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
                                 End If
                             End If
 
-                            objMailMessage.BodyParts.Add(strNotes, BodyPartFormat.HTML)
+                            objMailMessage.BodyParts.Add(strWatcherNotes, BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Queue Watcher Message about to be sent to: " & strActiveMailTo)
 
