@@ -540,6 +540,14 @@ Partial Public Class obnoTia
                         blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
                     End If
 
+                    'Delete fax temporary folder and files within
+                    If blnFaxSendAsAttachment = True Then
+                        Try
+                            IO.Directory.Delete(strTempFolderName, True)
+                        Catch ex As Exception
+                        End Try
+                    End If
+
                 End If
 
 #End Region
@@ -735,14 +743,15 @@ Partial Public Class obnoTia
                             objMessage.Subject = strSubject
 
                             'Convert body to HTML if necessary
+                            Dim strWBody As String = strMailContent
                             If blnCheckBodyForHTML = True Then
-                                If oUtils1.HTMLCheck(strMailContent) = False Then
-                                    strMailContent = Replace(oUtils1.ConvertToSpecialChars(strMailContent), vbCr, "<br>")
+                                If oUtils1.HTMLCheck(strWBody) = False Then
+                                    strWBody = Replace(oUtils1.ConvertToSpecialChars(strWBody), vbCr, "<br>")
                                 End If
                             End If
 
                             'Set Body
-                            objMessage.BodyParts.Add(strMailContent, Quiksoft.EasyMail.SMTP.BodyPartFormat.HTML)
+                            objMessage.BodyParts.Add(strWBody, Quiksoft.EasyMail.SMTP.BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Task Queue Watcher Message about to be sent to: " & strEmailWTo)
 
@@ -818,14 +827,15 @@ Partial Public Class obnoTia
                             objMessage.Subject = strSubject
 
                             'Convert body to HTML if necessary
+                            Dim strWBody As String = strMailContent
                             If blnCheckBodyForHTML = True Then
-                                If oUtils1.HTMLCheck(strMailContent) = False Then
-                                    strMailContent = Replace(oUtils1.ConvertToSpecialChars(strMailContent), vbCr, "<br>")
+                                If oUtils1.HTMLCheck(strWBody) = False Then
+                                    strWBody = Replace(oUtils1.ConvertToSpecialChars(strWBody), vbCr, "<br>")
                                 End If
                             End If
 
                             'Set Body
-                            objMessage.BodyParts.Add(strMailContent, Quiksoft.EasyMail.SMTP.BodyPartFormat.HTML)
+                            objMessage.BodyParts.Add(strWBody, Quiksoft.EasyMail.SMTP.BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Task Queue Group Watcher Message about to be sent to: " & strEmailWTo)
 
