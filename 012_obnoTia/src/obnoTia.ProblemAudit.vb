@@ -469,8 +469,8 @@ Partial Public Class obnoTia
                     ' In attachment mode, the row's attachments are parked in eMail2 so that
                     ' Fax.htm becomes the first attachment. They are then re-added after it, and
                     ' the message body is emptied so the fax content travels only in the file.
+                    Dim strFaxFolder As String = ""
                     If blnFaxSendAsAttachment = True Then
-                        Dim strFaxFolder As String
                         Dim eMail2 As SMTP.EmailMessage
                         Dim intIndex3 As Integer
 
@@ -531,6 +531,12 @@ Partial Public Class obnoTia
                     If blnResult = False Then
                         blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
+                    If strFaxFolder <> "" Then
+                        Try
+                            Directory.Delete(strFaxFolder, True)
+                        Catch SysEx As Exception
+                        End Try
+                    End If
 
                 End If
 
@@ -548,17 +554,17 @@ Partial Public Class obnoTia
                     sFromEmail = ""
                 End If
 
+                If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("Subject")) Then
+                    strMsgSubject = CStr(objDataSet.Tables("AuditLog").Rows(intIndex).Item("Subject"))
+                Else
+                    strMsgSubject = ""
+                End If
+
                 If IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("MailTo")) OrElse (objDataSet.Tables("AuditLog").Rows(intIndex).Item("MailTo") = "") Then
                     sReqEmail = strErrorEmail
                     strMsgSubject = "No To: Address Specified - " & strMsgSubject
                 Else
                     sReqEmail = CStr(objDataSet.Tables("AuditLog").Rows(intIndex).Item("MailTo"))
-                End If
-
-                If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("Subject")) Then
-                    strMsgSubject = CStr(objDataSet.Tables("AuditLog").Rows(intIndex).Item("Subject"))
-                Else
-                    strMsgSubject = ""
                 End If
 
                 If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("Notes")) Then
