@@ -385,7 +385,7 @@ Partial Public Class obnoTia
                         ' When MailTo is empty, the mail goes to strErrorEmail with a marked
                         ' subject, so a missing recipient still produces a mail instead of
                         ' skipping the entry.
-                        If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
+                        If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
                             strEmailAddress = strErrorEmail
                             strEmailSubject = "No To: Address Specified - " & strEmailSubject
                         Else
@@ -529,7 +529,7 @@ Partial Public Class obnoTia
                             objEmailMessageToSend.From.Name = GetEmailFromName(objChangeRequestDetails.HDUserFullName, objQueueDetails.PrimaryDisplayName)
                         End If
 
-                        If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
+                        If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
                             strEmailAddress = strErrorEmail
                             strEmailSubject = "No To: Address Specified - " & strEmailSubject
                         Else
@@ -567,10 +567,10 @@ Partial Public Class obnoTia
                         ' In attachment mode the body is saved as Fax.htm, which goes first in the
                         ' attachment list. The attachments fetched earlier are copied aside and
                         ' added again after it.
+                        Dim strFaxAttachmentPath As String = ""
                         If blnFaxSendAsAttachment = True Then
                             Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Sending Fax As Attachment")
 
-                            Dim strFaxAttachmentPath As String = ""
                             strFaxAttachmentPath = strTempFolder & GUIDGen()
 
                             Try
@@ -650,6 +650,14 @@ Partial Public Class obnoTia
                             blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
+                        If strFaxAttachmentPath <> "" Then
+                            Try
+                                System.IO.Directory.Delete(strFaxAttachmentPath, True)
+                            Catch ex As Exception
+                                Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Failed to remove temporary folder for Fax: " & ex.Source & " - " & ex.Message)
+                            End Try
+                        End If
+
                     End If ' primary address
 
 
@@ -668,17 +676,17 @@ Partial Public Class obnoTia
                         strEmailSentFrom = ""
                     End If
 
-                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
-                        strEmailAddress = strErrorEmail
-                        strEmailSubject = "No To: Address Specified - " & strEmailSubject
-                    Else
-                        strEmailAddress = CStr(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo"))
-                    End If
-
                     If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("Subject")) Then
                         strEmailSubject = CStr(objDataSet.Tables("AuditLog").Rows(intCtr).Item("Subject"))
                     Else
                         strEmailSubject = ""
+                    End If
+
+                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo") = "" Then
+                        strEmailAddress = strErrorEmail
+                        strEmailSubject = "No To: Address Specified - " & strEmailSubject
+                    Else
+                        strEmailAddress = CStr(objDataSet.Tables("AuditLog").Rows(intCtr).Item("MailTo"))
                     End If
 
                     If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCtr).Item("Notes")) Then
