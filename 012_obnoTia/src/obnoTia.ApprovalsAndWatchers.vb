@@ -76,6 +76,7 @@ Partial Public Class obnoTia
                 ' runs only when both are False.
                 blnAllMandatoryAreApproved = False
                 blnAllMandatoryRejected = False
+                boolError = False
 
                 If IsDBNull(dsChangeRequests.Tables(0).Rows(intDSLoopCounter).Item("ChangeRequestID")) = False Then
                     intChangeRequestID = dsChangeRequests.Tables(0).Rows(intDSLoopCounter).Item("ChangeRequestID")
@@ -164,10 +165,10 @@ Partial Public Class obnoTia
                             blnAllMandatoryAreApproved = True
                         End If
                     Else
-                        ' Otherwise the count must equal MinNumApprovers exactly. For example,
+                        ' Otherwise the count must reach at least MinNumApprovers. For example,
                         ' with a minimum of 2, two status-1 rows and no unapproved mandatory row,
                         ' the request is approved.
-                        If intNumApprovals = intMinNumApprovers Then
+                        If intNumApprovals >= intMinNumApprovers Then
                             blnAllMandatoryAreApproved = True
                         End If
                     End If
