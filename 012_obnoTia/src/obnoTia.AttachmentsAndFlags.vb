@@ -108,6 +108,7 @@ Partial Public Class obnoTia
         Dim strFileExt As String = ""
         Dim BinaryWriter As BinaryWriter
         Dim FileStreamObject As FileStream
+        Dim dsAttachment As SqlClient.SqlDataReader = Nothing
         strFileName = ""
         strSafeFileName = ""
 
@@ -134,7 +135,7 @@ Partial Public Class obnoTia
             Dim cmd As System.Data.Common.DbCommand = data.GetSqlStringCommand(strSQL)
             data.AddInParameter(cmd, "@ActionCount", DbType.Int32, intActionCount)
             data.AddInParameter(cmd, "@SeqNum", DbType.Int32, intSeqNum)
-            Dim dsAttachment As SqlClient.SqlDataReader = data.ExecuteReader(cmd)
+            dsAttachment = data.ExecuteReader(cmd)
             ' The outputs were cleared above, so if no row matches, both stay empty and no file is
             ' written.
             Do While dsAttachment.Read()
@@ -153,7 +154,7 @@ Partial Public Class obnoTia
                 strSafeFileName = strTempAttachFolder & "\" & strSafeFileName
 
                 'Setup stream object and binary writer to saving to disk objects
-                FileStreamObject = New FileStream(strSafeFileName, FileMode.OpenOrCreate, FileAccess.Write)
+                FileStreamObject = New FileStream(strSafeFileName, FileMode.Create, FileAccess.Write)
                 BinaryWriter = New BinaryWriter(FileStreamObject)
 
                 'Perform operation
@@ -185,6 +186,10 @@ Partial Public Class obnoTia
             strFileName = ""
             strSafeFileName = ""
             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Failed to retrieve attachment from database: " & ex.Source & " - " & ex.Message)
+        Finally
+            If BinaryWriter IsNot Nothing Then BinaryWriter.Close()
+            If FileStreamObject IsNot Nothing Then FileStreamObject.Close()
+            If dsAttachment IsNot Nothing Then dsAttachment.Close()
         End Try
 
     End Sub
@@ -208,9 +213,10 @@ Partial Public Class obnoTia
             'Full File Path
             strSafeFileName = strTempFaxFolder & "\" & strSafeFileName
             ' Append is False, so an existing file with the same name is overwritten.
-            Dim oStreamWriter As New StreamWriter(strSafeFileName, False)
-            oStreamWriter.Write(strFileText)
-            oStreamWriter.Close()
+            Using oStreamWriter As New StreamWriter(strSafeFileName, False)
+                oStreamWriter.Write(strFileText)
+                oStreamWriter.Close()
+            End Using
 
         Catch ex As Exception
             ' An empty name tells the caller that nothing usable was written.
@@ -441,6 +447,7 @@ Partial Public Class obnoTia
         'Build SQL Statement
         strSQL = "SELECT ActionID, Watchers FROM tbl_SystemActions ORDER BY ActionID"
         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Loading Watcher Actions")
+        Dim dsActions As SqlClient.SqlDataReader = Nothing
 
         Try
 
@@ -448,7 +455,7 @@ Partial Public Class obnoTia
             Dim data As New SqlDatabase(strConnect)
 
             'Retrieve Watcher Actions
-            Dim dsActions As SqlClient.SqlDataReader = data.ExecuteReader(CommandType.Text, strSQL)
+            dsActions = data.ExecuteReader(CommandType.Text, strSQL)
             ' Rows with a null ActionID or null Watchers are skipped rather than stored.
             Do While dsActions.Read()
 
@@ -474,6 +481,8 @@ Partial Public Class obnoTia
 
         Catch ex As Exception
             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Failed to load Watcher Actions Hash Table: " & ex.Source & " - " & ex.Message)
+        Finally
+            If dsActions IsNot Nothing Then dsActions.Close()
         End Try
 
         Return blnSuccess
