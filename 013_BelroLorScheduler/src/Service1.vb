@@ -1028,7 +1028,7 @@ Public Class Service1
                 If iFirstLowerEnabledDay = 0 Then
                     iFirstLowerEnabledDay = j
                 End If
-                If j > iStartDay Then
+                If j > iStartDay And iFirstHigherEnabledDay = 0 Then
                     iFirstHigherEnabledDay = j
                 End If
                 iLastEnabledDay = j
