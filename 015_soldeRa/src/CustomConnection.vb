@@ -80,8 +80,9 @@ Public Class CustomConnection
     ''' matching rows still counts.
     ''' </summary>
     Public Sub TestConnection(ByVal strDatabase As String)
+        Dim sql_conn As SqlConnection = Nothing
         Try
-            Dim sql_conn As New SqlConnection(strConnectionString)
+            sql_conn = New SqlConnection(strConnectionString)
             Dim sql_cmd As SqlCommand = sql_conn.CreateCommand
             Dim str_query As String = "SELECT TOP 1 * from INFORMATION_SCHEMA.COLUMNS WHERE TABLE_CATALOG = @catalog"
             sql_cmd.CommandText = str_query
@@ -102,6 +103,9 @@ Public Class CustomConnection
             frmMain.blnConnectSuccess = True
             MsgBox("Connection succeeded!")
         Catch ex As Exception
+            If sql_conn IsNot Nothing Then
+                sql_conn.Dispose()
+            End If
             frmMain.blnConnectSuccess = False
             MsgBox(ex.Message)
         End Try
