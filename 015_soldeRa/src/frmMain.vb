@@ -61,7 +61,7 @@ Public Class frmMain
                     btnCheckUpdate.Text = "Check for Updates"
                 Else
                     txtStatus.Text = txtStatus.Text & Environment.NewLine
-                    txtStatus.Text = patch.ApplicationName & " version: " & patch.NewerVersion & " is available for update." & Environment.NewLine & "For more information please visit http://updates.example/releasenotes"
+                    txtStatus.Text = txtStatus.Text & patch.ApplicationName & " version: " & patch.NewerVersion & " is available for update." & Environment.NewLine & "For more information please visit http://updates.example/releasenotes"
                     Me.Refresh()
                     btnCheckUpdate.Text = "Apply Update"
                 End If
@@ -83,6 +83,7 @@ Public Class frmMain
         PrepareBackupDirectory()
         PrepareLogDirectory()
 
+        Try
         If DownLoadPatchFile() Then
             txtStatus.Text = txtStatus.Text & Environment.NewLine
             txtStatus.Text = txtStatus.Text & "Extracting files ..." & Environment.NewLine
@@ -117,6 +118,12 @@ Public Class frmMain
             UpdateCurrentVersion()
 
         End If
+        Finally
+            If logWriter IsNot Nothing Then
+                logWriter.Close()
+                logWriter = Nothing
+            End If
+        End Try
     End Sub
 
     Private Sub GetConnectionString()
@@ -240,6 +247,15 @@ Public Class frmMain
                 bufferSize -= amountRead
             End While
 
+            If readByte > maxSizeMB * 1048576 Then
+                responseStream.Close()
+                DownLoadPatchFile = False
+                txtStatus.Text = txtStatus.Text & "Update file exceeds the maximum allowed size." & Environment.NewLine
+                logWriter.WriteLine("Update file exceeds the maximum allowed size.")
+                Me.Refresh()
+                Exit Function
+            End If
+
             outFile = New FileStream(destFile, FileMode.OpenOrCreate, FileAccess.Write)
             outFile.Write(buffer, 0, readByte)
             responseStream.Close()
@@ -249,13 +265,14 @@ Public Class frmMain
     End Function
 
     Private Sub ExtractFiles()
-        Dim zipArchive As New Ionic.Zip.ZipFile(patch.UpdateTempDirectory & "\" & ZipFileName)
+        Using zipArchive As New Ionic.Zip.ZipFile(patch.UpdateTempDirectory & "\" & ZipFileName)
         For Each entry As Ionic.Zip.ZipEntry In zipArchive
             If Not IsInsideDirectory(patch.UpdateTempDirectory, entry.FileName) Then
                 Throw New InvalidDataException("Archive entry '" & entry.FileName & "' resolves outside the patch directory.")
             End If
             entry.Extract(patch.UpdateTempDirectory)
         Next
+        End Using
     End Sub
 
     Private Shared Function IsInsideDirectory(ByVal baseDir As String, ByVal relativePath As String) As Boolean
@@ -285,6 +302,10 @@ Public Class frmMain
         Next
         item = Nothing
         pinfoNode = Nothing
+
+        FullFileNames.Clear()
+        FileNames.Clear()
+        SQLScripts.Clear()
 
         '************** record the list of files in Full File Paths and Just File Names
         Dim nList As XmlNodeList = doc.GetElementsByTagName("File")
@@ -446,7 +467,7 @@ Public Class frmMain
                     Catch ex As Exception
                         sqlTrans.Rollback()
                         sqlcon.Close()
-                        Exit Sub
+                        Throw
                     End Try
                 End If
             Next
