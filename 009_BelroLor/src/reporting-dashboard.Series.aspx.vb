@@ -95,9 +95,9 @@ Partial Class reporting_dashboard
 
                 Case "PIE", "DONUT"
                     If blnCustomColumns = False Then
-                        strChartSeriesData &= "{""Series"":[{""yaxis"":"""", ""xaxis"":""" & objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName & """"
+                        strChartSeriesData &= "{""Series"":[{""yaxis"":"""", ""xaxis"":""" & System.Web.HttpUtility.JavaScriptStringEncode(objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName) & """"
                     Else
-                        strChartSeriesData &= "{""Series"":[{""yaxis"":"""", ""xaxis"":""" & GetColumnName(intYColumn, intNumRows, ColumnsNodes) & """"
+                        strChartSeriesData &= "{""Series"":[{""yaxis"":"""", ""xaxis"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(GetColumnName(intYColumn, intNumRows, ColumnsNodes))) & """"
                     End If
 
                     If intSeriesColourID > 0 Then
@@ -108,11 +108,11 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""data"":[{""label"":""" & arrChartXData(intChartDataItem) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}"
+                            strChartSeriesData &= ", ""data"":[{""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}" & If(intNumChartData = 1, "]}]}", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
-                            strChartSeriesData &= ", {""label"":""" & arrChartXData(intChartDataItem) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}]}]}"
+                            strChartSeriesData &= ", {""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}]}]}"
                         Else
-                            strChartSeriesData &= ", {""label"":""" & arrChartXData(intChartDataItem) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}"
+                            strChartSeriesData &= ", {""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & ", " & Chr(34) & "data" & Chr(34) & ":" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "}"
                         End If
                         intChartDataItem += 1
                     Loop
@@ -120,10 +120,10 @@ Partial Class reporting_dashboard
                 Case "LINE", "SCATTER" 'Cartesian
                     If blnCustomColumns = False Then
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName) & """"
                     Else
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & GetColumnName(intYColumn, intNumRows, ColumnsNodes) & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(GetColumnName(intYColumn, intNumRows, ColumnsNodes))) & """"
                     End If
 
                     If intSeriesColourID > 0 Then
@@ -138,11 +138,11 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""data"":{""x"":[""" & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", ""data"":{""x"":[""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & If(intNumChartData = 1, "]", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34) & "]"
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & "]"
                         Else
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34)
                         End If
                         intChartDataItem += 1
                     Loop
@@ -151,7 +151,7 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem)
+                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & If(intNumChartData = 1, "]}", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
                             strChartSeriesData &= ", " & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "]}"
                         Else
@@ -165,10 +165,10 @@ Partial Class reporting_dashboard
                 Case "AREA" 'Cartesian
                     If blnCustomColumns = False Then
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""fitType"":""spline"", ""label"":""" & objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName & """"
+                            "{""legendEntry"":""true"", ""fitType"":""spline"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName) & """"
                     Else
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""fitType"":""spline"", ""label"":""" & GetColumnName(intYColumn, intNumRows, ColumnsNodes) & """"
+                            "{""legendEntry"":""true"", ""fitType"":""spline"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(GetColumnName(intYColumn, intNumRows, ColumnsNodes))) & """"
                     End If
 
                     If intSeriesColourID > 0 Then
@@ -183,11 +183,11 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""data"":{""x"":[""" & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", ""data"":{""x"":[""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & If(intNumChartData = 1, "]", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34) & "]"
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34) & "]"
                         Else
-                            strChartSeriesData &= ", """ & arrChartXData(intChartDataItem) & Chr(34)
+                            strChartSeriesData &= ", """ & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(arrChartXData(intChartDataItem))) & Chr(34)
                         End If
                         intChartDataItem += 1
                     Loop
@@ -196,7 +196,7 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem)
+                            strChartSeriesData &= ", ""y"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & If(intNumChartData = 1, "]}", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
                             strChartSeriesData &= ", " & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "]}"
                         Else
@@ -211,10 +211,10 @@ Partial Class reporting_dashboard
 
                     If blnCustomColumns = False Then
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(objResultsDataSet.Tables(0).Columns(intYColumn - 1).ColumnName) & """"
                     Else
                         strChartSeriesData &= If(strChartSeriesData <> "", ", ", "[") &
-                            "{""legendEntry"":""true"", ""label"":""" & GetColumnName(intYColumn, intNumRows, ColumnsNodes) & """"
+                            "{""legendEntry"":""true"", ""label"":""" & System.Web.HttpUtility.JavaScriptStringEncode(Convert.ToString(GetColumnName(intYColumn, intNumRows, ColumnsNodes))) & """"
                     End If
 
                     If intSeriesColourID > 0 Then
@@ -229,7 +229,7 @@ Partial Class reporting_dashboard
                     intChartDataItem = 0
                     Do Until intChartDataItem > intNumChartData - 1
                         If intChartDataItem = 0 Then
-                            strChartSeriesData &= ", ""data"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem)
+                            strChartSeriesData &= ", ""data"":[" & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & If(intNumChartData = 1, "]", "")
                         ElseIf intChartDataItem = intNumChartData - 1 Then
                             strChartSeriesData &= ", " & CType(arrChartYData(intSeriesID - 1), ArrayList).Item(intChartDataItem) & "]"
                         Else
