@@ -330,7 +330,7 @@ Public Class reporting_schedule
                 Case 3
                     intRangeType = 3
                     rbRangeType3.Checked = True
-                    If Not IsNothing(datEndDate) Then
+                    If datEndDate <> Date.MinValue Then
                         txtEndByDate.Value = oDateFormat.DisplayShortFormat(datEndDate, True)
                     End If
             End Select
