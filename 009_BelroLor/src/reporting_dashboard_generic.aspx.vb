@@ -128,14 +128,18 @@ Partial Class reporting_dashboard_generic
          strEndDate = Request.Form("endDate")
          Me.endDate.Value = strEndDate
          ' retain any date values passed through to display back on the pages dropdowns
-         intYear = CInt(DateAndTime.Year(CDate(strStartDate)))
-         intMonth = CInt(DateAndTime.Month(CDate(strStartDate)))
-         intDay = CInt(DateAndTime.Day(CDate(strStartDate)))
-         Me.Set_Date(1, intDay, intMonth, intYear)
-         intYear = CInt(DateAndTime.Year(CDate(strEndDate)))
-         intMonth = CInt(DateAndTime.Month(CDate(strEndDate)))
-         intDay = CInt(DateAndTime.Day(CDate(strEndDate)))
-         Me.Set_Date(2, intDay, intMonth, intYear)
+         If IsDate(strStartDate) Then
+            intYear = CInt(DateAndTime.Year(CDate(strStartDate)))
+            intMonth = CInt(DateAndTime.Month(CDate(strStartDate)))
+            intDay = CInt(DateAndTime.Day(CDate(strStartDate)))
+            Me.Set_Date(1, intDay, intMonth, intYear)
+         End If
+         If IsDate(strEndDate) Then
+            intYear = CInt(DateAndTime.Year(CDate(strEndDate)))
+            intMonth = CInt(DateAndTime.Month(CDate(strEndDate)))
+            intDay = CInt(DateAndTime.Day(CDate(strEndDate)))
+            Me.Set_Date(2, intDay, intMonth, intYear)
+         End If
          'print the report to the screen
          strReport = Request.Form("txtReport")
          Me.txtReport.Value = strReport
