@@ -142,6 +142,8 @@ Partial Class reporting_dashboard_generic
          End If
          'print the report to the screen
          strReport = Request.Form("txtReport")
+         ' the definition is read-only but for administrators: no one else runs a posted one
+         If Not oSecurityCheck.IsAdministrator Then strReport = String.Empty
          Me.txtReport.Value = strReport
 
          If Not Custom_Query(intReportID, strFreeText, strStartDate, strEndDate, strParam, strReport) Then
