@@ -342,7 +342,7 @@ Partial Class reporting_dashboard_generic
       strReportXML = Replace(strReportXML, "&lt;", "<")
       strReportXML = Replace(strReportXML, "&quot;", Chr(34))
 
-      strReportXML = Replace(strReportXML, "[FREETEXT1]", strFreeText)
+      strReportXML = Replace(strReportXML, "[FREETEXT1]", System.Security.SecurityElement.Escape(Replace(strFreeText, "'", "''")))
       If IsDate(strStartDate1) Then
          strReportXML = Replace(strReportXML, "[STARTDATE1]", strStartDate1)
       End If
