@@ -81,7 +81,7 @@ Partial Public Class reporting_dashboard
         strReport = Replace(strReport, "</versaScript>", "</script>")
         strReport = Replace(strReport, "versaScript:", "JavaScript:", 1, -1, vbTextCompare)
 
-        strReport = Replace(strReport, "[FREETEXT1]", strFreeText)
+        strReport = Replace(strReport, "[FREETEXT1]", System.Security.SecurityElement.Escape(Replace(strFreeText, "'", "''")))
 
         If IsUserMemberOfQueue(strParam(1)) = True Then
 
