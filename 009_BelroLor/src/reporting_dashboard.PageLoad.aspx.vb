@@ -317,16 +317,20 @@ Partial Public Class reporting_dashboard
             strEndDate1 = Request.Form("endDate")
 
             ' Year, Month and Day convert the posted string with the current culture. An empty or
-            ' unparsable startDate or endDate raises InvalidCastException here.
-            intYear = Year(strStartDate1)
-            intMonth = Month(strStartDate1)
-            intDay = Day(strStartDate1)
-            Set_Date(1, intDay, intMonth, intYear)
+            ' unparsable startDate or endDate does not set its lists.
+            If IsDate(strStartDate1) Then
+                intYear = Year(strStartDate1)
+                intMonth = Month(strStartDate1)
+                intDay = Day(strStartDate1)
+                Set_Date(1, intDay, intMonth, intYear)
+            End If
 
-            intYear = Year(strEndDate1)
-            intMonth = Month(strEndDate1)
-            intDay = Day(strEndDate1)
-            Set_Date(2, intDay, intMonth, intYear)
+            If IsDate(strEndDate1) Then
+                intYear = Year(strEndDate1)
+                intMonth = Month(strEndDate1)
+                intDay = Day(strEndDate1)
+                Set_Date(2, intDay, intMonth, intYear)
+            End If
 
 
             strReport = Request.Form("txtReport")
