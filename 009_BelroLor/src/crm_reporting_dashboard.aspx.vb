@@ -156,17 +156,23 @@ Partial Public Class crm_reporting_dashboard
             strStartDate1 = Request.Form("startDate")
             strEndDate1 = Request.Form("endDate")
 
-            intTheYear = Year(CDate(strStartDate1))
-            intTheMonth = Month(CDate(strStartDate1))
-            intTheDay = Microsoft.VisualBasic.Day(CDate(strStartDate1))
-            Set_Date(1, intTheDay, intTheMonth, intTheYear)
+            If IsDate(strStartDate1) Then
+                intTheYear = Year(CDate(strStartDate1))
+                intTheMonth = Month(CDate(strStartDate1))
+                intTheDay = Microsoft.VisualBasic.Day(CDate(strStartDate1))
+                Set_Date(1, intTheDay, intTheMonth, intTheYear)
+            End If
 
-            intTheYear = Year(CDate(strEndDate1))
-            intTheMonth = Month(CDate(strEndDate1))
-            intTheDay = Microsoft.VisualBasic.Day(CDate(strEndDate1))
-            Set_Date(2, intTheDay, intTheMonth, intTheYear)
+            If IsDate(strEndDate1) Then
+                intTheYear = Year(CDate(strEndDate1))
+                intTheMonth = Month(CDate(strEndDate1))
+                intTheDay = Microsoft.VisualBasic.Day(CDate(strEndDate1))
+                Set_Date(2, intTheDay, intTheMonth, intTheYear)
+            End If
 
             strCustomQuery = Request.Form("txtReport")
+            ' the definition is read-only but for administrators: no one else runs a posted one
+            If objSecurityCheck.IsAdministrator() = False Then strCustomQuery = String.Empty
 
             Dim intCount As Integer
             For intCount = 1 To intMaxParameters
