@@ -654,8 +654,8 @@ Partial Class reporting_dashboard_generic
                   Case 2  ' chart control
                      Dim imgReportChart As New System.Web.UI.DataVisualization.Charting.Chart
                      imgReportChart.ID = "chart_" & intT.ToString
-                     imgReportChart.Height = System.Web.UI.WebControls.Unit.Pixel(intChartHeight)
-                     imgReportChart.Width = System.Web.UI.WebControls.Unit.Pixel(intChartWidth)
+                     If intChartHeight >= 0 Then imgReportChart.Height = System.Web.UI.WebControls.Unit.Pixel(intChartHeight)
+                     If intChartWidth >= 0 Then imgReportChart.Width = System.Web.UI.WebControls.Unit.Pixel(intChartWidth)
 
                      ' set path to store temporary image file
                      imgReportChart.ImageLocation = "~/TempImages/ChartPic_#SEQ(300,3)_" & intT.ToString
