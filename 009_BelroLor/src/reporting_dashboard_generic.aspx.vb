@@ -1137,15 +1137,16 @@ Partial Class reporting_dashboard_generic
    Public Function QueryCheck(ByVal strQuery As String) As Boolean
       Dim strReserved As String = String.Empty
       Dim blnFail As Boolean = False
-      If InStr(strQuery, "DELETE ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "UPDATE ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "INSERT ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "APPEND ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "DROP ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "TRUNCATE ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "EXEC ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "EXECUTE ", CompareMethod.Text) <> 0 Then blnFail = True
-      If InStr(strQuery, "MERGE ", CompareMethod.Text) <> 0 Then blnFail = True
+      strReserved = System.Text.RegularExpressions.Regex.Replace(If(strQuery, ""), "\s", " ")
+      If InStr(strReserved, "DELETE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "UPDATE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "INSERT ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "APPEND ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "DROP ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "TRUNCATE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "EXEC ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "EXECUTE ", CompareMethod.Text) <> 0 Then blnFail = True
+      If InStr(strReserved, "MERGE ", CompareMethod.Text) <> 0 Then blnFail = True
       Return blnFail
    End Function
    Public Function GetQueryParameters(ByVal strParametersQuery As String) As DataSet
