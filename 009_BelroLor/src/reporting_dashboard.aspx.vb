@@ -833,8 +833,8 @@ Partial Public Class reporting_dashboard
                                 'CREATE BASIC CHART CONTROL
                                 Dim objChart As New System.Web.UI.DataVisualization.Charting.Chart
                                 objChart.ID = "chart_" & intQueryCounter.ToString & "_" & intReportCounter.ToString
-                                objChart.Width = intChartWidth - (CInt(GetValue(xmlChartSettings, "Chart", "ImagePadding", 0)) * 4)
-                                objChart.Height = intChartHeight - (CInt(GetValue(xmlChartSettings, "Chart", "ImagePadding", 0)) * 4)
+                                If intChartWidth >= 0 Then objChart.Width = intChartWidth - (CInt(GetValue(xmlChartSettings, "Chart", "ImagePadding", 0)) * 4)
+                                If intChartHeight >= 0 Then objChart.Height = intChartHeight - (CInt(GetValue(xmlChartSettings, "Chart", "ImagePadding", 0)) * 4)
                                 objChart.ImageLocation = "~/Charting/Temp/ChartPic_#SEQ(300,3)"
                                 objChart.ImageStorageMode = ImageStorageMode.UseImageLocation
                                 objChart.ImageType = GetValue(xmlChartSettings, "Chart", "ImageType", 1)
