@@ -43,6 +43,17 @@ Public Class DashboardsTests
         Assert.Contains("Invalid Report", s.PostBack(s.Get("reporting_dashboard_generic.aspx"), fields).Body)
         Assert.Equal(intOpen, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Calls WHERE CallStatusID IN (1, 2, 4, 5, 7)")))
 
+        ' Free text with an apostrophe runs inside the query's quoted literal, an empty start date is left out,
+        ' and a chart without a width or height is drawn at its default size.
+        fields("txtFreeText") = "O'Neil " & strTag
+        fields("startDate") = ""
+        fields("txtReport") = "<Report><Title>Free</Title><Query>SELECT 'Name [FREETEXT1]' AS Kind, 1 AS Num</Query>" &
+            "<ChartData type=""COLUMN"" xcol=""1"" ycol=""2"">TRUE</ChartData></Report>"
+        Dim f = s.PostBack(s.Get("reporting_dashboard_generic.aspx"), fields)
+        Assert.True(f.Status = 200, f.Body)
+        Assert.Matches("Name O'Neil " & strTag & "\s*</td>", f.Body)
+        Assert.Contains("class=""imgReportChart""", f.Body)
+
         ' The report service's contacts list (by library item) names the contacts.
         Dim gContact = Guid.NewGuid
         BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName) VALUES (@p0, @p1, N'Lookup')", gContact, "Ann " & strTag)

@@ -283,6 +283,45 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub RunReport_OneRow_BarCellSubReportAndClientChart()
+        Dim s = SignedIn()
+        Dim strTag = "ONE" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim strReport = "<Report><Title>One row " & strTag & "</Title><Query>SELECT 'Say ""hi"" " & strTag & "' AS Kind, 3 AS Num</Query>" &
+            "<Columns><Column /><Column charttype=""BAR"" threshold1=""0,green"" /></Columns>" &
+            "<SubReport><Query>SELECT 'Sub " & strTag & "' AS Detail WHERE [DATA2] IS NOT NULL</Query><Table>TRUE</Table></SubReport>" &
+            "<ChartData type=""COLUMN"" engine=""3"" xcol=""1"" ycol=""2"">TRUE</ChartData></Report>"
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "One row " & strTag, strReport))
+        Dim r = s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+        Assert.True(r.Status = 200, r.Body)
+        ' The bar cell closes its div, the sub-report binds the row's last column, and the client chart's
+        ' one-row series is closed with its label escaped.
+        Assert.Matches(">3</div>\s*</td>", r.Body)
+        Assert.Contains("Sub " & strTag, r.Body)
+        Dim strInput = Regex.Match(r.Body, "<input[^>]*id=""hdnClientChartData""[^>]*>").Value
+        Dim strChart = Net.WebUtility.HtmlDecode(Regex.Match(strInput, "value=""([^""]*)""").Groups(1).Value)
+        Assert.Contains("""x"":[""Say \""hi\"" " & strTag & """], ""y"":[3]}}", strChart)
+    End Sub
+
+    <Fact>
+    Public Sub ReportDownload_ExcelExport_KeepsAccentedText()
+        Dim s = SignedIn()
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("report_download.aspx")), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        req.Method = "POST"
+        req.ContentType = "application/x-www-form-urlencoded"
+        Dim data = Text.Encoding.UTF8.GetBytes("Extension=xls&FileName=Sales&HtmlContent=" & Uri.EscapeDataString("<table><tr><td>Café Zürich</td></tr></table>"))
+        Using st = req.GetRequestStream()
+            st.Write(data, 0, data.Length)
+        End Using
+        Using resp = CType(req.GetResponse(), Net.HttpWebResponse), ms As New MemoryStream
+            Assert.Equal("application/vnd.ms-excel", resp.ContentType)
+            resp.GetResponseStream().CopyTo(ms)
+            Assert.Contains("<td>Café Zürich</td>", Text.Encoding.UTF8.GetString(ms.ToArray()))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Announcement_ShownToQueueMember_DisplayLogged()
         Dim s = SignedIn()
         Dim strTitle = "Maintenance window " & Guid.NewGuid.ToString("N").Substring(0, 6)
