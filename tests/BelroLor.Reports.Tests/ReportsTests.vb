@@ -304,6 +304,20 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub ReportingDashboard_UserInNoQueue_OffersTheForm()
+        Dim s = SignedIn()
+        ' The administrator, out of every queue for a moment, still gets the report form, with no queue chosen.
+        BelroLorFixture.Scalar("UPDATE tbl_QueueUsers SET QueueID = -QueueID WHERE UserID = @p0 AND QueueID > 0", _intAdminID)
+        Try
+            Dim r = s.Get("reporting_dashboard.aspx")
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Equal("0", Field(r, "hdnQueueID"))
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_QueueUsers SET QueueID = -QueueID WHERE UserID = @p0 AND QueueID < 0", _intAdminID)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReportDownload_ExcelExport_KeepsAccentedText()
         Dim s = SignedIn()
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("report_download.aspx")), Net.HttpWebRequest)
