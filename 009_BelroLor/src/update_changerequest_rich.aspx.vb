@@ -303,6 +303,8 @@ Public Class update_changerequest_rich
                                 If hdnForceChangeRequestDependencies.Value = "" Or hdnForceChangeRequestDependencies.Value = "0" Then
                                     If Check_Dependencies(intTmp) = False Then
                                         intRecCount = 0
+                                    Else
+                                        intRecCount = intForceChangeRequestDependencies
                                     End If
                                     hdnForceChangeRequestDependencies.Value = intRecCount.ToString
                                     Select Case intRecCount
