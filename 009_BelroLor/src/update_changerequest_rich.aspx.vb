@@ -331,7 +331,7 @@ Public Class update_changerequest_rich
                     ' first record is ok so let's assume we can update the rest
                     hdnBulkChangeRequestIDs.Value = Request.QueryString("bulkids")
                     intTmp = strValues(0)
-                    intReturn = oSecurityCheck.CheckCall(intTmp, CType(Session("HD_USER"), UserDetails).UserID)
+                    intReturn = oSecurityCheck.CheckChangeRequest(intTmp, CType(Session("HD_USER"), UserDetails).UserID)
                     If intReturn = 0 Then
                         objValidChangeRequest = False
                     Else
@@ -343,6 +343,8 @@ Public Class update_changerequest_rich
                         End If
                     End If
                 End If
+
+                blnValidChangeRequest = CBool(objValidChangeRequest)
 
                 strTitleBar = "Bulk Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & HttpUtility.HtmlEncode(Request.QueryString("bulkids").ToString) & " ]"
 
