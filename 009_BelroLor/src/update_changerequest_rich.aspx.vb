@@ -843,7 +843,7 @@ Public Class update_changerequest_rich
                 Dim intUpper As Integer = UBound(strValues)
                 intLoop = 0
                 Do While intLoop <= intUpper
-                    hdnBulkChangeRequestIDs.Value = strValues(intLoop)
+                    hdnChangeRequestID.Value = strValues(intLoop)
 
                     If intActionUpdate > 0 Then
                         'copy the hidden attachments guid folder back to the main guid folder
@@ -851,7 +851,7 @@ Public Class update_changerequest_rich
                         Dim oST As New SystemTools With {
                             .ConnectionString = strConnect
                         }
-                        oST.CopyFowardAttachments(intSiteID, CType(hdnChangeRequestID.Value, Integer), 8, updateguid.Value, intActionUpdate)
+                        oST.CopyFowardAttachments(intSiteID, CType(strValues(0), Integer), 8, updateguid.Value, intActionUpdate)
                     End If
 
                     Update_Click(intActionUpdate)
