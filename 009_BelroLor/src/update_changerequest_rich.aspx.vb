@@ -1447,9 +1447,9 @@ Public Class update_changerequest_rich
 
                 intAuditActionID = 244
                 strAction = CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " closed confirmation"
-                intActionCount = oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", strSubject, strHTMLDocument, "", 0, 0, 1, 1, strGeoLocation)
+                Dim intConfirmActionCount As Integer = oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", strSubject, strHTMLDocument, "", 0, 0, 1, 1, strGeoLocation)
                 If intActionID = 3 And intEmailResolveAndClose = 2 Then
-                    oActionDetails.CommitAttachments(strGUID, intActionCount, -1)
+                    oActionDetails.CommitAttachments(strGUID, intConfirmActionCount, -1)
                 End If
             End If
 
