@@ -401,7 +401,7 @@ Public Class update_changerequest_rich
             intChangeRequestStatusID = oChangeRequestDetails.ChangeRequestStatusID
             intChangeRequestClosureTypeID = oChangeRequestDetails.ClosureTypeID
 
-            strTitleBar = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & intTmp.ToString & " ]"
+            If strTitleBar = "" Then strTitleBar = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & intTmp.ToString & " ]"
 
             If Not Check_Dependencies(intTmp) Then
                 intForceChangeRequestDependencies = 0
