@@ -403,6 +403,7 @@ Public Class update_changerequest_rich
 
             If strTitleBar = "" Then strTitleBar = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & intTmp.ToString & " ]"
 
+            If Request.QueryString("bulkids") = "" Then
             If Not Check_Dependencies(intTmp) Then
                 intForceChangeRequestDependencies = 0
             End If
@@ -415,6 +416,7 @@ Public Class update_changerequest_rich
                 Case 2
                     ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " has active dependencies and cannot be closed.\n\n"
             End Select
+            End If
 
             hdnForceCommentsOnClose.Value = intForceCommentsOnClose.ToString
 
