@@ -453,6 +453,7 @@ Public Class update_changerequest_rich
 
             Set_QueueUsers(intQueueID, oChangeRequestDetails.ResUserID)
 
+            If Request.QueryString("bulkids") = "" Then
             Select Case intEmailRequestors
                 Case 1
                     ' email the last person to amend the request
@@ -477,6 +478,7 @@ Public Class update_changerequest_rich
                         End If
                     End If
             End Select
+            End If
             txtRequestors.Enabled = False
 
             strHTMLPopUp = ""
