@@ -382,7 +382,7 @@ Public Class update_changerequest_rich
             End If
 
             If Request.QueryString("nounlock") <> "1" Then
-                If intReturn <> -1 Then
+                If intReturn <> -1 And intReadCheck = False Then
                     ' don't change the lock if the Master or QueueAdmin role has read access
                     Lock_Unlock_ChangeRequest(intTmp, CType(Session("HD_USER"), UserDetails).UserID)
                 Else
