@@ -579,13 +579,13 @@ Public Class update_changerequest_rich
 
                         strHTMLPopUp = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                         If objType8Details.MailTo.Trim <> "" Then
-                            strHTMLPopUp = strHTMLPopUp & "<b>From:</b> " & objType8Details.MailFrom & "<br /><b>Sent:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & objType8Details.MailTo & "<br />"
+                            strHTMLPopUp = strHTMLPopUp & "<b>From:</b> " & HttpUtility.HtmlEncode(objType8Details.MailFrom) & "<br /><b>Sent:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & HttpUtility.HtmlEncode(objType8Details.MailTo) & "<br />"
                         Else
-                            If objType8Details.MailFrom.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Requestor:</b> " & objType8Details.MailFrom & "<br />"
+                            If objType8Details.MailFrom.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Requestor:</b> " & HttpUtility.HtmlEncode(objType8Details.MailFrom) & "<br />"
                             strHTMLPopUp = strHTMLPopUp & "<b>Date:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
                         End If
-                        If objType8Details.MailCc.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Cc:</b> " & objType8Details.MailCc & "<br />"
-                        strHTMLPopUp = strHTMLPopUp & "<b>Subject:</b> " & objType8Details.Subject & "<br /><br /></font></p>" & objType8Details.Message
+                        If objType8Details.MailCc.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Cc:</b> " & HttpUtility.HtmlEncode(objType8Details.MailCc) & "<br />"
+                        strHTMLPopUp = strHTMLPopUp & "<b>Subject:</b> " & HttpUtility.HtmlEncode(objType8Details.Subject) & "<br /><br /></font></p>" & objType8Details.Message
 
                     End If
                 End If
@@ -696,12 +696,12 @@ Public Class update_changerequest_rich
 
                             strHTMLPopUp = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                             If objType8Details.MailTo.Trim <> "" Then
-                                strHTMLPopUp = strHTMLPopUp & "<b>From:</b> " & objType8Details.MailFrom & "<br /><b>Sent:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & objType8Details.MailTo & "<br />"
+                                strHTMLPopUp = strHTMLPopUp & "<b>From:</b> " & HttpUtility.HtmlEncode(objType8Details.MailFrom) & "<br /><b>Sent:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br /><b>To:</b> " & HttpUtility.HtmlEncode(objType8Details.MailTo) & "<br />"
                             Else
-                                strHTMLPopUp = strHTMLPopUp & "<b>Requestor:</b> " & objType8Details.MailFrom & "<br /><b>Date:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
+                                strHTMLPopUp = strHTMLPopUp & "<b>Requestor:</b> " & HttpUtility.HtmlEncode(objType8Details.MailFrom) & "<br /><b>Date:</b> " & objType8Details.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") & "<br />"
                             End If
-                            If objType8Details.MailCc.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Cc:</b> " & objType8Details.MailCc & "<br />"
-                            strHTMLPopUp = strHTMLPopUp & "<b>Subject:</b> " & objType8Details.Subject & "<br /><br /></font></p>" & objType8Details.Message
+                            If objType8Details.MailCc.Trim <> "" Then strHTMLPopUp = strHTMLPopUp & "<b>Cc:</b> " & HttpUtility.HtmlEncode(objType8Details.MailCc) & "<br />"
+                            strHTMLPopUp = strHTMLPopUp & "<b>Subject:</b> " & HttpUtility.HtmlEncode(objType8Details.Subject) & "<br /><br /></font></p>" & objType8Details.Message
 
                         End If
                         objType8Details = Nothing
