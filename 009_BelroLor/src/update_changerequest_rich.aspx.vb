@@ -1402,12 +1402,12 @@ Public Class update_changerequest_rich
             oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", oChangeRequestDetails.ChangeRequest, "", "", 0, 0, 1, 1, strGeoLocation)
             If intChangeRequestStatusID <> 3 Then
                 If IsNumeric(hdnChangeRequestPID.Value) And IsNumeric(hdnNotifyParentChangeRequest.Value) Then
-                    If CInt(hdnChangeRequestPID.Value) > 0 And CInt(hdnNotifyParentChangeRequest.Value) > 0 Then     ' only 1 and 2 are valid at the moment
+                    If oChangeRequestDetails.ChangeRequestPID > 0 And CInt(hdnNotifyParentChangeRequest.Value) > 0 Then     ' only 1 and 2 are valid at the moment
                         ' set the details for the parent request
                         Dim intSendMode As Integer = 0
 
                         strSubject = "Child record has been set to " & strChangeRequestStatus
-                        strHTMLDocument = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " " & hdnChangeRequestPID.Value.ToString & " has been set to " & strChangeRequestStatus
+                        strHTMLDocument = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " " & intChangeRequestID.ToString & " has been set to " & strChangeRequestStatus
                         strChangeRequest = strHTMLDocument
                         strHTMLDocument = "<p><font face=""Verdana"" size=""2"">" & strHTMLDocument & "</font></p>"
                         intAuditActionID = 252
@@ -1418,7 +1418,7 @@ Public Class update_changerequest_rich
                             intSendMode = 0  ' rich text email
                         End If
 
-                        oActionDetails.Update_AuditLog(CInt(hdnChangeRequestPID.Value), 0, intSiteID, intAuditActionID, intSupportUserID, strChangeRequest, "", "", "", "", strSubject, strHTMLDocument, "", 0, 0, 1, intSendMode, strGeoLocation)
+                        oActionDetails.Update_AuditLog(oChangeRequestDetails.ChangeRequestPID, 0, intSiteID, intAuditActionID, intSupportUserID, strChangeRequest, "", "", "", "", strSubject, strHTMLDocument, "", 0, 0, 1, intSendMode, strGeoLocation)
 
                     End If
                 End If
