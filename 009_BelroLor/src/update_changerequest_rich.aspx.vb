@@ -1389,10 +1389,11 @@ Public Class update_changerequest_rich
                 Dim datDueDate As DateTime
                 datDueDate = ReCalcDueDateFromStalledDate(intChangeRequestID, oChangeRequestDetails.DueDate)
                 If datDueDate <> Nothing Then
-                    UpdateChangeRequestDueDate(intChangeRequestID, intSiteID, datDueDate)
+                    If UpdateChangeRequestDueDate(intChangeRequestID, intSiteID, datDueDate) Then
                     strAction = "Due Date updated from " & oChangeRequestDetails.DueDate.ToString & " to " & datDueDate.ToString
                     intAuditActionID = 209
                     oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", oChangeRequestDetails.ChangeRequest, "", "", 0, 0, 1, 1, strGeoLocation)
+                    End If
                 End If
             End If
 
@@ -1517,7 +1518,7 @@ Public Class update_changerequest_rich
         End If
         objDB = Nothing
 
-        If intReturn = 2 Then
+        If intReturn > 0 Then
             blnReturn = True
         End If
 
