@@ -1256,9 +1256,9 @@ Public Class update_problem_rich
                 End If
                 intActionID = 135
                 strSysLabel = CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " closed confirmation"
-                intActionCount = oActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", strSubject, strUpdateBody, "", 0, 0, 1, 1, strGeoLocation)
+                Dim intConfirmActionCount As Integer = oActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", strSubject, strUpdateBody, "", 0, 0, 1, 1, strGeoLocation)
                 If (intListValue = 3 And intEmailResolveAndClose = 2) Then
-                    oActionDetails.CommitAttachments(strUpdateGuid, intActionCount, -1)
+                    oActionDetails.CommitAttachments(strUpdateGuid, intConfirmActionCount, -1)
                 End If
             End If
             Get_ProblemClosureType(intProblemID, intProblemClosureTypeID, strProblemClosureType)
