@@ -252,6 +252,8 @@ Partial Public Class updaterich
                                     If hdnForceCallDependencies.Value = "" Or hdnForceCallDependencies.Value = "0" Then
                                         If Check_Dependencies(intCallID) = False Then
                                             intForceCallDependencies = 0
+                                        Else
+                                            intForceCallDependencies = oGlobalSettings.ForceCallDependencies
                                         End If
                                         hdnForceCallDependencies.Value = CStr(intForceCallDependencies)
                                         Select Case intForceCallDependencies
