@@ -693,7 +693,7 @@ Partial Public Class updaterich
                                 ' The [SIGNATURE] placeholder is resolved or removed in
                                 ' Update_Click.
                                 strHTML = "<p><font face=""Verdana"" size=""2"">Dear " + oCallDetails.FirstName + ",<br /><br /><br /><br />" + _
-                                          "[SIGNATURE]<br /><br /></font></p>" + objActionDetails.Message
+                                          "[SIGNATURE]<br /><br /></font></p>" + strBody
                                 objActionDetails = Nothing
                             Else
                                 strHTML = ""
