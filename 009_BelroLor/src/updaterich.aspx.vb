@@ -321,7 +321,7 @@ Partial Public Class updaterich
                 ' Unless nounlock=1, the call is locked with the user ID, and Update_Click resets
                 ' it to 0. A CheckCall result of -1 refuses the page in that case.
                 If Request.QueryString("nounlock") <> "1" Then
-                    If intSecurityCheck <> -1 Then
+                    If intSecurityCheck <> -1 And blnDenyItem = False Then
                         Call Lock_Unlock_Call(intCallID, CType(Session("HD_USER"), UserDetails).UserID)
                     Else
                         blnDenyItem = True
