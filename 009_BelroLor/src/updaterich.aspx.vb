@@ -536,17 +536,17 @@ Partial Public Class updaterich
                             ' otherwise it has Requestor/Date lines.
                             strHTML = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                             If objActionDetails.MailTo.Trim <> "" Then
-                                strHTML = strHTML + "<b>From:</b> " + objActionDetails.MailFrom + "<br /><b>Sent:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + objActionDetails.MailTo + "<br />"
+                                strHTML = strHTML + "<b>From:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailFrom) + "<br /><b>Sent:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailTo) + "<br />"
                             Else
                                 If objActionDetails.MailFrom.Trim <> "" Then
-                                    strHTML = strHTML + "<b>Requestor:</b> " + objActionDetails.MailFrom + "<br />"
+                                    strHTML = strHTML + "<b>Requestor:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailFrom) + "<br />"
                                 End If
                                 strHTML = strHTML + "<b>Date:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
                             End If
                             If objActionDetails.MailCc.Trim <> "" Then
-                                strHTML = strHTML + "<b>Cc:</b> " + objActionDetails.MailCc + "<br />"
+                                strHTML = strHTML + "<b>Cc:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailCc) + "<br />"
                             End If
-                            strHTML = strHTML + "<b>Subject:</b> " + objActionDetails.Subject + "<br /><br /></font></p>" + objActionDetails.Message
+                            strHTML = strHTML + "<b>Subject:</b> " + HttpUtility.HtmlEncode(objActionDetails.Subject) + "<br /><br /></font></p>" + objActionDetails.Message
                         End If
                     End If
                     objActionDetails = Nothing
@@ -658,16 +658,16 @@ Partial Public Class updaterich
 
                                     strHTML = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                                     If objActionDetails.MailTo.Trim <> "" Then
-                                        strHTML = strHTML + "<b>From:</b> " + objActionDetails.MailFrom + "<br /><b>Sent:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + objActionDetails.MailTo + "<br />"
+                                        strHTML = strHTML + "<b>From:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailFrom) + "<br /><b>Sent:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailTo) + "<br />"
                                     Else
                                         ' Unlike the action path above, the Requestor line is
                                         ' written even when MailFrom is empty.
-                                        strHTML = strHTML + "<b>Requestor:</b> " + objActionDetails.MailFrom + "<br />" + "<b>Date:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
+                                        strHTML = strHTML + "<b>Requestor:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailFrom) + "<br />" + "<b>Date:</b> " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
                                     End If
                                     If objActionDetails.MailCc.Trim <> "" Then
-                                        strHTML = strHTML + "<b>Cc:</b> " + objActionDetails.MailCc + "<br />"
+                                        strHTML = strHTML + "<b>Cc:</b> " + HttpUtility.HtmlEncode(objActionDetails.MailCc) + "<br />"
                                     End If
-                                    strHTML = strHTML + "<b>Subject:</b> " + objActionDetails.Subject + "<br /><br /></font></p>" + objActionDetails.Message
+                                    strHTML = strHTML + "<b>Subject:</b> " + HttpUtility.HtmlEncode(objActionDetails.Subject) + "<br /><br /></font></p>" + objActionDetails.Message
                                 End If
                                 objActionDetails = Nothing
                             ElseIf intReqMode = 16 Or intReqMode = 19 Then
@@ -687,7 +687,7 @@ Partial Public Class updaterich
                                 objActionDetails.Get_LastCorrespondence(intCallID, 1)
                                 strBody = "<font face=""Verdana"" size=""2"">" + _
                                           "Date / Time: " + objActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "</font><br />" + _
-                                          "<font face=""Verdana"" size=""2"">Subject: " + objActionDetails.Subject + "</font><br />" + _
+                                          "<font face=""Verdana"" size=""2"">Subject: " + HttpUtility.HtmlEncode(objActionDetails.Subject) + "</font><br />" + _
                                           "<font face=""Verdana"" size=""2"">Message:</font><br /><br />" + _
                                           objActionDetails.Message + "<br />"
                                 ' The [SIGNATURE] placeholder is resolved or removed in
