@@ -1580,15 +1580,15 @@ Partial Public Class updaterich
             intActionID = 17
             newActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intUserID, strName, "", "", "", "", oCallDetails.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
 
-            ' The parent is written to only on the transition into status 3, and only when both
-            ' hidden values are positive. A NotifyParentCall value of 1 passes notify flag 1; any
+            ' The parent is written to only on the transition into status 3, and only when the call
+            ' has a parent and the notify value is positive. A NotifyParentCall value of 1 passes notify flag 1; any
             ' other positive value logs the entry with flag 0.
             If intCallStatusID <> 3 And intNewCallStatusID = 3 Then
                 If IsNumeric(hdnCallPID.Value) = True And IsNumeric(hdnNotifyParentCall.Value) = True Then
-                    If CInt(hdnCallPID.Value) > 0 And CInt(hdnNotifyParentCall.Value) > 0 Then
+                    If oCallDetails.CallPID > 0 And CInt(hdnNotifyParentCall.Value) > 0 Then
                         Dim intNotifyParentCall As Integer = 0
                         strMailSubject = "Child record has been set to " & strCallStatus
-                        strMailTemp = "The " & CStr(oGlobalSettings.SysLabels("SysLabel1")) & " " & hdnCallPID.Value.ToString & " has been set to " & strCallStatus
+                        strMailTemp = "The " & CStr(oGlobalSettings.SysLabels("SysLabel1")) & " " & intCallID.ToString & " has been set to " & strCallStatus
                         strName = strMailTemp
                         ' The parent entry carries this update's processed body, saved earlier in
                         ' strColor. Its name and subject describe the status change.
@@ -1599,7 +1599,7 @@ Partial Public Class updaterich
                         Else
                             intNotifyParentCall = 0
                         End If
-                        newActionDetails.Update_AuditLog(CInt(hdnCallPID.Value), 0, intSiteID, intActionID, intUserID, strName, "", "", "", "", strMailSubject, strMailTemp, "", 0, 0, 1, intNotifyParentCall, strGeoLocation)
+                        newActionDetails.Update_AuditLog(oCallDetails.CallPID, 0, intSiteID, intActionID, intUserID, strName, "", "", "", "", strMailSubject, strMailTemp, "", 0, 0, 1, intNotifyParentCall, strGeoLocation)
                     End If
                 End If
             End If
