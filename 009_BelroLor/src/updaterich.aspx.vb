@@ -1566,11 +1566,12 @@ Partial Public Class updaterich
             If intCallStatusID = 5 Then
                 Dim datTotalUpdateDueDate As DateTime = ReCalcDueDateFromStalledDate(intCallID, oCallDetails.DueDate)
                 If datTotalUpdateDueDate <> #12:00:00 AM# Then
-                    Call UpdateCallDueDate(intCallID, intSiteID, datTotalUpdateDueDate)
+                    If UpdateCallDueDate(intCallID, intSiteID, datTotalUpdateDueDate) Then
 
                     strName = "Due Date updated from " & oCallDetails.DueDate.ToString & " to " & datTotalUpdateDueDate.ToString
                     intActionID = 5
                     newActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intUserID, strName, "", "", "", "", oCallDetails.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
+                    End If
 
                 End If
             End If
@@ -1748,9 +1749,9 @@ Partial Public Class updaterich
 
         db = Nothing
 
-        ' True only when exactly two rows changed in total: the call row and one escalation row.
+        ' True when the call row changed (a call may have no escalation row).
         ' Exceptions from either statement are swallowed, and they leave the count short.
-        If intRowsAffected = 2 Then
+        If intRowsAffected > 0 Then
             blnUpdated = True
         End If
 
