@@ -448,17 +448,17 @@ Public Class update_action_rich
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                                     If oActionDetails.MailTo.Trim() <> "" Then
-                                        strMailContent = strMailContent + "<b>From:</b> " & oActionDetails.MailFrom + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + oActionDetails.MailTo + "<br />"
+                                        strMailContent = strMailContent + "<b>From:</b> " & HttpUtility.HtmlEncode(oActionDetails.MailFrom) + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailTo) + "<br />"
                                     Else
                                         If oActionDetails.MailFrom.Trim() <> "" Then
-                                            strMailContent = strMailContent + "<b>Requestor:</b> " + oActionDetails.MailFrom + "<br />"
+                                            strMailContent = strMailContent + "<b>Requestor:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailFrom) + "<br />"
                                         End If
                                         strMailContent = strMailContent + "<b>Date:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
                                     End If
                                     If oActionDetails.MailCc.Trim() <> "" Then
-                                        strMailContent = strMailContent + "<b>Cc:</b> " + oActionDetails.MailCc + "<br />"
+                                        strMailContent = strMailContent + "<b>Cc:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailCc) + "<br />"
                                     End If
-                                    strMailContent = strMailContent + "<b>Subject:</b> " + oActionDetails.Subject + "<br /><br /></font></p>"
+                                    strMailContent = strMailContent + "<b>Subject:</b> " + HttpUtility.HtmlEncode(oActionDetails.Subject) + "<br /><br /></font></p>"
                                     strMailContent = strMailContent + oActionDetails.Message
                                 End If
 
@@ -541,17 +541,17 @@ Public Class update_action_rich
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                                     If oActionDetails.MailTo.Trim() <> "" Then
-                                        strMailContent = strMailContent + "<b>From:</b> " & oActionDetails.MailFrom + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + oActionDetails.MailTo + "<br />"
+                                        strMailContent = strMailContent + "<b>From:</b> " & HttpUtility.HtmlEncode(oActionDetails.MailFrom) + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailTo) + "<br />"
                                     Else
                                         If oActionDetails.MailFrom.Trim() <> "" Then
-                                            strMailContent = strMailContent + "<b>Requestor:</b> " + oActionDetails.MailFrom + "<br />"
+                                            strMailContent = strMailContent + "<b>Requestor:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailFrom) + "<br />"
                                         End If
                                         strMailContent = strMailContent + "<b>Date:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
                                     End If
                                     If oActionDetails.MailCc.Trim() <> "" Then
-                                        strMailContent = strMailContent + "<b>Cc:</b> " + oActionDetails.MailCc + "<br />"
+                                        strMailContent = strMailContent + "<b>Cc:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailCc) + "<br />"
                                     End If
-                                    strMailContent = strMailContent + "<b>Subject:</b> " + oActionDetails.Subject + "<br /><br /></font></p>"
+                                    strMailContent = strMailContent + "<b>Subject:</b> " + HttpUtility.HtmlEncode(oActionDetails.Subject) + "<br /><br /></font></p>"
                                     strMailContent = strMailContent + oActionDetails.Message
                                 End If
                             End If
@@ -633,17 +633,17 @@ Public Class update_action_rich
 
                                     strMailContent = "<p><font face=""Verdana"" size=""2""><br /><br /><hr />"
                                     If oActionDetails.MailTo.Trim() <> "" Then
-                                        strMailContent = strMailContent + "<b>From:</b> " & oActionDetails.MailFrom + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + oActionDetails.MailTo + "<br />"
+                                        strMailContent = strMailContent + "<b>From:</b> " & HttpUtility.HtmlEncode(oActionDetails.MailFrom) + "<br /><b>Sent:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br /><b>To:</b> " + HttpUtility.HtmlEncode(oActionDetails.MailTo) + "<br />"
                                     Else
                                         If oActionDetails.MailFrom.Trim() <> "" Then
-                                            strMailContent = strMailContent & "<b>Requestor:</b> " & oActionDetails.MailFrom & "<br />"
+                                            strMailContent = strMailContent & "<b>Requestor:</b> " & HttpUtility.HtmlEncode(oActionDetails.MailFrom) & "<br />"
                                         End If
                                         strMailContent = strMailContent + "<b>Date:</b> " + oActionDetails.ActionDate.ToString("dddd, d MMMM yyyy HH:mm:ss") + "<br />"
                                     End If
                                     If oActionDetails.MailCc.Trim() <> "" Then
-                                        strMailContent = strMailContent & "<b>Cc:</b> " & oActionDetails.MailCc & "<br />"
+                                        strMailContent = strMailContent & "<b>Cc:</b> " & HttpUtility.HtmlEncode(oActionDetails.MailCc) & "<br />"
                                     End If
-                                    strMailContent = strMailContent + "<b>Subject:</b> " + oActionDetails.Subject + "<br /><br /></font></p>"
+                                    strMailContent = strMailContent + "<b>Subject:</b> " + HttpUtility.HtmlEncode(oActionDetails.Subject) + "<br /><br /></font></p>"
                                     strMailContent = strMailContent & oActionDetails.Message
                                 End If
                             End If
