@@ -105,6 +105,12 @@ Public Class TasksTests
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 262", oProblemTask.TaskID)))
         Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ProblemAudit WHERE ProblemID = @p0 AND ActionID = 264", intProblemID)))
 
+        ' A task of no record is updated as its form was opened.
+        Dim oOwnTask = NewTask(0, 0, "Clean the printers")
+        sent = Submit(s, s.Get("update_action_rich.aspx?taskid=" & oOwnTask.TaskID), New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"txtHTMLDocument", "Printers cleaned."}})
+        Assert.True(sent.Status = 200, sent.Status & " " & sent.Location)
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ActionAudit WHERE TaskID = @p0 AND ActionID = 84", oOwnTask.TaskID)))
+
         ' Archived: the task is read from its archive volume (this database), with its comments.
         Assert.Contains("The archived copy of record  was not found.", s.Get("viewArchivedTask.aspx?taskid=" & oCallTask.TaskID).Body)
         BelroLorFixture.Scalar("DELETE FROM tbl_ArchiveVolumes WHERE ArchiveID = 77; INSERT INTO tbl_ArchiveVolumes (ArchiveID, ArchiveServer, ArchiveDatabase, ArchiveUID, ArchivePWD) VALUES (77, '127.0.0.1', 'belroLor', 'sa', 'StandIn#1433')")
@@ -152,6 +158,11 @@ Public Class TasksTests
         Assert.Contains("<Subject>Your password</Subject>", upd.Body)
         Assert.Contains("<UpdateTypeID>4</UpdateTypeID>", upd.Body)
         Assert.Equal("howto.txt", CStr(BelroLorFixture.Scalar("SELECT FileName FROM tbl_CallAuditAttach WHERE CallID = @p0 AND UpdateGUID = @p1", intCallID, strGuid)))
+        ' An ampersand of the subject comes as the character, not as the text of its entity.
+        BelroLorFixture.Scalar("INSERT INTO tbl_CallUpdateTemplates (TemplateName, Subject, Body, UpdateTypeID, CallStatusID) VALUES (N'Fan & filter', N'Fan & filter swapped', N'Done.', 1, 2)")
+        upd = s.Send("updatetemplate.asmx/UpdateTemplate", New Dictionary(Of String, String) From {
+            {"intTemplateID", BelroLorFixture.Scalar("SELECT MAX(TemplateID) FROM tbl_CallUpdateTemplates").ToString}, {"intRecordID", "0"}, {"intRecordTypeID", "1"}, {"strUpdateGUID", strGuid}})
+        Assert.Contains("<Subject>Fan &amp; filter swapped</Subject>", upd.Body)
 
         ' Why the due date moved: the child calls' box only for a call with open children.
         Dim ask = s.Get("DueDate_Comments.aspx?callid=" & intCallID)
