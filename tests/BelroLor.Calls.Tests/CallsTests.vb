@@ -169,6 +169,10 @@ Partial Public Class CallsTests
         ' The status moved to In Progress and the call is unlocked again.
         Assert.Equal(2, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+        ' A call of status 9 is refused by the form and left unlocked.
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 9 WHERE CallID = @p0", intCallID)
+        s.Get("updaterich.aspx?callid=" & intCallID.ToString)
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT CallLocked FROM tbl_Calls WHERE CallID = @p0", intCallID)))
     End Sub
 
     <Fact>
