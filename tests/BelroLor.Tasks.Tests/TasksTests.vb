@@ -97,6 +97,10 @@ Public Class TasksTests
         Assert.True(details.Status = 200, details.Body)
         Assert.Contains("Toner ordered from the usual supplier.", Net.WebUtility.HtmlDecode(Field(details, "hdnMessage")))
         Assert.Equal(oCallTask.TaskID.ToString, Field(details, "hdnTaskID"))
+        ' A reply to a mail of the task that had no subject is headed "No Subject".
+        Dim oTaskActions As New TaskActionDetails With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim intMailCount = oTaskActions.Update_AuditLog(oCallTask.TaskID, intCallID, 1, 0, 86, _intAdminID, "Email Sent", "ann@example.com", "tom.tech@example.com", "", "", "", "Is the toner in?", "", 0, 0, 0, 1)
+        Assert.Equal("RE: No Subject", Field(s.Get("update_action_rich.aspx?taskid=" & oCallTask.TaskID & "&reqactioncount=" & intMailCount & "&reqmode=8"), "txtSubject"))
 
         ' An update to the parent goes into the problem's history too (264).
         form = s.Get("update_action_rich.aspx?taskid=" & oProblemTask.TaskID)
