@@ -95,12 +95,13 @@ Public Class ApprovalReadingPane
             End If
 
             'Populate change request attachments
-            Dim intActionCount As Integer = 0
-            intActionCount = GetActionCount(intChangeRequestID)
-            If intActionCount <> 0 Then
+            ltChangeRequestAttachments.Text = ""
+            For Each intActionCount As Integer In GetActionCounts(intChangeRequestID)
                 'Attachments found, build links
-                ltChangeRequestAttachments.Text = BuildAttachmentLinks(intActionCount)
-            Else
+                Dim strLinks As String = BuildAttachmentLinks(intActionCount)
+                If strLinks <> "No Attachments" Then ltChangeRequestAttachments.Text &= strLinks
+            Next
+            If ltChangeRequestAttachments.Text = "" Then
                 'No attachments found
                 ltChangeRequestAttachments.Text = "No Attachments"
             End If
@@ -353,30 +354,29 @@ Public Class ApprovalReadingPane
         Return strHTML
     End Function
 
-    Public Function GetActionCount(ByVal intChangeRequestID As Integer) As Integer
+    Public Function GetActionCounts(ByVal intChangeRequestID As Integer) As List(Of Integer)
         Dim oDatabase As SqlDatabase
         Dim strSQLQuery As String = String.Empty
         Dim dr As SqlDataReader
-        Dim intActionCount As Integer = 0
+        Dim lstActionCounts As New List(Of Integer)
 
-        intActionCount = 0
         oDatabase = New SqlDatabase(strConnect)
 
         strSQLQuery = "SELECT ActionCount FROM tbl_ChangeRequestAudit WHERE ChangeRequestID = " & intChangeRequestID.ToString & " AND ActionID = 242"
 
         dr = CType(oDatabase.ExecuteReader(CommandType.Text, strSQLQuery), SqlDataReader)
-        If dr.Read Then
+        While dr.Read
             'Determine whether the ActionCount is null
             If Not IsDBNull(dr.Item("ActionCount")) Then
-                intActionCount = CInt(dr.Item("ActionCount"))
+                lstActionCounts.Add(CInt(dr.Item("ActionCount")))
             End If
-        End If
+        End While
         dr.Close()
         dr = Nothing
 
         oDatabase = Nothing
 
-        Return intActionCount
+        Return lstActionCounts
 
     End Function
 
