@@ -100,10 +100,16 @@ Public Class PortalRecordsTests
                              intAction, intCall, Date.Now)
         PortalFixture.Scalar("INSERT INTO tbl_CallAuditAttach (ActionCount, CallID, SeqNum, SiteID, FileName, FileSize, FileObject) VALUES (@p0, @p1, 1, 1, N'error.log', 5, @p2)",
                              intAction, intCall, Text.Encoding.ASCII.GetBytes("ERROR"))
+        ' A second logged action with its own attachment is listed too.
+        PortalFixture.Scalar("INSERT INTO tbl_CallAudit (ActionCount, CallID, ActionID, ActionDate, SiteID, Subject) VALUES (@p0, @p1, 20, @p2, 1, N'Attachment added')",
+                             intAction + 1000000, intCall, Date.Now)
+        PortalFixture.Scalar("INSERT INTO tbl_CallAuditAttach (ActionCount, CallID, SeqNum, SiteID, FileName, FileSize, FileObject) VALUES (@p0, @p1, 1, 1, N'trace.log', 5, @p2)",
+                             intAction + 1000000, intCall, Text.Encoding.ASCII.GetBytes("TRACE"))
         Dim s = LoggedOn()
 
         Dim pane = s.Get("ReadingPane.aspx?callid=" & intCall)
         Assert.Contains("error.log", pane.Body)
+        Assert.Contains("trace.log", pane.Body)
         Dim file = s.Get("getattachment.aspx?siteid=1&recordtypeid=1&actioncount=" & intAction & "&seqnum=1")
         Assert.Equal(200, file.Status)
         Assert.Equal("ERROR", Text.Encoding.ASCII.GetString(file.Bytes))
@@ -212,11 +218,12 @@ Public Class PortalRecordsTests
 
         Dim r = s.PostBack("modules/profile/manage_velverex_profile.aspx", page.Body, New Dictionary(Of String, String) From {
             {"txtSalutation", "Dr"}, {"txtFirstName", "Gustav"}, {"txtLastName", "Client"}, {"txtJobTitle", "Director"},
-            {"txtBStreet1", "5 Mill Lane"}, {"txtBCity", "Hull"}, {"selBStates", "0"}, {"selBCountries", "0"}, {"selHStates", "0"}, {"selHCountries", "0"}})
+            {"txtBStreet1", "5 Mill Lane"}, {"txtBCity", "Hull"}, {"txtBEmail1", "gus@hull.example"}, {"selBStates", "0"}, {"selBCountries", "0"}, {"selHStates", "0"}, {"selHCountries", "0"}})
         Assert.Equal(302, r.Status)
         Assert.Equal("Gustav", CStr(PortalFixture.Scalar("SELECT FirstName FROM tbl_VCRMContact WHERE ContactID = @p0", oContact)))
         Assert.Equal("Director", CStr(PortalFixture.Scalar("SELECT JobTitle FROM tbl_VCRMContactOrganization WHERE ContactID = @p0", oContact)))
         Assert.Equal("5 Mill Lane", CStr(PortalFixture.Scalar("SELECT Address1 FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND AddressNumber = 1", oContact)))
+        Assert.Equal("gus@hull.example", CStr(PortalFixture.Scalar("SELECT EmailAddress1 FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND AddressNumber = 1", oContact)))
     End Sub
 
 End Class
