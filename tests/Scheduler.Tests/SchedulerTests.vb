@@ -40,6 +40,18 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub WeeklySchedule_MovesToTheNextEnabledDayOfTheWeek()
+        ' Monday, Wednesday and Friday on; from Monday 14 December 2026 the next run is the Wednesday.
+        Dim days(7) As Boolean
+        days(vbMonday) = True
+        days(vbWednesday) = True
+        days(vbFriday) = True
+        Dim datNext As Date
+        Call New BelroLorScheduler.Service1().Calculate_Weekly_NextDate(#12/14/2026 09:00#, datNext, 1, days, False)
+        Assert.Equal(#12/16/2026 09:00#, datNext)
+    End Sub
+
+    <Fact>
     Public Sub MonthlySchedule_MovesToItsDayNumber()
         Dim expected As Date
         If tick.Due.Day >= 28 Then
