@@ -107,6 +107,7 @@ Public Class SoldeRaTests
         Dim status As TextBox = Find(Of TextBox)(main, "txtStatus")
 
         check.PerformClick()
+        Assert.Contains("Checking server for updates, please wait...", status.Text)
         Assert.Contains("version: 1.0.1 is available", status.Text)
         Assert.Equal("Apply Update", check.Text)
 
@@ -122,6 +123,20 @@ Public Class SoldeRaTests
         Assert.Contains("Restoring completed.", status.Text)
         Assert.Equal("old page", File.ReadAllText(Path.Combine(appDir, "default.aspx")))
         Assert.Equal("old library", File.ReadAllText(Path.Combine(appDir, "bin", "belroLor.dll")))
+        Assert.Equal("1.0.0", Execute(DatabaseConnection, "SELECT CurrentVersion FROM tbl_CurrentVersion"))
+        main.Close()
+    End Sub
+
+    <Fact>
+    Public Sub FailingScriptLeavesTheVersionAndIsNotReportedComplete()
+        MakePatch("1.0.1")
+        Execute(DatabaseConnection, "CREATE TABLE tbl_PatchTest (PatchVersion nvarchar(20) NULL)")
+        Dim main As Form = OpenAndConnect()
+        Dim check As Button = Find(Of Button)(main, "btnCheckUpdate")
+        check.PerformClick()
+
+        Assert.ThrowsAny(Of Exception)(Sub() check.PerformClick())
+        Assert.DoesNotContain("Installation is complete.", Find(Of TextBox)(main, "txtStatus").Text)
         Assert.Equal("1.0.0", Execute(DatabaseConnection, "SELECT CurrentVersion FROM tbl_CurrentVersion"))
         main.Close()
     End Sub
