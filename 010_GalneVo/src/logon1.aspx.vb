@@ -346,13 +346,13 @@ Public Class Logon1
                     oMsg.Subject = strEmailSubject
                     oMsg.Body = strEmailBody
 
-                    Dim oSMTP As New System.Net.Mail.SmtpClient
-                    oSMTP.Host = strMailServer
-                    oSMTP.Port = intSMTPPort
-                    oSMTP.DeliveryMethod = Net.Mail.SmtpDeliveryMethod.Network
-                    oSMTP.Send(oMsg)
+                    Using oSMTP As New System.Net.Mail.SmtpClient
+                        oSMTP.Host = strMailServer
+                        oSMTP.Port = intSMTPPort
+                        oSMTP.DeliveryMethod = Net.Mail.SmtpDeliveryMethod.Network
+                        oSMTP.Send(oMsg)
+                    End Using
 
-                    oSMTP = Nothing
                     oMsg = Nothing
 
                     lblLabel2.Text = "Password reminder has been sent."
