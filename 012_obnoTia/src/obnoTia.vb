@@ -320,11 +320,11 @@ Partial Public Class obnoTia
 
         If Len(strTempFolder) <> 0 Then
             ' Later code builds paths by direct concatenation, so the folder must end with a
-            ' backslash. The directory is created only when a backslash had to be appended.
+            ' backslash. The directory is created when it does not yet exist.
             If Mid(strTempFolder, Len(strTempFolder), 1) <> "\" Then
                 strTempFolder = strTempFolder & "\"
-                System.IO.Directory.CreateDirectory(strTempFolder)
             End If
+            System.IO.Directory.CreateDirectory(strTempFolder)
         End If
 
         ' With an empty temp folder this is a bare file name, resolved against the process's
