@@ -101,13 +101,13 @@ Partial Public Class dalvaRia
         blnEmailEmbeddedObjects = oGlobalSettings.EmailEmbeddedObjects
         blnCheckEmailXML = oGlobalSettings.CheckEmailXML
         strTempFolder = oGlobalSettings.TempFolder
-        ' A non-zero length counts as True. The folder is only created when a trailing backslash
-        ' had to be added; CreateDirectory does nothing if the folder already exists.
+        ' A non-zero length counts as True. CreateDirectory does nothing if the folder already
+        ' exists.
         If Len(strTempFolder) Then
             If Mid(strTempFolder, Len(strTempFolder), 1) <> "\" Then
                 strTempFolder = strTempFolder & "\"
-                IO.Directory.CreateDirectory(strTempFolder)
             End If
+            IO.Directory.CreateDirectory(strTempFolder)
         End If
         ' With an empty temp folder this becomes a bare file name, relative to the process working
         ' directory.
