@@ -153,8 +153,8 @@ Public Class briteLio
         If Len(Me.strTempFolder) <> 0 Then
             If Mid(Me.strTempFolder, Len(Me.strTempFolder), 1) <> "\" Then
                 Me.strTempFolder += "\"
-                System.IO.Directory.CreateDirectory(Me.strTempFolder)
             End If
+            System.IO.Directory.CreateDirectory(Me.strTempFolder)
         End If
         ' strTempFolder ends in "\" when set, so C:\Temp gives C:\Temp\briteLioLog.txt.
         ' When TempFolder is empty, the bare file name is relative to the working directory.
