@@ -617,6 +617,10 @@ Partial Public Class obnoTia
                 svcctl = Nothing
             Catch expIce1 As Exception
                 objException = expIce1
+                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Service could not be stopped")
+                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & expIce1.Source & " - " & expIce1.Message & vbCrLf & expIce1.StackTrace)
+                blnProcessing = False
+                Timer1.Enabled = True
             End Try
         End Try
 
