@@ -563,7 +563,7 @@ Public Class briteLio
     End Sub
 
     Public Sub Shutdown()
-        ' Errors from enumerating or stopping services are ignored.
+        ' Errors from enumerating or stopping services are logged and the next tick is allowed to run.
         Try
             Dim cntsc As Integer = 0
             Dim scString As System.ServiceProcess.ServiceController()
@@ -580,6 +580,10 @@ Public Class briteLio
 
             scString = Nothing
         Catch ex As Exception
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Service could not be stopped")
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & ex.Source & " - " & ex.Message & vbNewLine & ex.StackTrace)
+            blnProcessing = False
+            Timer1.Enabled = True
         End Try
     End Sub
 
