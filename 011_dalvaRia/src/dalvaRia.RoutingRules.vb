@@ -240,7 +240,8 @@ Partial Public Class dalvaRia
             Next
 
         Catch ex As Exception
-
+            ' The log is not open yet when New calls this, so New writes the error once it is.
+            strConnectionStringError = ex.Source & " - " & ex.Message
         End Try
         objdom = Nothing
     End Function

@@ -174,6 +174,7 @@ Partial Public Class dalvaRia
         Logging.CreateLogFile(strDebugLogFileName)
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> ---- dalvaRia (" & ServiceName & ") Version " & Version & " Starting ----")
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Setting Culture " & strCultureError)
+        If strConnectionStringError <> "" Then Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Error in GetXMLConnectionString: " & strConnectionStringError)
 
     End Sub
 
@@ -365,6 +366,7 @@ Partial Public Class dalvaRia
     Dim strConnectionStringXML As String = String.Empty
     Dim strCulture As String = String.Empty
     Dim strCultureError As String = String.Empty
+    Dim strConnectionStringError As String = String.Empty
     Dim strAppDBDateFormat As String = String.Empty
     Dim strDebugLogFileName As String = String.Empty
     Dim strProxyURL As String = String.Empty
