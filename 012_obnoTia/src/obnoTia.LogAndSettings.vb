@@ -198,6 +198,8 @@ Partial Public Class obnoTia
                 End If
             Next
         Catch ex As Exception
+            ' The log is not open yet when New calls this, so New writes the error once it is.
+            strConnectionStringError = ex.Source & " - " & ex.Message
         End Try
 
         xmlDoc = Nothing

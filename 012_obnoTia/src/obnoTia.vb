@@ -137,6 +137,7 @@ Partial Public Class obnoTia
 
     Private strCulture As String = ""
     Private strCultureError As String = ""
+    Private strConnectionStringError As String = ""
     Private strAppDBDateFormat As String = ""
 
     Private strDebugLogFileName As String = ""
@@ -400,6 +401,7 @@ Partial Public Class obnoTia
 
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> ---- obnoTia Version " & Me.Version & " Starting ----")
         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Setting Culture " & strCultureError)
+        If strConnectionStringError <> "" Then Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Error in GetXMLConnectionString: " & strConnectionStringError)
 
     End Sub
 
