@@ -38,6 +38,7 @@ Public Class briteLio
     Private strRegistryKeyName As String = String.Empty
     Private strCulture As String = String.Empty
     Private strCultureError As String = String.Empty
+    Private strConnectionStringError As String = String.Empty
     Private strAppDBDateFormat As String = String.Empty
     ''' <summary>
     ''' Re-entrancy guard for Timer1_Elapsed, reset at the end of each tick and in OnStop.
@@ -203,6 +204,7 @@ Public Class briteLio
         AlreRen.belroLor.Library.Logging.CreateLogFile(strDebugLogFileName)
         AlreRen.belroLor.Library.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> ---- briteLio Version " & Version & " Starting ----")
         AlreRen.belroLor.Library.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Setting Culture " & strCultureError)
+        If strConnectionStringError <> "" Then AlreRen.belroLor.Library.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Error in GetXMLConnectionString: " & strConnectionStringError)
 
         'Initialise refresh rate ( default to 60 seconds )
         'get refresh rate if it exist - otherwise use 60
@@ -1141,6 +1143,8 @@ Public Class briteLio
             Next
 
         Catch ex As Exception
+            ' The log is not open yet when New calls this, so New writes the error once it is.
+            strConnectionStringError = ex.Source & " - " & ex.Message
         End Try
 
         ' Release the object reference
