@@ -166,10 +166,9 @@ Partial Public Class dalvaRia
                 If i = 0 Then
                 Else
                     'find the longest sequence of numbers starting at the first occurence of strPrefix
-                    m = InStr(i, strSubject, strSuffix, CompareMethod.Text)
-                    ' InStr returns 0 when the suffix is missing, and the search starts at the
-                    ' prefix itself. So m <= i covers both "no suffix" and a suffix found at
-                    ' the prefix position.
+                    m = InStr(i + strPrefix.Length, strSubject, strSuffix, CompareMethod.Text)
+                    ' InStr returns 0 when the suffix is missing, and the search starts just
+                    ' after the prefix, so a suffix text inside the prefix is not matched there.
                     If m <= i Then
                     Else
                         ' Example: "RE:[Ticket#123]x" with prefix "[Ticket#" gives i = 4, m =
@@ -253,7 +252,7 @@ Partial Public Class dalvaRia
                 If i = 0 Then
                 Else
                     'find the longest sequence of numbers starting at the first occurence of strPrefix
-                    m = InStr(i, strSubject, strSuffix, CompareMethod.Text)
+                    m = InStr(i + strPrefix.Length, strSubject, strSuffix, CompareMethod.Text)
                     If m <= i Then
                     Else
                         first = i + strPrefix.Length
@@ -423,7 +422,7 @@ Partial Public Class dalvaRia
                 If i = 0 Then
                 Else
                     'find the longest sequence of numbers starting at the first occurence of strPrefix
-                    last = InStr(i, strSubject, strSuffix, CompareMethod.Text)
+                    last = InStr(i + strPrefix.Length, strSubject, strSuffix, CompareMethod.Text)
                     ' last is 0 when the suffix is missing after the prefix, which this test
                     ' also catches.
                     If last <= i Then
@@ -499,7 +498,7 @@ Partial Public Class dalvaRia
                 If i = 0 Then
                 Else
                     'find the longest sequence of numbers starting at the first occurence of strPrefix
-                    last = InStr(i, strSubject, strSuffix, CompareMethod.Text)
+                    last = InStr(i + strPrefix.Length, strSubject, strSuffix, CompareMethod.Text)
                     If last <= i Then
                     Else
                         first = i + strPrefix.Length
@@ -566,7 +565,7 @@ Partial Public Class dalvaRia
                 If i = 0 Then
                 Else
                     'find the longest sequence of numbers starting at the first occurence of strPrefix
-                    last = InStr(i, strSubject, strSuffix, CompareMethod.Text)
+                    last = InStr(i + strPrefix.Length, strSubject, strSuffix, CompareMethod.Text)
                     If last <= i Then
                     Else
                         first = i + strPrefix.Length
