@@ -154,8 +154,9 @@ Public Class SystemTools
     ''' <summary>
     ''' The due date of a record logged at datStart in queue intQueueID with priority intPriorityID: the
     ''' queue's NumMins for that priority (tbl_QueueDueDates) counted in the queue's working hours on
-    ''' weekdays, or straight through when AbsoluteMins is set (skipping weekends when the queue works only
-    ''' on weekdays), as the services compute it. Given as text in the Region's format (-2 gives
+    ''' weekdays (on every day when the queue does not work only on weekdays), or straight through
+    ''' when AbsoluteMins is set (skipping weekends when the queue works only on weekdays), as the
+    ''' services compute it. Given as text in the Region's format (-2 gives
     ''' "dd/MM/yyyy HH:mm:ss"). Without working hours or a due-date row the due date is datStart.
     ''' </summary>
     Public Function CalcDueDate(ByVal intQueueID As Integer, ByVal intPriorityID As Integer, ByVal datStart As Date, ByVal intRegion As Integer, Optional ByVal intMode As Integer = 0) As String
@@ -208,11 +209,11 @@ Public Class SystemTools
 
         If intNumMins = 0 Then Return datStart
 
-        ' Working minutes: from the call time (or the window start) to the window end on each weekday
+        ' Working minutes: from the call time (or the window start) to the window end on each working day
         Dim datCurrent As Date = datStart
         Dim intMinsLeft As Integer = intNumMins
         Do
-            If datCurrent.DayOfWeek <> DayOfWeek.Saturday And datCurrent.DayOfWeek <> DayOfWeek.Sunday Then
+            If Not blnOnlyWeekdays Or (datCurrent.DayOfWeek <> DayOfWeek.Saturday And datCurrent.DayOfWeek <> DayOfWeek.Sunday) Then
                 Dim intNow As Integer = datCurrent.Hour * 60 + datCurrent.Minute
                 If intNow < intStart Then intNow = intStart
                 If intNow < intEnd Then
