@@ -385,10 +385,11 @@ Partial Public Class dalvaRia
         datStalledDate = New Date
 
         Dim intQueueID As Integer = 0
+        strSQL = String.Empty
         Select Case intRecordTypeID
             Case RecordTypes.ass_call
-                ' Task records have no case here, so for them the query run is whatever strSQL
-                ' last held.
+                ' Task records have no case here, so for them the empty query fails and Nothing
+                ' is returned.
                 strSQL = "SELECT TOP 1 ActionDate FROM tbl_CallAudit WHERE CallID = " & intRecordID.ToString & " AND ActionID = 17 ORDER BY ActionDate DESC"
             Case RecordTypes.ass_problem
                 strSQL = "SELECT TOP 1 ActionDate FROM tbl_ProblemAudit WHERE ProblemID = " & intRecordID.ToString & " AND ActionID = 130 ORDER BY ActionDate DESC"
