@@ -153,23 +153,23 @@ Partial Public Class obnoTia
             Else
                 strSecondaryAddress = ""
             End If
-            '*******************************************************************************
-            ' Retrieve the escalation notes from the Queue
-            '*******************************************************************************
-            Dim oQueue As New QueueDetails
-            oQueue.ConnectionString = strConnect
-            oQueue.QueueID = intQueueID
-            oQueue.GetQueueDetails()
-            strEscalationSubject = oQueue.ESubject
-            strEscalationMessage = oQueue.EMessage
-            oQueue = Nothing
-
-            oEscalationsData.Clear()
-            oEscalationsData = GetQueueEscalations(intQueueID)     ' Grab the list of escalations for the Queue
-            '*******************************************************************************
-            ' Parse through the list of escalations for the Queue looking for active escalations
-            '*******************************************************************************
             Try
+                '*******************************************************************************
+                ' Retrieve the escalation notes from the Queue
+                '*******************************************************************************
+                Dim oQueue As New QueueDetails
+                oQueue.ConnectionString = strConnect
+                oQueue.QueueID = intQueueID
+                oQueue.GetQueueDetails()
+                strEscalationSubject = oQueue.ESubject
+                strEscalationMessage = oQueue.EMessage
+                oQueue = Nothing
+
+                oEscalationsData.Clear()
+                oEscalationsData = GetQueueEscalations(intQueueID)     ' Grab the list of escalations for the Queue
+                '*******************************************************************************
+                ' Parse through the list of escalations for the Queue looking for active escalations
+                '*******************************************************************************
                 For intEscalationCounter = 0 To oEscalationsData.Tables("QueueEscalations").Rows.Count - 1
                     ' A row counts only if it has a level of 1 to 10, a non-null AlertTime and a
                     ' non-blank Recipients. The level range matters because the level picks column
