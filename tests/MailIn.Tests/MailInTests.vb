@@ -158,10 +158,24 @@ Public Class MailInTests
     End Sub
 
     <Fact>
+    Public Sub ReplyToATask_WithAnActionUpdate_SetsTheTasksProgressAndNotes()
+        Dim intTaskID = 81011
+        MailInHost.Run("INSERT INTO tbl_Actions (TaskID, SiteID, RecordID, RecordTypeID, ActionStatusID) VALUES (@id, 1, 80001, 1, 1)", New SqlParameter("@id", intTaskID))
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, "RE: Task [TASK:" & intTaskID & "]",
+                                                 "{ActionUpdate}{PercentComplete}50{/PercentComplete}{Notes}Cable & plug replaced {2 of 3}{/Notes}{/ActionUpdate}"))
+
+        TickLicensed()
+
+        Dim rTask = MailInHost.Rows("SELECT PercentComplete, Notes FROM tbl_Actions WHERE TaskID = @id", New SqlParameter("@id", intTaskID)).Rows(0)
+        Assert.Equal(50, CInt(rTask("PercentComplete")))
+        Assert.Contains("Cable & plug replaced {2 of 3}", CStr(rTask("Notes")))
+    End Sub
+
+    <Fact>
     Public Sub XmlMail_CreatesACallFromItsData()
         Dim strSubject = Unique("Logged from the web form")
         Dim strBody = "Form data follows" & vbCrLf & "{LogCall}{CallData}{SiteID}1{/SiteID}{QueueID}" & MailInHost.BillingQueueID & "{/QueueID}{CallStatusID}1{/CallStatusID}" &
-                      "{PriorityID}3{/PriorityID}{Subject}" & strSubject & "{/Subject}{Description}Printer on fire{/Description}" &
+                      "{PriorityID}3{/PriorityID}{ImpactID}2{/ImpactID}{Subject}" & strSubject & "{/Subject}{Description}Printer on fire{/Description}" &
                       "{Email}form@mailin.example{/Email}{FirstName}Web{/FirstName}{LastName}Form{/LastName}{/CallData}{/LogCall}"
         MailInHost.Deliver(MailInHost.NewMessage("Web Form", "form@mailin.example", MailInHost.SupportAddress, "Web form", strBody))
 
@@ -170,6 +184,7 @@ Public Class MailInTests
         Dim rCall = CallBySubject(strSubject)
         Assert.Equal(MailInHost.BillingQueueID, CInt(rCall("QueueID")))
         Assert.Equal(3, CInt(rCall("PriorityID")))
+        Assert.Equal(2, CInt(rCall("ImpactID")))
         Assert.Equal("Printer on fire", rCall("Description"))
         Assert.Equal("Web", rCall("FirstName"))
         Assert.Equal(1, CallAudit(CInt(rCall("CallID")), 20).Rows.Count)
@@ -277,6 +292,24 @@ Public Class MailInTests
 
         Assert.Equal(0, MailInHost.Rows("SELECT CallID FROM tbl_Calls WHERE Subject = @p", New SqlParameter("@p", strSubject)).Rows.Count)
         Assert.Equal(0, MailInHost.Waiting())
+    End Sub
+
+    <Fact>
+    Public Sub NewMail_InAQueueWorkingEveryDay_IsDueAfterItsWorkingMinutes_WeekendIncluded()
+        ' the support queue works 00:00-23:59 on every day (OnlyWeekdays 0): seven working days are seven days
+        MailInHost.Run("INSERT INTO tbl_QueueDueDates (QueueID, PriorityID, NumMins, AbsoluteMins) VALUES (@q, 2, 7 * 1439, 0)", New SqlParameter("@q", MailInHost.SupportQueueID))
+        Try
+            Dim strSubject = Unique("Due in a week")
+            MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, strSubject, "No rush."))
+
+            TickLicensed()
+
+            Dim rCall = CallBySubject(strSubject)
+            Dim dblDays = (CDate(rCall("DueDate")) - CDate(rCall("DateEntered"))).TotalDays
+            Assert.InRange(dblDays, 6.9, 7.1)
+        Finally
+            MailInHost.Run("DELETE FROM tbl_QueueDueDates WHERE QueueID = @q AND PriorityID = 2", New SqlParameter("@q", MailInHost.SupportQueueID))
+        End Try
     End Sub
 
     <Fact>
