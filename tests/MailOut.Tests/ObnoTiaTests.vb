@@ -169,12 +169,16 @@ Public Class ObnoTiaTests
     <Fact>
     Public Sub ChangeRequest_WhoseApproversAllApproved_IsSetApproved()
         Dim intChangeRequestID = NewChangeRequestForApproval(Unique("Upgrade the switch"), 1, 1)
+        ' three approvals where two are needed
+        Dim intMoreThanEnoughID = NewChangeRequestForApproval(Unique("Upgrade the router"), 1, 1, 1)
+        MailOutHost.Run("UPDATE tbl_ChangeRequests SET MinNumApprovers = '2' WHERE ChangeRequestID = @r", New SqlParameter("@r", intMoreThanEnoughID))
 
         TickLicensed()
 
         Dim r = ChangeRequestRow(intChangeRequestID)
         Assert.Equal(1, CInt(r("ApprovalStatusID")))
         Assert.False(IsDBNull(r("PolicyDecisionCompletedDate")))
+        Assert.Equal(1, CInt(ChangeRequestRow(intMoreThanEnoughID)("ApprovalStatusID")))
     End Sub
 
     <Fact>
