@@ -825,13 +825,14 @@ Partial Public Class obnoTia
 
                             objMailMessage.Subject = strEmailSubject
 
+                            Dim strWatcherNotes As String = strNotes
                             If blnCheckBodyForHTML Then
                                 If Not oUtils1.HTMLCheck((strNotes)) Then
-                                    strNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
+                                    strWatcherNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
                                 End If
                             End If
 
-                            objMailMessage.BodyParts.Add(strNotes, BodyPartFormat.HTML)
+                            objMailMessage.BodyParts.Add(strWatcherNotes, BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Queue Group Watcher Message about to be sent to: " & strActiveMailTo)
 
@@ -878,13 +879,14 @@ Partial Public Class obnoTia
 
                             objMailMessage.Subject = strEmailSubject
 
+                            Dim strWatcherNotes As String = strNotes
                             If blnCheckBodyForHTML Then
                                 If Not oUtils1.HTMLCheck((strNotes)) Then
-                                    strNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
+                                    strWatcherNotes = Replace(oUtils1.ConvertToSpecialChars(strNotes), vbCr, "<br>")
                                 End If
                             End If
 
-                            objMailMessage.BodyParts.Add(strNotes, BodyPartFormat.HTML)
+                            objMailMessage.BodyParts.Add(strWatcherNotes, BodyPartFormat.HTML)
 
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Call Watcher Message about to be sent to: " & strActiveMailTo)
 
