@@ -672,13 +672,14 @@ Partial Public Class obnoTia
                             eMail.From.Name = GetEmailFromName("", objQueue.PrimaryDisplayName)
                             eMail.Subject = strMsgSubject
 
+                            Dim strWatcherBody As String = strMsgBody
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strMsgBody) = False Then
-                                    strMsgBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
+                                    strWatcherBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
                                 End If
                             End If
 
-                            eMail.BodyParts.Add(strMsgBody, SMTP.BodyPartFormat.HTML)
+                            eMail.BodyParts.Add(strWatcherBody, SMTP.BodyPartFormat.HTML)
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> New Problem Queue Watcher Message about to be sent to: " & strWatcherEmail)
                             blnSendWatcherReminders = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                             ' A failed watcher mail only adds a line to strNotificationBody.
@@ -744,13 +745,14 @@ Partial Public Class obnoTia
                             eMail.From.Name = GetEmailFromName("", objQueue.PrimaryDisplayName)
                             eMail.Subject = strMsgSubject
 
+                            Dim strWatcherBody As String = strMsgBody
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strMsgBody) = False Then
-                                    strMsgBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
+                                    strWatcherBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
                                 End If
                             End If
 
-                            eMail.BodyParts.Add(strMsgBody, SMTP.BodyPartFormat.HTML)
+                            eMail.BodyParts.Add(strWatcherBody, SMTP.BodyPartFormat.HTML)
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Queue Watcher Message about to be sent to: " & strWatcherEmail)
                             blnSendWatcherReminders = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                             If blnSendWatcherReminders = False Then
@@ -794,13 +796,14 @@ Partial Public Class obnoTia
                             eMail.From.Name = GetEmailFromName("", objQueue.PrimaryDisplayName)
                             eMail.Subject = strMsgSubject
 
+                            Dim strWatcherBody As String = strMsgBody
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strMsgBody) = False Then
-                                    strMsgBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
+                                    strWatcherBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
                                 End If
                             End If
 
-                            eMail.BodyParts.Add(strMsgBody, SMTP.BodyPartFormat.HTML)
+                            eMail.BodyParts.Add(strWatcherBody, SMTP.BodyPartFormat.HTML)
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Queue Group Watcher Message about to be sent to: " & strWatcherEmail)
                             blnSendWatcherReminders = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                             If blnSendWatcherReminders = False Then
@@ -844,13 +847,14 @@ Partial Public Class obnoTia
                             eMail.From.Name = GetEmailFromName("", objQueue.PrimaryDisplayName)
                             eMail.Subject = strMsgSubject
 
+                            Dim strWatcherBody As String = strMsgBody
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strMsgBody) = False Then
-                                    strMsgBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
+                                    strWatcherBody = Replace(oUtils1.ConvertToSpecialChars(strMsgBody), vbCr, "<br>")
                                 End If
                             End If
 
-                            eMail.BodyParts.Add(strMsgBody, SMTP.BodyPartFormat.HTML)
+                            eMail.BodyParts.Add(strWatcherBody, SMTP.BodyPartFormat.HTML)
                             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Problem Watcher Message about to be sent to: " & strWatcherEmail)
                             blnSendWatcherReminders = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                             If blnSendWatcherReminders = False Then
