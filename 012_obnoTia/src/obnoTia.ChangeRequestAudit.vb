@@ -803,16 +803,15 @@ Partial Public Class obnoTia
 
                             objEmailMessageToSend.Subject = strEmailSubject
 
+                            Dim strWatcherMessage As String = strEmailMessage
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strEmailMessage) = False Then
-                                    ' This overwrites strEmailMessage itself, so from the second
-                                    ' watcher on, HTMLCheck sees the already converted text.
                                     ' Watcher mail is never passed through Branding.
-                                    strEmailMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
+                                    strWatcherMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
                                 End If
                             End If 'Check Body For HTML
 
-                            objEmailMessageToSend.BodyParts.Add(strEmailMessage, BodyPartFormat.HTML)
+                            objEmailMessageToSend.BodyParts.Add(strWatcherMessage, BodyPartFormat.HTML)
 
                             Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> New Change Request Queue Watcher Message about to be sent to: " & strWatcher)
 
@@ -883,13 +882,14 @@ Partial Public Class obnoTia
 
                             objEmailMessageToSend.Subject = strEmailSubject
 
+                            Dim strWatcherMessage As String = strEmailMessage
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strEmailMessage) = False Then
-                                    strEmailMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
+                                    strWatcherMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
                                 End If
                             End If 'Check Body For HTML
 
-                            objEmailMessageToSend.BodyParts.Add(strEmailMessage, BodyPartFormat.HTML)
+                            objEmailMessageToSend.BodyParts.Add(strWatcherMessage, BodyPartFormat.HTML)
 
                             Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Queue Watcher Message about to be sent to: " & strWatcher)
 
@@ -942,13 +942,14 @@ Partial Public Class obnoTia
 
                             objEmailMessageToSend.Subject = strEmailSubject
 
+                            Dim strWatcherMessage As String = strEmailMessage
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strEmailMessage) = False Then
-                                    strEmailMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
+                                    strWatcherMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
                                 End If
                             End If 'Check Body For HTML
 
-                            objEmailMessageToSend.BodyParts.Add(strEmailMessage, BodyPartFormat.HTML)
+                            objEmailMessageToSend.BodyParts.Add(strWatcherMessage, BodyPartFormat.HTML)
 
                             Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Queue Group Watcher Message about to be sent to: " & strWatcher)
 
@@ -998,13 +999,14 @@ Partial Public Class obnoTia
 
                             objEmailMessageToSend.Subject = strEmailSubject
 
+                            Dim strWatcherMessage As String = strEmailMessage
                             If blnCheckBodyForHTML = True Then
                                 If oUtils1.HTMLCheck(strEmailMessage) = False Then
-                                    strEmailMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
+                                    strWatcherMessage = Replace(oUtils1.ConvertToSpecialChars(strEmailMessage), vbCr, "<br>")
                                 End If
                             End If 'Check Body For HTML
 
-                            objEmailMessageToSend.BodyParts.Add(strEmailMessage, BodyPartFormat.HTML)
+                            objEmailMessageToSend.BodyParts.Add(strWatcherMessage, BodyPartFormat.HTML)
 
                             Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Change Request Watcher Message about to be sent to: " & strWatcher)
 
