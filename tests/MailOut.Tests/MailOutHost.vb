@@ -16,7 +16,7 @@ Public Class MailOutHost
     Public Const Pop3Port As Integer = 1310
     Public Const ImapPort As Integer = 1343
     ''' <summary>Mailboxes of the local mail host; mail to anyone else is refused (550).</summary>
-    Public Shared ReadOnly Users As String() = {"requestor", "watcher", "queuewatch", "manager", "approver", "customer", "crmcc"}
+    Public Shared ReadOnly Users As String() = {"requestor", "watcher", "queuewatch", "manager", "approver", "customer", "crmcc", "errors"}
     Public Shared ReadOnly TempFolder As String = Path.Combine(Path.GetTempPath(), "mailout-tests") & "/"
 
     ''' <summary>The queue the tests' calls are in; its PrimaryAddress is the From of the mails.</summary>
@@ -53,6 +53,7 @@ Public Class MailOutHost
         SetSetting("SMTPAuthentication", "0")
         SetSetting("SMTPSSLTLS", "0")
         SetSetting("EmailRequestors", "1")
+        SetSetting("ErrorEmail", Address("errors"))
         SetSetting("CallEscalation", "1")
         SetSetting("TaskEscalation", "1")
         SetSetting("CRMMailServer", "127.0.0.1")

@@ -86,6 +86,36 @@ Public Class ObnoTiaTests
     End Sub
 
     <Fact>
+    Public Sub CallAuditRow_OfAWatchedAction_MailsEachQueueWatcherTheTemplateEscapedOnce()
+        Dim strSubject = Unique("Queue watchers told")
+        MailOutHost.Run("DELETE FROM tbl_SystemActions WHERE ActionID = 21; INSERT INTO tbl_SystemActions (ActionID, ActionName, Watchers) VALUES (21, 'Open Confirmation', 1)")
+        MailOutHost.Run("UPDATE tbl_Queues SET QWSubject = @s, QWMessage = 'Fish & chips' WHERE QueueID = @q", New SqlParameter("@s", strSubject), New SqlParameter("@q", MailOutHost.QueueID))
+        For Each strUser In {"watcher", "queuewatch"}
+            MailOutHost.Run("INSERT INTO tbl_QueueWatchers (QueueID, Email) VALUES (@q, @e)", New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@e", MailOutHost.Address(strUser)))
+        Next
+        NewAudit("tbl_CallAudit", "CallID", NewCall(Unique("Watched queue")), 21, "Call logged", "Logged.")
+
+        TickLicensed()
+        MailOutHost.Run("DELETE FROM tbl_QueueWatchers WHERE QueueID = @q", New SqlParameter("@q", MailOutHost.QueueID))
+
+        For Each strUser In {"watcher", "queuewatch"}
+            Assert.Contains("Fish &amp; chips", MailOutHost.Mails(strUser, strSubject).Single().HtmlBody)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub CustomCallAuditRow_WithoutMailTo_GoesToTheErrorAddress_WithTheSubjectMarked()
+        Dim strSubject = Unique("Custom notice")
+        Dim intCount = NewAudit("tbl_CallAudit", "CallID", NewCall(strSubject), -1, strSubject, "Custom text.")
+        MailOutHost.Run("UPDATE tbl_CallAudit SET MailFrom = @f WHERE ActionCount = @n", New SqlParameter("@f", MailOutHost.QueueAddress), New SqlParameter("@n", intCount))
+
+        TickLicensed()
+
+        Assert.Equal(1, MailOutHost.Mails("errors", "No To: Address Specified - " & strSubject).Count)
+        Assert.Equal(0, SendMailFlag("tbl_CallAudit", intCount))
+    End Sub
+
+    <Fact>
     Public Sub WithoutTheEasyMailLicence_NothingIsSent_AndTheFailureIsLogged()
         Dim strSubject = Unique("Unlicensed")
         Dim intCallID = NewCall(strSubject)
@@ -145,6 +175,21 @@ Public Class ObnoTiaTests
         Dim mails = MailOutHost.Mails("requestor", strSubject)
         Assert.Equal(1, mails.Count)
         Assert.Contains("Your change request is open.", mails(0).HtmlBody)
+        Assert.Equal(0, SendMailFlag("tbl_ChangeRequestAudit", intCount))
+    End Sub
+
+    <Fact>
+    Public Sub ChangeRequestEmailedToClient_WithoutMailTo_GoesToTheErrorAddress()
+        Dim strSubject = Unique("Change request sent")
+        Dim intChangeRequestID = NextID("tbl_ChangeRequests", "ChangeRequestID")
+        MailOutHost.Run("INSERT INTO tbl_ChangeRequests (ChangeRequestID, QueueID, ChangeRequestStatusID, ApprovalStatusID, Subject, Email, DateEntered, UserID, GroupID) VALUES (@r, @q, 1, 0, @s, @e, GETDATE(), 0, 1)",
+                        New SqlParameter("@r", intChangeRequestID), New SqlParameter("@q", MailOutHost.QueueID), New SqlParameter("@s", strSubject), New SqlParameter("@e", MailOutHost.Address("requestor")))
+        Dim intCount = NewAudit("tbl_ChangeRequestAudit", "ChangeRequestID", intChangeRequestID, 248, strSubject, "Your change request, as sent.")
+        MailOutHost.Run("UPDATE tbl_ChangeRequestAudit SET MailTo = NULL WHERE ActionCount = @n", New SqlParameter("@n", intCount))
+
+        TickLicensed()
+
+        Assert.Equal(1, MailOutHost.Mails("errors", "No To: Address Specified - " & strSubject).Count)
         Assert.Equal(0, SendMailFlag("tbl_ChangeRequestAudit", intCount))
     End Sub
 
