@@ -54,6 +54,11 @@ Public Class MailOutHost
         SetSetting("SMTPSSLTLS", "0")
         SetSetting("EmailRequestors", "1")
         SetSetting("ErrorEmail", Address("errors"))
+        ' faxes go to <number>@localhost through the same mail host, as the attachment Fax.htm
+        SetSetting("FaxSMTPServer", "127.0.0.1")
+        SetSetting("FaxSMTPPort", SmtpPort.ToString)
+        SetSetting("FaxAddressSuffix", "@localhost")
+        SetSetting("FaxSendAsAttachment", "1")
         SetSetting("CallEscalation", "1")
         SetSetting("TaskEscalation", "1")
         SetSetting("CRMMailServer", "127.0.0.1")

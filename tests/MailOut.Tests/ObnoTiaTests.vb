@@ -104,6 +104,19 @@ Public Class ObnoTiaTests
     End Sub
 
     <Fact>
+    Public Sub CallFaxRow_IsSentAsFaxHtm_AndItsTemporaryFolderRemoved()
+        Dim strSubject = Unique("Fax of the call")
+        Dim intFolders = Directory.GetDirectories(MailOutHost.TempFolder).Length
+        Dim intCount = NewAudit("tbl_CallAudit", "CallID", NewCall(strSubject), 80, strSubject, "Fax text.", strMailTo:="requestor")
+
+        TickLicensed()
+
+        Assert.Equal("Fax.htm", MailOutHost.Mails("requestor", strSubject).Single().Attachments.Single().ContentDisposition.FileName)
+        Assert.Equal(intFolders, Directory.GetDirectories(MailOutHost.TempFolder).Length)
+        Assert.Equal(0, SendMailFlag("tbl_CallAudit", intCount))
+    End Sub
+
+    <Fact>
     Public Sub CustomCallAuditRow_WithoutMailTo_GoesToTheErrorAddress_WithTheSubjectMarked()
         Dim strSubject = Unique("Custom notice")
         Dim intCount = NewAudit("tbl_CallAudit", "CallID", NewCall(strSubject), -1, strSubject, "Custom text.")
