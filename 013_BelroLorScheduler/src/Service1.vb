@@ -2200,11 +2200,10 @@ Public Class Service1
 
                         intDueMins = 0
 
-                        ' Only Monday to Friday (2 to 6, with Sunday as day 1) can contribute
-                        ' minutes on the call day. A call on Saturday or Sunday leaves intDueMins
-                        ' at 0. This working-hours branch skips weekends whatever OnlyWeekdays
-                        ' holds; OnlyWeekdays is read only by the absolute branch.
-                        If iDayofweek >= 2 And iDayofweek <= 6 Then
+                        ' Monday to Friday (2 to 6, with Sunday as day 1) contribute minutes on the
+                        ' call day, and Saturday and Sunday too unless the queue works only on
+                        ' weekdays. Otherwise a call on Saturday or Sunday leaves intDueMins at 0.
+                        If Not blnQueueWeekday Or (iDayofweek >= 2 And iDayofweek <= 6) Then
                             blnWeekdaysOnly = False
 
                             intCallHour = Hour(datCallDate)
@@ -2253,11 +2252,11 @@ Public Class Service1
                         End If
 
                         ' if due mins remaining are more than the available mins left on the current day, increment the day until conditions are met.
-                        If intNumMins > 0 Then
+                        If intNumMins > 0 And intWindowMins > 0 Then
 
                             ' Each weekday after the call day takes one working window off the
-                            ' remainder. Saturday and Sunday only advance iCount. When the
-                            ' remainder drops to zero or below, one window is added back, so
+                            ' remainder. Saturday and Sunday only advance iCount when the queue works
+                            ' only on weekdays. When the remainder drops to zero or below, one window is added back, so
                             ' intNumMins becomes the minutes into that final day. Example: window
                             ' 540-1020, a call on Friday at 16:00 (960), NumMins 120. Friday uses
                             ' 60 minutes, leaving 60. Saturday and Sunday are skipped. Monday
@@ -2275,11 +2274,8 @@ Public Class Service1
                                 If iDayofweek = 8 Then
                                     iDayofweek = 1
                                 End If
-                                If iDayofweek >= 2 And iDayofweek <= 6 Then
+                                If Not blnQueueWeekday Or (iDayofweek >= 2 And iDayofweek <= 6) Then
 
-                                    ' The loop ends only when intWindowMins is positive. With
-                                    ' EndHour:EndMin at or before StartHour:StartMin, the
-                                    ' remainder never reaches zero.
                                     intNumMins = intNumMins - intWindowMins 'set the mins remaining after subtracting the working window minutes
 
                                     If intNumMins <= 0 Then
