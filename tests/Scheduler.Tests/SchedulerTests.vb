@@ -105,6 +105,19 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
+    Public Sub DueDate_InAQueueWorkingEveryDay_CountsItsHoursOnTheWeekend()
+        ' Queue 1 works 08:00-17:00; with OnlyWeekdays off, two working hours from Saturday 16:00 end on Sunday at 09:00.
+        tick.Run("UPDATE tbl_Queues SET OnlyWeekdays = 0 WHERE QueueID = 1")
+        tick.Run("INSERT INTO tbl_QueueDueDates (QueueID, PriorityID, NumMins, AbsoluteMins) VALUES (1, 4, 120, 0)")
+        Try
+            Assert.Equal(#12/20/2026 9:00:00 AM#, New BelroLorScheduler.Service1().Get_DueDate(1, 4, #12/19/2026 4:00:00 PM#))
+        Finally
+            tick.Run("DELETE FROM tbl_QueueDueDates WHERE QueueID = 1 AND PriorityID = 4")
+            tick.Run("UPDATE tbl_Queues SET OnlyWeekdays = 1 WHERE QueueID = 1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Tick_WritesTheHeartbeatAndTheLog()
         Dim objStamp = tick.Scalar("SELECT BelroLorScheduler FROM tbl_ServiceState WHERE RecID = 1")
         Assert.False(IsDBNull(objStamp))
