@@ -460,8 +460,8 @@ Partial Public Class ixvadorContaxImport
             End If
 
             '// Append the row with click handlers for the mapping file.
-            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" & strTemp & "');"
-            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" & strTemp & "');"
+            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" & Replace(strTemp, "'", "\'") & "');"
+            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" & Replace(strTemp, "'", "\'") & "');"
 
         End If
     End Sub
