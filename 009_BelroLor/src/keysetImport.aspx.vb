@@ -458,8 +458,8 @@ Public Class KeysetImport
                 strFilename = CStr(oDataRow.Item("Filename"))
             End If
 
-            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" & strFilename & "');"
-            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" & strFilename & "');"
+            objArgs.Row.Attributes("onclick") = "CmdRecordClick(this, '" & Replace(strFilename, "'", "\'") & "');"
+            objArgs.Row.Attributes("ondblclick") = "CmdRecordDblClick(this, '" & Replace(strFilename, "'", "\'") & "');"
         End If
     End Sub
     Function GetQueueIDByName(ByVal strQueueName As String) As Integer
