@@ -225,6 +225,11 @@ Public Class AssetsTests
             Assert.True(r.Status = 200, strPage & ": " & r.Body)
             Assert.Contains("CmdRecordClick(this, '" & strMap & "a.mp');", Net.WebUtility.HtmlDecode(r.Body))
         Next
+        ' A map whose name holds an apostrophe reaches the row's script with it escaped.
+        Assert.Contains("Mapping file saved!", s.Send("services/mapping_service.asmx/SaveMappingFile", New Dictionary(Of String, String) From {{"Filename", strMap & "'s"}, {"ColumnData", "AssetDisplayID"}}).Body)
+        For Each strPage In {"versaAssetsImport.aspx", "ixvadorContaxImport.aspx", "keysetImport.aspx"}
+            Assert.Contains("CmdRecordClick(this, '" & strMap & "\'s.mp');", Net.WebUtility.HtmlDecode(s.Get(strPage).Body))
+        Next
         Assert.Equal(200, s.Get("versaAssetsViewLog.aspx").Status)
         Assert.Equal(200, s.Get("versaContaxViewLog.aspx").Status)
 
