@@ -23,6 +23,10 @@ Public Class CrmLookupTests
             results = CrmUser.Ok(u.Session.Send("versaContax_Search_Panel1.aspx", New Dictionary(Of String, String) From {
                 {"txtFRM2KeyWords", "nobody" & u.Username}, {"txtFRM2SearchAreas", "2,3"}, {"txtFRM2SearchMode", "1"}, {"txtFRM2SearchUsing", "1"}}))
             Assert.DoesNotContain(u.ContactID.ToString, results.Body)
+            ' All words: the last name with a word it lacks finds no one.
+            results = CrmUser.Ok(u.Session.Send("versaContax_Search_Panel1.aspx", New Dictionary(Of String, String) From {
+                {"txtFRM2KeyWords", u.Username & " nobody"}, {"txtFRM2SearchAreas", "3"}, {"txtFRM2SearchMode", "1"}, {"txtFRM2SearchUsing", "1"}}))
+            Assert.DoesNotContain(u.ContactID.ToString, results.Body)
             ' The chosen contact, with the call form's requester commands.
             Dim details = CrmUser.Ok(u.Session.Get("versaContax_Search_Panel2.aspx?mode=1&rec=0&companyid=" & u.OrganizationID.ToString &
                 "&contactid=" & u.ContactID.ToString & "&companynum=1"))
