@@ -103,6 +103,16 @@ Public Class CrmTests
                 BelroLorFixture.Scalar("UPDATE tbl_VCRMCorrespondence SET IsUnread = 1 WHERE ContactID = @p0", u.ContactID)
                 Assert.Contains("Your order, Cora", CrmUser.Ok(u.Session.Get("view.aspx?mode=1&CorrespondenceID=" & strID)).Body)
                 Assert.False(CBool(BelroLorFixture.Scalar("SELECT IsUnread FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
+                ' A user who is no administrator sets its flag there; once the contact is outside the user's groups the
+                ' page is read-only and keeps it.
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET UserType = 2 WHERE UserID = @p0", u.UserID)
+                Dim view = CrmUser.Ok(u.Session.Get("view.aspx?mode=1&CorrespondenceID=" & strID))
+                CrmUser.Ok(u.Post(view, New Dictionary(Of String, String) From {{"hdnFlagID", "1"}}))
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", u.ContactID)
+                CrmUser.Ok(u.Post(view, New Dictionary(Of String, String) From {{"hdnFlagID", "0"}}))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT Flag FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
+                ' Opened without a correspondence, the page posts back.
+                CrmUser.Ok(u.Post(CrmUser.Ok(u.Session.Get("view.aspx?mode=1")), New Dictionary(Of String, String)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
             End Try
