@@ -73,5 +73,20 @@ Public Class VersaBoardTests
             Assert.True(r.Status = 200, r.Body)
             Assert.Matches("Open " & i & " " & strTag & "\s*</td>\s*<td[^>]*>\s*" & intOpen & "\s*</td>", r.Body)
         Next
+
+        ' The board's settings saved as its settings box sends them: its name is listed as text, its queue linked.
+        Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("api/Report/SaveVersaBoardDetails/" & Uri.EscapeDataString(strToken))), Net.HttpWebRequest)
+        req.CookieContainer = s.Cookies
+        req.Method = "POST"
+        req.ContentType = "application/json"
+        Dim body = Text.Encoding.UTF8.GetBytes("{""versaBoardID"":" & intBoardID & ",""BoardName"":""Q1 <draft> " & strTag & """,""Active"":true,""AllowPublic"":false,""QueueList"":""1""}")
+        Using st = req.GetRequestStream()
+            st.Write(body, 0, body.Length)
+        End Using
+        Using resp = req.GetResponse(), sr As New StreamReader(resp.GetResponseStream())
+            Assert.Contains("""OK""", sr.ReadToEnd())
+        End Using
+        Assert.Contains(">Q1 &lt;draft&gt; " & strTag & "<", s.Get("modules/versaBoard/versaBoard.aspx?versaboardid=" & intBoardID & "&pageid=1").Body)
+        Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_versaBoardQueues WHERE versaBoardID = @p0", intBoardID)))
     End Sub
 End Class
