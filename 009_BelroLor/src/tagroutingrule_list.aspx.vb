@@ -138,7 +138,10 @@ Public Class tagroutingrule_list
             End If
             If Not IsDBNull(objDRV("TagRoutingName")) Then
                 strRuleName = CStr(objDRV("TagRoutingName"))
+                strRuleName = Replace(strRuleName, "\", "\\")
                 strRuleName = Replace(strRuleName, "'", "\'")
+                strRuleName = Replace(strRuleName, vbCr, "\r")
+                strRuleName = Replace(strRuleName, vbLf, "\n")
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intRuleID.ToString & "', '" & strRuleName & "', '" & intOrder.ToString & "');"
