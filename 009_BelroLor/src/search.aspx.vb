@@ -1062,7 +1062,10 @@ Public Class search
         End Select
 
         If blnExact Then
-            aryKeywords = Split(strKeywords, " ")
+            aryKeywords = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If aryKeywords.Length = 0 Then
+                aryKeywords = New String() {""}
+            End If
             intUB = UBound(aryKeywords)
         Else
             intUB = 0
@@ -1230,7 +1233,10 @@ Public Class search
         End Select
 
         If blnExact Then
-            aryKeywords = Split(strKeywords, " ")
+            aryKeywords = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If aryKeywords.Length = 0 Then
+                aryKeywords = New String() {""}
+            End If
             intUB = UBound(aryKeywords)
         Else
             intUB = 0
@@ -1398,7 +1404,10 @@ Public Class search
         End Select
 
         If blnExact Then
-            aryKeywords = Split(strKeywords, " ")
+            aryKeywords = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If aryKeywords.Length = 0 Then
+                aryKeywords = New String() {""}
+            End If
             intUB = UBound(aryKeywords)
         Else
             intUB = 0
@@ -1568,7 +1577,10 @@ Public Class search
         End Select
 
         If blnExact Then
-            aryKeywords = Split(strKeywords, " ")
+            aryKeywords = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If aryKeywords.Length = 0 Then
+                aryKeywords = New String() {""}
+            End If
             intUB = UBound(aryKeywords)
         Else
             intUB = 0
