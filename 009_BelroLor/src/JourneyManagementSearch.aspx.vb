@@ -439,7 +439,10 @@ Partial Public Class JourneyManagementSearch
         End Select
 
         If (bolMode = True) Then
-            arysearch = Split(strKeywords, " ")
+            arysearch = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If arysearch.Length = 0 Then
+                arysearch = New String() {""}
+            End If
             intSearchValueUB = UBound(arysearch)
         Else
             intSearchValueUB = 0
