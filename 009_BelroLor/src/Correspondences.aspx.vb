@@ -309,7 +309,8 @@ Public Class Correspondences
 
 	    '1st Escape any ' in the keyword string.
 	    strKeywords = Replace(Keywords, "'", "''")
-	    KeywordArray = Split(strKeywords, " ")
+	    KeywordArray = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+	    If KeywordArray.Length = 0 Then KeywordArray = New String() {""}
 
 		strSQL = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 4 AND FieldTypeID = 1" & _
 			" ORDER BY SearchWithinID"
