@@ -427,7 +427,8 @@ Namespace Controllers
             Dim intDim As Integer = 0
             Dim strKeyWord As String
             Dim strKeywords As String = Replace(Keywords, "'", "''")
-            Dim str_Split() As String = Split(strKeywords, " ")
+            Dim str_Split() As String = Array.FindAll(Split(strKeywords, " "), Function(strWord As String) strWord <> "")
+            If str_Split.Length = 0 Then str_Split = New String() {""}
             Dim strSearchText As Object = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 4 AND FieldTypeID IN (1,3) ORDER BY SearchWithinID, SearchOrder"
             Dim oSqlDatabase As New SqlDatabase(strConnect)
             Dim FieldsDB As DataSet
