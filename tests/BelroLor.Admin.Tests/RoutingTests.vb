@@ -39,6 +39,19 @@ Public Class RoutingTests
     End Sub
 
     <Fact>
+    Public Sub TagRoutingRules_Swapped_EachTakesTheOthersPlace()
+        For Each intOrder In {9001, 9002}
+            BelroLorFixture.Scalar("INSERT INTO tbl_TagRoutingRules (TagRoutingName, TagRoutingOrder, LastUpdated) VALUES (@p0, @p1, GETDATE())", _strName, intOrder)
+        Next
+        Dim intA = Int("SELECT TagRoutingID FROM tbl_TagRoutingRules WHERE TagRoutingName = @p0 AND TagRoutingOrder = 9001", _strName), intB = Int("SELECT TagRoutingID FROM tbl_TagRoutingRules WHERE TagRoutingName = @p0 AND TagRoutingOrder = 9002", _strName)
+        Dim s = SignedIn()
+        ' Down on rule a: it changes places with b
+        Ok(Submit(s, Open(s, "tagroutingrule_list.aspx?alpha=27"), New Dictionary(Of String, String) From {{"ruleid", intA.ToString}, {"ruleorder", "9001"}, {"swapruleid", intB.ToString}, {"swapruleorder", "9002"}}))
+        Assert.Equal(9002, Int("SELECT TagRoutingOrder FROM tbl_TagRoutingRules WHERE TagRoutingID = @p0", intA))
+        Assert.Equal(9001, Int("SELECT TagRoutingOrder FROM tbl_TagRoutingRules WHERE TagRoutingID = @p0", intB))
+    End Sub
+
+    <Fact>
     Public Sub TagRoutingRule_SavedWithItsCallTagAndATaskTag()
         Dim s = SignedIn()
         Assert.Contains("tagroutingrule_list.aspx", Open(s, "tagroutingrulemain.aspx").Body)
