@@ -112,6 +112,8 @@ Public Class NotificationsTests
         Assert.Contains(_strName & " Ltd", r.Body)
         Assert.DoesNotContain(">Other<", r.Body)
         Assert.Equal("1", Regex.Match(r.Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
+        ' any of the words, typed with two spaces between them
+        Assert.Equal("1", Regex.Match(Ok(Submit(s, r, New Dictionary(Of String, String) From {{"txtKeywords", _strName & "  Ltd"}, {"lstSearchUsing", "1"}, {"lstSearchWithin", "1"}, {"txtUpdate", "0"}})).Body, "id=""lblNumRecords"">(\d+)<").Groups(1).Value)
 
         ' the row's list offers the SLAs in use; its Set gives the row the one chosen
         Assert.Contains("<option value=""" & _strName & " Silver"">", r.Body)
