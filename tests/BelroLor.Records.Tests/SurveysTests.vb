@@ -29,9 +29,12 @@ Partial Public Class RecordsTests
             Dim report = s.Send("survey_service.asmx/GenerateReport", New Dictionary(Of String, String) From {{"FormID", intFormID.ToString}, {"FormName", strName}})
             Assert.True(report.Status = 200, report.Body)
             Assert.Contains("How was it?", report.Body)
+            Assert.Contains("<Title>Q&amp;A", s.Send("survey_service.asmx/GenerateReport", New Dictionary(Of String, String) From {{"FormID", intFormID.ToString}, {"FormName", "Q&A " & strName}}).Body)
             Dim responses = s.Get("survey_responses.aspx?formid=" & intFormID)
             Assert.True(responses.Status = 200, responses.Body)
             Assert.Contains("No responses yet.", responses.Body)
+            ' an empty page number posts back as page 1
+            Assert.True(s.PostBack(responses, New Dictionary(Of String, String) From {{"txtPageNum", ""}}).Status = 200)
         Next
     End Sub
 
