@@ -448,7 +448,7 @@ Public Class frmMain
 
             'Split script on GO command
             Dim myRegex As Regex
-            myRegex = New Regex("^GO", RegexOptions.Multiline)
+            myRegex = New Regex("^GO\b", RegexOptions.Multiline)
             Dim commandTexts As String() = myRegex.Split(Script)
 
             'Set up SQL transaction that will allow a complete rollback in the event of a failure during execution
