@@ -336,15 +336,12 @@ Public Class Call_Actions
     Function Add_ActionTemplate(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer, ByVal intActionTemplateID As Integer) As Integer
 
         Dim intResult As Integer = 0
-        Dim intInstanceID As Integer = 0
-
-        intInstanceID = GetNextTemplateActionInstanceID(intTemplateID, intRecordTypeID, intActionTemplateID)
 
         strSQL = "INSERT INTO tbl_RecordTemplatesActions (" & _
                     "TemplateID, RecordTypeID, ActionTemplateID, InstanceID" & _
-                ") VALUES (" & _
-                    intTemplateID.ToString & ", " & intRecordTypeID.ToString & ", " & intActionTemplateID.ToString & ", " & intInstanceID.ToString & _
-                ")"
+                ") SELECT " & _
+                    intTemplateID.ToString & ", " & intRecordTypeID.ToString & ", " & intActionTemplateID.ToString & ", ISNULL(MAX(InstanceID), 0) + 1" & _
+                " FROM tbl_RecordTemplatesActions WITH (UPDLOCK, HOLDLOCK) WHERE TemplateID = " & intTemplateID.ToString & " AND RecordTypeID = " & intRecordTypeID.ToString & " AND ActionTemplateID = " & intActionTemplateID.ToString
 
         Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
         intResult = db.ExecuteNonQuery(CommandType.Text, strSQL)
