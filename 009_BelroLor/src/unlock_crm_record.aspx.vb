@@ -94,6 +94,9 @@ Public Class unlock_crm_record
         If dsLocked.Tables(0).Rows.Count = 0 Then
             gvLockedRecords.Visible = False
             lblSysMsg.Visible = True
+        Else
+            gvLockedRecords.Visible = True
+            lblSysMsg.Visible = False
         End If
     End Sub
 
