@@ -153,11 +153,11 @@ Partial Class velverex_calls
         intDirection = CInt(txtDir.Value)
       End If
       intPageNum = intPageNum + intDirection
-      If intPageNum < 1 Then
-        intPageNum = 1
-      End If
       If intPageNum > intMaxPages Then
         intPageNum = intMaxPages
+      End If
+      If intPageNum < 1 Then
+        intPageNum = 1
       End If
       'NOW WORK OUT IF WE WANT TO UNLOCK A CALL
       If IsNumeric(txtUnlockCallID.Value) Then
@@ -208,6 +208,8 @@ Partial Class velverex_calls
       ltSysMsg.Text = "<br>&nbsp;<b>No Records To Display</b>"
       dgCalls.Visible = False
     Else
+      ltSysMsg.Text = ""
+      dgCalls.Visible = True
       If blnShowCallTools = False Then
         dgCalls.Columns(0).Visible = False
       End If
