@@ -338,8 +338,8 @@ Partial Class queue_navbar
                     End If
                 End If
 
-                'Escape single quotes.
-                lstUserNames.Item(j) = Replace(lstUserNames.Item(j), "'", "\'")
+                'Encode for the tree's HTML and the script string.
+                lstUserNames.Item(j) = System.Web.HttpUtility.JavaScriptStringEncode(Server.HtmlEncode(lstUserNames.Item(j)))
 
                 strJavaScript = strJavaScript & "cat" & (i + 1).ToString & ".addSubCategory('" & lstUserNames.Item(j) & strTemp & "', '" & lstUsers.Item(j) & "');" & vbCrLf
 
