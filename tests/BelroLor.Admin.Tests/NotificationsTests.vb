@@ -65,6 +65,8 @@ Public Class NotificationsTests
         Assert.Contains("cmdAlpha(", main.Body)
         Dim r = Open(s, Net.WebUtility.HtmlDecode(Regex.Match(main.Body, "<iframe name=""frmList""[^>]*src=""([^""]*)""").Groups(1).Value))
         Assert.Contains("cmdSelect(this, '" & intID.ToString & "', '" & _strName & " Password reset');", Net.WebUtility.HtmlDecode(r.Body))
+        ' a record type the list does not know shows the call templates
+        Assert.Contains(_strName & " Password reset", Open(s, "template-list.aspx?recordtypeid=0&alpha=27").Body)
         Open(s, "template-list.aspx?recordtypeid=1&alpha=27&del=1&templateid=" & intID.ToString)
         Assert.Equal(0, Int("SELECT COUNT(*) FROM tbl_CallTemplates WHERE TemplateID = @p0", intID))
     End Sub
