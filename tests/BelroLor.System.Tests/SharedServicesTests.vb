@@ -19,6 +19,22 @@ Public Class SharedServicesTests
     End Sub
 
     <Fact>
+    Public Sub ChartData_DashboardFileOfOneQueue_Charted()
+        Dim intID = New Random().Next(800000000, 900000000)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, @p0, 1, 2, 'Charted call', GETDATE(), GETDATE())", intID)
+        Try
+            Using u As New PagesUser
+                ' the dashboard's call load for a queue with one open call: one chart entry
+                Dim r = u.Session.Send("tmp_vdiWebAgent.asmx/getSRSData", New Dictionary(Of String, String) From {{"DataFile", "belroLorCallData.xml"}, {"intQueueID", intID.ToString}})
+                Assert.True(r.Status = 200, r.Body)
+                Assert.Matches("<entry>\s*<data label=""Unassigned"" value=""1""\s*/>\s*</entry>", r.Body)
+            End Using
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intID)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Replication_AnotherSitesAuditEntry_Stored()
         Dim strText = "Replicated " & Guid.NewGuid.ToString("N").Substring(0, 8)
         Try
