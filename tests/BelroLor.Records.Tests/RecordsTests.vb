@@ -527,6 +527,25 @@ Partial Public Class RecordsTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub UnlockRecords_AllCrmUnlocked_LaterLockListed()
+        Dim s = SignedIn()
+        ' Unlock all CRM records leaves none to list.
+        Dim r = Submit(s, s.Get("unlock_records.aspx"), New Dictionary(Of String, String) From {{"hdnUnlockAllCRM", "-1"}})
+        Assert.True(r.Status = 200, r.Body)
+        ' A contact locked afterwards is listed on the next postback.
+        Dim gContact = Guid.NewGuid
+        Dim strLast = Unique("Relocked")
+        BelroLorFixture.Scalar("INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, RecordLockedBy) VALUES (@p0, 'Eva', @p1, 999999)", gContact, strLast)
+        Try
+            Dim again = Submit(s, r, New Dictionary(Of String, String))
+            Assert.True(again.Status = 200, again.Body)
+            Assert.Contains("Eva " & strLast, again.Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMContact WHERE ContactID = @p0", gContact)
+        End Try
+    End Sub
+
     <Theory>
     <InlineData(4, "tbl_Problems", "Problem", 102)>
     <InlineData(8, "tbl_ChangeRequests", "ChangeRequest", 208)>
