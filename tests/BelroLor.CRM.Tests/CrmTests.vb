@@ -459,8 +459,11 @@ Public Class CrmTests
                 Dim page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
                 Assert.DoesNotContain("Printer " & u.Username, page.Body)
                 Assert.Contains("No Records To Display", page.Body)
+                Dim emptyLog = CrmUser.Ok(u.Session.Get("velverex_action_log.aspx?contactidguid=" & u.ContactID.ToString))
 
                 BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) VALUES (1, @p0, 1)", u.UserID)
+                ' The list with no records, posted back now, shows the call.
+                Assert.Contains("Printer " & u.Username, CrmUser.Ok(u.Post(page, New Dictionary(Of String, String))).Body)
                 page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
                 Assert.Contains("Printer " & u.Username, page.Body)
                 Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
@@ -473,6 +476,14 @@ Public Class CrmTests
                 Assert.Contains("Reply " & u.Username, log.Body)
                 CrmUser.Ok(u.Post(log, New Dictionary(Of String, String) From {{"hdnCallID", intCallID.ToString}, {"hdnActionCount", intCount.ToString}, {"hdnMarkAs", "10"}}))
                 Assert.True(CBool(BelroLorFixture.Scalar("SELECT SendMail FROM tbl_CallAudit WHERE ActionCount = @p0", intCount)))
+                ' The history seen before with no records, posted back now, shows the e-mail.
+                Assert.Contains("Reply " & u.Username, CrmUser.Ok(u.Post(emptyLog, New Dictionary(Of String, String))).Body)
+
+                ' The call's e-mails marked read; one arriving later stays unread when the list is posted again.
+                Dim marked = CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtMarkAsRead", intCallID.ToString}}))
+                BelroLorFixture.Scalar("UPDATE tbl_CallAudit SET IsUnRead = 1 WHERE ActionCount = @p0", intCount)
+                CrmUser.Ok(u.Post(marked, New Dictionary(Of String, String)))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT IsUnRead FROM tbl_CallAudit WHERE ActionCount = @p0", intCount)))
 
                 ' Maintenance due for the contact next week is listed among the scheduled maintenance.
                 BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = DATEADD(d, 7, GETDATE()) WHERE ContactID = @p0", u.ContactID)
