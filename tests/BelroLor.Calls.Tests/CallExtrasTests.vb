@@ -75,6 +75,10 @@ Partial Public Class CallsTests
             Dim sent = Submit(s, update, New Dictionary(Of String, String) From {{"lstUpdateType", "1"}, {"lstStatus", "2"}, {"txtBody", "Tray two cleared."}})
             Assert.True(sent.Status = 302 AndAlso sent.Location.EndsWith("closelite.htm"), sent.Body)
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND Notes LIKE '%Tray two cleared%'", intCallID)))
+            ' A reply to that update, which has no subject, takes the call's subject.
+            Dim intAction = CInt(BelroLorFixture.Scalar("SELECT ActionCount FROM tbl_CallAudit WHERE CallID = @p0 AND Notes LIKE '%Tray two cleared%'", intCallID))
+            BelroLorFixture.Scalar("UPDATE tbl_CallAudit SET Subject = '' WHERE ActionCount = @p0", intAction)
+            Assert.Equal("RE: " & strSubject, Field(s.Get("updatelite.aspx?callid=" & intCallID.ToString & "&reqactioncount=" & intAction.ToString), "txtSubject"))
 
             sent = Submit(s, s.Get("updatelite.aspx?callid=" & intCallID.ToString), New Dictionary(Of String, String) From {
                 {"lstUpdateType", "3"}, {"lstStatus", "3"}, {"lstClosureType", "1"}, {"lstResolvedBy", _intAdminID.ToString}, {"txtBody", "Fixed."}})
