@@ -140,47 +140,47 @@ Public Class survey_service
         Dim strColumns As String = String.Empty
         Dim intColID As Integer = 0
         Try
-        Do While drData.Read
-            strQuestion = drData("Question")
-            intQuestionID = drData("QuestionID")
-            intResponseTypeID = drData("ResponseTypeID")
-            intColID = intColID + 1
-            strColumns = strColumns & "<column visible=""true"" id=""" & intColID.ToString & """>" & System.Security.SecurityElement.Escape(oUtils.HTMLToPlainText(strQuestion)) & "</column>"
+            Do While drData.Read
+                strQuestion = drData("Question")
+                intQuestionID = drData("QuestionID")
+                intResponseTypeID = drData("ResponseTypeID")
+                intColID = intColID + 1
+                strColumns = strColumns & "<column visible=""true"" id=""" & intColID.ToString & """>" & System.Security.SecurityElement.Escape(oUtils.HTMLToPlainText(strQuestion)) & "</column>"
 
-            Select Case intResponseTypeID
-                Case Is = 4 'CHOICES
-                    strChoices = Strings.Split(Replace(Replace(drData("Choices"), "'", "''"), vbCrLf, "|"), "|")
-                    strChoiceFormat = drData("ChoiceFormat")
-                    If Not IsDBNull(drData("AdditionalField")) Then
-                        blnAdditionalField = drData("AdditionalField")
-                    Else
-                        blnAdditionalField = False
-                    End If
-                    If String.Compare(strChoiceFormat, "CHECKBOX", True) = 0 Then
-                        For intC = 0 To strChoices.Length - 1
-                            strQuery = strQuery & vbCrLf & "'" & strChoices(intC) & "'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(intC + 1) & "], (SELECT CASE WHEN POWER(2," & intC & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(intC + 1) & "], "
-                        Next
-                        If blnAdditionalField Then
-                            strQuery = strQuery & vbCrLf & "'Others'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], (SELECT CASE WHEN POWER(2," & strChoices.Length & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], "
+                Select Case intResponseTypeID
+                    Case Is = 4 'CHOICES
+                        strChoices = Strings.Split(Replace(Replace(drData("Choices"), "'", "''"), vbCrLf, "|"), "|")
+                        strChoiceFormat = drData("ChoiceFormat")
+                        If Not IsDBNull(drData("AdditionalField")) Then
+                            blnAdditionalField = drData("AdditionalField")
+                        Else
+                            blnAdditionalField = False
                         End If
-                    Else 'RADIO BUTTON
-                        strQuery = strQuery & vbCrLf & "(Select CAST(Response As Nvarchar(1000)) FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-                    End If
-                Case Is = 5 'NUMERIC
-                    strQuery = strQuery & vbCrLf & "(Select CAST(CAST(Response As Nvarchar(20)) As Decimal) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-                Case Is = 6 'CURRENCY
-                    strQuery = strQuery & vbCrLf & "(Select CAST(Response As Money) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-                Case Is = 7 'DATE/TIME
-                    strQuery = strQuery & vbCrLf & "(Select CAST(Response As DateTime) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-                Case Is = 8 'CHECK BOX
-                    strQuery = strQuery & vbCrLf & "(Select CAST(CAST(Response As varchar(1)) As Bit) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-                Case Else 'ALL OTHER RESPONSE TYPES
-                    strQuery = strQuery & vbCrLf & "(Select CAST(Response As Nvarchar(4000)) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
-            End Select
-        Loop
+                        If String.Compare(strChoiceFormat, "CHECKBOX", True) = 0 Then
+                            For intC = 0 To strChoices.Length - 1
+                                strQuery = strQuery & vbCrLf & "'" & strChoices(intC) & "'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(intC + 1) & "], (SELECT CASE WHEN POWER(2," & intC & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(intC + 1) & "], "
+                            Next
+                            If blnAdditionalField Then
+                                strQuery = strQuery & vbCrLf & "'Others'  As [" & strChoiceFormat & "_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], (SELECT CASE WHEN POWER(2," & strChoices.Length & ") & ResponseIndex = 0 THEN CAST(0 As Bit) ELSE CAST(1 As Bit) END FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [" & strChoiceFormat & "_Picked_" & intColID.ToString & "_" & CStr(strChoices.Length + 1) & "], "
+                            End If
+                        Else 'RADIO BUTTON
+                            strQuery = strQuery & vbCrLf & "(Select CAST(Response As Nvarchar(1000)) FROM tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                        End If
+                    Case Is = 5 'NUMERIC
+                        strQuery = strQuery & vbCrLf & "(Select CAST(CAST(Response As Nvarchar(20)) As Decimal) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                    Case Is = 6 'CURRENCY
+                        strQuery = strQuery & vbCrLf & "(Select CAST(Response As Money) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                    Case Is = 7 'DATE/TIME
+                        strQuery = strQuery & vbCrLf & "(Select CAST(Response As DateTime) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                    Case Is = 8 'CHECK BOX
+                        strQuery = strQuery & vbCrLf & "(Select CAST(CAST(Response As varchar(1)) As Bit) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                    Case Else 'ALL OTHER RESPONSE TYPES
+                        strQuery = strQuery & vbCrLf & "(Select CAST(Response As Nvarchar(4000)) From tbl_VSCTResponses WHERE FormID = " & FormID & " AND ResponseID = A.ResponseID AND ResponseGUID = A.ResponseGUID AND QuestionID = " & intQuestionID & " And InstanceID = A.InstanceID) As [Response" & intColID.ToString & "], "
+                End Select
+            Loop
         Finally
-        drData.Close()
-        drData = Nothing
+            drData.Close()
+            drData = Nothing
         End Try
 
 

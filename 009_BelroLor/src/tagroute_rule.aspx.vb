@@ -76,157 +76,157 @@ Partial Class manage_tagroute_rule
             oDB.AddInParameter(oCmdRule, "TagRoutingID", SqlDbType.Float, CDbl(hdnRuleID.Value))
             Dim oDataReader As SqlDataReader = oDB.ExecuteReader(oCmdRule)
             Try
-            If oDataReader.Read Then
-                txtName.Value = oDataReader("TagRoutingName")
-                ' A null status or confirmation flag shows as unchecked.
-                If IsDBNull(oDataReader("TagRoutingStatus")) = False Then
-                    cbApplyRule.Checked = oDataReader("TagRoutingStatus")
-                Else
-                    cbApplyRule.Checked = False
-                End If
-                If IsDBNull(oDataReader("OpenConfirmation")) = False Then
-                    cbOpenConfirmation.Checked = oDataReader("OpenConfirmation")
-                Else
-                    cbOpenConfirmation.Checked = False
-                End If
-                If IsDBNull(oDataReader("TagRoutingData")) = False Then
-                    strXML = oDataReader("TagRoutingData")
+                If oDataReader.Read Then
+                    txtName.Value = oDataReader("TagRoutingName")
+                    ' A null status or confirmation flag shows as unchecked.
+                    If IsDBNull(oDataReader("TagRoutingStatus")) = False Then
+                        cbApplyRule.Checked = oDataReader("TagRoutingStatus")
+                    Else
+                        cbApplyRule.Checked = False
+                    End If
+                    If IsDBNull(oDataReader("OpenConfirmation")) = False Then
+                        cbOpenConfirmation.Checked = oDataReader("OpenConfirmation")
+                    Else
+                        cbOpenConfirmation.Checked = False
+                    End If
+                    If IsDBNull(oDataReader("TagRoutingData")) = False Then
+                        strXML = oDataReader("TagRoutingData")
 
-                    Dim oXmlDoc As New System.Xml.XmlDocument
+                        Dim oXmlDoc As New System.Xml.XmlDocument
 
-                    oXmlDoc.LoadXml(strXML)
+                        oXmlDoc.LoadXml(strXML)
 
-                    Dim nodeCallTag As XmlNode = oXmlDoc.GetElementsByTagName("CallTag").Item(0)
-                    Dim nodeCallTagValue As XmlNode
-                    If nodeCallTag Is Nothing = False Then
-                        nodeCallTagValue = nodeCallTag.SelectSingleNode("Tag")
-                        If nodeCallTagValue Is Nothing = False Then
-                            txtCallTag.Value = nodeCallTagValue.InnerText
-                        End If
-                        nodeCallTagValue = nodeCallTag.SelectSingleNode("CallTemplate")
-                        If nodeCallTagValue Is Nothing = False Then
-                            If IsNumeric(nodeCallTagValue.InnerText) Then
-                                intCallTemplateID = nodeCallTagValue.InnerText
-                                ' lstCallTemplate is rebound after this method in Page_Load, so
-                                ' the stored template id is kept in hdnCallTemplateID instead of
-                                ' as a list selection.
-                                hdnCallTemplateID.Value = intCallTemplateID.ToString
+                        Dim nodeCallTag As XmlNode = oXmlDoc.GetElementsByTagName("CallTag").Item(0)
+                        Dim nodeCallTagValue As XmlNode
+                        If nodeCallTag Is Nothing = False Then
+                            nodeCallTagValue = nodeCallTag.SelectSingleNode("Tag")
+                            If nodeCallTagValue Is Nothing = False Then
+                                txtCallTag.Value = nodeCallTagValue.InnerText
+                            End If
+                            nodeCallTagValue = nodeCallTag.SelectSingleNode("CallTemplate")
+                            If nodeCallTagValue Is Nothing = False Then
+                                If IsNumeric(nodeCallTagValue.InnerText) Then
+                                    intCallTemplateID = nodeCallTagValue.InnerText
+                                    ' lstCallTemplate is rebound after this method in Page_Load, so
+                                    ' the stored template id is kept in hdnCallTemplateID instead of
+                                    ' as a list selection.
+                                    hdnCallTemplateID.Value = intCallTemplateID.ToString
+                                End If
                             End If
                         End If
-                    End If
 
-                    Dim dsTaskList As New DataSet
-                    Dim dtTaskList As New DataTable
-                    dtTaskList.TableName = "TaskTags"
-                    dtTaskList.Columns.Add("id", Type.GetType("System.Int32"))
-                    dtTaskList.Columns.Add("TagStart", Type.GetType("System.String"))
-                    dtTaskList.Columns.Add("TagEnd", Type.GetType("System.String"))
-                    dtTaskList.Columns.Add("RepeaterStart", Type.GetType("System.String"))
-                    dtTaskList.Columns.Add("RepeaterEnd", Type.GetType("System.String"))
-                    dtTaskList.Columns.Add("TaskTemplate", Type.GetType("System.Int32"))
-                    dtTaskList.Columns.Add("RelativeTo", Type.GetType("System.Int32"))
-                    dtTaskList.Columns.Add("RelativeTime", Type.GetType("System.Int32"))
-                    dsTaskList.Tables.Clear()
-                    dsTaskList.Tables.Add(dtTaskList)
+                        Dim dsTaskList As New DataSet
+                        Dim dtTaskList As New DataTable
+                        dtTaskList.TableName = "TaskTags"
+                        dtTaskList.Columns.Add("id", Type.GetType("System.Int32"))
+                        dtTaskList.Columns.Add("TagStart", Type.GetType("System.String"))
+                        dtTaskList.Columns.Add("TagEnd", Type.GetType("System.String"))
+                        dtTaskList.Columns.Add("RepeaterStart", Type.GetType("System.String"))
+                        dtTaskList.Columns.Add("RepeaterEnd", Type.GetType("System.String"))
+                        dtTaskList.Columns.Add("TaskTemplate", Type.GetType("System.Int32"))
+                        dtTaskList.Columns.Add("RelativeTo", Type.GetType("System.Int32"))
+                        dtTaskList.Columns.Add("RelativeTime", Type.GetType("System.Int32"))
+                        dsTaskList.Tables.Clear()
+                        dsTaskList.Tables.Add(dtTaskList)
 
-                    Dim TaskTags As XmlNodeList
-                    Dim Tasks As XmlNodeList
-                    TaskTags = oXmlDoc.GetElementsByTagName("TaskTags")
-                    For Each tasktag As XmlNode In TaskTags
-                        Tasks = tasktag.ChildNodes
-                        For Each task As XmlNode In Tasks
-                            Dim strTagStart As String = String.Empty
-                            Dim strTagEnd As String = String.Empty
-                            ' Element names are matched without regard to case, but the attribute
-                            ' names and the child names read below are case-sensitive.
-                            Dim strNodeName As String = task.Name.ToUpper
-                            Select Case strNodeName
-                                Case "TASK"
-                                    Dim intID As Integer = 0
-                                    Dim attribCollection As XmlAttributeCollection = task.Attributes
-                                    For Each objAttrib As XmlAttribute In attribCollection
-                                        If String.Compare(objAttrib.Name, "id") = 0 Then
-                                            If IsNumeric(objAttrib.InnerXml.ToString) Then
-                                                intID = CInt(objAttrib.InnerXml.ToString)
-                                            Else : intID = 0
-                                            End If
-                                        End If
-                                    Next
-
-                                    Dim strTaskTagStart As String = String.Empty
-                                    Dim strTaskTagEnd As String = String.Empty
-                                    Dim strTaskRepeaterStart As String = String.Empty
-                                    Dim strTaskRepeaterEnd As String = String.Empty
-                                    Dim intTaskTemplateID As Integer = 0
-                                    Dim intTaskRelativeTo As Integer = 0
-                                    Dim intTaskRelativeTime As Integer = 0
-
-                                    Dim tempTaskNode As XmlNode
-                                    tempTaskNode = task.SelectSingleNode("TagStart")
-                                    If tempTaskNode Is Nothing = False Then
-                                        strTaskTagStart = tempTaskNode.InnerText
-                                    End If
-                                    tempTaskNode = task.SelectSingleNode("TagEnd")
-                                    If tempTaskNode Is Nothing = False Then
-                                        strTaskTagEnd = tempTaskNode.InnerText
-                                    End If
-                                    tempTaskNode = task.SelectSingleNode("RepeaterStart")
-                                    If tempTaskNode Is Nothing = False Then
-                                        strTaskRepeaterStart = tempTaskNode.InnerText
-                                    End If
-                                    tempTaskNode = task.SelectSingleNode("RepeaterEnd")
-                                    If tempTaskNode Is Nothing = False Then
-                                        strTaskRepeaterEnd = tempTaskNode.InnerText
-                                    End If
-
-                                    tempTaskNode = task.SelectSingleNode("TaskTemplate")
-                                    If tempTaskNode Is Nothing = False Then
-                                        If IsNumeric(tempTaskNode.InnerText) = True Then
-                                            intTaskTemplateID = CInt(tempTaskNode.InnerText)
-                                        End If
-                                    End If
-                                    tempTaskNode = task.SelectSingleNode("TaskDueDate")
-                                    If tempTaskNode Is Nothing = False Then
-                                        attribCollection = tempTaskNode.Attributes
+                        Dim TaskTags As XmlNodeList
+                        Dim Tasks As XmlNodeList
+                        TaskTags = oXmlDoc.GetElementsByTagName("TaskTags")
+                        For Each tasktag As XmlNode In TaskTags
+                            Tasks = tasktag.ChildNodes
+                            For Each task As XmlNode In Tasks
+                                Dim strTagStart As String = String.Empty
+                                Dim strTagEnd As String = String.Empty
+                                ' Element names are matched without regard to case, but the attribute
+                                ' names and the child names read below are case-sensitive.
+                                Dim strNodeName As String = task.Name.ToUpper
+                                Select Case strNodeName
+                                    Case "TASK"
+                                        Dim intID As Integer = 0
+                                        Dim attribCollection As XmlAttributeCollection = task.Attributes
                                         For Each objAttrib As XmlAttribute In attribCollection
-                                            If String.Compare(objAttrib.Name, "relativeto") = 0 Then
+                                            If String.Compare(objAttrib.Name, "id") = 0 Then
                                                 If IsNumeric(objAttrib.InnerXml.ToString) Then
-                                                    intTaskRelativeTo = CInt(objAttrib.InnerXml.ToString)
-                                                Else : intTaskRelativeTo = 0
-                                                End If
-                                            End If
-                                            If String.Compare(objAttrib.Name, "relativetime") = 0 Then
-                                                If IsNumeric(objAttrib.InnerXml.ToString) Then
-                                                    intTaskRelativeTime = CInt(objAttrib.InnerXml.ToString)
-                                                Else : intTaskRelativeTime = 0
+                                                    intID = CInt(objAttrib.InnerXml.ToString)
+                                                Else : intID = 0
                                                 End If
                                             End If
                                         Next
-                                    End If
 
-                                    ' Only complete tasks are listed: a nonzero id, both tags, a
-                                    ' nonzero template and a nonzero relative-to. RelativeTime may
-                                    ' be zero. A task saved with template 0 stays in the XML but
-                                    ' is not shown.
-                                    If intID <> 0 And strTaskTagStart <> "" And strTaskTagEnd <> "" And intTaskTemplateID <> 0 And _
-                                        intTaskRelativeTo <> 0 Then
-                                        Dim drTask As DataRow = dsTaskList.Tables(0).NewRow()
-                                        drTask("id") = intID
-                                        drTask("TagStart") = Trim(strTaskTagStart)
-                                        drTask("TagEnd") = Trim(strTaskTagEnd)
-                                        drTask("RepeaterStart") = Trim(strTaskRepeaterStart)
-                                        drTask("RepeaterEnd") = Trim(strTaskRepeaterEnd)
-                                        drTask("TaskTemplate") = intTaskTemplateID
-                                        drTask("RelativeTo") = intTaskRelativeTo
-                                        drTask("RelativeTime") = intTaskRelativeTime
-                                        dsTaskList.Tables(0).Rows.Add(drTask)
-                                    End If
-                            End Select
+                                        Dim strTaskTagStart As String = String.Empty
+                                        Dim strTaskTagEnd As String = String.Empty
+                                        Dim strTaskRepeaterStart As String = String.Empty
+                                        Dim strTaskRepeaterEnd As String = String.Empty
+                                        Dim intTaskTemplateID As Integer = 0
+                                        Dim intTaskRelativeTo As Integer = 0
+                                        Dim intTaskRelativeTime As Integer = 0
+
+                                        Dim tempTaskNode As XmlNode
+                                        tempTaskNode = task.SelectSingleNode("TagStart")
+                                        If tempTaskNode Is Nothing = False Then
+                                            strTaskTagStart = tempTaskNode.InnerText
+                                        End If
+                                        tempTaskNode = task.SelectSingleNode("TagEnd")
+                                        If tempTaskNode Is Nothing = False Then
+                                            strTaskTagEnd = tempTaskNode.InnerText
+                                        End If
+                                        tempTaskNode = task.SelectSingleNode("RepeaterStart")
+                                        If tempTaskNode Is Nothing = False Then
+                                            strTaskRepeaterStart = tempTaskNode.InnerText
+                                        End If
+                                        tempTaskNode = task.SelectSingleNode("RepeaterEnd")
+                                        If tempTaskNode Is Nothing = False Then
+                                            strTaskRepeaterEnd = tempTaskNode.InnerText
+                                        End If
+
+                                        tempTaskNode = task.SelectSingleNode("TaskTemplate")
+                                        If tempTaskNode Is Nothing = False Then
+                                            If IsNumeric(tempTaskNode.InnerText) = True Then
+                                                intTaskTemplateID = CInt(tempTaskNode.InnerText)
+                                            End If
+                                        End If
+                                        tempTaskNode = task.SelectSingleNode("TaskDueDate")
+                                        If tempTaskNode Is Nothing = False Then
+                                            attribCollection = tempTaskNode.Attributes
+                                            For Each objAttrib As XmlAttribute In attribCollection
+                                                If String.Compare(objAttrib.Name, "relativeto") = 0 Then
+                                                    If IsNumeric(objAttrib.InnerXml.ToString) Then
+                                                        intTaskRelativeTo = CInt(objAttrib.InnerXml.ToString)
+                                                    Else : intTaskRelativeTo = 0
+                                                    End If
+                                                End If
+                                                If String.Compare(objAttrib.Name, "relativetime") = 0 Then
+                                                    If IsNumeric(objAttrib.InnerXml.ToString) Then
+                                                        intTaskRelativeTime = CInt(objAttrib.InnerXml.ToString)
+                                                    Else : intTaskRelativeTime = 0
+                                                    End If
+                                                End If
+                                            Next
+                                        End If
+
+                                        ' Only complete tasks are listed: a nonzero id, both tags, a
+                                        ' nonzero template and a nonzero relative-to. RelativeTime may
+                                        ' be zero. A task saved with template 0 stays in the XML but
+                                        ' is not shown.
+                                        If intID <> 0 And strTaskTagStart <> "" And strTaskTagEnd <> "" And intTaskTemplateID <> 0 And _
+                                            intTaskRelativeTo <> 0 Then
+                                            Dim drTask As DataRow = dsTaskList.Tables(0).NewRow()
+                                            drTask("id") = intID
+                                            drTask("TagStart") = Trim(strTaskTagStart)
+                                            drTask("TagEnd") = Trim(strTaskTagEnd)
+                                            drTask("RepeaterStart") = Trim(strTaskRepeaterStart)
+                                            drTask("RepeaterEnd") = Trim(strTaskRepeaterEnd)
+                                            drTask("TaskTemplate") = intTaskTemplateID
+                                            drTask("RelativeTo") = intTaskRelativeTo
+                                            drTask("RelativeTime") = intTaskRelativeTime
+                                            dsTaskList.Tables(0).Rows.Add(drTask)
+                                        End If
+                                End Select
+                            Next
                         Next
-                    Next
-                    gvTaskList.DataSource = dsTaskList.Tables(0).DefaultView
-                    gvTaskList.DataBind()
-                End If
+                        gvTaskList.DataSource = dsTaskList.Tables(0).DefaultView
+                        gvTaskList.DataBind()
+                    End If
 
             End If
             Finally

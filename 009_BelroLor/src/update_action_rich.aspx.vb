@@ -326,16 +326,16 @@ Public Class update_action_rich
                 End If
 
                 If strObject = "" Then
-                Select Case intRecordTypeID
-                    Case 1
-                        strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel2") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
-                    Case 4
-                        strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel34") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
-                    Case 8
-                        strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel42") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
-                    Case Else
-                        strObject = "Task Update [ Task Number " + intTaskID.ToString + " ]"
-                End Select
+                    Select Case intRecordTypeID
+                        Case 1
+                            strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel2") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
+                        Case 4
+                            strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel34") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
+                        Case 8
+                            strObject = "Task Update [ " + oGlobalSettings.SysLabels("SysLabel42") + " " + intRecordID.ToString + " - Task Number " + intTaskID.ToString + " ]"
+                        Case Else
+                            strObject = "Task Update [ Task Number " + intTaskID.ToString + " ]"
+                    End Select
                 End If
 
                 lblPerformedOn.Text = "Performed On"

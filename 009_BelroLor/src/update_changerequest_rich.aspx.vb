@@ -404,18 +404,18 @@ Public Class update_changerequest_rich
             If strTitleBar = "" Then strTitleBar = "Update [ " & CType(oGlobalSettings.SysLabels("SysLabel42"), String) & " " & intTmp.ToString & " ]"
 
             If Request.QueryString("bulkids") = "" Then
-            If Not Check_Dependencies(intTmp) Then
-                intForceChangeRequestDependencies = 0
-            End If
-            hdnForceChangeRequestDependencies.Value = intForceChangeRequestDependencies.ToString
-            Select Case intForceChangeRequestDependencies
-                Case 0
-                    ltDependenciesMsg.Text = ""
-                Case 1
-                    ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " has active dependencies.\n\nSelect OK to confirm you wish to close the " & CType(oGlobalSettings.SysLabels("SysLabel41"), String)
-                Case 2
-                    ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " has active dependencies and cannot be closed.\n\n"
-            End Select
+                If Not Check_Dependencies(intTmp) Then
+                    intForceChangeRequestDependencies = 0
+                End If
+                hdnForceChangeRequestDependencies.Value = intForceChangeRequestDependencies.ToString
+                Select Case intForceChangeRequestDependencies
+                    Case 0
+                        ltDependenciesMsg.Text = ""
+                    Case 1
+                        ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " has active dependencies.\n\nSelect OK to confirm you wish to close the " & CType(oGlobalSettings.SysLabels("SysLabel41"), String)
+                    Case 2
+                        ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel41"), String) & " has active dependencies and cannot be closed.\n\n"
+                End Select
             End If
 
             hdnForceCommentsOnClose.Value = intForceCommentsOnClose.ToString
@@ -454,30 +454,30 @@ Public Class update_changerequest_rich
             Set_QueueUsers(intQueueID, oChangeRequestDetails.ResUserID)
 
             If Request.QueryString("bulkids") = "" Then
-            Select Case intEmailRequestors
-                Case 1
-                    ' email the last person to amend the request
-                    If oChangeRequestDetails.Email <> "" Then
-                        txtRequestors.Text = oChangeRequestDetails.Email
-                    End If
-                Case 2
-                    ' email the original logger of the request
-                    If oChangeRequestDetails.ReqEmail <> "" Then
-                        txtRequestors.Text = oChangeRequestDetails.ReqEmail
-                    End If
-                Case 3
-                    ' email the last person to amend the request and the original logger of the request
-                    If oChangeRequestDetails.Email <> "" Then
-                        txtRequestors.Text = oChangeRequestDetails.Email
-                    End If
-                    If oChangeRequestDetails.ReqEmail <> "" Then
+                Select Case intEmailRequestors
+                    Case 1
+                        ' email the last person to amend the request
                         If oChangeRequestDetails.Email <> "" Then
-                            txtRequestors.Text = txtRequestors.Text & "; " & oChangeRequestDetails.ReqEmail
-                        Else
+                            txtRequestors.Text = oChangeRequestDetails.Email
+                        End If
+                    Case 2
+                        ' email the original logger of the request
+                        If oChangeRequestDetails.ReqEmail <> "" Then
                             txtRequestors.Text = oChangeRequestDetails.ReqEmail
                         End If
-                    End If
-            End Select
+                    Case 3
+                        ' email the last person to amend the request and the original logger of the request
+                        If oChangeRequestDetails.Email <> "" Then
+                            txtRequestors.Text = oChangeRequestDetails.Email
+                        End If
+                        If oChangeRequestDetails.ReqEmail <> "" Then
+                            If oChangeRequestDetails.Email <> "" Then
+                                txtRequestors.Text = txtRequestors.Text & "; " & oChangeRequestDetails.ReqEmail
+                            Else
+                                txtRequestors.Text = oChangeRequestDetails.ReqEmail
+                            End If
+                        End If
+                End Select
             End If
             txtRequestors.Enabled = False
 
@@ -1390,9 +1390,9 @@ Public Class update_changerequest_rich
                 datDueDate = ReCalcDueDateFromStalledDate(intChangeRequestID, oChangeRequestDetails.DueDate)
                 If datDueDate <> Nothing Then
                     If UpdateChangeRequestDueDate(intChangeRequestID, intSiteID, datDueDate) Then
-                    strAction = "Due Date updated from " & oChangeRequestDetails.DueDate.ToString & " to " & datDueDate.ToString
-                    intAuditActionID = 209
-                    oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", oChangeRequestDetails.ChangeRequest, "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAction = "Due Date updated from " & oChangeRequestDetails.DueDate.ToString & " to " & datDueDate.ToString
+                        intAuditActionID = 209
+                        oActionDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, intAuditActionID, intSupportUserID, strAction, "", "", "", "", oChangeRequestDetails.ChangeRequest, "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                 End If
             End If

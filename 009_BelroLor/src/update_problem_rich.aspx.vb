@@ -309,18 +309,18 @@ Public Class update_problem_rich
 
             ' check dependencies
             If (Request.QueryString("bulkids") = "") Then
-            If (Check_Dependencies(intProblemID) = False) Then
-                intForceProblemDependencies = 0
-            End If
-            hdnForceProblemDependencies.Value = intForceProblemDependencies.ToString()
-            Select Case intForceProblemDependencies
-                Case 0 'no action
-                    ltDependenciesMsg.Text = ""
-                Case 1 'alert
-                    ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " has active dependencies.\n\nSelect OK to confirm you wish to close the " & CType(oGlobalSettings.SysLabels("SysLabel33"), String)
-                Case 2 'alert
-                    ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " has active dependencies and cannot be closed.\n\n"
-            End Select
+                If (Check_Dependencies(intProblemID) = False) Then
+                    intForceProblemDependencies = 0
+                End If
+                hdnForceProblemDependencies.Value = intForceProblemDependencies.ToString()
+                Select Case intForceProblemDependencies
+                    Case 0 'no action
+                        ltDependenciesMsg.Text = ""
+                    Case 1 'alert
+                        ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " has active dependencies.\n\nSelect OK to confirm you wish to close the " & CType(oGlobalSettings.SysLabels("SysLabel33"), String)
+                    Case 2 'alert
+                        ltDependenciesMsg.Text = "The " & CType(oGlobalSettings.SysLabels("SysLabel33"), String) & " has active dependencies and cannot be closed.\n\n"
+                End Select
             End If
 
             hdnForceCommentsOnClose.Value = intForceCommentsOnClose.ToString()
@@ -361,32 +361,32 @@ Public Class update_problem_rich
             Set_QueueUsers(intQueueID, oProblemDetails.ResUserID)
 
             If (Request.QueryString("bulkids") = "") Then
-            Select Case intEmailRequestors
-                Case 1
-                    ' populate requestor's email
-                    If (oProblemDetails.Email <> "") Then
-                        txtRequestors.Text = oProblemDetails.Email
-                    End If
-                Case 2
-                    ' populate requestor's email
-                    If (oProblemDetails.ReqEmail <> "") Then
-                        txtRequestors.Text = oProblemDetails.ReqEmail
-                    End If
-                Case 3
-                    ' populate both requestor and creator's email
-                    ' requestor
-                    If (oProblemDetails.Email <> "") Then
-                        txtRequestors.Text = oProblemDetails.Email
-                    End If
-                    ' creator
-                    If (oProblemDetails.ReqEmail <> "") Then
+                Select Case intEmailRequestors
+                    Case 1
+                        ' populate requestor's email
                         If (oProblemDetails.Email <> "") Then
-                            txtRequestors.Text = txtRequestors.Text & "; " & oProblemDetails.ReqEmail
-                        Else
+                            txtRequestors.Text = oProblemDetails.Email
+                        End If
+                    Case 2
+                        ' populate requestor's email
+                        If (oProblemDetails.ReqEmail <> "") Then
                             txtRequestors.Text = oProblemDetails.ReqEmail
                         End If
-                    End If
-            End Select
+                    Case 3
+                        ' populate both requestor and creator's email
+                        ' requestor
+                        If (oProblemDetails.Email <> "") Then
+                            txtRequestors.Text = oProblemDetails.Email
+                        End If
+                        ' creator
+                        If (oProblemDetails.ReqEmail <> "") Then
+                            If (oProblemDetails.Email <> "") Then
+                                txtRequestors.Text = txtRequestors.Text & "; " & oProblemDetails.ReqEmail
+                            Else
+                                txtRequestors.Text = oProblemDetails.ReqEmail
+                            End If
+                        End If
+                End Select
             End If
             txtRequestors.Enabled = False
 
@@ -1184,9 +1184,9 @@ Public Class update_problem_rich
                 Dim datCallDueDate As Date = ReCalcDueDateFromStalledDate(intProblemID, oProblemDetails.DueDate)
                 If (datCallDueDate = Nothing) = False Then
                     If (UpdateProblemDueDate(intProblemID, intSiteID, datCallDueDate) = True) Then
-                    strSysLabel = "Due Date updated from " & oProblemDetails.DueDate.ToString() & " to " & datCallDueDate.ToString()
-                    intActionID = 103
-                    oActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", oProblemDetails.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
+                        strSysLabel = "Due Date updated from " & oProblemDetails.DueDate.ToString() & " to " & datCallDueDate.ToString()
+                        intActionID = 103
+                        oActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, intActionID, intUserID, strSysLabel, "", "", "", "", oProblemDetails.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                 End If
             End If

@@ -66,69 +66,69 @@ Public Class versaBoardDetails
 		"FROM tbl_versaBoard WHERE versaBoardID = " & versaBoardID.ToString
 		Dim rdr As SqlDataReader = SqlDB.ExecuteReader(CommandType.Text, strSQL)
 		Try
-		If rdr.Read Then
-			GetVersaBoardDetails = True
-			_intBoardID = versaBoardID
-			' Each NULL column falls back to an empty string, 0 or False, so no property is
-			' left holding DBNull.
-			If Not IsDBNull(rdr("BoardName")) Then
-				_strBoardName = rdr("BoardName")
-			Else
-				_strBoardName = ""
-			End If
-			' Dates are kept only as display strings from DateFormatTools, and the raw values
-			' are discarded.
-			If Not IsDBNull(rdr("DateEntered")) Then
-				_strDisplayDateEntered = objFormats.DisplayFormat(rdr("DateEntered"), True)
-			Else
-				_strDisplayDateEntered = ""
-			End If
-			If Not IsDBNull(rdr("LastUpdated")) Then
-				_strDisplayLastUpdated = objFormats.DisplayFormat(rdr("LastUpdated"), True)
-			Else
-				_strDisplayLastUpdated = ""
-			End If
-			If Not IsDBNull(rdr("CreatedBy")) Then
-				_intCreatedBy = rdr("CreatedBy")
-			Else
-				_intCreatedBy = 0
-			End If
-			If Not IsDBNull(rdr("LastUpdatedBy")) Then
-				_intLastUpdatedBy = rdr("LastUpdatedBy")
-			Else
-				_intLastUpdatedBy = 0
-			End If
-			If Not IsDBNull(rdr("CreatedByName")) Then
-				_strCreatedByName = rdr("CreatedByName")
-			Else
-				_strCreatedByName = ""
-			End If
-			If Not IsDBNull(rdr("LastUpdatedByName")) Then
-				_strLastUpdatedByName = rdr("LastUpdatedByName")
-			Else
-				_strLastUpdatedByName = ""
-			End If
-			If Not IsDBNull(rdr("Status")) Then
-				_blnActive = rdr("Status")
-			Else
-				_blnActive = False
-			End If
-			If Not IsDBNull(rdr("AllowPublic")) Then
-				_blnPublic = rdr("AllowPublic")
-			Else
-				_blnPublic = False
-			End If
-			' Drops the trailing comma, so "3, 7," becomes "3, 7". An empty string from the
-			' subquery leaves QueueList as it was.
-			If Not IsDBNull(rdr("QueueList")) Then
-				If CType(rdr("QueueList"), String) <> "" Then
-					_strQueueList = rdr("QueueList")
-					_strQueueList = Left(_strQueueList, Len(_strQueueList) - 1)
+			If rdr.Read Then
+				GetVersaBoardDetails = True
+				_intBoardID = versaBoardID
+				' Each NULL column falls back to an empty string, 0 or False, so no property is
+				' left holding DBNull.
+				If Not IsDBNull(rdr("BoardName")) Then
+					_strBoardName = rdr("BoardName")
+				Else
+					_strBoardName = ""
 				End If
-			Else
-				_strQueueList = ""
+				' Dates are kept only as display strings from DateFormatTools, and the raw values
+				' are discarded.
+				If Not IsDBNull(rdr("DateEntered")) Then
+					_strDisplayDateEntered = objFormats.DisplayFormat(rdr("DateEntered"), True)
+				Else
+					_strDisplayDateEntered = ""
+				End If
+				If Not IsDBNull(rdr("LastUpdated")) Then
+					_strDisplayLastUpdated = objFormats.DisplayFormat(rdr("LastUpdated"), True)
+				Else
+					_strDisplayLastUpdated = ""
+				End If
+				If Not IsDBNull(rdr("CreatedBy")) Then
+					_intCreatedBy = rdr("CreatedBy")
+				Else
+					_intCreatedBy = 0
+				End If
+				If Not IsDBNull(rdr("LastUpdatedBy")) Then
+					_intLastUpdatedBy = rdr("LastUpdatedBy")
+				Else
+					_intLastUpdatedBy = 0
+				End If
+				If Not IsDBNull(rdr("CreatedByName")) Then
+					_strCreatedByName = rdr("CreatedByName")
+				Else
+					_strCreatedByName = ""
+				End If
+				If Not IsDBNull(rdr("LastUpdatedByName")) Then
+					_strLastUpdatedByName = rdr("LastUpdatedByName")
+				Else
+					_strLastUpdatedByName = ""
+				End If
+				If Not IsDBNull(rdr("Status")) Then
+					_blnActive = rdr("Status")
+				Else
+					_blnActive = False
+				End If
+				If Not IsDBNull(rdr("AllowPublic")) Then
+					_blnPublic = rdr("AllowPublic")
+				Else
+					_blnPublic = False
+				End If
+				' Drops the trailing comma, so "3, 7," becomes "3, 7". An empty string from the
+				' subquery leaves QueueList as it was.
+				If Not IsDBNull(rdr("QueueList")) Then
+					If CType(rdr("QueueList"), String) <> "" Then
+						_strQueueList = rdr("QueueList")
+						_strQueueList = Left(_strQueueList, Len(_strQueueList) - 1)
+					End If
+				Else
+					_strQueueList = ""
+				End If
 			End If
-		End If
 		Finally
 			rdr.Close()
 			rdr = Nothing
@@ -161,30 +161,30 @@ Public Class versaBoardDetails
 			' with its own command. Duplicates in the list are not removed here.
 			strSQL = "DELETE FROM tbl_versaBoardQueues WHERE versaBoardID = " & _intBoardID.ToString
 			Using conn As DbConnection = SqlDB.CreateConnection()
-			conn.Open()
-			Dim trans As DbTransaction = conn.BeginTransaction()
-			Try
-			Dim cmdDelete As DbCommand = SqlDB.GetSqlStringCommand(strSQL)
-			cmdDelete.Connection = conn
-			cmdDelete.Transaction = trans
-			cmdDelete.ExecuteNonQuery()
-			Dim aryQueueList() As String
-			aryQueueList = Split(_strQueueList, ",")
-			For intQueue As Integer = 0 To UBound(aryQueueList)
-				strSQL = "INSERT INTO tbl_versaBoardQueues (versaBoardID, QueueID) VALUES (" & _intBoardID.ToString & ", @QueueID)"
-				Dim cmdQueue As DbCommand = SqlDB.GetSqlStringCommand(strSQL)
-				' Each entry is sent as text exactly as split, including any leading space, as
-				' in " 7". SQL Server converts it to the column type.
-				SqlDB.AddInParameter(cmdQueue, "QueueID", SqlDbType.NVarChar, aryQueueList(intQueue))
-				cmdQueue.Connection = conn
-				cmdQueue.Transaction = trans
-				cmdQueue.ExecuteNonQuery()
-			Next
-			trans.Commit()
-			Catch
-				trans.Rollback()
-				Throw
-			End Try
+				conn.Open()
+				Dim trans As DbTransaction = conn.BeginTransaction()
+				Try
+					Dim cmdDelete As DbCommand = SqlDB.GetSqlStringCommand(strSQL)
+					cmdDelete.Connection = conn
+					cmdDelete.Transaction = trans
+					cmdDelete.ExecuteNonQuery()
+					Dim aryQueueList() As String
+					aryQueueList = Split(_strQueueList, ",")
+					For intQueue As Integer = 0 To UBound(aryQueueList)
+						strSQL = "INSERT INTO tbl_versaBoardQueues (versaBoardID, QueueID) VALUES (" & _intBoardID.ToString & ", @QueueID)"
+						Dim cmdQueue As DbCommand = SqlDB.GetSqlStringCommand(strSQL)
+						' Each entry is sent as text exactly as split, including any leading space, as
+						' in " 7". SQL Server converts it to the column type.
+						SqlDB.AddInParameter(cmdQueue, "QueueID", SqlDbType.NVarChar, aryQueueList(intQueue))
+						cmdQueue.Connection = conn
+						cmdQueue.Transaction = trans
+						cmdQueue.ExecuteNonQuery()
+					Next
+					trans.Commit()
+				Catch
+					trans.Rollback()
+					Throw
+				End Try
 			End Using
 		End If
 

@@ -53,13 +53,13 @@ Public Class versaReportBuilderService
 
             dbReader = db.ExecuteReader(CommandType.Text, strSQL)
             Try
-            If dbReader.Read = True Then
-                gReturn = "<versaReportBuilder><ReportName>" & CStr(dbReader("ReportName")) & "</ReportName>"
-                If IsDBNull(dbReader("ReportData")) = False Then
-                    gReturn &= CStr(dbReader("ReportData"))
+                If dbReader.Read = True Then
+                    gReturn = "<versaReportBuilder><ReportName>" & CStr(dbReader("ReportName")) & "</ReportName>"
+                    If IsDBNull(dbReader("ReportData")) = False Then
+                        gReturn &= CStr(dbReader("ReportData"))
+                    End If
+                    gReturn &= "</versaReportBuilder>"
                 End If
-                gReturn &= "</versaReportBuilder>"
-            End If
             Finally
                 dbReader.Close()
             End Try

@@ -203,49 +203,49 @@ Public Class sendemail
         Dim objMessage As New System.Net.Mail.MailMessage()
         Dim objSMTPClient As System.Net.Mail.SmtpClient = Nothing
         Try
-        objFrom = New System.Net.Mail.MailAddress(strPrimaryEmail)
-        objTo = New System.Net.Mail.MailAddress(strBelroLorEmail)
-        objMessage.From = objFrom
-        objMessage.Sender = objFrom
-        objMessage.ReplyTo = objFrom
-        objMessage.To.Add(strBelroLorEmail)
-        objMessage.Subject = txtSubject.Text
-        objMessage.IsBodyHtml = True
-        objMessage.Body = txtHTMLDocument.Value
+            objFrom = New System.Net.Mail.MailAddress(strPrimaryEmail)
+            objTo = New System.Net.Mail.MailAddress(strBelroLorEmail)
+            objMessage.From = objFrom
+            objMessage.Sender = objFrom
+            objMessage.ReplyTo = objFrom
+            objMessage.To.Add(strBelroLorEmail)
+            objMessage.Subject = txtSubject.Text
+            objMessage.IsBodyHtml = True
+            objMessage.Body = txtHTMLDocument.Value
 
-        Dim strPath As String = ""
+            Dim strPath As String = ""
 
-        If Len(strUploadPath) Then
-            If Mid(strUploadPath, Len(strUploadPath), 1) <> "\" Then
-                strUploadPath = strUploadPath & "\"
+            If Len(strUploadPath) Then
+                If Mid(strUploadPath, Len(strUploadPath), 1) <> "\" Then
+                    strUploadPath = strUploadPath & "\"
+                End If
             End If
-        End If
 
-        If IsNumeric(callid.Value) Then
-            intCallID = CInt(callid.Value)
-        End If
+            If IsNumeric(callid.Value) Then
+                intCallID = CInt(callid.Value)
+            End If
 
-        strUpdateGUID = System.IO.Path.GetFileName(Replace(updateguid.Value, "\", "/"))
+            strUpdateGUID = System.IO.Path.GetFileName(Replace(updateguid.Value, "\", "/"))
 
-        strPath = strUploadPath & strUpdateGUID & "_" & intCallID.ToString & "\"
-        Dim oClientSystemTools As New ClientSystemTools
-        oClientSystemTools.AddAttachmentsToMailMessage(strPath, objMessage)
-        oClientSystemTools = Nothing
+            strPath = strUploadPath & strUpdateGUID & "_" & intCallID.ToString & "\"
+            Dim oClientSystemTools As New ClientSystemTools
+            oClientSystemTools.AddAttachmentsToMailMessage(strPath, objMessage)
+            oClientSystemTools = Nothing
 
-        objSMTPClient = New System.Net.Mail.SmtpClient
-        objSMTPClient.Host = strMailServer
-        objSMTPClient.Port = intSMTPPort
-        objSMTPClient.Timeout = intSMTPTimeout
-        If blnSMTPAuthentication Then
-            objSMTPClient.Credentials = New System.Net.NetworkCredential(strSMTPAccount, strSMTPPassword)
-        End If
-        If blnSMTPSSL Then
-            objSMTPClient.EnableSsl = True
-        Else
-            objSMTPClient.EnableSsl = False
-        End If
-        objSMTPClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
-        objSMTPClient.Send(objMessage)
+            objSMTPClient = New System.Net.Mail.SmtpClient
+            objSMTPClient.Host = strMailServer
+            objSMTPClient.Port = intSMTPPort
+            objSMTPClient.Timeout = intSMTPTimeout
+            If blnSMTPAuthentication Then
+                objSMTPClient.Credentials = New System.Net.NetworkCredential(strSMTPAccount, strSMTPPassword)
+            End If
+            If blnSMTPSSL Then
+                objSMTPClient.EnableSsl = True
+            Else
+                objSMTPClient.EnableSsl = False
+            End If
+            objSMTPClient.DeliveryMethod = System.Net.Mail.SmtpDeliveryMethod.Network
+            objSMTPClient.Send(objMessage)
         Finally
             If objSMTPClient IsNot Nothing Then objSMTPClient.Dispose()
             objMessage.Dispose()

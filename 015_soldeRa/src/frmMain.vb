@@ -84,40 +84,40 @@ Public Class frmMain
         PrepareLogDirectory()
 
         Try
-        If DownLoadPatchFile() Then
-            txtStatus.Text = txtStatus.Text & Environment.NewLine
-            txtStatus.Text = txtStatus.Text & "Extracting files ..." & Environment.NewLine
-            logWriter.WriteLine("Extracting files.")
-            Me.Refresh()
-            ExtractFiles()
-            ReadPatchXMLData()
+            If DownLoadPatchFile() Then
+                txtStatus.Text = txtStatus.Text & Environment.NewLine
+                txtStatus.Text = txtStatus.Text & "Extracting files ..." & Environment.NewLine
+                logWriter.WriteLine("Extracting files.")
+                Me.Refresh()
+                ExtractFiles()
+                ReadPatchXMLData()
 
-            txtStatus.Text = txtStatus.Text & Environment.NewLine
-            txtStatus.Text = txtStatus.Text & "Backing up files  ..." & Environment.NewLine
-            logWriter.WriteLine("Backing up files.")
-            Me.Refresh()
-            BackupFiles()
-            UpdateFiles()
+                txtStatus.Text = txtStatus.Text & Environment.NewLine
+                txtStatus.Text = txtStatus.Text & "Backing up files  ..." & Environment.NewLine
+                logWriter.WriteLine("Backing up files.")
+                Me.Refresh()
+                BackupFiles()
+                UpdateFiles()
 
-            txtStatus.Text = txtStatus.Text & Environment.NewLine
-            txtStatus.Text = txtStatus.Text & "Updating SQL scripts  ..." & Environment.NewLine
-            logWriter.WriteLine("Updating SQL scripts.")
-            Me.Refresh()
-            UpdateSQLScripts()
+                txtStatus.Text = txtStatus.Text & Environment.NewLine
+                txtStatus.Text = txtStatus.Text & "Updating SQL scripts  ..." & Environment.NewLine
+                logWriter.WriteLine("Updating SQL scripts.")
+                Me.Refresh()
+                UpdateSQLScripts()
 
-            txtStatus.Text = txtStatus.Text & Environment.NewLine
-            txtStatus.Text = txtStatus.Text & "Installation is complete." & Environment.NewLine & "The original files are backed up at " & patch.BackupDirectory & "." & Environment.NewLine
-            Me.Refresh()
-            logWriter.WriteLine("Installation is complete." & Environment.NewLine & _
-                                "The original files are backed up at " & patch.BackupDirectory & ".")
-            logWriter.WriteLine("========================= Installation end ===========================")
-            logWriter.Close()
-            logWriter.Dispose()
-            logWriter = Nothing
+                txtStatus.Text = txtStatus.Text & Environment.NewLine
+                txtStatus.Text = txtStatus.Text & "Installation is complete." & Environment.NewLine & "The original files are backed up at " & patch.BackupDirectory & "." & Environment.NewLine
+                Me.Refresh()
+                logWriter.WriteLine("Installation is complete." & Environment.NewLine & _
+                                    "The original files are backed up at " & patch.BackupDirectory & ".")
+                logWriter.WriteLine("========================= Installation end ===========================")
+                logWriter.Close()
+                logWriter.Dispose()
+                logWriter = Nothing
 
-            UpdateCurrentVersion()
+                UpdateCurrentVersion()
 
-        End If
+            End If
         Finally
             If logWriter IsNot Nothing Then
                 logWriter.Close()
@@ -266,12 +266,12 @@ Public Class frmMain
 
     Private Sub ExtractFiles()
         Using zipArchive As New Ionic.Zip.ZipFile(patch.UpdateTempDirectory & "\" & ZipFileName)
-        For Each entry As Ionic.Zip.ZipEntry In zipArchive
-            If Not IsInsideDirectory(patch.UpdateTempDirectory, entry.FileName) Then
-                Throw New InvalidDataException("Archive entry '" & entry.FileName & "' resolves outside the patch directory.")
-            End If
-            entry.Extract(patch.UpdateTempDirectory)
-        Next
+            For Each entry As Ionic.Zip.ZipEntry In zipArchive
+                If Not IsInsideDirectory(patch.UpdateTempDirectory, entry.FileName) Then
+                    Throw New InvalidDataException("Archive entry '" & entry.FileName & "' resolves outside the patch directory.")
+                End If
+                entry.Extract(patch.UpdateTempDirectory)
+            Next
         End Using
     End Sub
 
