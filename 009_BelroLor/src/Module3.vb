@@ -368,31 +368,6 @@ Public Class Call_Actions
         Return intResult
 
     End Function
-
-    Function GetNextTemplateActionInstanceID(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer, ByVal intActionTemplateID As Integer) As Integer
-
-        Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase
-        Dim objResult As System.Data.SqlClient.SqlDataReader
-
-        Dim intMaxInstance As Integer = 1
-
-        strSQL = "SELECT MAX(InstanceID) AS MaxInstance FROM tbl_RecordTemplatesActions WHERE TemplateID = " & intTemplateID.ToString & " AND RecordTypeID = " & intRecordTypeID.ToString & " AND ActionTemplateID = " & intActionTemplateID.ToString
-
-        db = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
-        objResult = db.ExecuteReader(CommandType.Text, strSQL)
-        If objResult.Read Then
-            If Not IsDBNull(objResult("MaxInstance")) Then
-                intMaxInstance = objResult("MaxInstance")
-                intMaxInstance = intMaxInstance + 1
-            End If
-        End If
-        objResult.Close()
-        objResult = Nothing
-        db = Nothing
-
-        Return intMaxInstance
-
-    End Function
 End Class
 
 Public Class CalendarPage

@@ -460,25 +460,4 @@ Public Class Tasks
 
         Return lngRow
     End Function
-    Public Function GetNextTemplateActionInstanceID(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer,
-                                                    ByVal intActionTemplateID As Integer) As Integer
-        Dim rsData As SqlDataReader
-        Dim lngMaxInstanceID As Integer = 1
-
-        strSQL = "SELECT MAX(InstanceID) AS MaxInstance FROM tbl_RecordTemplatesActions" & _
-            " WHERE TemplateID = " & intTemplateID.ToString & " AND RecordTypeID = " & intRecordTypeID.ToString & " AND ActionTemplateID = " & intActionTemplateID.ToString
-        rsData = CType((New SqlDatabase(strConnect)).ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
-        If rsData.Read Then
-            If Not IsDBNull(rsData.Item("MaxInstance")) Then
-                lngMaxInstanceID = CInt(rsData.Item("MaxInstance"))
-                lngMaxInstanceID = lngMaxInstanceID + 1
-            End If
-        End If
-
-        'clean up
-        rsData.Close()
-        rsData = Nothing
-
-        Return lngMaxInstanceID
-    End Function
 End Class
