@@ -80,7 +80,6 @@ Module Module1
     Private Function GetLatestInstallerVersion() As String
         'get the latest version of the installer from the web site
         Dim fullInstaller As String = String.Empty
-        Dim tmpInstaller As String
 
         Try
             Dim request As HttpWebRequest = CType(WebRequest.Create(InstallerSite & VersionFile), HttpWebRequest)
@@ -107,8 +106,7 @@ Module Module1
                         bytesToRead -= bytesInOneRead
                     End While
 
-                    tmpInstaller = New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead)) & New StreamReader(s, Encoding.ASCII).ReadToEnd()
-                    fullInstaller = tmpInstaller.Trim()
+                    fullInstaller = (New [String](Encoding.ASCII.GetChars(buffer, 0, bytesAlreadyRead)) & New StreamReader(s, Encoding.ASCII).ReadToEnd()).Trim()
                 End Using
             End Using
 
