@@ -905,7 +905,7 @@ Public Class ApplicationSettings
                 If Trim(strQuery) <> "" Then
                     strValue = ""
                     Dim strArr() As String
-                    GetListFromDB(CType(strQuery, String), strValue, "")
+                    GetListFromDB(strQuery, strValue, "")
                     strArr = strValue.Split(vbLf)
                     intPosition = 0
                     Dim blnFoundSelection As Boolean = False
@@ -913,7 +913,7 @@ Public Class ApplicationSettings
                     ' vbLf. For example, keys "1\n2\n" split into "1", "2" and "", and only
                     ' positions 0 and 1 are compared.
                     While intPosition < UBound(strArr)
-                        If strArr(intPosition) = CType(Value, String) Then
+                        If strArr(intPosition) = Value Then
                             blnFoundSelection = True
                             ' Row i of the result table is the setting matched in objDataTable at
                             ' row i, because both tables share their row order.
@@ -1017,12 +1017,12 @@ Public Class ApplicationSettings
 
                         Case 7
                             Dim ListValue As String = ""
-                            GetListFromDB(CType(strQuery, String), ListValue, "")
+                            GetListFromDB(strQuery, ListValue, "")
                             Dim arrValue() As String = ListValue.Split(vbLf)
                             intPosition = 0
                             Dim blnFoundSelection As Boolean = False
                             While intPosition < UBound(arrValue)
-                                If arrValue(intPosition) = CType(Value, String) Then
+                                If arrValue(intPosition) = Value Then
                                     blnFoundSelection = True
                                     objResultTable.Rows(i).Item(2) = Value
                                     If blnEmptySelect Then
