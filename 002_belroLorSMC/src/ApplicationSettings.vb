@@ -1133,8 +1133,7 @@ Public Class ApplicationSettings
             Dim objDataSet As New DataSet
             ' The active rows are read again for every result row, so each setting costs one extra
             ' query.
-            Dim checkSql As String = "Select * From tbl_ApplicationSettings Where Status = 1"
-            objDataSet = objSQL.ExecuteDataSet(CommandType.Text, checkSql)
+            objDataSet = objSQL.ExecuteDataSet(CommandType.Text, "Select * From tbl_ApplicationSettings Where Status = 1")
 
             Dim strLogName As String
             Dim rowID As Integer
