@@ -263,10 +263,9 @@ Public Class DatabaseSettings
         Dim strMessage As String = "All current user sessions of belroLor will be broken." & Chr(13) & Chr(10) & _
                                    "All users will need to restart the application." & Chr(13) & Chr(10) & _
                                    "Are you sure you want to apply changes to the config files?"
-        Dim mType As MsgBoxResult = MsgBox(strMessage, MsgBoxStyle.YesNo, "DSN Settings")
 
         ' Only Yes applies the changes.
-        If mType = MsgBoxResult.Yes Then
+        If MsgBox(strMessage, MsgBoxStyle.YesNo, "DSN Settings") = MsgBoxResult.Yes Then
             UpdateConfigFile()
         End If
     End Sub
