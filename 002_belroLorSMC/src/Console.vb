@@ -859,7 +859,6 @@ Partial Public Class Console
     Function RemoveDatabase() As Boolean
 
         Dim blnHasAccess As Boolean = False
-        Dim strSQLQuery As String = ""
 
         Try
 
@@ -868,8 +867,7 @@ Partial Public Class Console
 
             Dim dbCheckConnRead As SqlDataReader
 
-            strSQLQuery = "Select * from dbo.sysdatabases where name = @DatabaseName"
-            Dim dbCheckCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strSQLQuery)
+            Dim dbCheckCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand("Select * from dbo.sysdatabases where name = @DatabaseName")
             db.AddInParameter(dbCheckCommand, "@DatabaseName", DbType.String, txtScriptDBName.Text)
             dbCheckConnRead = CType(db.ExecuteReader(dbCheckCommand), SqlDataReader)
 
@@ -1457,10 +1455,8 @@ Partial Public Class Console
                 ' leftover LF. A file with LF-only line ends runs as one batch.
                 strSQLContent = Replace(strSQLContent, "GO" & vbCr, "~")
 
-                Dim arySeparator As Char() = "~".ToCharArray
-
                 ' The marker is "~", so any "~" already in the script text also ends a batch.
-                strSQLArray = strSQLContent.Split(arySeparator)
+                strSQLArray = strSQLContent.Split("~".ToCharArray)
 
                 Dim db As SqlDatabase = New SqlDatabase(strConnectionString)
 
@@ -1845,13 +1841,11 @@ Partial Public Class Console
     ''' </summary>
     Public Sub RunInstaller()
         Dim SQLFile As New System.IO.FileInfo(txtWinsInstaller.Text)
-        Dim strInstallerPath As String = String.Empty
         Dim Startinfo_replication As ProcessStartInfo
 
         Try
 
-            strInstallerPath = txtWinsInstaller.Text
-            Startinfo_replication = New ProcessStartInfo(strInstallerPath)
+            Startinfo_replication = New ProcessStartInfo(txtWinsInstaller.Text)
 
             ' Dont display window and direct output to a text file
             Startinfo_replication.Arguments = " > " & "belrolor_winservices_installer_output.txt"
