@@ -89,11 +89,11 @@ Partial Public Class Console
 
 
         'Check if its 32bit
-        Dim is32bitOS As String = Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0").GetValue("Identifier").ToString
+        Dim strProcessorIdentifier As String = Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0").GetValue("Identifier").ToString
         ' The first processor's identifier chooses the default folders. A value containing "x86"
         ' uses Program Files; any other value uses the Program Files (x86) folder. Button2_Click
         ' repeats this test for its file filter.
-        If is32bitOS.Contains("x86") Then
+        If strProcessorIdentifier.Contains("x86") Then
             txtWinsInstaller.Text = "C:\Program Files\AlreRen\BelroLor\BelroLorWindowsServices\"
             txtXMLScript.Text = "C:\Program Files\AlreRen\BelroLor\Setup\SQLScripts"
         Else
@@ -1745,14 +1745,14 @@ Partial Public Class Console
     ''' *x86.cmd files; anything else shows *x64.cmd.
     ''' </summary>
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        Dim is32bitOS As String
+        Dim strProcessorIdentifier As String
 
         'locate the file path and send text directory to the textbox
         OpenFileDialog2.InitialDirectory = txtWinsInstaller.Text
 
         'Check if its 32bit
-        is32bitOS = Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0").GetValue("Identifier").ToString
-        If is32bitOS.Contains("x86") Then
+        strProcessorIdentifier = Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0").GetValue("Identifier").ToString
+        If strProcessorIdentifier.Contains("x86") Then
             OpenFileDialog2.Filter = "Configuration files (*x86.cmd)|*x86.cmd"
         Else
             OpenFileDialog2.Filter = "Configuration files (*x64.cmd)|*x64.cmd"
