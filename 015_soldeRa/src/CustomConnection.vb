@@ -182,27 +182,27 @@ Public Class CustomConnection
     End Sub
 
     ''' <summary>
-    ''' Bound to KeyDown despite the name; Enter in any field acts as the Connect button.
+    ''' Enter in any field acts as the Connect button.
     ''' </summary>
-    Private Sub txtServerName_TextChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtServerName.KeyDown
+    Private Sub txtServerName_EnterKey(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtServerName.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnConnect.PerformClick()
         End If
     End Sub
 
-    Private Sub txtPassword_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPassword.KeyDown
+    Private Sub txtPassword_EnterKey(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPassword.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnConnect.PerformClick()
         End If
     End Sub
 
-    Private Sub txtDatabase_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtDatabase.KeyDown
+    Private Sub txtDatabase_EnterKey(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtDatabase.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnConnect.PerformClick()
         End If
     End Sub
 
-    Private Sub txtUsername_TextChanged(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtUsername.KeyDown
+    Private Sub txtUsername_EnterKey(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtUsername.KeyDown
         If e.KeyCode = Keys.Enter Then
             btnConnect.PerformClick()
         End If
