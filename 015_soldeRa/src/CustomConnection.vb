@@ -84,8 +84,7 @@ Public Class CustomConnection
         Try
             sql_conn = New SqlConnection(strConnectionString)
             Dim sql_cmd As SqlCommand = sql_conn.CreateCommand
-            Dim str_query As String = "SELECT TOP 1 * from INFORMATION_SCHEMA.COLUMNS WHERE TABLE_CATALOG = @catalog"
-            sql_cmd.CommandText = str_query
+            sql_cmd.CommandText = "SELECT TOP 1 * from INFORMATION_SCHEMA.COLUMNS WHERE TABLE_CATALOG = @catalog"
             sql_cmd.Parameters.AddWithValue("@catalog", strDatabase)
 
             sql_conn.Open()
