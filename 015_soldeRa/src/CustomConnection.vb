@@ -120,13 +120,13 @@ Public Class CustomConnection
         Dim appSettings As XmlElement = CType(xmlDoc.GetElementsByTagName("appSettings").Item(0), XmlElement)
         Dim collAppSettingsValues As XmlNode
         Dim blnSavedIntoConfig As Boolean
-        Dim tmpString As String
+        Dim strConfigKey As String
         Dim tmpXMLAttributeCollection As XmlAttributeCollection
         Dim tmpXMLAttribute As XmlAttribute
         Dim tmpXMLAttributeValue As XmlAttribute = Nothing
         blnSavedIntoConfig = False
         For Each collAppSettingsValues In appSettings
-            tmpString = ""
+            strConfigKey = ""
             tmpXMLAttributeValue = Nothing
             tmpXMLAttributeCollection = collAppSettingsValues.Attributes
             Try
@@ -134,7 +134,7 @@ Public Class CustomConnection
                 If InStr(collAppSettingsValues.Name, "#", CompareMethod.Text) = 0 Then
                     For Each tmpXMLAttribute In tmpXMLAttributeCollection
                         If String.Compare(tmpXMLAttribute.Name, "key") = 0 Then
-                            tmpString = tmpXMLAttribute.InnerXml.ToString()
+                            strConfigKey = tmpXMLAttribute.InnerXml.ToString()
                         End If
                         If String.Compare(tmpXMLAttribute.Name, "value") = 0 Then
                             tmpXMLAttributeValue = tmpXMLAttribute
@@ -143,7 +143,7 @@ Public Class CustomConnection
 
                     ' A matching key with no value attribute throws here. The loop then stops, but
                     ' the file is still saved.
-                    Select Case tmpString
+                    Select Case strConfigKey
                         Case "DBServerName"
                             tmpXMLAttributeValue.Value = txtServerName.Text
                         Case "DBUsername"
@@ -159,7 +159,7 @@ Public Class CustomConnection
                     End Select
                 End If
             Catch err As Exception
-                MsgBox(UCase(tmpString) & ": " & err.Message)
+                MsgBox(UCase(strConfigKey) & ": " & err.Message)
                 Exit For
             End Try
         Next
