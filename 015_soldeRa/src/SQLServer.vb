@@ -31,8 +31,7 @@ Public Class SQLServer
             Dim clustered As Boolean = CBool(row("IsClustered").ToString())
             Dim local As Boolean = CBool(row("IsLocal").ToString())
 
-            Dim instance1 As New ServerInstance(name, server, instance, clustered, local)
-            servers(i) = instance1
+            servers(i) = New ServerInstance(name, server, instance, clustered, local)
 
         Next
         Return servers
