@@ -447,9 +447,7 @@ Public Class frmMain
             strFile.Close()
 
             'Split script on GO command
-            Dim myRegex As Regex
-            myRegex = New Regex("^GO\b", RegexOptions.Multiline)
-            Dim commandTexts As String() = myRegex.Split(Script)
+            Dim commandTexts As String() = New Regex("^GO\b", RegexOptions.Multiline).Split(Script)
 
             'Set up SQL transaction that will allow a complete rollback in the event of a failure during execution
             sqlcon = New SqlConnection(patch.ConnectionString)
