@@ -172,8 +172,8 @@ Public Class frmMain
             LogDirectory = System.Environment.CurrentDirectory & "\Logs"
         End If
         If Not Directory.Exists(LogDirectory) Then
-            Dim txtInfo As DirectoryInfo
-            txtInfo = Directory.CreateDirectory(LogDirectory)
+            Dim dirInfo As DirectoryInfo
+            dirInfo = Directory.CreateDirectory(LogDirectory)
         End If
 
         Dim logName As String
@@ -199,7 +199,7 @@ Public Class frmMain
         sitePath = System.Configuration.ConfigurationManager.AppSettings("UpdateDownloadSite") & patch.ApplicationName & "/"
         maxSizeMB = System.Configuration.ConfigurationManager.AppSettings("MaxFileSizeInMegaBytes")
 
-        Dim uploadPath As String = sitePath & ZipFileName
+        Dim downloadPath As String = sitePath & ZipFileName
         Dim destFile As String = patch.UpdateTempDirectory & "\" & ZipFileName
 
         DownLoadPatchFile = True
@@ -216,7 +216,7 @@ Public Class frmMain
             txtStatus.Text = txtStatus.Text & "Preparing to downloading update file '" & ZipFileName & "'" & Environment.NewLine
             logWriter.WriteLine("Preparing to downloading update file '" & ZipFileName & "' from " & sitePath)
             Me.Refresh()
-            fileRequest = DirectCast(WebRequest.Create(uploadPath), HttpWebRequest)
+            fileRequest = DirectCast(WebRequest.Create(downloadPath), HttpWebRequest)
             fileResponse = DirectCast(fileRequest.GetResponse(), HttpWebResponse)
         Catch ex As Exception
             DownLoadPatchFile = False
@@ -439,12 +439,12 @@ Public Class frmMain
         Directory.SetCurrentDirectory(patch.UpdateTempDirectory & patch.UpdateGenDirectory)
 
         For Each sqlFile As String In SQLScripts
-            Dim strFile As FileStream = New FileStream(sqlFile, FileMode.Open, FileAccess.Read)
-            Dim sr As StreamReader = New StreamReader(strFile)
+            Dim scriptStream As FileStream = New FileStream(sqlFile, FileMode.Open, FileAccess.Read)
+            Dim sr As StreamReader = New StreamReader(scriptStream)
             sr.BaseStream.Seek(0, SeekOrigin.Begin)
             Script = sr.ReadToEnd()
             sr.Close()
-            strFile.Close()
+            scriptStream.Close()
 
             'Split script on GO command
             Dim commandTexts As String() = New Regex("^GO\b", RegexOptions.Multiline).Split(Script)
