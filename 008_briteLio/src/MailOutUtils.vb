@@ -431,7 +431,7 @@ Public Class MailOutUtils
         ' False, and the function returns False with an empty error message. Attempts follow each
         ' other with no pause, and the error message holds only the last failure.
         For intR = 1 To intNumRetries
-            'Step 3 - Create / Initialise an instance of the SMTP.net Object
+            'Connect to the SMTP server
             Try
                 Logging.WriteToLogFile(strLogFile, Now() & ">> Trying to connect to SMTP server")
                 If intSMTPSSLTLS > 0 Then
