@@ -547,16 +547,16 @@ Public Class calls
                 dtmDateCreated = CType(dtrSource("DateEntered"), DateTime)
 
                 Select Case intRegion
-                    Case -1
+                    Case enumRegion.US
                         'US Standard 
                         strLogDate = Format(dtmDateCreated, "MM/dd/yyyy") + "<br />" + Format(dtmDateCreated, "HH:mm:ss")
-                    Case -2
+                    Case enumRegion.UK
                         'UK Standard 
                         strLogDate = Format(dtmDateCreated, "dd/MM/yyyy") + "<br />" + Format(dtmDateCreated, "HH:mm:ss")
-                    Case 1
+                    Case enumRegion.US_12
                         'US Standard 
                         strLogDate = Format(dtmDateCreated, "MM/dd/yyyy") + "<br>" + Format(dtmDateCreated, "h:mm:ss tt")
-                    Case 2
+                    Case enumRegion.UK_12
                         'UK Standard 
                         strLogDate = Format(dtmDateCreated, "dd/MM/yyyy") + "<br>" + Format(dtmDateCreated, "h:mm:ss tt")
                     Case Else
@@ -575,16 +575,16 @@ Public Class calls
                 dtmDueDate = CType(dtrSource("DueDate"), DateTime)
 
                 Select Case intRegion
-                    Case -1
+                    Case enumRegion.US
                         'US Standard 
                         strDueDate = Format(dtmDueDate, "MM/dd/yyyy") + "<br />" + Format(dtmDueDate, "HH:mm:ss")
-                    Case -2
+                    Case enumRegion.UK
                         'UK Standard 
                         strDueDate = Format(dtmDueDate, "dd/MM/yyyy") + "<br />" + Format(dtmDueDate, "HH:mm:ss")
-                    Case 1
+                    Case enumRegion.US_12
                         'US Standard 
                         strDueDate = Format(dtmDueDate, "MM/dd/yyyy") + "<br>" + Format(dtmDueDate, "h:mm:ss tt")
-                    Case 2
+                    Case enumRegion.UK_12
                         'UK Standard 
                         strDueDate = Format(dtmDueDate, "dd/MM/yyyy") + "<br>" + Format(dtmDueDate, "h:mm:ss tt")
                     Case Else
