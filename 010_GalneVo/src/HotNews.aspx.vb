@@ -165,13 +165,13 @@ Public Sub CheckNews(ByVal objSender As Object, ByVal objArgs As DataGridItemEve
             dtNewsStartDate = CDate(objDR("NewsStartDate"))
             ' Regions -1 and 1 show month first. Every other value shows day first.
             Select Case intRegion
-                Case -1
+                Case enumRegion.US
                     strNewsStartDate = Format(dtNewsStartDate, "MM/dd/yyyy")
-                Case -2
+                Case enumRegion.UK
                     strNewsStartDate = Format(dtNewsStartDate, "dd/MM/yyyy")
-                Case 1
+                Case enumRegion.US_12
                     strNewsStartDate = Format(dtNewsStartDate, "MM/dd/yyyy")
-                Case 2
+                Case enumRegion.UK_12
                     strNewsStartDate = Format(dtNewsStartDate, "dd/MM/yyyy")
                 Case Else
                     strNewsStartDate = Format(dtNewsStartDate, "dd/MM/yyyy")
@@ -180,13 +180,13 @@ Public Sub CheckNews(ByVal objSender As Object, ByVal objArgs As DataGridItemEve
         If Not IsDBNull(objDR("NewsEndDate")) Then
             dtNewsEndDate = CDate(objDR("NewsEndDate"))
             Select Case intRegion
-                Case -1
+                Case enumRegion.US
                     strNewsEndDate = Format(dtNewsEndDate, "MM/dd/yyyy")
-                Case -2
+                Case enumRegion.UK
                     strNewsEndDate = Format(dtNewsEndDate, "dd/MM/yyyy")
-                Case 1
+                Case enumRegion.US_12
                     strNewsEndDate = Format(dtNewsEndDate, "MM/dd/yyyy")
-                Case 2
+                Case enumRegion.UK_12
                     strNewsEndDate = Format(dtNewsEndDate, "dd/MM/yyyy")
                 Case Else
                     strNewsEndDate = Format(dtNewsEndDate, "dd/MM/yyyy")
