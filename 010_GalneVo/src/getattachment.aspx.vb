@@ -15,7 +15,7 @@ Public Class getattachment
     Dim oClientSecurityCheck As New ClientSecurityCheck
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim intRecordTypeID As Integer = 1
+        Dim intRecordTypeID As Integer = RecordTypeEnum.Call
         Dim intActionCount As Integer = 0
         Dim intSeqNum As Integer = 0
         Dim strEmail As String
@@ -34,11 +34,11 @@ Public Class getattachment
         Dim strAudit As String = "tbl_CallAudit"
         Dim strAttach As String = "tbl_CallAuditAttach"
         Dim strKey As String = "CallID"
-        If intRecordTypeID = 8 Then
+        If intRecordTypeID = RecordTypeEnum.ChangeRequest Then
             strAudit = "tbl_ChangeRequestAudit"
             strAttach = "tbl_ChangeRequestAuditAttach"
             strKey = "ChangeRequestID"
-        ElseIf intRecordTypeID <> 1 Then
+        ElseIf intRecordTypeID <> RecordTypeEnum.Call Then
             Server.Transfer("denied.aspx")
         End If
 
@@ -52,7 +52,7 @@ Public Class getattachment
             End Using
 
             If intRecordID <> 0 Then
-                If intRecordTypeID = 8 Then
+                If intRecordTypeID = RecordTypeEnum.ChangeRequest Then
                     blnAllowed = oClientSecurityCheck.CheckChangeRequest(intRecordID, strEmail, strAliasEmail)
                 Else
                     blnAllowed = IsOwnCall(cn, intRecordID, strEmail, strAliasEmail)
