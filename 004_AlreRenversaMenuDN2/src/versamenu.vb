@@ -385,10 +385,8 @@ Public Class versamenu
         If oMenuItemProperties.Role <> "" Then
             blnRoleMatch = False
             Dim arryItemRoles() As String
-            Dim intCount As Integer
             arryItemRoles = Split(oMenuItemProperties.Role, ",")
-            intCount = UBound(arryItemRoles)
-            For intIndex As Integer = 0 To intCount
+            For intIndex As Integer = 0 To UBound(arryItemRoles)
                 ' Role here is this class's property, the current user's role, not the item's.
                 If arryItemRoles(intIndex).Trim().ToUpper() = Role.ToUpper() Then
                     blnRoleMatch = True
@@ -453,7 +451,6 @@ Public Class versamenu
     ''' </summary>
     Public Function GetMenuAttributes(ByVal node As XmlNode) As MenuProperies
 
-        Dim strTemp As String
         Dim objAttribute As XmlAttribute
         Dim objXMLAttributeList As XmlAttributeCollection
         Dim oMenuProperties As New MenuProperies
@@ -461,8 +458,7 @@ Public Class versamenu
         objXMLAttributeList = node.Attributes
         For Each objAttribute In objXMLAttributeList
             If 0 = String.Compare(objAttribute.Name, "MenuType") Then
-                strTemp = objAttribute.InnerXml
-                Select Case strTemp.ToUpper()
+                Select Case objAttribute.InnerXml.ToUpper()
                     Case "MENUBAR"
                         oMenuProperties.MenuType = 1
                     Case "SIDEBAR"
