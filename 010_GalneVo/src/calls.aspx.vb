@@ -79,7 +79,7 @@ Public Class calls
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Dim strUserName As String = String.Empty
+        Dim strUserAliasEmail As String = String.Empty
         Dim strUserEmail As String = String.Empty
 
         Dim intCallStatusID As Integer = 0
@@ -104,7 +104,7 @@ Public Class calls
         If Me.oClientSecurityCheck.RunCheck Then
             'set a control to the logged in user 
             strUserEmail = CType(Me.Session("SYSTEM_USER"), AlreRen.belroLor.Library.ClientDetails).Email
-            strUserName = CType(Me.Session("SYSTEM_USER"), AlreRen.belroLor.Library.ClientDetails).AliasEmail
+            strUserAliasEmail = CType(Me.Session("SYSTEM_USER"), AlreRen.belroLor.Library.ClientDetails).AliasEmail
 
             If strUserEmail = "" Then
                 Me.Server.Transfer("logon1.aspx")
@@ -216,7 +216,7 @@ Public Class calls
         Me.hdnFilter5.Value = strFilter5
 
         'load calls 
-        Me.Show_Calls_By_Page(strUserEmail, strUserName, intCallStatusID, intOrderbyID, intPageNum, intPageSize, intTotalRecords, strFilter1, strFilter2, strFilter3, strFilter4, strFilter5)
+        Me.Show_Calls_By_Page(strUserEmail, strUserAliasEmail, intCallStatusID, intOrderbyID, intPageNum, intPageSize, intTotalRecords, strFilter1, strFilter2, strFilter3, strFilter4, strFilter5)
 
         'set the max pages 
 		intMaxPages = CType(Math.Ceiling(intTotalRecords / intPageSize), Integer)
