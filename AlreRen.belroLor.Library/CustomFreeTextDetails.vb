@@ -63,13 +63,13 @@ Public Class CustomFreeTextDetails
         If strOldXml = strNewXml Then Return
         Dim strNote As String = "Custom fields of " & strRecordTitle & " changed"
         Select Case RecordTypeID
-            Case 1
+            Case ActionTypes.Calls
                 Dim oAudit As New ActionDetails With {.ConnectionString = ConnectionString}
                 oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
-            Case 4
+            Case ActionTypes.Problems
                 Dim oAudit As New ProblemActionDetails With {.ConnectionString = ConnectionString}
                 oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
-            Case 8
+            Case ActionTypes.ChangeRequests
                 Dim oAudit As New ChangeRequestActionDetails With {.ConnectionString = ConnectionString}
                 oAudit.Update_AuditLog(RecordID, 0, SiteID, AuditCustomDataChanged, intUserID, strNote, "", "", "", "", "", strNewXml, "", 0, 0, 0, 0, strGeoLocation)
         End Select
