@@ -194,7 +194,7 @@ Public Class CustomContact1
     End Function
     Public Sub LoadControlData()
         ' The LEFT OUTER JOIN keeps fields that have no saved value for this contact, giving them
-        ' a null CustomData. Only active fields on active tab 1 of parent type 2 are listed, in
+        ' a null CustomData. Only active fields on active tab CustomTabID of parent type 2 are listed, in
         ' FieldSeqOrder.
         strSQL = "SELECT tbl_CustomControlFields.*, tbl_CustomControls.TabBodyName, tbl_CustomControls.TabBodyNumCols, tbl_CustomControlData.CustomData" _
         & " FROM tbl_CustomControlFields INNER JOIN tbl_CustomControls ON" _
