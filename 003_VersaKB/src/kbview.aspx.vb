@@ -223,7 +223,7 @@ Public Class kbview
             Dim strRequestPath As String
             strRequestPath = Request.PhysicalApplicationPath
             ' PhysicalApplicationPath ends in a backslash, so Left keeps the whole path and the
-            ' file name is appended after it, e.g. "C:\site\" gives "C:\site\\kbsettings.xml".
+            ' file name is appended after it, e.g. "C:\site\" gives "C:\site\kbsettings.xml".
             strFilePath = Left(strRequestPath, InStrRev(strRequestPath, "\")) & "kbsettings.xml"
             xml_doc.Load(strFilePath)
             ' Every Settings element is read, so a later element overwrites values from an earlier
