@@ -35,8 +35,8 @@ Public Enum NewEmailFlagID
 End Enum
 
 ''' <summary>
-''' Task statuses (tbl_ActionStatus) the task pages test for: 1 completed, 8 archived (never
-''' offered in the status list), 9 logged for later (activated by BelroLorScheduler).
+''' Task statuses (tbl_ActionStatus) the task pages test for: 1 completed, 5 reopened, 8 archived
+''' (never offered in the status list), 9 logged for later (activated by BelroLorScheduler).
 ''' </summary>
 Public Enum ActionStatususes
     Completed = 1
