@@ -60,10 +60,10 @@ Partial Public Class dalvaRia
                     If intInStrEndFound > intInStrFound Then
                         ' Example: a 5-character prefix found at 3 and the suffix at 12 give start
                         ' 8 and length 4, so characters 8 to 11 are taken.
-                        intRFCStart = CInt(intInStrFound + strCleanRFCTagPrefix.Length)
+                        intRFCStart = intInStrFound + strCleanRFCTagPrefix.Length
                         ' A suffix right after the prefix gives a length of 0, so the value is
                         ' empty and the ID stays at 0.
-                        intRFCLength = CInt(intInStrEndFound - intRFCStart)
+                        intRFCLength = intInStrEndFound - intRFCStart
                         strRFCTagPrefix = Mid(strSubject, intRFCStart, intRFCLength)
                         ' An empty or non-numeric value leaves the ID at 0; text such as "12.7"
                         ' passes IsNumeric and CInt rounds it to 13, and a value too large for
@@ -403,10 +403,10 @@ Partial Public Class dalvaRia
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Convert time to minutes past midnight")
 
                     'Convert the start times to numbers of minutes past midnight
-                    intQueueStartTimeInMins = (CInt(intQueueStartTimeHour) * 60) + CInt(intQueueStartTimeMin)
+                    intQueueStartTimeInMins = (intQueueStartTimeHour * 60) + intQueueStartTimeMin
                     ' Example: 09:00 to 17:00 gives start 540, end 1020 and a working day of 480
                     ' minutes.
-                    intQueueEndTimeInMins = (CInt(intQueueEndTimeHour) * 60) + CInt(intQueueEndTimeMin)
+                    intQueueEndTimeInMins = (intQueueEndTimeHour * 60) + intQueueEndTimeMin
 
                     'Determine the number of business hours in minutes for each day
                     'We know the start and end time for every day except on weekends.
@@ -625,7 +625,7 @@ Partial Public Class dalvaRia
         ' Int rounds down, so 605 / 60 gives hour 10, and the remaining 5 becomes the minutes.
         intTimeHour = CInt(Int(intNumMins / 60))
 
-        intTimeMin = CInt(intNumMins - (intTimeHour * 60))
+        intTimeMin = intNumMins - (intTimeHour * 60)
 
         'New Code 2013-05-23 for regional time
         If intRegionID >= 0 Then
