@@ -44,19 +44,19 @@ Partial Public Class dalvaRia
         intSysReplication = 2 ^ intSiteID
         db = New SqlDatabase(strConnect)
         Select Case intRecordTypeID
-            Case 1
+            Case RecordTypes.ass_call
                 Dim strFields As String = "(CallID, ActionCount, SeqNum, FileName, FileSize, FileObject, UpdateGUID, SiteID, SysReplication)"
                 Dim strValues As String = "(@CallID, @ActionCount, @SeqNum, @FileName, @FileSize, @FileObject, @UpdateGUID, @SiteID, @SysReplication)"
                 strSQL = "INSERT INTO tbl_CallAuditAttach " & strFields & " VALUES " & strValues
-            Case 2
+            Case RecordTypes.ass_task
                 Dim strFields As String = "(TaskID, ActionCount, SeqNum, FileName, FileSize, FileObject, UpdateGUID, SiteID, SysReplication)"
                 Dim strValues As String = "(@TaskID, @ActionCount, @SeqNum, @FileName, @FileSize, @FileObject, @UpdateGUID, @SiteID, @SysReplication)"
                 strSQL = "INSERT INTO tbl_ActionAuditAttach " & strFields & " VALUES " & strValues
-            Case 4
+            Case RecordTypes.ass_problem
                 Dim strFields As String = "(ProblemID, ActionCount, SeqNum, FileName, FileSize, FileObject, UpdateGUID, SiteID, SysReplication)"
                 Dim strValues As String = "(@ProblemID, @ActionCount, @SeqNum, @FileName, @FileSize, @FileObject, @UpdateGUID, @SiteID, @SysReplication)"
                 strSQL = "INSERT INTO tbl_ProblemAuditAttach " & strFields & " VALUES " & strValues
-            Case 8
+            Case RecordTypes.ass_change
                 Dim strFields As String = "(ChangeRequestID, ActionCount, SeqNum, FileName, FileSize, FileObject, UpdateGUID, SiteID, SysReplication)"
                 Dim strValues As String = "(@ChangeRequestID, @ActionCount, @SeqNum, @FileName, @FileSize, @FileObject, @UpdateGUID, @SiteID, @SysReplication)"
                 strSQL = "INSERT INTO tbl_ChangeRequestAuditAttach " & strFields & " VALUES " & strValues
@@ -65,13 +65,13 @@ Partial Public Class dalvaRia
         ' Each parameter name here must match the placeholder chosen for the same type above, or
         ' the insert fails for a missing parameter.
         Select Case intRecordTypeID
-            Case 1
+            Case RecordTypes.ass_call
                 db.AddInParameter(dbCommand, "@CallID", SqlDbType.Int, intRecordID)
-            Case 2
+            Case RecordTypes.ass_task
                 db.AddInParameter(dbCommand, "@TaskID", SqlDbType.Int, intRecordID)
-            Case 4
+            Case RecordTypes.ass_problem
                 db.AddInParameter(dbCommand, "@ProblemID", SqlDbType.Int, intRecordID)
-            Case 8
+            Case RecordTypes.ass_change
                 db.AddInParameter(dbCommand, "@ChangeRequestID", SqlDbType.Int, intRecordID)
         End Select
         db.AddInParameter(dbCommand, "@ActionCount", SqlDbType.Int, intActionCount)
@@ -127,11 +127,11 @@ Partial Public Class dalvaRia
 
         'Update Record Status
         Select Case intRecordTypeID
-            Case 1      ' Update Call Status
+            Case RecordTypes.ass_call      ' Update Call Status
                 strSQL = "UPDATE tbl_Calls SET CallStatusID = " & intCallStatusID.ToString & ", SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE CallID = " & intRecordID.ToString
-            Case 4      ' Update Problem Status
+            Case RecordTypes.ass_problem      ' Update Problem Status
                 strSQL = "UPDATE tbl_Problems SET ProblemStatusID = " & intCallStatusID.ToString & ", SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE ProblemID = " & intRecordID.ToString
-            Case 8      ' Update Change Request Status
+            Case RecordTypes.ass_change      ' Update Change Request Status
                 strSQL = "UPDATE tbl_ChangeRequests SET ChangeRequestStatusID = " & intCallStatusID.ToString & ", SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE ChangeRequestID = " & intRecordID.ToString
         End Select
 
@@ -161,11 +161,11 @@ Partial Public Class dalvaRia
         Dim intResult As Integer = 0
 
         Select Case intRecordTypeID
-            Case 1
+            Case RecordTypes.ass_call
                 strSQL = "SELECT CallStatusTitle AS RecordStatusTitle FROM tbl_CallStatus WHERE CallStatusID = " & intRecordStatusID.ToString
-            Case 4
+            Case RecordTypes.ass_problem
                 strSQL = "SELECT ProblemStatusTitle AS RecordStatusTitle FROM tbl_ProblemStatus WHERE ProblemStatusID = " & intRecordStatusID.ToString
-            Case 8
+            Case RecordTypes.ass_change
                 strSQL = "SELECT ChangeRequestStatusTitle AS RecordStatusTitle FROM tbl_ChangeRequestStatus WHERE ChangeRequestStatusID = " & intRecordStatusID.ToString
         End Select
 
@@ -245,11 +245,11 @@ Partial Public Class dalvaRia
         intSysReplication = 2 ^ intSiteID
         strSQL = String.Empty
         Select Case intRecordTypeID
-            Case 1      ' Update Call
+            Case RecordTypes.ass_call      ' Update Call
                 strSQL = "UPDATE tbl_Calls SET DueDateNotification = 0, DueDate = '" & DBTools.DBDateWriteFormat(datDueDate) & "', SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE CallID=" & intRecordID.ToString
-            Case 4      ' Update Problem
+            Case RecordTypes.ass_problem      ' Update Problem
                 strSQL = "UPDATE tbl_Problems SET DueDateNotification = 0, DueDate = '" & DBTools.DBDateWriteFormat(datDueDate) & "', SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE ProblemID=" & intRecordID.ToString
-            Case 8      ' Update Change Request
+            Case RecordTypes.ass_change      ' Update Change Request
                 strSQL = "UPDATE tbl_ChangeRequests SET DueDateNotification = 0, DueDate = '" & DBTools.DBDateWriteFormat(datDueDate) & "', SysReplication = " & intSysReplication.ToString & ", LastUpdated = '" & DBTools.DBDateWriteFormat(Now) & "' WHERE ChangeRequestID=" & intRecordID.ToString
         End Select
 
@@ -271,11 +271,11 @@ Partial Public Class dalvaRia
 
         ' Update the Record Escalations back to zero - so for a Record with 10 escalations set, they will only be triggered once
         Select Case intRecordTypeID
-            Case 1      ' Call
+            Case RecordTypes.ass_call      ' Call
                 strSQL = "UPDATE tbl_CallEscalations SET Trigger1 = 0, Trigger2 = 0, Trigger3 = 0, Trigger4 = 0, Trigger5 = 0, Trigger6 = 0, Trigger7 = 0, Trigger8 = 0, Trigger9 = 0, Trigger10 = 0, SysReplication = " & intSysReplication.ToString & " WHERE CallID=" & intRecordID.ToString
-            Case 4      ' Problem
+            Case RecordTypes.ass_problem      ' Problem
                 strSQL = "UPDATE tbl_ProblemEscalations SET Trigger1 = 0, Trigger2 = 0, Trigger3 = 0, Trigger4 = 0, Trigger5 = 0, Trigger6 = 0, Trigger7 = 0, Trigger8 = 0, Trigger9 = 0, Trigger10 = 0, SysReplication = " & intSysReplication.ToString & " WHERE ProblemID=" & intRecordID.ToString
-            Case 8      ' Change Request
+            Case RecordTypes.ass_change      ' Change Request
                 strSQL = "UPDATE tbl_ChangeRequestEscalations SET Trigger1 = 0, Trigger2 = 0, Trigger3 = 0, Trigger4 = 0, Trigger5 = 0, Trigger6 = 0, Trigger7 = 0, Trigger8 = 0, Trigger9 = 0, Trigger10 = 0, SysReplication = " & intSysReplication.ToString & " WHERE ChangeRequestID=" & intRecordID.ToString
         End Select
         Try
