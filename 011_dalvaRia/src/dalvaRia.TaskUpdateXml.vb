@@ -433,7 +433,7 @@ Partial Public Class dalvaRia
     Public Function Get_QueueIDByAddress(ByVal dsQueueDetails As DataSet, ByVal strRecipientEmail As String) As Integer
 
         Dim intCnt As Integer
-        Dim intQueueID As Integer = -1
+        Dim intQueueIndex As Integer = -1
 
         'Searching the record set of all possible QueueID
         For intCnt = 0 To dsQueueDetails.Tables(0).Rows.Count - 1
@@ -454,13 +454,13 @@ Partial Public Class dalvaRia
 
                 'Checking against the recipient
                 If strEmail.ToLower = strRecipientEmail.ToLower Then
-                    intQueueID = intCnt
+                    intQueueIndex = intCnt
                     Exit For
                 End If
             End If
         Next
 
-        Return intQueueID
+        Return intQueueIndex
     End Function
 
     ''' <summary>
