@@ -110,24 +110,24 @@ Partial Public Class dalvaRia
                         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> POP3 server connected successfully")
                         ' Modes 2, 3 and any unknown value use Standard. Here 4 is APOP and 8 is
                         ' CRAM-MD5.
-                        Dim poppingAuth As EasyMail.POP3.AuthMode = Nothing
+                        Dim pop3Auth As EasyMail.POP3.AuthMode = Nothing
                         Select Case intMailAuthMode
                             Case 1
-                                poppingAuth = EasyMail.POP3.AuthMode.Auto
+                                pop3Auth = EasyMail.POP3.AuthMode.Auto
                             Case 2
-                                poppingAuth = EasyMail.POP3.AuthMode.Standard
+                                pop3Auth = EasyMail.POP3.AuthMode.Standard
                             Case 3
-                                poppingAuth = EasyMail.POP3.AuthMode.Standard
+                                pop3Auth = EasyMail.POP3.AuthMode.Standard
                             Case 4
-                                poppingAuth = EasyMail.POP3.AuthMode.APOP
+                                pop3Auth = EasyMail.POP3.AuthMode.APOP
                             Case 8
-                                poppingAuth = EasyMail.POP3.AuthMode.CRAMMD5
+                                pop3Auth = EasyMail.POP3.AuthMode.CRAMMD5
                             Case Else
-                                poppingAuth = EasyMail.POP3.AuthMode.Standard
+                                pop3Auth = EasyMail.POP3.AuthMode.Standard
                         End Select
 
-                        inBoundMail.Login(strProfileName, strProfilePassword, poppingAuth)
-                        poppingAuth = Nothing
+                        inBoundMail.Login(strProfileName, strProfilePassword, pop3Auth)
+                        pop3Auth = Nothing
                         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> POP3 server logged on successfully")
                     Catch oErr As Exception
                         blnConnectFailed = True
@@ -229,20 +229,20 @@ Partial Public Class dalvaRia
                     ' any failure.
                     blnDownloaded = True
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Start processing mail " & strNewMail)
-                    Dim strMemoryStream As New System.IO.MemoryStream
+                    Dim objMessageStream As New System.IO.MemoryStream
                     Try
                         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Downloading email")
                         Select Case intMailProtocol
                             Case 1 'pop3
-                                inBoundMail.DownloadMessage(1, strMemoryStream)
+                                inBoundMail.DownloadMessage(1, objMessageStream)
                             Case 2 'imap
-                                imap.DownloadMessage(CStr(1), 1, strMemoryStream)
+                                imap.DownloadMessage(CStr(1), 1, objMessageStream)
                         End Select
                         ' The stream is rewound after the download so the parser reads from the
                         ' first byte.
-                        strMemoryStream.Position = 0
+                        objMessageStream.Position = 0
 
-                        objEmailMessage = New EasyMail.Parse.EmailMessage(strMemoryStream)
+                        objEmailMessage = New EasyMail.Parse.EmailMessage(objMessageStream)
                         'determine a valid filename
                         strFilename = Correct_Filename("message_" & strNewMail & ".eml")
                         ' Save message to file
@@ -250,7 +250,7 @@ Partial Public Class dalvaRia
                         Try
                             ' MemoryStream.WriteTo writes the whole buffer whatever its Position, so
                             ' the parser having read the stream does not shorten the saved file.
-                            strMemoryStream.WriteTo(stream)
+                            objMessageStream.WriteTo(stream)
                             stream.Position = 0
                         Finally
                             Try
@@ -359,8 +359,8 @@ Partial Public Class dalvaRia
                         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Failed to delete temporary file: " & oErr.Source & " - " & oErr.Message)
                     End Try
 
-                    strMemoryStream.Dispose()
-                    strMemoryStream = Nothing
+                    objMessageStream.Dispose()
+                    objMessageStream = Nothing
                 End If
             End If
 
