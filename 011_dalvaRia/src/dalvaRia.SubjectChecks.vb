@@ -69,14 +69,14 @@ Partial Public Class dalvaRia
         Dim i As Integer = 0
 
         Dim j As Integer = 0
-        Dim x As Integer = 0
+        Dim intCallID As Integer = 0
         Dim str_ID As String = ""
 
         Dim strPrefix As String = oGlobalSettings.CallTagPrefix
         Dim strSuffix As String = oGlobalSettings.CallTagSuffix
 
         strSubject = Replace(strSubject, " ", "") 'get rid of all of the spaces in the subject.
-        x = 0
+        intCallID = 0
         str_ID = ""
         'find the first occurence of strPrefix
         i = InStr(strSubject, strPrefix, CompareMethod.Text)
@@ -99,7 +99,7 @@ Partial Public Class dalvaRia
                         Else
                             ' A digit run too long for Integer throws here. The catch logs it
                             ' and 0 is returned.
-                            x = str_ID
+                            intCallID = str_ID
                         End If
                         Exit For
                     End If
@@ -109,17 +109,17 @@ Partial Public Class dalvaRia
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Check_Subject - Error when processing subject " & ex2.Source & " - " & ex2.Message)
         End Try
 
-        If x = 0 Then
+        If intCallID = 0 Then
         Else
-            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Call ID Is " & x.ToString)
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Call ID Is " & intCallID.ToString)
         End If
 
-        If x = 0 Then
+        If intCallID = 0 Then
             'no call id was detected
             Library.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> A Ticket # Was Not Found")
         End If
 
-        Return x
+        Return intCallID
     End Function
 
     ''' <summary>
@@ -137,9 +137,9 @@ Partial Public Class dalvaRia
         Dim m As Integer = 0 'Position of closing Ticket# tag to resume searching from.
 
         Dim first As Integer = 0
-        Dim last As Integer = 0
+        Dim count As Integer = 0
 
-        Dim called As Integer = 0
+        Dim intCallID As Integer = 0
 
         Dim strPrefix As String = ""
         Dim strSuffix As String = ""
@@ -151,7 +151,7 @@ Partial Public Class dalvaRia
         strPrefix = Replace(oGlobalSettings.CallTagPrefix, " ", "")  'get rid of all of the spaces in the subject.
         strSuffix = Replace(oGlobalSettings.CallTagSuffix, " ", "")  'get rid of all of the spaces in the subject.
 
-        called = 0
+        intCallID = 0
         strTempTagData = ""
 
         ' VB treats Nothing as equal to "", so an unset tag also skips this pair.
@@ -172,17 +172,17 @@ Partial Public Class dalvaRia
                     If m <= i Then
                     Else
                         ' Example: "RE:[Ticket#123]x" with prefix "[Ticket#" gives i = 4, m =
-                        ' 15, first = 12 and last = 3, so Mid takes "123".
+                        ' 15, first = 12 and count = 3, so Mid takes "123".
                         first = i + strPrefix.Length
-                        last = m - first
+                        count = m - first
                         'cut out the possible sequence of numbers
-                        strTempTagData = Mid(strSubject, first, last)
+                        strTempTagData = Mid(strSubject, first, count)
                         ' IsNumeric also accepts a sign or a decimal point. The implicit
                         ' conversion below then rounds to an Integer, or throws on overflow,
                         ' and the catch leaves the ID at 0.
                         If IsNumeric(strTempTagData) = True Then
                             'see if we have a numeric value.  If so
-                            called = strTempTagData
+                            intCallID = strTempTagData
                         End If
                     End If
                 End If
@@ -193,7 +193,7 @@ Partial Public Class dalvaRia
         End If
 
         'Then Test Default Hard Coded Call Tags (if applicable)
-        If (called = 0) And (blnEnableDefaultTags = True) Then
+        If (intCallID = 0) And (blnEnableDefaultTags = True) Then
             ' A configured tag holding 0 counts as not found, so the subject falls through to
             ' the default tags as well.
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Check For Default Ticket Syntax Enabled")
@@ -202,10 +202,10 @@ Partial Public Class dalvaRia
             strPrefix = Replace("[Ticket #", " ", "")
             strSuffix = Replace("]", " ", "")
 
-            called = 0
+            intCallID = 0
             strTempTagData = ""
             first = 0
-            last = 0
+            count = 0
 
             If strPrefix = "" Or strSuffix = "" Then
                 'one or both tags were not defined, need to skip call id parsing
@@ -220,12 +220,12 @@ Partial Public Class dalvaRia
                         If m <= i Then
                         Else
                             first = i + strPrefix.Length
-                            last = m - first
+                            count = m - first
                             'cut out the possible sequence of numbers
-                            strTempTagData = Mid(strSubject, first, last)
+                            strTempTagData = Mid(strSubject, first, count)
                             If IsNumeric(strTempTagData) = True Then
                                 'see if we have a numeric value.  If so
-                                called = strTempTagData
+                                intCallID = strTempTagData
                             End If
                         End If
                     End If
@@ -236,14 +236,14 @@ Partial Public Class dalvaRia
         End If
 
         'Next test Custom Call Tags if Enabled
-        If (called = 0) And (strCustomCallTagPrefix <> "") And (strCustomCallTagSuffix <> "") Then
+        If (intCallID = 0) And (strCustomCallTagPrefix <> "") And (strCustomCallTagSuffix <> "") Then
             ' This checks the raw custom settings; their spaces are removed only afterwards.
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Check For Custom Call Tag Enabled")
 
             strPrefix = Replace(strCustomCallTagPrefix, " ", "")  'get rid of all of the spaces in the subject.
             strSuffix = Replace(strCustomCallTagSuffix, " ", "")  'get rid of all of the spaces in the subject.
 
-            called = 0
+            intCallID = 0
             strTempTagData = ""
 
             'find the first occurence of strPrefix
@@ -256,12 +256,12 @@ Partial Public Class dalvaRia
                     If m <= i Then
                     Else
                         first = i + strPrefix.Length
-                        last = m - first
+                        count = m - first
                         'cut out the possible sequence of numbers
-                        strTempTagData = Mid(strSubject, first, last)
+                        strTempTagData = Mid(strSubject, first, count)
                         If IsNumeric(strTempTagData) = True Then
                             'see if we have a numeric value.  If so
-                            called = strTempTagData
+                            intCallID = strTempTagData
                         End If
                     End If
                 End If
@@ -272,15 +272,15 @@ Partial Public Class dalvaRia
         End If
 
 
-        If called <> 0 Then
-            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Call ID Is " & called.ToString)
+        If intCallID <> 0 Then
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Call ID Is " & intCallID.ToString)
         Else
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> A Ticket # Was Not Found")
         End If
 
         ' 0 means no ticket number was found. Callers cannot tell it apart from an explicit
         ' ticket 0.
-        Return called
+        Return intCallID
     End Function
 
     ''' <summary>
@@ -328,7 +328,7 @@ Partial Public Class dalvaRia
 
         Dim i As Integer = 0
         Dim j As Integer = 0
-        Dim act As Integer = 0
+        Dim intActionID As Integer = 0
         Dim str_ID As String = String.Empty
 
         Dim strPrefix As String = String.Empty
@@ -341,7 +341,7 @@ Partial Public Class dalvaRia
         strSuffix = oGlobalSettings.TaskTagSuffix
 
         ' -99 marks "not found". A tag holding 0 returns 0, which stays distinct from -99.
-        act = -99
+        intActionID = -99
         str_ID = ""
 
         'find the first occurence of strPrefix
@@ -362,10 +362,10 @@ Partial Public Class dalvaRia
                             str_ID = str_ID & Mid(strSubject, j, 1)
                         End If
                     Else
-                        ' With no digits before the suffix, act keeps -99.
+                        ' With no digits before the suffix, intActionID keeps -99.
                         If IsNumeric(str_ID) = False Then
                         Else
-                            act = str_ID
+                            intActionID = str_ID
                         End If
                         Exit For
                     End If
@@ -375,13 +375,13 @@ Partial Public Class dalvaRia
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Check_SubjectForTask - Error when processing subject " & ex.Source & " - " & ex.Message)
         End Try
 
-        If act <> -99 Then
-            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Task ID Is " & act)
+        If intActionID <> -99 Then
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> The Task ID Is " & intActionID)
         Else
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Task Update Was Not Detected")
         End If
 
-        Return act
+        Return intActionID
     End Function
 
     ''' <summary>
