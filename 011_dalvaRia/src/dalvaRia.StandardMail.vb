@@ -42,7 +42,7 @@ Partial Public Class dalvaRia
         Dim strOverrideAddress, strMailTo, strRouteName, strActionDesc, strStandardOperationalEmailAddress As String
 
         '------------------------------------------------------------------------------
-        ' Part M - Determine if the mail is a new call, task, update call
+        ' Determine if the mail is a new call, task, update call
         '------------------------------------------------------------------------------
 
         ' Initialise variables 
@@ -665,7 +665,7 @@ Partial Public Class dalvaRia
                     '' calculate due date
                     dteCallDueDate = Get_DueDate(intQueueID, intPriorityID, intTimeShift, Now)
 
-                    ''''N.B Grip 4726 - Set the requestor's name to be imported to a maximum of 100 characters  ''''
+                    ' Cut the requestor's name to be imported to a maximum of 100 characters
                     If (Len(strFromDisplayName) > 100) Then
                         strFromDisplayName = Mid(strFromDisplayName, 1, 100)
 
@@ -813,7 +813,7 @@ Partial Public Class dalvaRia
 
         Else ' end processing as a new call
             '------------------------------------------------------------------------------------------------------
-            ' Section 2 - Determine the validity of the call, task, iniciative, RFC update
+            ' Determine the validity of the call, task, iniciative, RFC update
             ' Add Update Notes to the Call Action Log
             ' Determine the effect of the update and update the record accordingly
             '------------------------------------------------------------------------------------------------------
