@@ -129,7 +129,7 @@ Partial Public Class dalvaRia
         ' Determine Mail Cc Addresses
         '---------------------------------------------------
         strCc = ""
-        intCount = objMail.CC.Count.ToString
+        intCount = objMail.CC.Count
         If intCount <> 0 Then
             For intIndex = 0 To intCount - 1
                 If intIndex = 0 Then
