@@ -862,7 +862,7 @@ Partial Public Class dalvaRia
                     Case 1 ' Call Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Call audit log - Email Update")
                         intRecordID = intCallID
-                        intActionTypeID = 19
+                        intActionTypeID = MailActionIDs.Incoming_Email
                         strActionDesc = "Email update"
 
                         intActionID = oActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
@@ -871,7 +871,7 @@ Partial Public Class dalvaRia
                     Case 4
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Problem audit log - Email Update")
                         intRecordID = intProblemID
-                        intActionTypeID = 132
+                        intActionTypeID = MailActionIDs.ProblemIncoming_Email
                         strActionDesc = "Email update"
 
                         intActionID = oProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
@@ -880,7 +880,7 @@ Partial Public Class dalvaRia
                     Case 8 ' Change Request Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Change Request audit log - Email Update")
                         intRecordID = intChangeRequestID
-                        intActionTypeID = 241
+                        intActionTypeID = MailActionIDs.ChangeRequestIncoming_Email
                         strActionDesc = "Email update"
 
                         intActionID = oChangeRequestActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
