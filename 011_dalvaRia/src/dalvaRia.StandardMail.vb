@@ -261,33 +261,33 @@ Partial Public Class dalvaRia
 
         If intCallID <> 0 And intTaskID = 0 Then
             intRecordID = intCallID
-            intRecordTypeID = 1
+            intRecordTypeID = RecordTypes.ass_call
         End If
 
         If intCallID <> 0 And intTaskID <> 0 Then
             intRecordID = intTaskID
-            intRecordTypeID = 2
+            intRecordTypeID = RecordTypes.ass_task
         End If
 
         If intTaskID <> 0 Then
             intRecordID = intTaskID
-            intRecordTypeID = 2
+            intRecordTypeID = RecordTypes.ass_task
         End If
 
         If intProblemID <> 0 Then
             intRecordID = intProblemID
-            intRecordTypeID = 4
+            intRecordTypeID = RecordTypes.ass_problem
         End If
 
         If intChangeRequestID <> 0 Then
             intRecordID = intChangeRequestID
-            intRecordTypeID = 8
+            intRecordTypeID = RecordTypes.ass_change
         End If
 
         ' Determine the validity of the 'Update ID'
         '------------------------------------------
         Select Case intRecordTypeID
-            Case 1
+            Case RecordTypes.ass_call
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Checking For Valid Call Update")
                 oCallDetails.CallID = intCallID
                 If oCallDetails.GetCallDetails Then
@@ -303,7 +303,7 @@ Partial Public Class dalvaRia
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Call Does Not Exist. Will Log As New Call")
                     blnNewCall = True
                 End If
-            Case 2
+            Case RecordTypes.ass_task
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Checking For Valid Task Update")
                 oTaskDetails2.TaskID = intTaskID
                 If oTaskDetails2.GetTaskDetails Then
@@ -322,7 +322,7 @@ Partial Public Class dalvaRia
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Task Does Not Exist. Will Log As New Call")
                     blnNewCall = True
                 End If
-            Case 4
+            Case RecordTypes.ass_problem
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Checking For Valid Problem Update")
                 oProblemDetails.ProblemID = intProblemID
                 If oProblemDetails.GetProblemDetails Then
@@ -339,7 +339,7 @@ Partial Public Class dalvaRia
                     blnNewCall = True
                 End If
 
-            Case 8
+            Case RecordTypes.ass_change
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Checking For Valid Change Request Update")
                 oChangeRequestDetails.ChangeRequestID = intChangeRequestID
                 If oChangeRequestDetails.GetChangeRequestDetails Then
@@ -385,7 +385,7 @@ Partial Public Class dalvaRia
             '-------------------
             intCallID = New_CallID()
             intRecordID = intCallID
-            intRecordTypeID = 1
+            intRecordTypeID = RecordTypes.ass_call
 
             Dim objCall As New AlreRen.belroLor.Library.CallDetails
             Dim blnQueueFound = False
@@ -701,7 +701,7 @@ Partial Public Class dalvaRia
                     intSiteID = objCall.SiteID
                     intQueueID = objCall.QueueID
                 End If
-                Process_Attachments(objMail, intSiteID, intCallID, 1, intActionID, strTempAttFolder)
+                Process_Attachments(objMail, intSiteID, intCallID, RecordTypes.ass_call, intActionID, strTempAttFolder)
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Determine the open confirmation template for the queue, provide the requestor with email confirmation")
                 Dim objQDetails = New AlreRen.belroLor.Library.QueueDetails
                 objQDetails.ConnectionString = strConnect
@@ -832,11 +832,11 @@ Partial Public Class dalvaRia
 
             If Not blnTaskUpdate Then     ' Process a Record Update
                 Select Case intRecordTypeID
-                    Case 1 ' Call Update
+                    Case RecordTypes.ass_call ' Call Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Existing Call: " & intCallID.ToString)
-                    Case 4 ' Problem Record Update
+                    Case RecordTypes.ass_problem ' Problem Record Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Existing Problem: " & intProblemID.ToString)
-                    Case 8 ' Change Request Update
+                    Case RecordTypes.ass_change ' Change Request Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Existing Change Request: " & intChangeRequestID.ToString)
                 End Select
 
@@ -859,7 +859,7 @@ Partial Public Class dalvaRia
                 End If
 
                 Select Case intRecordTypeID
-                    Case 1 ' Call Update
+                    Case RecordTypes.ass_call ' Call Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Call audit log - Email Update")
                         intRecordID = intCallID
                         intActionTypeID = MailActionIDs.Incoming_Email
@@ -868,7 +868,7 @@ Partial Public Class dalvaRia
                         intActionID = oActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
                                               strSubject, strBody_New, "", 0, 0, intNotify, 1)
 
-                    Case 4
+                    Case RecordTypes.ass_problem
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Problem audit log - Email Update")
                         intRecordID = intProblemID
                         intActionTypeID = MailActionIDs.ProblemIncoming_Email
@@ -877,7 +877,7 @@ Partial Public Class dalvaRia
                         intActionID = oProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
                                                 strSubject, strBody_New, "", 0, 0, intNotify, 1)
 
-                    Case 8 ' Change Request Update
+                    Case RecordTypes.ass_change ' Change Request Update
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the Change Request audit log - Email Update")
                         intRecordID = intChangeRequestID
                         intActionTypeID = MailActionIDs.ChangeRequestIncoming_Email
@@ -893,17 +893,17 @@ Partial Public Class dalvaRia
                 ' Get details from the record required for checking on whether 
                 ' the record status and due date need to be updated
                 Select Case intRecordTypeID
-                    Case 1
+                    Case RecordTypes.ass_call
                         lngStatusID = oCallDetails.CallStatusID
                         dteDueDate = oCallDetails.DueDate
                         intQueueID = oCallDetails.QueueID
                         intPriorityID = oCallDetails.PriorityID
-                    Case 4
+                    Case RecordTypes.ass_problem
                         lngStatusID = oProblemDetails.ProblemStatusID
                         dteDueDate = oProblemDetails.DueDate
                         intQueueID = oProblemDetails.QueueID
                         intPriorityID = oProblemDetails.PriorityID
-                    Case 8
+                    Case RecordTypes.ass_change
                         lngStatusID = oChangeRequestDetails.ChangeRequestStatusID
                         dteDueDate = oChangeRequestDetails.DueDate
                         intQueueID = oChangeRequestDetails.QueueID
@@ -934,17 +934,17 @@ Partial Public Class dalvaRia
                     If dteNewDueDate <> Nothing Then
                         UpdateRecordDueDate(intRecordID, intRecordTypeID, intSiteID, dteNewDueDate)
                         Select Case intRecordTypeID
-                            Case 1
+                            Case RecordTypes.ass_call
                                 strActionDesc = "Due Date updated from " & oCallDetails.DueDate.ToString & " to " & dteNewDueDate.ToString
                                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the audit log for Stalled Call - Due Date Change")
                                 oActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 5, 1, strActionDesc, "", "", "", "", _
                                                                                     "", "", "", 0, 0, 1, 1)
-                            Case 4
+                            Case RecordTypes.ass_problem
                                 strActionDesc = "Due Date updated from " & oProblemDetails.DueDate.ToString & " to " & dteNewDueDate.ToString
                                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the audit log for Stalled Problem - Due Date Change")
                                 oProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 5, 1, strActionDesc, "", "", "", "", _
                                                                                     "", "", "", 0, 0, 1, 1)
-                            Case 8
+                            Case RecordTypes.ass_change
                                 strActionDesc = "Due Date updated from " & oChangeRequestDetails.DueDate.ToString & " to " & dteNewDueDate.ToString
                                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the audit log for Stalled Change Request - Due Date Change")
                                 oChangeRequestActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 5, 1, strActionDesc, "", "", "", "", _
@@ -968,13 +968,13 @@ Partial Public Class dalvaRia
                         UpdateRecordDueDate(intRecordID, intRecordTypeID, intSiteID, dteNewDueDate)
                         Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Update the audit log - Due Date Change")
                         Select Case intRecordTypeID
-                            Case 1
+                            Case RecordTypes.ass_call
                                 oActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 5, 1, strDueDateText, "", "", "", "", _
                                                                     "", "", "", 0, 0, 1, 1)
-                            Case 4
+                            Case RecordTypes.ass_problem
                                 oProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 103, 1, strDueDateText, "", "", "", "", _
                                                                   "", "", "", 0, 0, 1, 1)
-                            Case 8
+                            Case RecordTypes.ass_change
                                 oChangeRequestActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 209, 1, strDueDateText, "", "", "", "", _
                                                                    "", "", "", 0, 0, 1, 1)
                         End Select
@@ -994,21 +994,21 @@ Partial Public Class dalvaRia
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Updated the Record Status to Re-Opened")
 
                     Select Case intRecordTypeID
-                        Case 1
+                        Case RecordTypes.ass_call
                             strActionDesc = oGlobalSettings.SysLabels("SysLabel1") & " Status changed from " & _
                                          oCallDetails.CallStatus & " to " & _
                                          Get_RecordStatus(2, intRecordTypeID) & " Due to Email Update Received"
                             intActionTypeID = 17
                             intActionID = oActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, "", "", "", "", _
                                                   "", "", "", 0, 0, 1, 1)
-                        Case 4
+                        Case RecordTypes.ass_problem
                             strActionDesc = oGlobalSettings.SysLabels("SysLabel33") & " Status changed from " & _
                                          oProblemDetails.ProblemStatus & " to " & _
                                          Get_RecordStatus(2, intRecordTypeID) & " Due to Email Update Received"
                             intActionTypeID = 130
                             intActionID = oProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, intActionTypeID, 1, strActionDesc, "", "", "", "", _
                                                   "", "", "", 0, 0, 1, 1)
-                        Case 8
+                        Case RecordTypes.ass_change
                             strActionDesc = oGlobalSettings.SysLabels("SysLabel41") & " Status changed from " & _
                                          oChangeRequestDetails.ChangeRequestStatus & " to " & _
                                          Get_RecordStatus(2, intRecordTypeID) & " Due to Email Update Received"
@@ -1036,7 +1036,7 @@ Partial Public Class dalvaRia
                 intActionID = oTaskDetails1.Update_TaskAuditLog(intTaskID, oTaskDetails1.RecordID, oTaskDetails1.RecordTypeID, intSiteID, intActionTypeID, 1, strActionDesc, strFrom, strToCc, strCc, strMessageID, _
                                                         strSubject, strBody_New, "", 0, 0, intNotify, 1)
 
-                Process_Attachments(objMail, intSiteID, intTaskID, 2, intActionID, strTempAttFolder)
+                Process_Attachments(objMail, intSiteID, intTaskID, RecordTypes.ass_task, intActionID, strTempAttFolder)
                 ' Look for tasks and task updates in the email body if tasks via email
                 ' has been enabled
 
