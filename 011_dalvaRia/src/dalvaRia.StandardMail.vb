@@ -36,8 +36,8 @@ Partial Public Class dalvaRia
         intRoutePriorityID, intRouteQueueID, intRouteUserID, intNotify, intGroupID, intTaskID, intTimeShift, intUserID, intRow As Integer
         Dim objBP As BodyPartCollection
         Dim intBodyPart As Integer
-        Dim strFrom, strFromDisplayName, strCc, strToCc, strMessageID, stringReqNameSetting As String
-        Dim strBodyHTML, strBodyText, strBody_New, strBodyX, strBodyEnriched, strBodyRTF, strBodyXML As String
+        Dim strFrom, strFromDisplayName, strCc, strToCc, strMessageID, strFromLastName As String
+        Dim strBodyHTML, strBodyText, strBody_New, strBodyPlainText, strBodyEnriched, strBodyRTF, strBodyXML As String
         Dim strBodyOER, strBodyUNK As String
         Dim strOverrideAddress, strMailTo, strRouteName, strActionDesc, strStandardOperationalEmailAddress As String
 
@@ -54,7 +54,7 @@ Partial Public Class dalvaRia
         strStandardOperationalEmailAddress = String.Empty
         strFrom = String.Empty
         strFromDisplayName = String.Empty
-        stringReqNameSetting = String.Empty
+        strFromLastName = String.Empty
         strBody_New = String.Empty
         strToCc = String.Empty
         strCc = String.Empty
@@ -152,7 +152,7 @@ Partial Public Class dalvaRia
 
         objBP = objMail.BodyParts
         strBody_New = ""
-        strBodyX = ""
+        strBodyPlainText = ""
         strBodyHTML = ""
         strBodyText = ""
         strBodyEnriched = ""
@@ -169,7 +169,7 @@ Partial Public Class dalvaRia
                 Case BodyPartFormat.Text
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">>>> " & "Message part " & (intBodyPart + 1).ToString & " is TEXT - Converting to HTML")
                     strBodyText = Replace(Utils.ConvertToSpecialChars(objMail.BodyParts.GetBodyPart(BodyPartFormat.Text).BodyText), vbCr, "<br>")
-                    strBodyX = objMail.BodyParts.GetBodyPart(BodyPartFormat.Text).BodyText
+                    strBodyPlainText = objMail.BodyParts.GetBodyPart(BodyPartFormat.Text).BodyText
                 Case BodyPartFormat.Enriched
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">>>> " & "Message part " & (intBodyPart + 1).ToString & " is ENRICHED")
                     strBodyEnriched = "<br><b>Enriched Email Body Format Not Supported:</b><br>Set your mail server to deliver HTML or Plain Text<br>" & objMail.BodyParts.GetBodyPart(BodyPartFormat.Enriched).BodyText
@@ -227,11 +227,11 @@ Partial Public Class dalvaRia
 
         Try
             strFromDisplayName = objMail.From.Item(0).Name()
-            stringReqNameSetting = ""
+            strFromLastName = ""
             If strFromDisplayName = "" Then
                 strFromDisplayName = strFrom
             Else
-                ProcessReqName(strFromDisplayName, stringReqNameSetting)
+                ProcessReqName(strFromDisplayName, strFromLastName)
             End If
         Catch ex As Exception
             strFromDisplayName = ""
@@ -391,7 +391,7 @@ Partial Public Class dalvaRia
             Dim blnQueueFound = False
             If blnCheckEmailXML Then
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Checking message body for Call XML")
-                If Me.Process_CallXML(strBody_New, strBodyX, objCall) Then
+                If Me.Process_CallXML(strBody_New, strBodyPlainText, objCall) Then
                     Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Call XML detected")
                     objCall.CallID = intCallID
                     For intRow = 0 To objQDataSet.Tables(0).Rows.Count - 1
@@ -425,7 +425,7 @@ Partial Public Class dalvaRia
                     If blnQueueFound Then
                         intActionID = Log_NewCall(intCallID, intLinkedCallID, intSiteID, intQueueID, intGroupID, intUserID, intKey1, intKey2, intKey3, intCallTypeID, intPriorityID, dteCallDueDate, strFrom, _
                                         strToCc, strCc, strMessageID, strSubject, strBody_New, _
-                                        strFromDisplayName, stringReqNameSetting, blnOpenConfirmation, intActionCount, True, objCall)
+                                        strFromDisplayName, strFromLastName, blnOpenConfirmation, intActionCount, True, objCall)
                         If intActionID = -99 Then 'Call Failed To Log - Log as email
                             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & "Failed to log new call based on XML - call will be logged as email")
                             blnQueueFound = False
@@ -691,7 +691,7 @@ Partial Public Class dalvaRia
                     intActionCount = 2
                     intActionID = Log_NewCall(intCallID, intLinkedCallID, intSiteID, intQueueID, intGroupID, intUserID, intKey1, intKey2, intKey3, intCallTypeID, intPriorityID, dteCallDueDate, strFrom, _
                                     strToCc, strCc, strMessageID, strSubject, strBody_New, _
-                                    strFromDisplayName, stringReqNameSetting, blnOpenConfirmation, intActionCount, False, objCall)
+                                    strFromDisplayName, strFromLastName, blnOpenConfirmation, intActionCount, False, objCall)
 
                 End If
             End If
