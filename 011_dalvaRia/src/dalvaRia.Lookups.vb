@@ -31,7 +31,7 @@ Partial Public Class dalvaRia
         Dim intRFCStart As Integer = 0
         Dim intRFCLength As Integer = 0
         Dim intRFCID As Integer = 0
-        Dim strRFCTagPrefix As String = ""
+        Dim strRFCTagData As String = ""
         Dim strRFCTagSuffix As String = ""
         Dim strCleanRFCTagPrefix As String = ""
         Dim strCleanRFCTagSuffix As String = ""
@@ -44,7 +44,7 @@ Partial Public Class dalvaRia
         strCleanRFCTagSuffix = Replace(oGlobalSettings.ChangeRequestTagSuffix, " ", "")
 
         intRFCID = 0
-        strRFCTagPrefix = ""
+        strRFCTagData = ""
 
         ' Both tags must be non-empty after space removal, otherwise no search is made and 0 is
         ' returned.
@@ -64,12 +64,12 @@ Partial Public Class dalvaRia
                         ' A suffix right after the prefix gives a length of 0, so the value is
                         ' empty and the ID stays at 0.
                         intRFCLength = intInStrEndFound - intRFCStart
-                        strRFCTagPrefix = Mid(strSubject, intRFCStart, intRFCLength)
+                        strRFCTagData = Mid(strSubject, intRFCStart, intRFCLength)
                         ' An empty or non-numeric value leaves the ID at 0; text such as "12.7"
                         ' passes IsNumeric and CInt rounds it to 13, and a value too large for
                         ' Integer throws into the catch.
-                        If IsNumeric(strRFCTagPrefix) = True Then
-                            intRFCID = CInt(strRFCTagPrefix)
+                        If IsNumeric(strRFCTagData) = True Then
+                            intRFCID = CInt(strRFCTagData)
                         End If
                     End If
                 End If
