@@ -39,7 +39,7 @@ Partial Public Class obnoTia
         Dim intMasterEmailID As Integer = 0
         Dim intAttachSeqNum As Integer = 0
         Dim blnSend As Boolean = False
-        Dim strUnique As Integer = 0
+        Dim intActionCount As Integer = 0
         Dim intSkillGroupID As Integer = 0
         Dim intIndex2 As Integer = 0
 
@@ -133,9 +133,9 @@ Partial Public Class obnoTia
             ' ActionCount identifies the audit row. It is passed as the key for attachments,
             ' failure logging and UpdateSendMailFlag, and the value 4 goes with it in each of
             ' those calls.
-            strUnique = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("ActionCount"))
+            intActionCount = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("ActionCount"))
 
-            objAuditAttach = GetAttachmentDetails(strUnique, 4)
+            objAuditAttach = GetAttachmentDetails(intActionCount, 4)
             lngAttachmentCount = objAuditAttach.Tables("Attachments").Rows.Count
 
             ' Attachments are cleared here, before this row's files are added, so no file from the
@@ -159,7 +159,7 @@ Partial Public Class obnoTia
                         ' Attachment rows with a null SeqNum are skipped.
                         If Not IsDBNull(objAuditAttach.Tables("Attachments").Rows(intIndex2).Item("SeqNum")) Then
                             intAttachSeqNum = CInt(objAuditAttach.Tables("Attachments").Rows(intIndex2).Item("SeqNum"))
-                            GetAttachmentFromDB(strAttachFolder, strUnique, 4, intAttachSeqNum, strAttachFileName, strAttachFileAlias)
+                            GetAttachmentFromDB(strAttachFolder, intActionCount, 4, intAttachSeqNum, strAttachFileName, strAttachFileAlias)
                             ' An attachment is added only when both the stored file name and its
                             ' alias came back non-empty.
                             If (strAttachFileName <> "") And (strAttachFileAlias <> "") Then
@@ -265,13 +265,13 @@ Partial Public Class obnoTia
                                 ' If the send fails, blnResult takes the result of logging the
                                 ' failure. Once the failure is logged, the row is marked as sent
                                 ' and is not retried.
-                                blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                                blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
                     Else
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
 
@@ -335,7 +335,7 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                 End If
@@ -402,7 +402,7 @@ Partial Public Class obnoTia
 
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
                 End If
@@ -491,7 +491,7 @@ Partial Public Class obnoTia
                         Next
                         CType(eMail.Attachments, SMTP.Collection).Clear()
 
-                        FaxToFile(strMsgBody, strFaxFolder, strUnique, 0, strAttachFileName)
+                        FaxToFile(strMsgBody, strFaxFolder, intActionCount, 0, strAttachFileName)
                         ' If FaxToFile gives back no file name, the fax goes out without Fax.htm.
                         If strAttachFileName <> "" Then
                             eMail.Attachments.Add(strAttachFileName, "Fax.htm")
@@ -529,7 +529,7 @@ Partial Public Class obnoTia
                     ' are logged the same way as mail failures.
                     blnResult = oMailOutUtils.SendFaxObject(eMail, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                     If strFaxFolder <> "" Then
                         Try
@@ -575,7 +575,7 @@ Partial Public Class obnoTia
 
                 If (sFromEmail <> "") And (sReqEmail <> "") And (strMsgSubject <> "") And (strMsgBody <> "") Then
 
-                    Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email (Audit Log: " & strUnique.ToString & ") To: " & sReqEmail)
+                    Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email (Audit Log: " & intActionCount.ToString & ") To: " & sReqEmail)
                     oMailOutUtils.AddRecipients(eMail, "", "", strLoggingBCCAddress)
                     If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("MailCc")) Then
                         strMsgCc = CStr(objDataSet.Tables("AuditLog").Rows(intIndex).Item("MailCc"))
@@ -610,10 +610,10 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                 Else
-                    Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email Failed (Audit Log: " & strUnique.ToString & ") - Minimum Email Requirements Were Not Met")
+                    Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email Failed (Audit Log: " & intActionCount.ToString & ") - Minimum Email Requirements Were Not Met")
                 End If
 
             End If
@@ -696,7 +696,7 @@ Partial Public Class obnoTia
                         ' One failure entry covers every watcher in this group who could not be
                         ' reached. The To, Cc and Bcc fields are empty because the recipients are
                         ' listed in the notification body.
-                        LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                 End If
@@ -763,7 +763,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
                     blnFailed = False
                     strNotificationBody = "Queue Group Watcher Mail Delivery Failure: " & "<br><br>"
@@ -814,7 +814,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
@@ -865,7 +865,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
@@ -905,7 +905,7 @@ Partial Public Class obnoTia
                                 strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Here the failure is logged right away, because this branch sends
                                 ' at most one mail.
-                                LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                             End If
                         End If
                     Else
@@ -943,7 +943,7 @@ Partial Public Class obnoTia
                                     If blnSendWatcherReminders = False Then
                                         blnFailed = True
                                         strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                        LogMailDeliveryFailure(CStr(strUnique), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                                     End If
                                 End If
                             End If
@@ -966,7 +966,7 @@ Partial Public Class obnoTia
             ' The row is marked as sent only when blnResult is True: the mail went out, the
             ' failure was logged, or no branch tried to send. A row stays pending, and is retried
             ' in full on a later run, only when both the send and LogMailDeliveryFailure fail.
-            If blnResult = True Then UpdateSendMailFlag(strUnique, 4)
+            If blnResult = True Then UpdateSendMailFlag(intActionCount, 4)
 
         Next intIndex
 
