@@ -32,7 +32,7 @@ Partial Public Class obnoTia
         Dim intSkillGroupID As Integer
         Dim intSubType As Integer = 0
         Dim intActionID As Integer
-        Dim intPerformedOn As Integer
+        Dim intActionCount As Integer
         Dim intTotalAttachments As Integer
         Dim intAttachmentCtr As Integer
         Dim intSeqNum As Integer
@@ -143,12 +143,12 @@ Partial Public Class obnoTia
 
             intActionID = CInt(objDataSet.Tables("AuditLog").Rows(intCtr).Item("ActionID"))
 
-            ' ActionCount, kept in intPerformedOn, keys this entry for attachments, failure
+            ' ActionCount, kept in intActionCount, keys this entry for attachments, failure
             ' logging and the sent flag.
-            intPerformedOn = CInt(objDataSet.Tables("AuditLog").Rows(intCtr).Item("ActionCount"))
+            intActionCount = CInt(objDataSet.Tables("AuditLog").Rows(intCtr).Item("ActionCount"))
 
             'Get and add attachments
-            objDataSetAttachments = GetAttachmentDetails(intPerformedOn, 8)
+            objDataSetAttachments = GetAttachmentDetails(intActionCount, 8)
             intTotalAttachments = objDataSetAttachments.Tables("Attachments").Rows.Count
 
             objEmailMessageToSend.Attachments.Clear()
@@ -186,7 +186,7 @@ Partial Public Class obnoTia
 
                             intSeqNum = CInt(objDataSetAttachments.Tables("Attachments").Rows(intAttachmentCtr).Item("SeqNum"))
 
-                            GetAttachmentFromDB(strEmailAttachmentPath, intPerformedOn, 8, intSeqNum, strRealFilename, strStoredFilename)
+                            GetAttachmentFromDB(strEmailAttachmentPath, intActionCount, 8, intSeqNum, strRealFilename, strStoredFilename)
 
                             ' A file is attached only when GetAttachmentFromDB returned both a
                             ' real and a stored file name.
@@ -333,13 +333,13 @@ Partial Public Class obnoTia
                                     ' LogMailDeliveryFailure replaces the send result. That value
                                     ' alone then decides whether watchers are mailed and whether
                                     ' the entry is marked at the end of the loop.
-                                    blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                    blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                                 End If
                             End If
                         Else
                             blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                             If blnPrimaryEmailSuccess = False Then
-                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
 
@@ -410,7 +410,7 @@ Partial Public Class obnoTia
 
                         blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True = SEND FROM LIST
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                     End If
@@ -493,7 +493,7 @@ Partial Public Class obnoTia
 
                             blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                             If blnPrimaryEmailSuccess = False Then
-                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                             End If
 
                         End If
@@ -594,7 +594,7 @@ Partial Public Class obnoTia
                             objEmailMessageToSend.Attachments.Clear()
 
                             'Save main email as htm file
-                            FaxToFile(strEmailMessage, strFaxAttachmentPath, intPerformedOn, 0, strRealFilename)
+                            FaxToFile(strEmailMessage, strFaxAttachmentPath, intActionCount, 0, strRealFilename)
 
                             If strRealFilename <> "" Then
                                 objEmailMessageToSend.Attachments.Add(strRealFilename, "Fax.htm")
@@ -647,7 +647,7 @@ Partial Public Class obnoTia
                         blnPrimaryEmailSuccess = oMailOutUtils.SendFaxObject(objEmailMessageToSend, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
 
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                         If strFaxAttachmentPath <> "" Then
@@ -696,7 +696,7 @@ Partial Public Class obnoTia
                     End If
 
                     If strEmailSentFrom <> "" And strEmailAddress <> "" And strEmailSubject <> "" And strEmailMessage <> "" Then
-                        Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Special Feature - About To Send Email (Audit Log: " & intPerformedOn.ToString & ") To: " & strEmailAddress)
+                        Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Special Feature - About To Send Email (Audit Log: " & intActionCount.ToString & ") To: " & strEmailAddress)
 
                         oMailOutUtils.AddRecipients(objEmailMessageToSend, "", "", strLoggingBCCAddress)
 
@@ -730,14 +730,14 @@ Partial Public Class obnoTia
 
                         blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                     Else
 
                         ' A skipped custom entry leaves blnPrimaryEmailSuccess True, so it still
                         ' gets watcher processing and is marked as sent.
-                        Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Special Feature - About To Send Email Failed (Audit Log: " & intPerformedOn.ToString & ") - Minimum Email Requirements Were Not Met")
+                        Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Special Feature - About To Send Email Failed (Audit Log: " & intActionCount.ToString & ") - Minimum Email Requirements Were Not Met")
 
                     End If
 
@@ -780,7 +780,7 @@ Partial Public Class obnoTia
                     strEmailMessage = objQueueDetails.QWMessage
 
                     ' ReplaceAuditTags gets intCtr, the row index into the AuditLog table, not the
-                    ' ActionCount value held in intPerformedOn.
+                    ' ActionCount value held in intActionCount.
                     strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, 8)
                     strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, 8)
 
@@ -827,7 +827,7 @@ Partial Public Class obnoTia
                     ' The group summary is logged only when at least one watcher in the group
                     ' failed.
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                 End If
@@ -903,7 +903,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     blnSendWatcherEmailFailureMessage = False
@@ -963,7 +963,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     blnSendWatcherEmailFailureMessage = False
@@ -1020,7 +1020,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     ' OWNER IS CHANGE REQUEST WATCHER
@@ -1065,7 +1065,7 @@ Partial Public Class obnoTia
                                 strWatcherEmailBody = strWatcherEmailBody & "Recipient: " & strWatcher & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Only one recipient is tried here, so the failure is logged at
                                 ' once instead of after a loop.
-                                LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                                LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                             End If
                         End If
 
@@ -1111,7 +1111,7 @@ Partial Public Class obnoTia
                                 If blnSecondaryEmailSuccess = False Then
                                     blnSendWatcherEmailFailureMessage = True
                                     strWatcherEmailBody = strWatcherEmailBody & "Recipient: " & strWatcher & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                    LogMailDeliveryFailure(intPerformedOn, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                                    LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                                 End If
 
                             End If
@@ -1144,7 +1144,7 @@ Partial Public Class obnoTia
             ' blnEmailResolveAndClose off. Otherwise the row keeps SendMail = 1 and the query at
             ' the top selects it again on the next run.
             If blnPrimaryEmailSuccess = True Then
-                UpdateSendMailFlag(intPerformedOn, 8)
+                UpdateSendMailFlag(intActionCount, 8)
             End If
 
         Next ' intCtr = 0 To intTotalRecords - 1
