@@ -133,7 +133,7 @@ Partial Public Class obnoTia
             intTempActionID = objDataSet.Tables("AuditLog").Rows(intCRt)("ActionID")
             intTempAuditCount = objDataSet.Tables("AuditLog").Rows(intCRt)("ActionCount")
 
-            objMailTempDataSet = GetAttachmentDetails(intTempAuditCount, 1)
+            objMailTempDataSet = GetAttachmentDetails(intTempAuditCount, RecordType.Call)
 
             intTempEmailAttachments = objMailTempDataSet.Tables("Attachments").Rows.Count
 
@@ -164,7 +164,7 @@ Partial Public Class obnoTia
                         If Not IsDBNull(objMailTempDataSet.Tables("Attachments").Rows(intART)("SeqNum")) Then
                             intTempSeqNum = objMailTempDataSet.Tables("Attachments").Rows(intART)("SeqNum")
 
-                            GetAttachmentFromDB(strTempEmailAttachmentPath, intTempAuditCount, 1, intTempSeqNum, strTempGUIDFile, strTempOriginalFile)
+                            GetAttachmentFromDB(strTempEmailAttachmentPath, intTempAuditCount, RecordType.Call, intTempSeqNum, strTempGUIDFile, strTempOriginalFile)
 
                             ' Both the stored file and its original name are needed; the second is
                             ' the name given to the attachment.
@@ -287,14 +287,14 @@ Partial Public Class obnoTia
                                 ' the send result. A failed mail whose failure is logged with a
                                 ' True return still lets the row be marked as sent. Only when that
                                 ' call returns False does the row stay pending.
-                                blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                                blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
                     Else
                         blnResult = oMailOutUtils.SendEmailObject(objMailMessage, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
 
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
                 End If
@@ -361,7 +361,7 @@ Partial Public Class obnoTia
                     blnResult = oMailOutUtils.SendEmailObject(objMailMessage, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
 
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                     End If
                 End If
             End If
@@ -433,7 +433,7 @@ Partial Public Class obnoTia
                         blnResult = oMailOutUtils.SendEmailObject(objMailMessage, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
 
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
                 End If
@@ -562,7 +562,7 @@ Partial Public Class obnoTia
                     blnResult = oMailOutUtils.SendFaxObject(objMailMessage, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
 
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                     If strFaxAttachmentPath <> "" Then
@@ -642,7 +642,7 @@ Partial Public Class obnoTia
                     blnResult = oMailOutUtils.SendEmailObject(objMailMessage, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
 
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, strEmailTo, strActiveMailCc, strActiveMailBcc, strEmailSubject, strNotes, oMailOutUtils.SendMailErrorMessage)
                     End If
                 Else
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email Failed (Audit Log: " & intTempAuditCount.ToString & ") - Minimum Email Requirements Were Not Met")
@@ -723,7 +723,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherLoopFailed = True Then
-                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                     End If
                 End If
 
@@ -792,7 +792,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherLoopFailed = True Then
-                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                     End If
 
                     blnSendWatcherLoopFailed = False
@@ -846,7 +846,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherLoopFailed = True Then
-                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                     End If
 
                     'Call Watcher
@@ -900,7 +900,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherLoopFailed = True Then
-                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                        LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                     End If
 
                     'Call Watcher (Special Option)
@@ -944,7 +944,7 @@ Partial Public Class obnoTia
                                 strCustomBody &= "Recipient: " & strActiveMailTo & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Only one recipient is involved here, so the failure is logged at
                                 ' once instead of after a loop.
-                                LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                                LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                             End If
                         End If
                     Else
@@ -984,7 +984,7 @@ Partial Public Class obnoTia
                                 If blnSendWatcherLoopOK = False Then
                                     blnSendWatcherLoopFailed = True
                                     strCustomBody &= "Recipient: " & strActiveMailTo & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                    LogMailDeliveryFailure(intTempAuditCount, intTempCallID, 1, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
+                                    LogMailDeliveryFailure(intTempAuditCount, intTempCallID, RecordType.Call, intTempLinkID, "", "", "", strEmailSubject, strNotes, strCustomBody)
                                 End If
                             End If
                         End If
@@ -1006,7 +1006,7 @@ Partial Public Class obnoTia
             ' Rows not marked here keep SendMail = 1. They are selected again by the next call and
             ' go through every step again, including the main mail.
             If blnResult = True Then
-                UpdateSendMailFlag(intTempAuditCount, 1)
+                UpdateSendMailFlag(intTempAuditCount, RecordType.Call)
             End If
         Next
 

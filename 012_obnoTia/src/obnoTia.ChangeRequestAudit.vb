@@ -148,7 +148,7 @@ Partial Public Class obnoTia
             intActionCount = CInt(objDataSet.Tables("AuditLog").Rows(intCtr).Item("ActionCount"))
 
             'Get and add attachments
-            objDataSetAttachments = GetAttachmentDetails(intActionCount, 8)
+            objDataSetAttachments = GetAttachmentDetails(intActionCount, RecordType.ChangeRequest)
             intTotalAttachments = objDataSetAttachments.Tables("Attachments").Rows.Count
 
             objEmailMessageToSend.Attachments.Clear()
@@ -186,7 +186,7 @@ Partial Public Class obnoTia
 
                             intSeqNum = CInt(objDataSetAttachments.Tables("Attachments").Rows(intAttachmentCtr).Item("SeqNum"))
 
-                            GetAttachmentFromDB(strEmailAttachmentPath, intActionCount, 8, intSeqNum, strRealFilename, strStoredFilename)
+                            GetAttachmentFromDB(strEmailAttachmentPath, intActionCount, RecordType.ChangeRequest, intSeqNum, strRealFilename, strStoredFilename)
 
                             ' A file is attached only when GetAttachmentFromDB returned both a
                             ' real and a stored file name.
@@ -333,13 +333,13 @@ Partial Public Class obnoTia
                                     ' LogMailDeliveryFailure replaces the send result. That value
                                     ' alone then decides whether watchers are mailed and whether
                                     ' the entry is marked at the end of the loop.
-                                    blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                    blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                                 End If
                             End If
                         Else
                             blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                             If blnPrimaryEmailSuccess = False Then
-                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
 
@@ -410,7 +410,7 @@ Partial Public Class obnoTia
 
                         blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True = SEND FROM LIST
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                     End If
@@ -493,7 +493,7 @@ Partial Public Class obnoTia
 
                             blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                             If blnPrimaryEmailSuccess = False Then
-                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                                blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                             End If
 
                         End If
@@ -647,7 +647,7 @@ Partial Public Class obnoTia
                         blnPrimaryEmailSuccess = oMailOutUtils.SendFaxObject(objEmailMessageToSend, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
 
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                         If strFaxAttachmentPath <> "" Then
@@ -730,7 +730,7 @@ Partial Public Class obnoTia
 
                         blnPrimaryEmailSuccess = oMailOutUtils.SendEmailObject(objEmailMessageToSend, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True) 'True=SEND FROM LIST
                         If blnPrimaryEmailSuccess = False Then
-                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
+                            blnPrimaryEmailSuccess = LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, strEmailAddress, strOrigEmailCc, strOrigEmailBcc, strEmailSubject, strEmailMessage, oMailOutUtils.SendMailErrorMessage)
                         End If
 
                     Else
@@ -827,7 +827,7 @@ Partial Public Class obnoTia
                     ' The group summary is logged only when at least one watcher in the group
                     ' failed.
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                 End If
@@ -903,7 +903,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     blnSendWatcherEmailFailureMessage = False
@@ -963,7 +963,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     blnSendWatcherEmailFailureMessage = False
@@ -1020,7 +1020,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnSendWatcherEmailFailureMessage = True Then
-                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                        LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                     End If
 
                     ' OWNER IS CHANGE REQUEST WATCHER
@@ -1065,7 +1065,7 @@ Partial Public Class obnoTia
                                 strWatcherEmailBody = strWatcherEmailBody & "Recipient: " & strWatcher & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Only one recipient is tried here, so the failure is logged at
                                 ' once instead of after a loop.
-                                LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                                LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                             End If
                         End If
 
@@ -1111,7 +1111,7 @@ Partial Public Class obnoTia
                                 If blnSecondaryEmailSuccess = False Then
                                     blnSendWatcherEmailFailureMessage = True
                                     strWatcherEmailBody = strWatcherEmailBody & "Recipient: " & strWatcher & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                    LogMailDeliveryFailure(intActionCount, intChangeRequestID, 8, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
+                                    LogMailDeliveryFailure(intActionCount, intChangeRequestID, RecordType.ChangeRequest, intParentChangeRequestID, "", "", "", strEmailSubject, strEmailMessage, strWatcherEmailBody)
                                 End If
 
                             End If
@@ -1144,7 +1144,7 @@ Partial Public Class obnoTia
             ' blnEmailResolveAndClose off. Otherwise the row keeps SendMail = 1 and the query at
             ' the top selects it again on the next run.
             If blnPrimaryEmailSuccess = True Then
-                UpdateSendMailFlag(intActionCount, 8)
+                UpdateSendMailFlag(intActionCount, RecordType.ChangeRequest)
             End If
 
         Next ' intCtr = 0 To intTotalRecords - 1

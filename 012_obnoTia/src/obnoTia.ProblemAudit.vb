@@ -135,7 +135,7 @@ Partial Public Class obnoTia
             ' those calls.
             intActionCount = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("ActionCount"))
 
-            objAuditAttach = GetAttachmentDetails(intActionCount, 4)
+            objAuditAttach = GetAttachmentDetails(intActionCount, RecordType.Problem)
             lngAttachmentCount = objAuditAttach.Tables("Attachments").Rows.Count
 
             ' Attachments are cleared here, before this row's files are added, so no file from the
@@ -159,7 +159,7 @@ Partial Public Class obnoTia
                         ' Attachment rows with a null SeqNum are skipped.
                         If Not IsDBNull(objAuditAttach.Tables("Attachments").Rows(intIndex2).Item("SeqNum")) Then
                             intAttachSeqNum = CInt(objAuditAttach.Tables("Attachments").Rows(intIndex2).Item("SeqNum"))
-                            GetAttachmentFromDB(strAttachFolder, intActionCount, 4, intAttachSeqNum, strAttachFileName, strAttachFileAlias)
+                            GetAttachmentFromDB(strAttachFolder, intActionCount, RecordType.Problem, intAttachSeqNum, strAttachFileName, strAttachFileAlias)
                             ' An attachment is added only when both the stored file name and its
                             ' alias came back non-empty.
                             If (strAttachFileName <> "") And (strAttachFileAlias <> "") Then
@@ -265,13 +265,13 @@ Partial Public Class obnoTia
                                 ' If the send fails, blnResult takes the result of logging the
                                 ' failure. Once the failure is logged, the row is marked as sent
                                 ' and is not retried.
-                                blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                                blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
                     Else
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
 
@@ -335,7 +335,7 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                 End If
@@ -402,7 +402,7 @@ Partial Public Class obnoTia
 
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
                 End If
@@ -529,7 +529,7 @@ Partial Public Class obnoTia
                     ' are logged the same way as mail failures.
                     blnResult = oMailOutUtils.SendFaxObject(eMail, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                     If strFaxFolder <> "" Then
                         Try
@@ -610,7 +610,7 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                 Else
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email Failed (Audit Log: " & intActionCount.ToString & ") - Minimum Email Requirements Were Not Met")
@@ -696,7 +696,7 @@ Partial Public Class obnoTia
                         ' One failure entry covers every watcher in this group who could not be
                         ' reached. The To, Cc and Bcc fields are empty because the recipients are
                         ' listed in the notification body.
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                 End If
@@ -763,7 +763,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
                     blnFailed = False
                     strNotificationBody = "Queue Group Watcher Mail Delivery Failure: " & "<br><br>"
@@ -814,7 +814,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
@@ -865,7 +865,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
@@ -905,7 +905,7 @@ Partial Public Class obnoTia
                                 strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Here the failure is logged right away, because this branch sends
                                 ' at most one mail.
-                                LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                             End If
                         End If
                     Else
@@ -943,7 +943,7 @@ Partial Public Class obnoTia
                                     If blnSendWatcherReminders = False Then
                                         blnFailed = True
                                         strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, 4, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                                     End If
                                 End If
                             End If
@@ -966,7 +966,7 @@ Partial Public Class obnoTia
             ' The row is marked as sent only when blnResult is True: the mail went out, the
             ' failure was logged, or no branch tried to send. A row stays pending, and is retried
             ' in full on a later run, only when both the send and LogMailDeliveryFailure fail.
-            If blnResult = True Then UpdateSendMailFlag(intActionCount, 4)
+            If blnResult = True Then UpdateSendMailFlag(intActionCount, RecordType.Problem)
 
         Next intIndex
 

@@ -212,7 +212,7 @@ Partial Public Class obnoTia
             intActionCount = CInt(objDataSet.Tables("AuditLog").Rows(intCount).Item("ActionCount"))
 
             'Set Attachment Dataset
-            objAttachDataSet = GetAttachmentDetails(intActionCount, 2)
+            objAttachDataSet = GetAttachmentDetails(intActionCount, RecordType.Task)
 
             'Check if there are any attachments
             intNumAtts = objAttachDataSet.Tables("Attachments").Rows.Count
@@ -259,7 +259,7 @@ Partial Public Class obnoTia
                             intSeqNum = CInt(objAttachDataSet.Tables("Attachments").Rows(intAttCount).Item("SeqNum"))
 
                             'Save attachment object
-                            GetAttachmentFromDB(strTempWFolderName, intActionCount, 2, intSeqNum, strAttachmentFileName, strFileName)
+                            GetAttachmentFromDB(strTempWFolderName, intActionCount, RecordType.Task, intSeqNum, strAttachmentFileName, strFileName)
 
                             'Add file to EasyMail component
                             If strAttachmentFileName <> "" And strFileName <> "" Then
@@ -363,7 +363,7 @@ Partial Public Class obnoTia
                     'Check if mail was sent successfully
                     If blnEmailSent = False Then
                         'Log failure
-                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
+                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, RecordType.Task, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                 End If
@@ -537,7 +537,7 @@ Partial Public Class obnoTia
                     'Check if mail was sent successfully
                     If blnEmailSent = False Then
                         'Log failure
-                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
+                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, RecordType.Task, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                     'Delete fax temporary folder and files within
@@ -646,7 +646,7 @@ Partial Public Class obnoTia
                     'Check if mail was sent successfully
                     If blnEmailSent = False Then
                         'Log failure
-                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
+                        blnEmailSent = LogMailDeliveryFailure(intActionCount, intTaskID, RecordType.Task, intRecordID, strEmailTo, strEmailCc, strEmailBCC, strSubject, strMailContent, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                 Else
@@ -773,7 +773,7 @@ Partial Public Class obnoTia
                         ' All failed queue watchers go into one failure record with empty
                         ' recipient fields. Its return value is ignored, so watcher failures never
                         ' stop the row from being marked processed.
-                        LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, "", "", "", strSubject, strMailContent, strWMailContent)
+                        LogMailDeliveryFailure(intActionCount, intTaskID, RecordType.Task, intRecordID, "", "", "", strSubject, strMailContent, strWMailContent)
                     End If
 
                     '// NEXT WATCH EMAIL /////////////////////////////////////////////////////////////////////
@@ -856,7 +856,7 @@ Partial Public Class obnoTia
                     If blnHasWatcherErrors = True Then
                         ' One failure record for all failed group watchers, again not affecting
                         ' the processed flag.
-                        LogMailDeliveryFailure(intActionCount, intTaskID, 2, intRecordID, "", "", "", strSubject, strMailContent, strWMailContent)
+                        LogMailDeliveryFailure(intActionCount, intTaskID, RecordType.Task, intRecordID, "", "", "", strSubject, strMailContent, strWMailContent)
                     End If
 
                 End If
@@ -888,7 +888,7 @@ Partial Public Class obnoTia
             If blnEmailSent = True Then
                 ' Rows not marked here keep SendMail = 1 and are sent again on the next call. This
                 ' covers failed sends whose failure could not be recorded.
-                UpdateSendMailFlag(intActionCount, 2)
+                UpdateSendMailFlag(intActionCount, RecordType.Task)
             End If
 
         Next
