@@ -30,16 +30,16 @@ Partial Public Class obnoTia
         Try
 
             Select Case intRecordTypeID
-                Case 1  'Calls
+                Case RecordType.Call  'Calls
                     'Replace tag names with data values from the audit log
                     strText = Replace(strText, "[CALLID]", objDataSet.Tables("AuditLog").Rows(intIndex).Item("CallID").ToString, , , CompareMethod.Text)
-                Case 2  'Actions
+                Case RecordType.Task  'Actions
                     'Replace tag names with data values from the audit log
                     strText = Replace(strText, "[TASKID]", objDataSet.Tables("AuditLog").Rows(intIndex).Item("TaskID").ToString, , , CompareMethod.Text)
-                Case 4   'Problems
+                Case RecordType.Problem   'Problems
                     'Replace tag names with data values from the audit log
                     strText = Replace(strText, "[PROBLEMID]", objDataSet.Tables("AuditLog").Rows(intIndex).Item("ProblemID").ToString, , , CompareMethod.Text)
-                Case 8   'Change Requests
+                Case RecordType.ChangeRequest   'Change Requests
                     'Replace tag names with data values from the audit log
                     strText = Replace(strText, "[CHANGEREQUESTID]", objDataSet.Tables("AuditLog").Rows(intIndex).Item("ChangeRequestID").ToString, , , CompareMethod.Text)
             End Select
@@ -65,13 +65,13 @@ Partial Public Class obnoTia
         'Build SQL Statement
         Select Case intRecordTypeID
 
-            Case 1   'Call
+            Case RecordType.Call   'Call
                 strSQL = "SELECT SeqNum FROM tbl_CallAuditAttach WHERE ActionCount = @ActionCount"
-            Case 2   'Action
+            Case RecordType.Task   'Action
                 strSQL = "SELECT SeqNum FROM tbl_ActionAuditAttach WHERE ActionCount = @ActionCount"
-            Case 4   'Problem
+            Case RecordType.Problem   'Problem
                 strSQL = "SELECT SeqNum FROM tbl_ProblemAuditAttach WHERE ActionCount = @ActionCount"
-            Case 8   'Change Request
+            Case RecordType.ChangeRequest   'Change Request
                 strSQL = "SELECT SeqNum FROM tbl_ChangeRequestAuditAttach WHERE ActionCount = @ActionCount"
 
         End Select
@@ -115,13 +115,13 @@ Partial Public Class obnoTia
         'Build SQL Statement
         Select Case intRecordTypeID
 
-            Case 1   'Call
+            Case RecordType.Call   'Call
                 strSQL = "Select FileName, FileObject From tbl_CallAuditAttach Where ActionCount=@ActionCount AND SeqNum=@SeqNum"
-            Case 2   'Action
+            Case RecordType.Task   'Action
                 strSQL = "Select FileName, FileObject From tbl_ActionAuditAttach Where ActionCount=@ActionCount AND SeqNum=@SeqNum"
-            Case 4   'Problem
+            Case RecordType.Problem   'Problem
                 strSQL = "Select FileName, FileObject From tbl_ProblemAuditAttach Where ActionCount=@ActionCount AND SeqNum=@SeqNum"
-            Case 8   'Change Request
+            Case RecordType.ChangeRequest   'Change Request
                 strSQL = "Select FileName, FileObject From tbl_ChangeRequestAuditAttach Where ActionCount=@ActionCount AND SeqNum=@SeqNum"
 
         End Select
@@ -394,15 +394,15 @@ Partial Public Class obnoTia
         Dim blnSuccess As Boolean = False
 
         Select Case intRecordTypeID
-            Case 1   'Calls
+            Case RecordType.Call   'Calls
                 ' Setting SendMail to 0 clears the flag for this single audit item, matched by
                 ' ActionCount.
                 strSQL = "UPDATE tbl_CallAudit SET SendMail = 0 WHERE ActionCount=@ActionCount"
-            Case 2   'Actions
+            Case RecordType.Task   'Actions
                 strSQL = "UPDATE tbl_ActionAudit SET SendMail = 0 WHERE ActionCount=@ActionCount"
-            Case 4   'Problems
+            Case RecordType.Problem   'Problems
                 strSQL = "UPDATE tbl_ProblemAudit SET SendMail = 0 WHERE ActionCount=@ActionCount"
-            Case 8   'Change Requests
+            Case RecordType.ChangeRequest   'Change Requests
                 strSQL = "UPDATE tbl_ChangeRequestAudit SET SendMail = 0 WHERE ActionCount=@ActionCount"
         End Select
 
