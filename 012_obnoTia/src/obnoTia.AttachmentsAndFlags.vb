@@ -108,7 +108,7 @@ Partial Public Class obnoTia
         Dim strFileExt As String = ""
         Dim BinaryWriter As BinaryWriter
         Dim FileStreamObject As FileStream
-        Dim dsAttachment As SqlClient.SqlDataReader = Nothing
+        Dim drAttachment As SqlClient.SqlDataReader = Nothing
         strFileName = ""
         strSafeFileName = ""
 
@@ -135,12 +135,12 @@ Partial Public Class obnoTia
             Dim cmd As System.Data.Common.DbCommand = data.GetSqlStringCommand(strSQL)
             data.AddInParameter(cmd, "@ActionCount", DbType.Int32, intActionCount)
             data.AddInParameter(cmd, "@SeqNum", DbType.Int32, intSeqNum)
-            dsAttachment = data.ExecuteReader(cmd)
+            drAttachment = data.ExecuteReader(cmd)
             ' The outputs were cleared above, so if no row matches, both stay empty and no file is
             ' written.
-            Do While dsAttachment.Read()
+            Do While drAttachment.Read()
 
-                strFileName = dsAttachment.GetString(0)
+                strFileName = drAttachment.GetString(0)
 
                 'Get correct extension to use when storing to disk
                 strFileExt = ".tmp"
@@ -162,11 +162,11 @@ Partial Public Class obnoTia
                 Dim bytArray() As Byte
                 ' Passing Nothing as the buffer makes GetBytes return the full length of the field
                 ' without copying any data. That length then sizes the buffer for the real read.
-                lngReadCount = dsAttachment.GetBytes(dsAttachment.GetOrdinal("FileObject"), 0, Nothing, 0, 0)  'Get length of file to be read
+                lngReadCount = drAttachment.GetBytes(drAttachment.GetOrdinal("FileObject"), 0, Nothing, 0, 0)  'Get length of file to be read
                 ' ReDim takes an upper bound, so the array holds lngReadCount + 1 bytes. Only
                 ' lngReadCount bytes are written below, so the extra byte never reaches disk.
                 ReDim bytArray(lngReadCount)
-                dsAttachment.GetBytes(dsAttachment.GetOrdinal("FileObject"), 0, bytArray, 0, lngReadCount)  'Read file
+                drAttachment.GetBytes(drAttachment.GetOrdinal("FileObject"), 0, bytArray, 0, lngReadCount)  'Read file
                 BinaryWriter.Write(bytArray, 0, lngReadCount)  'Write the file to disk
                 BinaryWriter.Flush()
                 BinaryWriter.Close()
@@ -175,8 +175,8 @@ Partial Public Class obnoTia
             Loop
 
             'Destroy Data Reader
-            dsAttachment.Close()
-            dsAttachment = Nothing
+            drAttachment.Close()
+            drAttachment = Nothing
 
             'Destroy database object
             data = Nothing
@@ -189,7 +189,7 @@ Partial Public Class obnoTia
         Finally
             If BinaryWriter IsNot Nothing Then BinaryWriter.Close()
             If FileStreamObject IsNot Nothing Then FileStreamObject.Close()
-            If dsAttachment IsNot Nothing Then dsAttachment.Close()
+            If drAttachment IsNot Nothing Then drAttachment.Close()
         End Try
 
     End Sub
@@ -447,7 +447,7 @@ Partial Public Class obnoTia
         'Build SQL Statement
         strSQL = "SELECT ActionID, Watchers FROM tbl_SystemActions ORDER BY ActionID"
         Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Loading Watcher Actions")
-        Dim dsActions As SqlClient.SqlDataReader = Nothing
+        Dim drActions As SqlClient.SqlDataReader = Nothing
 
         Try
 
@@ -455,24 +455,24 @@ Partial Public Class obnoTia
             Dim data As New SqlDatabase(strConnect)
 
             'Retrieve Watcher Actions
-            dsActions = data.ExecuteReader(CommandType.Text, strSQL)
+            drActions = data.ExecuteReader(CommandType.Text, strSQL)
             ' Rows with a null ActionID or null Watchers are skipped rather than stored.
-            Do While dsActions.Read()
+            Do While drActions.Read()
 
                 'use the accessors to retrieve the column data...
-                If Not IsDBNull(dsActions("ActionID")) AndAlso Not IsDBNull(dsActions("Watchers")) Then
+                If Not IsDBNull(drActions("ActionID")) AndAlso Not IsDBNull(drActions("Watchers")) Then
                     ' Hashtable.Add throws on a duplicate key. Keys are upper-cased, so two
                     ' ActionIDs that differ only in case also collide. Either case jumps to the
                     ' Catch, and the table is left partly filled. The table is not cleared here,
                     ' so a second load repeats every key.
-                    hshWatcherActions.Add(UCase(dsActions("ActionID")), dsActions("Watchers"))
+                    hshWatcherActions.Add(UCase(drActions("ActionID")), drActions("Watchers"))
                 End If
 
             Loop
 
             'Destroy Data Reader
-            dsActions.Close()
-            dsActions = Nothing
+            drActions.Close()
+            drActions = Nothing
 
             'Destroy database object
             data = Nothing
@@ -482,7 +482,7 @@ Partial Public Class obnoTia
         Catch ex As Exception
             Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Failed to load Watcher Actions Hash Table: " & ex.Source & " - " & ex.Message)
         Finally
-            If dsActions IsNot Nothing Then dsActions.Close()
+            If drActions IsNot Nothing Then drActions.Close()
         End Try
 
         Return blnSuccess
