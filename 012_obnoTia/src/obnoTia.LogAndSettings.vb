@@ -19,7 +19,7 @@ Partial Public Class obnoTia
     ''' Always returns True, even when the audit write throws, so callers cannot use the result to
     ''' see whether the failure was recorded.
     ''' </summary>
-    Public Function LogMailDeliveryFailure(ByVal intActionCount As String, intRecordID As Integer, intRecordTypeID As Integer, intLinkID As Integer, strEmailTo As String, strEmailCC As String, strEmailBCC As String, strSubject As String, strBodyText As String, strMailError As String) As Boolean
+    Public Function LogMailDeliveryFailure(ByVal strActionCount As String, intRecordID As Integer, intRecordTypeID As Integer, intLinkID As Integer, strEmailTo As String, strEmailCC As String, strEmailBCC As String, strSubject As String, strBodyText As String, strMailError As String) As Boolean
         Dim intReturnValue As Integer = 0
         Dim logFileName As String = strDebugLogFileName
         Dim MailProvider As MailUtil
@@ -30,7 +30,7 @@ Partial Public Class obnoTia
         Dim SendChangeRequestActionDetails As ChangeRequestActionDetails
         Dim ex As Exception
 
-        Logging.WriteToLogFile(logFileName, Now & ">> About To Log Mail Delivery Failure For Action Count: " & intActionCount.ToString & " Record Type: " & intRecordTypeID.ToString)
+        Logging.WriteToLogFile(logFileName, Now & ">> About To Log Mail Delivery Failure For Action Count: " & strActionCount.ToString & " Record Type: " & intRecordTypeID.ToString)
 
         Try
             MailProvider = New MailUtil
