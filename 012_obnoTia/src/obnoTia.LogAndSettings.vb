@@ -45,28 +45,28 @@ Partial Public Class obnoTia
             ' Only record types 1, 2, 4 and 8 write an audit entry. Any other value writes
             ' nothing, yet the success line is still logged with a count of 0.
             Select Case intRecordTypeID
-                Case 1
+                Case RecordType.Call
                     SendActionDetails = New AlreRen.belroLor.Library.ActionDetails
                     SendActionDetails.ConnectionString = strConnect
                     'write to audit log
                     intReturnValue = SendActionDetails.Update_AuditLog(intRecordID, intLinkID, intSiteID, 19, 1, strUser, "", strEmailTo, strEmailCC, strEmailBCC, strSubject, strBodyText, "", 0, 0, 0, 1)
                     SendActionDetails = Nothing
 
-                Case 2
+                Case RecordType.Task
                     SendTaskActionDetails = New AlreRen.belroLor.Library.TaskActionDetails
                     SendTaskActionDetails.ConnectionString = strConnect
                     'write to audit log
                     intReturnValue = SendTaskActionDetails.Update_AuditLog(intRecordID, 0, 0, intSiteID, 241, 1, strUser, "", strEmailTo, strEmailCC, strEmailBCC, strSubject, strBodyText, "", 0, 0, 0, 1)
                     SendTaskActionDetails = Nothing
 
-                Case 4
+                Case RecordType.Problem
                     SendProblemActionDetails = New AlreRen.belroLor.Library.ProblemActionDetails
                     SendProblemActionDetails.ConnectionString = strConnect
                     'write to audit log
                     intReturnValue = SendProblemActionDetails.Update_AuditLog(intRecordID, intLinkID, intSiteID, 132, 1, strUser, "", strEmailTo, strEmailCC, strEmailBCC, strSubject, strBodyText, "", 0, 0, 0, 1)
                     SendProblemActionDetails = Nothing
 
-                Case 8
+                Case RecordType.ChangeRequest
                     SendChangeRequestActionDetails = New AlreRen.belroLor.Library.ChangeRequestActionDetails
                     SendChangeRequestActionDetails.ConnectionString = strConnect
                     'write to audit log
