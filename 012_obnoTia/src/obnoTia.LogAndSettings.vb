@@ -152,11 +152,11 @@ Partial Public Class obnoTia
         ' "conn.xml" under "C:\svc" becomes "C:\svc\conn.xml".
         If InStr(strCSXMLFile, "\", CompareMethod.Text) = 0 Then
             '	no drive information was sent, so assume running at root
-            Dim c As String = System.AppDomain.CurrentDomain.BaseDirectory
-            If Len(c) <> 0 Then
-                If Mid(c, Len(c), 1) <> "\" Then c = c & "\"
+            Dim strFilePath As String = System.AppDomain.CurrentDomain.BaseDirectory
+            If Len(strFilePath) <> 0 Then
+                If Mid(strFilePath, Len(strFilePath), 1) <> "\" Then strFilePath = strFilePath & "\"
             End If
-            strCSXMLFile = c & strCSXMLFile
+            strCSXMLFile = strFilePath & strCSXMLFile
         End If
 
         xmlDoc = New XmlDocument
