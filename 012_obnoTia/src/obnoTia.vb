@@ -278,13 +278,13 @@ Partial Public Class obnoTia
 
             If strCustomServiceName.Trim <> "" Then Me.ServiceName = strCustomServiceName
 
-        Catch expIce As Exception
+        Catch ex As Exception
 
         End Try
 
         Try
             strConnectionStringXML = CType(AppSettings.GetValue("ConnectionStringXML", GetType(String)), String)
-        Catch Exception As Exception
+        Catch ex As Exception
 
         End Try
 
@@ -307,7 +307,7 @@ Partial Public Class obnoTia
                 objRegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strRegistryKeyName, False)
                 strConnect = CType(objRegistryKey.GetValue("DSN"), String)
                 objRegistryKey.Close()
-            Catch expIce As Exception
+            Catch ex As Exception
 
             End Try
         End If
@@ -346,7 +346,7 @@ Partial Public Class obnoTia
         strCulture = ""
         Try
             strCulture = CType(AppSettings.GetValue("Culture", GetType(String)), String).Trim
-        Catch expIce As Exception
+        Catch ex As Exception
             strCulture = ""
         End Try
 
@@ -355,7 +355,7 @@ Partial Public Class obnoTia
         strAppDBDateFormat = ""
         Try
             strAppDBDateFormat = CType(AppSettings.GetValue("DBDateFormat", GetType(String)), String).Trim
-        Catch expIce As Exception
+        Catch ex As Exception
             strAppDBDateFormat = ""
         End Try
 
@@ -371,7 +371,7 @@ Partial Public Class obnoTia
                     blnExtendedLogging = True
                 End If
             End If
-        Catch expIce As Exception
+        Catch ex As Exception
             blnExtendedLogging = False
         End Try
 
@@ -383,7 +383,7 @@ Partial Public Class obnoTia
             ' "TRUE" matches in any case but only with no surrounding spaces, while "1" is matched
             ' after trimming.
             If strTemp = "TRUE" Or strTemp2 = "1" Then blnCheckBodyForHTML = True
-        Catch expIce As Exception
+        Catch ex As Exception
             blnCheckBodyForHTML = False
         End Try
 
@@ -597,12 +597,12 @@ Partial Public Class obnoTia
                     blnProcessing = False
                 End If
             End If
-        Catch expIce As Exception
+        Catch ex As Exception
             ' The timer is disabled first so that no further tick runs Process while the service
             ' is being stopped.
             Timer1.Enabled = False
             Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Service Stopping - Unhandled Critical Error")
-            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & expIce.Source & " - " & expIce.Message & vbCrLf & expIce.StackTrace)
+            Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & ex.Source & " - " & ex.Message & vbCrLf & ex.StackTrace)
             Dim svcctl() As ServiceProcess.ServiceController
             Dim i As Integer = 0
             Dim objException As Exception
@@ -617,10 +617,10 @@ Partial Public Class obnoTia
                     End If
                 Next
                 svcctl = Nothing
-            Catch expIce1 As Exception
-                objException = expIce1
+            Catch exStop As Exception
+                objException = exStop
                 Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Service could not be stopped")
-                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & expIce1.Source & " - " & expIce1.Message & vbCrLf & expIce1.StackTrace)
+                Logging.WriteToLogFile(strDebugLogFileName, Now & ">> " & exStop.Source & " - " & exStop.Message & vbCrLf & exStop.StackTrace)
                 blnProcessing = False
                 Timer1.Enabled = True
             End Try
