@@ -51,13 +51,13 @@ Partial Public Class obnoTia
         Dim strSubject As String = String.Empty
         Dim strMessageHTML As String = String.Empty
         Dim strMessageText As String = String.Empty
-        Dim strHistory As String = String.Empty
+        Dim strAuditSubject As String = String.Empty
 
         Dim oCallDetails As New CallDetails
         Dim oMailUtil As New MailUtil
         oActionDetails = New ActionDetails
-        Dim intCallStatusID As Integer = 0
-        Dim strCallStatus As String = String.Empty
+        Dim intUserID As Integer = 0
+        Dim strActionDesc As String = String.Empty
 
         oCallDetails.ConnectionString = strConnect
         oMailUtil.ConnectionString = strConnect
@@ -124,12 +124,12 @@ Partial Public Class obnoTia
                     oCallDetails.CallID = intCallID
                     oCallDetails.GetCallDetails()
                     ' Cleared so text from the previous call is not logged against this one.
-                    strHistory = ""
+                    strAuditSubject = ""
                     strMessageHTML = ""
                     ' If GetCallDetails returns False, the audit entry is still written, with an
                     ' empty history and an empty message.
                     If oMailUtil.GetCallDetails(intCallID) = True Then
-                        strHistory = oMailUtil.ParseMailText(strSubject, intRegionID)
+                        strAuditSubject = oMailUtil.ParseMailText(strSubject, intRegionID)
                         strMessageHTML = oMailUtil.ParseMailText(strMessageText, intRegionID)
                     End If
                     'Email Notification
@@ -137,12 +137,11 @@ Partial Public Class obnoTia
                     ' UpdateCallFlag runs before the audit entry. Argument 1 here and 2 in the
                     ' second pass keep the two kinds of notification apart.
                     intActionID = 23
-                    strCallStatus = oGlobalSettings.SysLabels("SysLabel1") & " due date notification"
+                    strActionDesc = oGlobalSettings.SysLabels("SysLabel1") & " due date notification"
 
-                    ' The audit entry is written with status 1 whatever the call's own
-                    ' CallStatusID is.
-                    intCallStatusID = 1
-                    oActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intCallStatusID, strCallStatus, String.Empty, String.Empty, String.Empty, String.Empty, strHistory, strMessageHTML, String.Empty, 0, 0, 1, 1)
+                    ' The audit entry is written as user 1.
+                    intUserID = 1
+                    oActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intUserID, strActionDesc, String.Empty, String.Empty, String.Empty, String.Empty, strAuditSubject, strMessageHTML, String.Empty, 0, 0, 1, 1)
 
                 Next
 
@@ -209,21 +208,21 @@ Partial Public Class obnoTia
                     oCallDetails.CallID = intCallID
                     oCallDetails.GetCallDetails()
 
-                    strHistory = ""
+                    strAuditSubject = ""
                     strMessageHTML = ""
 
                     If oMailUtil.GetCallDetails(intCallID) = True Then
-                        strHistory = oMailUtil.ParseMailText(strSubject, intRegionID)
+                        strAuditSubject = oMailUtil.ParseMailText(strSubject, intRegionID)
                         strMessageHTML = oMailUtil.ParseMailText(strMessageText, intRegionID)
                     End If
 
                     'Email Notification
                     UpdateCallFlag(intCallID, 2)
                     intActionID = 24
-                    strCallStatus = oGlobalSettings.SysLabels("SysLabel1") & " estimated solution date notification"
+                    strActionDesc = oGlobalSettings.SysLabels("SysLabel1") & " estimated solution date notification"
 
-                    intCallStatusID = 1
-                    oActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intCallStatusID, strCallStatus, String.Empty, String.Empty, String.Empty, String.Empty, strHistory, strMessageHTML, String.Empty, 0, 0, 1, 1)
+                    intUserID = 1
+                    oActionDetails.Update_AuditLog(intCallID, 0, intSiteID, intActionID, intUserID, strActionDesc, String.Empty, String.Empty, String.Empty, String.Empty, strAuditSubject, strMessageHTML, String.Empty, 0, 0, 1, 1)
 
                 Next
 
