@@ -101,11 +101,11 @@ Partial Public Class obnoTia
         Dim oEscalationsData As New DataSet
         Dim oCallData As New DataSet
         Dim intQueueCount As Integer = 0
-        Dim intQueueCounter As Integer = 0
+        Dim intCallCounter As Integer = 0
         Dim intEscalationCounter As Integer = 0
         Dim intEscalationLevel As Integer = 0
         Dim intCallCount As Integer = 0
-        Dim intCallCounter As Integer = 0
+        Dim intQueueCounter As Integer = 0
         Dim intCallID As Integer = 0
         Dim intAlertTime As Integer = 0
         Dim intAlertStatus As Integer = 0
@@ -139,17 +139,17 @@ Partial Public Class obnoTia
         '*******************************************************************************
         ' Parse through the Call Queues assigned to this application instance
         '*******************************************************************************
-        For intCallCounter = 0 To intQueueCount - 1
+        For intQueueCounter = 0 To intQueueCount - 1
             ' QueueID must not be null. This read sits outside the Try, so a failure here ends the
             ' whole method and no later queue is checked.
-            intQueueID = oQueueData.Tables(0).Rows(intCallCounter).Item("QueueID")
-            If IsDBNull(oQueueData.Tables(0).Rows(intCallCounter).Item("PrimaryAddress")) = False Then
-                strPrimaryAddress = oQueueData.Tables(0).Rows(intCallCounter).Item("PrimaryAddress")
+            intQueueID = oQueueData.Tables(0).Rows(intQueueCounter).Item("QueueID")
+            If IsDBNull(oQueueData.Tables(0).Rows(intQueueCounter).Item("PrimaryAddress")) = False Then
+                strPrimaryAddress = oQueueData.Tables(0).Rows(intQueueCounter).Item("PrimaryAddress")
             Else
                 strPrimaryAddress = ""
             End If
-            If IsDBNull(oQueueData.Tables(0).Rows(intCallCounter).Item("SecondaryAddress")) = False Then
-                strSecondaryAddress = oQueueData.Tables(0).Rows(intCallCounter).Item("SecondaryAddress")
+            If IsDBNull(oQueueData.Tables(0).Rows(intQueueCounter).Item("SecondaryAddress")) = False Then
+                strSecondaryAddress = oQueueData.Tables(0).Rows(intQueueCounter).Item("SecondaryAddress")
             Else
                 strSecondaryAddress = ""
             End If
@@ -222,8 +222,8 @@ Partial Public Class obnoTia
                         oCallData.Tables(0).TableName = "Calls"
                         intCallCount = oCallData.Tables("Calls").Rows.Count
 
-                        For intQueueCounter = 0 To intCallCount - 1
-                            intCallID = oCallData.Tables("Calls").Rows(intQueueCounter).Item("CallID")
+                        For intCallCounter = 0 To intCallCount - 1
+                            intCallID = oCallData.Tables("Calls").Rows(intCallCounter).Item("CallID")
                             oCallDetails.CallID = intCallID
                             oCallDetails.GetCallDetails()
 
