@@ -534,13 +534,13 @@ Partial Public Class obnoTia
         Dim dsWatchers As New DataSet
 
         Select Case intRecordTypeID
-            Case 1
+            Case RecordType.Call
                 strSQL = "SELECT Email FROM tbl_CallWatchers WHERE CallID = " & intRecordID.ToString
-            Case 2
+            Case RecordType.Task
                 strSQL = ""
-            Case 4
+            Case RecordType.Problem
                 strSQL = "SELECT Email FROM tbl_ProblemWatchers WHERE ProblemID = " & intRecordID.ToString
-            Case 8
+            Case RecordType.ChangeRequest
                 strSQL = "SELECT Email FROM tbl_ChangeRequestWatchers WHERE ChangeRequestID = " & intRecordID.ToString
         End Select
 

@@ -677,8 +677,8 @@ Partial Public Class obnoTia
                     ' ReplaceAuditTags receives the row index intCRt, not the audit count. It
                     ' therefore relies on objDataSet still holding this run's AuditLog table in
                     ' the same order.
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, 1)
-                    strNotes = ReplaceAuditTags(strNotes, intCRt, 1)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, RecordType.Call)
+                    strNotes = ReplaceAuditTags(strNotes, intCRt, RecordType.Call)
 
                     intRt = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -751,8 +751,8 @@ Partial Public Class obnoTia
 
                     strEmailSubject = objQueueDetails.QWSubject
                     strNotes = objQueueDetails.QWMessage
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, 1)
-                    strNotes = ReplaceAuditTags(strNotes, intCRt, 1)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, RecordType.Call)
+                    strNotes = ReplaceAuditTags(strNotes, intCRt, RecordType.Call)
 
                     intRt = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -805,8 +805,8 @@ Partial Public Class obnoTia
 
                     strEmailSubject = objQueueDetails.GWSubject
                     strNotes = objQueueDetails.GWMessage
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, 1)
-                    strNotes = ReplaceAuditTags(strNotes, intCRt, 1)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, RecordType.Call)
+                    strNotes = ReplaceAuditTags(strNotes, intCRt, RecordType.Call)
 
                     intRt = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -855,12 +855,12 @@ Partial Public Class obnoTia
                     strCustomBody = "Call Watcher Mail Delivery Failure: " & "<br><br>"
                     objWDataSet.Clear()
                     ' Call watchers are looked up by call ID.
-                    objWDataSet = GetRecordWatchers(intTempCallID, 1)
+                    objWDataSet = GetRecordWatchers(intTempCallID, RecordType.Call)
 
                     strEmailSubject = objQueueDetails.CWSubject
                     strNotes = objQueueDetails.CWMessage
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, 1)
-                    strNotes = ReplaceAuditTags(strNotes, intCRt, 1)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCRt, RecordType.Call)
+                    strNotes = ReplaceAuditTags(strNotes, intCRt, RecordType.Call)
 
                     intRt = objWDataSet.Tables("Watchers").Rows.Count
 

@@ -781,8 +781,8 @@ Partial Public Class obnoTia
 
                     ' ReplaceAuditTags gets intCtr, the row index into the AuditLog table, not the
                     ' ActionCount value held in intActionCount.
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, 8)
-                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, 8)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, RecordType.ChangeRequest)
+                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, RecordType.ChangeRequest)
 
                     intTotalWatchers = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -860,8 +860,8 @@ Partial Public Class obnoTia
                     strEmailSubject = objQueueDetails.QWSubject
                     strEmailMessage = objQueueDetails.QWMessage
 
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, 8)
-                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, 8)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, RecordType.ChangeRequest)
+                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, RecordType.ChangeRequest)
 
                     intTotalWatchers = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -920,8 +920,8 @@ Partial Public Class obnoTia
                     strEmailSubject = objQueueDetails.GWSubject
                     strEmailMessage = objQueueDetails.GWMessage
 
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, 8)
-                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, 8)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, RecordType.ChangeRequest)
+                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, RecordType.ChangeRequest)
 
                     intTotalWatchers = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -977,8 +977,8 @@ Partial Public Class obnoTia
                     strEmailSubject = objQueueDetails.CWSubject
                     strEmailMessage = objQueueDetails.CWMessage
 
-                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, 8)
-                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, 8)
+                    strEmailSubject = ReplaceAuditTags(strEmailSubject, intCtr, RecordType.ChangeRequest)
+                    strEmailMessage = ReplaceAuditTags(strEmailMessage, intCtr, RecordType.ChangeRequest)
 
                     intTotalWatchers = objWDataSet.Tables("Watchers").Rows.Count
 

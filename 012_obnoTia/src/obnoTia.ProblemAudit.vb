@@ -647,8 +647,8 @@ Partial Public Class obnoTia
                     ' ReplaceAuditTags takes intIndex, the row's position in the AuditLog table,
                     ' not ActionCount. objDataSet must not be reloaded or reordered while the loop
                     ' runs.
-                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, 4)
-                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, 4)
+                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, RecordType.Problem)
+                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, RecordType.Problem)
 
                     intAllWatchersCount = objWDataSet.Tables("Watchers").Rows.Count
 
@@ -724,8 +724,8 @@ Partial Public Class obnoTia
                     strMsgSubject = objQueue.QWSubject
                     strMsgBody = objQueue.QWMessage
 
-                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, 4)
-                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, 4)
+                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, RecordType.Problem)
+                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, RecordType.Problem)
 
                     intAllWatchersCount = objWDataSet.Tables("Watchers").Rows.Count
                     For intWatcherIndex = 0 To intAllWatchersCount - 1
@@ -775,8 +775,8 @@ Partial Public Class obnoTia
                     strMsgSubject = objQueue.GWSubject
                     strMsgBody = objQueue.GWMessage
 
-                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, 4)
-                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, 4)
+                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, RecordType.Problem)
+                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, RecordType.Problem)
 
                     intAllWatchersCount = objWDataSet.Tables("Watchers").Rows.Count
                     For intWatcherIndex = 0 To intAllWatchersCount - 1
@@ -821,13 +821,13 @@ Partial Public Class obnoTia
                     strNotificationBody = "Problem Watcher Mail Delivery Failure: " & "<br><br>"
 
                     objWDataSet.Clear()
-                    objWDataSet = GetRecordWatchers(intMasterEmailID, 4)
+                    objWDataSet = GetRecordWatchers(intMasterEmailID, RecordType.Problem)
 
                     strMsgSubject = objQueue.CWSubject
                     strMsgBody = objQueue.CWMessage
 
-                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, 4)
-                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, 4)
+                    strMsgSubject = ReplaceAuditTags(strMsgSubject, intIndex, RecordType.Problem)
+                    strMsgBody = ReplaceAuditTags(strMsgBody, intIndex, RecordType.Problem)
 
                     intAllWatchersCount = objWDataSet.Tables("Watchers").Rows.Count
                     For intWatcherIndex = 0 To intAllWatchersCount - 1
