@@ -31,7 +31,7 @@ Partial Public Class obnoTia
         Dim blnGoodToSend As Boolean = False
         Dim blnHasNoErrors As Boolean = False
         Dim blnEmailSent As Boolean
-        Dim objTaskDetail As New AlreRen.belroLor.Library.CallDetails
+        Dim objCallDetail As New AlreRen.belroLor.Library.CallDetails
         Dim objProblemDetail As New AlreRen.belroLor.Library.ProblemDetails
         Dim objChangeRequestDetail As New AlreRen.belroLor.Library.ChangeRequestDetails
         Dim objQueueDetail As New AlreRen.belroLor.Library.QueueDetails
@@ -53,7 +53,7 @@ Partial Public Class obnoTia
         Dim strEscalationEmailFrom As String
 
         'Set connection strings
-        objTaskDetail.ConnectionString = strConnect
+        objCallDetail.ConnectionString = strConnect
         objProblemDetail.ConnectionString = strConnect
         objChangeRequestDetail.ConnectionString = strConnect
         objQueueDetail.ConnectionString = strConnect
@@ -153,17 +153,17 @@ Partial Public Class obnoTia
                 Case 1
 
                     'Extract call details
-                    objTaskDetail.CallID = intRecordID
-                    objTaskDetail.GetCallDetails()
+                    objCallDetail.CallID = intRecordID
+                    objCallDetail.GetCallDetails()
 
                     'Set QueueID property
-                    intQueueID = objTaskDetail.QueueID
+                    intQueueID = objCallDetail.QueueID
 
                     'Set Owner property
-                    intSkillGroupID = objTaskDetail.SkillGroupID
+                    intSkillGroupID = objCallDetail.SkillGroupID
 
                     'Set Owner Full name Property
-                    strQueueUserName = objTaskDetail.HDUserFullName
+                    strQueueUserName = objCallDetail.HDUserFullName
 
                 Case 4
 
@@ -899,7 +899,7 @@ Partial Public Class obnoTia
         ' cleared here.
         objWDataSet.Clear()
 
-        objTaskDetail = Nothing
+        objCallDetail = Nothing
         objProblemDetail = Nothing
         objChangeRequestDetail = Nothing
         objQueueDetail = Nothing
