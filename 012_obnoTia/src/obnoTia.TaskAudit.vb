@@ -150,7 +150,7 @@ Partial Public Class obnoTia
             'Based on Event Type set Record ID
             Select Case intRecordTypeID
 
-                Case 1
+                Case RecordType.Call
 
                     'Extract call details
                     objCallDetail.CallID = intRecordID
@@ -165,7 +165,7 @@ Partial Public Class obnoTia
                     'Set Owner Full name Property
                     strQueueUserName = objCallDetail.HDUserFullName
 
-                Case 4
+                Case RecordType.Problem
 
                     'Extract problem details
                     objProblemDetail.ProblemID = intRecordID
@@ -180,7 +180,7 @@ Partial Public Class obnoTia
                     'Set Owner Full name Property
                     strQueueUserName = objProblemDetail.HDUserFullName
 
-                Case 8
+                Case RecordType.ChangeRequest
 
                     'Extract change request details
                     objChangeRequestDetail.ChangeRequestID = intRecordID
