@@ -2786,7 +2786,7 @@ Public Class Service1
                 myDB.AddInParameter(obj, "TargetUpdateGUID", SqlDbType.NVarChar, _strTargetUpdateGUID)
                 ' A replication mask with only this site's bit set: SiteID 0 gives 1 and SiteID 3
                 ' gives 8. A SiteID of 31 or more overflows CInt.
-                myDB.AddInParameter(obj, "TargetSysReplication", SqlDbType.Int, CInt(2 ^ CInt(intSiteID)))
+                myDB.AddInParameter(obj, "TargetSysReplication", SqlDbType.Int, CInt(2 ^ intSiteID))
                 myDB.AddOutParameter(obj, "RetVal", SqlDbType.Int, 4)
 
                 intSQLResult = myDB.ExecuteNonQuery(obj)
