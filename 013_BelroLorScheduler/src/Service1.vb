@@ -709,9 +709,9 @@ Public Class Service1
     Public Sub Process_ScheduledCalls()
         Dim iRec As Integer = 0
         Dim x As Integer = 0
-        Dim y As Integer = 0
-        Dim z As Integer
-        Dim iTemplateId As Integer = 0
+        Dim intTemplateID As Integer = 0
+        Dim intRowsUpdated As Integer
+        Dim intScheduleID As Integer = 0
         Dim iEvery As Integer = 0
         Dim intDayNum As Integer = 0
         Dim dtNextDate As DateTime
@@ -764,17 +764,17 @@ Public Class Service1
             blnActiveStatus = True
             blnApplyRepeatCount = False
             blnScheduleterminated = True
-            iTemplateId = 0
+            intScheduleID = 0
             intRepeat = 0
             intRepCount = 0
 
             If IsDBNull(ds1.Tables("ScheduledCalls").Rows(x).Item("ScheduleID")) = False Then
-                ' iTemplateId here holds ScheduleID and is only logged. The template comes from
+                ' ScheduleID is only logged. The template comes from
                 ' TemplateID further down.
-                iTemplateId = ds1.Tables("ScheduledCalls").Rows(x).Item("ScheduleID")
+                intScheduleID = ds1.Tables("ScheduledCalls").Rows(x).Item("ScheduleID")
             End If
 
-            Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Schedule ID: " & iTemplateId.ToString)
+            Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Schedule ID: " & intScheduleID.ToString)
 
             If IsDBNull(ds1.Tables("ScheduledCalls").Rows(x).Item("NextDate")) = False Then
                 dtThisNextDate = ds1.Tables("ScheduledCalls").Rows(x).Item("NextDate")
@@ -940,18 +940,18 @@ Public Class Service1
                 ' if the schedule is active, get the templateID
                 If blnScheduleterminated = True Then
                     If IsDBNull(ds1.Tables("ScheduledCalls").Rows(x).Item("TemplateID")) = False Then
-                        y = ds1.Tables("ScheduledCalls").Rows(x).Item("TemplateID")
-                        Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Template ID: " & y.ToString)
-                        Call Log_Call(y)
+                        intTemplateID = ds1.Tables("ScheduledCalls").Rows(x).Item("TemplateID")
+                        Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Template ID: " & intTemplateID.ToString)
+                        Call Log_Call(intTemplateID)
                     End If
                 End If
             End If
         Next x
 
-        z = 0
+        intRowsUpdated = 0
         ' Only rows changed in the loop are sent. The insert and delete commands are Nothing
         ' because rows are never added or removed here.
-        z = oDB.UpdateDataSet(ds1, "ScheduledCalls", Nothing, obj1, Nothing, UpdateBehavior.Standard)
+        intRowsUpdated = oDB.UpdateDataSet(ds1, "ScheduledCalls", Nothing, obj1, Nothing, UpdateBehavior.Standard)
 
         ds1.Clear()
         ds1 = Nothing
