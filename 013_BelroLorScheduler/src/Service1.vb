@@ -1492,12 +1492,11 @@ Public Class Service1
                 ' Check for any template made forms / assets and add to Call Log here
                 Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Checking For Form Templates")
                 Dim ds4 As New DataSet
-                Dim iFormCount As Integer = 0
+                Dim iFormID As Integer = 0
 
                 ' Get the record templates forms
-                iFormCount = 0
+                iFormID = 0
                 ' Record type 1 is used for the ticket and 2 for tasks throughout this function.
-                ' iFormCount holds the FormID of each row.
                 ds4 = Get_RecordTemplateForms(intTemplateID, 1)
 
                 ' The template helpers return a DataSet with no tables when their query fails, so
@@ -1506,12 +1505,12 @@ Public Class Service1
 
                     For i = 0 To ds4.Tables(0).Rows.Count - 1
 
-                        iFormCount = 0
+                        iFormID = 0
 
                         If IsDBNull(ds4.Tables(0).Rows(i).Item("FormID")) = False Then
-                            iFormCount = ds4.Tables(0).Rows(i).Item("FormID")
+                            iFormID = ds4.Tables(0).Rows(i).Item("FormID")
                             ' Copy form to the new record
-                            AddFormToRecord(intCallID, 1, iFormCount)
+                            AddFormToRecord(intCallID, 1, iFormID)
                         End If
 
                     Next i
@@ -2048,14 +2047,14 @@ Public Class Service1
 
                                         If dsTForms.Tables.Count <> 0 Then
                                             Call Logging.WriteToLogFile(strDebugLogFileName, Now & ">> No. Of Task Forms: " & dsTForms.Tables(0).Rows.Count.ToString)
-                                            Dim iFormTCount As Integer = 0
+                                            Dim iFormTID As Integer = 0
                                             Dim yt As Integer = 0
                                             For yt = 0 To dsTForms.Tables(0).Rows.Count - 1
-                                                iFormTCount = 0
+                                                iFormTID = 0
                                                 If IsDBNull(dsTForms.Tables(0).Rows(yt).Item("FormID")) = False Then
-                                                    iFormTCount = dsTForms.Tables(0).Rows(yt).Item("FormID")
+                                                    iFormTID = dsTForms.Tables(0).Rows(yt).Item("FormID")
                                                     ' Copy form to the new record
-                                                    AddFormToRecord(i_NewTaskID, 2, iFormTCount)
+                                                    AddFormToRecord(i_NewTaskID, 2, iFormTID)
                                                 End If
                                             Next yt
                                         Else
