@@ -36,7 +36,7 @@ Partial Public Class obnoTia
         Dim intQueueID As Integer = 0
         Dim intLinkID As Integer = 0
         Dim intActionID As Integer = 0
-        Dim intMasterEmailID As Integer = 0
+        Dim intProblemID As Integer = 0
         Dim intAttachSeqNum As Integer = 0
         Dim blnSend As Boolean = False
         Dim intActionCount As Integer = 0
@@ -111,7 +111,7 @@ Partial Public Class obnoTia
             blnResult = True
             drCheckPredicate = True
 
-            intMasterEmailID = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("ProblemID"))
+            intProblemID = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("ProblemID"))
             ' A null LinkID is stored as 0 in the failure log.
             If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intIndex).Item("LinkID")) Then
                 intLinkID = CInt(objDataSet.Tables("AuditLog").Rows(intIndex).Item("LinkID"))
@@ -121,7 +121,7 @@ Partial Public Class obnoTia
 
             ' Problem and queue are reloaded for every row. Sender address, templates and watcher
             ' lists therefore follow the problem's current queue.
-            objProblem.ProblemID = intMasterEmailID
+            objProblem.ProblemID = intProblemID
             objProblem.GetProblemDetails()
 
             intQueueID = objProblem.QueueID
@@ -265,13 +265,13 @@ Partial Public Class obnoTia
                                 ' If the send fails, blnResult takes the result of logging the
                                 ' failure. Once the failure is logged, the row is marked as sent
                                 ' and is not retried.
-                                blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                                blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                             End If
                         End If
                     Else
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
 
@@ -335,7 +335,7 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
 
                 End If
@@ -359,7 +359,7 @@ Partial Public Class obnoTia
                 End If
                 If (objQueue.PrimaryAddress <> "") And (strMsgSubject <> "") And (strMsgBody <> "") Then
 
-                    objProblem.ProblemID = intMasterEmailID
+                    objProblem.ProblemID = intProblemID
                     objProblem.GetProblemDetails()
 
                     sReqEmail = ""
@@ -402,7 +402,7 @@ Partial Public Class obnoTia
 
                         blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                         If blnResult = False Then
-                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                            blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                         End If
                     End If
                 End If
@@ -529,7 +529,7 @@ Partial Public Class obnoTia
                     ' are logged the same way as mail failures.
                     blnResult = oMailOutUtils.SendFaxObject(eMail, strFaxSMTPServer, intFaxSMTPPort, intFaxSMTPAuthentication, strFaxSMTPAccount, strFaxSMTPPassword, intFAXSMTPSSLTLS, blnFAXSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                     If strFaxFolder <> "" Then
                         Try
@@ -610,7 +610,7 @@ Partial Public Class obnoTia
 
                     blnResult = oMailOutUtils.SendEmailObject(eMail, strSMTPServers, intSMTPPort, intSMTPAuthenticationMode, strSMTPAccount, strSMTPPassword, intSMTPSSLTLS, blnSMTPStartTLS, blnSMTPLog, strSMTPLogFileName, strSMTPDateHeaderFormat, strSMTPDateHeaderTimeZone, intNumSMTPRetries, True)
                     If blnResult = False Then
-                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
+                        blnResult = LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, sReqEmail, strMsgCc, strMsgBcc, strMsgSubject, strMsgBody, oMailOutUtils.SendMailErrorMessage)
                     End If
                 Else
                     Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Special Feature - About To Send Email Failed (Audit Log: " & intActionCount.ToString & ") - Minimum Email Requirements Were Not Met")
@@ -696,7 +696,7 @@ Partial Public Class obnoTia
                         ' One failure entry covers every watcher in this group who could not be
                         ' reached. The To, Cc and Bcc fields are empty because the recipients are
                         ' listed in the notification body.
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                 End If
@@ -763,7 +763,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
                     blnFailed = False
                     strNotificationBody = "Queue Group Watcher Mail Delivery Failure: " & "<br><br>"
@@ -814,14 +814,14 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
                     strNotificationBody = "Problem Watcher Mail Delivery Failure: " & "<br><br>"
 
                     objWDataSet.Clear()
-                    objWDataSet = GetRecordWatchers(intMasterEmailID, RecordType.Problem)
+                    objWDataSet = GetRecordWatchers(intProblemID, RecordType.Problem)
 
                     strMsgSubject = objQueue.CWSubject
                     strMsgBody = objQueue.CWMessage
@@ -865,7 +865,7 @@ Partial Public Class obnoTia
                     Next
 
                     If blnFailed = True Then
-                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                        LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                     End If
 
                     blnFailed = False
@@ -905,7 +905,7 @@ Partial Public Class obnoTia
                                 strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
                                 ' Here the failure is logged right away, because this branch sends
                                 ' at most one mail.
-                                LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                             End If
                         End If
                     Else
@@ -943,7 +943,7 @@ Partial Public Class obnoTia
                                     If blnSendWatcherReminders = False Then
                                         blnFailed = True
                                         strNotificationBody &= "Recipient: " & strWatcherEmail & " - " & oMailOutUtils.SendMailErrorMessage & "<br>"
-                                        LogMailDeliveryFailure(CStr(intActionCount), intMasterEmailID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
+                                        LogMailDeliveryFailure(CStr(intActionCount), intProblemID, RecordType.Problem, intLinkID, "", "", "", strMsgSubject, strMsgBody, strNotificationBody)
                                     End If
                                 End If
                             End If
