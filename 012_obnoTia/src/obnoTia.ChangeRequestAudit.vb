@@ -583,12 +583,12 @@ Partial Public Class obnoTia
 
                             'Backup the attachments added above to the temporary email object
                             Dim objEmailMessageBackup As New EmailMessage
-                            Dim intCtriFnl As Integer
+                            Dim intBackupCtr As Integer
 
-                            intCtriFnl = 0
+                            intBackupCtr = 0
 
-                            For intCtriFnl = 0 To objEmailMessageToSend.Attachments.Count - 1
-                                objEmailMessageBackup.Attachments.Add(objEmailMessageToSend.Attachments(intCtriFnl))
+                            For intBackupCtr = 0 To objEmailMessageToSend.Attachments.Count - 1
+                                objEmailMessageBackup.Attachments.Add(objEmailMessageToSend.Attachments(intBackupCtr))
                             Next
 
                             objEmailMessageToSend.Attachments.Clear()
@@ -601,8 +601,8 @@ Partial Public Class obnoTia
                             End If
 
                             'Add backup attachments
-                            For intCtriFnl = 0 To objEmailMessageBackup.Attachments.Count - 1
-                                objEmailMessageToSend.Attachments.Add(objEmailMessageBackup.Attachments(intCtriFnl))
+                            For intBackupCtr = 0 To objEmailMessageBackup.Attachments.Count - 1
+                                objEmailMessageToSend.Attachments.Add(objEmailMessageBackup.Attachments(intBackupCtr))
                             Next
 
                             ' The body now lives in the file, so the body part added below is
