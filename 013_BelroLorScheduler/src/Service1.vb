@@ -2358,7 +2358,6 @@ Public Class Service1
         Dim intAMPMHour As Integer = 0
         Dim strAMPM As String = ""
         Dim strTime As String = ""
-        Dim strResponse As String = ""
 
         intHour = 0
         intMin = 0
@@ -2383,9 +2382,8 @@ Public Class Service1
 
 
         strTime = intHour.ToString("00") & ":" & intMin.ToString("00") & ":00 " & strAMPM
-        strResponse = strTime
 
-        Return strResponse
+        Return strTime
 
     End Function
 
