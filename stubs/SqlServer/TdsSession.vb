@@ -236,9 +236,9 @@ Public Class TdsSession
             Case PktRpc
                 Dim more = True
                 While more AndAlso Not r.AtEnd
-                    Dim call1 = ReadRpc(r)
-                    If Trace Then Console.Error.WriteLine("rpc: " & If(call1.ProcName, "#" & call1.ProcId) & " " & String.Join(", ", call1.Params.Select(Function(p) p.Name & "=" & TdsType.ToText(p.Value))))
-                    more = Executor.ExecuteRpcRequest(call1, Not r.AtEnd)
+                    Dim rpcCall = ReadRpc(r)
+                    If Trace Then Console.Error.WriteLine("rpc: " & If(rpcCall.ProcName, "#" & rpcCall.ProcId) & " " & String.Join(", ", rpcCall.Params.Select(Function(p) p.Name & "=" & TdsType.ToText(p.Value))))
+                    more = Executor.ExecuteRpcRequest(rpcCall, Not r.AtEnd)
                     If Not r.AtEnd Then
                         Dim sep = r.Data(r.Pos)
                         If sep = &H80 OrElse sep = &HFF Then r.Pos += 1
