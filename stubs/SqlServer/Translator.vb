@@ -241,19 +241,19 @@ Public Module Translator
             i += 1
         End If
         info.TokenCount = i - start
-        Dim a0 = If(args.Count > 0, args(0), Nothing)
+        Dim firstArg = If(args.Count > 0, args(0), Nothing)
         Select Case name
             Case "NVARCHAR", "VARCHAR", "CHAR", "NCHAR", "NTEXT", "TEXT", "SYSNAME", "XML", "CHARACTER", "NATIONAL"
                 info.PgType = "citext"
                 info.IsString = True
                 Dim len As Integer
-                If a0 IsNot Nothing AndAlso Integer.TryParse(a0, len) Then info.Length = len
+                If firstArg IsNot Nothing AndAlso Integer.TryParse(firstArg, len) Then info.Length = len
             Case "INT", "INTEGER" : info.PgType = "integer" : info.IsIdentityCapable = True
             Case "BIGINT" : info.PgType = "bigint" : info.IsIdentityCapable = True
             Case "SMALLINT", "TINYINT" : info.PgType = "smallint" : info.IsIdentityCapable = True
             Case "BIT" : info.PgType = "boolean"
             Case "DECIMAL", "NUMERIC", "DEC"
-                info.PgType = "numeric(" & If(a0, "18") & "," & If(args.Count > 1, args(1), "0") & ")"
+                info.PgType = "numeric(" & If(firstArg, "18") & "," & If(args.Count > 1, args(1), "0") & ")"
                 info.IsIdentityCapable = args.Count < 2 OrElse args(1) = "0"
             Case "MONEY" : info.PgType = "numeric(19,4)"
             Case "SMALLMONEY" : info.PgType = "numeric(10,4)"
