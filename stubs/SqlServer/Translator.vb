@@ -190,8 +190,7 @@ Public Module Translator
     ''' <summary>A name as PostgreSQL sees it: lower case (names are case-insensitive), always quoted so that
     ''' no word reserved only in PostgreSQL (user, offset, analyse, ...) gets in the way.</summary>
     Public Function QuoteIdent(name As String) As String
-        Dim l = name.ToLowerInvariant()
-        Return """" & l.Replace("""", """""") & """"
+        Return """" & name.ToLowerInvariant().Replace("""", """""") & """"
     End Function
 
     ''' <summary>A value as a PostgreSQL literal; strings stay untyped so PostgreSQL fits them to their use, as SQL Server converts.</summary>
@@ -206,8 +205,7 @@ Public Module Translator
             Return If(s.StartsWith("-"), "(" & s & ")", s)
         End If
         If TypeOf v Is Double OrElse TypeOf v Is Single Then
-            Dim s = Convert.ToDouble(v).ToString("R", inv)
-            Return "(" & s & ")::float8"
+            Return "(" & Convert.ToDouble(v).ToString("R", inv) & ")::float8"
         End If
         If TypeOf v Is Date Then Return "timestamp '" & DirectCast(v, Date).ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
         If TypeOf v Is DateTimeOffset Then Return "timestamp '" & DirectCast(v, DateTimeOffset).DateTime.ToString("yyyy-MM-dd HH:mm:ss.fff", inv) & "'"
