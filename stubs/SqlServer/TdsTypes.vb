@@ -174,8 +174,7 @@ Public Class TdsType
                 Case Else
                     r.Pos += propLen
             End Select
-            Dim raw = r.ReadBytes(endPos - r.Pos)
-            Return inner.Decode(raw)
+            Return inner.Decode(r.ReadBytes(endPos - r.Pos))
         Else
             Dim n = r.ReadByte()
             If n = 0 Then Return DBNull.Value
@@ -205,8 +204,7 @@ Public Class TdsType
                 Return BitConverter.ToDouble(b, 0)
             Case Money, Money4, MoneyN
                 If b.Length = 4 Then Return BitConverter.ToInt32(b, 0) / 10000D
-                Dim v = (CLng(BitConverter.ToInt32(b, 0)) << 32) Or CLng(BitConverter.ToUInt32(b, 4))
-                Return v / 10000D
+                Return ((CLng(BitConverter.ToInt32(b, 0)) << 32) Or CLng(BitConverter.ToUInt32(b, 4))) / 10000D
             Case DateTime, DateTim4, DateTimeN
                 If b.Length = 4 Then Return BaseDate.AddDays(BitConverter.ToUInt16(b, 0)).AddMinutes(BitConverter.ToUInt16(b, 2))
                 Dim days = BitConverter.ToInt32(b, 0)
