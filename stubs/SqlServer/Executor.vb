@@ -405,8 +405,7 @@ Public Class Executor
     End Sub
 
     Private Function EvalCondition(toks As List(Of Token), sc As Scope) As Boolean
-        Dim v = Scalar("SELECT CASE WHEN " & Translator.Translate(toks, sc) & " THEN 1 ELSE 0 END")
-        Return Convert.ToInt32(v) = 1
+        Return Convert.ToInt32(Scalar("SELECT CASE WHEN " & Translator.Translate(toks, sc) & " THEN 1 ELSE 0 END")) = 1
     End Function
 
     Private Function Eval(toks As IList(Of Token), s As Integer, e As Integer, sc As Scope, Optional type As Translator.SqlTypeInfo = Nothing) As Object
