@@ -226,8 +226,7 @@ Public Class TdsSession
         Catalog.CurrentPg = Pg
         Dim r As New TdsReader(body)
         ' ALL_HEADERS
-        Dim total = r.ReadInt32()
-        r.Pos = total
+        r.Pos = r.ReadInt32()
         Select Case type
             Case PktSqlBatch
                 Dim sql = Encoding.Unicode.GetString(body, r.Pos, body.Length - r.Pos)
