@@ -35,16 +35,16 @@ Public Class SpellCheckerTests
     <Fact>
     Public Sub Word_added_to_the_database_is_known_after_reload()
         Dim sp As SpellChk = NewChecker()
-        Dim intBefore As Integer = CInt(sp.getWordListWordCount)
+        Dim intBefore As Integer = sp.getWordListWordCount
         Assert.Equal(1, sp.doSpellChk("printer jammed again belrolor").Count)
 
         ' SpellCheckService.addWord
         sp.addWordToDatabase(strConnect, "belrolor")
         sp.loadLexiconFromDatabase(strConnect)
 
-        Assert.Equal(intBefore + 1, CInt(sp.getWordListWordCount))
+        Assert.Equal(intBefore + 1, sp.getWordListWordCount)
         Assert.Equal(0, sp.doSpellChk("belrolor").Count)
-        Assert.Equal(1, CInt(New SpellChk(_lexiconFile).doSpellChk("belrolor").Count))
+        Assert.Equal(1, New SpellChk(_lexiconFile).doSpellChk("belrolor").Count)
         Using cn As New SqlConnection(strConnect)
             cn.Open()
             Using cmd As New SqlCommand("SELECT SoundexCode FROM tbl_SpellCheckLexicon WHERE Word = 'belrolor'", cn)
@@ -69,7 +69,7 @@ Public Class SpellCheckerTests
         Dim sp As SpellChk = NewChecker()
         Dim strCodes As New HashSet(Of String)({"the", "printer", "on", "level", "is", "jammed", "again", "printed", "pointer"}.Select(Function(w) sp.getSoundexCode(w)))
 
-        Assert.Equal(strCodes.Count, CInt(sp.getSndXWordListCount))
+        Assert.Equal(strCodes.Count, sp.getSndXWordListCount)
         Dim errs As ArrayList = sp.doSpellChk("zzzq, zzzq and ZZZQ")
         Assert.Equal(2, errs.Count)   ' "zzzq" once, "and" is not in the lexicon
         Assert.StartsWith("zzzq~", errs(0).ToString)
