@@ -52,8 +52,7 @@ Public Class SqlStandInFixture
     End Sub
 
     Public Shared Function ConnectionString(Optional ByVal db As String = Database) As String
-        Dim pw As String = If(Environment.GetEnvironmentVariable("SQLSTANDIN_SA_PASSWORD"), "StandIn#1433")
-        Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & db & ";User ID=sa;Password=" & pw
+        Return "Data Source=127.0.0.1," & Port & ";Initial Catalog=" & db & ";User ID=sa;Password=" & If(Environment.GetEnvironmentVariable("SQLSTANDIN_SA_PASSWORD"), "StandIn#1433")
     End Function
 End Class
 
