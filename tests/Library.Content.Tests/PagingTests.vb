@@ -139,8 +139,7 @@ Public Class PagingTests
         HttpContext.Current = New HttpContext(New FormPost(strForm))
         Try
             Dim oController As New ContactsPagingController
-            Dim objResult = oController.GetRecordsByPage(strToken)
-            Return CType(objResult, OkNegotiatedContentResult(Of ixvadorPagingData)).Content
+            Return CType(oController.GetRecordsByPage(strToken), OkNegotiatedContentResult(Of ixvadorPagingData)).Content
         Finally
             HttpContext.Current = Nothing
         End Try
