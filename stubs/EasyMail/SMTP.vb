@@ -379,7 +379,6 @@ Namespace Quiksoft.EasyMail.SMTP
         ''' <summary>The MIME message to send; reads the attachment files.</summary>
         Friend Function ToMimeMessage() As MimeMessage
             Dim msg As New MimeMessage()
-            Dim charset As String = _charsetEncoding.WebName
             msg.From.Add(New MailboxAddress(_charsetEncoding, _from.Name, _from.Email))
             For i As Integer = 0 To _recipients.Count - 1
                 Dim r As Recipient = _recipients(i)
