@@ -96,7 +96,6 @@ Public Class CategoriesTests
     Private Shared Function RowCommand(r As BelroLorSession.Reply, intID As Integer, strText As String) As String
         Dim row = Regex.Matches(r.Body, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match).
             First(Function(m) Regex.IsMatch(m.Groups(1).Value, "<td[^>]*>\s*" & intID.ToString & "\s*</td>"))
-        Dim link = Regex.Match(row.Value, "__doPostBack\(&#39;([^&]*)&#39;|__doPostBack\('([^']*)'[^>]*>" & strText & "<")
         Dim m2 = Regex.Match(row.Value, "<a[^>]*__doPostBack\((?:&#39;|')([^&']*)(?:&#39;|')[^>]*>" & strText & "</a>")
         Assert.True(m2.Success, "no " & strText & " link in " & row.Value)
         Return m2.Groups(1).Value
