@@ -96,9 +96,9 @@ Public Class CategoriesTests
     Private Shared Function RowCommand(r As BelroLorSession.Reply, intID As Integer, strText As String) As String
         Dim row = Regex.Matches(r.Body, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match).
             First(Function(m) Regex.IsMatch(m.Groups(1).Value, "<td[^>]*>\s*" & intID.ToString & "\s*</td>"))
-        Dim m2 = Regex.Match(row.Value, "<a[^>]*__doPostBack\((?:&#39;|')([^&']*)(?:&#39;|')[^>]*>" & strText & "</a>")
-        Assert.True(m2.Success, "no " & strText & " link in " & row.Value)
-        Return m2.Groups(1).Value
+        Dim link = Regex.Match(row.Value, "<a[^>]*__doPostBack\((?:&#39;|')([^&']*)(?:&#39;|')[^>]*>" & strText & "</a>")
+        Assert.True(link.Success, "no " & strText & " link in " & row.Value)
+        Return link.Groups(1).Value
     End Function
     <Fact>
     Public Sub Key_NotRemovedForANonAdministrator()
