@@ -298,19 +298,19 @@ Partial Public Class CallsTests
             req.Method = "POST"
             req.ContentType = "multipart/form-data; boundary=" & strBoundary
             Using body As New MemoryStream
-                Dim w = Sub(t As String)
+                Dim write = Sub(t As String)
                             Dim b = Text.Encoding.UTF8.GetBytes(t)
                             body.Write(b, 0, b.Length)
                         End Sub
                 For Each kv In fields
-                    w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+                    write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
                 Next
                 If bytFile IsNot Nothing Then
-                    w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""file0""; filename=""" & strFileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+                    write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""file0""; filename=""" & strFileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
                     body.Write(bytFile, 0, bytFile.Length)
-                    w(vbCrLf)
+                    write(vbCrLf)
                 End If
-                w("--" & strBoundary & "--" & vbCrLf)
+                write("--" & strBoundary & "--" & vbCrLf)
                 Using rs = req.GetRequestStream()
                     body.WriteTo(rs)
                 End Using
