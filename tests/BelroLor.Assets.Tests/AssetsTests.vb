@@ -307,7 +307,7 @@ Public Class AssetsTests
     Private Shared Function Upload(s As BelroLorSession, r As BelroLorSession.Reply, strFile As String, data As Byte(), Optional fields As Dictionary(Of String, String) = Nothing, Optional ByRef strBody As String = "") As Integer
         Dim strBoundary = "----b" & Guid.NewGuid.ToString("N")
         Dim ms As New MemoryStream
-        Dim w = Sub(t As String)
+        Dim write = Sub(t As String)
                     Dim b = Text.Encoding.UTF8.GetBytes(t)
                     ms.Write(b, 0, b.Length)
                 End Sub
@@ -322,11 +322,11 @@ Public Class AssetsTests
             Next
         End If
         For Each kv In form
-            If True Then w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+            If True Then write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
         Next
-        w("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFile & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFile & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
         ms.Write(data, 0, data.Length)
-        w(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
+        write(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url(r.Page)), Net.HttpWebRequest)
         req.Method = "POST"
         req.AllowAutoRedirect = False
