@@ -322,7 +322,7 @@ Public Class AssetsTests
             Next
         End If
         For Each kv In form
-            If True Then write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
+            write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
         Next
         write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFile & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
         ms.Write(data, 0, data.Length)
