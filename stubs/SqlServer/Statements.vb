@@ -98,7 +98,6 @@ Public Module Statements
         End If
         Dim e = FindEnd(toks, i, False)
         If e = i Then e = i + 1
-        Dim last = toks(e - 1)
         Dim srcEnd = If(e < toks.Count, toks(e).Pos, sql.Length)
         Dim simple As New Stmt With {.Kind = "SIMPLE", .Toks = toks.GetRange(i, e - i), .Source = sql.Substring(toks(i).Pos, srcEnd - toks(i).Pos)}
         i = e
