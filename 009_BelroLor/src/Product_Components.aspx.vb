@@ -179,7 +179,7 @@ Public Class VersaAsset_SMS_PC_Software_Product_Components
 
         oDatabase.AddInParameter(oDBCommandWrapper, "ReqClientID", SqlDbType.Int, intClientID)
         oDatabase.AddInParameter(oDBCommandWrapper, "ReqProductID", SqlDbType.Int, intProductID)
-        oDatabase.AddInParameter(oDBCommandWrapper, "SortBy", SqlDbType.Int, System.Math.Abs(CInt(intOrderByID)))
+        oDatabase.AddInParameter(oDBCommandWrapper, "SortBy", SqlDbType.Int, System.Math.Abs(intOrderByID))
 
         If intOrderByID > 0 Then
             intSortOrder = 1
@@ -210,8 +210,8 @@ Public Class VersaAsset_SMS_PC_Software_Product_Components
         intCount = 1
 
         Do
-            If intCount = (System.Math.Abs(CInt(intOrderByID))) Then
-                intTemp = CInt(intOrderByID) * (-1)
+            If intCount = (System.Math.Abs(intOrderByID)) Then
+                intTemp = intOrderByID * (-1)
             Else
                 intTemp = intCount
             End If
