@@ -107,7 +107,7 @@ Partial Public Class OrganizationList
         End If
 
         lblPageNum.Text = intPageNum.ToString
-        intMaxPages = CInt(Math.Ceiling(CDbl(intTotalRecords / intCRMPageSize)))
+        intMaxPages = CInt(Math.Ceiling(intTotalRecords / intCRMPageSize))
         If intTotalRecords = 0 Then intMaxPages = 1
         lblNumPages.Text = intMaxPages.ToString
         lblNumRecords.Text = intTotalRecords.ToString
@@ -463,7 +463,7 @@ Partial Public Class OrganizationList
             objDB.AddInParameter(objCommand, "UserID", SqlDbType.Int, 0)
         End If
         objDB.AddInParameter(objCommand, "ReqCriteria", SqlDbType.NVarChar, ReqCriteria)
-        objDB.AddInParameter(objCommand, "SortBy", SqlDbType.Int, CInt(Math.Abs(SortBy)))
+        objDB.AddInParameter(objCommand, "SortBy", SqlDbType.Int, Math.Abs(SortBy))
         Me.hdnSortBy.Value = SortBy
         If SortBy < 1 Then
             objDB.AddInParameter(objCommand, "SortOrder", SqlDbType.Int, -1)
