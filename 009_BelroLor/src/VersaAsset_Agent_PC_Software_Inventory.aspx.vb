@@ -95,7 +95,7 @@ Public Class VersaAsset_Agent_PC_Software_Inventory
         End If
 
         lblPageNum.Text = intPageNum.ToString
-        intMaxPages = CInt(Math.Ceiling(CType((intTotalRecords / intPageSize), Double)))
+        intMaxPages = CInt(Math.Ceiling(intTotalRecords / intPageSize))
         lblNumPages.Text = intMaxPages.ToString
         lblNumRecords.Text = intTotalRecords.ToString
 
