@@ -303,16 +303,16 @@ Partial Class custom_problems
         Dim bndTemplateColumn As TemplateField
         Dim intColumnCount As Integer = 6
         For Each nodeHeader In nodeList
-            Dim xmlCSTn As New CustomColumn
-            xmlCSTn.SortID = If(IsNumeric(nodeHeader.Attributes("sortid").InnerText), CInt(nodeHeader.Attributes("sortid").InnerText), 0)
-            xmlCSTn.ColumnHeader = nodeHeader.InnerText
-            xmlCSTn.ColumnPrefix = nodeHeader.Attributes("prefix").InnerText
-            xmlCSTn.DataField = nodeHeader.Attributes("datafield").InnerText
-            xmlCSTn.UseSystemLabel = nodeHeader.Attributes("usesystemlabel").InnerText
-            If UBound(Split(xmlCSTn.DataField, "+")) = 0 Then
+            Dim objCustomColumn As New CustomColumn
+            objCustomColumn.SortID = If(IsNumeric(nodeHeader.Attributes("sortid").InnerText), CInt(nodeHeader.Attributes("sortid").InnerText), 0)
+            objCustomColumn.ColumnHeader = nodeHeader.InnerText
+            objCustomColumn.ColumnPrefix = nodeHeader.Attributes("prefix").InnerText
+            objCustomColumn.DataField = nodeHeader.Attributes("datafield").InnerText
+            objCustomColumn.UseSystemLabel = nodeHeader.Attributes("usesystemlabel").InnerText
+            If UBound(Split(objCustomColumn.DataField, "+")) = 0 Then
                 bndColumn = New BoundField
-                bndColumn.HeaderText = xmlCSTn.ColumnHeader
-                bndColumn.DataField = xmlCSTn.DataField
+                bndColumn.HeaderText = objCustomColumn.ColumnHeader
+                bndColumn.DataField = objCustomColumn.DataField
                 bndColumn.Visible = nodeHeader.Attributes("visible").InnerText
                 bndColumn.HeaderStyle.CssClass = "datagridHeader"
                 bndColumn.HeaderStyle.Wrap = False
@@ -320,15 +320,15 @@ Partial Class custom_problems
                 gvProblems.Columns.Add(bndColumn)
             Else
                 bndTemplateColumn = New TemplateField
-                bndTemplateColumn.HeaderText = xmlCSTn.ColumnHeader
+                bndTemplateColumn.HeaderText = objCustomColumn.ColumnHeader
                 bndTemplateColumn.Visible = nodeHeader.Attributes("visible").InnerText
                 bndTemplateColumn.HeaderStyle.CssClass = "datagridHeader"
                 bndTemplateColumn.HeaderStyle.Wrap = False
                 gvProblems.Columns.Add(bndTemplateColumn)
             End If
             intColumnCount += 1
-            oSortableColumnList(intColumnCount) = xmlCSTn
-            xmlCSTn = Nothing
+            oSortableColumnList(intColumnCount) = objCustomColumn
+            objCustomColumn = Nothing
         Next
         'Add Tool column at end
         bndTemplateColumn = New TemplateField
@@ -347,79 +347,79 @@ Partial Class custom_problems
             End If
             intColumn(intCount) = intDir
         Next intCount
-        Dim xmlCSTn1 As CustomColumn = Nothing
+        Dim oSortableColumn As CustomColumn = Nothing
         For intCount = 7 To intColumnCount
-            xmlCSTn1 = oSortableColumnList(intCount)
-            If IsNothing(xmlCSTn1) = False Then
-                Select Case xmlCSTn1.SortID
+            oSortableColumn = oSortableColumnList(intCount)
+            If IsNothing(oSortableColumn) = False Then
+                Select Case oSortableColumn.SortID
                     Case 1 'Ticket Number
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(1).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel34"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(1).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel34"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 2 'Call Status
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(2).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(2).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 3 'Call Priority
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(3).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel11"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(3).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel11"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 4 'Follow-up date
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(4).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(4).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 5 'Requestor
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(5).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(5).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 6 'Subject
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(6).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel33"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(6).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel33"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 7 'Group
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(7).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel20"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(7).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel20"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 8 'Queue
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(8).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel9"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(8).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel9"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 9 'User
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(9).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(9).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 10 'User 2
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(10).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(10).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 11 'Date Entered
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(11).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel8"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(11).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel8"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 12 'Date Assigned
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(12).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel12"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(12).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel12"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 13 'Date Closed
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(13).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel13"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(13).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel13"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 14 'Date Resolved
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(14).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel14"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(14).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel14"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 15 'Action
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(15).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel35"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(15).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel35"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 16 'Action Group
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(16).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(16).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 17 'Action User
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(17).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(17).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 18 'Inbox Status
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(18).ToString & ");' title='Click to sort'>" & xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(18).ToString & ");' title='Click to sort'>" & oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader & "</a>")
                     Case 19 'Current Group
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(19).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel46"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(19).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel46"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 20 'Current Queue
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(20).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel47"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(20).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel47"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 21 'Current User
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(21).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel48"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(21).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel48"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 22 'Current User 2
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(22).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel49"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(22).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel49"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 23 'Requestor Location
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(23).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel50"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(23).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel50"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 24 'Current Requestor Location
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(24).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel51"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(24).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel51"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 25 'Call Key1
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(25).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel15"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(25).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel15"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 26 'Call Key2
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(26).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel16"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(26).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel16"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 27 'Call Key3
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(27).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel17"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(27).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel17"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 28 'Call Key4
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(28).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel18"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(28).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel18"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 29 'Call Key5
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(29).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel19"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(29).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel19"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 30 'P Call Key1
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(30).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel15"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(30).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel15"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 31 'P Call Key2
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(31).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel16"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(31).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel16"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 32 'P Call Key3
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(32).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel17"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(32).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel17"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 33 'P Call Key4
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(33).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel18"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(33).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel18"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case 34 'P Call Key5
-                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(34).ToString & ");' title='Click to sort'>" & If(xmlCSTn1.UseSystemLabel, xmlCSTn1.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel19"), xmlCSTn1.ColumnPrefix & xmlCSTn1.ColumnHeader) & "</a>")
+                        gvProblems.Columns(intCount).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intColumn(34).ToString & ");' title='Click to sort'>" & If(oSortableColumn.UseSystemLabel, oSortableColumn.ColumnPrefix & oGlobalSettings.SysLabels.Item("SysLabel19"), oSortableColumn.ColumnPrefix & oSortableColumn.ColumnHeader) & "</a>")
                     Case Else
                 End Select
             End If
@@ -817,11 +817,11 @@ Partial Class custom_problems
             Else
                 bndImage.Visible = False
             End If
-            Dim xmlCSTn1 As CustomColumn = Nothing
+            Dim oSortableColumn As CustomColumn = Nothing
             For intCount = 7 To UBound(oSortableColumnList)
-                xmlCSTn1 = oSortableColumnList(intCount)
-                If IsNothing(xmlCSTn1) = False Then
-                    Select Case xmlCSTn1.SortID
+                oSortableColumn = oSortableColumnList(intCount)
+                If IsNothing(oSortableColumn) = False Then
+                    Select Case oSortableColumn.SortID
                         Case 2 'Call Status
                             bndLabel = New Label
                             bndLabel.ID = "status"
@@ -931,8 +931,8 @@ Partial Class custom_problems
                             objArgs.Row.Cells(intCount).Controls.Add(bndLabel)
                         Case Else
                     End Select
-                    If InStr(xmlCSTn1.DataField, "+", CompareMethod.Text) > 0 Then
-                        Dim strBound() As String = Split(xmlCSTn1.DataField, "+")
+                    If InStr(oSortableColumn.DataField, "+", CompareMethod.Text) > 0 Then
+                        Dim strBound() As String = Split(oSortableColumn.DataField, "+")
                         bndLabel = New Label
                         For intQueueID = 0 To UBound(strBound)
                             If strBound(intQueueID) <> "' '" Then
