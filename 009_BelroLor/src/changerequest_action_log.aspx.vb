@@ -371,7 +371,7 @@ Partial Public Class changerequest_action_log
             End If
 
             ' format the action date
-            Dim obj2 As Label = CType(objArgs.Item.FindControl("lblActionDate"), Label)
+            Dim lbl As Label = CType(objArgs.Item.FindControl("lblActionDate"), Label)
 
             If Not IsDBNull(oDV("ActionDate")) Then
                 dtDate = CDate(oDV("ActionDate"))
@@ -395,51 +395,51 @@ Partial Public Class changerequest_action_log
                         strDate = Format(dtDate, "dd/MM/yyyy h:mm:ss tt")
 
                 End Select
-                obj2.Text = strDate
+                lbl.Text = strDate
 
             End If
 
-            obj2 = CType(objArgs.Item.FindControl("lblDetails"), Label)
-            obj2.Text = "<i>See Details</i>"
+            lbl = CType(objArgs.Item.FindControl("lblDetails"), Label)
+            lbl.Text = "<i>See Details</i>"
 
             ' SECTION: Configure Email Update Image
-            Dim obj3 As Image
-            obj3 = CType(objArgs.Item.FindControl("imgEmailUpdate"), Image)
-            obj3.Visible = False
+            Dim img As Image
+            img = CType(objArgs.Item.FindControl("imgEmailUpdate"), Image)
+            img.Visible = False
 
             If Not IsDBNull(oDV("IsUnRead")) Then
                 ' The email icon appears only for these action IDs with a non-null IsUnRead.
                 ' Unread shows email1 and read shows email2.
                 If intActionID = 19 Or intActionID = 76 Or intActionID = 32 Or intActionID = 265 Then
-                    obj3.Visible = True
+                    img.Visible = True
                     If CBool(oDV("IsUnRead")) Then
-                        obj3.ImageUrl = "images/email1.png"
-                        obj3.AlternateText = "Email Update"
+                        img.ImageUrl = "images/email1.png"
+                        img.AlternateText = "Email Update"
                     Else
-                        obj3.ImageUrl = "images/email2.png"
-                        obj3.AlternateText = "Email Update"
+                        img.ImageUrl = "images/email2.png"
+                        img.AlternateText = "Email Update"
                     End If
                 End If
             End If
 
             ' SECTION: Configure Attachment Images
-            obj3 = CType(objArgs.Item.FindControl("imgAttachment"), Image)
+            img = CType(objArgs.Item.FindControl("imgAttachment"), Image)
 
             ' get the no of attachments
             If Not IsDBNull(oDV("NumAtt")) Then
                 ' The attachment icon is hidden when the count is null or zero.
                 If CInt(oDV("NumAtt")) <> 0 Then
-                    obj3.ImageUrl = "images/attachments.png"
-                    obj3.AlternateText = "Attachments"
+                    img.ImageUrl = "images/attachments.png"
+                    img.AlternateText = "Attachments"
                 Else
-                    obj3.Visible = False
+                    img.Visible = False
                 End If
             Else
-                obj3.Visible = False
+                img.Visible = False
             End If
 
             ' SECTION: Configure Flag Images
-            obj3 = CType(objArgs.Item.FindControl("imgFlag"), Image)
+            img = CType(objArgs.Item.FindControl("imgFlag"), Image)
 
             If Not IsDBNull(oDV("Flag")) Then
 
@@ -473,28 +473,28 @@ Partial Public Class changerequest_action_log
                 End Select
 
                 If strImg <> "" Then
-                    obj3.ImageUrl = "images/" & strImg
-                    obj3.AlternateText = strAlt
+                    img.ImageUrl = "images/" & strImg
+                    img.AlternateText = strAlt
                 Else
-                    obj3.Visible = False
+                    img.Visible = False
                 End If
             Else
-                obj3.Visible = False
+                img.Visible = False
             End If
 
             ' SECTION: Configure For Review Images
-            obj3 = CType(objArgs.Item.FindControl("imgForReview"), Image)
+            img = CType(objArgs.Item.FindControl("imgForReview"), Image)
 
             ' The review icon shows only when IsForReview is true. Null or false hides it.
             If Not IsDBNull(oDV("IsForReview")) Then
                 If CBool(oDV("IsForReview")) Then
-                    obj3.ImageUrl = "images/review.png"
-                    obj3.AlternateText = "For Review"
+                    img.ImageUrl = "images/review.png"
+                    img.AlternateText = "For Review"
                 Else
-                    obj3.Visible = False
+                    img.Visible = False
                 End If
             Else
-                obj3.Visible = False
+                img.Visible = False
             End If
 
         End If
