@@ -327,7 +327,7 @@ Public Class action_log
         Dim strBuffer As String
         Dim intActionID As Integer
         Dim lbl As Label
-        Dim irk As Image
+        Dim img As Image
         Dim strImageUrl, strAlt As String
 
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
@@ -367,36 +367,36 @@ Public Class action_log
                     lbl.Text = "" & objArgs.Item.DataItem("Description")
             End Select
 
-            irk = CType(objArgs.Item.FindControl("imgEmailUpdate"), Image)
-            irk.Visible = False
+            img = CType(objArgs.Item.FindControl("imgEmailUpdate"), Image)
+            img.Visible = False
             If Not IsDBNull(oDRV.Item("IsUnRead")) Then
                 ' The email icon appears only for these action types, and only when IsUnRead is
                 ' not null. email1 marks unread and email2 marks read.
                 If intActionID = 19 Or intActionID = 76 Or intActionID = 32 Or intActionID = 263 Then
-                    irk.Visible = True
+                    img.Visible = True
                     If CBool(oDRV.Item("IsUnRead")) = True Then
-                        irk.ImageUrl = "images/email1.png"
-                        irk.AlternateText = "Email Update"
+                        img.ImageUrl = "images/email1.png"
+                        img.AlternateText = "Email Update"
                     Else
-                        irk.ImageUrl = "images/email2.png"
-                        irk.AlternateText = "Email Update"
+                        img.ImageUrl = "images/email2.png"
+                        img.AlternateText = "Email Update"
                     End If
                 End If
             End If
 
-            irk = CType(objArgs.Item.FindControl("imgAttachment"), Image)
+            img = CType(objArgs.Item.FindControl("imgAttachment"), Image)
             If Not IsDBNull(oDRV.Item("NumAtt")) Then
                 If CInt(oDRV.Item("NumAtt")) <> 0 Then
-                    irk.ImageUrl = "images/attachments.png"
-                    irk.AlternateText = "Attachments"
+                    img.ImageUrl = "images/attachments.png"
+                    img.AlternateText = "Attachments"
                 Else
-                    irk.Visible = False
+                    img.Visible = False
                 End If
             Else
-                irk.Visible = False
+                img.Visible = False
             End If
 
-            irk = CType(objArgs.Item.FindControl("imgFlag"), Image)
+            img = CType(objArgs.Item.FindControl("imgFlag"), Image)
             If Not IsDBNull(oDRV.Item("Flag")) Then
                 Select Case CInt(oDRV.Item("Flag"))
                     Case 1
@@ -424,25 +424,25 @@ Public Class action_log
                 ' A flag outside 1-7 leaves strImageUrl as Nothing, which compares equal to ""
                 ' here, so the icon is hidden. Flag 0, which code 8 writes, is hidden this way.
                 If strImageUrl = "" Then
-                    irk.Visible = False
+                    img.Visible = False
                 Else
-                    irk.ImageUrl = "images/" & strImageUrl
-                    irk.AlternateText = strAlt
+                    img.ImageUrl = "images/" & strImageUrl
+                    img.AlternateText = strAlt
                 End If
             Else
-                irk.Visible = False
+                img.Visible = False
             End If
 
-            irk = CType(objArgs.Item.FindControl("imgForReview"), Image)
+            img = CType(objArgs.Item.FindControl("imgForReview"), Image)
             If Not IsDBNull(oDRV.Item("IsForReview")) Then
                 If CBool(oDRV.Item("IsForReview")) = True Then
-                    irk.ImageUrl = "images/review.png"
-                    irk.AlternateText = "For Review"
+                    img.ImageUrl = "images/review.png"
+                    img.AlternateText = "For Review"
                 Else
-                    irk.Visible = False
+                    img.Visible = False
                 End If
             Else
-                irk.Visible = False
+                img.Visible = False
             End If
         End If
 
