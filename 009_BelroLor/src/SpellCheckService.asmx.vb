@@ -51,13 +51,13 @@ Public Class SpellCheckService
         Dim xml As New Xml.XmlDocument
         Dim delim As Char = "~"c
         Dim offerDelim As Char = ","c
-        Dim xmlx As String = String.Empty
+        Dim strXml As String = String.Empty
         Dim i As Integer = 0
         Dim j As Integer = 0
 
         Try
 
-            xmlx = "<err_words>"
+            strXml = "<err_words>"
             If Text.RegularExpressions.Regex.IsMatch(s, "[0-9]") Then
             Else
                 Dim errs As ArrayList = sp.doSpellChk(s)
@@ -67,19 +67,19 @@ Public Class SpellCheckService
 
                     Dim sOffers As String() = offers(1).Split(offerDelim)
 
-                    xmlx = xmlx & "<word id=" & Chr(34) & offers(0) & Chr(34) & ">"
+                    strXml = strXml & "<word id=" & Chr(34) & offers(0) & Chr(34) & ">"
                     For j = 0 To sOffers.Length - 1
-                        xmlx = xmlx & "<offer id=" & Chr(34) & sOffers(j) & Chr(34) & ">" & sOffers(j) & "</offer>"
+                        strXml = strXml & "<offer id=" & Chr(34) & sOffers(j) & Chr(34) & ">" & sOffers(j) & "</offer>"
                     Next
-                    xmlx = xmlx & "</word>"
+                    strXml = strXml & "</word>"
                 Next
             End If
-            xmlx = xmlx & "</err_words>"
+            strXml = strXml & "</err_words>"
 
         Catch ex As Exception
-            xmlx = "<err_words><error>" & System.Security.SecurityElement.Escape(ex.Source & " - " & ex.Message) & "</error></err_words>"
+            strXml = "<err_words><error>" & System.Security.SecurityElement.Escape(ex.Source & " - " & ex.Message) & "</error></err_words>"
         End Try
-        xml.LoadXml(xmlx)
+        xml.LoadXml(strXml)
 
         Return xml
     End Function
