@@ -60,14 +60,14 @@ Public Class QuoteSettings
     ''' by default.
     ''' </summary>
     Sub LoadCurrency()
-        Dim sSQLZ As String = String.Empty
+        Dim sSQL As String = String.Empty
 
-        sSQLZ = "SELECT CurrencyCodeID, CurrencyCode " & _
+        sSQL = "SELECT CurrencyCodeID, CurrencyCode " & _
                  "FROM tbl_VCRMQuoteCurrency"
 
         Dim db As Database = New SqlDatabase(strConnect)
         Dim sqlDR As SqlDataReader
-        sqlDR = db.ExecuteReader(CommandType.Text, sSQLZ)
+        sqlDR = db.ExecuteReader(CommandType.Text, sSQL)
 
         With ddlCurrency
             .DataTextField = "CurrencyCode"
