@@ -261,7 +261,7 @@ Public Class attachments
                                      ByVal _intRecordID As Integer, _
                                      ByVal _intRecordTypeID As Integer, _
                                      ByVal _strUpdateGUID As String) As Boolean
-        Dim xobjDS As DataSet
+        Dim objDS As DataSet
 
         If intPageMode = 0 Then
             Select Case _intRecordTypeID
@@ -547,14 +547,14 @@ Public Class attachments
             objDB.AddInParameter(objCmd, "UpdateGUID", DbType.String, _strUpdateGUID)
         End If
 
-        xobjDS = New DataSet
-        xobjDS = objDB.ExecuteDataSet(objCmd)
+        objDS = New DataSet
+        objDS = objDB.ExecuteDataSet(objCmd)
 
-        dgAttachments.DataSource = xobjDS.Tables(0).DefaultView
+        dgAttachments.DataSource = objDS.Tables(0).DefaultView
         dgAttachments.DataBind()
 
-        xobjDS.Dispose()
-        xobjDS = Nothing
+        objDS.Dispose()
+        objDS = Nothing
 
         Return True
     End Function
