@@ -150,9 +150,9 @@ Partial Public Class ManageAddress
         Dim itemNodes As System.Xml.XmlNodeList
         itemNodes = xmlDoc.GetElementsByTagName("MenuItem")
 
-        Dim testCtrl As AlreRen.versaMenuDN2.versaMenuControl
-        testCtrl = CType(vCtrl, AlreRen.versaMenuDN2.versaMenuControl)
-        testCtrl.xmlDoc = xmlDoc.OuterXml
+        Dim objMenuControl As AlreRen.versaMenuDN2.versaMenuControl
+        objMenuControl = CType(vCtrl, AlreRen.versaMenuDN2.versaMenuControl)
+        objMenuControl.xmlDoc = xmlDoc.OuterXml
 
         vCtrl.Visible = True
         Me.plc1.Controls.Add(vCtrl)
