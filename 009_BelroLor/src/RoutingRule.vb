@@ -296,7 +296,7 @@ Public Class RoutingRule
 
         Dim returnValue As Boolean = False
         Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase
-        Dim dtmRet As SqlClient.SqlDataReader
+        Dim oReader As SqlClient.SqlDataReader
         Dim strSQL As String = ""
 
         db = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(_strConnectionString)
@@ -314,137 +314,137 @@ Public Class RoutingRule
             "OpenConfirmation, Status " & _
             "FROM tbl_RoutingRules " & _
             "WHERE RuleID = " & _intRuleID.ToString
-        dtmRet = db.ExecuteReader(CommandType.Text, strSQL)
-        If dtmRet.Read = True Then
+        oReader = db.ExecuteReader(CommandType.Text, strSQL)
+        If oReader.Read = True Then
             returnValue = True
-            If IsDBNull(dtmRet.Item("DateEntered")) = False Then
-                _datDateEntered = CDate(dtmRet.Item("DateEntered"))
+            If IsDBNull(oReader.Item("DateEntered")) = False Then
+                _datDateEntered = CDate(oReader.Item("DateEntered"))
             Else
                 _datDateEntered = Nothing
             End If
-            If IsDBNull(dtmRet.Item("LastUpdated")) = False Then
-                _datLastUpdated = CDate(dtmRet.Item("LastUpdated"))
+            If IsDBNull(oReader.Item("LastUpdated")) = False Then
+                _datLastUpdated = CDate(oReader.Item("LastUpdated"))
             Else
                 _datLastUpdated = Nothing
             End If
 
             'General Information Section
-            If IsDBNull(dtmRet.Item("RuleName")) = False Then
-                _strRuleName = dtmRet.Item("RuleName")
+            If IsDBNull(oReader.Item("RuleName")) = False Then
+                _strRuleName = oReader.Item("RuleName")
             Else
                 _strRuleName = ""
             End If
-            If IsDBNull(dtmRet.Item("RuleOrder")) = False Then
-                _intRuleOrder = dtmRet.Item("RuleOrder")
+            If IsDBNull(oReader.Item("RuleOrder")) = False Then
+                _intRuleOrder = oReader.Item("RuleOrder")
             Else
                 _intRuleOrder = 0
             End If
 
             'Route Call
-            If IsDBNull(dtmRet.Item("TemplateID")) = False Then
-                _intTemplateID = dtmRet.Item("TemplateID")
+            If IsDBNull(oReader.Item("TemplateID")) = False Then
+                _intTemplateID = oReader.Item("TemplateID")
             Else
                 _intTemplateID = 0
             End If
-            If IsDBNull(dtmRet.Item("QueueID")) = False Then
-                _intQueueID = dtmRet.Item("QueueID")
+            If IsDBNull(oReader.Item("QueueID")) = False Then
+                _intQueueID = oReader.Item("QueueID")
             Else
                 _intQueueID = 0
             End If
-            If IsDBNull(dtmRet.Item("GroupID")) = False Then
-                _intGroupID = dtmRet.Item("GroupID")
+            If IsDBNull(oReader.Item("GroupID")) = False Then
+                _intGroupID = oReader.Item("GroupID")
             Else
                 _intGroupID = 0
             End If
-            If IsDBNull(dtmRet.Item("UserID")) = False Then
-                _intUserID = dtmRet.Item("UserID")
+            If IsDBNull(oReader.Item("UserID")) = False Then
+                _intUserID = oReader.Item("UserID")
             Else
                 _intUserID = 0
             End If
-            If IsDBNull(dtmRet.Item("Key1")) = False Then
-                _intKey1 = dtmRet.Item("Key1")
+            If IsDBNull(oReader.Item("Key1")) = False Then
+                _intKey1 = oReader.Item("Key1")
             Else
                 _intKey1 = 0
             End If
-            If IsDBNull(dtmRet.Item("Key2")) = False Then
-                _intKey2 = dtmRet.Item("Key2")
+            If IsDBNull(oReader.Item("Key2")) = False Then
+                _intKey2 = oReader.Item("Key2")
             Else
                 _intKey2 = 0
             End If
-            If IsDBNull(dtmRet.Item("Key3")) = False Then
-                _intKey3 = dtmRet.Item("Key3")
+            If IsDBNull(oReader.Item("Key3")) = False Then
+                _intKey3 = oReader.Item("Key3")
             Else
                 _intKey3 = 0
             End If
 
             'Classification Section
-            If IsDBNull(dtmRet.Item("CallTypeID")) = False Then
-                _intCallTypeID = dtmRet.Item("CallTypeID")
+            If IsDBNull(oReader.Item("CallTypeID")) = False Then
+                _intCallTypeID = oReader.Item("CallTypeID")
             Else
                 _intCallTypeID = 0
             End If
-            If IsDBNull(dtmRet.Item("PriorityID")) = False Then
-                _intPriorityID = dtmRet.Item("PriorityID")
+            If IsDBNull(oReader.Item("PriorityID")) = False Then
+                _intPriorityID = oReader.Item("PriorityID")
             Else
                 _intPriorityID = 0
             End If
-            If IsDBNull(dtmRet.Item("UrgencyID")) = False Then
-                _intUrgencyID = dtmRet.Item("UrgencyID")
+            If IsDBNull(oReader.Item("UrgencyID")) = False Then
+                _intUrgencyID = oReader.Item("UrgencyID")
             Else
                 _intUrgencyID = 0
             End If
-            If IsDBNull(dtmRet.Item("RiskID")) = False Then
-                _intRiskID = dtmRet.Item("RiskID")
+            If IsDBNull(oReader.Item("RiskID")) = False Then
+                _intRiskID = oReader.Item("RiskID")
             Else
                 _intRiskID = 0
             End If
 
             'Product Type-Product Section
-            If IsDBNull(dtmRet.Item("ProductTypeID")) = False Then
-                _intProductTypeID = dtmRet.Item("ProductTypeID")
+            If IsDBNull(oReader.Item("ProductTypeID")) = False Then
+                _intProductTypeID = oReader.Item("ProductTypeID")
             Else
                 _intProductTypeID = 0
             End If
-            If IsDBNull(dtmRet.Item("ProductID")) = False Then
-                _intProductID = dtmRet.Item("ProductID")
+            If IsDBNull(oReader.Item("ProductID")) = False Then
+                _intProductID = oReader.Item("ProductID")
             Else
                 _intProductID = 0
             End If
 
             'Impact-ServiceArea Section
-            If IsDBNull(dtmRet.Item("ImpactID")) = False Then
-                _intImpactID = dtmRet.Item("ImpactID")
+            If IsDBNull(oReader.Item("ImpactID")) = False Then
+                _intImpactID = oReader.Item("ImpactID")
             Else
                 _intImpactID = 0
             End If
-            If IsDBNull(dtmRet.Item("ServiceAreaID")) = False Then
-                _intServiceAreaID = dtmRet.Item("ServiceAreaID")
+            If IsDBNull(oReader.Item("ServiceAreaID")) = False Then
+                _intServiceAreaID = oReader.Item("ServiceAreaID")
             Else
                 _intServiceAreaID = 0
             End If
 
             'Symptom-Cause Code section
-            If IsDBNull(dtmRet.Item("SymptomCodeID")) = False Then
-                _intSymptomCodeID = dtmRet.Item("SymptomCodeID")
+            If IsDBNull(oReader.Item("SymptomCodeID")) = False Then
+                _intSymptomCodeID = oReader.Item("SymptomCodeID")
             Else
                 _intSymptomCodeID = 0
             End If
-            If IsDBNull(dtmRet.Item("CauseCodeID")) = False Then
-                _intCauseCodeID = dtmRet.Item("CauseCodeID")
+            If IsDBNull(oReader.Item("CauseCodeID")) = False Then
+                _intCauseCodeID = oReader.Item("CauseCodeID")
             Else
                 _intCauseCodeID = 0
             End If
 
             'Notification
-            If IsDBNull(dtmRet.Item("OpenConfirmation")) = False Then
+            If IsDBNull(oReader.Item("OpenConfirmation")) = False Then
                 ' CBool turns any non-zero stored value into True.
-                _blnOpenConfirmation = CBool(dtmRet.Item("OpenConfirmation"))
+                _blnOpenConfirmation = CBool(oReader.Item("OpenConfirmation"))
             Else
                 _blnOpenConfirmation = False
             End If
             'Rule Status
-            If IsDBNull(dtmRet.Item("Status")) = False Then
-                _blnRouteStatus = CBool(dtmRet.Item("Status"))
+            If IsDBNull(oReader.Item("Status")) = False Then
+                _blnRouteStatus = CBool(oReader.Item("Status"))
             Else
                 _blnRouteStatus = False
             End If
@@ -467,21 +467,21 @@ Public Class RoutingRule
             Do
                 ' Closes the previous reader before the next query, so only one reader is open at
                 ' a time. On the first pass this is the main rule reader.
-                dtmRet.Close()
+                oReader.Close()
                 strSQL = "SELECT RecID, RuleData " & _
                     "FROM tbl_RoutingRuleTypeData " & _
                     "WHERE RuleID = " & _intRuleID.ToString & " AND " & _
                     "RuleTypeID = " & intRecCtr.ToString
-                dtmRet = db.ExecuteReader(CommandType.Text, strSQL)
+                oReader = db.ExecuteReader(CommandType.Text, strSQL)
 
-                If dtmRet.Read = True Then
-                    If IsDBNull(dtmRet.Item("RecID")) = False Then
-                        intThisRecID = CInt(dtmRet.Item("RecID"))
+                If oReader.Read = True Then
+                    If IsDBNull(oReader.Item("RecID")) = False Then
+                        intThisRecID = CInt(oReader.Item("RecID"))
                     Else
                         intThisRecID = 0
                     End If
-                    If IsDBNull(dtmRet.Item("RuleData")) = False Then
-                        strThisData = dtmRet.Item("RuleData")
+                    If IsDBNull(oReader.Item("RuleData")) = False Then
+                        strThisData = oReader.Item("RuleData")
                     Else
                         strThisData = ""
                     End If
@@ -505,8 +505,8 @@ Public Class RoutingRule
         End If
         ' Closes whichever reader is still open: the main one when the rule was not found,
         ' otherwise the one from the third entry query.
-        dtmRet.Close()
-        dtmRet = Nothing
+        oReader.Close()
+        oReader = Nothing
         db = Nothing
         Return returnValue
     End Function
@@ -520,11 +520,11 @@ Public Class RoutingRule
 
         Dim returnValue As Boolean = False
         Dim db As Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase
-        Dim strMysql As String = ""
+        Dim strSQL As String = ""
         Dim strFields As String = ""
         Dim strValues As String = ""
         Dim intRet As Integer = 0
-        Dim dtmRet As SqlClient.SqlDataReader
+        Dim oReader As SqlClient.SqlDataReader
         Dim intNumRec As Integer = 0
         Dim intNextRuleID As Integer = 0
         Dim intNextRuleOrder As Integer = 0
@@ -533,20 +533,20 @@ Public Class RoutingRule
 
         ' COUNT always returns exactly one row. NumRec tells whether this RuleID already exists,
         ' and the two subqueries read the table-wide maxima used to number a new rule.
-        strMysql = "SELECT COUNT(RuleID) AS NumRec, " & _
+        strSQL = "SELECT COUNT(RuleID) AS NumRec, " & _
             "(select Max(RuleID) from tbl_RoutingRules) AS MaxRuleID, " & _
             "(select Max(RuleOrder) from tbl_RoutingRules) AS MaxRuleOrder " & _
             "FROM tbl_RoutingRules " & _
             "WHERE RuleID = " & _intRuleID.ToString
-        dtmRet = db.ExecuteReader(CommandType.Text, strMysql)
+        oReader = db.ExecuteReader(CommandType.Text, strSQL)
         intNumRec = 0
-        If dtmRet.Read = True Then
-            intNumRec = dtmRet.Item("NumRec")
-            If IsDBNull(dtmRet.Item("MaxRuleID")) = False Then
-                intNextRuleID = CInt(dtmRet.Item("MaxRuleID")) + 1
+        If oReader.Read = True Then
+            intNumRec = oReader.Item("NumRec")
+            If IsDBNull(oReader.Item("MaxRuleID")) = False Then
+                intNextRuleID = CInt(oReader.Item("MaxRuleID")) + 1
             End If
-            If IsDBNull(dtmRet.Item("MaxRuleOrder")) = False Then
-                intNextRuleOrder = CInt(dtmRet.Item("MaxRuleOrder")) + 1
+            If IsDBNull(oReader.Item("MaxRuleOrder")) = False Then
+                intNextRuleOrder = CInt(oReader.Item("MaxRuleOrder")) + 1
             End If
         End If
 
@@ -565,8 +565,8 @@ Public Class RoutingRule
                 _intRuleOrder = intNextRuleOrder
             End If
         End If
-        dtmRet.Close()
-        dtmRet = Nothing
+        oReader.Close()
+        oReader = Nothing
 
         ' A rule with none of its three extra data entries is always saved inactive, whatever
         ' RouteStatus was set to. A string that is Nothing compares equal to "" here, so unset
@@ -618,12 +618,12 @@ Public Class RoutingRule
                 DBBoolean(_blnOpenConfirmation) & ", " & _
                 DBBoolean(_blnRouteStatus) & ")"
 
-            strMysql = "INSERT INTO tbl_RoutingRules " & strFields & " VALUES " & strValues
+            strSQL = "INSERT INTO tbl_RoutingRules " & strFields & " VALUES " & strValues
 
 
         Else
             'UPDATE RECORD
-            strMysql = "UPDATE tbl_RoutingRules " & _
+            strSQL = "UPDATE tbl_RoutingRules " & _
                 "Set LastUpdated = '" & Format(Now(), "yyyy/MM/dd HH:mm:ss") & "', " & _
                 "RuleName = N'" & Replace(_strRuleName, "'", "''") & "', " & _
                 "TemplateID = " & _intTemplateID.ToString & ", " & _
@@ -652,16 +652,16 @@ Public Class RoutingRule
 
 
         intRet = 0
-        intRet = db.ExecuteNonQuery(CommandType.Text, strMysql)
+        intRet = db.ExecuteNonQuery(CommandType.Text, strSQL)
         ' Extra data is rewritten only when the insert or update touched a row. All existing
         ' entries for the rule are deleted and only the non-empty ones are inserted again, so an
         ' entry set to "" is removed. RecID is not supplied in these inserts, and the Rule1RecID
         ' to Rule3RecID properties are not refreshed here.
         If intRet > 0 Then
             'delete existing data
-            strMysql = "DELETE FROM tbl_RoutingRuleTypeData " & _
+            strSQL = "DELETE FROM tbl_RoutingRuleTypeData " & _
                 "WHERE RuleID = " & _intRuleID.ToString
-            intRet = db.ExecuteNonQuery(CommandType.Text, strMysql)
+            intRet = db.ExecuteNonQuery(CommandType.Text, strSQL)
             'Data, insert 
             'Extra Routing Data
             Dim intThisDataType As Integer = 0
@@ -691,9 +691,9 @@ Public Class RoutingRule
                     strValues = "(" & _intRuleID.ToString & ", " & intThisDataType.ToString & ", " & _
                         "N'" & Replace(strThisData, "'", "''") & "')"
 
-                    strMysql = "INSERT INTO tbl_RoutingRuleTypeData " & strFields & " VALUES " & strValues
+                    strSQL = "INSERT INTO tbl_RoutingRuleTypeData " & strFields & " VALUES " & strValues
 
-                    intRet = db.ExecuteNonQuery(CommandType.Text, strMysql)
+                    intRet = db.ExecuteNonQuery(CommandType.Text, strSQL)
                 End If
                 intThisDataType += 1
             Loop Until intThisDataType = 4
