@@ -337,7 +337,6 @@ Partial Public Class actiontemplate_duedate
     Private Function Set_Settings(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer, ByVal intActionTemplateID As Integer, ByVal intInstanceID As Integer, ByVal intLoggedRelativeToID As Integer, ByVal intLoggedRelativeToValue As Integer, ByVal blnNotificationWhenLogged As Boolean, ByVal intRelativeToID As Integer, ByVal intRelativeToValue As Integer) As Integer
 
         Dim strSQL As String = String.Empty
-        Dim intRowsAffected As Integer
 
         ' This is an UPDATE only, so when no row matches the keys nothing is inserted and 0 is
         ' returned.
@@ -354,8 +353,7 @@ Partial Public Class actiontemplate_duedate
 
         Dim db As Database
         db = New SqlDatabase(strConnect)
-        intRowsAffected = db.ExecuteNonQuery(CommandType.Text, strSQL)
-        Return intRowsAffected
+        Return db.ExecuteNonQuery(CommandType.Text, strSQL)
 
     End Function
 
