@@ -200,7 +200,6 @@ Partial Class ScheduledMaintenance
         Dim arrWord() As String
         Dim strFormattedKeywords As String
         Dim intParentID As Integer
-        Dim strResult As String = ""
         Dim intSearchOrder As Integer = 1
         Dim intCurrentSearchOrder As Integer = 1
 
@@ -319,8 +318,7 @@ Partial Class ScheduledMaintenance
         End If
 
         strSearchWords = "(" & strSearchWords & ") "
-        strResult = strSearchWords
-        Return strResult
+        Return strSearchWords
 
     End Function
 
