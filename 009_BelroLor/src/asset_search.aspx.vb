@@ -230,7 +230,7 @@ Public Class asset_search
     End Sub
 
     Sub Asset_Search_By_Page(ByVal strKeywords As String, ByVal intSearchWithin As Integer, ByVal intAssetStatusID As Integer, ByVal intOrderByID As Integer, ByVal intPageNum As Integer, ByVal intPageSize As Integer, ByRef intTotalRecords As Integer)
-        Dim a(10), x, y, z As Integer
+        Dim intSortIDs(10), x, y, z As Integer
         Dim strWhereClaus As String
         Dim strKeywordsArr() As String
         Dim blnAnyWords As Boolean
@@ -320,19 +320,19 @@ Public Class asset_search
                 y = x
             End If
 
-            a(x) = y
+            intSortIDs(x) = y
         Next
 
-        dgAssets.Columns(1).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(1).ToString & ");' title='Click to sort'>Asset ID</a>")
-        dgAssets.Columns(2).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(2).ToString & ");' title='Click to sort'>Type</a>")
-        dgAssets.Columns(3).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(3).ToString & ");' title='Click to sort'>Model</a>")
-        dgAssets.Columns(4).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(4).ToString & ");' title='Click to sort'>Computer Name</a>")
-        dgAssets.Columns(5).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(5).ToString & ");' title='Click to sort'>Serial No.</a>")
-        dgAssets.Columns(6).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(6).ToString & ");' title='Click to sort'>Assigned To</a>")
-        dgAssets.Columns(7).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(7).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel28") & "</a>")
-        dgAssets.Columns(8).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(8).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel29") & "</a>")
-        dgAssets.Columns(9).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(9).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel30") & "</a>")
-        dgAssets.Columns(10).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & a(10).ToString & ");' title='Click to sort'>Status</a>")
+        dgAssets.Columns(1).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(1).ToString & ");' title='Click to sort'>Asset ID</a>")
+        dgAssets.Columns(2).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(2).ToString & ");' title='Click to sort'>Type</a>")
+        dgAssets.Columns(3).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(3).ToString & ");' title='Click to sort'>Model</a>")
+        dgAssets.Columns(4).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(4).ToString & ");' title='Click to sort'>Computer Name</a>")
+        dgAssets.Columns(5).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(5).ToString & ");' title='Click to sort'>Serial No.</a>")
+        dgAssets.Columns(6).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(6).ToString & ");' title='Click to sort'>Assigned To</a>")
+        dgAssets.Columns(7).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(7).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel28") & "</a>")
+        dgAssets.Columns(8).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(8).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel29") & "</a>")
+        dgAssets.Columns(9).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(9).ToString & ");' title='Click to sort'>" & oGlobalSettings.SysLabels.Item("SysLabel30") & "</a>")
+        dgAssets.Columns(10).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intSortIDs(10).ToString & ");' title='Click to sort'>Status</a>")
     End Sub
 
     Sub CheckAsset(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
