@@ -540,7 +540,7 @@ Public Class RecordsKnown
         Dim strTemp As String = String.Empty
         Dim strOut As String = String.Empty
         Dim strCharacter As String = String.Empty
-        Dim intInt As Integer = 0
+        Dim intPos As Integer = 0
         Dim objUtils As New utils1
 
         objUtils.ConnectionString = oGlobalSettings.ConnectionString
@@ -551,12 +551,12 @@ Public Class RecordsKnown
 
         If Len(strOut) > 0 And Len(strOut) < Len(strTemp) Then
             If Mid(strOut, strOut.Length, 1) <> " " And Mid(strOut, strOut.Length, 1) <> "." Then
-                intInt = strOut.Length + 1
+                intPos = strOut.Length + 1
                 Do
-                    strCharacter = Mid(strTemp, intInt, 1)
+                    strCharacter = Mid(strTemp, intPos, 1)
                     strOut += strCharacter
-                    intInt += 1
-                Loop Until (strCharacter = " " Or strCharacter = ".") Or intInt > strTemp.Length
+                    intPos += 1
+                Loop Until (strCharacter = " " Or strCharacter = ".") Or intPos > strTemp.Length
             End If
         End If
 
