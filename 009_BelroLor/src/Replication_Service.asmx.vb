@@ -35,7 +35,7 @@ Public Class ReplicationService
                                 ByVal intTimeWorked As Integer, ByVal intUserID As Integer, ByVal strDescription As String,
                                 ByVal strNotes As String, ByVal strHeaders As String, ByVal strMailTo As String, ByVal strMailCc As String,
                                 ByVal strMailBcc As String, ByVal strSubject As String, intResUserID As Integer) As Boolean
-        Dim Holder As New SqlConnection
+        Dim objConnection As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim intSendMail As Integer = 0
         Dim blnResult As Boolean = False
@@ -43,10 +43,10 @@ Public Class ReplicationService
         Dim tran As SqlTransaction
 
         Try
-            Holder.ConnectionString = strConnect
-            Holder.Open()
+            objConnection.ConnectionString = strConnect
+            objConnection.Open()
 
-            tran = Holder.BeginTransaction()
+            tran = objConnection.BeginTransaction()
 
             If IsDate(strPerformedOn) Then
                 strPerformedOn = "'" & strPerformedOn & "'"
@@ -67,21 +67,21 @@ Public Class ReplicationService
                         strPerformedOn & ", " & intTimeWorked.ToString & ", " & intResUserID.ToString & ", " & intSysReplication.ToString & ", " & intSendMail & ")"
             strSQL = "INSERT INTO tbl_CallAudit " & strColumns & " VALUES " & strValues
 
-            Dim OleAuditCheck As New SqlCommand("", Holder)
-            OleAuditCheck.Transaction = tran
-            OleAuditCheck.CommandText = strSQL
+            Dim objCommand As New SqlCommand("", objConnection)
+            objCommand.Transaction = tran
+            objCommand.CommandText = strSQL
 
-            If OleAuditCheck.ExecuteNonQuery > 0 Then
+            If objCommand.ExecuteNonQuery > 0 Then
                 blnResult = True
             End If
 
-            OleAuditCheck.Dispose()
+            objCommand.Dispose()
 
             tran.Commit()
 
-            Holder.Close()
-            Holder.Dispose()
-            Holder = Nothing
+            objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
         Catch e As Exception
             tran.Rollback()
             blnResult = False
@@ -93,7 +93,7 @@ Public Class ReplicationService
 
     <System.Web.Services.WebMethod()>
     Public Function Set_AuditLogAttachment(ByVal intCallID As Integer, ByVal intActionCount As Integer, ByVal intSeqNum As Integer, ByVal strFileName As String, ByVal intFileSize As Integer, ByVal intSiteID As Integer) As Boolean
-        Dim Holder As New SqlConnection
+        Dim objConnection As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim strColumns, strValues, strSQL As String
         Dim blnResult As Boolean = False
@@ -101,19 +101,19 @@ Public Class ReplicationService
         Dim objData As SqlDataReader
         Dim bolInsert As Boolean
 
-        Holder.ConnectionString = strConnect
+        objConnection.ConnectionString = strConnect
 
         If IsNumeric(intActionCount) Then
 
             Try
-                Holder.Open()
-                tran = Holder.BeginTransaction()
+                objConnection.Open()
+                tran = objConnection.BeginTransaction()
 
-                Dim OleAuditCheck As New SqlCommand("", Holder)
-                OleAuditCheck.Transaction = tran
+                Dim objCommand As New SqlCommand("", objConnection)
+                objCommand.Transaction = tran
                 strSQL = "SELECT ActionCount FROM tbl_CallAuditAttach WHERE ActionCount = " & intActionCount.ToString & " AND SeqNum = " & intSeqNum.ToString
-                OleAuditCheck.CommandText = strSQL
-                objData = OleAuditCheck.ExecuteReader
+                objCommand.CommandText = strSQL
+                objData = objCommand.ExecuteReader
 
                 If objData.Read Then
                     'Dont add new record
@@ -142,21 +142,21 @@ Public Class ReplicationService
 
                 End If
 
-                OleAuditCheck.Transaction = tran
-                OleAuditCheck.CommandText = strSQL
+                objCommand.Transaction = tran
+                objCommand.CommandText = strSQL
 
-                If OleAuditCheck.ExecuteNonQuery > 0 Then
+                If objCommand.ExecuteNonQuery > 0 Then
                     blnResult = True
                 End If
 
-                OleAuditCheck.Dispose()
-                OleAuditCheck = Nothing
+                objCommand.Dispose()
+                objCommand = Nothing
 
                 tran.Commit()
 
-                Holder.Close()
-                Holder.Dispose()
-                Holder = Nothing
+                objConnection.Close()
+                objConnection.Dispose()
+                objConnection = Nothing
 
             Catch e As Exception
                 tran.Rollback()
@@ -205,7 +205,7 @@ Public Class ReplicationService
                             ByVal strReqComputer As String) As Boolean
 
 
-        Dim Holder As New SqlConnection
+        Dim objConnection As New SqlConnection
         Dim intSysReplication As Integer = 0
         Dim strColumns, strValues, strSQL As String
         Dim blnResult As Boolean = False
@@ -213,20 +213,20 @@ Public Class ReplicationService
         Dim objData As SqlDataReader
         Dim bolInsert As Boolean
 
-        Holder.ConnectionString = strConnect
+        objConnection.ConnectionString = strConnect
 
         Try
-            Holder.Open()
-            tran = Holder.BeginTransaction()
+            objConnection.Open()
+            tran = objConnection.BeginTransaction()
 
-            Dim OleLoginCheck As New SqlCommand("", Holder)
-            OleLoginCheck.Transaction = tran
+            Dim objCommand As New SqlCommand("", objConnection)
+            objCommand.Transaction = tran
 
             If IsNumeric(intCallID) Then
 
                 strSQL = "SELECT SiteID From tbl_Calls Where CallID=" & intCallID.ToString
-                OleLoginCheck.CommandText = strSQL
-                objData = OleLoginCheck.ExecuteReader
+                objCommand.CommandText = strSQL
+                objData = objCommand.ExecuteReader
                 If objData.Read Then
                     'call already exists - do an update
                     bolInsert = False
@@ -351,21 +351,21 @@ Public Class ReplicationService
 
                 End If
 
-                OleLoginCheck.CommandText = strSQL
+                objCommand.CommandText = strSQL
 
-                If OleLoginCheck.ExecuteNonQuery > 0 Then
+                If objCommand.ExecuteNonQuery > 0 Then
                     blnResult = True
                 End If
             End If
 
-            OleLoginCheck.Dispose()
-            OleLoginCheck = Nothing
+            objCommand.Dispose()
+            objCommand = Nothing
 
             tran.Commit()
 
-            Holder.Close()
-            Holder.Dispose()
-            Holder = Nothing
+            objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
         Catch e As Exception
             tran.Rollback()
             blnResult = False
@@ -378,15 +378,15 @@ Public Class ReplicationService
     <System.Web.Services.WebMethod()>
     Public Function Manage_DBRecords(strTableName As String, objSourceDBTableDataSet As DataSet) As Integer
 
-        Dim Holder As New SqlConnection
+        Dim objConnection As New SqlConnection
         Dim strSQL As String
         Dim intReturn As Integer
         Dim DestDBTableDataSet As New DataSet
 
-        Holder.ConnectionString = strConnect
+        objConnection.ConnectionString = strConnect
 
         Try
-            Holder.Open()
+            objConnection.Open()
 
             If Not System.Text.RegularExpressions.Regex.IsMatch(strTableName, "^[\w\.\[\]]+$") Then
                 Throw New ArgumentException("Invalid table name")
@@ -394,15 +394,15 @@ Public Class ReplicationService
 
             strSQL = "DELETE FROM " & strTableName
 
-            Dim OleDBValuesCommand As New SqlCommand("", Holder)
-            OleDBValuesCommand.CommandText = strSQL
+            Dim objCommand As New SqlCommand("", objConnection)
+            objCommand.CommandText = strSQL
 
-            OleDBValuesCommand.ExecuteNonQuery()
-            OleDBValuesCommand.Dispose()
+            objCommand.ExecuteNonQuery()
+            objCommand.Dispose()
 
             strSQL = "SELECT * FROM " & strTableName
 
-            Dim DestDbDataAdapter As New SqlDataAdapter(strSQL, Holder)
+            Dim DestDbDataAdapter As New SqlDataAdapter(strSQL, objConnection)
             DestDbDataAdapter.Fill(DestDBTableDataSet)
 
             Dim table1 As DataTable = objSourceDBTableDataSet.Tables(0)
@@ -420,9 +420,9 @@ Public Class ReplicationService
 
             DestDbDataAdapter.Dispose()
             DestDbDataAdapter = Nothing
-            Holder.Close()
-            Holder.Dispose()
-            Holder = Nothing
+            objConnection.Close()
+            objConnection.Dispose()
+            objConnection = Nothing
 
         Catch e As Exception
             intReturn = -99
