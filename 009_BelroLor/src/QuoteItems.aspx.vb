@@ -123,19 +123,15 @@ Public Class QuoteItems
         If sReader.Read() Then
             ' Tax
             If sReader("Tax") IsNot System.DBNull.Value Then
-                Dim dbl As Double = CDbl(sReader("Tax"))
                 hdnTax.Value = FormatNumber(CDbl(sReader("Tax")), 2)
             Else
-                Dim dbl As Double = CDbl("0.00")
                 hdnTax.Value = FormatNumber(CDbl("0.00"), 2)
             End If
 
             ' SubTotal
             If sReader("SubTotal") IsNot System.DBNull.Value Then
-                Dim dbl As Double = CDbl(sReader("SubTotal"))
                 hdnSubTotal.Value = FormatNumber(CDbl(sReader("SubTotal")), 2)
             Else
-                Dim dbl As Double = CDbl("0.00")
                 hdnSubTotal.Value = FormatNumber(CDbl("0.00"), 2)
             End If
 
