@@ -35,7 +35,7 @@ Partial Class Problem_Action_Details
 
         intRegionID = oGlobalSettings.Region
 
-        blnEmailResolveAndClose = CBool(oGlobalSettings.EmailResolveAndClose)
+        blnEmailResolveAndClose = oGlobalSettings.EmailResolveAndClose
         intEmailRequestors = oGlobalSettings.EmailRequestors
         intSiteID = oGlobalSettings.SiteID
 

@@ -35,7 +35,7 @@ Partial Class changerequest_action_details
         Dim intActionCount As Integer = 0
 
         intRegionID = oGlobalSettings.Region
-        blnEmailResolveAndClose = CBool(oGlobalSettings.EmailResolveAndClose)
+        blnEmailResolveAndClose = oGlobalSettings.EmailResolveAndClose
         intEmailRequestors = oGlobalSettings.EmailRequestors
         intSiteID = oGlobalSettings.SiteID
 
