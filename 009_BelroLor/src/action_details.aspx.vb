@@ -107,7 +107,7 @@ Public Class action_details
                 If oActionDetails1.Get_ActionDetails(intActionCount) = True Then
 
                     blnValid = True
-                    intCallID = CInt(oActionDetails1.CallID)
+                    intCallID = oActionDetails1.CallID
                     hdnActionCount.Value = intActionCount.ToString
 
                     If oSecurityCheck.CheckCall(intCallID, oUserDetails.UserID) = 0 Then
