@@ -225,7 +225,7 @@ Partial Public Class changerequest_action_log
         If Not oAction.Get_ActionDetails(intActionCount) Then
             Return False
         End If
-        Return CInt(oAction.ChangeRequestID) = intChangeRequestID
+        Return oAction.ChangeRequestID = intChangeRequestID
     End Function
 
     ''' <summary>
