@@ -133,21 +133,21 @@ Public Class custom_calls
 
         intPageSize = 10
         If IsNumeric(oGlobalSettings.PageSize) = True Then
-            intPageSize = CInt(oGlobalSettings.PageSize)
+            intPageSize = oGlobalSettings.PageSize
             If intPageSize < 1 Then intPageSize = 10
             If intPageSize > 200 Then intPageSize = 200
         End If
 
         blnShowCallTools = True
         If IsNumeric(oGlobalSettings.ShowCallTools) = True Then
-            If CBool(oGlobalSettings.ShowCallTools) = False Then
+            If oGlobalSettings.ShowCallTools = False Then
                 blnShowCallTools = False
             End If
         End If
 
         blnShowPriorityLabel = False
         If IsNumeric(oGlobalSettings.ShowPriorityLabel) = True Then
-            If CInt(oGlobalSettings.ShowPriorityLabel) = 1 Then
+            If oGlobalSettings.ShowPriorityLabel = 1 Then
                 blnShowPriorityLabel = True
             End If
         End If
