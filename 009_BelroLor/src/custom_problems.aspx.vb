@@ -87,7 +87,7 @@ Partial Class custom_problems
         End If
         blnShowPriorityLabel = False
         If IsNumeric(oGlobalSettings.ShowPriorityLabel) Then
-            If CInt(oGlobalSettings.ShowPriorityLabel) = 1 Then blnShowPriorityLabel = True
+            If oGlobalSettings.ShowPriorityLabel = 1 Then blnShowPriorityLabel = True
         End If
         Dim intUnlockProblemID As Integer = 0
         Dim intMarkAsReadID As Integer = 0
@@ -992,7 +992,7 @@ Partial Class custom_problems
                                 End If
                             Case 1 'percentage
                                 intDueHourSpan = DateDiff(intMinute, dtmEnteredDate, dtmAlertDate)
-                                intCurrentHourSpan = DateDiff(intMinute, dtmEnteredDate, CDate(System.DateTime.Now))
+                                intCurrentHourSpan = DateDiff(intMinute, dtmEnteredDate, System.DateTime.Now)
                                 intPercentage = 0
                                 If intDueHourSpan <> 0 Then
                                     intPercentage = Math.Abs((intCurrentHourSpan / intDueHourSpan) * 100)
