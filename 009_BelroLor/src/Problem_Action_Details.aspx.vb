@@ -47,7 +47,7 @@ Partial Class Problem_Action_Details
         If oSecurityCheck.RunCheck = False Then
             Response.Redirect("denied.aspx")
         Else
-            oUserDetails = CType(oSecurityCheck.UserDetails, UserDetails)
+            oUserDetails = oSecurityCheck.UserDetails
         End If
 
         blnCheck = False
