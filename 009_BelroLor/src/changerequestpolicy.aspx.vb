@@ -61,8 +61,8 @@ Partial Class manage_changerequestpolicy
         ' Update_Click reads it back.
         hdnPolicyID.Value = policyID.ToString
         txtPolicyName.Text = oChangeRequestPolicy.PolicyName
-        cboxEnablePolicy.Checked = CType(oChangeRequestPolicy.IsActive, Boolean)
-        cboxOnlyWorkingHours.Checked = CType(oChangeRequestPolicy.IsWorkingHours, Boolean)
+        cboxEnablePolicy.Checked = oChangeRequestPolicy.IsActive
+        cboxOnlyWorkingHours.Checked = oChangeRequestPolicy.IsWorkingHours
         txtInstructions.Text = oChangeRequestPolicy.PolicyDetails
 
         Page.DataBind()
