@@ -136,9 +136,7 @@ Public Class SecurityCheck
         Dim strAppHost As String
         strAppHost = ConfigurationManager.AppSettings("APPHOST")
         If strAppHost <> "" Then
-            Dim strAppHost2 As String
-            strAppHost2 = "/" & strAppHost
-            strScriptName = Replace(strScriptName, strAppHost2, "", 1, -1, CompareMethod.Text)
+            strScriptName = Replace(strScriptName, "/" & strAppHost, "", 1, -1, CompareMethod.Text)
         Else
             If Mid(strScriptName, 1, 1) = "/" Then
                 strScriptName = Mid(strScriptName, 2, Len(strScriptName) - 1)
