@@ -402,7 +402,7 @@ Public Class custom_calls
     End Sub
 
     Function Show_Calls_By_Page(ByVal intCustomMode As Integer, ByVal strReqContactEmail As String, ByVal intQueueID As Integer, ByVal intGroupID As Integer, ByVal intUserID As Integer, ByVal intKey1ID As Integer, ByVal intKey2ID As Integer, ByVal intKey3ID As Integer, ByVal intCallStatusID As Integer, ByVal intOrderByID As Integer, ByVal intPageNum As Integer, ByVal intPageSize As Integer, ByRef intTotalRecords As Integer) As Boolean
-        Dim j(34) As Integer
+        Dim intColumn(34) As Integer
         Dim I As Integer = 0
         Dim K As Integer = 0
 
@@ -518,7 +518,7 @@ Public Class custom_calls
             Else
                 K = I
             End If
-            j(I) = K
+            intColumn(I) = K
             I = I + 1
         Loop While I <= 34
 
@@ -527,73 +527,73 @@ Public Class custom_calls
             If IsNothing(oSortableColumn) = False Then
                 Select Case oSortableColumn.SortID
                     Case 1
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(1).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel2")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(1).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel2")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 2
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(2).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(2).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 3
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(3).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel11")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(3).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel11")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 4
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(4).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(4).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 5
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(5).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(5).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 6
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(6).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel3")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(6).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel3")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 7
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(7).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel20")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(7).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel20")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 8
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(8).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel9")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(8).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel9")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 9
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(9).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(9).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 10
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(10).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(10).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 11
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(11).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel8")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(11).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel8")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 12
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(12).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel12")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(12).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel12")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 13
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(13).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel13")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(13).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel13")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 14
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(14).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel14")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(14).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel14")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 15
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(15).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel4")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(15).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel4")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 16
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(16).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(16).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 17
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(17).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(17).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 18
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(18).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(18).ToString + ");' title='Click to sort'>" + oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader + "</a>")
                     Case 19
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(19).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel46")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(19).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel46")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 20
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(20).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel47")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(20).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel47")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 21
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(21).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel48")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(21).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel48")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 22
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(22).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel49")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(22).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel49")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 23
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(23).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel50")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(23).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel50")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 24
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(24).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel51")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(24).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel51")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 25
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(25).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel15")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(25).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel15")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 26
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(26).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel16")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(26).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel16")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 27
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(27).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel17")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(27).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel17")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 28
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(28).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel18")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(28).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel18")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 29
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(29).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel19")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(29).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel19")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 30
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(30).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel15")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(30).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel15")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 31
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(31).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel16")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(31).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel16")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 32
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(32).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel17")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(32).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel17")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 33
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(33).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel18")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(33).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel18")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                     Case 34
-                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + j(34).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel19")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
+                        gvCalls.Columns(I).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + intColumn(34).ToString + ");' title='Click to sort'>" + If(oSortableColumn.UseSystemLabel = True, oSortableColumn.ColumnPrefix + CStr(oGlobalSettings.SysLabels("SysLabel19")), oSortableColumn.ColumnPrefix + oSortableColumn.ColumnHeader) + "</a>")
                 End Select
             End If
         Next
