@@ -176,26 +176,26 @@ Namespace Controllers
         Public Function GetRecordsByPage(SecurityToken As String) As IHttpActionResult
             Dim objIsAdministrator As Object
             Dim objCounter As Object
-            Dim x As HttpRequest = HttpContext.Current.Request
+            Dim req As HttpRequest = HttpContext.Current.Request
 
-            Dim intPageNum As Integer = CInt(x.Form("PageNum"))
-            Dim intOrderByID As Integer = CInt(x.Form("OrderByID"))
-            Dim strAlphaFilter As String = Replace(x.Form("AlphaFilter"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim strKeywords As String = x.Form("Keywords")
+            Dim intPageNum As Integer = CInt(req.Form("PageNum"))
+            Dim intOrderByID As Integer = CInt(req.Form("OrderByID"))
+            Dim strAlphaFilter As String = Replace(req.Form("AlphaFilter"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strKeywords As String = req.Form("Keywords")
             Dim strSearchCriteria As String = ""
-            Dim strSearchWithin As String = Replace(x.Form("SearchWithin"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strSearchWithin As String = Replace(req.Form("SearchWithin"), "'", "''", 1, -1, CompareMethod.Text)
             Dim strUsing As String = ""
             Dim arrTemp As String() = Split(strSearchWithin, "|")
             If arrTemp.Length > 1 Then
                 strUsing = arrTemp(0)
                 strSearchWithin = arrTemp(1)
             End If
-            Dim strDateField As String = Replace(x.Form("DateField"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim strStartDate As String = x.Form("StartDate")
-            Dim strEndDate As String = x.Form("EndDate")
-            Dim strPrimaryCategory As String = Replace(x.Form("PrimaryCategory"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim strSecondaryCategory As String = Replace(x.Form("SecondaryCategory"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim blnShowArchive As Boolean = CBool(x.Form("ShowArchive"))
+            Dim strDateField As String = Replace(req.Form("DateField"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strStartDate As String = req.Form("StartDate")
+            Dim strEndDate As String = req.Form("EndDate")
+            Dim strPrimaryCategory As String = Replace(req.Form("PrimaryCategory"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim strSecondaryCategory As String = Replace(req.Form("SecondaryCategory"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim blnShowArchive As Boolean = CBool(req.Form("ShowArchive"))
 
             Dim blnSearchScopeTool As Boolean = False
             If strSearchWithin <> "" Then
@@ -492,10 +492,10 @@ Namespace Controllers
         Public Function MarkRecordAs(SecurityToken As String) As IHttpActionResult
             Dim arrMsg As New List(Of String)()
 
-            Dim x As HttpRequest = HttpContext.Current.Request
+            Dim req As HttpRequest = HttpContext.Current.Request
 
-            Dim strRecordID As String = Replace(x.Form("RecordID"), "'", "''", 1, -1, CompareMethod.Text)
-            Dim intContext As Integer = CInt(x.Form("ContextItem"))
+            Dim strRecordID As String = Replace(req.Form("RecordID"), "'", "''", 1, -1, CompareMethod.Text)
+            Dim intContext As Integer = CInt(req.Form("ContextItem"))
 
             ' contextItem
             ' 9 - archive
