@@ -250,7 +250,7 @@ Partial Class ContractList
         Dim strOutput As String
         Dim i As Integer
         Dim j As Integer
-        Dim x As Integer = 0
+        Dim intLastKeyword As Integer = 0
         Dim intFieldID As Integer
         Dim strCheck As String
         Dim arrKeywords() As String
@@ -265,9 +265,9 @@ Partial Class ContractList
         Dim dsFields As DataSet = objDB.ExecuteDataSet(CommandType.Text, strSQL)
 
         Dim intRecords As Integer = dsFields.Tables(0).Rows.Count
-        x = UBound(arrKeywords)
-        Dim k As Integer = 1
-        Dim l As Integer = 1
+        intLastKeyword = UBound(arrKeywords)
+        Dim intSearchOrder As Integer = 1
+        Dim intLastSearchOrder As Integer = 1
 
         If intRecords > 0 Then
             If CInt(strUsing) = 0 Then 'all words
@@ -275,9 +275,9 @@ Partial Class ContractList
                 If CInt(strWithin) = 0 Then ' all fields
                     For i = 0 To intRecords - 1
                         strCheck = dsFields.Tables(0).Rows(i).Item("FieldName")
-                        For j = 0 To x
+                        For j = 0 To intLastKeyword
                             strOutput = strOutput & strCheck & " LIKE '%" & arrKeywords(j) & "%' "
-                            If j <> x And x <> 0 Then
+                            If j <> intLastKeyword And intLastKeyword <> 0 Then
                                 strOutput = strOutput & " OR "
                             End If
                         Next
@@ -289,22 +289,22 @@ Partial Class ContractList
                     Dim strField As String = ""
                     Dim arrFields() As String = Split(strModKeywords, "/")
                     arrKeywords = Split(arrFields(0), " ")
-                    x = UBound(arrKeywords)
+                    intLastKeyword = UBound(arrKeywords)
                     For i = 0 To intRecords - 1
                         intFieldID = dsFields.Tables(0).Rows(i).Item("SearchWithinID")
                         strCheck = dsFields.Tables(0).Rows(i).Item("FieldName")
-                        k = dsFields.Tables(0).Rows(i).Item("SearchOrder")
+                        intSearchOrder = dsFields.Tables(0).Rows(i).Item("SearchOrder")
                         If CInt(dsFields.Tables(0).Rows(i).Item("FieldTypeID")) = 3 Then 'category (multiple fields) 
                             If CInt(strWithin) = intFieldID Then
-                                If k <> l Then
+                                If intSearchOrder <> intLastSearchOrder Then
                                     strField = strField & ") AND"
                                     If arrFields.Length > 1 Then
                                         arrKeywords = Split(arrFields(1), " ")
-                                        x = UBound(arrKeywords)
+                                        intLastKeyword = UBound(arrKeywords)
                                     End If
                                 End If
 
-                                For j = 0 To x
+                                For j = 0 To intLastKeyword
                                     If arrKeywords(j) <> "" Then
                                         If strField = "" Then
                                             strField = strCheck & " LIKE '%" & arrKeywords(j) & "%' "
@@ -319,11 +319,11 @@ Partial Class ContractList
                                     End If
                                 Next
 
-                                l = k
+                                intLastSearchOrder = intSearchOrder
                             End If
                         Else
                             If CInt(strWithin) = intFieldID Then
-                                For j = 0 To x
+                                For j = 0 To intLastKeyword
                                     If arrKeywords(j) <> "" Then
                                         If strField = "" Then
                                             strField = strCheck & " LIKE '%" & arrKeywords(j) & "%' "
