@@ -167,7 +167,7 @@ Partial Class ChangeRequests
         End If
 
         If intQueueID > 0 Then
-            If Not oSecurityCheck.IsQueueMember(CInt(intQueueID)) Then
+            If Not oSecurityCheck.IsQueueMember(intQueueID) Then
                 Response.Redirect("denied.aspx")
             End If
         End If
