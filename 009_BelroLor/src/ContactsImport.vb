@@ -576,13 +576,13 @@ Public Class ContactsImport
                             _objDBContact.SpousesName = sdi
                         Case "Birthday"
                             'verify date using isdate here
-                            If isdate(CStr(sdi)) Then
-                                _objDBContact.Birthday = Format(CDate(CStr(sdi)), "yyyy/MM/dd HH:mm:ss")
+                            If isdate(sdi) Then
+                                _objDBContact.Birthday = Format(CDate(sdi), "yyyy/MM/dd HH:mm:ss")
                             End If
                         Case "Anniversary"
                             'verify date using isdate here
-                            If isdate(CStr(sdi)) Then
-                                _objDBContact.Anniversary = Format(CDate(CStr(sdi)), "yyyy/MM/dd HH:mm:ss")
+                            If isdate(sdi) Then
+                                _objDBContact.Anniversary = Format(CDate(sdi), "yyyy/MM/dd HH:mm:ss")
                             End If
                         Case "Notes"
                             _objDBContact.Notes = (sdi)
