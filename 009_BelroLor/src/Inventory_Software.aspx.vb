@@ -162,19 +162,19 @@ Public Class VersaAsset_SMS_PC_Software_Inventory
         db = New SqlDatabase(strConnect)
 
         dbCommand = db.GetStoredProcCommand("sp_Get_SMS_PC_Software_Inventory_By_Page")
-        db.AddInParameter(dbCommand, "ReqClientID", SqlDbType.Int, CInt(intClientID))
-        db.AddInParameter(dbCommand, "SortBy", SqlDbType.Int, CInt(System.Math.Abs(intOrderByID)))
+        db.AddInParameter(dbCommand, "ReqClientID", SqlDbType.Int, intClientID)
+        db.AddInParameter(dbCommand, "SortBy", SqlDbType.Int, System.Math.Abs(intOrderByID))
 
         If intOrderByID > 0 Then
             k = 1
-            db.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, CInt(k))
+            db.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, k)
         Else
             k = 0
-            db.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, CInt(k))
+            db.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, k)
         End If
 
-        db.AddInParameter(dbCommand, "CurrentPage", SqlDbType.Int, CInt(intPageNum))
-        db.AddInParameter(dbCommand, "PageSize", SqlDbType.Int, CInt(intPageSize))
+        db.AddInParameter(dbCommand, "CurrentPage", SqlDbType.Int, intPageNum)
+        db.AddInParameter(dbCommand, "PageSize", SqlDbType.Int, intPageSize)
         db.AddOutParameter(dbCommand, "TotalRecords", SqlDbType.Int, 4)
 
         dsTemp = db.ExecuteDataSet(dbCommand)
