@@ -166,8 +166,7 @@ Namespace Controllers
                 ' the last backslash is at 8 and Mid(name, 9, 5) gives "a.txt". With no backslash,
                 ' InStrRev returns 0 and the whole name is kept. Forward slashes are not stripped.
                 Dim intFileNameSpot As Integer = InStrRev(strFileName, "\")
-                Dim strFileNameOnly As String = Mid(strFileName, intFileNameSpot + 1, intFileNameLength - intFileNameSpot)
-                strFileName = strFileNameOnly
+                strFileName = Mid(strFileName, intFileNameSpot + 1, intFileNameLength - intFileNameSpot)
                 inStream.Read(outBuffer, 0, lngLength)
 
                 Dim intSiteID As Integer = oGlobalSettings.SiteID
@@ -455,8 +454,7 @@ Namespace Controllers
                 ' Same path stripping as in SaveAttachment: only the text after the last backslash
                 ' is stored.
                 Dim intFileNameSpot As Integer = InStrRev(strFilename, "\")
-                Dim strFileNameOnly As String = Mid(strFilename, intFileNameSpot + 1, intFileNameLength - intFileNameSpot)
-                strFilename = strFileNameOnly
+                strFilename = Mid(strFilename, intFileNameSpot + 1, intFileNameLength - intFileNameSpot)
                 inStream.Read(outBuffer, 0, lngLength)
 
                 Dim intSeqNum As Integer = 0
