@@ -144,12 +144,10 @@ Partial Public Class reporting_dashboard
     ''' "&lt;body class=x&gt;", is left in place.
     ''' </summary>
     Public Function RemoveUnwantedTags(strSourceData As String) As String
-        Dim strTemp As String = String.Empty
         Dim strClear1 As String = Replace(strSourceData, "<html>", "", 1, -1, CompareMethod.Text)
         Dim strClear2 As String = Replace(strClear1, "</html>", "", 1, -1, CompareMethod.Text)
         Dim strClear3 As String = Replace(strClear2, "<body>", "", 1, -1, CompareMethod.Text)
-        Dim strClear4 As String = Replace(strClear3, "</body>", "", 1, -1, CompareMethod.Text)
-        Return strClear4
+        Return Replace(strClear3, "</body>", "", 1, -1, CompareMethod.Text)
     End Function
     Function XMLSafe(strTextData As String) As String
         ' The ampersand must be escaped first. Otherwise the "&" in the new "&gt;" and "&lt;"
