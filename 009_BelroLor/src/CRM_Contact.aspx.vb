@@ -86,7 +86,7 @@ Public Class CRM_Contact
                 oSRSContacts.ID = 0
             End If
 
-            oSRSContacts.Title = CStr(lstTitle.SelectedItem.Value)
+            oSRSContacts.Title = lstTitle.SelectedItem.Value
             oSRSContacts.FirstName = txtFirst.Text
             oSRSContacts.MiddleName = txtMiddle.Text
             oSRSContacts.Surname = txtLast.Text
@@ -102,7 +102,7 @@ Public Class CRM_Contact
             oSRSContacts.Fax = txtFax.Text
             oSRSContacts.Mobile = txtMobile.Text
             oSRSContacts.Email = txtEmail.Text
-            oSRSContacts.TCustom1 = CStr(lstTCustom1.SelectedItem.Value)
+            oSRSContacts.TCustom1 = lstTCustom1.SelectedItem.Value
             intID = oSRSContacts.Set_ContactDetails
 
             Response.Redirect("../../close.htm")

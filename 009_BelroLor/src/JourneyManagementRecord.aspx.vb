@@ -148,8 +148,8 @@ Public Class JourneyManagementRecord
     Public Function GetForm() As Boolean
         oST_JourneyManagementRecord.HDUserID = intHDUserID
         oST_JourneyManagementRecord.RecordID = CInt(hdnRecordID.Value)
-        oST_JourneyManagementRecord.CompanyIDGUID = CStr(txtCompanyIDGUID.Value)
-        oST_JourneyManagementRecord.ContactIDGUID = CStr(txtContactIDGUID.Value)
+        oST_JourneyManagementRecord.CompanyIDGUID = txtCompanyIDGUID.Value
+        oST_JourneyManagementRecord.ContactIDGUID = txtContactIDGUID.Value
         oST_JourneyManagementRecord.Company = txtCompany.Text
         oST_JourneyManagementRecord.FirstName = txtFirstName.Text
         oST_JourneyManagementRecord.LastName = txtLastName.Text

@@ -193,7 +193,7 @@ Partial Public Class JourneyManagementSearch
                 intPageNum = intMaxPages
             End If
 
-            strKeywords = CStr(txtKeywords.Text)
+            strKeywords = txtKeywords.Text
             txtKeywords.Text = strKeywords
 
             strStartDate = startDate.Value

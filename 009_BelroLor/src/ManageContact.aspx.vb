@@ -1007,7 +1007,7 @@ Partial Public Class ManageContact
         objAddressDetails.Set_AddressDetails()
 
         guidAddressID = objAddressDetails.AddressID
-        strBSelectedState = CStr(Request.Form("selBStates"))
+        strBSelectedState = Request.Form("selBStates")
         strBSelectedCountry = selBCountries.Items(selBCountries.SelectedIndex).Value
 
     End Sub
@@ -1053,7 +1053,7 @@ Partial Public Class ManageContact
 
         objAddressDetails.Set_AddressDetails()
 
-        strHSelectedState = CStr(Request.Form("selHStates"))
+        strHSelectedState = Request.Form("selHStates")
         strHSelectedCountry = selHCountries.Items(selHCountries.SelectedIndex).Value
 
     End Sub

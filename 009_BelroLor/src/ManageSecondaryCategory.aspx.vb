@@ -50,7 +50,7 @@ Public Class ManageSecondaryCategory
             ' later postback. IsNumeric accepts "1.5", which CInt rounds to 2, so it is treated as
             ' Contact.
             If IsNumeric(Request.QueryString("ParentTypeID")) Then
-                hdnParentTypeID.Value = CStr(Request.QueryString("ParentTypeID"))
+                hdnParentTypeID.Value = Request.QueryString("ParentTypeID")
                 If CInt(hdnParentTypeID.Value) = 1 Then
                     lblTabTitle.Text = "Organization"
                 ElseIf CInt(hdnParentTypeID.Value) = 2 Then
