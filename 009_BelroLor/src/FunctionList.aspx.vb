@@ -485,7 +485,7 @@ Public Class FunctionList
         Dim sortimage As String
 
         For i = 1 To 5
-            If i = CInt(Math.Abs(SortBy)) Then
+            If i = Math.Abs(SortBy) Then
                 SortB = CInt(SortBy * -1)
                 If SortBy < 1 Then
                     sortimage = "<img src=""../../images/descending.png"">"
