@@ -154,7 +154,7 @@ Public Class GetDocument
 
         If Len(strFileName) <> 0 Then
             If InStrRev(strFileName, ".") > 0 Then
-                strExtension = Mid(strFileName, CInt(InStrRev(strFileName, ".")) + 1, CInt(strFileName.Length - InStrRev(strFileName, ".")) + 1)
+                strExtension = Mid(strFileName, InStrRev(strFileName, ".") + 1, strFileName.Length - InStrRev(strFileName, ".") + 1)
             End If
 
             Dim str1 As String = ""
