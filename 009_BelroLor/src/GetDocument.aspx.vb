@@ -157,12 +157,12 @@ Public Class GetDocument
                 strExtension = Mid(strFileName, InStrRev(strFileName, ".") + 1, strFileName.Length - InStrRev(strFileName, ".") + 1)
             End If
 
-            Dim str1 As String = ""
+            Dim strFilter As String = ""
             Dim datarows() As DataRow
             Dim datarow As DataRow
-            str1 = "FileExtension = '" & Replace(strExtension, "'", "''") & "'"
+            strFilter = "FileExtension = '" & Replace(strExtension, "'", "''") & "'"
 
-            datarows = objFTDataSet.Tables(0).Select(str1)
+            datarows = objFTDataSet.Tables(0).Select(strFilter)
 
             If datarows.Length <> 0 Then
                 datarow = CType(datarows.GetValue(0), DataRow)
