@@ -261,126 +261,126 @@ Public Class FunctionList
 
     Function GetKeywords(ByVal Keywords As String) As String
 
-        Dim Operator1 As String = hdnUsing.Value
-        Dim JoinOperator As String = hdnSearchWithin.Value
+        Dim strUsing As String = hdnUsing.Value
+        Dim strWithin As String = hdnSearchWithin.Value
 
-        Dim Criteria() As String
-        Dim msg As String
-        Dim Count As Integer = 0
-        Dim Msg1 As String
+        Dim arrKeywords() As String
+        Dim strOutput As String
+        Dim intLastKeyword As Integer = 0
+        Dim strModKeywords As String
 
-        Msg1 = Replace(Keywords, "'", "''")
+        strModKeywords = Replace(Keywords, "'", "''")
 
-        Criteria = Split(Msg1, " ")
+        arrKeywords = Split(strModKeywords, " ")
 
         strSQL = "Select * From tbl_VCRMSearchableFields WHERE ParentTypeID = 3 AND FieldTypeID = 1 ORDER BY SearchWithinID"
 
         Dim db As Database = New SqlDatabase(strConnect)
 
         Dim ds As DataSet
-        Dim count1 As Integer
+        Dim intRecords As Integer
         Dim i, j As Integer
 
         ds = db.ExecuteDataSet(CommandType.Text, strSQL)
 
-        count1 = ds.Tables(0).Rows.Count
+        intRecords = ds.Tables(0).Rows.Count
 
-        Count = UBound(Criteria)
+        intLastKeyword = UBound(arrKeywords)
 
-        If count1 > 0 Then
+        If intRecords > 0 Then
 
             Dim fieldname1 As String
             Dim SearchWithinID1 As Integer
 
-            Dim Criteria1 As String
+            Dim strField As String
 
             'Check if the user is concerned with all three fields firstname, lastname and companyname
-            If CType(Operator1, Integer) = 0 Then
+            If CType(strUsing, Integer) = 0 Then
 
                 'check whether he wants the operator AND or OR
-                If CType(JoinOperator, Integer) = 0 Then
+                If CType(strWithin, Integer) = 0 Then
 
-                    For i = 0 To count1 - 1
+                    For i = 0 To intRecords - 1
                         fieldname1 = ds.Tables(0).Rows(i).Item("FieldName")
 
                         'Loop through the number of criteria to get the required SQL
-                        For j = 0 To Count
-                            msg = msg & fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
+                        For j = 0 To intLastKeyword
+                            strOutput = strOutput & fieldname1 & " Like " & "'%" & arrKeywords(j) & "%' "
 
-                            If Not j = Count And Not Count = 0 Then
-                                msg &= " Or "
+                            If Not j = intLastKeyword And Not intLastKeyword = 0 Then
+                                strOutput &= " Or "
                             End If
 
                         Next
 
                         'check whether its the last element in the arraylist, we should not append the OR clause
-                        If Not i >= count1 - 1 Then
-                            msg &= " Or "
+                        If Not i >= intRecords - 1 Then
+                            strOutput &= " Or "
                         End If
 
                     Next
 
                 Else
 
-                    Criteria1 = ""
+                    strField = ""
 
-                    For i = 0 To count1 - 1
+                    For i = 0 To intRecords - 1
                         SearchWithinID1 = ds.Tables(0).Rows(i).Item("SearchWithinID")
                         fieldname1 = ds.Tables(0).Rows(i).Item("FieldName")
 
                         'compare the searchwithinID to get the fieldname
-                        If CType(JoinOperator, Integer) = SearchWithinID1 Then
+                        If CType(strWithin, Integer) = SearchWithinID1 Then
 
-                            For j = 0 To Count
-                                If Criteria1 = "" Then
-                                    Criteria1 = fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
+                            For j = 0 To intLastKeyword
+                                If strField = "" Then
+                                    strField = fieldname1 & " Like " & "'%" & arrKeywords(j) & "%' "
                                 Else
-                                    Criteria1 &= " Or " & fieldname1 & " Like " & "'%" & Criteria(j) & "%' "
+                                    strField &= " Or " & fieldname1 & " Like " & "'%" & arrKeywords(j) & "%' "
                                 End If
                             Next
                         End If
 
                     Next
-                    msg &= Criteria1
+                    strOutput &= strField
 
                 End If
 
             Else
                 'Check if he wants to search for the exact keyword
-                If CType(JoinOperator, Integer) = 0 Then
+                If CType(strWithin, Integer) = 0 Then
 
-                    For i = 0 To count1 - 1
+                    For i = 0 To intRecords - 1
 
                         fieldname1 = ds.Tables(0).Rows(i).Item("FieldName")
-                        msg = msg & fieldname1 & " LIKE '" & Msg1 & "' "
+                        strOutput = strOutput & fieldname1 & " LIKE '" & strModKeywords & "' "
 
-                        If Not i >= count1 - 1 Then
-                            msg &= " Or "
+                        If Not i >= intRecords - 1 Then
+                            strOutput &= " Or "
                         End If
 
                     Next
 
                 Else
 
-                    Criteria1 = ""
+                    strField = ""
 
-                    For i = 0 To count1 - 1
+                    For i = 0 To intRecords - 1
                         SearchWithinID1 = ds.Tables(0).Rows(i).Item("SearchWithinID")
                         fieldname1 = ds.Tables(0).Rows(i).Item("FieldName")
 
                         'compare the searchwithinID to get the fieldname
-                        If CType(JoinOperator, Integer) = SearchWithinID1 Then
+                        If CType(strWithin, Integer) = SearchWithinID1 Then
 
-                            If Criteria1 = "" Then
-                                Criteria1 = fieldname1 & " LIKE " & "'" & Msg1 & "' "
+                            If strField = "" Then
+                                strField = fieldname1 & " LIKE " & "'" & strModKeywords & "' "
                             Else
-                                Criteria1 &= " Or "
-                                Criteria1 &= fieldname1 & " LIKE " & "'" & Msg1 & "' "
+                                strField &= " Or "
+                                strField &= fieldname1 & " LIKE " & "'" & strModKeywords & "' "
                             End If
                         End If
 
                     Next
-                    msg &= Criteria1
+                    strOutput &= strField
 
                 End If
 
@@ -390,13 +390,13 @@ Public Class FunctionList
 
         ds = Nothing
 
-        If msg = "" Then
-            msg = "1=0"
+        If strOutput = "" Then
+            strOutput = "1=0"
         End If
 
-        msg = "(" & msg & ") "
+        strOutput = "(" & strOutput & ") "
 
-        GetKeywords = msg
+        GetKeywords = strOutput
 
         Return GetKeywords
 
