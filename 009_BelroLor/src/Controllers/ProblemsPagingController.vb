@@ -365,23 +365,23 @@ Namespace Controllers
                                         End If
                                     End If
 
-                                    Dim y As Integer : Dim p As Integer
+                                    Dim intIndex As Integer : Dim intAlertThreshold As Integer
                                     Dim intAlertMode As Integer
                                     Dim intPercentage As Long
 
-                                    For y = 10 To 1 Step -1
-                                        If IsNumeric(strAlerts(y, 1)) And strAlerts(y, 2) <> "" Then
-                                            p = CInt(strAlerts(y, 1))
+                                    For intIndex = 10 To 1 Step -1
+                                        If IsNumeric(strAlerts(intIndex, 1)) And strAlerts(intIndex, 2) <> "" Then
+                                            intAlertThreshold = CInt(strAlerts(intIndex, 1))
                                             Select Case intAlertMode
                                                 Case 0 'Past Due
-                                                    If DateDiff(DateInterval.Minute, Date.Now, dtDueDate) < p Then intCFID = y
+                                                    If DateDiff(DateInterval.Minute, Date.Now, dtDueDate) < intAlertThreshold Then intCFID = intIndex
                                                 Case 1
-                                                    Dim NoD, Ret, DiffTime
-                                                    NoD = DateDiff(DateInterval.Minute, dtDateEntered, dtDueDate)
-                                                    Ret = DateDiff(DateInterval.Minute, dtDateEntered, DateTime.Now)
-                                                    DiffTime = 0
-                                                    If NoD <> 0 Then DiffTime = CInt(Math.Abs(Ret / NoD * 100))
-                                                    If DiffTime > p Then intCFID = y
+                                                    Dim intDueMinutes, intElapsedMinutes, intElapsedPercent
+                                                    intDueMinutes = DateDiff(DateInterval.Minute, dtDateEntered, dtDueDate)
+                                                    intElapsedMinutes = DateDiff(DateInterval.Minute, dtDateEntered, DateTime.Now)
+                                                    intElapsedPercent = 0
+                                                    If intDueMinutes <> 0 Then intElapsedPercent = CInt(Math.Abs(intElapsedMinutes / intDueMinutes * 100))
+                                                    If intElapsedPercent > intAlertThreshold Then intCFID = intIndex
                                             End Select
                                         End If
                                     Next
