@@ -296,7 +296,7 @@ Partial Public Class Logon1
         If oGlobalSettings.UserAccessAudit Then
             Dim oSec As New SecurityCheck
             oSec.ConnectionString = strConnect
-            oSec.SetUserAccessAudit(intUserID, -1, 101, 0, 0, strLogDesc)
+            oSec.SetUserAccessAudit(intUserID, -1, AuditType.UserLogon, 0, 0, strLogDesc)
         End If
 
         If storageConnectionString <> "" And strLogTable <> "" Then
