@@ -80,7 +80,7 @@ Namespace Controllers
       End If
 
       Dim strColumnData As String = String.Empty
-      Dim strColumn As Boolean = False
+      Dim blnUseSysLabel As Boolean = False
       Dim strPrefixTitle As String = String.Empty
       Dim intSortField As Integer = -1
 
@@ -89,19 +89,19 @@ Namespace Controllers
 
         strPrefixTitle = ""
         strColumnData = ""
-        strColumn = False
+        blnUseSysLabel = False
         intSortField = -1
 
         If CBool(oXMLNode.Attributes("visible").InnerText) = True Then
           strColumnData = oXMLNode.InnerText
-          strColumn = CBool(oXMLNode.Attributes("usesystemlabel").InnerText)
+          blnUseSysLabel = CBool(oXMLNode.Attributes("usesystemlabel").InnerText)
           strPrefixTitle = oXMLNode.Attributes("prefix").InnerText
           intSortField = If(IsNumeric(oXMLNode.Attributes("sortid").InnerText), CInt(oXMLNode.Attributes("sortid").InnerText), 1)
 
           Select Case intSortField
             Case 3
               'Email Address
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel100")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -109,7 +109,7 @@ Namespace Controllers
 
             Case 4
               'Address 
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel130")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -117,7 +117,7 @@ Namespace Controllers
 
             Case 5
               'Phone
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel135")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -125,7 +125,7 @@ Namespace Controllers
 
             Case 6
               'Fax
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel133")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -133,7 +133,7 @@ Namespace Controllers
 
             Case 7
               'Mob
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel131")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -141,7 +141,7 @@ Namespace Controllers
 
             Case 8
               'Custom 1
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel132")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -149,7 +149,7 @@ Namespace Controllers
 
             Case 9
               'Custom 2
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel134")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -157,7 +157,7 @@ Namespace Controllers
 
             Case 10
               'Custom 3
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel136")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -165,7 +165,7 @@ Namespace Controllers
 
             Case 11
               'Custom 4
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel149")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -173,7 +173,7 @@ Namespace Controllers
 
             Case 12
               'Web Address
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel137")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -181,7 +181,7 @@ Namespace Controllers
 
             Case 13
               'Address 2
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel138")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -189,7 +189,7 @@ Namespace Controllers
 
             Case 14
               'Address 3
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel114")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -197,7 +197,7 @@ Namespace Controllers
 
             Case 15
               'Location
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel115")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -205,7 +205,7 @@ Namespace Controllers
 
             Case 16
               'City
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel116")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -213,7 +213,7 @@ Namespace Controllers
 
             Case 17
               'State
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel117")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -221,7 +221,7 @@ Namespace Controllers
 
             Case 18
               'Postcode
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel118")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -229,7 +229,7 @@ Namespace Controllers
 
             Case 19
               'Country
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel120")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -237,7 +237,7 @@ Namespace Controllers
 
             Case 20
               'Reg
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel119")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -245,7 +245,7 @@ Namespace Controllers
 
             Case 24
               'Title
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel106")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -253,7 +253,7 @@ Namespace Controllers
 
             Case 25
               'DOB
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel111")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -261,7 +261,7 @@ Namespace Controllers
 
             Case 26
               'List 1
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel139")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -269,7 +269,7 @@ Namespace Controllers
 
             Case 27
               'List 2
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel140")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -277,7 +277,7 @@ Namespace Controllers
 
             Case 28
               'List 3
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel141")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -285,7 +285,7 @@ Namespace Controllers
 
             Case 29
               'List 4
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel142")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -293,7 +293,7 @@ Namespace Controllers
 
             Case 30
               'List 5
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel143")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -301,7 +301,7 @@ Namespace Controllers
 
             Case 31
               'List 6
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel144")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -309,7 +309,7 @@ Namespace Controllers
 
             Case 32
               'Text 1
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel145")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -317,7 +317,7 @@ Namespace Controllers
 
             Case 33
               'Text 2
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel146")
               Else
                 strColumnData = strPrefixTitle & strColumnData
@@ -325,7 +325,7 @@ Namespace Controllers
 
             Case 34
               'Text 3
-              If strColumn = True Then
+              If blnUseSysLabel = True Then
                 strColumnData = strPrefixTitle & oGlobalSettings.SysLabels("SysLabel147")
               Else
                 strColumnData = strPrefixTitle & strColumnData
