@@ -122,9 +122,9 @@ Partial Class CRM_Search_Panel2
 
             If intCRMModule = 2 Then
                 oVCRMContacts.ConnectionString = oGlobalSettings.CRMDSN
-                strCoID = CType(Request.QueryString("companyid"), String)
+                strCoID = Request.QueryString("companyid")
                 ' For module 2 the "contactid" value is taken as text, with no numeric check.
-                strContactID = CType(Request.QueryString("contactid"), String)
+                strContactID = Request.QueryString("contactid")
 
                 ' companynum is optional. intComID stays 0 when it is absent or not numeric.
                 If IsNumeric(Request.QueryString("companynum")) Then
@@ -168,7 +168,7 @@ Partial Class CRM_Search_Panel2
 
             If intCRMModule = 4 Then
                 oMSCRMContacts.ConnectionString = oGlobalSettings.CRMDSN
-                strContactID = CType(Request.QueryString("contactid"), String)
+                strContactID = Request.QueryString("contactid")
 
                 ' Same rule as module 2: an absent contactid redirects before the lookup.
                 If strContactID = "" Then
