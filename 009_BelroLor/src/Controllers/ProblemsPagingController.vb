@@ -576,8 +576,7 @@ Namespace Controllers
             Dim intPageNum As Integer = req.Form("PageNum")
             Dim intOrderById As Integer = req.Form("OrderByID")
             Dim intReqMode As Integer = req.Form("ReqMode")
-            Dim reqCount As String = req.Form("RecordID")
-            Dim intRecordID As Integer = CInt(reqCount)
+            Dim intRecordID As Integer = CInt(req.Form("RecordID"))
             Dim blnProceed As Boolean = False
             Dim strUserProfile As String = String.Empty
             Dim db As SqlDatabase = New SqlDatabase(strConnect)
