@@ -129,11 +129,7 @@ Public Class ImagePreview
 
                 If IsDBNull(rdr1!ImageFile) = False Then
 
-                    Dim bytes_Image As Object = DirectCast(rdr1!ImageFile, Object)
-                    Dim firstNumber As String = String.Empty
-                    Dim secondNumber As String = String.Empty
-                    Dim result As Integer = 0
-                    Dim imageBytes As Byte() = DirectCast(bytes_Image, Byte())
+                    Dim imageBytes As Byte() = DirectCast(rdr1!ImageFile, Byte())
 
                     Dim ms As New MemoryStream()
                     ' The whole stored file is copied, then the stream is rewound for reading.
