@@ -139,23 +139,23 @@ Public Class FormResponses
         Dim blnGUIDResponses As Boolean
         blnGUIDResponses = oGlobalSettings.UseGUID
 
-        Dim dbGScale As New SqlDatabase(strConnect)
+        Dim dbFormResponses As New SqlDatabase(strConnect)
         Dim objTempDS As New DataSet
 
-        Dim dbCommand As Common.DbCommand = dbGScale.GetStoredProcCommand("sp_Get_FormResponses_By_Page")
-        dbGScale.AddInParameter(dbCommand, "GUIDResponses", SqlDbType.Bit, blnGUIDResponses)
+        Dim dbCommand As Common.DbCommand = dbFormResponses.GetStoredProcCommand("sp_Get_FormResponses_By_Page")
+        dbFormResponses.AddInParameter(dbCommand, "GUIDResponses", SqlDbType.Bit, blnGUIDResponses)
         ' CInt turns the form id into an integer before it is joined into the criteria text.
-        dbGScale.AddInParameter(dbCommand, "ReqCriterias", SqlDbType.NVarChar, " WHERE FormID=" & CInt(hdnFormID.Value))
-        dbGScale.AddInParameter(dbCommand, "SortBy", SqlDbType.Int, 1)
-        dbGScale.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, 0)
-        dbGScale.AddInParameter(dbCommand, "CurrentPage", SqlDbType.Int, intPageNum)
-        dbGScale.AddInParameter(dbCommand, "PageSize", SqlDbType.Int, intPageSize)
-        dbGScale.AddOutParameter(dbCommand, "TotalRecords", SqlDbType.Int, 4)
+        dbFormResponses.AddInParameter(dbCommand, "ReqCriterias", SqlDbType.NVarChar, " WHERE FormID=" & CInt(hdnFormID.Value))
+        dbFormResponses.AddInParameter(dbCommand, "SortBy", SqlDbType.Int, 1)
+        dbFormResponses.AddInParameter(dbCommand, "SortOrder", SqlDbType.Int, 0)
+        dbFormResponses.AddInParameter(dbCommand, "CurrentPage", SqlDbType.Int, intPageNum)
+        dbFormResponses.AddInParameter(dbCommand, "PageSize", SqlDbType.Int, intPageSize)
+        dbFormResponses.AddOutParameter(dbCommand, "TotalRecords", SqlDbType.Int, 4)
 
-        objTempDS = dbGScale.ExecuteDataSet(dbCommand)
+        objTempDS = dbFormResponses.ExecuteDataSet(dbCommand)
 
         ' The output value is read only after the command has run.
-        intTotalRecords = CInt(dbGScale.GetParameterValue(dbCommand, "TotalRecords"))
+        intTotalRecords = CInt(dbFormResponses.GetParameterValue(dbCommand, "TotalRecords"))
 
         dgFormResponses.DataSource = objTempDS.Tables(0).DefaultView
         dgFormResponses.DataBind()
@@ -164,7 +164,7 @@ Public Class FormResponses
         dbCommand = Nothing
         objTempDS.Dispose()
         objTempDS = Nothing
-        dbGScale = Nothing
+        dbFormResponses = Nothing
 
     End Sub
 
