@@ -251,7 +251,7 @@ Public Class ManageOrganization
         Else
             Dim blnNewOrganization As Boolean = True
             guidOrganizationID = Nothing
-            '27874 - no additional tabs on new records.
+            'No additional tabs on new records.
             If hdnOrganizationID.Value <> "" Then
                 blnNewOrganization = False
                 guidOrganizationID = New System.Guid(hdnOrganizationID.Value)
@@ -648,7 +648,7 @@ Public Class ManageOrganization
         txtInstructions.Text = objOrganizationDetails.ScheduledMaintenanceNotes
 
         'Set the Primary contact, if it exists.
-        If objOrganizationDetails.PrimaryContactID.Equals(Guid.Empty) = False Then '27878
+        If objOrganizationDetails.PrimaryContactID.Equals(Guid.Empty) = False Then
             hdnContactID.Value = objOrganizationDetails.PrimaryContactID.ToString
         End If
         hdnContactName.Value = objOrganizationDetails.PrimaryContact
@@ -702,7 +702,7 @@ Public Class ManageOrganization
         'The initial contact for this Organization record has been added, set the 
         'primary contact ID to the newly created contact ID
         'Update the Organization by setting the Primary Contact ID.
-        If guidContactID.Equals(Guid.Empty) = False Then '27878
+        If guidContactID.Equals(Guid.Empty) = False Then
             objOrganizationDetails.PrimaryContactID = guidContactID
             hdnContactID.Value = guidContactID.ToString
         End If
@@ -750,11 +750,11 @@ Public Class ManageOrganization
         intContactMethodID = objOrganizationDetails.ContactMethodID
         intRatingID = objOrganizationDetails.RatingID
 
-        If guidContactID.Equals(Guid.Empty) = True Then '27878
+        If guidContactID.Equals(Guid.Empty) = True Then
             'No primary contact exists yet, create one from the contact name.
             Create_NewContact()
         Else
-            'Existing contact record.  Make sure only the primary is set, ignore others. 27820.
+            'Existing contact record.  Make sure only the primary is set, ignore others.
             Dim strSQL As String
             Dim sqlCreateHR As SqlDataReader
 
