@@ -243,7 +243,7 @@ Namespace Controllers
                             Dim xmlColumn As XmlNode
                             Dim strFieldParams As String = String.Empty
                             Dim strColData As String = String.Empty
-                            Dim tempobj As Object
+                            Dim objCounter As Object
                             Dim arrColFields() As String = Nothing
                             Dim intRecordTypeID As Integer = 0
 
@@ -341,10 +341,10 @@ Namespace Controllers
                                             End If
                                         Case "System.String"
                                             strFieldParams = ""
-                                            For tempobj = 0 To UBound(arrColFields)
-                                                If arrColFields(tempobj).Trim <> "" And arrColFields(tempobj).Trim <> "' '" Then
-                                                    If Not IsDBNull(oDRX(arrColFields(tempobj).Trim)) Then
-                                                        strFieldParams = strFieldParams & If(strFieldParams <> "", " ", "") & oDRX(arrColFields(tempobj).Trim)
+                                            For objCounter = 0 To UBound(arrColFields)
+                                                If arrColFields(objCounter).Trim <> "" And arrColFields(objCounter).Trim <> "' '" Then
+                                                    If Not IsDBNull(oDRX(arrColFields(objCounter).Trim)) Then
+                                                        strFieldParams = strFieldParams & If(strFieldParams <> "", " ", "") & oDRX(arrColFields(objCounter).Trim)
                                                     Else
                                                         strFieldParams = strFieldParams & ""
                                                     End If
