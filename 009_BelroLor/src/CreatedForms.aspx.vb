@@ -206,15 +206,15 @@ Public Class CreatedForms
         objDataset = objDatabase.ExecuteDataSet(CommandType.Text, strSQL)
         intColumns = objDataset.Tables(0).Columns.Count
         Dim objCommand As Data.Common.DbCommand
-        Dim Listing1 As String = "(FormName, FormDescription, DateEntered, LastUpdated, CreatedBy, UpdatedBy, ShowUser, MultipleResponse, Publish)"
-        Dim Listing2 As String = "(@FormName, @FormDescription, @DateEntered, @LastUpdated, @CreatedBy, @UpdatedBy, @ShowUser, @MultipleResponse, @Publish)"
+        Dim strColumns As String = "(FormName, FormDescription, DateEntered, LastUpdated, CreatedBy, UpdatedBy, ShowUser, MultipleResponse, Publish)"
+        Dim strValues As String = "(@FormName, @FormDescription, @DateEntered, @LastUpdated, @CreatedBy, @UpdatedBy, @ShowUser, @MultipleResponse, @Publish)"
         ' The trailing select returns the new row's FormID, which is read back below as NewFormID.
-        strSQL = "INSERT INTO tbl_VFCTForms " & Listing1 & " Values " & Listing2 & "; Select FormID From tbl_VFCTForms WHERE FormID = @@IDENTITY"
+        strSQL = "INSERT INTO tbl_VFCTForms " & strColumns & " Values " & strValues & "; Select FormID From tbl_VFCTForms WHERE FormID = @@IDENTITY"
         objCommand = objDatabase.GetSqlStringCommand(strSQL)
         Dim intIndex As Integer
         Dim strCName As String
         ' Column 0 is skipped and every other column becomes a parameter named "@" plus its column
-        ' name. Each name in Listing2 must match a column from index 1 on, or the insert lacks a
+        ' name. Each name in strValues must match a column from index 1 on, or the insert lacks a
         ' value for it.
         For intIndex = 1 To intColumns - 1
             strCName = objDataset.Tables(0).Columns(intIndex).ColumnName
