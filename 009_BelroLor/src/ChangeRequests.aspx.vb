@@ -298,7 +298,7 @@ Partial Class ChangeRequests
         'Show list of change requests by Queue
         Dim arrOrderBy(10) As Integer
         Dim intLoop As Integer = 0
-        Dim x As Integer = 0
+        Dim intSort As Integer = 0
         Dim oDB As New SqlDatabase(strConnect)
         Dim oDataSet As New DataSet
         Dim oICommand As DbCommand = oDB.GetStoredProcCommand("sp_Get_ChangeRequests_By_Page")
@@ -353,12 +353,12 @@ Partial Class ChangeRequests
 
         For intLoop = 1 To 10
             If intLoop = Math.Abs(intOrderByID) Then
-                x = (intOrderByID * -1)
+                intSort = (intOrderByID * -1)
             Else
-                x = intLoop
+                intSort = intLoop
             End If
 
-            arrOrderBy(intLoop) = x
+            arrOrderBy(intLoop) = intSort
         Next
 
         dgChangeRequests.Columns(7).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" + arrOrderBy(1).ToString + ");' title='Click to sort'>" + CStr(oGlobalSettings.SysLabels("SysLabel42")) + "</a>")

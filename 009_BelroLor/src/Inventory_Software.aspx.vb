@@ -150,7 +150,7 @@ Public Class VersaAsset_SMS_PC_Software_Inventory
 
         Dim intControl(10) As Integer
         Dim i As Integer
-        Dim j As Integer
+        Dim intSort As Integer
         Dim k As Integer
 
         Dim db As SqlDatabase
@@ -191,11 +191,11 @@ Public Class VersaAsset_SMS_PC_Software_Inventory
 
         For i = 1 To 10
             If i = System.Math.Abs(intOrderByID) Then
-                j = intOrderByID * -1
+                intSort = intOrderByID * -1
             Else
-                j = i
+                intSort = i
             End If
-            intControl(i) = j
+            intControl(i) = intSort
         Next
 
         dgSoftwareInventory.Columns(0).HeaderText = oUtils1.ConvertQuotes("<a href='javascript:cmdSort(" & intControl(1).ToString & ");' title='Click to sort'>Software</a>")
