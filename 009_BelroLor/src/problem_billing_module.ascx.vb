@@ -159,7 +159,7 @@ Public Class ProblemBillingModule
         oProblemBillingDetails.ConnectionString = oGlobalSettings.ConnectionString
         ' SysReplication is a bit flag for the site, 2 raised to SiteID, so site 3 gives 8. CInt
         ' throws OverflowException from SiteID 31 upward.
-        Dim intSysReplication As Integer = CInt(2 ^ CInt(intSiteID))
+        Dim intSysReplication As Integer = CInt(2 ^ intSiteID)
         oProblemBillingDetails.SysReplication = intSysReplication
 
         ' Text that is not numeric is saved as 0, the Unassigned entry.
