@@ -1049,7 +1049,7 @@ Public Class update_action_rich
             intAttActionCount = intActionCount
         Else
             'Insert attachments for a forked task
-            oActionDetails.CommitAttachments(strUpdateGUID, intActionCount, CInt(intTaskID))
+            oActionDetails.CommitAttachments(strUpdateGUID, intActionCount, intTaskID)
         End If
 
         If cboxForReview.Checked Then
