@@ -439,25 +439,19 @@ Public Class Tasks
     End Sub
     Public Function Add_ActionTemplate(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer,
         ByVal intActionTemplateID As Integer) As Integer
-        Dim lngRow As Integer
 
         strSQL = "INSERT INTO tbl_RecordTemplatesActions (TemplateID, RecordTypeID, ActionTemplateID, InstanceID) SELECT " & _
             intTemplateID.ToString & ", " & intRecordTypeID.ToString & ", " & _
             intActionTemplateID.ToString & ", ISNULL(MAX(InstanceID), 0) + 1 FROM tbl_RecordTemplatesActions WITH (UPDLOCK, HOLDLOCK)" & _
             " WHERE TemplateID = " & intTemplateID.ToString & " AND RecordTypeID = " & intRecordTypeID.ToString & " AND ActionTemplateID = " & intActionTemplateID.ToString
-        lngRow = CInt((New SqlDatabase(strConnect)).ExecuteNonQuery(CommandType.Text, strSQL))
-
-        Return lngRow
+        Return (New SqlDatabase(strConnect)).ExecuteNonQuery(CommandType.Text, strSQL)
     End Function
     Public Function Remove_ActionTemplate(ByVal intTemplateID As Integer, ByVal intRecordTypeID As Integer,
         ByVal intActionTemplateID As Integer, ByVal intInstanceID As Integer) As Integer
-        Dim lngRow As Integer
 
 
         strSQL = "DELETE FROM tbl_RecordTemplatesActions WHERE ActionTemplateID = " & intActionTemplateID.ToString &
             " AND RecordTypeID = " & intRecordTypeID.ToString & " AND TemplateID = " & intTemplateID.ToString & " AND InstanceID = " & intInstanceID.ToString
-        lngRow = CInt((New SqlDatabase(strConnect)).ExecuteNonQuery(CommandType.Text, strSQL))
-
-        Return lngRow
+        Return (New SqlDatabase(strConnect)).ExecuteNonQuery(CommandType.Text, strSQL)
     End Function
 End Class
