@@ -660,18 +660,13 @@ Partial Public Class printcall
 
     Function HHMMSS(ByVal intTime As Integer) As String
 
-        Dim strTemp As String
         Dim intHours As Integer = 0, intMinutes As Integer = 0, intSeconds As Integer = 0
-
-        strTemp = String.Empty
 
         intHours = CInt(Math.Floor(intTime / 3600))
         intMinutes = CInt(Math.Floor((intTime - (intHours * 3600)) / 60))
         intSeconds = CInt(intTime - (intHours * 3600) - (intMinutes * 60))
 
-        strTemp = intHours.ToString & ":" & intMinutes.ToString("00") & ":" & intSeconds.ToString("00")
-
-        Return strTemp
+        Return intHours.ToString & ":" & intMinutes.ToString("00") & ":" & intSeconds.ToString("00")
 
     End Function
 
