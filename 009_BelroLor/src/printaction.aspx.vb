@@ -702,14 +702,11 @@ Public Class printaction
 
     Public Function GetAttachmentList(ByVal intActionCount As Integer) As DataSet
         Dim strSQL As String = String.Empty
-        Dim dsData As DataSet = New DataSet
 
         Dim oDB As SqlDatabase = New SqlDatabase(strConnect)
         strSQL = "SELECT TaskID, SeqNum, FileName, FileSize, FileObject, SiteID FROM tbl_ActionAuditAttach WHERE ActionCount = " & intActionCount.ToString & " ORDER BY SeqNum"
 
-        dsData = oDB.ExecuteDataSet(CommandType.Text, strSQL)
-
-        Return dsData
+        Return oDB.ExecuteDataSet(CommandType.Text, strSQL)
 
     End Function
 
