@@ -595,13 +595,11 @@ Public Class printproblem
     Public Function GetAttachmentList(ByVal intActionCount As Integer) As DataSet
 
       Dim strSQL As String = String.Empty
-      Dim oDataSet As New DataSet
 
       Dim oDatabase As New SqlDatabase(strConnect)
 
       strSQL = "SELECT SeqNum, FileName, FileSize, FileObject, SiteID FROM tbl_ProblemAuditAttach WHERE ActionCount = " & intActionCount.ToString & " ORDER BY SeqNum"
-      oDataSet = oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
-      Return oDataSet
+      Return oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
 
     End Function
 
