@@ -390,15 +390,12 @@ Partial Class viewArchivedCall
     Function GetAttachmentList(ByVal intActionCount As Integer) As DataSet
         Dim strSQL As String = String.Empty
         Dim db As SqlDatabase
-        Dim ods As New DataSet
 
         db = New SqlDatabase(obelroLorArchiveViewerTools.ArchiveConnectionString)
 
         strSQL = "SELECT CallID, SeqNum, FileName, FileSize, SiteID FROM tbl_CallAuditAttach WHERE ActionCount = " & intActionCount.ToString & " ORDER BY SeqNum"
 
-        ods = db.ExecuteDataSet(CommandType.Text, strSQL)
-
-        Return ods
+        Return db.ExecuteDataSet(CommandType.Text, strSQL)
     End Function
 
     Function BuildAttachmentLinks(ByVal intActionCount As Integer) As String
