@@ -414,7 +414,6 @@ Public Class viewArchivedTask
 #Region "Pull Attachment List"
     Function GetAttachmentList(ByVal intActionCount As Integer) As DataSet
 
-        Dim oDataSet As New DataSet
         Dim strSQL As String = String.Empty
         Dim oSQLDatabase As SqlDatabase
 
@@ -422,9 +421,7 @@ Public Class viewArchivedTask
 
         strSQL = "SELECT TaskID, SeqNum, FileName, FileSize, SiteID FROM tbl_ActionAuditAttach WHERE ActionCount = " & intActionCount.ToString & " ORDER BY SeqNum"
 
-        oDataSet = oSQLDatabase.ExecuteDataSet(CommandType.Text, strSQL)
-
-        Return oDataSet
+        Return oSQLDatabase.ExecuteDataSet(CommandType.Text, strSQL)
 
 
     End Function
