@@ -128,9 +128,7 @@ Partial Class queuefilter
                  "FROM tbl_CallStatus " & _
                  "ORDER BY CallStatusTitle"
 
-        Dim oDataset As New DataSet
-        oDataset = oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
-        Return oDataset
+        Return oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
 
     End Function
 
