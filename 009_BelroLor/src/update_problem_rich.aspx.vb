@@ -41,8 +41,8 @@ Public Class update_problem_rich
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         Dim i As Integer = 0
-        Dim int As Integer = 1
-        Dim z As Integer = 0
+        Dim intDefaultUpdateType As Integer = 1
+        Dim intDefaultSignature As Integer = 0
         Dim intAddCommentsToSolution As Integer = 0
         Dim strValue As String = String.Empty
         Dim strUpdateGuid As String = String.Empty
@@ -52,7 +52,7 @@ Public Class update_problem_rich
         Dim intQueueID As Integer = 0
         Dim intContactModule As Integer = 0
         Dim intModalDisplayMode As Integer = 0
-        Dim z1 As Integer = 0
+        Dim intReqMode As Integer = 0
         Dim z2 As Integer = 0
         Dim blnIsProblemValid As Boolean = False
         Dim blnNotifyOnClose As Boolean = False
@@ -95,9 +95,9 @@ Public Class update_problem_rich
             intEmailResolveAndClose = 1
         End If
 
-        int = oGlobalSettings.DefaultUpdateType
-        If int < 1 Or int > 4 Then
-            int = 1
+        intDefaultUpdateType = oGlobalSettings.DefaultUpdateType
+        If intDefaultUpdateType < 1 Or intDefaultUpdateType > 4 Then
+            intDefaultUpdateType = 1
         End If
 
         intBillingModule = CType(oGlobalSettings.BillingModule, Integer)
@@ -108,7 +108,7 @@ Public Class update_problem_rich
         intBillingPrompt = 0
         intBillingPrompt = CType(oGlobalSettings.BillingPrompt, Integer)
 
-        z = oGlobalSettings.DefaultSignature
+        intDefaultSignature = oGlobalSettings.DefaultSignature
 
         intForceProblemDependencies = oGlobalSettings.ForceCallDependencies
 
@@ -392,7 +392,7 @@ Public Class update_problem_rich
 
             strUpdateBody = ""
             blnIsReq = False
-            z1 = 0
+            intReqMode = 0
             z2 = 0
             If IsNumeric(Request.QueryString("reqactioncount")) Then
                 Dim intReqActionCount As Integer = 0
@@ -410,25 +410,25 @@ Public Class update_problem_rich
                         If (IsNothing(oReqActionDetails.Subject) = False) Then
                             oReqActionDetails.Subject = oReqActionDetails.Subject.Trim()
                         End If
-                        z1 = 0
+                        intReqMode = 0
                         If (IsNumeric(Request.QueryString("reqmode")) = True) Then
-                            z1 = CType(Request.QueryString("reqmode"), Integer)
-                            hdnReqMode.Value = z1.ToString()
+                            intReqMode = CType(Request.QueryString("reqmode"), Integer)
+                            hdnReqMode.Value = intReqMode.ToString()
                         End If
-                        If (z1 = 8 Or z1 = 13 Or z1 = 15 Or z1 = 16) Then
+                        If (intReqMode = 8 Or intReqMode = 13 Or intReqMode = 15 Or intReqMode = 16) Then
                             MarkedAsRead(intReqActionCount)
-                            If (z1 = 8) Then
-                                int = 4
+                            If (intReqMode = 8) Then
+                                intDefaultUpdateType = 4
                                 txtTo.Text = oReqActionDetails.MailFrom
                             End If
-                            If (z1 = 13) Then
+                            If (intReqMode = 13) Then
                                 Dim mto As String = String.Empty
                                 Dim mcc As String = String.Empty
 
                                 mto = oReqActionDetails.MailTo
                                 mcc = oReqActionDetails.MailCc
 
-                                int = 4
+                                intDefaultUpdateType = 4
                                 txtTo.Text = oReqActionDetails.MailFrom
                                 Dim osys As New SystemTools()
                                 osys.ConnectionString = strConnect
@@ -443,14 +443,14 @@ Public Class update_problem_rich
                                 End If
                                 txtCc.Text = mcc
                             End If
-                            If (z1 = 15) Then
-                                int = 4
+                            If (intReqMode = 15) Then
+                                intDefaultUpdateType = 4
                                 Dim osys As New SystemTools()
                                 osys.ConnectionString = strConnect
                                 osys.CopyFowardAttachments(intSiteID, intProblemID, 4, strUpdateGuid, intReqActionCount)
                             End If
-                            If (z1 = 16) Then
-                                int = 3
+                            If (intReqMode = 16) Then
+                                intDefaultUpdateType = 3
                                 intProblemStatusID = 3
                                 txtTo.Text = oReqActionDetails.MailFrom
                             End If
@@ -466,7 +466,7 @@ Public Class update_problem_rich
                         If (IsNothing(strSubject) = False) Then
                             strSubject = strSubject.Trim()
                         End If
-                        If (z1 = 15) Then
+                        If (intReqMode = 15) Then
                             strSubject = "FW: " & strSubject
                         Else
                             strSubject = "RE: " & strSubject
@@ -491,9 +491,9 @@ Public Class update_problem_rich
             End If
             If (blnIsReq = False) Then
                 If IsNumeric(Request.QueryString("reqmode")) = True Then
-                    z1 = CType(Request.QueryString("reqmode"), Integer)
-                    If (z1 = 8 Or z1 = 9 Or z1 = 13 Or z1 = 14 Or z1 = 15) Then
-                        Select Case z1
+                    intReqMode = CType(Request.QueryString("reqmode"), Integer)
+                    If (intReqMode = 8 Or intReqMode = 9 Or intReqMode = 13 Or intReqMode = 14 Or intReqMode = 15) Then
+                        Select Case intReqMode
                             Case 8
                                 z2 = 0 'telephone call
                             Case 9
@@ -514,7 +514,7 @@ Public Class update_problem_rich
                             ' check type
                             If (oReqActionDetails.ActionID = 133) Then
                                 ' get text from problem itself
-                                int = 2
+                                intDefaultUpdateType = 2
                                 If (oReqActionDetails.Message = "") Then
                                     oReqActionDetails.Message = oProblemDetails.Description
                                 End If
@@ -526,17 +526,17 @@ Public Class update_problem_rich
                                 End If
 
                             Else
-                                int = 4
+                                intDefaultUpdateType = 4
                                 txtTo.Text = oReqActionDetails.MailFrom
                             End If
-                            If (z1 = 13 Or z1 = 14) Then
+                            If (intReqMode = 13 Or intReqMode = 14) Then
                                 Dim mto As String = String.Empty
                                 Dim mcc As String = String.Empty
 
                                 mto = oReqActionDetails.MailTo
                                 mcc = oReqActionDetails.MailCc
 
-                                int = 4
+                                intDefaultUpdateType = 4
                                 txtTo.Text = oReqActionDetails.MailFrom
                                 Dim osys As New SystemTools()
                                 osys.ConnectionString = strConnect
@@ -551,8 +551,8 @@ Public Class update_problem_rich
                                 End If
                                 txtCc.Text = mcc
                             End If
-                            If (z1 = 15) Then
-                                int = 4
+                            If (intReqMode = 15) Then
+                                intDefaultUpdateType = 4
                                 Dim osys As New SystemTools()
                                 osys.ConnectionString = strConnect
                                 osys.CopyFowardAttachments(intSiteID, intProblemID, 4, strUpdateGuid, oReqActionDetails.ActionCount)
@@ -568,7 +568,7 @@ Public Class update_problem_rich
                             If (IsNothing(strSubject) = False) Then
                                 strSubject = strSubject.Trim()
                             End If
-                            If (z1 = 15) Then
+                            If (intReqMode = 15) Then
                                 strSubject = "FW: " & strSubject
                             Else
                                 strSubject = "RE: " & strSubject
@@ -587,7 +587,7 @@ Public Class update_problem_rich
                         oReqActionDetails = Nothing
                     End If
                 Else
-                    If (int = 2) Then
+                    If (intDefaultUpdateType = 2) Then
                         Dim oReqActionDetails As New ProblemActionDetails()
                         oReqActionDetails.ConnectionString = strConnect
                         oReqActionDetails.Region = oGlobalSettings.Region
@@ -631,7 +631,7 @@ Public Class update_problem_rich
             Next
             lstSec.DataBind()
 
-            Set_UpdateTypes(int)
+            Set_UpdateTypes(intDefaultUpdateType)
 
             hdnProblemID.Value = intProblemID.ToString()
             updateguid.Value = strUpdateGuid
@@ -646,7 +646,7 @@ Public Class update_problem_rich
             HDUserID.Text = CType(Session("HD_User"), UserDetails).UserID.ToString()
             HDUserID.DataBind()
 
-            Select Case z
+            Select Case intDefaultSignature
                 Case 0
                     rbSig1.Checked = True
                 Case 1
