@@ -29,7 +29,6 @@ Partial Class ntautologon
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim strStartURL As String = String.Empty
-        Dim pageName As String = String.Empty
         strStartURL = Request.Url.ToString
         strStartURL = Replace(strStartURL, "#", "", , , Text)
 
