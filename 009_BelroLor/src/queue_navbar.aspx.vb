@@ -146,7 +146,6 @@ Partial Class queue_navbar
 
     Function Get_SecProfile(ByVal intQueueID As Integer, ByVal intUserID As Integer) As Boolean
         Dim intCount As Integer = 0
-        Dim strSecProfileName As String = String.Empty
         Dim intSecProfileID As Integer = 0
 
         Get_SecProfile = False
