@@ -31,7 +31,6 @@ Partial Public Class reporting_dashboard
 
 		Dim intRowCounter As Integer = 0
 		Dim intColumnCounter As Integer = 0
-		Dim strCellContents As String = String.Empty
 		Dim strChartType As String = String.Empty
 
 		If blnCustomColumns Then
@@ -147,7 +146,6 @@ Partial Public Class reporting_dashboard
 
 						If String.Compare(Attrib.Name, "charttype") = 0 Then
 							Dim intThresholdCounter As Integer
-							Dim strThresholdValue As String = ""
 							Dim strThresholdColor As String = ""
 							Dim strThresholdFrom As String = ""
 							Dim blnPassThreshold As Boolean = False
