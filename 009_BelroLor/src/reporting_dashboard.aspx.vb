@@ -41,11 +41,8 @@ Partial Public Class reporting_dashboard
         Dim strReportHeader As String = String.Empty
         Dim strReportFooter As String = String.Empty
         Dim strReportTitle As String = String.Empty
-        Dim strSQLInsertString As String = String.Empty
-        Dim strSQLInsertHeader As String = String.Empty
         Dim strSubReportQuery As String = String.Empty
         Dim strReportSeq As String = String.Empty
-        Dim strColText As String = String.Empty
         Dim strChartTitleX As String = String.Empty
         Dim strChartTitleY As String = String.Empty
         Dim strRowHeading As String = String.Empty
