@@ -1059,7 +1059,6 @@ Partial Class reporting_dashboard_generic
    Public Function SetColumns(ByVal intNumRows As Integer, ByVal intNumColumns As Integer, ByVal blnCustomColumns As Boolean, ByVal ColumnsNodes As System.Xml.XmlNodeList, ByRef objCustomHTMLTable As HtmlTable) As Boolean
       Dim i As Integer = 0
       Dim intC As Integer = 0
-      Dim strRowCount As String = String.Empty
       If blnCustomColumns Then
          For Each xml_Node As System.Xml.XmlNode In ColumnsNodes
             If xml_Node.InnerText <> "" Then
@@ -1151,7 +1150,6 @@ Partial Class reporting_dashboard_generic
    End Function
    Public Function GetQueryParameters(ByVal strParametersQuery As String) As DataSet
       Dim objSqlDatabase As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(Me.strConnect)
-      Dim objParamDataSet As New DataSet
 
       Return objSqlDatabase.ExecuteDataSet(Data.CommandType.Text, strParametersQuery)
 
