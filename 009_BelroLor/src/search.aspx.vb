@@ -91,11 +91,9 @@ Public Class search
         Dim strStartDate As String = String.Empty
         Dim strEndDate As String = String.Empty
         Dim intSearchUsing As Integer = 0
-        Dim intSearchToken As Integer = 0
         Dim intSearchWithin As Integer = 0
         Dim intQueueID As Integer = 0
         Dim intStatusID As Integer = 0
-        Dim intShowAll As Integer = 0
         Dim intLockedRecordID As Integer = 0
         Dim intRequestTypeID As Integer = 0
 
@@ -2169,7 +2167,6 @@ Public Class search
             Dim dteTempDueDate As Date
             Dim strTempDateEntered As String = String.Empty
             Dim dteTempDateEntered As Date
-            Dim strRecordTitle As String = String.Empty
             Dim strRecordDesc As String = String.Empty
             Dim intRecordStatusID As Integer = 0
             Dim strRecordStatusTitle As String = String.Empty
@@ -2251,7 +2248,6 @@ Public Class search
             Else
                 strRecordStatusTitle = ""
             End If
-            Dim blnLabelOverwrite As String = ""
 
             Dim intPriority As Integer
             Dim strPriorityLabel As String
