@@ -121,7 +121,6 @@ Public Class secprofile_settings
         Else
             ' Execute on Post Back.
 
-            Dim strPostOption(3) As String
 
             ' Get security profile to edit settings.
             intProfileID = CInt(Request.Form("spid"))
