@@ -406,7 +406,6 @@ Partial Class task_workflow
 
         Dim i As Integer = 0
         Dim strList As String = String.Empty
-        Dim strTemp As String = String.Empty
         Dim intTaskID As Integer = 0
         Dim intActionTemplateID As Integer = 0
         Dim intInstanceID As Integer = 0
@@ -535,7 +534,6 @@ Partial Class task_workflow
         Dim intSuccessorTaskID As Integer = 0
         Dim intSuccessorInstanceID As Integer = 0
 
-        Dim strTaskTemplateList As String = String.Empty
 
         'ITERATE THROUGH ALL WORKFLOW TABLE RECORDS
         '--------------------------------------------------
