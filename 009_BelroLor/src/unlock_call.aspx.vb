@@ -107,7 +107,6 @@ Partial Class unlock_call
         '**          unlock call if called during content view
 
         Dim objCmd As SqlCommand
-        Dim objRdrAddendum As SqlDataReader
         Dim objDataConn As New SqlDatabase(strConnect)
 
         '** SET LOCK STATUS
