@@ -92,7 +92,6 @@ Partial Class unlock_changerequest
         '**          unlock Change Request if called during content view
 
         Dim objCmd As SqlCommand
-        Dim objRdrAddendum As SqlDataReader
         Dim objDataConn As New SqlDatabase(strConnect)
 
         '** Set lock status
