@@ -335,7 +335,6 @@ Public Class velverex_action_log
             Dim strDateString As String = String.Empty
             Dim intActionID As Integer = 0
             Dim intLinkID As Integer = 0
-            Dim intCnt As Integer
 
             Dim strImage As String
             Dim strAlt As String
