@@ -48,7 +48,6 @@ Partial Class velverex_assets
 
 
         Dim intOrderByID As Integer
-        Dim intStatusID As Integer
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
