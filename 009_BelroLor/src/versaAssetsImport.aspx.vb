@@ -455,7 +455,6 @@ Public Class versaAssetsImport
     ''' </summary>
     Public Function GetLookupIndex(ByVal aryMapDestination() As String, ByVal intLookupType As Integer) As Integer
         Dim aryCtr As Integer = 0
-        Dim strMatchCriteria As String = String.Empty
         Dim index As Integer = 0
         Dim strFieldName As String = String.Empty
 
@@ -1222,7 +1221,6 @@ Public Class versaAssetsImport
         Dim j As Integer = 0
         Dim intLookupType As Integer = 0
         Dim intLookupIndex As Integer = 0
-        Dim strLookupValue As String = String.Empty
         Dim intAssetID As Integer = 0
         Dim intAssetTypeID As Integer = 0
         Dim intAssetTypeIndex As Integer = 0
