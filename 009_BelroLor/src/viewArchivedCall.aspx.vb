@@ -56,7 +56,6 @@ Partial Class viewArchivedCall
         Dim intCallID As Integer = 0
         Dim intAuthCheck As Integer = 0
         Dim intAttachCount As Integer = 0
-        Dim p As String = ""
         Dim intUserID As Integer
 
         intRegion = oGlobalSettings.Region
@@ -232,7 +231,6 @@ Partial Class viewArchivedCall
         Dim strBcc As String = String.Empty
         Dim strSubject As String = String.Empty
         Dim strNotes As String = String.Empty
-        Dim strPriavate As String = String.Empty
         Dim strDataType As String = String.Empty
 
         Dim SqlWhere As String = String.Empty
@@ -399,7 +397,6 @@ Partial Class viewArchivedCall
     End Function
 
     Function BuildAttachmentLinks(ByVal intActionCount As Integer) As String
-        Dim strSQL1 As String = String.Empty
         Dim i, intAttachCount, intCallID, intPosition, intFileSize, intSiteID As Integer
         Dim strResult As String = String.Empty
         Dim strFileSize As String = String.Empty
