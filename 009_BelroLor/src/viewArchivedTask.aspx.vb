@@ -239,7 +239,6 @@ Public Class viewArchivedTask
         Dim strSQL As String = String.Empty
         Dim strTotalNotes As String = String.Empty
         Dim strNotes As String = String.Empty
-        Dim strAttachmentCount As String = String.Empty
         Dim intActionCount As Integer = 0
         Dim intAttachmentCount As Integer = 0
         Dim strAttachmentList As String = String.Empty
@@ -431,7 +430,6 @@ Public Class viewArchivedTask
         Dim intUseCount As Integer = 0
         Dim intSeqNum As Integer = 0
         Dim intTaskID As Integer = -1
-        Dim strFileSize As String = String.Empty
         Dim intFileSize As Integer = 0
         Dim strFileSizeBracket As String = String.Empty
         Dim i As Integer = 0
