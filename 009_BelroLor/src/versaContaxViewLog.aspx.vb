@@ -13,9 +13,8 @@ Public Class versaContaxViewLog
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         _strDebugLogFileName = oGlobalSettings.TempFolder & "\" & _strDebugLogFileName
 
-        Dim s As String = _strDebugLogFileName
         Try
-            Dim sr As StreamReader = File.OpenText(s)
+            Dim sr As StreamReader = File.OpenText(_strDebugLogFileName)
             Do While sr.Peek() >= 0
                 txtLog.Value = txtLog.Value & sr.ReadLine() & vbCrLf
             Loop
