@@ -1062,25 +1062,25 @@ Public Class update_action_rich
         'Copy to linked record
         If intUpdateActionCode = 262 Then
 
-            Dim tmpActionCount As Integer = intActionCount
+            Dim intTaskActionCount As Integer = intActionCount
             Select Case intRecordTypeID
                 Case 1
                     Dim oTmpCallActionDetails As New ActionDetails
                     oTmpCallActionDetails.ConnectionString = strConnect
                     intActionCount = oTmpCallActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 263, intRequestorID, strComments, "", strMailTo, strMailCc, strMailBCc, strSubject, strMailHTML, strPerformedOn, intResolutionTime, 0, 1, 1, strGeoLocation)
-                    CommitTaskToParentAttachments(intRecordID, 1, intActionCount, strUpdateGUID, tmpActionCount)
+                    CommitTaskToParentAttachments(intRecordID, 1, intActionCount, strUpdateGUID, intTaskActionCount)
 
                 Case 4
                     Dim oTmpProblemActionDetails As New ProblemActionDetails
                     oTmpProblemActionDetails.ConnectionString = strConnect
                     intActionCount = oTmpProblemActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 264, intRequestorID, strComments, "", strMailTo, strMailCc, strMailBCc, strSubject, strMailHTML, strPerformedOn, intResolutionTime, 0, 1, 1, strGeoLocation)
-                    CommitTaskToParentAttachments(intRecordID, 4, intActionCount, strUpdateGUID, tmpActionCount)
+                    CommitTaskToParentAttachments(intRecordID, 4, intActionCount, strUpdateGUID, intTaskActionCount)
 
                 Case 8
                     Dim oTmpChangeRequestActionDetails As New ChangeRequestActionDetails
                     oTmpChangeRequestActionDetails.ConnectionString = strConnect
                     intActionCount = oTmpChangeRequestActionDetails.Update_AuditLog(intRecordID, 0, intSiteID, 265, intRequestorID, strComments, "", strMailTo, strMailCc, strMailBCc, strSubject, strMailHTML, strPerformedOn, intResolutionTime, 0, 1, 1, strGeoLocation)
-                    CommitTaskToParentAttachments(intRecordID, 8, intActionCount, strUpdateGUID, tmpActionCount)
+                    CommitTaskToParentAttachments(intRecordID, 8, intActionCount, strUpdateGUID, intTaskActionCount)
 
 
             End Select
