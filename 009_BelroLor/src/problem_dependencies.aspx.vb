@@ -25,7 +25,7 @@ Public Class problem_dependencies
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim r1 As HtmlTableRow
+        Dim rowHeader As HtmlTableRow
         Dim blnProblemExists As Boolean = False
         Dim intDisplayResolution As Integer = 0
         Dim intUserID As Integer = 0
@@ -96,7 +96,7 @@ Public Class problem_dependencies
         End If
 
         'Build the table...
-        Dim e3 As HtmlTableCell
+        Dim cellHeader As HtmlTableCell
         Dim tblChartDependencies As HtmlTable
         tblChartDependencies = New HtmlTable
         tblChartDependencies.ID = "tblChartDependencies"
@@ -108,69 +108,69 @@ Public Class problem_dependencies
         tblChartDependencies.Attributes.Add("class", "datagrid")
         tblChartDependencies.Attributes.Add("style", "background-color:White;border-width:1px;border-style:solid;border-collapse:collapse;")
 
-        r1 = New HtmlTableRow
-        r1.Attributes.Add("class", "datagridHeader")
+        rowHeader = New HtmlTableRow
+        rowHeader.Attributes.Add("class", "datagridHeader")
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "20"
-        e3.NoWrap = True
-        e3.InnerHtml = ""
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "20"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = ""
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "100"
-        e3.NoWrap = True
-        e3.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel34"))
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "100"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel34"))
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "70"
-        e3.NoWrap = True
-        e3.InnerHtml = "Status"
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "70"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = "Status"
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "200"
-        e3.NoWrap = True
-        e3.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel3"))
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "200"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel3"))
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "100"
-        e3.NoWrap = True
-        e3.InnerHtml = "Date Logged"
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "100"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = "Date Logged"
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "100"
-        e3.NoWrap = True
-        e3.InnerHtml = "Due Date"
-        e3.Attributes.Add("class", "datagridHeader")
-        r1.Cells.Add(e3)
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "100"
+        cellHeader.NoWrap = True
+        cellHeader.InnerHtml = "Due Date"
+        cellHeader.Attributes.Add("class", "datagridHeader")
+        rowHeader.Cells.Add(cellHeader)
 
-        e3 = New HtmlTableCell
-        e3.Align = "left"
-        e3.VAlign = "top"
-        e3.Width = "100%"
-        e3.InnerHtml = "Time Line&nbsp;"
-        e3.Attributes.Add("class", "datagridHeader")
+        cellHeader = New HtmlTableCell
+        cellHeader.Align = "left"
+        cellHeader.VAlign = "top"
+        cellHeader.Width = "100%"
+        cellHeader.InnerHtml = "Time Line&nbsp;"
+        cellHeader.Attributes.Add("class", "datagridHeader")
 
         'Add For next display selection
         Dim lstDisplayRes As HtmlSelect
@@ -185,12 +185,12 @@ Public Class problem_dependencies
         lstDisplayRes.Name = "lstDisplayRes"
         lstDisplayRes.ID = "lstDisplayRes"
         lstDisplayRes.Attributes.Add("onchange", "cmdSetResolution();")
-        e3.Controls.Add(lstDisplayRes)
-        r1.Cells.Add(e3)
+        cellHeader.Controls.Add(lstDisplayRes)
+        rowHeader.Cells.Add(cellHeader)
 
         'End For next display selection
 
-        tblChartDependencies.Rows.Add(r1)
+        tblChartDependencies.Rows.Add(rowHeader)
 
         'Gantt Chart
         Dim oProblemDetailsParent As ProblemDetails
@@ -392,55 +392,55 @@ Public Class problem_dependencies
         End Select
 
         'Create a new HTML row...
-        Dim e1 As HtmlTableRow
-        Dim e2 As HtmlTableCell
-        e1 = New HtmlTableRow
-        e1.BgColor = "#eeeeee"
-        e1.BorderColor = "#cccccc"
-        e1.Attributes.Add("class", "style1")
-        e1.Attributes("onclick") = "cmdRecordClick(this, '" & dr("ProblemID") & "');"
-        e1.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & dr("ProblemID") & "');"
+        Dim rowProblem As HtmlTableRow
+        Dim cell As HtmlTableCell
+        rowProblem = New HtmlTableRow
+        rowProblem.BgColor = "#eeeeee"
+        rowProblem.BorderColor = "#cccccc"
+        rowProblem.Attributes.Add("class", "style1")
+        rowProblem.Attributes("onclick") = "cmdRecordClick(this, '" & dr("ProblemID") & "');"
+        rowProblem.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & dr("ProblemID") & "');"
 
         'Column: 1 Break link icon
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
         If dr("ProblemPID") <> 0 Then
-            e2.InnerHtml = "<img src=""images/break_link.png"" alt=""Click to break link"" border=""0"" hspace=""0"" vspace=""0"" onclick=""cmdBreakLink('" & dr("ProblemID").ToString & "')"" >"
+            cell.InnerHtml = "<img src=""images/break_link.png"" alt=""Click to break link"" border=""0"" hspace=""0"" vspace=""0"" onclick=""cmdBreakLink('" & dr("ProblemID").ToString & "')"" >"
         Else
-            e2.InnerHtml = ""
+            cell.InnerHtml = ""
         End If
-        e1.Cells.Add(e2)
+        rowProblem.Cells.Add(cell)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = dr("ProblemID").ToString
-        e1.Cells.Add(e2)
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = dr("ProblemID").ToString
+        rowProblem.Cells.Add(cell)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = CStr(dr("Status"))
-        e1.Cells.Add(e2)
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = CStr(dr("Status"))
+        rowProblem.Cells.Add(cell)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = Server.HtmlEncode(CStr(dr("Subject")))
-        e1.Cells.Add(e2)
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = Server.HtmlEncode(CStr(dr("Subject")))
+        rowProblem.Cells.Add(cell)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = strDateEntered
-        e1.Cells.Add(e2)
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = strDateEntered
+        rowProblem.Cells.Add(cell)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = strDueDate
-        e1.Cells.Add(e2)
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = strDueDate
+        rowProblem.Cells.Add(cell)
 
         intDuration = DateDiff(DateInterval.Minute, datDateEntered, datDueDate)
         intOffset = DateDiff(DateInterval.Minute, datRoot, datDateEntered)
@@ -462,22 +462,22 @@ Public Class problem_dependencies
 
         End Select
 
-        Dim y As New ProblemTimeline
+        Dim oTimeline As New ProblemTimeline
 
-        y.ProblemID = dr("ProblemID")
-        y.ProblemPID = dr("ProblemPID")
-        y.Problem = dr("Subject")
-        y.Offset = intOffset
-        y.Duration = intDuration
+        oTimeline.ProblemID = dr("ProblemID")
+        oTimeline.ProblemPID = dr("ProblemPID")
+        oTimeline.Problem = dr("Subject")
+        oTimeline.Offset = intOffset
+        oTimeline.Duration = intDuration
 
-        oProblemTimelines.Add(y)
+        oProblemTimelines.Add(oTimeline)
 
-        e2 = New HtmlTableCell
-        e2.Align = "left"
-        e2.VAlign = "top"
-        e2.InnerHtml = ""
-        e1.Cells.Add(e2)
-        Return e1
+        cell = New HtmlTableCell
+        cell.Align = "left"
+        cell.VAlign = "top"
+        cell.InnerHtml = ""
+        rowProblem.Cells.Add(cell)
+        Return rowProblem
 
     End Function
 
