@@ -49,7 +49,7 @@ Partial Public Class updatelite
         Dim intCallID As Integer = 0
         Dim i As Integer = 0
         Dim intUpdateCon As Integer = 0
-        Dim intCallAuthorised As Boolean = False
+        Dim blnCallAuthorised As Boolean = False
         Dim blnNotifyOnClose As Boolean = False
         Dim strUpdateGUID As String = String.Empty
 
@@ -109,26 +109,26 @@ Partial Public Class updatelite
             strUpdateGUID = oUtils1.GUIDGen()
 
             If i = 0 Then
-                intCallAuthorised = False
+                blnCallAuthorised = False
 
                 'Get Calls ID
                 If IsNumeric(Request.QueryString("callid")) = True Then
                     intCallID = CInt(Request.QueryString("callid"))
 
                     If oSecurityCheck.CheckCall(intCallID, CType(Session("HD_USER"), UserDetails).UserID) = 0 Then
-                        intCallAuthorised = False
+                        blnCallAuthorised = False
                     Else
                         'Get Call Details
                         oCallDetails.CallID = intCallID
                         If oCallDetails.GetCallDetails() = True Then
-                            intCallAuthorised = True
+                            blnCallAuthorised = True
                             intQueueID = oCallDetails.QueueID
                         End If
                     End If
                 End If
 
                 'Was Call Authorised
-                If intCallAuthorised = False Then
+                If blnCallAuthorised = False Then
                     Server.Transfer("../../denied.aspx")
                 End If
 
