@@ -369,28 +369,28 @@ Public Class update_changerequest_rich
 
             If Not blnValidChangeRequest Then Server.Transfer("denied.aspx")
 
-            Dim intReadCheck As Boolean = False
+            Dim blnReadCheck As Boolean = False
 
             ' do we have read or write access to this call?
             If oChangeRequestDetails.ChangeRequestStatusID = 9 Then
                 ' user has read access to closed call
-                intReadCheck = True
+                blnReadCheck = True
             End If
             ' if the user is a site administrator -- grant it read access
             If oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, oChangeRequestDetails.QueueID) Then
-                If oSecurityProfile.ManageChangeRequests = False Then intReadCheck = True
+                If oSecurityProfile.ManageChangeRequests = False Then blnReadCheck = True
             End If
 
             If Request.QueryString("nounlock") <> "1" Then
-                If intReturn <> -1 And intReadCheck = False Then
+                If intReturn <> -1 And blnReadCheck = False Then
                     ' don't change the lock if the Master or QueueAdmin role has read access
                     Lock_Unlock_ChangeRequest(intTmp, CType(Session("HD_USER"), UserDetails).UserID)
                 Else
-                    intReadCheck = True
+                    blnReadCheck = True
                 End If
             End If
 
-            If intReadCheck Then
+            If blnReadCheck Then
                 Server.Transfer("SystemMsg.aspx?msgmode=83&changerequestid=" & intTmp.ToString)
             End If
 
