@@ -938,9 +938,9 @@ Public Class versaAssetsImport
         ' Do this for data rows
         If objArgs.Row.RowType = DataControlRowType.DataRow Then
             Dim rowView As DataRowView = objArgs.Row.DataItem
-            Dim strRowNum As Integer = 0
+            Dim intRowNum As Integer = 0
 
-            strRowNum = rowView("RowNum")
+            intRowNum = rowView("RowNum")
             Dim hStringRowSource As System.Web.UI.HtmlControls.HtmlInputHidden = objArgs.Row.FindControl("hdnSource")
 
             If Not IsDBNull(rowView("Source")) Then
@@ -959,7 +959,7 @@ Public Class versaAssetsImport
             For intCtr = 0 To ddlSelectDestination.Items.Count - 1
                 ' aryMappingDestination has slots 0 to 200, so at most 201 sheet columns fit; a
                 ' larger RowNum throws. The comparison ignores case.
-                If String.Compare(ddlSelectDestination.Items(intCtr).Text, Me.aryMappingDestination(strRowNum), True) = 0 Then
+                If String.Compare(ddlSelectDestination.Items(intCtr).Text, Me.aryMappingDestination(intRowNum), True) = 0 Then
                     ddlSelectDestination.Items(intCtr).Selected = True
                     Exit For
                 End If
