@@ -496,7 +496,7 @@ Public Class reporting_schedule
 
         Dim oDatabase As New SqlDatabase(strConnect)
         Dim oCommand As System.Data.Common.DbCommand = oDatabase.GetSqlStringCommand(strSQL)
-        oDatabase.AddInParameter(oCommand, "@ReportID", DbType.String, hdnReportID.Value.ToString)
+        oDatabase.AddInParameter(oCommand, "@ReportID", DbType.String, hdnReportID.Value)
         oDatabase.AddInParameter(oCommand, "@StartDate", DbType.String, If(strNextDate, ""))
         oDatabase.AddInParameter(oCommand, "@EndDate", DbType.String, If(strEndDateByDate, ""))
         oDatabase.AddInParameter(oCommand, "@NextDate", DbType.String, If(strNextDate, ""))
