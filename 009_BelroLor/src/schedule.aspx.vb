@@ -292,7 +292,7 @@ Partial Class schedule
         Dim oDb As Database = New SqlDatabase(strConnect)
         Dim oCommand As DbCommand = oDb.GetSqlStringCommand(strSQL)
         oDb.AddInParameter(oCommand, "@ScheduleName", DbType.String, If(txtName.Value Is Nothing, "", txtName.Value))
-        oDb.AddInParameter(oCommand, "@TemplateID", DbType.String, lstTemplate.SelectedItem.Value.ToString)
+        oDb.AddInParameter(oCommand, "@TemplateID", DbType.String, lstTemplate.SelectedItem.Value)
         oDb.AddInParameter(oCommand, "@StartDate", DbType.String, If(strStartDate Is Nothing, "", strStartDate))
         oDb.AddInParameter(oCommand, "@EndDate", DbType.String, If(strEndDate Is Nothing, "", strEndDate))
         Set_Schedule = oDb.ExecuteNonQuery(oCommand)
