@@ -495,7 +495,7 @@ Partial Public Class reporting_dashboard
                             End If
                             If String.Compare(ChartAttrib.Name, "xcol") = 0 Then
                                 If IsNumeric(ChartAttrib.InnerText) Then
-                                    intChartXColumn = CType(ChartAttrib.InnerText.ToString, Integer)
+                                    intChartXColumn = CType(ChartAttrib.InnerText, Integer)
                                 End If
                             End If
                             If (String.Compare(ChartAttrib.Name, "ycol") = 0) Or (String.Compare(ChartAttrib.Name, "ycol1") = 0) Then
