@@ -325,29 +325,29 @@ Public Class printproblem
 
         Dim pdfBytes As Byte()
 
-        Dim strHtml24 As String = String.Empty
-        Dim objRequest24 As WebRequest = WebRequest.Create(Replace(HttpContext.Current.Request.Url.AbsoluteUri, HttpContext.Current.Request.Url.Query, "", 1, -1, CompareMethod.Text) & "?printall=1&problemid=" & intProblemID.ToString)
-        objRequest24.Method = "GET"
-        objRequest24.PreAuthenticate = True
+        Dim strHtml As String = String.Empty
+        Dim objRequest As WebRequest = WebRequest.Create(Replace(HttpContext.Current.Request.Url.AbsoluteUri, HttpContext.Current.Request.Url.Query, "", 1, -1, CompareMethod.Text) & "?printall=1&problemid=" & intProblemID.ToString)
+        objRequest.Method = "GET"
+        objRequest.PreAuthenticate = True
 
         If oGlobalSettings.SysServiceUserName <> "" And oGlobalSettings.SysServicePassword <> "" Then
-          objRequest24.UseDefaultCredentials = False
+          objRequest.UseDefaultCredentials = False
           If oGlobalSettings.SysServiceDomain <> "" Then
-            objRequest24.Credentials = New NetworkCredential(oGlobalSettings.SysServiceUserName, oGlobalSettings.SysServicePassword, oGlobalSettings.SysServiceDomain)
+            objRequest.Credentials = New NetworkCredential(oGlobalSettings.SysServiceUserName, oGlobalSettings.SysServicePassword, oGlobalSettings.SysServiceDomain)
           Else
-            objRequest24.Credentials = New NetworkCredential(oGlobalSettings.SysServiceUserName, oGlobalSettings.SysServicePassword)
+            objRequest.Credentials = New NetworkCredential(oGlobalSettings.SysServiceUserName, oGlobalSettings.SysServicePassword)
           End If
         Else
           'if no credentials, use the default credentials
-          objRequest24.UseDefaultCredentials = True
-          objRequest24.Credentials = CredentialCache.DefaultNetworkCredentials
+          objRequest.UseDefaultCredentials = True
+          objRequest.Credentials = CredentialCache.DefaultNetworkCredentials
         End If
 
-        Dim objStreamReader24 As StreamReader = New StreamReader(objRequest24.GetResponse.GetResponseStream())
-        strHtml24 = objStreamReader24.ReadToEnd()
-        objStreamReader24.Close()
+        Dim objStreamReader As StreamReader = New StreamReader(objRequest.GetResponse.GetResponseStream())
+        strHtml = objStreamReader.ReadToEnd()
+        objStreamReader.Close()
 
-        pdfBytes = oHtmlToPdfConverter.ConvertHtml(strHtml24, HttpContext.Current.Request.Url.AbsoluteUri)
+        pdfBytes = oHtmlToPdfConverter.ConvertHtml(strHtml, HttpContext.Current.Request.Url.AbsoluteUri)
 
         If strExportFolder <> "" Then
           If Directory.Exists(strExportFolder) Then
