@@ -101,19 +101,16 @@ Public Class unlock_crm_record
     End Sub
 
     Function UnlockAll() As Integer
-        Dim rtrn As Integer = 0
         Dim ret As Integer = 0
         Dim objDatabase As New SqlDatabase(strConnect)
 
         ' contact mode
         strSQL = "UPDATE tbl_VCRMContact SET RecordLockedBy = 0 WHERE RecordLockedBy <> 0"
-        rtrn = objDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
-        ret = rtrn
+        ret = objDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
 
         ' org mode
         strSQL = "UPDATE tbl_VCRMOrganization SET RecordLockedBy = 0 WHERE RecordLockedBy <> 0"
-        rtrn = objDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
-        ret += rtrn
+        ret += objDatabase.ExecuteNonQuery(CommandType.Text, strSQL)
 
         Return ret
     End Function
