@@ -434,26 +434,26 @@ Partial Class task_workflow
         'Read Workflow List
         strList = hdnWorkflowTasks.Value
         If strList <> "" Then
-            Dim arrTemp1 As Array = Split(strList, ";")
-            Dim arrTemp2 As Array
-            For i = 0 To arrTemp1.Length - 1
-                arrTemp2 = Split(arrTemp1(i), ",")
-                If arrTemp2.Length = 3 Then
+            Dim arrWorkflowTasks As Array = Split(strList, ";")
+            Dim arrTaskFields As Array
+            For i = 0 To arrWorkflowTasks.Length - 1
+                arrTaskFields = Split(arrWorkflowTasks(i), ",")
+                If arrTaskFields.Length = 3 Then
                     'TaskID
-                    If IsNumeric(arrTemp2(0)) Then intTaskID = CInt(arrTemp2(0)) Else intTaskID = 0
+                    If IsNumeric(arrTaskFields(0)) Then intTaskID = CInt(arrTaskFields(0)) Else intTaskID = 0
                     'InstanceID
-                    If IsNumeric(arrTemp2(1)) Then intInstanceID = CInt(arrTemp2(1)) Else intInstanceID = 0
+                    If IsNumeric(arrTaskFields(1)) Then intInstanceID = CInt(arrTaskFields(1)) Else intInstanceID = 0
                     'WorkflowOrder
-                    If IsNumeric(arrTemp2(2)) Then intWorkflowOrder = CInt(arrTemp2(2)) Else intWorkflowOrder = 0
+                    If IsNumeric(arrTaskFields(2)) Then intWorkflowOrder = CInt(arrTaskFields(2)) Else intWorkflowOrder = 0
                     Dim drTmp As DataRow = dtTmp.NewRow()
                     drTmp("TaskID") = intTaskID
                     drTmp("InstanceID") = intInstanceID
                     drTmp("WorkflowOrder") = intWorkflowOrder
                     dtTmp.Rows.Add(drTmp)
                 End If
-                arrTemp2 = Nothing
+                arrTaskFields = Nothing
             Next
-            arrTemp1 = Nothing
+            arrWorkflowTasks = Nothing
         End If
 
         dsTmp.Clear()
