@@ -508,9 +508,7 @@ Partial Class queue_navbar
         db.AddInParameter(cmdGetCallDetails, "ReqGroupID", SqlDbType.Int, 0)
         db.AddInParameter(cmdGetCallDetails, "ReqUserID", SqlDbType.Int, 0)
 
-        Dim intTemp As Integer = intCriteriaID
-
-        Select Case intTemp
+        Select Case intCriteriaID
             Case 1
                 'Current.
                 db.AddInParameter(cmdGetCallDetails, "ReqMode", SqlDbType.Int, 0)
