@@ -70,8 +70,7 @@ Partial Class reporting_dashboard_generic
          End If
       End If
       If Not blnAccess Then
-         Dim strDenied As String = "denied.aspx"
-         Server.Transfer(strDenied)
+         Server.Transfer("denied.aspx")
       End If
 
       '-------------------------------------------------------
