@@ -58,7 +58,7 @@ Public Class locked_record
                         Case 1
                             Dim oCallDetail As New AlreRen.belroLor.Library.CallDetails
                             oCallDetail.ConnectionString = strConnect
-                            oCallDetail.CallID = CInt(intRecordID)
+                            oCallDetail.CallID = intRecordID
                             If oCallDetail.GetCallDetails() Then
                                 intQueueID = oCallDetail.QueueID
                             End If
