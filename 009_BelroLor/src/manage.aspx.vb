@@ -412,7 +412,7 @@ Public Class ManageTransaction
             End If
 
             strSortBy(intLoop) = CStr(intNewSortBy)
-            strSortPictures(intLoop) = CStr(strSortPics)
+            strSortPictures(intLoop) = strSortPics
         Next
 
         Dim strColumnName(5) As String
