@@ -273,14 +273,14 @@ Partial Public Class manage_queue
 
             strAlertTime = intAlertTime.ToString("0")
 
-            lstDDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
-            lstESDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
+            lstDDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
+            lstESDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
 
-            lstProblemDDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
-            lstProblemESDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
+            lstProblemDDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
+            lstProblemESDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
 
-            lstRFCDDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
-            lstRFCESDAlert.Items.Add(New ListItem(strAlertTime, CInt(intAlertTime)))
+            lstRFCDDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
+            lstRFCESDAlert.Items.Add(New ListItem(strAlertTime, intAlertTime))
 
         Next
 
