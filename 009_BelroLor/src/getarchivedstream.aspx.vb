@@ -114,7 +114,7 @@ Partial Class getarchivedstream
                             End If
                             Response.AddHeader("Content-Disposition", "filename=""" & strFileName.Replace("""", "") & """")
                             Response.Buffer = False
-                            Response.BinaryWrite(CType(arrFile, Byte()))
+                            Response.BinaryWrite(arrFile)
                             HttpContext.Current.ApplicationInstance.CompleteRequest()
                         End If
                         rdr.Close()
