@@ -255,7 +255,7 @@ Public Class getattachment : Inherits System.Web.UI.Page
 
             strSQL = "SELECT FileExtension, MimeType, SendAsAttachment" _
             & " FROM tbl_FileTypes Order By FileTypeID"
-            objFTDataSet = CType(oDatabase.ExecuteDataSet(CommandType.Text, strSQL), DataSet)
+            objFTDataSet = oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
             oDatabase = Nothing
         Catch ex As Exception
             blnSuccess = False
