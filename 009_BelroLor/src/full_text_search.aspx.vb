@@ -891,9 +891,7 @@ Public Class full_text_search
         ' TotalRecords is read only after ExecuteDataSet has consumed the results. SqlClient fills
         ' output parameters only once the result set is closed.
         ds = db.ExecuteDataSet(dbCmd)
-        Dim intLocalTotalRecords As Integer = 0
-        intLocalTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
-        intTotalRecords = intLocalTotalRecords
+        intTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
 
         Me.dgSearchResults.DataSource = ds.Tables(0).DefaultView
         Me.dgSearchResults.DataBind()
@@ -1032,9 +1030,7 @@ Public Class full_text_search
         db.AddOutParameter(dbCmd, "TotalRecords", SqlDbType.Int, 4)
 
         ds = db.ExecuteDataSet(dbCmd)
-        Dim intLocalTotalRecords As Integer = 0
-        intLocalTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
-        intTotalRecords = intLocalTotalRecords
+        intTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
 
         Me.dgSearchResults.DataSource = ds.Tables(0).DefaultView
         Me.dgSearchResults.DataBind()
@@ -1167,9 +1163,7 @@ Public Class full_text_search
         db.AddOutParameter(dbCmd, "TotalRecords", SqlDbType.Int, 4)
 
         ds = db.ExecuteDataSet(dbCmd)
-        Dim intLocalTotalRecords As Integer = 0
-        intLocalTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
-        intTotalRecords = intLocalTotalRecords
+        intTotalRecords = CType(db.GetParameterValue(dbCmd, "TotalRecords"), Integer)
 
         Me.dgSearchResults.DataSource = ds.Tables(0).DefaultView
         Me.dgSearchResults.DataBind()
