@@ -848,7 +848,7 @@ Public Class full_text_search
 
             ' The audit reads the user from the session entry "HD_USER". A missing entry, or one
             ' of another type, throws here before any search runs.
-            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, 7, 0, 0, strDetails)
+            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, UserAccessTypes.Search, 0, 0, strDetails)
         End If
 
         Dim db As SqlDatabase = New SqlDatabase(strSearchConnect)
@@ -995,7 +995,7 @@ Public Class full_text_search
                 "StartDate: " & strStartDate & vbCrLf &
                 "EndDate: " & strEndDate & vbCrLf
 
-            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, 7, 0, 0, strDetails)
+            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, UserAccessTypes.Search, 0, 0, strDetails)
         End If
 
         Dim db As SqlDatabase = New SqlDatabase(strSearchConnect)
@@ -1128,7 +1128,7 @@ Public Class full_text_search
                 "StartDate: " & strStartDate & vbCrLf &
                 "EndDate: " & strEndDate & vbCrLf
 
-            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, 7, 0, 0, strDetails)
+            oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, 0, UserAccessTypes.Search, 0, 0, strDetails)
         End If
 
         Dim db As SqlDatabase = New SqlDatabase(strSearchConnect)
