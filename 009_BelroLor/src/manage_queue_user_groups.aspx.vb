@@ -349,7 +349,7 @@ Partial Public Class manage_queue_user_groups
                 strMessage = Replace(strMessage, "[USERFULLNAME]", strFirstLastName, 1, -1, CompareMethod.Text)
                 strMessage = Replace(strMessage, "[USERNAME]", strUsername, 1, -1, CompareMethod.Text)
 
-                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, 102, 0, 0, strMessage)
+                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, AuditType.UserMaintenance, 0, 0, strMessage)
             End If
 
             ds.Dispose()
@@ -449,7 +449,7 @@ Partial Public Class manage_queue_user_groups
                 strMessage = Replace(strMessage, "[USERFULLNAME]", strFirstLastName, 1, -1, CompareMethod.Text)
                 strMessage = Replace(strMessage, "[USERNAME]", strUsername, 1, -1, CompareMethod.Text)
 
-                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, 102, 0, 0, strMessage)
+                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, AuditType.UserMaintenance, 0, 0, strMessage)
             End If
 
             ds.Dispose()

@@ -187,7 +187,7 @@ Public Class manage_queue_users
             If dsTemp.Tables(0).Rows.Count > 0 Then
                 'logging
                 strTempDetails = Replace(strTempDetails, "[QUEUENAME]", strQueueName, 1, -1, CompareMethod.Text)
-                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, 102, 0, 0, strTempDetails)
+                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, AuditType.UserMaintenance, 0, 0, strTempDetails)
             End If
             dsTemp.Dispose()
         End If
@@ -235,7 +235,7 @@ Public Class manage_queue_users
                 If dsTemp2.Tables(0).Rows.Count > 0 Then
                     'logging
                     strTempDetails = Replace(strTempDetails, "[QUEUENAME]", strQueueName, 1, -1, CompareMethod.Text)
-                    oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, 102, 0, 0, strTempDetails)
+                    oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, AuditType.UserMaintenance, 0, 0, strTempDetails)
                 End If
                 dsTemp2.Dispose()
             End If
@@ -295,7 +295,7 @@ Public Class manage_queue_users
             If dsTemp.Tables(0).Rows.Count > 0 Then
                 'logging
                 strTempDetails = Replace(strTempDetails, "[QUEUENAME]", strQueueName, 1, -1, CompareMethod.Text)
-                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, 102, 0, 0, strTempDetails)
+                oSecurityCheck.SetUserAccessAudit(oSecurityCheck.UserID, -1, AuditType.UserMaintenance, 0, 0, strTempDetails)
             End If
             dsTemp.Dispose()
         End If
