@@ -755,7 +755,6 @@ Public Class inout
     End Function
 
     Public Function CalcDueDate(ByVal intQueueID As Integer, ByVal Duration As Integer) As String
-        Dim strAns As String
         Dim DefaultDate As Date = Now
         Dim intRegion As Integer = oGlobalSettings.Region
         Dim SLA As Integer = 0
@@ -874,15 +873,11 @@ Public Class inout
         End If
         oDateTools = Nothing
 
-        strAns = strDueDate
-        CalcDueDate = strAns
+        CalcDueDate = strDueDate
     End Function
     Private Function MinsToTime(ByVal intNumMins As Integer, ByVal intRegion As Integer) As String
-        Dim strAns As String
-
         Dim intHours As Integer = 0
         Dim intMins As Integer = 0
-        Dim strTime As String = String.Empty
         Dim strSuffix As String = String.Empty
         Dim am As String = String.Empty
 
@@ -902,9 +897,6 @@ Public Class inout
             End If
         End If
 
-        strTime = intHours.ToString("00") & ":" & intMins.ToString("00") & ":00" & strSuffix
-
-        strAns = strTime
-        MinsToTime = strAns
+        MinsToTime = intHours.ToString("00") & ":" & intMins.ToString("00") & ":00" & strSuffix
     End Function
 End Class
