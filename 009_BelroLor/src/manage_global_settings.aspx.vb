@@ -848,11 +848,7 @@ Public Class manage_global_settings
     ''' &amp;amp; is replaced last, so "&amp;amp;lt;" becomes "&amp;lt;", not "&lt;".
     ''' </summary>
     Public Function XMLToHTML(ByVal strXML As String) As String
-        Dim strTemp As String = String.Empty
-
-        strTemp = Replace(Replace(Replace(strXML, "&lt;", "<", , , CompareMethod.Text), "&gt;", ">", , , CompareMethod.Text), "&amp;", "&", , , CompareMethod.Text)
-
-        Return strTemp
+        Return Replace(Replace(Replace(strXML, "&lt;", "<", , , CompareMethod.Text), "&gt;", ">", , , CompareMethod.Text), "&amp;", "&", , , CompareMethod.Text)
     End Function
 
     ''' <summary>
