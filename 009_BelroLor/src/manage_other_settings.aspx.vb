@@ -512,12 +512,8 @@ Public Class manage_other_settings
     End Sub
 
     Function XMLToHTML(ByVal strXML As String) As String
-        Dim strResult As String = String.Empty
-
         ' &amp; is replaced last, so only one level of escaping is undone: "&amp;lt;" becomes
         ' "&lt;", not "<".
-        strResult = Replace(Replace(Replace(strXML, "&lt;", "<", 1, -1, CompareMethod.Text), "&gt;", ">", 1, -1, CompareMethod.Text), "&amp;", "&", 1, -1, CompareMethod.Text)
-
-        Return strResult
+        Return Replace(Replace(Replace(strXML, "&lt;", "<", 1, -1, CompareMethod.Text), "&gt;", ">", 1, -1, CompareMethod.Text), "&amp;", "&", 1, -1, CompareMethod.Text)
     End Function
 End Class
