@@ -662,12 +662,9 @@ Public Class manage_events
     Function GetAvailableQueues() As DataSet
 
         Dim oDatabase As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
-        Dim oDataSet As New DataSet
 
         strSQL = "SELECT QueueID, QueueName FROM tbl_Queues ORDER BY QueueName"
-        oDataSet = oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
-
-        GetAvailableQueues = oDataSet
+        GetAvailableQueues = oDatabase.ExecuteDataSet(CommandType.Text, strSQL)
 
     End Function
 
