@@ -107,7 +107,7 @@ Partial Public Class manage_changerequest_rich
     ''' </summary>
     Public Function Get_FormChangeRequestDetails(ByVal intUpdate As Integer) As AlreRen.belroLor.Library.ChangeRequestDetails
 
-        Dim intTempDate As String
+        Dim strTempDate As String
         Dim i As Integer
 
         ' The hidden field must hold an integer; a blank value makes the conversion throw.
@@ -167,16 +167,16 @@ Partial Public Class manage_changerequest_rich
         ' The typed date goes through CorrectFormat before IsDate checks it. Blank or
         ' unparseable text sets the field to Nothing instead of throwing. The same pattern
         ' repeats for each date below.
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtDueDate.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.DueDate = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtDueDate.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.DueDate = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.DueDate = Nothing
         End If
 
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtEstSolDate.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.EstSolDate = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtEstSolDate.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.EstSolDate = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.EstSolDate = Nothing
         End If
@@ -217,28 +217,28 @@ Partial Public Class manage_changerequest_rich
         oChangeRequestDetails2.ReqLocation = txtReqLocation.Text
         oChangeRequestDetails2.ReqComputer = txtReqComputer.Text
 
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtCRPlanStart.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.PlanStart = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtCRPlanStart.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.PlanStart = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.PlanStart = Nothing
         End If
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtCRPlanEnd.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.PlanEnd = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtCRPlanEnd.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.PlanEnd = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.PlanEnd = Nothing
         End If
 
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtCRActualStart.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.ActualStart = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtCRActualStart.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.ActualStart = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.ActualStart = Nothing
         End If
-        intTempDate = oDateFormat.CorrectFormat(Trim(txtCRActualEnd.Text), True)
-        If IsDate(intTempDate) Then
-            oChangeRequestDetails2.ActualEnd = CType(intTempDate, Date)
+        strTempDate = oDateFormat.CorrectFormat(Trim(txtCRActualEnd.Text), True)
+        If IsDate(strTempDate) Then
+            oChangeRequestDetails2.ActualEnd = CType(strTempDate, Date)
         Else
             oChangeRequestDetails2.ActualEnd = Nothing
         End If
