@@ -359,8 +359,8 @@ Public Class ixvadorAssets_service
         Dim AssetDisplayID As String = ""
         Dim AssetType As String = ""
         Dim strIconFile As String = ""
-        Dim strDriveSizeGB As Int64 = 0
-        Dim strDriveFreeSpaceGB As Int64 = 0
+        Dim lngDriveSizeGB As Int64 = 0
+        Dim lngDriveFreeSpaceGB As Int64 = 0
         Dim driveUsedPercent As Integer = 0
         Dim driveUsedColor As String = ""
         While dr.Read
@@ -383,25 +383,25 @@ Public Class ixvadorAssets_service
             If Not (IsDBNull(dr("Size"))) Then
                 ' Bytes are rounded to whole GB. A 0.4 GB volume becomes 0 and gets no usage
                 ' percent.
-                strDriveSizeGB = CType(CLng(dr("Size")) / 1024 / 1024 / 1024, Int64)
+                lngDriveSizeGB = CType(CLng(dr("Size")) / 1024 / 1024 / 1024, Int64)
             Else
-                strDriveSizeGB = 0
+                lngDriveSizeGB = 0
             End If
             If Not (IsDBNull(dr("FreeSpace"))) Then
-                strDriveFreeSpaceGB = CType(CLng(dr("FreeSpace")) / 1024 / 1024 / 1024, Int64)
+                lngDriveFreeSpaceGB = CType(CLng(dr("FreeSpace")) / 1024 / 1024 / 1024, Int64)
                 ' CLng(-1) / 1024^3 rounds to 0, so the -1 sentinel has to be restored explicitly
                 ' to suppress the percentage.
                 If CLng(dr("FreeSpace")) = -1 Then
-                    strDriveFreeSpaceGB = -1
+                    lngDriveFreeSpaceGB = -1
                 End If
             Else
-                strDriveFreeSpaceGB = 0
+                lngDriveFreeSpaceGB = 0
             End If
             'Calculate percent Used
-            If strDriveSizeGB > 0 And strDriveFreeSpaceGB <> -1 Then
+            If lngDriveSizeGB > 0 And lngDriveFreeSpaceGB <> -1 Then
                 ' For example, 500 GB with 120 GB free gives 100 - 24 = 76%, which is orange. Both
                 ' values are already rounded to whole GB.
-                driveUsedPercent = 100 - CType((strDriveFreeSpaceGB / strDriveSizeGB) * 100, Integer)
+                driveUsedPercent = 100 - CType((lngDriveFreeSpaceGB / lngDriveSizeGB) * 100, Integer)
             End If
             ' Order matters: the 90% check runs second and overrides orange with red.
             If driveUsedPercent >= 75 Then
@@ -453,7 +453,7 @@ Public Class ixvadorAssets_service
                 strIconFile = "usb-drive.png"
                 ' Drives up to 64 whole GB count as flash drives. A "card" match in the label then
                 ' overrides both USB types.
-                If strDriveSizeGB > 0 And strDriveSizeGB <= 64 Then
+                If lngDriveSizeGB > 0 And lngDriveSizeGB <= 64 Then
                     AssetType = "USB Flash"
                     strIconFile = "usb-flash.png"
                 End If
