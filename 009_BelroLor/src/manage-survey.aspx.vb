@@ -195,7 +195,7 @@ Public Class manage_survey
         Dim blnDateOnly As Boolean = False
         Dim dblMin As Double = 0
         Dim dblMax As Double = 0
-        Dim dblDecimals As Integer = 0
+        Dim intDecimals As Integer = 0
         Dim blnPercent As Boolean = False
         Dim intCurrencyFormatID As Integer = 0
         Dim strChoices As String = ""
@@ -240,14 +240,14 @@ Public Class manage_survey
                 ' A minimum or maximum that is empty or not numeric is stored as 0.
                 If IsNumeric(txtMin5.Value) Then dblMin = CType(txtMin5.Value, Double)
                 If IsNumeric(txtMax5.Value) Then dblMax = CType(txtMax5.Value, Double)
-                If IsNumeric(selDecimals5.Value) Then dblDecimals = CType(selDecimals5.Value, Integer)
+                If IsNumeric(selDecimals5.Value) Then intDecimals = CType(selDecimals5.Value, Integer)
                 strDefault = txtDefault5.Value
                 blnPercent = chkPercent5.Checked
             Case 6
                 strTextStyle = txtStyle6.Value
                 If IsNumeric(txtMin6.Value) Then dblMin = CType(txtMin6.Value, Double)
                 If IsNumeric(txtMax6.Value) Then dblMax = CType(txtMax6.Value, Double)
-                If IsNumeric(selDecimals6.Value) Then dblDecimals = CType(selDecimals6.Value, Integer)
+                If IsNumeric(selDecimals6.Value) Then intDecimals = CType(selDecimals6.Value, Integer)
                 strDefault = txtDefault6.Value
                 If IsNumeric(selCurrencyFormat6.Value) Then intCurrencyFormatID = CType(selCurrencyFormat6.Value, Integer)
             Case 7
@@ -267,7 +267,7 @@ Public Class manage_survey
         End Select
 
         Dim oService As New survey_service
-        oService.AddQuestionToForm(intFormID, intQuestionID, strQuestion, intResponseTypeID, blnDateOnly, dblMin, dblMax, dblDecimals, blnPercent, intCurrencyFormatID, strChoices, strResponseStyle, blnOptional, strOtherText, blnHorizontal, strTextStyle, blnRequired, strErrorMessage, blnHasHTML, intMaxChars, strDefault, intCreatedBy, intUpdatedBy)
+        oService.AddQuestionToForm(intFormID, intQuestionID, strQuestion, intResponseTypeID, blnDateOnly, dblMin, dblMax, intDecimals, blnPercent, intCurrencyFormatID, strChoices, strResponseStyle, blnOptional, strOtherText, blnHorizontal, strTextStyle, blnRequired, strErrorMessage, blnHasHTML, intMaxChars, strDefault, intCreatedBy, intUpdatedBy)
     End Sub
 
     ''' <summary>
