@@ -629,7 +629,7 @@ Public Class manage_global_settings
                                 Dim strUsers As String = String.Empty
                                 strUsers = "SELECT (SELECT TOP 1 Value1 FROM tbl_ApplicationSettings WHERE Name = N'UNPWDEncryption') As UNPWDEncryption, UserID, UserCode, Username, Password FROM tbl_Users"
 
-                                Dim strOldEncrypt As Integer = 0
+                                Dim intOldEncrypt As Integer = 0
                                 Dim intUserID As Integer = -1
                                 Dim strUsername As String = String.Empty
                                 Dim strPassword As String = String.Empty
@@ -639,7 +639,7 @@ Public Class manage_global_settings
 
                                 Do While dbReaders.Read
                                     If IsDBNull(dbReaders("UNPWDEncryption")) = False Then
-                                        strOldEncrypt = CInt(dbReaders("UNPWDEncryption"))
+                                        intOldEncrypt = CInt(dbReaders("UNPWDEncryption"))
                                     End If
                                     If IsDBNull(dbReaders("UserID")) = False Then
                                         intUserID = CInt(dbReaders("UserID"))
@@ -664,24 +664,24 @@ Public Class manage_global_settings
                                         strPassword = ""
                                     End If
                                     ' Case 1 - changed to encrypt passwords
-                                    If (CInt(strValues(1)) = 1) And (strOldEncrypt = 0) Then
+                                    If (CInt(strValues(1)) = 1) And (intOldEncrypt = 0) Then
                                         strUsername = oGlobUtils.EncryptString(strUsername, "")
                                         strPassword = oGlobUtils.EncryptString(strPassword, strUserCode)
                                         ' Case 2 - changed to UID encrypt, passwords were not encrypted
-                                    ElseIf (CInt(strValues(1)) = 2) And (strOldEncrypt = 0) Then
+                                    ElseIf (CInt(strValues(1)) = 2) And (intOldEncrypt = 0) Then
                                         strPassword = oGlobUtils.EncryptString(strPassword, strUserCode)
                                         ' Case 3 - changed to no encryption but passwords were already encrypted
-                                    ElseIf (CInt(strValues(1)) = 0) And (strOldEncrypt = 1) Then
+                                    ElseIf (CInt(strValues(1)) = 0) And (intOldEncrypt = 1) Then
                                         strUsername = oGlobUtils.DecryptString(strUsername, "")
                                         strPassword = oGlobUtils.DecryptString(strPassword, strUserCode)
                                         ' Case 4 - changed to UID encrypt but usernames were already encrypted
-                                    ElseIf (CInt(strValues(1)) = 2) And (strOldEncrypt = 1) Then
+                                    ElseIf (CInt(strValues(1)) = 2) And (intOldEncrypt = 1) Then
                                         strUsername = oGlobUtils.DecryptString(strUsername, "")
                                         ' Case 5 - changed to no encryption but passwords were UID encrypted
-                                    ElseIf (CInt(strValues(1)) = 0) And (strOldEncrypt = 2) Then
+                                    ElseIf (CInt(strValues(1)) = 0) And (intOldEncrypt = 2) Then
                                         strPassword = oGlobUtils.DecryptString(strPassword, strUserCode)
                                         ' Case 6 - changed to encrypt usernames, passwords stay UID encrypted
-                                    ElseIf (CInt(strValues(1)) = 1) And (strOldEncrypt = 2) Then
+                                    ElseIf (CInt(strValues(1)) = 1) And (intOldEncrypt = 2) Then
                                         strUsername = oGlobUtils.EncryptString(strUsername, "")
                                     End If
 
