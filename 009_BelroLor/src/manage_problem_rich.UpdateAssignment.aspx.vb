@@ -289,8 +289,8 @@ Partial Public Class manage_problem_rich
 
         Dim intCount As Integer = 0
         Dim i As Integer = 0
-        Dim strTemp1 As String = String.Empty
-        Dim strTemp2 As String = String.Empty
+        Dim strItemText As String = String.Empty
+        Dim strLastNameField As String = String.Empty
         Dim strDataField1 As String = String.Empty
         Dim strDataField2 As String = String.Empty
         Dim oAssignmentReader As SqlClient.SqlDataReader
@@ -310,7 +310,7 @@ Partial Public Class manage_problem_rich
                 strSQL = strSQL & " UNION  SELECT " & intParent1ID.ToString() & " As QueueID, " & intParent2ID.ToString() & " As GroupID, UserID,  Username, FirstName, LastName, Archived  FROM tbl_Users WHERE UserID = " & oProblemDetails1.UserID & " AND Archived = 1 Order By LastName"
                 strDataField1 = "UserID"
                 strDataField2 = "FirstName"
-                strTemp2 = "LastName"
+                strLastNameField = "LastName"
         End Select
 
         Dim oDatabase As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
@@ -322,8 +322,8 @@ Partial Public Class manage_problem_rich
                 Me.lstQueue.Items.Add(New ListItem("{ Select Below }", "0"))
                 Do While oAssignmentReader.Read()
                     intCount = intCount + 1
-                    strTemp1 = oAssignmentReader(strDataField2)
-                    Me.lstQueue.Items.Add(New ListItem(strTemp1, CStr(oAssignmentReader(strDataField1))))
+                    strItemText = oAssignmentReader(strDataField2)
+                    Me.lstQueue.Items.Add(New ListItem(strItemText, CStr(oAssignmentReader(strDataField1))))
                 Loop
                 Me.lstQueue.DataBind()
                 If intAssignmentValue <> 0 Then
@@ -337,8 +337,8 @@ Partial Public Class manage_problem_rich
                 Me.lstSkillGroup.Items.Add(New ListItem("{ Select Below }", "0"))
                 Do While oAssignmentReader.Read()
                     intCount = intCount + 1
-                    strTemp1 = oAssignmentReader(strDataField2)
-                    Me.lstSkillGroup.Items.Add(New ListItem(strTemp1, CStr(oAssignmentReader(strDataField1))))
+                    strItemText = oAssignmentReader(strDataField2)
+                    Me.lstSkillGroup.Items.Add(New ListItem(strItemText, CStr(oAssignmentReader(strDataField1))))
                 Loop
                 If intAssignmentValue <> 0 Then
                     i = Me.lstSkillGroup.Items.IndexOf(Me.lstSkillGroup.Items.FindByValue(intAssignmentValue.ToString()))
@@ -355,8 +355,8 @@ Partial Public Class manage_problem_rich
                     If Not IsDBNull(oAssignmentReader(strDataField2)) Then
                         strFullName = CStr(oAssignmentReader(strDataField2))
                     End If
-                    If Not IsDBNull(oAssignmentReader(strTemp2)) Then
-                        strFullName = strFullName & " " & CStr(oAssignmentReader(strTemp2))
+                    If Not IsDBNull(oAssignmentReader(strLastNameField)) Then
+                        strFullName = strFullName & " " & CStr(oAssignmentReader(strLastNameField))
                     End If
                     If Not IsDBNull(oAssignmentReader("Archived")) Then
                         If CBool(oAssignmentReader("Archived")) = True Then
