@@ -308,31 +308,31 @@ Partial Public Class manage_call_lite
     ''' null.
     ''' </summary>
     Function Get_QueuePriority(intQueueID As Integer) As Integer
-        Dim intTemp1 As Integer = 0
-        Dim strTemp As String = String.Empty
+        Dim intQueuePriority As Integer = 0
+        Dim strQuery As String = String.Empty
 
         Dim objDB As New SqlDatabase(strConnect)
         Dim oDataReader As SqlDataReader
 
 
-        strTemp = "SELECT tbl_Queues.PriorityStart FROM tbl_Queues WHERE QueueID = " & intQueueID.ToString
+        strQuery = "SELECT tbl_Queues.PriorityStart FROM tbl_Queues WHERE QueueID = " & intQueueID.ToString
 
 
-        intTemp1 = 0
+        intQueuePriority = 0
 
         ' GRAB Queue Primary Keys...
-        oDataReader = objDB.ExecuteReader(CommandType.Text, strTemp)
+        oDataReader = objDB.ExecuteReader(CommandType.Text, strQuery)
 
         If oDataReader.Read Then
             If Not IsDBNull(oDataReader.Item("PriorityStart")) Then
-                intTemp1 = CInt(oDataReader.Item("PriorityStart"))
+                intQueuePriority = CInt(oDataReader.Item("PriorityStart"))
             End If
         End If
 
         oDataReader.Close()
         oDataReader = Nothing
 
-        Get_QueuePriority = intTemp1
+        Get_QueuePriority = intQueuePriority
 
     End Function
 
