@@ -328,13 +328,13 @@ Partial Public Class manage_call_rich
     ''' </summary>
     Public Function Get_QueuePriority(ByVal intQueueID As Integer) As Integer
         Dim intQueuePriority As Integer = 0
-        Dim s As String = String.Empty
+        Dim strQuery As String = String.Empty
         Dim sqlDatabase As New SqlDatabase(strConnect)
-        s = "SELECT tbl_Queues.PriorityStart " & _
+        strQuery = "SELECT tbl_Queues.PriorityStart " & _
             "FROM tbl_Queues " & _
             "WHERE QueueID = " & intQueueID.ToString
         intQueuePriority = 0
-        Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, s)
+        Dim dr As SqlDataReader = sqlDatabase.ExecuteReader(CommandType.Text, strQuery)
         Try
             If dr.Read() = True Then
                 If Not IsDBNull(dr.Item("PriorityStart")) Then
