@@ -23,12 +23,12 @@ Public Class getstyle
 
         Dim MySR As StreamReader
 
-        Dim tempCheck As SecurityCheck
-        tempCheck = New SecurityCheck
-        tempCheck.ConnectionString = strConnect
+        Dim oSecurityCheck As SecurityCheck
+        oSecurityCheck = New SecurityCheck
+        oSecurityCheck.ConnectionString = strConnect
         ' The application theme is added only when the check passes. Otherwise the type codes read
         ' from plain ~/css.
-        If tempCheck.RunCheck() Then
+        If oSecurityCheck.RunCheck() Then
             oGlobalSettings.ConnectionString = strConnect
             cssFolder = "~/css/" & oGlobalSettings.ApplicationTheme
         End If
@@ -36,13 +36,13 @@ Public Class getstyle
         If Request.QueryString("cssname") <> "" Then
             ' A user with an empty or "default" theme reads straight from ~/css. This branch never
             ' uses the application theme in cssFolder.
-            If tempCheck.UserDetails.UserTheme = "" Or tempCheck.UserDetails.UserTheme.ToLower = "default" Then
+            If oSecurityCheck.UserDetails.UserTheme = "" Or oSecurityCheck.UserDetails.UserTheme.ToLower = "default" Then
                 MySR = New StreamReader(MapCssPath("~/css/" + Request.QueryString("cssname")))
             Else
                 ' The file comes from the user's theme folder only when it exists there. Otherwise
                 ' the base ~/css copy is used.
-                If File.Exists(MapCssPath("~/css/theme/" + tempCheck.UserDetails.UserTheme.ToLower + "/" + Request.QueryString("cssname"))) Then
-                    MySR = New StreamReader(MapCssPath("~/css/theme/" + tempCheck.UserDetails.UserTheme.ToLower + "/" + Request.QueryString("cssname")))
+                If File.Exists(MapCssPath("~/css/theme/" + oSecurityCheck.UserDetails.UserTheme.ToLower + "/" + Request.QueryString("cssname"))) Then
+                    MySR = New StreamReader(MapCssPath("~/css/theme/" + oSecurityCheck.UserDetails.UserTheme.ToLower + "/" + Request.QueryString("cssname")))
                 Else
                     MySR = New StreamReader(MapCssPath("~/css/" + Request.QueryString("cssname")))
                 End If
@@ -89,7 +89,7 @@ Public Class getstyle
 
         cssFilename = MySR.ReadToEnd()
         MySR.Dispose()
-        tempCheck = Nothing
+        oSecurityCheck = Nothing
 
         Response.Write(cssFilename)
         Response.Flush()
