@@ -131,7 +131,7 @@ Partial Class manage_call_rich
         vdb.AddInParameter(vCmd, "@CallerID", DbType.String, If(strCallerID, ""))
         vdb.AddInParameter(vCmd, "@Location", DbType.String, If(strPhoneLocation, ""))
         vdb.AddInParameter(vCmd, "@Language", DbType.String, If(strPhoneLanguage, ""))
-        Dim vint As Integer = vdb.ExecuteNonQuery(vCmd)
+        Dim intRowsAffected As Integer = vdb.ExecuteNonQuery(vCmd)
     End Sub
 
     ''' <summary>
@@ -253,24 +253,24 @@ Partial Class manage_call_rich
         Dim bRes As Boolean = False
 
         Try
-            Dim vint As Integer = 0
+            Dim intRowsAffected As Integer = 0
             Dim intInstanceID As Integer = 0
 
-            Dim formX As New FormDetails()
-            formX.ConnectionString = oGlobalSettings.FCTDSN
-            intInstanceID = formX.GetNextInstanceID(intFormID)
+            Dim oFormDetails As New FormDetails()
+            oFormDetails.ConnectionString = oGlobalSettings.FCTDSN
+            intInstanceID = oFormDetails.GetNextInstanceID(intFormID)
 
             strSQL = "INSERT INTO tbl_RecordForms (RecordID, RecordTypeID, FormID, InstanceID) VALUES (" & intRecordID.ToString & ", " & intRecordTypeID.ToString & ", " & intFormID.ToString & ", " & intInstanceID.ToString & ")"
 
             Dim vdb As New SqlDatabase(oGlobalSettings.FCTDSN)
-            vint = vdb.ExecuteNonQuery(CommandType.Text, strSQL)
+            intRowsAffected = vdb.ExecuteNonQuery(CommandType.Text, strSQL)
 
             'add / update form 
             strSQL = "INSERT INTO tbl_VFCTFormStatus (FormID, ResponseID, DateEntered, LastUpdated, InstanceID) VALUES (" & intFormID.ToString & ", " & intRecordID & ", '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "', " & intInstanceID.ToString & ")"
-            vint += vdb.ExecuteNonQuery(CommandType.Text, strSQL)
+            intRowsAffected += vdb.ExecuteNonQuery(CommandType.Text, strSQL)
 
             ' The result is True if either insert affected a row.
-            If vint > 0 Then
+            If intRowsAffected > 0 Then
                 bRes = True
             Else
                 bRes = False
