@@ -573,7 +573,7 @@ Public Class KeysetImport
         Dim blnRowErrors As Boolean = False
 
         Try
-            strFieldMappings = Split(CStr(hdnMappingFields.Value), ",")
+            strFieldMappings = Split(hdnMappingFields.Value, ",")
 
             LoadExcel(_strMSExcelFilename, False)
             dsData = dsExcel
