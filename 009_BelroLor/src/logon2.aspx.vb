@@ -231,12 +231,12 @@ Public Class logon2
                         Dim blnCaptcha As Boolean = False
                         If CInt(hdnLoginType.Value) = 0 Then
                             'Captcha Check here
-                            If CInt(Request.TotalBytes) <> 0 Then
+                            If Request.TotalBytes <> 0 Then
                                 Dim strGetCaptcha As String = ""
                                 If Not IsNothing(Session.Item("vCaptcha")) Then
                                     strGetCaptcha = Session.Item("vCaptcha")
                                 End If
-                                If String.Compare(CType(Context.Cache.Get(strGetCaptcha), String), CStr(Request.Form("txtVerifyCode")), False) = 0 Then
+                                If String.Compare(CType(Context.Cache.Get(strGetCaptcha), String), Request.Form("txtVerifyCode"), False) = 0 Then
                                     blnCaptcha = True
                                     lblSysMsg.Text = strGetCaptcha
                                 Else
