@@ -207,21 +207,21 @@ Public Class manage_call_lite10
                     saveCallDetails.QueueName = Get_QueueName(saveCallDetails.QueueID)
                     updatedCallDetails.QueueName = Get_QueueName(updatedCallDetails.QueueID)
                     strUpdateComment = CType(oGlobalSettings.SysLabels.Item("SysLabel8"), String) & " changed from " & saveCallDetails.QueueName & " to " & updatedCallDetails.QueueName
-                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 8, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, CType(txtAssignmentAlertStatus.Value, String), "", 0, 0, 1, 1, strSessionGeoLocation)
+                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 8, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, txtAssignmentAlertStatus.Value, "", 0, 0, 1, 1, strSessionGeoLocation)
                 End If
 
                 If (updatedCallDetails.SkillGroupID <> saveCallDetails.SkillGroupID) Then
                     saveCallDetails.SkillGroupName = Get_SkillGroupName(saveCallDetails.SkillGroupID)
                     updatedCallDetails.SkillGroupName = Get_SkillGroupName(updatedCallDetails.SkillGroupID)
                     strUpdateComment = CType(oGlobalSettings.SysLabels.Item("SysLabel9"), String) & " changed from " & saveCallDetails.SkillGroupName & " to " & updatedCallDetails.SkillGroupName
-                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 9, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, CType(txtAssignmentAlertStatus.Value, String), "", 0, 0, 1, 1, strSessionGeoLocation)
+                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 9, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, txtAssignmentAlertStatus.Value, "", 0, 0, 1, 1, strSessionGeoLocation)
                 End If
 
                 If (updatedCallDetails.UserID <> saveCallDetails.UserID) Then
                     saveCallDetails.UserFullName = Get_UserFullName(saveCallDetails.UserID)
                     updatedCallDetails.UserFullName = Get_UserFullName(updatedCallDetails.UserID)
                     strUpdateComment = CType(oGlobalSettings.SysLabels.Item("SysLabel20"), String) & " changed from " & saveCallDetails.UserFullName & " to " & updatedCallDetails.UserFullName
-                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 10, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, CType(txtAssignmentAlertStatus.Value, String), "", 0, 0, 1, 1, strSessionGeoLocation)
+                    objActions.Update_AuditLog(intCallID, 0, intSiteID, 10, intReqUserID, strUpdateComment, "", "", "", "", updatedCallDetails.Problem, txtAssignmentAlertStatus.Value, "", 0, 0, 1, 1, strSessionGeoLocation)
                 End If
 
                 updatedCallDetails.SetCallDetails()
