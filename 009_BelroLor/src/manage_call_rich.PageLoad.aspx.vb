@@ -319,7 +319,7 @@ Partial Public Class manage_call_rich
             ' Template ID 0 means call mode.
             If intTemplateID = 0 Then
                 divRowTemplateName.Visible = False
-                strCallID = CStr(Request.QueryString("callid"))
+                strCallID = Request.QueryString("callid")
                 If IsNumeric(Request.QueryString("mode")) Then
                     intMode = Request.QueryString("mode")
                 Else
