@@ -155,7 +155,7 @@ Partial Public Class manage_call_lite
         End If
 
 
-        _strDefaultTab = CStr(oGlobalSettings.CallDefaultTab)
+        _strDefaultTab = oGlobalSettings.CallDefaultTab
 
         Set_ConfirmationCheckboxes()
 

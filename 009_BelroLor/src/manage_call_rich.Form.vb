@@ -146,7 +146,7 @@ Partial Public Class manage_call_rich
         End If
 
 
-        _strDefaultTab = CStr(oGlobalSettings.CallDefaultTab)
+        _strDefaultTab = oGlobalSettings.CallDefaultTab
 
         Set_ConfirmationCheckboxes()
 

@@ -636,7 +636,7 @@ Partial Public Class manage_problem_rich
         SetFormDefaultKeys(strDefaultKeyLabel)
         SetDefaultRichText()
 
-        _strDefaultTab = CStr(oGlobalSettings.CallDefaultTab)
+        _strDefaultTab = oGlobalSettings.CallDefaultTab
 
         Set_ConfirmationCheckboxes()
 
