@@ -42,9 +42,9 @@ Partial Public Class manage_call_lite
         Dim intSaveMode As Integer = 0
 
         'Setup the objects to work with that connection.
-        intRegionID = CInt(oGlobalSettings.Region)
-        intSiteID = CInt(oGlobalSettings.SiteID)
-        blnPriorityDueDateChangedPrompt = CBool(oGlobalSettings.PriorityDueDateChangedPrompt)
+        intRegionID = oGlobalSettings.Region
+        intSiteID = oGlobalSettings.SiteID
+        blnPriorityDueDateChangedPrompt = oGlobalSettings.PriorityDueDateChangedPrompt
         intEmailRequestors = oGlobalSettings.EmailRequestors
 
         hdnCRMModuleID.Value = oGlobalSettings.CRMModule
@@ -507,7 +507,7 @@ Partial Public Class manage_call_lite
             ltUserText.Text = oGlobalSettings.SysLabels("SysLabel10")
 
             Dim intManageClientDetails As Integer
-            intManageClientDetails = CInt(oGlobalSettings.ManualClientDetails)
+            intManageClientDetails = oGlobalSettings.ManualClientDetails
             If intManageClientDetails <> 0 Then
                 Disable_EditClientDetails(intManageClientDetails)
             End If
