@@ -309,13 +309,13 @@ Partial Class manage_queue
         ' empty after loading.
         txtSMTPPassword.Value = ""
         lstSMTPAuthentication.Value = objQueue.SMTPAuthentication
-        lstSMTPSSLTLS.Value = CStr(objQueue.SMTPSSLTLS)
+        lstSMTPSSLTLS.Value = objQueue.SMTPSSLTLS
         chkSMTPStartTLS.Checked = objQueue.SMTPStartTLS
         txtSMTPDateHeaderFormat.Value = objQueue.SMTPDateHeaderFormat
         txtSMTPDateHeaderTimezone.Value = objQueue.SMTPDateHeaderTimezone
 
         chkSMTPStatus.Checked = objQueue.SMTPStatus
-        lstMailOutProtocol.Value = CStr(objQueue.SMTPProtocol)
+        lstMailOutProtocol.Value = objQueue.SMTPProtocol
         objQueue = Nothing
 
         objDropList.Dispose()
