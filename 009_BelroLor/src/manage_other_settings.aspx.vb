@@ -251,44 +251,44 @@ Public Class manage_other_settings
 
         objUtils.ConnectionString = strConnect
 
-        For Each s As DataRow In dsAppSettings.Tables(0).Rows
+        For Each drSetting As DataRow In dsAppSettings.Tables(0).Rows
             ' Stored rows are matched to XML properties by Name, not ID. A match clears
             ' NewProperty, and the value is normalised according to TypeID.
-            If s("Name") = dr.Item("Name") Then
+            If drSetting("Name") = dr.Item("Name") Then
                 dr.Item("NewProperty") = False
-                Select Case CInt(s("TypeID"))
+                Select Case CInt(drSetting("TypeID"))
                     ' Type 1 holds an integer; NULL or empty reads as 0.
                     Case 1
-                        If Not IsDBNull(s("Value1")) Then
-                            If s("Value1") = "" Then
+                        If Not IsDBNull(drSetting("Value1")) Then
+                            If drSetting("Value1") = "" Then
                                 dr.Item("Value1") = 0
                             Else
-                                dr.Item("Value1") = CInt(s("Value1"))
+                                dr.Item("Value1") = CInt(drSetting("Value1"))
                             End If
                         Else
                             dr.Item("Value1") = 0
                         End If
-                        If s("Name") = "MailboxProtocol" Then
+                        If drSetting("Name") = "MailboxProtocol" Then
                             hdnMailboxProtocol.Value = CStr(dr.Item("Value1"))
                         ElseIf hdnMailboxProtocol.Value = "" Then
                             hdnMailboxProtocol.Value = "1"
                         End If
                     Case 2
-                        If Not IsDBNull(s("Value1")) Then
-                            dr.Item("Value1") = CStr(s("Value1"))
+                        If Not IsDBNull(drSetting("Value1")) Then
+                            dr.Item("Value1") = CStr(drSetting("Value1"))
                         Else
                             dr.Item("Value1") = ""
                         End If
                     ' Type 3 is shown as "0" or "1". NULL, empty and "False" read as "0", "True"
                     ' reads as "1", and any other text passes through unchanged.
                     Case 3
-                        If Not IsDBNull(s("Value1")) Then
-                            If CStr(s("Value1")) = "" Or CStr(s("Value1")) = "False" Then
+                        If Not IsDBNull(drSetting("Value1")) Then
+                            If CStr(drSetting("Value1")) = "" Or CStr(drSetting("Value1")) = "False" Then
                                 dr.Item("Value1") = "0"
-                            ElseIf CStr(s("Value1")) = "True" Then
+                            ElseIf CStr(drSetting("Value1")) = "True" Then
                                 dr.Item("Value1") = "1"
                             Else
-                                dr.Item("Value1") = s("Value1")
+                                dr.Item("Value1") = drSetting("Value1")
                             End If
                         Else
                             dr.Item("Value1") = "0"
@@ -296,23 +296,23 @@ Public Class manage_other_settings
                     ' Type 6 spreads one connection over four values: server, database, user and
                     ' password.
                     Case 6
-                        If Not IsDBNull(s("Value1")) Then
-                            dr.Item("Value1") = Trim(CStr(s("Value1")))
+                        If Not IsDBNull(drSetting("Value1")) Then
+                            dr.Item("Value1") = Trim(CStr(drSetting("Value1")))
                         Else
                             dr.Item("Value1") = ""
                         End If
-                        If Not IsDBNull(s("Value2")) Then
-                            dr.Item("Value2") = Trim(CStr(s("Value2")))
+                        If Not IsDBNull(drSetting("Value2")) Then
+                            dr.Item("Value2") = Trim(CStr(drSetting("Value2")))
                         Else
                             dr.Item("Value2") = ""
                         End If
-                        If Not IsDBNull(s("Value3")) Then
-                            dr.Item("Value3") = Trim(CStr(s("Value3")))
+                        If Not IsDBNull(drSetting("Value3")) Then
+                            dr.Item("Value3") = Trim(CStr(drSetting("Value3")))
                         Else
                             dr.Item("Value3") = ""
                         End If
-                        If Not IsDBNull(s("Value4")) Then
-                            dr.Item("Value4") = Trim(CStr(s("Value4")))
+                        If Not IsDBNull(drSetting("Value4")) Then
+                            dr.Item("Value4") = Trim(CStr(drSetting("Value4")))
                         Else
                             dr.Item("Value4") = ""
                         End If
@@ -332,8 +332,8 @@ Public Class manage_other_settings
                         ' result is strCS alone.
                         dr.Item("ConnectionString") = objUtils.EncryptString(strCS & Replace(Replace(strConnect, "; ", ";"), strCS, ""), "")
                     Case 7
-                        If Not IsDBNull(s("Value1")) Then
-                            dr.Item("Value1") = CStr(s("Value1"))
+                        If Not IsDBNull(drSetting("Value1")) Then
+                            dr.Item("Value1") = CStr(drSetting("Value1"))
                         Else
                             dr.Item("Value1") = ""
                         End If
@@ -461,25 +461,25 @@ Public Class manage_other_settings
         ' slot as Nothing, which reads as empty text when concatenated.
         Dim entries(4) As String
 
-        For Each s As DataRow In dsTempAppSettings.Tables(0).Rows
-            If CInt(s("ID")) = PropertyID Then
-                If Not IsDBNull(s("Value1")) Then
-                    entries(1) = CStr(s("Value1"))
+        For Each drSetting As DataRow In dsTempAppSettings.Tables(0).Rows
+            If CInt(drSetting("ID")) = PropertyID Then
+                If Not IsDBNull(drSetting("Value1")) Then
+                    entries(1) = CStr(drSetting("Value1"))
                 Else
                     entries(1) = ""
                 End If
-                If Not IsDBNull(s("Value2")) Then
-                    entries(2) = CStr(s("Value2"))
+                If Not IsDBNull(drSetting("Value2")) Then
+                    entries(2) = CStr(drSetting("Value2"))
                 Else
                     entries(2) = ""
                 End If
-                If Not IsDBNull(s("Value3")) Then
-                    entries(3) = CStr(s("Value3"))
+                If Not IsDBNull(drSetting("Value3")) Then
+                    entries(3) = CStr(drSetting("Value3"))
                 Else
                     entries(3) = ""
                 End If
-                If Not IsDBNull(s("Value4")) Then
-                    entries(4) = CStr(s("Value4"))
+                If Not IsDBNull(drSetting("Value4")) Then
+                    entries(4) = CStr(drSetting("Value4"))
                 Else
                     entries(4) = ""
                 End If
