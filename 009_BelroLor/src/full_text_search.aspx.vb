@@ -788,7 +788,6 @@ Public Class full_text_search
 
         Dim intOrderBy(10) As Integer
         Dim i As Integer = 0
-        Dim x As Integer = 0
         Dim strQueueList As String = String.Empty
         Dim strCallStatusList As String = String.Empty
         Dim strDateRange As String = String.Empty
@@ -940,7 +939,6 @@ Public Class full_text_search
 
         Dim intOrderBy(10) As Integer
         Dim i As Integer = 0
-        Dim x As Integer = 0
         Dim strQueueList As String = String.Empty
         Dim strProblemStatusList As String = String.Empty
         Dim strDateRange As String = String.Empty
@@ -1076,7 +1074,6 @@ Public Class full_text_search
 
         Dim intOrderBy(10) As Integer
         Dim i As Integer = 0
-        Dim x As Integer = 0
         Dim strQueueList As String = String.Empty
         Dim strChangeRequestStatusList As String = String.Empty
         Dim strDateRange As String = String.Empty
