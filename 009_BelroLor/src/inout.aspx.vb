@@ -879,7 +879,6 @@ Public Class inout
         Dim intHours As Integer = 0
         Dim intMins As Integer = 0
         Dim strSuffix As String = String.Empty
-        Dim am As String = String.Empty
 
         intHours = 0
         intMins = 0
