@@ -55,7 +55,7 @@ Public Class locked_record
                     oSecurityProfile.ConnectionString = strConnect
 
                     Select Case CInt(hdnRecordTypeID.Value)
-                        Case 1
+                        Case RecordTypes.Calls
                             Dim oCallDetail As New AlreRen.belroLor.Library.CallDetails
                             oCallDetail.ConnectionString = strConnect
                             oCallDetail.CallID = intRecordID
@@ -63,7 +63,7 @@ Public Class locked_record
                                 intQueueID = oCallDetail.QueueID
                             End If
                             oCallDetail = Nothing
-                        Case 4
+                        Case RecordTypes.Problems
                             Dim oProblemDetails As New AlreRen.belroLor.Library.ProblemDetails
                             oProblemDetails.ConnectionString = strConnect
                             oProblemDetails.Problem = CStr(intRecordID)
@@ -71,7 +71,7 @@ Public Class locked_record
                                 intQueueID = oProblemDetails.QueueID
                             End If
                             oProblemDetails = Nothing
-                        Case 8
+                        Case RecordTypes.ChangeRequests
                             Dim oChangeRequestDetails As New AlreRen.belroLor.Library.ChangeRequestDetails
                             oChangeRequestDetails.ConnectionString = strConnect
                             oChangeRequestDetails.ChangeRequestID = intRecordID
