@@ -170,7 +170,7 @@ Partial Class manage_action_rich
                     intSourceRecordTypeID = intRecordTypeID
                     'get action title and description from action
                     Select Case intRecordTypeID
-                        Case 1
+                        Case RecordTypes.Calls
                             Dim oActionDetails As New AlreRen.belroLor.Library.ActionDetails
                             oActionDetails.ConnectionString = strConnect
                             If oActionDetails.Get_ActionDetails(intReqActionCount) Then
@@ -184,7 +184,7 @@ Partial Class manage_action_rich
                                 End If
                             End If
                             oActionDetails = Nothing
-                        Case 2
+                        Case RecordTypes.Tasks
                             Dim oActionDetails As New AlreRen.belroLor.Library.TaskActionDetails
                             oActionDetails.ConnectionString = strConnect
                             If oActionDetails.Get_ActionDetails(intReqActionCount) Then
@@ -214,7 +214,7 @@ Partial Class manage_action_rich
                             End If
                             oForwardingTask = Nothing
                             oActionDetails = Nothing
-                        Case 4
+                        Case RecordTypes.Problems
                             Dim oActionDetails As New AlreRen.belroLor.Library.ProblemActionDetails
                             oActionDetails.ConnectionString = strConnect
                             If oActionDetails.Get_ActionDetails(intReqActionCount) Then
@@ -228,7 +228,7 @@ Partial Class manage_action_rich
                                 End If
                             End If
                             oActionDetails = Nothing
-                        Case 8
+                        Case RecordTypes.ChangeRequests
                             Dim oActionDetails As New AlreRen.belroLor.Library.ChangeRequestActionDetails
                             oActionDetails.ConnectionString = strConnect
                             If oActionDetails.Get_ActionDetails(intReqActionCount) Then
@@ -307,9 +307,9 @@ Partial Class manage_action_rich
                 divRowTemplateName.Visible = False
                 'set title of form
                 Select Case intRecordTypeID
-                    Case 1 : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel2") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
-                    Case 4 : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel34") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
-                    Case 8 : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel42") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
+                    Case RecordTypes.Calls : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel2") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
+                    Case RecordTypes.Problems : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel34") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
+                    Case RecordTypes.ChangeRequests : LiteralTitle.Text = "Task Details [ " & oGlobalSettings.SysLabels("SysLabel42") & " " & intRecordID.ToString & " - Task Number " & intTaskID.ToString & " ]" & strReadOnly
                     Case Else : LiteralTitle.Text = "Task Details [ Task Number " & intTaskID.ToString & " ]" & strReadOnly
                 End Select
                 'bind xml data to form
