@@ -126,12 +126,11 @@ Public Class getstream
                                 If drRecord.Read Then
                                     If Not IsDBNull(drRecord.Item("FileName")) Then strFilename = drRecord.Item("FileName")
                                     If Not IsDBNull(drRecord.Item("FileSize")) Then intSize = drRecord.Item("FileSize")
-                                    Dim contentLength As Integer = intSize
                                     ' The buffer is sized from the stored FileSize, not from the blob.
                                     ' A size of 0 or null gives an upper bound of -1, an empty array,
                                     ' so GetBytes copies nothing. A FileSize of 2048 gives indices 0
                                     ' to 2047.
-                                    Dim imageBytes(Math.Max(contentLength, 0) - 1) As Byte
+                                    Dim imageBytes(Math.Max(intSize, 0) - 1) As Byte
                                     drRecord.GetBytes(drRecord.GetOrdinal("FileObject"), 0, imageBytes, 0, imageBytes.Length)
                                     ' An unknown or missing extension gives an empty content type.
                                     strMimeType = SetContentType(strFilename)
