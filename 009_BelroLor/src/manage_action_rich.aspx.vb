@@ -163,7 +163,7 @@ Partial Class manage_action_rich
                         intTaskID = 0
                         hdnNew.Value = "Invalid Record"
                     End If
-                    If oGlobalSettings.UserAccessAudit = True Then oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intTaskID, 2, 0, 0, "")
+                    If oGlobalSettings.UserAccessAudit = True Then oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intTaskID, RecordTypes.Tasks, 0, 0, "")
                 ElseIf IsNumeric(Request.QueryString("reqactioncount")) Then
                     intReqActionCount = Request.QueryString("reqactioncount")
                     intSourceRecordID = intRecordID

@@ -424,7 +424,7 @@ Partial Public Class manage_call_lite
 
                             If oGlobalSettings.UserAccessAudit Then
                                 'Add an audit record to the audit table.
-                                oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, intCallID, 1, 0, 0, "")
+                                oSecurityCheck.SetUserAccessAudit(DirectCast(Session("HD_USER"), UserDetails).UserID, intCallID, RecordTypes.Calls, 0, 0, "")
                             End If
 
                     End Select

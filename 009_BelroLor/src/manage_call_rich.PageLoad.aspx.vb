@@ -392,7 +392,7 @@ Partial Public Class manage_call_rich
                             SetFormToEditMode()
                             SetFormCallAssignment(oCallDetails1.QueueID, oCallDetails1.SkillGroupID, oCallDetails1.UserID, intCreator)
                             If oGlobalSettings.UserAccessAudit Then
-                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intCallID, 1, 0, 0, "")
+                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intCallID, RecordTypes.Calls, 0, 0, "")
                             End If
                         Case Else
                             If intResult = -1 Then Response.Redirect("SystemMsg.aspx?msgmode=1&callid=" & intCallID.ToString)
@@ -406,7 +406,7 @@ Partial Public Class manage_call_rich
                                 SetPhoneRouteLog(intOverrideUserEntryMode, strRouteKey, strRouteKeyCode, strRouteCallerID, intCallID, intPhoneRouteTemplateID, strLocation, strLanguage, blnshowcontacts, blnshowkbkeysets, blnnocall)
                             End If
                             If oGlobalSettings.UserAccessAudit Then
-                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intCallID, 1, 0, 0, "")
+                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intCallID, RecordTypes.Calls, 0, 0, "")
                             End If
                     End Select
 

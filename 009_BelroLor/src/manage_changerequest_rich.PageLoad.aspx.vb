@@ -238,7 +238,7 @@ Partial Public Class manage_changerequest_rich
                             SetFormToEditMode()
                             SetFormChangeRequestAssignment(oChangeRequestDetails1.QueueID, oChangeRequestDetails1.SkillGroupID, oChangeRequestDetails1.UserID)
                             If oGlobalSettings.UserAccessAudit Then
-                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intChangeRequestID, 8, 0, 0, "")
+                                oSecurityCheck.SetUserAccessAudit(CType(Session("HD_USER"), UserDetails).UserID, intChangeRequestID, RecordTypes.ChangeRequests, 0, 0, "")
                             End If
                     End Select
 
