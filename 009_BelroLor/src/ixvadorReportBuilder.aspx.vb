@@ -1111,46 +1111,46 @@ Public Class ixvadorReportBuilder
     Public Function GetKeyDate(ByVal inputDate As String, ByVal position As Integer) As String
         Dim tempDate As DateTime
         Dim inputString As String = ConvertSpecialCases(inputDate)
-        Dim partOne As String = String.Empty
-        Dim partTwo As Integer
-        Dim partThree(2) As String
-        Dim sample As String = String.Empty
+        Dim strPeriod As String = String.Empty
+        Dim intPeriodsBack As Integer
+        Dim strInputParts(2) As String
+        Dim strKeyDate As String = String.Empty
 
         If inputString.Contains("-") Then
-            partThree = inputString.Split("-")
-            partOne = partThree(0).Trim
-            partTwo = CInt(partThree(1).Trim)
+            strInputParts = inputString.Split("-")
+            strPeriod = strInputParts(0).Trim
+            intPeriodsBack = CInt(strInputParts(1).Trim)
         ElseIf inputString.Contains("+") Then
-            partThree = inputString.Split("+")
-            partOne = partThree(0).Trim
-            partTwo = -CInt(partThree(1).Trim)
+            strInputParts = inputString.Split("+")
+            strPeriod = strInputParts(0).Trim
+            intPeriodsBack = -CInt(strInputParts(1).Trim)
         Else
-            partOne = inputString
-            partTwo = 0
+            strPeriod = inputString
+            intPeriodsBack = 0
         End If
 
-        Select Case partOne.ToUpper()
+        Select Case strPeriod.ToUpper()
 
             Case "THISYEAR"
-                tempDate = DateAndTime.Now.AddYears(-partTwo)
+                tempDate = DateAndTime.Now.AddYears(-intPeriodsBack)
 
                 If position = 0 Then
-                    sample = tempDate.Year.ToString & strDelimiter & "01" & strDelimiter & "01"
+                    strKeyDate = tempDate.Year.ToString & strDelimiter & "01" & strDelimiter & "01"
                 Else
-                    sample = tempDate.Year.ToString & strDelimiter & "12" & strDelimiter & System.DateTime.DaysInMonth(tempDate.Year, 12).ToString
+                    strKeyDate = tempDate.Year.ToString & strDelimiter & "12" & strDelimiter & System.DateTime.DaysInMonth(tempDate.Year, 12).ToString
                 End If
 
             Case "THISMONTH"
-                tempDate = DateAndTime.Now.AddMonths(-partTwo)
+                tempDate = DateAndTime.Now.AddMonths(-intPeriodsBack)
 
                 If position = 0 Then
-                    sample = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & "01"
+                    strKeyDate = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & "01"
                 Else
-                    sample = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & System.DateTime.DaysInMonth(tempDate.Year, tempDate.Month).ToString
+                    strKeyDate = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & System.DateTime.DaysInMonth(tempDate.Year, tempDate.Month).ToString
                 End If
 
             Case "THISWEEK"
-                tempDate = DateAndTime.Now.AddDays(-7 * partTwo)
+                tempDate = DateAndTime.Now.AddDays(-7 * intPeriodsBack)
 
                 If position = 0 Then
                     tempDate = Me.FirstDayOfTheWeek(tempDate)
@@ -1159,11 +1159,11 @@ Public Class ixvadorReportBuilder
                     tempDate = Me.LastDayOfTheWeek(tempDate)
 
                 End If
-                sample = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
+                strKeyDate = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
 
             Case "THISDAY"
-                tempDate = DateAndTime.Now.AddDays(-partTwo)
-                sample = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
+                tempDate = DateAndTime.Now.AddDays(-intPeriodsBack)
+                strKeyDate = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
 
 
             Case "THISFISCALYEAR"
@@ -1206,19 +1206,19 @@ Public Class ixvadorReportBuilder
                         End If
                     End If
 
-                    tempDate = tempDate.AddYears(-partTwo)
-                    sample = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
+                    tempDate = tempDate.AddYears(-intPeriodsBack)
+                    strKeyDate = tempDate.Year.ToString & strDelimiter & Format(tempDate.Month, "0#") & strDelimiter & Format(tempDate.Day, "0#")
                 Else
-                    sample = ""
+                    strKeyDate = ""
                 End If
 
             Case Else
-                sample = inputDate
+                strKeyDate = inputDate
 
         End Select
 
 
-        Return sample
+        Return strKeyDate
     End Function
 	
 	''' <summary>
