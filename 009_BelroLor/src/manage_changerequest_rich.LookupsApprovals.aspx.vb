@@ -224,28 +224,28 @@ Partial Public Class manage_changerequest_rich
     Public Function Get_QueueName(ByVal intQueueID As Integer) As String
 
         Dim strQueueName As String = String.Empty
-        Dim dbTest As SqlDatabase
-        Dim drdTest As SqlDataReader
+        Dim dbLookup As SqlDatabase
+        Dim drdLookup As SqlDataReader
 
         ' "Not Assigned" is returned only when no queue row exists. A row with a null name gives
         ' an empty string instead.
         strQueueName = "Not Assigned"
-        dbTest = New SqlDatabase(strConnect)
+        dbLookup = New SqlDatabase(strConnect)
 
         strSQL = "SELECT QueueName From tbl_Queues Where QueueID = " & intQueueID.ToString
 
         ''    Execute SQL Statement and return recordset
-        drdTest = dbTest.ExecuteReader(CommandType.Text, strSQL)
+        drdLookup = dbLookup.ExecuteReader(CommandType.Text, strSQL)
 
-        If drdTest.Read Then
-            If Not IsDBNull(drdTest.Item("QueueName")) Then
-                strQueueName = CType(drdTest.Item("QueueName"), String)
+        If drdLookup.Read Then
+            If Not IsDBNull(drdLookup.Item("QueueName")) Then
+                strQueueName = CType(drdLookup.Item("QueueName"), String)
             Else
                 strQueueName = ""
             End If
         End If
-        drdTest.Close()
-        drdTest = Nothing
+        drdLookup.Close()
+        drdLookup = Nothing
 
         Return strQueueName
 
@@ -254,28 +254,28 @@ Partial Public Class manage_changerequest_rich
     Public Function Get_SkillGroupName(ByVal intSkillGroupID As Integer) As String
 
         Dim strSkillGroupName As String = String.Empty
-        Dim dbTest As SqlDatabase
-        Dim drdTest As SqlDataReader
+        Dim dbLookup As SqlDatabase
+        Dim drdLookup As SqlDataReader
 
         ' "Not Assigned" is returned only when no group row exists. A row with a null name gives
         ' an empty string instead.
         strSkillGroupName = "Not Assigned"
-        dbTest = New SqlDatabase(strConnect)
+        dbLookup = New SqlDatabase(strConnect)
 
         strSQL = "SELECT GroupName From tbl_Groups Where GroupID = " & intSkillGroupID.ToString
 
         ''    Execute SQL Statement and return recordset
-        drdTest = dbTest.ExecuteReader(CommandType.Text, strSQL)
+        drdLookup = dbLookup.ExecuteReader(CommandType.Text, strSQL)
 
-        If drdTest.Read Then
-            If Not IsDBNull(drdTest.Item("GroupName")) Then
-                strSkillGroupName = CType(drdTest.Item("GroupName"), String)
+        If drdLookup.Read Then
+            If Not IsDBNull(drdLookup.Item("GroupName")) Then
+                strSkillGroupName = CType(drdLookup.Item("GroupName"), String)
             Else
                 strSkillGroupName = ""
             End If
         End If
-        drdTest.Close()
-        drdTest = Nothing
+        drdLookup.Close()
+        drdLookup = Nothing
 
         Return strSkillGroupName
 
@@ -284,31 +284,31 @@ Partial Public Class manage_changerequest_rich
     Public Function Get_UserFullName(ByVal intUserID As Integer) As String
 
         Dim strUserFullName As String = String.Empty
-        Dim dbTest As SqlDatabase
-        Dim drdTest As SqlDataReader
+        Dim dbLookup As SqlDatabase
+        Dim drdLookup As SqlDataReader
 
         ' "Not Assigned" is returned only when no user row exists. When the first name is null,
         ' the result starts with a space before the last name.
         strUserFullName = "Not Assigned"
-        dbTest = New SqlDatabase(strConnect)
+        dbLookup = New SqlDatabase(strConnect)
 
         '' Select User from Database
         strSQL = "SELECT FirstName, LastName From tbl_Users Where UserID = " & intUserID.ToString
 
         ''    Execute SQL Statement and return recordset
-        drdTest = dbTest.ExecuteReader(CommandType.Text, strSQL)
+        drdLookup = dbLookup.ExecuteReader(CommandType.Text, strSQL)
 
-        If drdTest.Read Then
+        If drdLookup.Read Then
             strUserFullName = ""
-            If Not IsDBNull(drdTest.Item("FirstName")) Then
-                strUserFullName = CType(drdTest.Item("FirstName"), String)
+            If Not IsDBNull(drdLookup.Item("FirstName")) Then
+                strUserFullName = CType(drdLookup.Item("FirstName"), String)
             End If
-            If Not IsDBNull(drdTest.Item("LastName")) Then
-                strUserFullName = strUserFullName & " " & CType(drdTest.Item("LastName"), String)
+            If Not IsDBNull(drdLookup.Item("LastName")) Then
+                strUserFullName = strUserFullName & " " & CType(drdLookup.Item("LastName"), String)
             End If
         End If
-        drdTest.Close()
-        drdTest = Nothing
+        drdLookup.Close()
+        drdLookup = Nothing
 
         Return strUserFullName
 
