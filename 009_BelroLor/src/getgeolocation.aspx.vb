@@ -118,18 +118,18 @@ Partial Public Class getgeolocation : Inherits System.Web.UI.Page
                                         Case &H1 '1
                                             strLatitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
                                         Case &H2 '2
-                                            dLat = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
-                                            dLat += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
-                                            dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
-                                            dLat += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
+                                            dLat = System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4)
+                                            dLat += System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12) / 60
+                                            dDiv = System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20)
+                                            dLat += dDiv / 3600 '3600 is number of seconds in an hour
                                             hdnLatitude.Value = FormatNumber(dLat, 7)
                                         Case &H3 '3
                                             strLongitudeRef = encode.GetString(oProperty.Value, 0, oProperty.Len - 1)
                                         Case &H4 '4
-                                            dLong = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4))
-                                            dLong += CDbl(System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12)) / 60
-                                            dDiv = CDbl(System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20))
-                                            dLong += CDbl(dDiv / 3600) '3600 is number of seconds in an hour
+                                            dLong = System.BitConverter.ToUInt32(oProperty.Value, 0) / System.BitConverter.ToUInt32(oProperty.Value, 4)
+                                            dLong += System.BitConverter.ToUInt32(oProperty.Value, 8) / System.BitConverter.ToUInt32(oProperty.Value, 12) / 60
+                                            dDiv = System.BitConverter.ToUInt32(oProperty.Value, 16) / System.BitConverter.ToUInt32(oProperty.Value, 20)
+                                            dLong += dDiv / 3600 '3600 is number of seconds in an hour
                                             hdnLongitude.Value = FormatNumber(dLong, 7)
                                     End Select
                                 Next
