@@ -836,8 +836,7 @@ Public Class inout
                 RunningMins = (SLA - StartCountAt)
 
                 If RunningMins <= 0 Then
-                    Dim dMyNewTime As Integer = (DatePeriod + SLA)
-                    strDueDate = Year(DefaultDate) & "-" & Month(DefaultDate).ToString("00") & "-" & Day(DefaultDate).ToString("00") & " " & MinsToTime(dMyNewTime, intRegion)
+                    strDueDate = Year(DefaultDate) & "-" & Month(DefaultDate).ToString("00") & "-" & Day(DefaultDate).ToString("00") & " " & MinsToTime(DatePeriod + SLA, intRegion)
                 End If
 
                 If RunningMins > 0 AndAlso numMins > 0 Then
@@ -857,9 +856,8 @@ Public Class inout
                             End If
                         End If
                     Loop Until found = True
-                    Dim dMyNewTime As Integer = (StartTime + RunningMins)
                     NewDefaultDate = DateAdd("d", DayCount, DefaultDate)
-                    strDueDate = Year(NewDefaultDate) & "-" & Month(NewDefaultDate).ToString("00") & "-" & Day(NewDefaultDate).ToString("00") & " " & MinsToTime(dMyNewTime, intRegion)
+                    strDueDate = Year(NewDefaultDate) & "-" & Month(NewDefaultDate).ToString("00") & "-" & Day(NewDefaultDate).ToString("00") & " " & MinsToTime(StartTime + RunningMins, intRegion)
                 ElseIf RunningMins > 0 Then
                     strDueDate = DefaultDate.AddMinutes(SLA).ToString("yyyy-MM-dd HH:mm:ss")
                 End If
