@@ -234,7 +234,7 @@ Public Class manage_call_lite10
     End Function
 
     Public Function Set_AssignmentList(ByVal intAssignmentLevel As Integer, ByVal intParent1ID As Integer, ByVal intParent2ID As Integer, ByVal intAssignmentValue As Integer, ByVal intSessionUserID As Integer) As Boolean
-        Dim dbCommand As String
+        Dim strQuery As String
         Dim i As Integer = 0
         Dim intFieldValue As Integer = 0
         Dim strFieldValue As String = String.Empty
@@ -246,22 +246,22 @@ Public Class manage_call_lite10
         Select Case intAssignmentLevel
             Case 1 'Queue
                 If oGlobalSettings.RestrictQueueAssignment = True Then
-                    dbCommand = "SELECT tbl_QueueUsers.QueueID, tbl_Queues.QueueName FROM tbl_QueueUsers INNER JOIN tbl_Queues ON tbl_QueueUsers.QueueID = tbl_Queues.QueueID WHERE UserID = " & intSessionUserID.ToString & " AND QueueStatus = 1 ORDER BY QueueName"
+                    strQuery = "SELECT tbl_QueueUsers.QueueID, tbl_Queues.QueueName FROM tbl_QueueUsers INNER JOIN tbl_Queues ON tbl_QueueUsers.QueueID = tbl_Queues.QueueID WHERE UserID = " & intSessionUserID.ToString & " AND QueueStatus = 1 ORDER BY QueueName"
                 Else
-                    dbCommand = "SELECT tbl_Queues.QueueID, tbl_Queues.QueueName From tbl_Queues WHERE QueueStatus = 1 Order By QueueName"
+                    strQuery = "SELECT tbl_Queues.QueueID, tbl_Queues.QueueName From tbl_Queues WHERE QueueStatus = 1 Order By QueueName"
                 End If
                 strFieldValue = "QueueID"
                 strFieldText = "QueueName"
 
             Case 2 'SkillGroup
-                dbCommand = "SELECT DISTINCT tbl_QueueGroups.QueueID, tbl_QueueGroups.GroupID, tbl_Groups.GroupName, tbl_Groups.GroupStatus " &
+                strQuery = "SELECT DISTINCT tbl_QueueGroups.QueueID, tbl_QueueGroups.GroupID, tbl_Groups.GroupName, tbl_Groups.GroupStatus " &
                             "From tbl_QueueGroups INNER JOIN tbl_Groups ON tbl_QueueGroups.GroupID = tbl_Groups.GroupID " &
                             "WHERE QueueID = " & intParent1ID.ToString & " AND GroupStatus = 1 Order By GroupName"
                 strFieldValue = "GroupID"
                 strFieldText = "GroupName"
 
             Case 3 'Users
-                dbCommand = "SELECT DISTINCT tbl_QueueGroupUsers.QueueID, tbl_QueueGroupUsers.GroupID, tbl_QueueGroupUsers.UserID, tbl_Users.Username, tbl_Users.FirstName, tbl_Users.LastName, tbl_Users.CanBeAssignedJobs " &
+                strQuery = "SELECT DISTINCT tbl_QueueGroupUsers.QueueID, tbl_QueueGroupUsers.GroupID, tbl_QueueGroupUsers.UserID, tbl_Users.Username, tbl_Users.FirstName, tbl_Users.LastName, tbl_Users.CanBeAssignedJobs " &
                             "From tbl_QueueGroupUsers INNER JOIN tbl_Users ON tbl_QueueGroupUsers.UserID = tbl_Users.UserID " &
                             "WHERE QueueID = " & intParent1ID.ToString & " AND GroupID = " & intParent2ID.ToString & " AND CanBeAssignedJobs = 1 Order By LastName"
                 strFieldValue = "UserID"
@@ -270,7 +270,7 @@ Public Class manage_call_lite10
 
         End Select
 
-        objDR = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, dbCommand)
+        objDR = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, strQuery)
         i = 0
         Select Case intAssignmentLevel
             Case 1 'Queue
@@ -333,16 +333,16 @@ Public Class manage_call_lite10
     End Function
 
     Public Function Set_Priority(ByVal intQueueID As Integer, ByVal intListValue As Integer) As Boolean
-        Dim dbCommand As String
+        Dim strQuery As String
         Dim i As Integer = 0
         Dim intFieldValue As Integer = 0
         Dim strFieldText As String = String.Empty
 
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
-        dbCommand = "SELECT tbl_Priority.PriorityID, tbl_Priority.PriorityDesc, " &
+        strQuery = "SELECT tbl_Priority.PriorityID, tbl_Priority.PriorityDesc, " &
                     "(Select tbl_QueueDueDates.DisplayLabel From tbl_QueueDueDates Where QueueID = " & intQueueID.ToString & " And PriorityID = tbl_Priority.PriorityID) AS DisplayLabel From tbl_Priority Order By tbl_Priority.PriorityID"
 
-        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, dbCommand)
+        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strQuery)
 
         lstPriority.Items.Clear()
         Do While objDR.Read() = True
@@ -370,7 +370,7 @@ Public Class manage_call_lite10
     End Function
 
     Public Function Set_KeyList(ByVal intQueueID As Integer, ByVal intKeyLevel As Integer, ByVal intParent1ID As Integer, ByVal intParent2ID As Integer, ByVal intKeyValue As Integer) As Boolean
-        Dim dbCommand As String
+        Dim strQuery As String
         Dim i As Integer = 0
         Dim intFieldValue As Integer = 0
         Dim strFieldValue As String = String.Empty
@@ -378,19 +378,19 @@ Public Class manage_call_lite10
 
         Select Case intKeyLevel
             Case 1
-                dbCommand = "SELECT DISTINCT tbl_QueueKeySets.PrimaryKeyID, tbl_PrimaryKeys.PrimaryKey " &
+                strQuery = "SELECT DISTINCT tbl_QueueKeySets.PrimaryKeyID, tbl_PrimaryKeys.PrimaryKey " &
                             "From tbl_QueueKeySets INNER JOIN tbl_PrimaryKeys ON tbl_QueueKeySets.PrimaryKeyID = tbl_PrimaryKeys.PrimaryKeyID " &
                             "WHERE QueueID = " & intQueueID.ToString & " Order By PrimaryKey"
                 strFieldValue = "PrimaryKeyID"
                 strFieldText = "PrimaryKey"
             Case 2
-                dbCommand = "SELECT DISTINCT tbl_QueueKeySets.SecondaryKeyID, tbl_SecondaryKeys.SecondaryKey " &
+                strQuery = "SELECT DISTINCT tbl_QueueKeySets.SecondaryKeyID, tbl_SecondaryKeys.SecondaryKey " &
                             "From tbl_QueueKeySets INNER JOIN tbl_SecondaryKeys ON tbl_QueueKeySets.SecondaryKeyID = tbl_SecondaryKeys.SecondaryKeyID " &
                             "WHERE QueueID = " & intQueueID.ToString & " AND tbl_QueueKeySets.PrimaryKeyID = " & intParent1ID.ToString & " Order By SecondaryKey"
                 strFieldValue = "SecondaryKeyID"
                 strFieldText = "SecondaryKey"
             Case 3
-                dbCommand = "SELECT DISTINCT tbl_QueueKeySets.TertiaryKeyID, tbl_TertiaryKeys.TertiaryKey " &
+                strQuery = "SELECT DISTINCT tbl_QueueKeySets.TertiaryKeyID, tbl_TertiaryKeys.TertiaryKey " &
                             "From tbl_QueueKeySets INNER JOIN tbl_TertiaryKeys ON tbl_QueueKeySets.TertiaryKeyID = tbl_TertiaryKeys.TertiaryKeyID " &
                             "WHERE QueueID = " & intQueueID.ToString & " AND tbl_QueueKeySets.PrimaryKeyID = " & intParent1ID.ToString & " AND tbl_QueueKeySets.SecondaryKeyID = " & intParent2ID.ToString & " Order By TertiaryKey"
                 strFieldValue = "TertiaryKeyID"
@@ -399,7 +399,7 @@ Public Class manage_call_lite10
 
         Dim db As Database = New SqlDatabase(strConnect)
         Dim objDR As SqlDataReader
-        objDR = db.ExecuteReader(CommandType.Text, dbCommand)
+        objDR = db.ExecuteReader(CommandType.Text, strQuery)
         i = 0
         Select Case intKeyLevel
             Case 1
@@ -458,9 +458,9 @@ Public Class manage_call_lite10
         strQueueName = "Not Assigned"
 
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
-        Dim dbCommand As String
-        dbCommand = "SELECT QueueName From tbl_Queues Where QueueID = " & intQueueID.ToString
-        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, dbCommand)
+        Dim strQuery As String
+        strQuery = "SELECT QueueName From tbl_Queues Where QueueID = " & intQueueID.ToString
+        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strQuery)
 
         If (objDR.Read()) Then
             If Not (IsDBNull(objDR("QueueName"))) Then
@@ -482,9 +482,9 @@ Public Class manage_call_lite10
         strSkillGroupName = "Not Assigned"
 
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
-        Dim dbCommand As String
-        dbCommand = "SELECT GroupName From tbl_Groups Where GroupID = " & intSkillGroupID.ToString
-        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, dbCommand)
+        Dim strQuery As String
+        strQuery = "SELECT GroupName From tbl_Groups Where GroupID = " & intSkillGroupID.ToString
+        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strQuery)
 
         If (objDR.Read()) Then
             If Not (IsDBNull(objDR("GroupName"))) Then
@@ -504,10 +504,10 @@ Public Class manage_call_lite10
         strUserFullName = "Not Assigned"
 
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
-        Dim dbCommand As String
+        Dim strQuery As String
 
-        dbCommand = "SELECT FirstName, LastName From tbl_Users Where UserID = " & intUserID.ToString
-        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, dbCommand)
+        strQuery = "SELECT FirstName, LastName From tbl_Users Where UserID = " & intUserID.ToString
+        Dim objDR As SqlDataReader = db.ExecuteReader(CommandType.Text, strQuery)
         If (objDR.Read()) Then
             strUserFullName = ""
             If Not (IsDBNull(objDR("FirstName"))) Then
@@ -524,7 +524,7 @@ Public Class manage_call_lite10
     End Function
 
     Public Function GetKey(ByVal intKeyLevel As Integer, ByVal intKeyID As Integer) As String
-        Dim dbCommand As String
+        Dim strQuery As String
         Dim objDR As SqlDataReader
         Dim strKey As String = String.Empty
         Dim strKeyFieldName As String = String.Empty
@@ -533,17 +533,17 @@ Public Class manage_call_lite10
         If Not (intKeyID = 0) Then
             Select Case intKeyLevel
                 Case 1
-                    dbCommand = "SELECT PrimaryKey FROM tbl_PrimaryKeys WHERE PrimaryKeyID = " & intKeyID.ToString
+                    strQuery = "SELECT PrimaryKey FROM tbl_PrimaryKeys WHERE PrimaryKeyID = " & intKeyID.ToString
                     strKeyFieldName = "PrimaryKey"
                 Case 2
-                    dbCommand = "SELECT SecondaryKey FROM tbl_SecondaryKeys WHERE SecondaryKeyID = " & intKeyID.ToString
+                    strQuery = "SELECT SecondaryKey FROM tbl_SecondaryKeys WHERE SecondaryKeyID = " & intKeyID.ToString
                     strKeyFieldName = "SecondaryKey"
                 Case 3
-                    dbCommand = "SELECT TertiaryKey FROM tbl_TertiaryKeys WHERE TertiaryKeyID = " & intKeyID.ToString
+                    strQuery = "SELECT TertiaryKey FROM tbl_TertiaryKeys WHERE TertiaryKeyID = " & intKeyID.ToString
                     strKeyFieldName = "TertiaryKey"
             End Select
 
-            objDR = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, dbCommand)
+            objDR = New SqlDatabase(strConnect).ExecuteReader(CommandType.Text, strQuery)
             If (objDR.Read()) Then
                 strKey = objDR(strKeyFieldName)
             End If
