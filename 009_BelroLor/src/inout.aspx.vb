@@ -233,7 +233,7 @@ Public Class inout
                 Dim oAction As New ActionDetails
                 oAction.ConnectionString = strConnectionString
 
-                Dim oAuditTable As String = String.Empty
+                Dim strAuditText As String = String.Empty
                 Dim strUpdateMessage As String = String.Empty
 
                 If lstTime.Value <> "" Then
@@ -323,7 +323,7 @@ Public Class inout
                     oNewCall.Problem = oMailUtil.ParseMailText(oNewCall.Problem, oGlobalSettings.Region, True)
                     oNewCall.Description = oMailUtil.ParseMailText(oNewCall.Description, oGlobalSettings.Region, True)
 
-                    oAuditTable = CStr(oGlobalSettings.SysLabels("SysLabel2")) & ": " & CStr(oNewCall.CallID) & "<br>" & _
+                    strAuditText = CStr(oGlobalSettings.SysLabels("SysLabel2")) & ": " & CStr(oNewCall.CallID) & "<br>" & _
                                   "Logged By: " & oNewCall.HDUserFullName & "<br>" & _
                                   CStr(oGlobalSettings.SysLabels("SysLabel3")) & ": " & oNewCall.Problem & "<br>" & _
                                   CStr(oGlobalSettings.SysLabels("SysLabel4")) & ": " & oNewCall.CallType & "<br>" & _
@@ -341,16 +341,16 @@ Public Class inout
                                   CStr(oGlobalSettings.SysLabels("SysLabel13")) & ": " & GetKey(2, oNewCall.Key2) & "<br>" & _
                                   CStr(oGlobalSettings.SysLabels("SysLabel14")) & ": " & GetKey(3, oNewCall.Key3) & "<br>"
                     If Not oNewCall.DueDate = Nothing Then
-                        oAuditTable += "Due Date: " & CStr(oNewCall.DueDate) & "<br>"
+                        strAuditText += "Due Date: " & CStr(oNewCall.DueDate) & "<br>"
                     Else
-                        oAuditTable += "Due Date: " & "<br>"
+                        strAuditText += "Due Date: " & "<br>"
                     End If
                     If Not oNewCall.EstSolDate = Nothing Then
-                        oAuditTable += "Est Soln Date: " & CStr(oNewCall.EstSolDate) & "<br>"
+                        strAuditText += "Est Soln Date: " & CStr(oNewCall.EstSolDate) & "<br>"
                     Else
-                        oAuditTable += "Est Soln Date: " & "<br>"
+                        strAuditText += "Est Soln Date: " & "<br>"
                     End If
-                    oAuditTable += "Product Type: " & oNewCall.ProductType & _
+                    strAuditText += "Product Type: " & oNewCall.ProductType & _
                                   "Product: " & oNewCall.Product & _
                                   "Impact: " & oNewCall.Impact & _
                                   "Service Area: " & oNewCall.ServiceArea & _
@@ -378,9 +378,9 @@ Public Class inout
                                   CStr(oGlobalSettings.SysLabels("SysLabel17")) & ": " & oNewCall.ReqLocation & "<br>" & _
                                   CStr(oGlobalSettings.SysLabels("SysLabel18")) & ": " & oNewCall.ReqComputer & "<br>" & _
                                   CStr(oGlobalSettings.SysLabels("SysLabel19")) & ": " & oNewCall.ReqUsername & "<br>"
-                    oAuditTable = Replace(oAuditTable, "'", "''")
+                    strAuditText = Replace(strAuditText, "'", "''")
 
-                    intActionCount = oAction.Update_AuditLog(intCallID, 0, intSiteID, 20, intReqUserID, oAuditTable, "", "", "", "", oNewCall.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
+                    intActionCount = oAction.Update_AuditLog(intCallID, 0, intSiteID, 20, intReqUserID, strAuditText, "", "", "", "", oNewCall.Problem, "", "", 0, 0, 1, 1, strGeoLocation)
                 Else
                     oOldCall.ConnectionString = strConnectionString
                     oOldCall.CallID = intCallID
@@ -487,36 +487,36 @@ Public Class inout
                         oAction.Update_AuditLog(intCallID, 0, intSiteID, 4, intReqUserID, strUpdateMessage, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.UrgencyID <> oOldCall.UrgencyID Then
-                        oAuditTable = "Urgency updated from " & oOldCall.Urgency & " to " & oNewCall.Urgency
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 33, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Urgency updated from " & oOldCall.Urgency & " to " & oNewCall.Urgency
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 33, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.RiskID <> oOldCall.RiskID Then
-                        oAuditTable = "Risk updated from " & oOldCall.Risk & " to " & oNewCall.Risk
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 34, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Risk updated from " & oOldCall.Risk & " to " & oNewCall.Risk
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 34, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.ProductTypeID <> oOldCall.ProductTypeID Then
-                        oAuditTable = "Product Type updated from " & oOldCall.ProductType & " to " & oNewCall.ProductType
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 35, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Product Type updated from " & oOldCall.ProductType & " to " & oNewCall.ProductType
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 35, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.ProductID <> oOldCall.ProductID Then
-                        oAuditTable = "Product updated from " & oOldCall.Product & " to " & oNewCall.Product
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 36, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Product updated from " & oOldCall.Product & " to " & oNewCall.Product
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 36, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.ImpactID <> oOldCall.ImpactID Then
-                        oAuditTable = "Impact updated from " & oOldCall.Impact & " to " & oNewCall.Impact
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 37, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Impact updated from " & oOldCall.Impact & " to " & oNewCall.Impact
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 37, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.ServiceAreaID <> oOldCall.ServiceAreaID Then
-                        oAuditTable = "Service Area updated from " & oOldCall.ServiceArea & " to " & oNewCall.ServiceArea
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 38, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Service Area updated from " & oOldCall.ServiceArea & " to " & oNewCall.ServiceArea
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 38, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.SymptomCodeID <> oOldCall.SymptomCodeID Then
-                        oAuditTable = "Symptom Code updated from " & oOldCall.SymptomCode & " to " & oNewCall.SymptomCode
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 39, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Symptom Code updated from " & oOldCall.SymptomCode & " to " & oNewCall.SymptomCode
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 39, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.CauseCodeID <> oOldCall.CauseCodeID Then
-                        oAuditTable = "Cause Code updated from " & oOldCall.CauseCode & " to " & oNewCall.CauseCode
-                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 40, intReqUserID, oAuditTable, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
+                        strAuditText = "Cause Code updated from " & oOldCall.CauseCode & " to " & oNewCall.CauseCode
+                        oAction.Update_AuditLog(intCallID, 0, intSiteID, 40, intReqUserID, strAuditText, "", "", "", "", "", "", "", 0, 0, 1, 1, strGeoLocation)
                     End If
                     If oNewCall.QueueID <> oOldCall.QueueID Then
                         oOldCall.QueueName = Get_QueueName(oOldCall.QueueID)
