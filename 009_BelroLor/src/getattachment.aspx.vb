@@ -113,7 +113,7 @@ Public Class getattachment : Inherits System.Web.UI.Page
                                     'not allowed
                                     blnAuth = False
                                 End If
-                            Case RecordTypeEnum.ChangeRequests             '7.0.1 (F1016523)
+                            Case RecordTypeEnum.ChangeRequests
                                 'change request
                                 If oSecurityCheck.CheckChangeRequest(intRecordID, (CType(Session("HD_USER"), UserDetails)).UserID) Then
                                     'allowed
@@ -143,7 +143,7 @@ Public Class getattachment : Inherits System.Web.UI.Page
                                     strSQL = "Select FileName, FileSize, FileObject From tbl_ProblemAuditAttach" _
                                     & " Where ActionCount=" & intActionCount.ToString _
                                     & " AND SeqNum=" & intSeqNum.ToString
-                                Case RecordTypeEnum.ChangeRequests                     '7.0.1 (F1016523)
+                                Case RecordTypeEnum.ChangeRequests
                                     'change request
                                     strSQL = "Select FileName, FileSize, FileObject From tbl_ChangeRequestAuditAttach" _
                                     & " Where ActionCount=" & intActionCount.ToString _
@@ -215,7 +215,7 @@ Public Class getattachment : Inherits System.Web.UI.Page
                 strSQL = "SELECT CallID AS RecordID" _
                 & " FROM tbl_CallAudit WHERE ActionCount = " & intActionCount.ToString
             Case RecordTypeEnum.Tasks
-                'task (7.0.1 (F1014907))
+                'task
                 strSQL = "SELECT TaskID AS RecordID" _
             & " FROM tbl_ActionAudit WHERE ActionCount = " & intActionCount.ToString
 
@@ -224,7 +224,7 @@ Public Class getattachment : Inherits System.Web.UI.Page
                 strSQL = "SELECT ProblemID AS RecordID" _
             & " FROM tbl_ProblemAudit WHERE ActionCount = " & intActionCount.ToString
 
-            Case RecordTypeEnum.ChangeRequests                     '7.0.1 (F1016523)
+            Case RecordTypeEnum.ChangeRequests
                 'change request - 7.0 upgrade
                 strSQL = "SELECT ChangeRequestID AS RecordID" _
             & " FROM tbl_ChangeRequestAudit WHERE ActionCount = " & intActionCount.ToString

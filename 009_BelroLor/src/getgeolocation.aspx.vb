@@ -60,7 +60,7 @@ Partial Public Class getgeolocation : Inherits System.Web.UI.Page
                     strSQL = "Select FileSize, FileName, FileObject From tbl_ProblemAuditAttach" _
                     & " Where ActionCount=" & ActionCount.ToString _
                     & " AND SeqNum=" & SeqNum.ToString
-                Case RecordTypeEnum.ChangeRequests                     '7.0.1 (F1016523)
+                Case RecordTypeEnum.ChangeRequests
                     'change request
                     strSQL = "Select FileSize, FileName, FileObject From tbl_ChangeRequestAuditAttach" _
                     & " Where ActionCount=" & ActionCount.ToString _
