@@ -568,7 +568,8 @@ Partial Public Class obnoTia
                     If strFaxAttachmentPath <> "" Then
                         Try
                             System.IO.Directory.Delete(strFaxAttachmentPath, True)
-                        Catch exDeleteFaxDir As Exception
+                        Catch ex As Exception
+                            Call Logging.WriteToLogFile(strDebugLogFileName, DateAndTime.Now & ">> Failed to remove temporary folder for Fax: " & ex.Source & " - " & ex.Message)
                         End Try
                     End If
                 End If
