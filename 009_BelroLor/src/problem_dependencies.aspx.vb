@@ -25,7 +25,7 @@ Public Class problem_dependencies
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
 
-        Dim rowHeader As HtmlTableRow
+        Dim oHeaderRow As HtmlTableRow
         Dim blnProblemExists As Boolean = False
         Dim intDisplayResolution As Integer = 0
         Dim intUserID As Integer = 0
@@ -96,7 +96,7 @@ Public Class problem_dependencies
         End If
 
         'Build the table...
-        Dim cellHeader As HtmlTableCell
+        Dim oHeaderCell As HtmlTableCell
         Dim tblChartDependencies As HtmlTable
         tblChartDependencies = New HtmlTable
         tblChartDependencies.ID = "tblChartDependencies"
@@ -108,69 +108,69 @@ Public Class problem_dependencies
         tblChartDependencies.Attributes.Add("class", "datagrid")
         tblChartDependencies.Attributes.Add("style", "background-color:White;border-width:1px;border-style:solid;border-collapse:collapse;")
 
-        rowHeader = New HtmlTableRow
-        rowHeader.Attributes.Add("class", "datagridHeader")
+        oHeaderRow = New HtmlTableRow
+        oHeaderRow.Attributes.Add("class", "datagridHeader")
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "20"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = ""
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "20"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = ""
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "100"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel34"))
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "100"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel34"))
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "70"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = "Status"
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "70"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = "Status"
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "200"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel3"))
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "200"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = CStr(oGlobalSettings.SysLabels("SysLabel3"))
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "100"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = "Date Logged"
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "100"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = "Date Logged"
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "100"
-        cellHeader.NoWrap = True
-        cellHeader.InnerHtml = "Due Date"
-        cellHeader.Attributes.Add("class", "datagridHeader")
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "100"
+        oHeaderCell.NoWrap = True
+        oHeaderCell.InnerHtml = "Due Date"
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
+        oHeaderRow.Cells.Add(oHeaderCell)
 
-        cellHeader = New HtmlTableCell
-        cellHeader.Align = "left"
-        cellHeader.VAlign = "top"
-        cellHeader.Width = "100%"
-        cellHeader.InnerHtml = "Time Line&nbsp;"
-        cellHeader.Attributes.Add("class", "datagridHeader")
+        oHeaderCell = New HtmlTableCell
+        oHeaderCell.Align = "left"
+        oHeaderCell.VAlign = "top"
+        oHeaderCell.Width = "100%"
+        oHeaderCell.InnerHtml = "Time Line&nbsp;"
+        oHeaderCell.Attributes.Add("class", "datagridHeader")
 
         'Add For next display selection
         Dim lstDisplayRes As HtmlSelect
@@ -185,12 +185,12 @@ Public Class problem_dependencies
         lstDisplayRes.Name = "lstDisplayRes"
         lstDisplayRes.ID = "lstDisplayRes"
         lstDisplayRes.Attributes.Add("onchange", "cmdSetResolution();")
-        cellHeader.Controls.Add(lstDisplayRes)
-        rowHeader.Cells.Add(cellHeader)
+        oHeaderCell.Controls.Add(lstDisplayRes)
+        oHeaderRow.Cells.Add(oHeaderCell)
 
         'End For next display selection
 
-        tblChartDependencies.Rows.Add(rowHeader)
+        tblChartDependencies.Rows.Add(oHeaderRow)
 
         'Gantt Chart
         Dim oProblemDetailsParent As ProblemDetails
@@ -392,55 +392,55 @@ Public Class problem_dependencies
         End Select
 
         'Create a new HTML row...
-        Dim rowProblem As HtmlTableRow
-        Dim cell As HtmlTableCell
-        rowProblem = New HtmlTableRow
-        rowProblem.BgColor = "#eeeeee"
-        rowProblem.BorderColor = "#cccccc"
-        rowProblem.Attributes.Add("class", "style1")
-        rowProblem.Attributes("onclick") = "cmdRecordClick(this, '" & dr("ProblemID") & "');"
-        rowProblem.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & dr("ProblemID") & "');"
+        Dim oRow As HtmlTableRow
+        Dim oCell As HtmlTableCell
+        oRow = New HtmlTableRow
+        oRow.BgColor = "#eeeeee"
+        oRow.BorderColor = "#cccccc"
+        oRow.Attributes.Add("class", "style1")
+        oRow.Attributes("onclick") = "cmdRecordClick(this, '" & dr("ProblemID") & "');"
+        oRow.Attributes("ondblclick") = "cmdRecordDblClick(this, '" & dr("ProblemID") & "');"
 
         'Column: 1 Break link icon
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
         If dr("ProblemPID") <> 0 Then
-            cell.InnerHtml = "<img src=""images/break_link.png"" alt=""Click to break link"" border=""0"" hspace=""0"" vspace=""0"" onclick=""cmdBreakLink('" & dr("ProblemID").ToString & "')"" >"
+            oCell.InnerHtml = "<img src=""images/break_link.png"" alt=""Click to break link"" border=""0"" hspace=""0"" vspace=""0"" onclick=""cmdBreakLink('" & dr("ProblemID").ToString & "')"" >"
         Else
-            cell.InnerHtml = ""
+            oCell.InnerHtml = ""
         End If
-        rowProblem.Cells.Add(cell)
+        oRow.Cells.Add(oCell)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = dr("ProblemID").ToString
-        rowProblem.Cells.Add(cell)
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = dr("ProblemID").ToString
+        oRow.Cells.Add(oCell)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = CStr(dr("Status"))
-        rowProblem.Cells.Add(cell)
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = CStr(dr("Status"))
+        oRow.Cells.Add(oCell)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = Server.HtmlEncode(CStr(dr("Subject")))
-        rowProblem.Cells.Add(cell)
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = Server.HtmlEncode(CStr(dr("Subject")))
+        oRow.Cells.Add(oCell)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = strDateEntered
-        rowProblem.Cells.Add(cell)
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = strDateEntered
+        oRow.Cells.Add(oCell)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = strDueDate
-        rowProblem.Cells.Add(cell)
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = strDueDate
+        oRow.Cells.Add(oCell)
 
         intDuration = DateDiff(DateInterval.Minute, datDateEntered, datDueDate)
         intOffset = DateDiff(DateInterval.Minute, datRoot, datDateEntered)
@@ -472,12 +472,12 @@ Public Class problem_dependencies
 
         oProblemTimelines.Add(oTimeline)
 
-        cell = New HtmlTableCell
-        cell.Align = "left"
-        cell.VAlign = "top"
-        cell.InnerHtml = ""
-        rowProblem.Cells.Add(cell)
-        Return rowProblem
+        oCell = New HtmlTableCell
+        oCell.Align = "left"
+        oCell.VAlign = "top"
+        oCell.InnerHtml = ""
+        oRow.Cells.Add(oCell)
+        Return oRow
 
     End Function
 
