@@ -41,6 +41,9 @@ Public Class VersaAsset_links
         intRegion = oGlobalSettings.Region
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
 
         If Not Page.IsPostBack Then
 
@@ -63,8 +66,8 @@ Public Class VersaAsset_links
                 int_Remove = 0
             End If
 
-            'check if ok to proceed.
-            If Not int_AssetID = 0 And Not int_AssetLinkID = 0 Then
+            'check if ok to proceed (links change only for a user who may manage assets).
+            If Not int_AssetID = 0 And Not int_AssetLinkID = 0 And oSecurityCheck.UserDetails.CanManageAssets Then
                 'check if remove instruction was given.
                 If int_Remove = 0 Then
                     Me.Set_AssetLink(int_AssetID, int_AssetLinkID)
