@@ -25,6 +25,7 @@ Public Class ContractDocumentView
     Private oGlobalSettings As New AlreRen.belroLor.Library.GlobalSettings
     Private strSQL As String
     Private strConnect As String = oGlobalSettings.CRMDSN
+    Private objSecurityCheck As New SecurityCheck
 
     Dim hshFileTypes As New Hashtable
 
@@ -45,6 +46,13 @@ Public Class ContractDocumentView
         varFileObject = Nothing
         strFileName = ""
         strContentType = ""
+
+        objSecurityCheck.ConnectionString = strConnect
+
+        If Not objSecurityCheck.RunCheck() Then
+            objSecurityCheck = Nothing
+            Response.Redirect("crm_denied.aspx?errorid=1001")
+        End If
 
         If Not Page.IsPostBack Then
 
