@@ -47,6 +47,9 @@ Public Class VersaAsset_AuditLogs
         Dim i As Integer
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
 
         If Not Page.IsPostBack Then
 
