@@ -40,6 +40,9 @@ Public Class VersaAsset_SMS_PC_Software_Inventory
         strConnect = oGlobalSettings.VersaAssetsDSN
         intRegion = oGlobalSettings.Region
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
         intPageSize = 10
