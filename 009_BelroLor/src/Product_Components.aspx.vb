@@ -43,6 +43,9 @@ Public Class VersaAsset_SMS_PC_Software_Product_Components
         intRegion = oGlobalSettings.Region
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
         intPageSize = 10
