@@ -32,6 +32,9 @@ Public Class VersaAsset_Agent_PC_Software_Inventory
         intRegion = oGlobalSettings.Region
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
         intPageSize = 10
