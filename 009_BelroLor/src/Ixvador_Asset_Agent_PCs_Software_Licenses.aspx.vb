@@ -29,6 +29,9 @@ Public Class IxvadorAsset_Agent_PC_Software_Licenses
         intRegion = oGlobalSettings.Region
 
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
         intPageSize = 10
