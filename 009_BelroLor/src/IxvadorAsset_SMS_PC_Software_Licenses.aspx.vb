@@ -44,6 +44,9 @@ Partial Class IxvadorAsset_SMS_PC_Software_Licenses
 
         'REQUIRED FOR SECURITY CALLS!
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
 
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
