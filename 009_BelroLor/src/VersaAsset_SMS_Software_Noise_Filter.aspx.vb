@@ -59,6 +59,9 @@ Public Class VersaAsset_SMS_Software_Noise_Filter
 
         'Code that runs on page load
         oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("../../denied.aspx")
+        End If
         oUtils1.ConnectionString = oGlobalSettings.ConnectionString
 
         strConnectionString = oGlobalSettings.VersaAssetsDSN
