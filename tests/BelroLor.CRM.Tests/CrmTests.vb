@@ -315,6 +315,29 @@ Public Class CrmTests
         End Using
     End Sub
 
+    ' A contract's document opens past the sign-in check its list makes: the sign-in ticket alone (its session gone)
+    ' of an account since switched off is sent to crm_denied.aspx, as the list sends it.
+    <Fact>
+    Public Sub ContractDocument_NotOpenedForASwitchedOffAccount()
+        Using u As New CrmUser
+            Dim intRecordID = -u.UserID
+            Try
+                BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAttachments (RecordID, SeqNum, FileName, FileSize, FileObject, CreatedBy, DateEntered) VALUES (@p0, 1, N'terms.txt', 5, @p1, @p2, GETDATE())",
+                    intRecordID, Text.Encoding.ASCII.GetBytes("Terms"), u.UserID)
+                Dim strPage = "ContractDocumentView.aspx?RecordID=" & intRecordID.ToString & "&SeqNum=1"
+                Assert.Equal("Terms", u.Session.Get(strPage).Body)
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE UserID = @p0", u.UserID)
+                Dim stale As New BelroLorSession
+                stale.Cookies.Add(u.Session.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
+                Assert.Contains("crm_denied.aspx", stale.Get("ContractDocumentList.aspx?RecordID=" & intRecordID.ToString).Location)
+                Dim r = stale.Get(strPage)
+                Assert.True(r.Status = 302 AndAlso r.Location.Contains("crm_denied.aspx"), r.Status & " " & r.Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMAttachments WHERE RecordID = @p0", intRecordID)
+            End Try
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Contract_NotSavedWhileItsContactIsLockedByAnother()
         Using u As New CrmUser
