@@ -92,11 +92,13 @@ Partial Class getarchivedstream
                         Dim db As New SqlDatabase(obelroLorArchiveViewerTools.ArchiveConnectionString)
                         Select Case intRecordTypeID
                             Case 1
-                                strSQL = "Select FileName, FileSize, FileObject From tbl_CallAuditAttach Where ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
+                                strSQL = "Select FileName, FileSize, FileObject From tbl_CallAuditAttach Where CallID=@RecordID AND ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
                             Case 2
-                                strSQL = "Select FileName, FileSize, FileObject From tbl_ActionAuditAttach Where ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
+                                strSQL = "Select FileName, FileSize, FileObject From tbl_ActionAuditAttach Where TaskID=@RecordID AND ActionCount=" & intActionCount.ToString & " AND SeqNum=" & intSeqNum.ToString
                         End Select
-                        rdr = db.ExecuteReader(System.Data.CommandType.Text, strSQL)
+                        Dim cmd As System.Data.Common.DbCommand = db.GetSqlStringCommand(strSQL)
+                        db.AddInParameter(cmd, "@RecordID", DbType.Int32, intRecordID)
+                        rdr = db.ExecuteReader(cmd)
                         If rdr.Read() Then
                             If Not IsDBNull(rdr.Item("FileName")) Then
                                 strFileName = CType(rdr.Item("FileName"), String)
