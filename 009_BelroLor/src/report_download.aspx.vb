@@ -9,12 +9,18 @@ Imports System.Text
 Public Class report_download
     Inherits System.Web.UI.Page
     Public oGlobalSettings As AlreRen.belroLor.Library.GlobalSettings
+    Private oSecurityCheck As New SecurityCheck
 
     Sub New()
         oGlobalSettings = New AlreRen.belroLor.Library.GlobalSettings()
     End Sub
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
+        If Not oSecurityCheck.RunCheck Then
+            Response.Redirect("denied.aspx")
+        End If
+
         If Request.TotalBytes = Nothing Then
             Exit Sub
         End If
