@@ -182,6 +182,20 @@ Partial Public Class CallsTests
         Next
     End Sub
 
+    ' An archived call's number beside another call's update and file numbers: getarchivedattachment.aspx and
+    ' getarchivedstream.aspx give nothing of the other call's file.
+    <Fact>
+    Public Sub ArchivedCall_AnotherCallsFileNumbers_NothingGiven()
+        Dim s = SignedIn()
+        BelroLorFixture.Scalar("DELETE FROM tbl_ArchiveVolumes WHERE ArchiveID = 79; INSERT INTO tbl_ArchiveVolumes (ArchiveID, ArchiveServer, ArchiveDatabase, ArchiveUID, ArchivePWD) VALUES (79, '127.0.0.1', 'belroLor', 'sa', 'StandIn#1433')")
+        Dim intArchivedID = LogCall(s, "Archived desk")
+        Dim ids = AttachToUpdate(s, LogCall(s, "Other desk"), "other.log", Text.Encoding.ASCII.GetBytes("log of other desk"))
+        BelroLorFixture.Scalar("UPDATE tbl_Calls SET ArchiveID = 79 WHERE CallID = @p0", intArchivedID)
+        For Each strPage In {"getarchivedattachment.aspx", "getarchivedstream.aspx"}
+            Assert.Empty(Bytes(s, strPage & "?recordid=" & intArchivedID.ToString & "&recordtypeid=1&actioncount=" & ids(0).ToString & "&seqnum=" & ids(1).ToString))
+        Next
+    End Sub
+
     ' The custom view of a queue (custom_calls.aspx): its calls with the columns of custom_calls.xml, a header sorting;
     ' a view of no queue, user or custom mode is refused.
     <Fact>
