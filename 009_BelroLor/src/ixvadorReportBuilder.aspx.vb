@@ -646,10 +646,26 @@ Public Class ixvadorReportBuilder
         Dim intCompare As Integer = 0
         Dim cmdReport As New SqlCommand()
 
+        ' The fields and date fields the report types of this base table offer (versaReportBuilderTemplate_n.xml,
+        ' which the page's lists are filled from): no other table or field is put into the SQL
+        Dim colOffered As New List(Of String)
+        Dim intTemplate As Integer = 1
+        Do While File.Exists(Server.MapPath("~/versaReportBuilderTemplate_" & intTemplate.ToString & ".xml"))
+            Dim xmlTemplate As New System.Xml.XmlDocument()
+            xmlTemplate.Load(Server.MapPath("~/versaReportBuilderTemplate_" & intTemplate.ToString & ".xml"))
+            If xmlTemplate.DocumentElement.GetAttribute("basetable") = strBaseTable Then
+                colOffered.Add(xmlTemplate.DocumentElement.GetAttribute("datefield"))
+                For Each xmlField As System.Xml.XmlElement In xmlTemplate.DocumentElement.GetElementsByTagName("Field")
+                    colOffered.Add(xmlField.GetAttribute("name"))
+                Next
+            End If
+            intTemplate += 1
+        Loop
+
         ' ******************************************************************
         ' Collect fields
         ' ******************************************************************
-        If strReportFields <> "" Then
+        If strReportFields <> "" And colOffered.Count > 0 Then
 
             Dim aryReportFields As Array = Split(strReportFields, ";")
 
@@ -664,8 +680,8 @@ Public Class ixvadorReportBuilder
 
                 Dim aryTemp As Array = Split(aryReportFields(intPos), "|")
 
-                ' Expected length = 6
-                If aryTemp.Length = 6 Then
+                ' Expected length = 6, a field a report type offers
+                If aryTemp.Length = 6 AndAlso colOffered.Contains(aryTemp(1)) Then
 
                     strTable = aryTemp(0)
                     strField = aryTemp(1)
@@ -688,11 +704,11 @@ Public Class ixvadorReportBuilder
 
                     If intPos = 0 Then
 
-                        strSQL = strSQL & " " & strField & " AS [" & strAlias & "]"
+                        strSQL = strSQL & " " & strField & " AS [" & Replace(strAlias, "]", "]]") & "]"
 
                     Else
 
-                        strSQL = strSQL & ", " & strField & " AS [" & strAlias & "]"
+                        strSQL = strSQL & ", " & strField & " AS [" & Replace(strAlias, "]", "]]") & "]"
 
                     End If
 
@@ -757,8 +773,8 @@ Public Class ixvadorReportBuilder
 
                 End If
 
-                ' Add to where clause
-                If strName <> "" And strOperator <> "" Then
+                ' Add to where clause (a field a report type offers)
+                If strName <> "" And strOperator <> "" And colOffered.Contains(strName) Then
 
                     ' Add WHERE
                     If strSQLWhere = "" Then
@@ -787,7 +803,7 @@ Public Class ixvadorReportBuilder
             End If
 
             ' Date filter
-            If strDateField <> "0" Then
+            If strDateField <> "0" And colOffered.Contains(strDateField) Then
 
                 If strSQLWhere <> "" Then
 
