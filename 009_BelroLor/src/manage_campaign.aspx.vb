@@ -195,7 +195,8 @@ Partial Class manage_campaign
         Dim strFilterField As String = String.Empty, strFilterOperator As String = String.Empty, strFilterOperatorValue As String = String.Empty, strFilterValue As String = String.Empty
         Dim lstFilterValues As New List(Of String)
 
-        'retrieve selected fields
+        'retrieve selected fields (the table and its fields as [table].[field] names, ] doubled)
+        strBaseTable = "[" & strBaseTable.Replace("]", "]]").Replace(".", "].[") & "]"
         If strReportFields <> "" Then
             row = Split(strReportFields, ";")
 
@@ -209,8 +210,8 @@ Partial Class manage_campaign
                 Dim strFDetail() As String = Split(row(intCnt), ",")
                 If strFDetail.Length = 4 Then
                     Dim strFName As String = strFDetail(0)
-                    strField = strFDetail(1)
-                    strFieldAlias = strFDetail(2)
+                    strField = "[" & strFDetail(1).Replace("]", "]]").Replace(".", "].[") & "]"
+                    strFieldAlias = strFDetail(2).Replace("]", "]]")
                     If IsNumeric(strFDetail(3)) Then
                         Dim intFCast As Integer = CInt(strFDetail(3))
                     End If
@@ -272,7 +273,7 @@ Partial Class manage_campaign
                     Else
                         strWhere = strWhere & " AND "
                     End If
-                    strWhere = strWhere & strFilterField & strFilterOperator & "@FilterValue" & lstFilterValues.Count.ToString
+                    strWhere = strWhere & "[" & strFilterField.Replace("]", "]]").Replace(".", "].[") & "]" & strFilterOperator & "@FilterValue" & lstFilterValues.Count.ToString
                     lstFilterValues.Add(strFilterValue)
                 End If
             Next
