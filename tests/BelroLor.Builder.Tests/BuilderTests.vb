@@ -107,6 +107,17 @@ Public Class BuilderTests
         Assert.Matches("<td>admin</td>", ran.Body)
     End Sub
 
+    ' Run, a target list names its columns with the aliases as posted, brackets and all.
+    <Fact>
+    Public Sub Campaign_AliasWithBrackets_Run()
+        Dim s = SignedIn()
+        Dim ran = Submit(s, s.Get("manage_campaign.aspx"), New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "Username,tbl_Users.Username,Login [name],0"},
+            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}, {"hdnSave", "0"}})
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("Login \[name\]</a></th>\s*</tr>\s*<tr[^>]*>\s*<td>admin</td>", ran.Body)
+    End Sub
+
     <Fact>
     Public Sub ReportBuilder_TypeChosenFromItsTemplate_RunsItsFields()
         Dim s = SignedIn()
@@ -223,6 +234,18 @@ Public Class BuilderTests
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_ixvadorReports WHERE ReportID = @p0", intReportID)
         End Try
+    End Sub
+
+    ' Run, a report holds the fields its report types offer, under their aliases as posted; a field no type offers is left out.
+    <Fact>
+    Public Sub ReportBuilder_FieldNoTypeOffers_LeftOut()
+        Dim s = SignedIn()
+        Dim ran = Submit(s, s.Get("modules/ixvadorReportBuilder/ixvadorReportBuilder.aspx"), New Dictionary(Of String, String) From {
+            {"hdnBaseTable", "tbl_Users"}, {"hdnReportFields", "tbl_Users|tbl_Users.Username|Login [name]|null||0;tbl_Users|tbl_Users.UserType|Kind of user|null||0"},
+            {"hdnAppliedFilters", "0,tbl_Users.Username,1,admin"}, {"hdnDateField", "0"}, {"hdnSave", "0"}})
+        Assert.True(ran.Status = 200, ran.Body)
+        Assert.Matches("Login \[name\]</a></th>\s*</tr>\s*<tr[^>]*>\s*<td>admin</td>", ran.Body)
+        Assert.DoesNotContain(">Kind of user</a></th>", ran.Body)
     End Sub
 
     <Fact>
