@@ -285,6 +285,8 @@ Partial Public Class ManageContact
                 guidOrganizationID = New Guid(hdnOrganizationID.Value)
             End If
 
+            CheckPostedRecordAccess()
+
             If CInt(hdnReadonly.Value) <> 1 Then
 
                 'Save Photo Image
@@ -599,6 +601,23 @@ Partial Public Class ManageContact
             End If
         End If
 
+    End Sub
+
+    Private Sub CheckPostedRecordAccess()
+        'Applies the record access rules on postback using the group owners stored for the record
+        If hdnContactID.Value <> "" Then
+            Dim strOwnerIDList As String = CStr(objSecurityProfile.GetCRMRecordSecurityProfiles(2, guidContactID))
+            If strOwnerIDList = "" Or strOwnerIDList = "0" Then
+                strOwnerIDList = CStr(intDefaultSecurityProfileID)
+            End If
+            If Not objSecurityProfile.UserInSecurityGroup(strOwnerIDList) OrElse Not objSecurityProfile.CanViewRecords Then
+                Response.Redirect("crm_denied.aspx?errorid=1002")
+            ElseIf Not objSecurityProfile.CanEditRecords Then
+                hdnReadonly.Value = "1"
+            End If
+        Else
+            CheckSecurityProfile()
+        End If
     End Sub
 
     Sub GetOrganizationName()
