@@ -9,6 +9,9 @@ Public Class ManageItem
     Dim strConnect As String = AppConfiguration.ConnectionStringSettings.ConnectionString
     Public oUserDetails As New UserDetails
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Not (New SecurityCheck() With {.ConnectionString = strConnect}).RunCheck() Then
+            Response.Redirect("../../crm_denied.aspx")
+        End If
         Dim gContactIDGUID As New Guid
         Dim strContactIDGUID As String = String.Empty
         strContactIDGUID = Request.QueryString("ContactIDGUID")
