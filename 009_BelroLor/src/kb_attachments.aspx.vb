@@ -83,6 +83,7 @@ Partial Public Class kb_attachments
                 _intArticleID = 0
             End If
             If ((intPageMode = 0) And (intSeqNum <> 0) And (_intArticleID <> 0)) Then
+                If Not CanManageArticle(_intArticleID) Then Response.Redirect("../../denied.aspx")
                 Call Delete_Attachment(_intArticleID, intSeqNum)
             End If
             Call Show_Attachments(_intArticleID)
@@ -104,6 +105,21 @@ Partial Public Class kb_attachments
         objDS = Nothing
 
         Return True
+    End Function
+
+    'As manage_article.aspx: the signed-in user is an administrator or may manage the knowledge base in the article's queue.
+    Function CanManageArticle(ByVal _intArticleID As Integer) As Boolean
+        Dim oSecurityCheck As New SecurityCheck
+        oSecurityCheck.ConnectionString = strConnect
+        If Not oSecurityCheck.RunCheck() Then Return False
+        If oSecurityCheck.IsAdministrator() Then Return True
+        Dim oKnowledgeBase As New AlreRen.belroLor.Library.KnowledgeBase
+        oKnowledgeBase.ConnectionString = strConnect
+        oKnowledgeBase.ArticleID = _intArticleID
+        If Not oKnowledgeBase.GetKnowledgeBaseArticle() Then Return False
+        Dim oSecurityProfile As New AlreRen.belroLor.Library.SecurityProfile
+        oSecurityProfile.ConnectionString = strConnect
+        Return oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, oKnowledgeBase.QueueID) AndAlso oSecurityProfile.ManageKnowledgeBase
     End Function
 
     Function Delete_Attachment(ByVal _intArticleID As Integer, ByVal intSeqNum As Integer) As Integer
