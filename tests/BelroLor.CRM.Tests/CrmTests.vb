@@ -355,6 +355,46 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub Contact_NotSavedForAViewOnlyProfile_ThoughPostedBackAsEditable()
+        Using u As New CrmUser
+            Dim intProfileID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, CanViewRecords, CanEditRecords) VALUES (@p0, 1, 0); SELECT CAST(SCOPE_IDENTITY() AS int)", "View " & u.Username))
+            Try
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMUserSecurityProfiles SET SecProfileID = @p1 WHERE UserID = @p0", u.UserID, intProfileID)
+                BelroLorFixture.Scalar("UPDATE tbl_VCRMRecordSecurity SET SecProfileID = @p1 WHERE ParentID = @p0", u.ContactID, intProfileID)
+                Dim page = CrmUser.Ok(u.Session.Get("ManageContact.aspx?ContactID=" & u.ContactID.ToString))
+                Assert.Equal("1", CrmUser.Field(page, "hdnReadonly"))
+                u.Post(page, New Dictionary(Of String, String) From {{"hdnReadonly", "0"}, {"txtFirstName", "Changed"}})
+                Assert.Equal("Cora", CStr(BelroLorFixture.Scalar("SELECT FirstName FROM tbl_VCRMContact WHERE ContactID = @p0", u.ContactID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intProfileID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QuoteItem_NotSavedForAUserTurnedAwayByTheSignInCheck()
+        Using u As New CrmUser
+            Dim intQuoteID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMQuotes (Name, ContactID) VALUES (N'Quote', @p0); SELECT CAST(SCOPE_IDENTITY() AS int)", u.ContactID))
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageItemCatalog.aspx?ContactIDGUID=" & u.ContactID.ToString & "&QuoteID=" & intQuoteID.ToString))
+                ' The account is disabled; its sign-in ticket outlives its session (a new session, the ticket alone).
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE UserID = @p0", u.UserID)
+                Dim ss As New BelroLorSession
+                ss.Cookies.Add(u.Session.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
+                Assert.Contains("crm_denied.aspx", ss.Get("QuoteItems.aspx?quoteID=" & intQuoteID.ToString).Location)
+                Dim r = ss.PostBack(page, New Dictionary(Of String, String) From {
+                    {"btnUpdate", "Save"}, {"txtQuantity", "1"}, {"txtCode", "W-2"}, {"txtDescription", "Gadget"},
+                    {"txtUnitCost", "10"}, {"txtPriceModifier", "0"}, {"txtTaxRate", "0"}, {"txtUnitPrice", "10"}})
+                Assert.Contains("crm_denied.aspx", r.Location)
+                Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuoteItems WHERE QuoteID = @p0", intQuoteID)
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMQuotes WHERE QuoteID = @p0", intQuoteID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Venue_SavedOnItsPage()
         Using u As New CrmUser
             Dim strName = "Hall " & u.Username
