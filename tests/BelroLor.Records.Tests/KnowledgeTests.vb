@@ -124,7 +124,7 @@ Partial Public Class RecordsTests
     End Sub
 
     <Fact>
-    Public Sub KnowledgeBaseAttachment_NotDeletedByAUserWhoMayNotManageTheArticle()
+    Public Sub KnowledgeBaseAttachment_NotDeletedNorAddedByAUserWhoMayNotManageTheArticle()
         Dim strUser = "kb" & Guid.NewGuid.ToString("N").Substring(0, 10)
         BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
             "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
@@ -140,6 +140,9 @@ Partial Public Class RecordsTests
             Dim list = s.Get("kb_attachments.aspx?pagemode=0&articleid=" & intArticleID)
             Assert.True(list.Status = 200, list.Body)
             s.PostBack(list, New Dictionary(Of String, String) From {{"hdnSeqNum", "1"}})
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
+            ' Nor is a file attached by him.
+            Upload(s, s.Get("kb_AttachmentMgr.aspx?articleid=" & intArticleID), "txtFilename", "more.txt", Encoding.UTF8.GetBytes("More steps"))
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)
