@@ -42,18 +42,29 @@ Public Class crm_report
     ' *************************************************************************
     ' Web Services
     ' *************************************************************************    
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
     Public Function GetReportByID(ByVal intReportID As Integer) As System.Xml.XmlDocument
         ' *** Instantiate the report details object
         Dim objReportDetails As New ReportDetails
         objReportDetails.ConnectionString = strConnect
+        Dim objSecurityCheck As New SecurityCheck
+        objSecurityCheck.ConnectionString = strConnect
 
         ' *** XML Document
         Dim xmlDoc As New System.Xml.XmlDocument
 
-        ' *** Get the report by ID
+        ' *** Get the report by ID - only for a logged in user who may run it, as on the report list
+        ' *** (report users see user reports (2), admin report users admin and user reports (1, 2))
         objReportDetails.ID = intReportID
-        objReportDetails.GetReportDetails()
+        If objSecurityCheck.RunCheck() = True Then
+            objReportDetails.GetReportDetails()
+            If Not ((objSecurityCheck.UserDetails.CanRunReports = True And objReportDetails.Security = 2) Or _
+                    (objSecurityCheck.UserDetails.CanRunAdminReports = True And (objReportDetails.Security = 1 Or objReportDetails.Security = 2))) Then
+                objReportDetails = New ReportDetails
+                objReportDetails.ID = intReportID
+            End If
+        End If
+        objSecurityCheck = Nothing
 
         ' *** Need to encode certain characters
         objReportDetails.Name = System.Security.SecurityElement.Escape(objReportDetails.Name)
