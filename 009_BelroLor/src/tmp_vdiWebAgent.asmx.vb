@@ -31,8 +31,16 @@ Public Class ChartData
         Return xmlDoc
     End Function
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
     Public Function getQueryData(strQuery As String) As XmlDocument
+        '*--- the query is the caller's own SQL: only a logged in administrator may run it
+        Dim oSecurityCheck As New SecurityCheck
+        oSecurityCheck.ConnectionString = strConnect
+        If oSecurityCheck.RunCheck() = False OrElse oSecurityCheck.IsAdministrator() = False Then
+            Dim xmlDenied As New XmlDocument
+            xmlDenied.LoadXml("<?xml version=""1.0"" encoding=""utf-8"" ?><error>Access denied</error>")
+            Return xmlDenied
+        End If
         Return executeQuery(strQuery, strConnect)
     End Function
 
@@ -74,9 +82,14 @@ Public Class ChartData
         Dim xmlDoc As New XmlDocument
         If InStr(sqlQuery, "UPDATE", CompareMethod.Text) Or _
             InStr(sqlQuery, "DELETE", CompareMethod.Text) Or _
-            InStr(sqlQuery, "ALTER", CompareMethod.Text) _
+            InStr(sqlQuery, "ALTER", CompareMethod.Text) Or _
+            InStr(sqlQuery, "INSERT", CompareMethod.Text) Or _
+            InStr(sqlQuery, "DROP", CompareMethod.Text) Or _
+            InStr(sqlQuery, "TRUNCATE", CompareMethod.Text) Or _
+            InStr(sqlQuery, "EXEC", CompareMethod.Text) Or _
+            InStr(sqlQuery, "MERGE", CompareMethod.Text) _
             Then
-            Dim strError As String = "<error>UPDATE, DELETE, ALTER not allowed in query</error>"
+            Dim strError As String = "<error>UPDATE, DELETE, ALTER, INSERT, DROP, TRUNCATE, EXEC, MERGE not allowed in query</error>"
             strError = "<?xml version=""1.0"" encoding=""utf-8"" ?>" & strError
             xmlDoc.LoadXml(strError)
             Return xmlDoc
