@@ -88,15 +88,25 @@ Public Class versaReportBuilderService
         Return xmlSampleReport
     End Function
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
     Public Function GetLookup(ByVal LookupQuery As String) As XmlDocument
         Dim strSQL As String = String.Empty
         Dim strResults As XmlDocument = New XmlDocument
         Dim ds As DataSet = New DataSet
 
+        ' Only a logged in user who may run reports (as on the report list) runs a report's query
+        Dim oSecurityCheck As New SecurityCheck
+        oSecurityCheck.ConnectionString = strConnect
+        If oSecurityCheck.RunCheck() = False OrElse (oSecurityCheck.UserDetails.CanRunReports = False And oSecurityCheck.UserDetails.CanRunAdminReports = False) Then
+            strResults.LoadXml("<Error><message>Access denied</message></Error>")
+            Return strResults
+        End If
+
         Dim db As SqlDatabase = New SqlDatabase(strConnect)
         Try
             strSQL = Replace(LookupQuery, "|PLUS|", "+")
+            ' a query that changes data is refused, as on the reporting dashboards
+            If QueryCheck(strSQL) = True Then Throw New ArgumentException("Only a query that reads data can be run")
             ds.DataSetName = "LookupData"
             ds = db.ExecuteDataSet(CommandType.Text, strSQL)
             strResults.LoadXml(ds.Tables(0).DataSet.GetXml)
@@ -111,5 +121,21 @@ Public Class versaReportBuilderService
         db = Nothing
 
         Return strResults
+    End Function
+
+    Private Function QueryCheck(ByVal strQuery As String) As Boolean
+        Dim strReserved As String = String.Empty
+        Dim blnFail As Boolean = False
+        strReserved = System.Text.RegularExpressions.Regex.Replace(If(strQuery, ""), "\s", " ")
+        If InStr(strReserved, "DELETE ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "UPDATE ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "INSERT ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "APPEND ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "DROP ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "TRUNCATE ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "EXEC ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "EXECUTE ", CompareMethod.Text) <> 0 Then blnFail = True
+        If InStr(strReserved, "MERGE ", CompareMethod.Text) <> 0 Then blnFail = True
+        Return blnFail
     End Function
 End Class
