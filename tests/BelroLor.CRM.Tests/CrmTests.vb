@@ -681,6 +681,26 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub CrmReport_ReadOnlyByAUserWhoMayRunIt()
+        Using u As New CrmUser
+            Dim strName = "Admin only " & u.Username
+            Dim intID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+                "VALUES (@p0, N'', N'<Report />', 1, 1, 1, @p1, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName, u.UserID))
+            Try
+                Dim strUrl = "crm_report.asmx/GetReportByID?intReportID=" & intID.ToString
+                ' Not given to a user who may run no reports, nor to one who may run only user reports.
+                Assert.DoesNotContain(strName, CrmUser.Ok(u.Session.Get(strUrl)).Body)
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
+                Assert.DoesNotContain(strName, CrmUser.Ok(u.Session.Get(strUrl)).Body)
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunAdminReports = 1 WHERE UserID = @p0", u.UserID)
+                Assert.Contains("<ReportName>" & strName & "</ReportName>", CrmUser.Ok(u.Session.Get(strUrl)).Body)
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ActivityContextMenus_AndMaintenanceAlert()
         Using u As New CrmUser
             BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET ScheduledMaintenance = GETDATE(), ScheduledMaintenanceNotes = N'Replace the filters.' WHERE ContactID = @p0", u.ContactID)
