@@ -19,6 +19,17 @@ Public Class SharedServicesTests
     End Sub
 
     <Fact>
+    Public Sub ChartData_QueryOnlyForAnAdministrator_AndNoInsert()
+        Dim strQuery = "SELECT QueueID, QueueName FROM tbl_Queues WHERE QueueID = 1"
+        Using u As New PagesUser(2)
+            Assert.DoesNotContain("<QueueID>", u.Session.Send("tmp_vdiWebAgent.asmx/getQueryData", New Dictionary(Of String, String) From {{"strQuery", strQuery}}).Body)
+        End Using
+        Using u As New PagesUser
+            Assert.Contains("not allowed", u.Session.Send("tmp_vdiWebAgent.asmx/getQueryData", New Dictionary(Of String, String) From {{"strQuery", "INSERT INTO tbl_NoSuchTable (Name) VALUES ('x')"}}).Body)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ChartData_DashboardFileOfOneQueue_Charted()
         Dim intID = New Random().Next(800000000, 900000000)
         BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, @p0, 1, 2, 'Charted call', GETDATE(), GETDATE())", intID)
