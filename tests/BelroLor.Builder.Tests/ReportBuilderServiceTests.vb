@@ -28,6 +28,12 @@ Public Class ReportBuilderServiceTests
         Dim l = s.Get("versaReportBuilderService.asmx/GetLookup?LookupQuery=" & Uri.EscapeDataString(strQuery.Replace("+", "|PLUS|")))
         Assert.True(l.Status = 200, l.Body)
         Assert.Matches("<Username>admin</Username>\s*<Num>" & intAdminID.ToString & "</Num>", l.Body)
+        ' Not run for a user who may run no reports, nor when it changes data.
+        Using u As New PagesUser
+            Assert.DoesNotContain("<Username>", u.Session.Get("versaReportBuilderService.asmx/GetLookup?LookupQuery=" & Uri.EscapeDataString(strQuery)).Body)
+            s.Get("versaReportBuilderService.asmx/GetLookup?LookupQuery=" & Uri.EscapeDataString("UPDATE tbl_Users SET LastName = N'Changed' WHERE UserID = " & u.UserID.ToString))
+            Assert.Equal("Tester", CStr(BelroLorFixture.Scalar("SELECT LastName FROM tbl_Users WHERE UserID = @p0", u.UserID)))
+        End Using
         ' A report that is not there gives an empty builder document.
         Assert.Contains("<versaReportBuilder />", s.Get("versaReportBuilderService.asmx/GetReportData?ReportID=-1").Body)
 
