@@ -66,6 +66,22 @@ Public Class DashboardsTests
         End Try
     End Sub
 
+    ' A report user who is not an administrator cannot edit the CRM dashboard's definition: a posted one is not run.
+    <Fact>
+    Public Sub CrmDashboard_PostedDefinition_NotRunForANonAdministrator()
+        Dim strTag = "NAD" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Using u As New PagesUser(2)
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
+            Dim c = u.Session.Get("crm_reporting_dashboard.aspx")
+            Assert.True(c.Status = 200, c.Body)
+            Dim fields As New Dictionary(Of String, String) From {{"txtPrint", "0"}, {"txtFreeText", ""}, {"startDate", "2020-01-01"}, {"endDate", "2030-01-01"}, {"rbExport", "rbExport1"},
+                {"txtReport", "<Report><Title>Contacts</Title><Query>SELECT 'Contacts " & strTag & "' AS Kind, 1 AS Num</Query></Report>"}}
+            Dim r = u.Session.PostBack(c, fields)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.DoesNotMatch("Contacts " & strTag & "\s*</td>", r.Body)
+        End Using
+    End Sub
+
     ' The CRM dashboard substitutes the function and venue lists (its 10th and 11th parameters), shows every query of
     ' an aggregate, and says a report is invalid when its parameters query would change data or a query fails.
     <Fact>
