@@ -318,6 +318,24 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub ReportingDashboard_KeywordBeforeALineBreak_NotRun()
+        Dim s = SignedIn()
+        Dim intID = New Random().Next(800000000, 900000000)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, 1, 1, 2, 'Kept', GETDATE(), GETDATE())", intID)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Line break " & intID.ToString,
+            "<Report><Title>Line break</Title><Query>UPDATE" & vbLf & "tbl_Calls SET Subject = 'Changed' WHERE CallID = " & intID.ToString & "</Query></Report>"))
+        Try
+            ' UPDATE followed by a line break is refused as one followed by a space is: the call keeps its subject.
+            s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+            Assert.Equal("Kept", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intID)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ReportDownload_ExcelExport_KeepsAccentedText()
         Dim s = SignedIn()
         Dim req = CType(Net.WebRequest.Create(BelroLorSession.Url("report_download.aspx")), Net.HttpWebRequest)
