@@ -55,15 +55,27 @@ Public Class Report1
 
 #End Region
 
-    <WebMethod()> _
+    <WebMethod(EnableSession:=True)> _
     Public Function GetReportByID(intReportID As Integer) As XmlDocument
         Dim oReportDetails As New AlreRen.belroLor.Library.ReportDetails
         Dim oXMLReturn As New XmlDocument
         Dim strReturnXml As String = String.Empty
+        Dim oSecurityCheck As New SecurityCheck
 
         oReportDetails.ConnectionString = oGlobalSettings.ConnectionString
+        oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
         oReportDetails.ID = intReportID
-        oReportDetails.GetReportDetails()
+        ' only for a logged in user who may run the report, as on the report list: report users see
+        ' user reports (2), admin report users admin and user reports (1, 2)
+        If oSecurityCheck.RunCheck Then
+            oReportDetails.GetReportDetails()
+            If Not ((oSecurityCheck.UserDetails.CanRunReports And oReportDetails.Security = 2) Or _
+                    (oSecurityCheck.UserDetails.CanRunAdminReports And (oReportDetails.Security = 1 Or oReportDetails.Security = 2))) Then
+                oReportDetails = New AlreRen.belroLor.Library.ReportDetails
+                oReportDetails.ID = intReportID
+            End If
+        End If
+        oSecurityCheck = Nothing
         oReportDetails.Name = XMLSafe(oReportDetails.Name)
         oReportDetails.Description = XMLSafe(oReportDetails.Description)
 
