@@ -82,6 +82,26 @@ Public Class DashboardsTests
         End Using
     End Sub
 
+    ' The report service gives an admin report only to a user who may run admin reports, as the report list lists it.
+    <Fact>
+    Public Sub ReportService_AdminReport_OnlyForAdminReportUsers()
+        Dim strName = "Admin only " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, N'<Report />', 1, 1, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", strName))
+        Dim fields As New Dictionary(Of String, String) From {{"intReportID", intReportID.ToString}}
+        Try
+            Using u As New PagesUser(2)
+                BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
+                Dim r = u.Session.Send("Report1.asmx/GetReportByID", fields)
+                Assert.True(r.Status = 200, r.Body)
+                Assert.DoesNotContain(strName, r.Body)
+            End Using
+            Assert.Contains("<ReportName>" & strName & "</ReportName>", SignedIn().Send("Report1.asmx/GetReportByID", fields).Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
+        End Try
+    End Sub
+
     ' The CRM dashboard substitutes the function and venue lists (its 10th and 11th parameters), shows every query of
     ' an aggregate, and says a report is invalid when its parameters query would change data or a query fails.
     <Fact>
