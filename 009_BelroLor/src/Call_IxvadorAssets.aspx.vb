@@ -303,7 +303,7 @@ Public Class Call_IxvadorAssets
             If IsDBNull(drv("AssetID")) = False Then intID = drv("AssetID")
             If IsDBNull(drv("AssetDisplayID")) = False Then
                 strAssetDisplayID = drv("AssetDisplayID")
-                strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
+                strAssetDisplayID = HttpUtility.JavaScriptStringEncode(strAssetDisplayID)
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intID.ToString & "', '" & strAssetDisplayID & "');"
