@@ -231,9 +231,11 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strBody) = False Then
                     strBody = utils1.ConvertToSpecialChars(strBody)
                     strBody = Replace(strBody, Chr(13), "<br />")
+                Else
+                    strBody = ClientUtils.CheckForScript(strBody)
                 End If
             End If
-            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & CType(objInfo("CreatedBy"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & CType(objInfo("LastUpdatedBy"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Subject: </span>" & CType(objInfo("Subject"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Message: </span><br />" & strBody & "<br /><hr />"
+            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & Server.HtmlEncode(CType(objInfo("CreatedBy"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & Server.HtmlEncode(CType(objInfo("LastUpdatedBy"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Subject: </span>" & Server.HtmlEncode(CType(objInfo("Subject"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Message: </span><br />" & strBody & "<br /><hr />"
 
             strList = strList & "</div>"
 
