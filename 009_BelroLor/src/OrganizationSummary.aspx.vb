@@ -160,6 +160,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strBody) Then
                     strBody = oUtils.ConvertToSpecialChars(strBody)
                     strBody = Replace(strBody, Chr(13), "<br />")
+                Else
+                    strBody = ClientUtils.CheckForScript(strBody)
                 End If
             End If
             strHTML += "<div style=""width:100%"" class=""style1"">" &
