@@ -332,6 +332,7 @@ Partial Class viewArchivedCall
                     strDataType = "HTML"
                 End If
             End If
+            If strDataType = "HTML" Then strNotes = ClientUtils.CheckForScript(strNotes)
 
             strTitle = ""
             Select Case CInt(ods.Tables(0).Rows(i).Item("ActionID"))
