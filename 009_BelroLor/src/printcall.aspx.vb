@@ -477,9 +477,11 @@ Partial Public Class printcall
                     strNotes = Replace(strNotes, Chr(13), "<br />")
                 Else
                     strFormat = "HTML"
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             Else
                 strFormat = "HTML"
+                strNotes = ClientUtils.CheckForScript(strNotes)
             End If
 
             strActionType = ""
