@@ -352,6 +352,7 @@ Public Class viewArchivedTask
                     strContentType = "HTML"
                 End If
             End If
+            If strContentType = "HTML" Then strNotes = ClientUtils.CheckForScript(strNotes)
 
             strField = ""
             Select Case CType(oDataSet.Tables(0).Rows(i)("ActionID"), Integer)
