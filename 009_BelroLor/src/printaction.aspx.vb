@@ -634,9 +634,11 @@ Public Class printaction
                     strNotes = Replace(strNotes, Chr(13), "<br />")
                 Else
                     strHTML = "HTML"
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             Else
                 strHTML = "HTML"
+                strNotes = ClientUtils.CheckForScript(strNotes)
             End If
 
             strLogDesc = ""
