@@ -526,9 +526,11 @@ Public Class printproblem
             strNotes = Replace(strNotes, Chr(13), "<br />")
           Else
             strContentFormat = "HTML"
+            strNotes = ClientUtils.CheckForScript(strNotes)
           End If
         Else
           strContentFormat = "HTML"
+          strNotes = ClientUtils.CheckForScript(strNotes)
         End If
 
         strAction = ""
