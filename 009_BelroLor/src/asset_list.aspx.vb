@@ -237,7 +237,7 @@ Public Class asset_list
             End If
             If Not IsDBNull(drvTemp.Item("AssetDisplayID")) Then
                 strAssetDisplayID = CStr(drvTemp.Item("AssetDisplayID"))
-                strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
+                strAssetDisplayID = HttpUtility.JavaScriptStringEncode(strAssetDisplayID)
             End If
             ' Working of the ROW OPTION right-click code.
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intAssetID.ToString & "', '" & strAssetDisplayID & "');"
