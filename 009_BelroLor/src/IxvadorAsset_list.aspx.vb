@@ -271,8 +271,8 @@ Public Class IxvadorAsset_list
             End If
             If Not IsDBNull(drvAsset("AssetDisplayID")) Then
                 strAssetDisplayID = CStr(drvAsset("AssetDisplayID"))
-                'Escape any apostrophes
-                strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
+                'Escape the display ID for the script string (quotes, backslashes)
+                strAssetDisplayID = HttpUtility.JavaScriptStringEncode(strAssetDisplayID)
             End If
 
             'Call the javascript routine
