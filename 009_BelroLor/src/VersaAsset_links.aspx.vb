@@ -211,7 +211,7 @@ Public Class VersaAsset_links
 
             If Not IsDBNull(rowView.Item("AssetDisplayID")) Then
                 strAssetDisplayID = CStr(rowView.Item("AssetDisplayID"))
-                strAssetDisplayID = Replace(strAssetDisplayID, "'", "\'")
+                strAssetDisplayID = HttpUtility.JavaScriptStringEncode(strAssetDisplayID)
             End If
 
             objArgs.Item.Attributes("onclick") = "cmdRecordClick(this, '" & intAssetID.ToString & "', '" & strAssetDisplayID & "');"
