@@ -39,6 +39,10 @@ Public Class CrmTests
             notes = CrmUser.Ok(u.Post(notes, New Dictionary(Of String, String) From {{"hdnDeleteNoteID", strNoteID}}))
             Assert.DoesNotContain("Rang back", notes.Body)
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_VCRMNotes WHERE ParentID = @p0", u.ContactID)))
+            ' The contact's summary shows a note's subject as typed, a tag in it as text.
+            CrmUser.Ok(u.Post(CrmUser.Ok(u.Session.Get("ManageNote.aspx?" & strQuery)), New Dictionary(Of String, String) From {
+                {"hdnSave", "1"}, {"txtSubject", "Call <b>Ann</b>"}, {"txtMessage", "Soon."}}))
+            Assert.Contains("Call &lt;b&gt;Ann&lt;/b&gt;", CrmUser.Ok(u.Session.Get("ContactSummary.aspx?notes=1&ContactID=" & u.ContactID.ToString)).Body)
 
             page = CrmUser.Ok(u.Session.Get("crm_Address_Manage.aspx?" & strQuery))
             Dim strType = Text.RegularExpressions.Regex.Match(page.Body, "<option value=""([1-9][0-9]*)""").Groups(1).Value
