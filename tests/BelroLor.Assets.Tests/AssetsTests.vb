@@ -47,6 +47,9 @@ Public Class AssetsTests
         Assert.Contains("Laptop X2", r.Body)
         Assert.Contains("Desk phone", r.Body)
         Assert.DoesNotContain("Laptop X2", s.Get("asset_list.aspx?alpha=1&filter=1").Body)
+        ' A display ID with a backslash and a quote stays whole inside the row's script string.
+        Dim intID3 = AddAsset("Z\'s " & strTag, "Hub")
+        Assert.Contains("cmdRecordClick(this, '" & intID3 & "', 'Z\\\u0027s " & strTag & "');", Net.WebUtility.HtmlDecode(s.Get("asset_list.aspx?alpha=26&filter=1&orderbyid=-9").Body))
 
         Dim ds As DataSet = SearchAssets("tbl_Assets.AssetDisplayID Like '" & strTag & "%'", 101)
         Assert.Equal(2, ds.Tables(0).Rows.Count)
@@ -159,6 +162,9 @@ Public Class AssetsTests
         Assert.Contains(strTag & "-B", r.Body)
         Assert.Equal(intA, CInt(BelroLorFixture.Scalar("SELECT AssetPID FROM tbl_VersaAssets WHERE AssetID = @p0", intB)))
         Assert.Contains(strTag & "-A", s.Get("VersaAsset_links.aspx?assetid=" & intB).Body)
+        ' A display ID with a backslash and a quote stays whole inside the row's script string.
+        SaveVersaAsset(intA, strTag & "-A\'s", "Switch 48")
+        Assert.Contains("cmdRecordClick(this, '" & intA & "', '" & strTag & "-A\\\u0027s');", Net.WebUtility.HtmlDecode(s.Get("VersaAsset_links.aspx?assetid=" & intB).Body))
         r = s.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB & "&remove=1")
         Assert.DoesNotContain(strTag & "-B", r.Body)
 
