@@ -290,102 +290,102 @@ Partial Class ContactSummary
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span><br />"
             End If
             If Not IsDBNull(objInfo("CreatedBy")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & CType(objInfo("CreatedBy"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & Server.HtmlEncode(CType(objInfo("CreatedBy"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span><br />"
             End If
             If Not IsDBNull(objInfo("LastUpdatedBy")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & CType(objInfo("LastUpdatedBy"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & Server.HtmlEncode(CType(objInfo("LastUpdatedBy"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span><br />"
             End If
             If Not IsDBNull(objInfo("AddressName")) Then
-                strList &= "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Address Name: </span>" & CType(objInfo("AddressName"), String) & "<br />"
+                strList &= "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Address Name: </span>" & Server.HtmlEncode(CType(objInfo("AddressName"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address Name: </span><br />"
             End If
             If Not IsDBNull(objInfo("AddressType")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address Type: </span>" & CType(objInfo("AddressType"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address Type: </span>" & Server.HtmlEncode(CType(objInfo("AddressType"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address Type: </span><br />"
             End If
             If Not IsDBNull(objInfo("Address1")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 1: </span>" & CType(objInfo("Address1"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 1: </span>" & Server.HtmlEncode(CType(objInfo("Address1"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 1: </span><br />"
             End If
             If Not IsDBNull(objInfo("Address2")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 2: </span>" & CType(objInfo("Address2"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 2: </span>" & Server.HtmlEncode(CType(objInfo("Address2"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 2: </span><br />"
             End If
             If Not IsDBNull(objInfo("Address3")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 3: </span>" & CType(objInfo("Address3"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 3: </span>" & Server.HtmlEncode(CType(objInfo("Address3"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Address 3: </span><br />"
             End If
             If Not IsDBNull(objInfo("City")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">City: </span>" & CType(objInfo("City"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">City: </span>" & Server.HtmlEncode(CType(objInfo("City"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">City: </span><br />"
             End If
             If Not IsDBNull(objInfo("StateName")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">State: </span>" & CType(objInfo("StateName"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">State: </span>" & Server.HtmlEncode(CType(objInfo("StateName"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">State: </span><br />"
             End If
             If Not IsDBNull(objInfo("Zip")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Zip: </span>" & CType(objInfo("Zip"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Zip: </span>" & Server.HtmlEncode(CType(objInfo("Zip"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Zip: </span><br />"
             End If
             If Not IsDBNull(objInfo("CountryName")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Country: </span>" & CType(objInfo("CountryName"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Country: </span>" & Server.HtmlEncode(CType(objInfo("CountryName"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Country: </span><br />"
             End If
             If Not IsDBNull(objInfo("Telephone1")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel130") & ": </span>" & CType(objInfo("Telephone1"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel130") & ": </span>" & Server.HtmlEncode(CType(objInfo("Telephone1"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel130") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("Telephone2")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel131") & ": </span>" & CType(objInfo("Telephone2"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel131") & ": </span>" & Server.HtmlEncode(CType(objInfo("Telephone2"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel131") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("Telephone3")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel132") & ": </span>" & CType(objInfo("Telephone3"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel132") & ": </span>" & Server.HtmlEncode(CType(objInfo("Telephone3"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel132") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("Fax1")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel133") & ": </span>" & CType(objInfo("Fax1"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel133") & ": </span>" & Server.HtmlEncode(CType(objInfo("Fax1"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel133") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("Fax2")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel134") & ": </span>" & CType(objInfo("Fax2"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel134") & ": </span>" & Server.HtmlEncode(CType(objInfo("Fax2"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel134") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("EmailAddress1")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel135") & ": </span>" & CType(objInfo("EmailAddress1"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel135") & ": </span>" & Server.HtmlEncode(CType(objInfo("EmailAddress1"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel135") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("EmailAddress2")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel136") & ": </span>" & CType(objInfo("EmailAddress2"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel136") & ": </span>" & Server.HtmlEncode(CType(objInfo("EmailAddress2"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel136") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("WebsiteURL")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel137") & ": </span>" & CType(objInfo("WebsiteURL"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel137") & ": </span>" & Server.HtmlEncode(CType(objInfo("WebsiteURL"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel137") & ": </span><br />"
             End If
             If Not IsDBNull(objInfo("FTPSiteURL")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel138") & ": </span>" & CType(objInfo("FTPSiteURL"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel138") & ": </span>" & Server.HtmlEncode(CType(objInfo("FTPSiteURL"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel138") & ": </span><br />"
             End If
@@ -430,14 +430,14 @@ Partial Class ContactSummary
                     strScheduledMaintenanceNotes = Replace(strScheduledMaintenanceNotes, Chr(13), "<br />")
                 End If
             End If
-            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & CType(objInfo("CreatedBy"), String) & "<br />"
+            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & Server.HtmlEncode(CType(objInfo("CreatedBy"), String)) & "<br />"
             If Not IsDBNull(objInfo("LastUpdatedBy")) Then
-                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & CType(objInfo("LastUpdatedBy"), String) & "<br />"
+                strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & Server.HtmlEncode(CType(objInfo("LastUpdatedBy"), String)) & "<br />"
             Else
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span><br />"
             End If
 
-            strList &= "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel101") & ": </span>" & CType(objInfo("Name1"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Notes: </span><br />" & strNotes & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Job Title: </span>" & CType(objInfo("JobTitle"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel139") & ": </span>" & CType(objInfo("EmployeeID"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel144") & ": </span>" & CType(objInfo("AssistantName"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel145") & ": </span>" & CType(objInfo("AssistantPhone"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel146") & ": </span>" & CType(objInfo("ManagerName"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel147") & ": </span>" & CType(objInfo("ManagerPhone"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel140") & ": </span>" & CType(objInfo("OrganizationLevel1"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel141") & ": </span>" & CType(objInfo("OrganizationLevel2"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel142") & ": </span>" & CType(objInfo("OrganizationLevel3"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel143") & ": </span>" & CType(objInfo("OrganizationLevel4"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Scheduled Maintenance: </span>" & oDateFormat.DisplayFormat(CType(objInfo("ScheduledMaintenance"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Scheduled Maintenance Notes: </span>" & strScheduledMaintenanceNotes & "<br />"
+            strList &= "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel101") & ": </span>" & Server.HtmlEncode(CType(objInfo("Name1"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Notes: </span><br />" & strNotes & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Job Title: </span>" & Server.HtmlEncode(CType(objInfo("JobTitle"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel139") & ": </span>" & Server.HtmlEncode(CType(objInfo("EmployeeID"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel144") & ": </span>" & Server.HtmlEncode(CType(objInfo("AssistantName"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel145") & ": </span>" & Server.HtmlEncode(CType(objInfo("AssistantPhone"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel146") & ": </span>" & Server.HtmlEncode(CType(objInfo("ManagerName"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel147") & ": </span>" & Server.HtmlEncode(CType(objInfo("ManagerPhone"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel140") & ": </span>" & Server.HtmlEncode(CType(objInfo("OrganizationLevel1"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel141") & ": </span>" & Server.HtmlEncode(CType(objInfo("OrganizationLevel2"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel142") & ": </span>" & Server.HtmlEncode(CType(objInfo("OrganizationLevel3"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">" & hshSystemLabels("SysLabel143") & ": </span>" & Server.HtmlEncode(CType(objInfo("OrganizationLevel4"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Scheduled Maintenance: </span>" & oDateFormat.DisplayFormat(CType(objInfo("ScheduledMaintenance"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Scheduled Maintenance Notes: </span>" & strScheduledMaintenanceNotes & "<br />"
             strList &= "<hr />"
             strList = strList & "</div>"
         Loop
@@ -551,7 +551,7 @@ Partial Class ContactSummary
                 End If
             End If
 
-            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & CType(objInfo("CreatedBy"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & CType(objInfo("LastUpdatedBy"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Title: </span>" & CType(objInfo("ContractTitle"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract #: </span>" & If(IsDBNull(objInfo("ContractNum")), "", CType(objInfo("ContractNum"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Amount: </span>" & If(IsDBNull(objInfo("ContractAmount")), "", FormatCurrency(CType(objInfo("ContractAmount"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Reference: </span>" & If(IsDBNull(objInfo("ContractRef")), "", CType(objInfo("ContractRef"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Type: </span>" & If(IsDBNull(objInfo("ContractType")), "", CType(objInfo("ContractType"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Status: </span>" & If(IsDBNull(objInfo("ContractStatus")), "", CType(objInfo("ContractStatus"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Purchase #: </span>" & If(IsDBNull(objInfo("PONumber")), "", CType(objInfo("PONumber"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Invoice #: </span>" & If(IsDBNull(objInfo("InvoiceNumber")), "", CType(objInfo("InvoiceNumber"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Owner: </span>" & CType(objInfo("Owner"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Signed By: </span>" & CType(objInfo("SignedBy"), String) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Start Date: </span>" & If(IsDBNull(objInfo("StartDate")), "", oDateFormat.DisplayFormat(CType(objInfo("StartDate"), DateTime))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">End Date: </span>" & If(IsDBNull(objInfo("EndDate")), "", oDateFormat.DisplayFormat(CType(objInfo("EndDate"), DateTime))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Monthly Cost: </span>" & If(IsDBNull(objInfo("MonthlyCost")), "", FormatCurrency(CType(objInfo("MonthlyCost"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Current Cost: </span>" & If(IsDBNull(objInfo("CurrentCost")), "", FormatCurrency(CType(objInfo("CurrentCost"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Discount: </span>" & If(IsDBNull(objInfo("Discount")), "", FormatNumber(CType(objInfo("Discount"), Double), 2) & "%") & "<br />"
+            strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & Server.HtmlEncode(CType(objInfo("CreatedBy"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Updated By: </span>" & Server.HtmlEncode(CType(objInfo("LastUpdatedBy"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Title: </span>" & Server.HtmlEncode(CType(objInfo("ContractTitle"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract #: </span>" & If(IsDBNull(objInfo("ContractNum")), "", Server.HtmlEncode(CType(objInfo("ContractNum"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Amount: </span>" & If(IsDBNull(objInfo("ContractAmount")), "", FormatCurrency(CType(objInfo("ContractAmount"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Reference: </span>" & If(IsDBNull(objInfo("ContractRef")), "", Server.HtmlEncode(CType(objInfo("ContractRef"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Type: </span>" & If(IsDBNull(objInfo("ContractType")), "", Server.HtmlEncode(CType(objInfo("ContractType"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Contract Status: </span>" & If(IsDBNull(objInfo("ContractStatus")), "", Server.HtmlEncode(CType(objInfo("ContractStatus"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Purchase #: </span>" & If(IsDBNull(objInfo("PONumber")), "", Server.HtmlEncode(CType(objInfo("PONumber"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Invoice #: </span>" & If(IsDBNull(objInfo("InvoiceNumber")), "", Server.HtmlEncode(CType(objInfo("InvoiceNumber"), String))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Owner: </span>" & Server.HtmlEncode(CType(objInfo("Owner"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Signed By: </span>" & Server.HtmlEncode(CType(objInfo("SignedBy"), String)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Start Date: </span>" & If(IsDBNull(objInfo("StartDate")), "", oDateFormat.DisplayFormat(CType(objInfo("StartDate"), DateTime))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">End Date: </span>" & If(IsDBNull(objInfo("EndDate")), "", oDateFormat.DisplayFormat(CType(objInfo("EndDate"), DateTime))) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Monthly Cost: </span>" & If(IsDBNull(objInfo("MonthlyCost")), "", FormatCurrency(CType(objInfo("MonthlyCost"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Current Cost: </span>" & If(IsDBNull(objInfo("CurrentCost")), "", FormatCurrency(CType(objInfo("CurrentCost"), Double), 2)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Discount: </span>" & If(IsDBNull(objInfo("Discount")), "", FormatNumber(CType(objInfo("Discount"), Double), 2) & "%") & "<br />"
             If Not IsDBNull(objInfo("RevDate")) Then
                 strList &= "<span class=""bold1"" style=""width:120;white-space:nowrap"">Review Dated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("RevDate"), DateTime)) & "<br />"
             End If
