@@ -57,6 +57,9 @@ Public Class CrmTests
             CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
                 {"hdnSave", "1"}, {"selAddressType", strType}, {"txtAddressName", "Depot"}, {"txtStreet1", "9 Mill Lane"}, {"txtCity", "Leeds"}}))
             Assert.Equal(3, CInt(BelroLorFixture.Scalar("SELECT AddressNumber FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND Address1 = N'9 Mill Lane'", u.ContactID)))
+            ' The contact's summary lists it, a tag in its name as text.
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET AddressName = N'Depot <b>2</b>' WHERE ParentID = @p0 AND AddressNumber = 3", u.ContactID)
+            Assert.Contains("Depot &lt;b&gt;2&lt;/b&gt;", CrmUser.Ok(u.Session.Get("ContactSummary.aspx?addy=1&ContactID=" & u.ContactID.ToString)).Body)
             Dim list = CrmUser.Ok(u.Session.Get("moreaddresses.aspx?" & strQuery))
             Assert.Contains("9 Mill Lane", list.Body)
             Assert.DoesNotContain("1 Mill Lane", list.Body)
