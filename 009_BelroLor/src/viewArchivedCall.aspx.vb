@@ -132,6 +132,8 @@ Partial Class viewArchivedCall
                     oCallDetails.Solution = Replace(oCallDetails.Solution, Chr(13), "<br>")
                 End If
             End If
+            oCallDetails.Description = ClientUtils.CheckForScript(oCallDetails.Description)
+            oCallDetails.Solution = ClientUtils.CheckForScript(oCallDetails.Solution)
 
             oDateFormat.Region = intRegion
             strDateEntered = oDateFormat.DisplayFormat(oCallDetails.DateEntered, True)
