@@ -145,6 +145,9 @@ Public Class viewArchivedTask
                     oTaskDetails.Resolution = Replace(oTaskDetails.Resolution, Chr(13), "<br>")
                 End If
             End If
+            oTaskDetails.ActionDescription = ClientUtils.CheckForScript(oTaskDetails.ActionDescription)
+            oTaskDetails.Notes = ClientUtils.CheckForScript(oTaskDetails.Notes)
+            oTaskDetails.Resolution = ClientUtils.CheckForScript(oTaskDetails.Resolution)
 
             oDateFormat.Region = intRegion
             strDateEntered = oDateFormat.DisplayFormat(oTaskDetails.DateEntered, True)
