@@ -1132,7 +1132,7 @@ Partial Class reporting_dashboard_generic
       Return True
 
    End Function
-   Public Function QueryCheck(ByVal strQuery As String) As Boolean
+   Public Shared Function QueryCheck(ByVal strQuery As String) As Boolean
       Dim strReserved As String = String.Empty
       Dim blnFail As Boolean = False
       strReserved = System.Text.RegularExpressions.Regex.Replace(If(strQuery, ""), "\s", " ")

@@ -106,7 +106,7 @@ Public Class versaReportBuilderService
         Try
             strSQL = Replace(LookupQuery, "|PLUS|", "+")
             ' a query that changes data is refused, as on the reporting dashboards
-            If QueryCheck(strSQL) = True Then Throw New ArgumentException("Only a query that reads data can be run")
+            If reporting_dashboard_generic.QueryCheck(strSQL) = True Then Throw New ArgumentException("Only a query that reads data can be run")
             ds.DataSetName = "LookupData"
             ds = db.ExecuteDataSet(CommandType.Text, strSQL)
             strResults.LoadXml(ds.Tables(0).DataSet.GetXml)
@@ -121,21 +121,5 @@ Public Class versaReportBuilderService
         db = Nothing
 
         Return strResults
-    End Function
-
-    Private Function QueryCheck(ByVal strQuery As String) As Boolean
-        Dim strReserved As String = String.Empty
-        Dim blnFail As Boolean = False
-        strReserved = System.Text.RegularExpressions.Regex.Replace(If(strQuery, ""), "\s", " ")
-        If InStr(strReserved, "DELETE ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "UPDATE ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "INSERT ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "APPEND ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "DROP ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "TRUNCATE ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "EXEC ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "EXECUTE ", CompareMethod.Text) <> 0 Then blnFail = True
-        If InStr(strReserved, "MERGE ", CompareMethod.Text) <> 0 Then blnFail = True
-        Return blnFail
     End Function
 End Class
