@@ -41,7 +41,7 @@ Partial Public Class kb_AttachmentMgr
                 intArticleID = CInt(Request.QueryString("articleid"))
         Else
             If (IsNumeric(hdnArticleID.value)) Then intArticleID = CInt(hdnArticleID.value)
-            If Not CanManageArticle(intArticleID) Then Response.Redirect("../../denied.aspx")
+            If Not kb_attachments.CanManageArticle(strConnect, intArticleID) Then Response.Redirect("../../denied.aspx")
             Dim strFileName As String
             Dim intFileSize As Integer
             Dim bytFileData() As Byte
@@ -107,19 +107,4 @@ Partial Public Class kb_AttachmentMgr
         hdnArticleID.Value = CStr(intArticleID)
         Page.DataBind()
     End Sub
-
-    'As manage_article.aspx: the signed-in user is an administrator or may manage the knowledge base in the article's queue.
-    Function CanManageArticle(ByVal intArticleID As Integer) As Boolean
-        Dim oSecurityCheck As New SecurityCheck
-        oSecurityCheck.ConnectionString = strConnect
-        If Not oSecurityCheck.RunCheck() Then Return False
-        If oSecurityCheck.IsAdministrator() Then Return True
-        Dim oKnowledgeBase As New AlreRen.belroLor.Library.KnowledgeBase
-        oKnowledgeBase.ConnectionString = strConnect
-        oKnowledgeBase.ArticleID = intArticleID
-        If Not oKnowledgeBase.GetKnowledgeBaseArticle() Then Return False
-        Dim oSecurityProfile As New AlreRen.belroLor.Library.SecurityProfile
-        oSecurityProfile.ConnectionString = strConnect
-        Return oSecurityProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, oKnowledgeBase.QueueID) AndAlso oSecurityProfile.ManageKnowledgeBase
-    End Function
 End Class

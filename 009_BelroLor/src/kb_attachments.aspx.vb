@@ -83,7 +83,7 @@ Partial Public Class kb_attachments
                 _intArticleID = 0
             End If
             If ((intPageMode = 0) And (intSeqNum <> 0) And (_intArticleID <> 0)) Then
-                If Not CanManageArticle(_intArticleID) Then Response.Redirect("../../denied.aspx")
+                If Not CanManageArticle(strConnect, _intArticleID) Then Response.Redirect("../../denied.aspx")
                 Call Delete_Attachment(_intArticleID, intSeqNum)
             End If
             Call Show_Attachments(_intArticleID)
@@ -108,7 +108,7 @@ Partial Public Class kb_attachments
     End Function
 
     'As manage_article.aspx: the signed-in user is an administrator or may manage the knowledge base in the article's queue.
-    Function CanManageArticle(ByVal _intArticleID As Integer) As Boolean
+    Shared Function CanManageArticle(ByVal strConnect As String, ByVal _intArticleID As Integer) As Boolean
         Dim oSecurityCheck As New SecurityCheck
         oSecurityCheck.ConnectionString = strConnect
         If Not oSecurityCheck.RunCheck() Then Return False
