@@ -634,12 +634,11 @@ Public Class printaction
                     strNotes = Replace(strNotes, Chr(13), "<br />")
                 Else
                     strHTML = "HTML"
-                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             Else
                 strHTML = "HTML"
-                strNotes = ClientUtils.CheckForScript(strNotes)
             End If
+            If strHTML = "HTML" Then strNotes = ClientUtils.CheckForScript(strNotes)
 
             strLogDesc = ""
             Select Case CInt(ds.Tables(0).Rows(i).Item("ActionID"))

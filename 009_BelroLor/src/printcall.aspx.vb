@@ -477,12 +477,11 @@ Partial Public Class printcall
                     strNotes = Replace(strNotes, Chr(13), "<br />")
                 Else
                     strFormat = "HTML"
-                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             Else
                 strFormat = "HTML"
-                strNotes = ClientUtils.CheckForScript(strNotes)
             End If
+            If strFormat = "HTML" Then strNotes = ClientUtils.CheckForScript(strNotes)
 
             strActionType = ""
 

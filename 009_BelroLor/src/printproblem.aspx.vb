@@ -526,12 +526,11 @@ Public Class printproblem
             strNotes = Replace(strNotes, Chr(13), "<br />")
           Else
             strContentFormat = "HTML"
-            strNotes = ClientUtils.CheckForScript(strNotes)
           End If
         Else
           strContentFormat = "HTML"
-          strNotes = ClientUtils.CheckForScript(strNotes)
         End If
+        If strContentFormat = "HTML" Then strNotes = ClientUtils.CheckForScript(strNotes)
 
         strAction = ""
         Select Case CInt(oDataSet.Tables(0).Rows(y).Item("ActionID"))
