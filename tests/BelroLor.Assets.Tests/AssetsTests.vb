@@ -214,25 +214,16 @@ Public Class AssetsTests
     ' denied.aspx; a user without asset rights sees an asset's links but links no asset to it.
     <Fact>
     Public Sub AssetPages_RefuseASwitchedOffAccount_LinksNeedAssetRights()
-        Dim strUser = "as" & Guid.NewGuid.ToString("N").Substring(0, 10)
-        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
-            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
-            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
-            "VALUES (@p0, @p1, N'', N'Asset', N'Viewer', @p2, 2, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
-            strUser, "pw-" & strUser, strUser & "@localhost")
-        Dim intUserID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", strUser))
         Dim strTag = "VL" & DateTime.Now.Ticks.ToString.Substring(10)
         Dim intA = SaveVersaAsset(0, strTag & "-A", "Switch 8"), intB = SaveVersaAsset(0, strTag & "-B", "Router 2")
-        Try
-            Dim u As New BelroLorSession
-            Assert.Equal(302, u.SignIn(strUser, "pw-" & strUser).Status)
-            Dim r = u.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB)
+        Using u As New PagesUser(2)
+            Dim r = u.Session.Get("VersaAsset_links.aspx?assetid=" & intA & "&assetlinkid=" & intB)
             Assert.True(r.Status = 200, r.Page & ": " & r.Body)
             Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT ISNULL(AssetPID, 0) FROM tbl_VersaAssets WHERE AssetID = @p0", intB)))
 
-            BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE UserID = @p0", intUserID)
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE UserID = @p0", u.UserID)
             Dim stale As New BelroLorSession
-            stale.Cookies.Add(u.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
+            stale.Cookies.Add(u.Session.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
             For Each strPage In {"VersaAsset_AuditLogs.aspx?assetid=" & intA, "VersaAsset_links.aspx?assetid=" & intA,
                                  "Inventory_Software.aspx?clientid=" & intA, "Product_Components.aspx?clientid=" & intA & "&productid=" & intB,
                                  "VersaAsset_Agent_PC_Software_Inventory.aspx?assetid=" & intA, "Ixvador_Asset_Agent_PCs_Software_Licenses.aspx?assetid=" & intA,
@@ -240,10 +231,7 @@ Public Class AssetsTests
                 r = stale.Get(strPage)
                 Assert.True(r.Status = 302 AndAlso r.Location.Contains("denied.aspx"), strPage & ": " & r.Status & " " & r.Location)
             Next
-        Finally
-            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intUserID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", intUserID)
-        End Try
+        End Using
     End Sub
 
     ' The three import pages open; a column map is saved and loaded through each mapping service and listed by

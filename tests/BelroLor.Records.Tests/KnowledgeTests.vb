@@ -125,30 +125,22 @@ Partial Public Class RecordsTests
 
     <Fact>
     Public Sub KnowledgeBaseAttachment_NotDeletedNorAddedByAUserWhoMayNotManageTheArticle()
-        Dim strUser = "kb" & Guid.NewGuid.ToString("N").Substring(0, 10)
-        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
-            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
-            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
-            "VALUES (@p0, @p1, N'', N'Kb', N'Reader', @p2, 2, 1, 0, 0, 1, 0, 0, 0, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
-            strUser, "pw-" & strUser, strUser & "@localhost")
-        Dim intUserID = CInt(BelroLorFixture.Scalar("SELECT UserID FROM tbl_Users WHERE Username = @p0", strUser))
         Dim intArticleID = SaveArticle(Unique("Scanner jams"))
-        Try
-            BelroLorFixture.Scalar("INSERT INTO tbl_kbarticlesattach (ArticleID, SeqNum, DateEntered, FileName, FileSize, SiteID) VALUES (@p0, 1, GETDATE(), N'steps.txt', 0, 1)", intArticleID)
-            Dim s As New BelroLorSession
-            Assert.Equal(302, s.SignIn(strUser, "pw-" & strUser).Status)
-            Dim list = s.Get("kb_attachments.aspx?pagemode=0&articleid=" & intArticleID)
-            Assert.True(list.Status = 200, list.Body)
-            s.PostBack(list, New Dictionary(Of String, String) From {{"hdnSeqNum", "1"}})
-            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
-            ' Nor is a file attached by him.
-            Upload(s, s.Get("kb_AttachmentMgr.aspx?articleid=" & intArticleID), "txtFilename", "more.txt", Encoding.UTF8.GetBytes("More steps"))
-            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
-        Finally
-            BelroLorFixture.Scalar("DELETE FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intUserID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", intUserID)
-        End Try
+        Using u As New PagesUser(2)
+            Try
+                BelroLorFixture.Scalar("INSERT INTO tbl_kbarticlesattach (ArticleID, SeqNum, DateEntered, FileName, FileSize, SiteID) VALUES (@p0, 1, GETDATE(), N'steps.txt', 0, 1)", intArticleID)
+                Dim s = u.Session
+                Dim list = s.Get("kb_attachments.aspx?pagemode=0&articleid=" & intArticleID)
+                Assert.True(list.Status = 200, list.Body)
+                s.PostBack(list, New Dictionary(Of String, String) From {{"hdnSeqNum", "1"}})
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
+                ' Nor is a file attached by him.
+                Upload(s, s.Get("kb_AttachmentMgr.aspx?articleid=" & intArticleID), "txtFilename", "more.txt", Encoding.UTF8.GetBytes("More steps"))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_kbarticlesattach WHERE ArticleID = @p0", intArticleID)
+            End Try
+        End Using
     End Sub
 
     <Fact>

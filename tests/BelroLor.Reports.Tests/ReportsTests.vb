@@ -357,23 +357,13 @@ Public Class ReportsTests
     ' withdrawn, coming back with the logon cookie alone (no session), is sent to denied.aspx.
     <Fact>
     Public Sub ReportDownload_LogonWithdrawn_Denied()
-        Dim strUser = "rd" & Guid.NewGuid.ToString("N").Substring(0, 10)
-        BelroLorFixture.Scalar("INSERT INTO tbl_Users (Username, Password, UserCode, FirstName, LastName, Email, UserType, LogonStatus, Archived, LoggedIn, " &
-            "CanBeAssignedJobs, CanManageAssets, CanManageLibrary, CanRunReports, CanRunAdminReports, MustChangePassword, PasswordNeverExpires, " &
-            "CannotChangePassword, DefaultQueueID, UserTimezone, UserRegion, PasswordLastUpdated) " &
-            "VALUES (@p0, @p1, N'', N'Report', N'Reader', @p2, 2, 1, 0, 0, 1, 0, 0, 1, 0, 0, 1, 0, 1, N'UTC', N'en-US', GETDATE())",
-            strUser, "pw-" & strUser, strUser & "@localhost")
-        Try
-            Dim a As New BelroLorSession
-            Assert.Equal(302, a.SignIn(strUser, "pw-" & strUser).Status)
-            BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE Username = @p0", strUser)
+        Using u As New PagesUser(2)
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET LogonStatus = 0 WHERE UserID = @p0", u.UserID)
             Dim b As New BelroLorSession
-            b.Cookies.Add(a.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
+            b.Cookies.Add(u.Session.Cookies.GetCookies(New Uri(BelroLorSession.Url("")))(".BELROLORAUTH"))
             Dim r = b.Send("report_download.aspx", New Dictionary(Of String, String) From {{"Extension", "xls"}, {"FileName", "Sales"}, {"HtmlContent", "<table><tr><td>Sales</td></tr></table>"}})
             Assert.EndsWith("denied.aspx", If(r.Location, ""))
-        Finally
-            BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE Username = @p0", strUser)
-        End Try
+        End Using
     End Sub
 
     <Fact>
