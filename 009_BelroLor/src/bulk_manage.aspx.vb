@@ -468,12 +468,12 @@ Partial Public Class bulk_manage
 
                 Select Case intRecordTypeID
                     Case recordtypes.call
-                        ' The title lists the raw comma-separated IDs.
-                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel21") & " [# " & hdnBulkIDs.Value & "]"
+                        ' The title lists the posted comma-separated IDs, encoded.
+                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel21") & " [# " & HttpUtility.HtmlEncode(hdnBulkIDs.Value) & "]"
                     Case recordtypes.problem
-                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel36") & " [# " & hdnBulkIDs.Value & "]"
+                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel36") & " [# " & HttpUtility.HtmlEncode(hdnBulkIDs.Value) & "]"
                     Case recordtypes.changerequest
-                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel44") & " [# " & hdnBulkIDs.Value & "]"
+                        LiteralTitle.Text = "Bulk Manage " & oGlobalSettings.SysLabels("SysLabel44") & " [# " & HttpUtility.HtmlEncode(hdnBulkIDs.Value) & "]"
                 End Select
             Else
                 ' A queue mismatch shows a message instead of redirecting. The Exit For statements
