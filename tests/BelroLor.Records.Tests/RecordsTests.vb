@@ -122,6 +122,18 @@ Partial Public Class RecordsTests
         Next
     End Sub
 
+    ' A posted ID list with text besides the numbers is shown in the title as text.
+    <Fact>
+    Public Sub BulkManage_IdListWithMarkup_TitleEncoded()
+        Dim s = SignedIn()
+        Dim intCallID = LogCall(s, Unique("Bulk edit"), _intAdminID)
+        Dim r = s.Send("bulk_manage.aspx?dmode=1", New Dictionary(Of String, String) From {
+            {"bulkids", intCallID.ToString & ",<b>"}, {"recordtypeid", "1"}})
+        Assert.True(r.Status = 200, r.Body)
+        Assert.Contains("[# " & intCallID.ToString & ",&lt;b&gt;]", r.Body)
+        Assert.DoesNotContain(",<b>]", r.Body)
+    End Sub
+
     <Fact>
     Public Sub LinkToChild_CallBecomesChild_LinkBrokenOnDependencies()
         Dim s = SignedIn()
