@@ -528,7 +528,7 @@ Partial Class custom_problems
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
             If intPID = 0 And InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Dead
-                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & strPerformedOn & "' " & _
+                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' " & _
                 "WHERE ProblemID = " & intBulkDead.ToString
                 oDB.ExecuteNonQuery(CommandType.Text, strUpdate)
                 'Audit Entry
