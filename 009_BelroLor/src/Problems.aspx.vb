@@ -853,7 +853,7 @@ Public Class Problems
                 Loop
                 strSubjectVisible = Mid(strSubjectVisible, 1, intNumMaxChars) + vbNewLine + vbNewLine + "more..."
             End If
-            lblRow.Text = strSubject
+            lblRow.Text = Server.HtmlEncode(strSubject)
 
             lblRow = CType(objArgs.Item.FindControl("dateEntered"), Label)
 
@@ -995,11 +995,11 @@ Public Class Problems
             strRequestors = String.Empty
             strResponders = String.Empty
 
-            If Not IsDBNull(drv("CFN")) Then strRequestors += CType(drv("CFN"), String)
-            If Not IsDBNull(drv("CLN")) Then strRequestors = strRequestors + "&nbsp;" + CType(drv("CLN"), String)
+            If Not IsDBNull(drv("CFN")) Then strRequestors += Server.HtmlEncode(CType(drv("CFN"), String))
+            If Not IsDBNull(drv("CLN")) Then strRequestors = strRequestors + "&nbsp;" + Server.HtmlEncode(CType(drv("CLN"), String))
 
-            If Not IsDBNull(drv("RFN")) Then strResponders += CType(drv("RFN"), String)
-            If Not IsDBNull(drv("RLN")) Then strResponders = strResponders + "&nbsp;" + CType(drv("RLN"), String)
+            If Not IsDBNull(drv("RFN")) Then strResponders += Server.HtmlEncode(CType(drv("RFN"), String))
+            If Not IsDBNull(drv("RLN")) Then strResponders = strResponders + "&nbsp;" + Server.HtmlEncode(CType(drv("RLN"), String))
 
             If Not IsDBNull(drv("CUsername")) Then
                 If InStr(CType(drv("CUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
