@@ -499,7 +499,7 @@ Public Class Problems
 
                         oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(intSiteID), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
-                        hdnBulkDead.Value = hdnBulkDead.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
+                        hdnBulkDead.Value = hdnBulkDead.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + Server.HtmlEncode(strSubject) + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else
                         If InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
                         If InStr(";" + strLinkTable, ";" + intProblemPID.ToString + ";", CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
@@ -636,7 +636,7 @@ Public Class Problems
 
                         oProblemActionDetails.Update_AuditLog(intProblemID, 0, CInt(intSiteID), intEventType, oSecurityCheck.UserID, strActivity, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
-                        hdnBulkClose.Value = hdnBulkClose.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + strSubject + "<br />Logged Date: " + strDateEntered + "<br /><br />"
+                        hdnBulkClose.Value = hdnBulkClose.Value + CStr(oGlobalSettings.SysLabels("SysLabel34")) + ": " + intProblemID.ToString + "<br />Status: " + strProblemStatusTitle + "<br />Subject: " + Server.HtmlEncode(strSubject) + "<br />Logged Date: " + strDateEntered + "<br /><br />"
                     Else
                         If InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 And intProblemID > 0 Then strLinkTable = strLinkTable + intProblemID.ToString + ";"
                         If InStr(";" + strLinkTable, ";" + intProblemPID.ToString + ";", CompareMethod.Text) = 0 And intProblemPID > 0 Then strLinkTable = strLinkTable + intProblemPID.ToString + ";"
