@@ -188,7 +188,7 @@ Public Class Problems
         'Mark As Read
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intMarkAsRead = CType(txtMarkAsRead.Value, Integer)
-            If intMarkAsRead <> 0 Then MarkEmailsAsRead(intMarkAsRead)
+            If intMarkAsRead <> 0 AndAlso oSecurityCheck.CheckProblem(intMarkAsRead, intUserID) <> 0 Then MarkEmailsAsRead(intMarkAsRead)
         End If
 
         ' Mark Bulk Dead
@@ -466,7 +466,7 @@ Public Class Problems
                 intSysReplication = CInt(2 ^ intSiteID)
                 hdnBulkDead.Value = ""
 
-                strSQL = "SELECT tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered " & _
+                strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered " & _
                     "FROM tbl_Problems with (NOLOCK)  WHERE tbl_Problems.ProblemStatusID = " + intProblemStatusID.ToString + " And CONVERT(nvarchar(10), tbl_Problems.DateEntered, 111) = @DateEntered  AND tbl_Problems.Subject LIKE '%' + @Subject + '%' AND CONVERT(nvarchar(MAX), FirstName + ' ' + LastName) LIKE @PRequestorName AND Email LIKE @PRequestorEmail ORDER BY ProblemPID DESC"
 
                 Dim oSearchCommand As DbCommand = oDatabase.GetSqlStringCommand(strSQL)
@@ -479,6 +479,7 @@ Public Class Problems
 
                 Do While dr.Read
                     intProblemID = CInt(dr("ProblemID"))
+                    If oSecurityCheck.IsQueueMember(CInt(dr("QueueID"))) = False Then Continue Do
 
                     If Not IsDBNull(dr("ProblemPID")) Then
                         intProblemPID = CInt(dr("ProblemPID"))
@@ -586,6 +587,7 @@ Public Class Problems
                 Do While dr.Read
                     intQueueID = CInt(dr("QueueID"))
                     intProblemID = CInt(dr("ProblemID"))
+                    If oSecurityCheck.IsQueueMember(intQueueID) = False Then Continue Do
 
                     If Not IsDBNull(dr("ProblemPID")) Then
                         intProblemPID = CInt(dr("ProblemPID"))
