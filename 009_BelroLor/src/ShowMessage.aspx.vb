@@ -181,7 +181,7 @@ Public Class ShowMessage
 
                                     Dim strBody As New String(objHTMLView.Body)
 
-                                    Me.MessageBody.Controls.Add(New LiteralControl(strBody))
+                                    Me.MessageBody.Controls.Add(New LiteralControl(ClientUtils.CheckForScript(strBody)))
 
                                 ElseIf objParser.BodyParts.GetBodyPart(BodyPartFormat.Plain) IsNot Nothing Then
                                     Me.MessageBody.Controls.Add(New LiteralControl(Server.HtmlEncode(objParser.BodyParts.GetBodyPart(BodyPartFormat.Plain).BodyText).Replace(vbCrLf, "<br />")))
