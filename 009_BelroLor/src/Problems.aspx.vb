@@ -598,7 +598,7 @@ Public Class Problems
                     strDateEntered = odtf.DisplayFormat(CDate(dr("DateEntered")), True)
 
                     If intProblemPID = 0 And InStr(";" + strLinkTable, ";" + intProblemID.ToString + ";", CompareMethod.Text) = 0 Then
-                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 6, Closed = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE ProblemID = " + intProblemID.ToString
+                        strReplicateSQL = "UPDATE tbl_Problems Set SysReplication = " + intSysReplication.ToString + ", ProblemStatusID = 3, Closed = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', PerformedOn = '" + Format(Now(), "yyyy/MM/dd HH:mm:ss") + "', ResUserID = " + CStr(oSecurityCheck.UserID) + "WHERE ProblemID = " + intProblemID.ToString
                         oDatabase.ExecuteNonQuery(CommandType.Text, strReplicateSQL)
 
                         'Retrieve Close Template
