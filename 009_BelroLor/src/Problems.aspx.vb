@@ -464,6 +464,7 @@ Public Class Problems
                 Dim strLinkTable As String = String.Empty
 
                 intSysReplication = CInt(2 ^ intSiteID)
+                strPerformedOn = Format(Now(), "yyyy/MM/dd HH:mm:ss")
                 hdnBulkDead.Value = ""
 
                 strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered " & _
