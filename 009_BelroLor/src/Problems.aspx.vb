@@ -258,6 +258,10 @@ Public Class Problems
 
         'Setup Paging Variables
         intMaxPages = Math.Ceiling(intTotalRecords / intPageSize)
+        If intPageNum > intMaxPages Then
+            intPageNum = intMaxPages
+            If intPageNum > 0 Then Show_Problems_By_Page(intCustomMode, strReqContactEmail, intQueueID, intGroupID, intReqUserID, intKey1ID, intKey2ID, intKey3ID, intProblemStatusID, intOrderByID, intPageNum, intPageSize, intTotalRecords)
+        End If
 
         If intMaxPages = 0 Then
             intPageNum = 0
