@@ -1009,13 +1009,13 @@ Public Class Problems
             If Not IsDBNull(drv("RLN")) Then strResponders = strResponders + "&nbsp;" + Server.HtmlEncode(CType(drv("RLN"), String))
 
             If Not IsDBNull(drv("CUsername")) Then
-                If InStr(CType(drv("CUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                If strVIPTag.Trim <> "" AndAlso InStr(CType(drv("CUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                     strRequestors = "<FONT COLOR=""" + strVIPColor + """><b>" + strRequestors + "</b></FONT>"
                 End If
             End If
 
             If Not IsDBNull(drv("RUsername")) Then
-                If InStr(CType(drv("RUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                If strVIPTag.Trim <> "" AndAlso InStr(CType(drv("RUsername"), String).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                     strResponders = "<FONT COLOR=""" + strVIPColor + """><b>" + strResponders + "</b></FONT>"
                 End If
             End If
