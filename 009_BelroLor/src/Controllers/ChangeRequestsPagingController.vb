@@ -1416,15 +1416,15 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
                     End If
                 Else
                     If strUpdateGUID <> "" And strUpdateGUID <> "''" Then
-                        strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ChangeRequestAuditAttach WHERE UpdateGUID = @UpdateGUID"
+                        strSQL = "SELECT COUNT(ActionCount) As TotalRecs FROM tbl_ChangeRequestAuditAttach WHERE UpdateGUID = @UpdateGUID AND ChangeRequestID = @ChangeRequestID"
                         If intSQLVersion > -1 And intSQLVersion < 2012 Then
                             strDataSQL = "WITH AUDIT_CTE As (SELECT tbl_ChangeRequestAuditAttach.SiteID, tbl_ChangeRequestAuditAttach.ChangeRequestID As RecordID, 8 AS RecordTypeID, tbl_ChangeRequestAuditAttach.ActionCount, tbl_ChangeRequestAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ChangeRequestAuditAttach.FileName, tbl_ChangeRequestAuditAttach.FileSize, tbl_ChangeRequestAuditAttach.FileObject, tbl_ChangeRequestAudit.ActionDate," +
                                 " [ROWNUMBER] FROM tbl_ChangeRequestAuditAttach LEFT OUTER JOIN tbl_ChangeRequestAudit ON tbl_ChangeRequestAudit.ActionCount = tbl_ChangeRequestAuditAttach.ActionCount LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 3) Or tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 4))" +
-                                " WHERE tbl_ChangeRequestAuditAttach.UpdateGUID = @UpdateGUID)"
+                                " WHERE tbl_ChangeRequestAuditAttach.UpdateGUID = @UpdateGUID AND tbl_ChangeRequestAuditAttach.ChangeRequestID = @ChangeRequestID)"
                         Else
                             strDataSQL = "SELECT tbl_ChangeRequestAuditAttach.SiteID, tbl_ChangeRequestAuditAttach.ChangeRequestID As RecordID, 8 AS RecordTypeID, tbl_ChangeRequestAuditAttach.ActionCount, tbl_ChangeRequestAuditAttach.SeqNum, tbl_FileTypes.FileExtension, tbl_FileTypes.IconFile, tbl_ChangeRequestAuditAttach.FileName, tbl_ChangeRequestAuditAttach.FileSize, tbl_ChangeRequestAuditAttach.FileObject, (SELECT ActionDate FROM tbl_ChangeRequestAudit WHERE ActionCount = tbl_ChangeRequestAuditAttach.ActionCount) AS ActionDate" +
                                 " FROM tbl_ChangeRequestAuditAttach LEFT OUTER JOIN tbl_FileTypes On (tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 3) Or tbl_FileTypes.FileExtension = RIGHT(tbl_ChangeRequestAuditAttach.Filename, 4))" +
-                                " WHERE tbl_ChangeRequestAuditAttach.UpdateGUID = @UpdateGUID"
+                                " WHERE tbl_ChangeRequestAuditAttach.UpdateGUID = @UpdateGUID AND tbl_ChangeRequestAuditAttach.ChangeRequestID = @ChangeRequestID"
                         End If
                     End If
 
