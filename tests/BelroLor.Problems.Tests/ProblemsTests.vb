@@ -123,6 +123,41 @@ Public Class ProblemsTests
         Assert.Contains("<CompanyIDGUID>" & oTemplate.CompanyIDGUID & "</CompanyIDGUID>", template.Body)
     End Sub
 
+    ' The attachments grid of a record's history (api/<controller>/GetAttachmentsByPage, with the token the attachment
+    ' manager gives its script) lists the files of the update asked for, or of the update being written (its GUID),
+    ' from the record asked for only. On the second record: a file sent with its update, and one waiting under a GUID.
+    Private Shared Sub AssertAttachmentGrid(strController As String, strTable As String, strIDColumn As String, intRecordTypeID As Integer,
+                                            intFirst As Integer, intSecond As Integer, intSecondCount As Integer)
+        Dim s = SignedIn()
+        Dim strGuid = Guid.NewGuid.ToString
+        Dim oSystemTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
+        Dim strInsert = "INSERT INTO " & strTable & " (" & strIDColumn & ", ActionCount, SeqNum, FileName, FileSize, FileObject, UpdateGUID, SiteID, SysReplication) VALUES (@p0, @p1, 1, @p2, 3, 0x010203, @p3, 0, 0)"
+        BelroLorFixture.Scalar(strInsert, intSecond, intSecondCount, "fan-log.txt", "")
+        BelroLorFixture.Scalar(strInsert, intSecond, oSystemTools.Get_TempAttachmentCount(), "fan-photo.txt", strGuid)
+        Dim mgr = Open(s, "attachmentmgr.aspx?recordtypeid=" & intRecordTypeID & "&recordid=" & intSecond & "&attactioncount=0&updateguid=" & strGuid)
+        Dim strToken = Regex.Match(mgr.Body, "var AuthToken = ""([^""]*)""").Groups(1).Value
+        Assert.NotEqual("", strToken)
+        Dim grid = Function(intRecordID As Integer, intActionCount As Integer, strUpdateGUID As String) Ok(s.Send("api/" & strController & "/GetAttachmentsByPage/" & Uri.EscapeDataString(strToken),
+            New Dictionary(Of String, String) From {{"PageNum", "1"}, {"OrderByID", "1"}, {"PageMode", "0"}, {"RecordID", intRecordID.ToString},
+                {"ActionCount", intActionCount.ToString}, {"UpdateGUID", strUpdateGUID}})).Body
+        ' The second record's grid lists its update's file and the waiting one.
+        Assert.Contains("fan-log.txt", grid(intSecond, intSecondCount, ""))
+        Assert.Contains("fan-photo.txt", grid(intSecond, 0, strGuid))
+        ' The first record's grid, given the second's update or GUID, lists none of them.
+        For Each strBody In {grid(intFirst, intSecondCount, ""), grid(intFirst, 0, strGuid)}
+            Assert.DoesNotContain("fan-", strBody)
+            Assert.Contains("""TotalRecords"":0", strBody)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ProblemAttachments_GridListsTheFilesOfTheProblemAskedFor()
+        Dim intFirstCount, intSecondCount As Integer
+        Dim intFirst = LogProblem("Disk full " & Guid.NewGuid.ToString("N").Substring(0, 8), intFirstCount)
+        Dim intSecond = LogProblem("Fan noise " & Guid.NewGuid.ToString("N").Substring(0, 8), intSecondCount)
+        AssertAttachmentGrid("ProblemsPaging", "tbl_ProblemAuditAttach", "ProblemID", 4, intFirst, intSecond, intSecondCount)
+    End Sub
+
     ' A change request as manage_changerequest_rich.aspx saves it past its gate, with an update's audit entry (comments).
     Private Shared Function LogChangeRequest(strSubject As String, intPriorityID As Integer, ByRef intActionCount As Integer) As Integer
         Dim oSystemTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
@@ -140,6 +175,14 @@ Public Class ProblemsTests
         intActionCount = oActions.Update_AuditLog(intChangeRequestID, 0, 0, 237, 1, "Comments", "", "", "", "", strSubject & " update", "Plan agreed.", "", 0, 0, 1, 0)
         Return intChangeRequestID
     End Function
+
+    <Fact>
+    Public Sub ChangeRequestAttachments_GridListsTheFilesOfTheChangeRequestAskedFor()
+        Dim intFirstCount, intSecondCount As Integer
+        Dim intFirst = LogChangeRequest("Disk swap " & Guid.NewGuid.ToString("N").Substring(0, 8), 1, intFirstCount)
+        Dim intSecond = LogChangeRequest("Fan swap " & Guid.NewGuid.ToString("N").Substring(0, 8), 1, intSecondCount)
+        AssertAttachmentGrid("ChangeRequestsPaging", "tbl_ChangeRequestAuditAttach", "ChangeRequestID", 8, intFirst, intSecond, intSecondCount)
+    End Sub
 
     <Fact>
     Public Sub ChangeRequests_HistoryReadingPanePrintAndServices_PagesBehindTheChangeRequestGate()
