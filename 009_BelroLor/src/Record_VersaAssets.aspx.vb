@@ -362,7 +362,7 @@ Partial Class Record_VersaAssets
             If Not IsDBNull(itemData("AssetID")) Then intAssetID = CType(itemData("AssetID"), Integer)
             If Not IsDBNull(itemData("AssetDisplayID")) Then
                 strAssetID = CType(itemData("AssetDisplayID"), String)
-                strAssetID = Replace(strAssetID, "'", "\'")
+                strAssetID = HttpUtility.JavaScriptStringEncode(strAssetID)
             End If
             objArgs.Item.Attributes("onclick") = "cmdAssetRecordClick(this, '" & intAssetID.ToString & "', '" & strAssetID & "');"
             objArgs.Item.Attributes("ondblclick") = "cmdAssetRecordDblClick(this, '" & intAssetID.ToString & "', '" & strAssetID & "');"
@@ -408,7 +408,7 @@ Partial Class Record_VersaAssets
             If Not IsDBNull(itemData("AssetID")) Then intAssetID = CType(itemData("AssetID"), Integer)
             If Not IsDBNull(itemData("AssetDisplayID")) Then
                 strAssetID = CType(itemData("AssetDisplayID"), String)
-                strAssetID = Replace(strAssetID, "'", "\'")
+                strAssetID = HttpUtility.JavaScriptStringEncode(strAssetID)
             End If
             objArgs.Item.Attributes("onclick") = "cmdAssetRecordClick(this, '" & intAssetID.ToString & "', '" & strAssetID & "');"
             objArgs.Item.Attributes("ondblclick") = "cmdAssetRecordDblClick(this, '" & intAssetID.ToString & "', '" & strAssetID & "');"
