@@ -32,14 +32,14 @@
 
         <table class="form-table" style="width:100%">
             <tr><td rowspan="8" style="width:180px;vertical-align:top"><img id="imgContactPhoto" runat="server" alt="" /></td>
-                <td colspan="2" class="headingText"><%# oContactDetails.Salutation %> <%# oContactDetails.FirstName %> <%# oContactDetails.MiddleName %> <%# oContactDetails.LastName %></td></tr>
-            <tr><td>Known as</td><td><%# oContactDetails.KnownAs %></td></tr>
-            <tr><td>Organisation</td><td><%# oBusinessDetails.Name1 %><%# oContactDetails.OrganizationName %></td></tr>
-            <tr><td>Job title</td><td><%# oBusinessDetails.JobTitle %></td></tr>
-            <tr><td>Business address</td><td><%# oAddressDetails1.Address1 %> <%# oAddressDetails1.Address2 %> <%# oAddressDetails1.City %> <%# oAddressDetails1.Zip %></td></tr>
-            <tr><td>Telephone</td><td><%# oAddressDetails1.Telephone1 %></td></tr>
-            <tr><td>E-mail</td><td><%# oAddressDetails1.EmailAddress1 %></td></tr>
-            <tr><td>Home address</td><td><%# oAddressDetails2.Address1 %> <%# oAddressDetails2.City %> <%# oAddressDetails2.Zip %> <%# oAddressDetails2.Telephone1 %></td></tr>
+                <td colspan="2" class="headingText"><%# Server.HtmlEncode("" & oContactDetails.Salutation) %> <%# Server.HtmlEncode("" & oContactDetails.FirstName) %> <%# Server.HtmlEncode("" & oContactDetails.MiddleName) %> <%# Server.HtmlEncode("" & oContactDetails.LastName) %></td></tr>
+            <tr><td>Known as</td><td><%# Server.HtmlEncode("" & oContactDetails.KnownAs) %></td></tr>
+            <tr><td>Organisation</td><td><%# Server.HtmlEncode("" & oBusinessDetails.Name1) %><%# Server.HtmlEncode("" & oContactDetails.OrganizationName) %></td></tr>
+            <tr><td>Job title</td><td><%# Server.HtmlEncode("" & oBusinessDetails.JobTitle) %></td></tr>
+            <tr><td>Business address</td><td><%# Server.HtmlEncode("" & oAddressDetails1.Address1) %> <%# Server.HtmlEncode("" & oAddressDetails1.Address2) %> <%# Server.HtmlEncode("" & oAddressDetails1.City) %> <%# Server.HtmlEncode("" & oAddressDetails1.Zip) %></td></tr>
+            <tr><td>Telephone</td><td><%# Server.HtmlEncode("" & oAddressDetails1.Telephone1) %></td></tr>
+            <tr><td>E-mail</td><td><%# Server.HtmlEncode("" & oAddressDetails1.EmailAddress1) %></td></tr>
+            <tr><td>Home address</td><td><%# Server.HtmlEncode("" & oAddressDetails2.Address1) %> <%# Server.HtmlEncode("" & oAddressDetails2.City) %> <%# Server.HtmlEncode("" & oAddressDetails2.Zip) %> <%# Server.HtmlEncode("" & oAddressDetails2.Telephone1) %></td></tr>
         </table>
 
         <div class="toolbar">
