@@ -32,19 +32,19 @@
         <table class="form-table" style="width:100%">
             <tr><td rowspan="6" style="width:180px;vertical-align:top">
                     <img id="imgOrganization" runat="server" alt="" src='<%# "GetOrganizationLogo.aspx?OrganizationID=" & Server.UrlEncode(hdnOrganizationID.Value) & "&iWidth=170" %>' onerror="this.style.display='none'" /></td>
-                <td colspan="2" class="headingText"><%# oOrganizationDetails.Name1 %> <%# oOrganizationDetails.Name2 %></td></tr>
-            <tr><td>Description</td><td><%# oOrganizationDetails.Description %></td></tr>
-            <tr><td>Address</td><td><%# oOrganizationAddress.Address1 %> <%# oOrganizationAddress.Address2 %> <%# oOrganizationAddress.City %> <%# oOrganizationAddress.Zip %></td></tr>
-            <tr><td>Telephone</td><td><%# oOrganizationAddress.Telephone1 %></td></tr>
-            <tr><td>E-mail</td><td><%# oOrganizationAddress.EmailAddress1 %></td></tr>
-            <tr><td>Web site</td><td><%# oOrganizationAddress.WebSiteURL %></td></tr>
+                <td colspan="2" class="headingText"><%# Server.HtmlEncode("" & oOrganizationDetails.Name1) %> <%# Server.HtmlEncode("" & oOrganizationDetails.Name2) %></td></tr>
+            <tr><td>Description</td><td><%# Server.HtmlEncode("" & oOrganizationDetails.Description) %></td></tr>
+            <tr><td>Address</td><td><%# Server.HtmlEncode("" & oOrganizationAddress.Address1) %> <%# Server.HtmlEncode("" & oOrganizationAddress.Address2) %> <%# Server.HtmlEncode("" & oOrganizationAddress.City) %> <%# Server.HtmlEncode("" & oOrganizationAddress.Zip) %></td></tr>
+            <tr><td>Telephone</td><td><%# Server.HtmlEncode("" & oOrganizationAddress.Telephone1) %></td></tr>
+            <tr><td>E-mail</td><td><%# Server.HtmlEncode("" & oOrganizationAddress.EmailAddress1) %></td></tr>
+            <tr><td>Web site</td><td><%# Server.HtmlEncode("" & oOrganizationAddress.WebSiteURL) %></td></tr>
         </table>
         <table class="form-table" style="width:100%">
             <tr><td rowspan="3" style="width:120px;vertical-align:top">
                     <img id="imgContactPhoto" runat="server" alt="" src='<%# "GetContactPhoto.aspx?ContactID=" & oOrganizationDetails.PrimaryContactID.ToString & "&iWidth=100" %>' onerror="this.style.display='none'" /></td>
-                <td>Primary contact</td><td><%# oContactDetails.Salutation %> <%# oContactDetails.FirstName %> <%# oContactDetails.LastName %></td></tr>
-            <tr><td>Telephone</td><td><%# oContactAddress.Telephone1 %></td></tr>
-            <tr><td>E-mail</td><td><%# oContactAddress.EmailAddress1 %></td></tr>
+                <td>Primary contact</td><td><%# Server.HtmlEncode("" & oContactDetails.Salutation) %> <%# Server.HtmlEncode("" & oContactDetails.FirstName) %> <%# Server.HtmlEncode("" & oContactDetails.LastName) %></td></tr>
+            <tr><td>Telephone</td><td><%# Server.HtmlEncode("" & oContactAddress.Telephone1) %></td></tr>
+            <tr><td>E-mail</td><td><%# Server.HtmlEncode("" & oContactAddress.EmailAddress1) %></td></tr>
         </table>
 
         <div class="toolbar">
