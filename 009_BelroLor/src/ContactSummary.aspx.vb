@@ -420,6 +420,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strNotes) = False Then
                     strNotes = utils1.ConvertToSpecialChars(strNotes)
                     strNotes = Replace(strNotes, Chr(13), "<br />")
+                Else
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             End If
             strScheduledMaintenanceNotes = ""
@@ -428,6 +430,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strScheduledMaintenanceNotes) = False Then
                     strScheduledMaintenanceNotes = utils1.ConvertToSpecialChars(strScheduledMaintenanceNotes)
                     strScheduledMaintenanceNotes = Replace(strScheduledMaintenanceNotes, Chr(13), "<br />")
+                Else
+                    strScheduledMaintenanceNotes = ClientUtils.CheckForScript(strScheduledMaintenanceNotes)
                 End If
             End If
             strList &= "<div style=""width:100%"" class=""style1""><span class=""bold1"" style=""width:120;white-space:nowrap"">Date Entered: </span>" & oDateFormat.DisplayFormat(CType(objInfo("DateEntered"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Last Updated: </span>" & oDateFormat.DisplayFormat(CType(objInfo("LastUpdated"), DateTime)) & "<br /><span class=""bold1"" style=""width:120;white-space:nowrap"">Entered By: </span>" & Server.HtmlEncode(CType(objInfo("CreatedBy"), String)) & "<br />"
