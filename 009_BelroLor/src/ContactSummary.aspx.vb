@@ -488,6 +488,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strDescription) = False Then
                     strDescription = utils1.ConvertToSpecialChars(strDescription)
                     strDescription = Replace(strDescription, Chr(13), "<br />")
+                Else
+                    strDescription = ClientUtils.CheckForScript(strDescription)
                 End If
             End If
 
@@ -496,6 +498,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strNotes) = False Then
                     strNotes = utils1.ConvertToSpecialChars(strNotes)
                     strNotes = Replace(strNotes, Chr(13), "<br />")
+                Else
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             End If
 
@@ -504,6 +508,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strTerms) = False Then
                     strTerms = utils1.ConvertToSpecialChars(strTerms)
                     strTerms = Replace(strTerms, Chr(13), "<br />")
+                Else
+                    strTerms = ClientUtils.CheckForScript(strTerms)
                 End If
             End If
 
@@ -512,6 +518,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strTermination) = False Then
                     strTermination = utils1.ConvertToSpecialChars(strTermination)
                     strTermination = Replace(strTermination, Chr(13), "<br />")
+                Else
+                    strTermination = ClientUtils.CheckForScript(strTermination)
                 End If
             End If
 
@@ -520,6 +528,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strLicense) = False Then
                     strLicense = utils1.ConvertToSpecialChars(strLicense)
                     strLicense = Replace(strLicense, Chr(13), "<br />")
+                Else
+                    strLicense = ClientUtils.CheckForScript(strLicense)
                 End If
             End If
 
@@ -528,6 +538,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strOwnership) = False Then
                     strOwnership = utils1.ConvertToSpecialChars(strOwnership)
                     strOwnership = Replace(strOwnership, Chr(13), "<br />")
+                Else
+                    strOwnership = ClientUtils.CheckForScript(strOwnership)
                 End If
             End If
 
@@ -536,6 +548,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strWarranty) = False Then
                     strWarranty = utils1.ConvertToSpecialChars(strWarranty)
                     strWarranty = Replace(strWarranty, Chr(13), "<br />")
+                Else
+                    strWarranty = ClientUtils.CheckForScript(strWarranty)
                 End If
             End If
 
@@ -544,6 +558,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strConfidentiality) = False Then
                     strConfidentiality = utils1.ConvertToSpecialChars(strConfidentiality)
                     strConfidentiality = Replace(strConfidentiality, Chr(13), "<br />")
+                Else
+                    strConfidentiality = ClientUtils.CheckForScript(strConfidentiality)
                 End If
             End If
 
@@ -552,6 +568,8 @@ Partial Class ContactSummary
                 If utils1.HTMLCheck(strIndemnification) = False Then
                     strIndemnification = utils1.ConvertToSpecialChars(strIndemnification)
                     strIndemnification = Replace(strIndemnification, Chr(13), "<br />")
+                Else
+                    strIndemnification = ClientUtils.CheckForScript(strIndemnification)
                 End If
             End If
 
