@@ -460,6 +460,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strDesc) Then
                     strDesc = oUtils.ConvertToSpecialChars(strDesc)
                     strDesc = Replace(strDesc, Chr(13), "<br />")
+                Else
+                    strDesc = ClientUtils.CheckForScript(strDesc)
                 End If
             End If
             If Not IsDBNull(drData("Notes")) Then
@@ -467,6 +469,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strNotes) Then
                     strNotes = oUtils.ConvertToSpecialChars(strNotes)
                     strNotes = Replace(strNotes, Chr(13), "<br />")
+                Else
+                    strNotes = ClientUtils.CheckForScript(strNotes)
                 End If
             End If
             If Not IsDBNull(drData("Terms")) Then
@@ -474,6 +478,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strTerms) Then
                     strTerms = oUtils.ConvertToSpecialChars(strTerms)
                     strTerms = Replace(strTerms, Chr(13), "<br />")
+                Else
+                    strTerms = ClientUtils.CheckForScript(strTerms)
                 End If
             End If
             If Not IsDBNull(drData("Termination")) Then
@@ -481,6 +487,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strTermination) Then
                     strTermination = oUtils.ConvertToSpecialChars(strTermination)
                     strTermination = Replace(strTermination, Chr(13), "<br />")
+                Else
+                    strTermination = ClientUtils.CheckForScript(strTermination)
                 End If
             End If
             If Not IsDBNull(drData("License")) Then
@@ -488,6 +496,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strLicense) Then
                     strLicense = oUtils.ConvertToSpecialChars(strLicense)
                     strLicense = Replace(strLicense, Chr(13), "<br />")
+                Else
+                    strLicense = ClientUtils.CheckForScript(strLicense)
                 End If
             End If
             If Not IsDBNull(drData("Ownership")) Then
@@ -495,6 +505,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strOwnership) Then
                     strOwnership = oUtils.ConvertToSpecialChars(strOwnership)
                     strOwnership = Replace(strOwnership, Chr(13), "<br />")
+                Else
+                    strOwnership = ClientUtils.CheckForScript(strOwnership)
                 End If
             End If
             If Not IsDBNull(drData("Warranty")) Then
@@ -502,6 +514,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strWarranty) Then
                     strWarranty = oUtils.ConvertToSpecialChars(strWarranty)
                     strWarranty = Replace(strWarranty, Chr(13), "<br />")
+                Else
+                    strWarranty = ClientUtils.CheckForScript(strWarranty)
                 End If
             End If
             If Not IsDBNull(drData("Confidentiality")) Then
@@ -509,6 +523,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strConfidentiality) Then
                     strConfidentiality = oUtils.ConvertToSpecialChars(strConfidentiality)
                     strConfidentiality = Replace(strConfidentiality, Chr(13), "<br />")
+                Else
+                    strConfidentiality = ClientUtils.CheckForScript(strConfidentiality)
                 End If
             End If
             If Not IsDBNull(drData("Indemnification")) Then
@@ -516,6 +532,8 @@ Partial Class OrganizationSummary
                 If Not oUtils.HTMLCheck(strIndemnify) Then
                     strIndemnify = oUtils.ConvertToSpecialChars(strIndemnify)
                     strIndemnify = Replace(strIndemnify, Chr(13), "<br />")
+                Else
+                    strIndemnify = ClientUtils.CheckForScript(strIndemnify)
                 End If
             End If
 
