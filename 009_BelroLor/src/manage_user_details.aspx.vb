@@ -122,7 +122,7 @@ Partial Public Class manage_user_details
                     txtPage.Text = oUserDetails.Page
                     txtEmail.Text = oUserDetails.Email
                     txtSignature.Value = oUserDetails.Signature
-                    divSignature.InnerHtml = oUserDetails.Signature
+                    divSignature.InnerHtml = ClientUtils.CheckForScript(oUserDetails.Signature)
                     txtNotes.Text = oUserDetails.Notes
                     intUserType = oUserDetails.UserType
                     strTitle = oUserDetails.Title
