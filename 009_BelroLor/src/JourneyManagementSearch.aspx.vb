@@ -589,7 +589,7 @@ Partial Public Class JourneyManagementSearch
                 End Select
 
                 If (Not IsDBNull(rowView("DepartureLocation"))) Then
-                    lbl.Text = rowView("DepartureLocation") & "<br />" & strDateTime
+                    lbl.Text = Server.HtmlEncode(CStr(rowView("DepartureLocation"))) & "<br />" & strDateTime
                 Else
                     lbl.Text = strDateTime
                 End If
@@ -614,7 +614,7 @@ Partial Public Class JourneyManagementSearch
 
 
                 If (Not IsDBNull(rowView("DestinationLocation"))) Then
-                    lbl.Text = rowView("DestinationLocation") & "<br />" & strDateTime
+                    lbl.Text = Server.HtmlEncode(CStr(rowView("DestinationLocation"))) & "<br />" & strDateTime
                 Else
                     lbl.Text = strDateTime
                 End If
