@@ -61,9 +61,9 @@
             <HeaderStyle CssClass="datagridHeader" />
             <Columns>
                 <asp:BoundColumn DataField="SeqNum" HeaderText="#" />
-                <asp:BoundColumn DataField="DepartureLocation" HeaderText="Departure" />
+                <asp:TemplateColumn HeaderText="Departure"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("DepartureLocation"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Departure time"><ItemTemplate><asp:Label ID="DepartureTime" runat="server" /></ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="DestinationLocation" HeaderText="Destination" />
+                <asp:TemplateColumn HeaderText="Destination"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("DestinationLocation"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Arrival time"><ItemTemplate><asp:Label ID="DestinationTime" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Duration"><ItemTemplate><asp:Label ID="TripDuration" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="ActionStatus" HeaderText="Status" />
