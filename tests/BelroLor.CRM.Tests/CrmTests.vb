@@ -75,6 +75,21 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub ContactSummary_HeadingShowsJobTitleAndAddressAsTyped()
+        Using u As New CrmUser
+            ' The summary's heading shows the contact's job title and business address, a tag in them as text.
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMContactOrganization SET JobTitle = N'Head <b>buyer</b>' WHERE ContactID = @p0 AND OrganizationNumber = 1", u.ContactID)
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'1 <b>Mill</b> Lane' WHERE ParentID = @p0 AND AddressNumber = 1", u.ContactID)
+            Dim page = CrmUser.Ok(u.Session.Get("ContactSummary.aspx?ContactID=" & u.ContactID.ToString))
+            Assert.Contains("Head &lt;b&gt;buyer&lt;/b&gt;", page.Body)
+            Assert.Contains("1 &lt;b&gt;Mill&lt;/b&gt; Lane", page.Body)
+            ' So does the organisation's summary for its address, the contact being its primary one.
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET Salutation = N'<b>Dr</b>' WHERE ContactID = @p0", u.ContactID)
+            Assert.Contains("&lt;b&gt;Dr&lt;/b&gt; Cora", CrmUser.Ok(u.Session.Get("OrganizationSummary.aspx?OrganizationID=" & u.OrganizationID.ToString)).Body)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Correspondence_EmailToAContact_LeftForBriteLio()
         Using u As New CrmUser
             Try
