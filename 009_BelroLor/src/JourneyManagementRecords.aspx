@@ -55,11 +55,11 @@
             <Columns>
                 <asp:TemplateColumn><ItemTemplate><asp:Image ID="imgActions" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="RecordID" />
-                <asp:BoundColumn DataField="Company" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Company"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("FirstName")) & " " & Convert.ToString(Eval("LastName"))) %></ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="State" />
-                <asp:BoundColumn DataField="VehicleRego" />
-                <asp:BoundColumn DataField="UnitNumber" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("State"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("VehicleRego"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("UnitNumber"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="CallStatusTitle" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="DueDate" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="LoggedDate" runat="server" /></ItemTemplate></asp:TemplateColumn>
