@@ -61,11 +61,11 @@
             <Columns>
                 <asp:BoundColumn DataField="RecordID" HeaderText="Journey" />
                 <asp:BoundColumn DataField="TripID" />
-                <asp:BoundColumn DataField="Company" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Company"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("FirstName")) & " " & Convert.ToString(Eval("LastName"))) %></ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="State" />
-                <asp:BoundColumn DataField="VehicleRego" />
-                <asp:BoundColumn DataField="UnitNumber" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("State"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("VehicleRego"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("UnitNumber"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="ActionStatus" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="lblDeparture" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="lblDestination" runat="server" /></ItemTemplate></asp:TemplateColumn>
