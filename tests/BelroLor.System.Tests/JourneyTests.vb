@@ -45,6 +45,12 @@ Public Class JourneyTests
                     {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
                     {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
                 Assert.Matches("Acme " & strTag & "[\s\S]*?Depot " & strTag & "[\s\S]*?Mine " & strTag, found.Body)
+                ' A location's name is shown as typed, a tag in it as text.
+                BelroLorFixture.Scalar("UPDATE tbl_ST_Locations SET Location = @p0 WHERE LocationID = @p1", "Mine <b>" & strTag & "</b>", intFrom + 1)
+                Assert.Contains("Mine &lt;b&gt;" & strTag & "&lt;/b&gt;", PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
+                    {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
+                    {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}})).Body)
+                Assert.DoesNotContain("Mine <b>" & strTag, PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
                 ' and by its company within all the journey's fields
                 Assert.Matches("id=""lblNumRecords"">1<", PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
                     {"txtKeywords", "Acme " & strTag}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "0"}, {"lstStatus", "101"}, {"lstDateField", "1"},
@@ -62,6 +68,16 @@ Public Class JourneyTests
                 Dim all = PagesUser.Ok(u.Session.PostBack(none, New Dictionary(Of String, String) From {{"txtRecordStatusID", "101"}, {"txtPageNum", "1"}}))
                 Assert.Contains("cmdRecordDblClick(this, &#39;" & intRecordID.ToString & "&#39;)", all.Body)
                 Assert.DoesNotContain("No Records To Display", all.Body)
+                ' The journey's company is listed as typed, a tag in it as text.
+                BelroLorFixture.Scalar("UPDATE tbl_ST_JourneyManagementRecords SET Company = @p0 WHERE RecordID = @p1", "Acme <b>" & strTag & "</b>", intRecordID)
+                list = PagesUser.Ok(u.Session.Get("JourneyManagementRecords.aspx"))
+                Assert.Contains("Acme &lt;b&gt;" & strTag & "&lt;/b&gt;", list.Body)
+                Assert.DoesNotContain("Acme <b>" & strTag, list.Body)
+                found = PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
+                    {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
+                    {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
+                Assert.Contains("Acme &lt;b&gt;" & strTag & "&lt;/b&gt;", found.Body)
+                Assert.DoesNotContain("Acme <b>" & strTag, found.Body)
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
