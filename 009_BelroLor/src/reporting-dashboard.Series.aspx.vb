@@ -357,8 +357,9 @@ Partial Class reporting_dashboard
     End Function
 
 
-    Public Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String) As String
+    Public Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String, Optional ByVal blnSQL As Boolean = False) As String
         'This function replaces all instances of [QPARAM#] with the value returned by a parameters query, and assigns this to the chart query.
+        'In a query (blnSQL) the value's quotes are doubled, as [FREETEXT1]'s are, so it stays inside the query's quoted text.
 
         Dim intParam As Integer = 0
         Dim strParam As String = String.Empty
@@ -375,6 +376,7 @@ Partial Class reporting_dashboard
                 If Not IsDBNull(objQueryParameters.Tables(0).Rows(intQueryItem).Item(intParam)) Then
                     strParam = "[QPARAM" & (intParam + 1).ToString & "]"
                     strParamValue = objQueryParameters.Tables(0).Rows(intQueryItem).Item(intParam)
+                    If blnSQL Then strParamValue = Replace(strParamValue, "'", "''")
                     strSourceString = Replace(strSourceString, strParam, strParamValue, 1, , CompareMethod.Text)
                 End If
             Next

@@ -583,7 +583,7 @@ Partial Public Class reporting_dashboard
                     Try
 
                         If Not blnAggregateQuery Then
-                            strSQLString = ReplaceQueryParameters(blnParamQuery, dsParameters, intQueryCounter - 1, strSQLString)
+                            strSQLString = ReplaceQueryParameters(blnParamQuery, dsParameters, intQueryCounter - 1, strSQLString, True)
 
                             If InStr(strSQLString, "[QPARAM", CompareMethod.Text) <> 0 Then
                                 blnQueryStatus = False
@@ -608,7 +608,7 @@ Partial Public Class reporting_dashboard
 
                             For intQueryCount = 0 To hshParams.Count - 1
                                 strSQLString = hshParams.Item(intQueryCount)
-                                strSQLString = ReplaceQueryParameters(blnParamQuery, dsParameters, intQueryCounter - 1, strSQLString)
+                                strSQLString = ReplaceQueryParameters(blnParamQuery, dsParameters, intQueryCounter - 1, strSQLString, True)
 
                                 If InStr(strSQLString, "[QPARAM", CompareMethod.Text) = 0 Then
                                     strSQLString = Replace(strSQLString, "[NOW]", Format(Now, "yyyy-MM-dd HH:mm:ss"))
