@@ -563,12 +563,12 @@ Partial Class reporting_dashboard_generic
 
                ' Only replace the parameters here as long as the last item is still the action query
                If Not blnAggregateQueries Then
-                  strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, i - 1, strQuery)
+                  strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, i - 1, strQuery, True)
                   objResultsDataSet = objSqlDatabase.ExecuteDataSet(Data.CommandType.Text, strQuery)
                Else
                   For x As Integer = 0 To myHt.Count - 1
                      strQuery = CStr(myHt.Item(x))
-                     strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, i - 1, strQuery)
+                     strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, i - 1, strQuery, True)
                      objResultsDataSet = objSqlDatabase.ExecuteDataSet(Data.CommandType.Text, strQuery)
                   Next
 
@@ -1153,7 +1153,8 @@ Partial Class reporting_dashboard_generic
       Return objSqlDatabase.ExecuteDataSet(Data.CommandType.Text, strParametersQuery)
 
    End Function
-   Public Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String) As String
+   Public Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String, Optional ByVal blnSQL As Boolean = False) As String
+      ' In a query (blnSQL) the value's quotes are doubled, as [FREETEXT1]'s are, so it stays inside the query's quoted text.
       Dim i As Integer = 0
       Dim strSearchString As String = String.Empty
       Dim strReplacementValue As String = String.Empty
@@ -1164,6 +1165,7 @@ Partial Class reporting_dashboard_generic
             If Not IsDBNull(objQueryParameters.Tables(0).Rows(intQueryItem).Item(i)) Then
                strSearchString = "[QPARAM" & (i + 1).ToString & "]"
                strReplacementValue = objQueryParameters.Tables(0).Rows(intQueryItem).Item(i)
+               If blnSQL Then strReplacementValue = Replace(strReplacementValue, "'", "''")
                strSourceString = Replace(strSourceString, strSearchString, strReplacementValue, 1, -1, CompareMethod.Text)
             End If
          Next
