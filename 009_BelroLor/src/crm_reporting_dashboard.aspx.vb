@@ -598,13 +598,13 @@ Partial Public Class crm_reporting_dashboard
                 Try
                     If blnAggregateQueries = False Then
                         'Replace Query Paramaters
-                        strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, intQ - 1, strQuery)
+                        strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, intQ - 1, strQuery, True)
                         objResultsDataSet = objDB.ExecuteDataSet(CommandType.Text, strQuery)
                     Else
                         For intRow = 0 To hshQueries.Count - 1
                             strQuery = hshQueries(intRow)
                             'Replace Query Paramaters
-                            strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, intQ - 1, strQuery)
+                            strQuery = ReplaceQueryParameters(blnAvailableParametersQuery, objQueryParameters, intQ - 1, strQuery, True)
                             objResultsDataSet.Merge(objDB.ExecuteDataSet(CommandType.Text, strQuery))
                         Next
                     End If
@@ -1280,7 +1280,8 @@ Partial Public Class crm_reporting_dashboard
 
     End Function
 
-    Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String) As String
+    Function ReplaceQueryParameters(ByVal blnAvailableParametersQuery As Boolean, ByVal objQueryParameters As DataSet, ByVal intQueryItem As Integer, ByVal strSourceString As String, Optional ByVal blnSQL As Boolean = False) As String
+        ' In a query (blnSQL) the value's quotes are doubled, as [FREETEXT]'s are, so it stays inside the query's quoted text.
 
         Dim intCount As Integer
         Dim strTemp As String = strSourceString
@@ -1291,6 +1292,7 @@ Partial Public Class crm_reporting_dashboard
                 If IsDBNull(objQueryParameters.Tables(0).Rows(intQueryItem)(intCount)) = False Then
                     strKey = "[QPARAM" & CStr(intCount + 1) & "]"
                     strTemp = CType(objQueryParameters.Tables(0).Rows(intQueryItem)(intCount), String)
+                    If blnSQL Then strTemp = Replace(strTemp, "'", "''")
                     strSourceString = Replace(strSourceString, strKey, strTemp, 1, -1, CompareMethod.Text)
                 End If
             Next
