@@ -139,10 +139,10 @@ Partial Public Class reporting_dashboard
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)) Then
                     strCellData = objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)
                     ' The result goes into InnerHtml, so any markup left in it renders as
-                    ' HTML.
+                    ' HTML, save script tags, neutralised as the generic and CRM dashboards do.
                     strCellData = RemoveUnwantedTags(strCellData)
 
-                    objCustomHTMLCell.InnerHtml = strCellData
+                    objCustomHTMLCell.InnerHtml = ClientUtils.CheckForScript(strCellData)
                 End If
 
                 objCustomHTMLRow.Cells.Add(objCustomHTMLCell)
@@ -273,7 +273,7 @@ Partial Public Class reporting_dashboard
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)) Then
                     strCellData = objResultsDataSet.Tables(0).Rows(intRow - 1).Item(intCol - 1)
                     strCellData = RemoveUnwantedTags(strCellData)
-                    objCustomHTMLCell.InnerHtml = strCellData
+                    objCustomHTMLCell.InnerHtml = ClientUtils.CheckForScript(strCellData)
                 End If
 
                 objCustomHTMLRow.Cells.Add(objCustomHTMLCell)
