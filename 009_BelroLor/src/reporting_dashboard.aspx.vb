@@ -234,6 +234,10 @@ Partial Public Class reporting_dashboard
         blnParamQuery = False
 
         If Not strSubReportQuery = "" Then
+            If QueryCheck(strSubReportQuery) = True Then
+                blnQueryStatus = False
+                Return blnQueryStatus
+            End If
             dsParameters = GetQueryParameters(strSubReportQuery)
             intQueryCount = dsParameters.Tables(0).Rows.Count
             If intQueryCount = 0 Then
