@@ -93,13 +93,14 @@ Public Class report_list
                 intRMode = 0        '  0=reports(details), 2 = charts
             End If
 
-            ' Deleting needs del=1, a numeric reportid and administrator rights; if any is
+            ' Deleting needs del=1, a numeric reportid, the user's own API token (reportsmain hands
+            ' it on, so a link from elsewhere deletes nothing) and administrator rights; if any is
             ' missing, nothing is deleted. It runs before Set_Reports so the deleted row is gone
             ' from the list.
             If IsNumeric(Request.QueryString("del")) Then
                 If CInt(Request.QueryString("del")) = 1 Then
                     If IsNumeric(Request.QueryString("reportid")) Then
-                        If oSecurityCheck.RunCheck Then
+                        If Request.QueryString("token") <> "" AndAlso oSecurityCheck.CheckSecurityToken(Request.QueryString("token")) AndAlso oSecurityCheck.UserID = CType(Session("HD_USER"), UserDetails).UserID Then
                             If oSecurityCheck.IsAdministrator Then
                                 Delete_Report(CInt(Request.QueryString("reportid")))
                             End If

@@ -32,7 +32,7 @@
         function cmdRemove() {
             var id = SelectedReportID();
             if (id != "" && confirm("Remove the selected report?"))
-                document.getElementById("SysReportFrame").src = "report_list.aspx?del=1&reportid=" + id + "&alpha=27&dmode=" + document.Form1.txtDMode.value;
+                document.getElementById("SysReportFrame").src = "report_list.aspx?del=1&reportid=" + id + "&token=" + encodeURIComponent("<%# HttpUtility.JavaScriptStringEncode(gSecurityToken) %>") + "&alpha=27&dmode=" + document.Form1.txtDMode.value;
         }
 
         function cmdRefresh() {

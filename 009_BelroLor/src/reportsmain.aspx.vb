@@ -12,6 +12,9 @@ Imports System.Data.SqlClient
 Public Class reportsmain
     Inherits System.Web.UI.Page
 
+    ' The signed-in user's API token, which report_list asks of a delete.
+    Public gSecurityToken As String = String.Empty
+
 #Region " Web Form Designer Generated Code "
 
     'This call is required by the Web Form Designer.
@@ -57,6 +60,9 @@ Public Class reportsmain
             SysReportFrame.Attributes.Add("SRC", "report_list.aspx?dmode=" & intDMode.ToString)
 
         End If
+
+        Dim oSecurityCheck As New SecurityCheck With {.ConnectionString = AppConfiguration.ConnectionStringSettings.ConnectionString}
+        If oSecurityCheck.RunCheck Then gSecurityToken = oSecurityCheck.UserDetails.AuthenticationToken
 
         ' Binding runs on every request, including postbacks.
         Page.DataBind()
