@@ -26,7 +26,7 @@
         function cmdRemove() {
             var id = SelectedReportID();
             if (id != "" && confirm("Remove the selected report?"))
-                document.getElementById("SysReportFrame").src = listUrl() + "&del=1&reportid=" + id;
+                document.getElementById("SysReportFrame").src = listUrl() + "&del=1&reportid=" + id + "&token=" + encodeURIComponent("<%# HttpUtility.JavaScriptStringEncode(gSecurityToken) %>");
         }
         function cmdRefresh() { document.getElementById("SysReportFrame").contentWindow.location.reload(); }
         function cmdApply() {

@@ -1,6 +1,9 @@
 Public Class crm_reportsmain
     Inherits System.Web.UI.Page
 
+    ' The signed-in user's API token, which crm_report_list asks of a delete.
+    Public gSecurityToken As String = String.Empty
+
 
     Private Sub Page_Init(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Init
         'CODEGEN: This method call is required by the Web Form Designer
@@ -43,6 +46,9 @@ Public Class crm_reportsmain
             ' *** Set the Dev Mode for javascript checks
             txtDMode.Value = intDMode.ToString
         End If             ' *** Page IsPostback
+
+        Dim objSecurityCheck As New SecurityCheck With {.ConnectionString = New AlreRen.belroLor.Library.GlobalSettings().CRMDSN}
+        If objSecurityCheck.RunCheck() Then gSecurityToken = objSecurityCheck.UserDetails.AuthenticationToken
 
         Page.DataBind()
     End Sub
