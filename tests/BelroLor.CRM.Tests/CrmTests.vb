@@ -684,7 +684,8 @@ Public Class CrmTests
                 BelroLorFixture.Scalar("UPDATE tbl_Users SET CanRunReports = 1 WHERE UserID = @p0", u.UserID)
                 Dim ss As New BelroLorSession
                 Assert.Equal(302, ss.SignIn(u.Username, "pw-" & u.Username).Status)
-                Assert.Contains("crm_report_list.aspx", CrmUser.Ok(ss.Get("crm_reportsmain.aspx")).Body)
+                Dim main = CrmUser.Ok(ss.Get("crm_reportsmain.aspx"))
+                Assert.Contains("crm_report_list.aspx", main.Body)
                 Dim list = CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&dmode=0&rmode=0"))
                 Assert.Contains("cmdSelect(&#39;" & intID.ToString & "&#39;, &#39;" & strName & "&#39;)", list.Body)
                 ' Read back through crm_report.asmx, as the reports' pages ask for it.
@@ -693,8 +694,11 @@ Public Class CrmTests
                 Assert.Contains("<Description>Calls &amp; contacts</Description>", xml)
                 ' The report's own XML is given as elements.
                 Assert.Matches("<ReportData>\s*<Report />\s*</ReportData>", xml)
-                ' Removed from the list by an administrator.
-                Assert.DoesNotContain(strName, CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&del=1&reportid=" & intID.ToString)).Body)
+                ' Removed from the list by an administrator, with the token the reports page hands on; a link without it removes nothing.
+                Assert.Contains(strName, CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&del=1&reportid=" & intID.ToString)).Body)
+                Dim strToken = Regex.Match(main.Body, "&token="" \+ encodeURIComponent\(""([^""]+)""\)").Groups(1).Value
+                Assert.True(strToken <> "", main.Body)
+                Assert.DoesNotContain(strName, CrmUser.Ok(ss.Get("crm_report_list.aspx?alpha=26&del=1&reportid=" & intID.ToString & "&token=" & Uri.EscapeDataString(strToken))).Body)
                 Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = @p0", intID)))
             Finally
                 BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intID)
