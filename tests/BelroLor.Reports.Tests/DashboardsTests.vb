@@ -66,6 +66,22 @@ Public Class DashboardsTests
         End Try
     End Sub
 
+    ' A parameters query value with an apostrophe stays inside the query's quoted text on the generic and CRM dashboards.
+    <Fact>
+    Public Sub GenericAndCrmDashboards_ParameterWithApostrophe_Run()
+        Dim s = SignedIn()
+        Dim strTag = "QPG" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim fields As New Dictionary(Of String, String) From {{"txtPrint", "0"}, {"txtFreeText", ""}, {"startDate", "2020-01-01"}, {"endDate", "2030-01-01"}, {"rbExport", "rbExport1"},
+            {"txtReport", "<Report><ParametersQuery>SELECT 'O''Neil " & strTag & "' AS Who</ParametersQuery><Title>Param</Title>" &
+                "<Query>SELECT 'Name [QPARAM1]' AS Kind, 1 AS Num</Query></Report>"}}
+        Dim g = s.PostBack(s.Get("reporting_dashboard_generic.aspx"), fields)
+        Assert.True(g.Status = 200, g.Body)
+        Assert.Matches("Name O'Neil " & strTag & "\s*</td>", g.Body)
+        Dim c = s.PostBack(s.Get("crm_reporting_dashboard.aspx"), fields)
+        Assert.True(c.Status = 200, c.Body)
+        Assert.Matches("Name O'Neil " & strTag & "\s*</td>", c.Body)
+    End Sub
+
     ' A report user who is not an administrator cannot edit the CRM dashboard's definition: a posted one is not run.
     <Fact>
     Public Sub CrmDashboard_PostedDefinition_NotRunForANonAdministrator()

@@ -303,6 +303,69 @@ Public Class ReportsTests
         Assert.Contains("""x"":[""Say \""hi\"" " & strTag & """], ""y"":[3]}}", strChart)
     End Sub
 
+    ' A parameters query value with an apostrophe stays inside the query's quoted text, and a call subject naming
+    ' script tags is shown as text in the report's cell.
+    <Fact>
+    Public Sub RunReport_ParameterWithApostropheAndSubjectWithScriptTags()
+        Dim s = SignedIn()
+        Dim strTag = "QPR" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim intID = New Random().Next(800000000, 900000000)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, 1, 1, 2, @p1, GETDATE(), GETDATE())",
+            intID, "Use <script> tags " & strTag)
+        Dim strReport = "<Report><ParametersQuery>SELECT 'O''Neil " & strTag & "' AS Who</ParametersQuery><Title>Param " & strTag & "</Title>" &
+            "<Query>SELECT 'Name [QPARAM1]' AS Kind, Subject FROM tbl_Calls WHERE CallID = " & intID.ToString & "</Query></Report>"
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Param " & strTag, strReport))
+        Try
+            Dim r = s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+            Assert.True(r.Status = 200, r.Body)
+            Assert.Matches("Name O'Neil " & strTag & "\s*</td>", r.Body)
+            Assert.Contains("Use &lt;script> tags " & strTag, r.Body)
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intID)
+        End Try
+    End Sub
+
+    ' A parameters query that would change data is refused as the report's own query is: the call keeps its subject.
+    <Fact>
+    Public Sub ReportingDashboard_ParametersQueryKeyword_NotRun()
+        Dim s = SignedIn()
+        Dim intID = New Random().Next(800000000, 900000000)
+        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, 1, 1, 2, 'Kept', GETDATE(), GETDATE())", intID)
+        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
+            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Parameters " & intID.ToString,
+            "<Report><ParametersQuery>UPDATE tbl_Calls SET Subject = 'Changed' WHERE CallID = " & intID.ToString & "</ParametersQuery>" &
+            "<Title>Parameters</Title><Query>SELECT 1 AS Num</Query></Report>"))
+        Try
+            s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+            Assert.Equal("Kept", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
+            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intID)
+        End Try
+    End Sub
+
+    ' The report list deletes a report with the token the reports page hands on, and not from a link without it.
+    <Fact>
+    Public Sub ReportList_Delete_OnlyWithTheReportsPageToken()
+        Dim s = SignedIn()
+        Dim intReportID = NewCountReport("Delete me " & Guid.NewGuid.ToString("N").Substring(0, 6), "x")
+        Try
+            Assert.Equal(200, s.Get("report_list.aspx?del=1&reportid=" & intReportID.ToString & "&alpha=27&dmode=0").Status)
+            Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = @p0", intReportID)))
+
+            Dim m = s.Get("reportsmain.aspx")
+            Assert.True(m.Status = 200, m.Body)
+            Dim strToken = Regex.Match(m.Body, "&token="" \+ encodeURIComponent\(""([^""]+)""\)").Groups(1).Value
+            Assert.True(strToken <> "", m.Body)
+            Assert.Equal(200, s.Get("report_list.aspx?del=1&reportid=" & intReportID.ToString & "&token=" & Uri.EscapeDataString(strToken) & "&alpha=27&dmode=0").Status)
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Reports WHERE ReportID = @p0", intReportID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ReportingDashboard_UserInNoQueue_OffersTheForm()
         Dim s = SignedIn()
