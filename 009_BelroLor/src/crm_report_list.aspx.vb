@@ -92,7 +92,7 @@ Public Class crm_report_list
                 If CType(Request.QueryString("del"), Integer) = 1 Then
                     ' *** Check if Report ID has also been passed, with the user's own API token (crm_reportsmain hands it on)
                     If IsNumeric(Request.QueryString("reportid")) Then
-                        If Request.QueryString("token") <> "" AndAlso objSecurityCheck.CheckSecurityToken(Request.QueryString("token")) AndAlso objSecurityCheck.UserID = objUserDetails.UserID AndAlso objSecurityCheck.IsAdministrator() = True Then
+                        If Request.QueryString("token") <> "" AndAlso Request.QueryString("token") = objSecurityCheck.UserDetails.AuthenticationToken AndAlso objSecurityCheck.IsAdministrator() = True Then
                             Call Delete_Report(CType(Request.QueryString("reportid"), Integer))
                         End If
                     End If

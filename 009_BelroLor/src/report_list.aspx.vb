@@ -100,7 +100,7 @@ Public Class report_list
             If IsNumeric(Request.QueryString("del")) Then
                 If CInt(Request.QueryString("del")) = 1 Then
                     If IsNumeric(Request.QueryString("reportid")) Then
-                        If Request.QueryString("token") <> "" AndAlso oSecurityCheck.CheckSecurityToken(Request.QueryString("token")) AndAlso oSecurityCheck.UserID = CType(Session("HD_USER"), UserDetails).UserID Then
+                        If oSecurityCheck.RunCheck AndAlso Request.QueryString("token") <> "" AndAlso Request.QueryString("token") = oSecurityCheck.UserDetails.AuthenticationToken Then
                             If oSecurityCheck.IsAdministrator Then
                                 Delete_Report(CInt(Request.QueryString("reportid")))
                             End If
