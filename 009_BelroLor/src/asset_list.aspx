@@ -25,14 +25,14 @@
     <form id="Form1" runat="server">
         <asp:DataGrid ID="dgAssets" runat="server" AutoGenerateColumns="false" CssClass="table" OnItemDataBound="CheckAsset">
             <Columns>
-                <asp:BoundColumn DataField="AssetDisplayID" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetType" />
-                <asp:BoundColumn DataField="Model" />
-                <asp:BoundColumn DataField="SerialNumber" />
-                <asp:BoundColumn DataField="Configuration" />
-                <asp:BoundColumn DataField="AssignedTo" />
-                <asp:BoundColumn DataField="BDepartment" />
-                <asp:BoundColumn DataField="Location" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Model"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("SerialNumber"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Configuration"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssignedTo"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("BDepartment"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Location"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetStatus" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
