@@ -47,9 +47,13 @@ Public Class AssetsTests
         Assert.Contains("Laptop X2", r.Body)
         Assert.Contains("Desk phone", r.Body)
         Assert.DoesNotContain("Laptop X2", s.Get("asset_list.aspx?alpha=1&filter=1").Body)
-        ' A display ID with a backslash and a quote stays whole inside the row's script string.
-        Dim intID3 = AddAsset("Z\'s " & strTag, "Hub")
-        Assert.Contains("cmdRecordClick(this, '" & intID3 & "', 'Z\\\u0027s " & strTag & "');", Net.WebUtility.HtmlDecode(s.Get("asset_list.aspx?alpha=26&filter=1&orderbyid=-9").Body))
+        ' A display ID with a backslash, a quote and a tag stays whole inside the row's script string, and its tag
+        ' and the model's show as text in the list.
+        Dim intID3 = AddAsset("Z\'s <b>" & strTag, "Hub <i>")
+        r = s.Get("asset_list.aspx?alpha=26&filter=1&orderbyid=-9")
+        Assert.Contains("cmdRecordClick(this, '" & intID3 & "', 'Z\\\u0027s \u003cb\u003e" & strTag & "');", Net.WebUtility.HtmlDecode(r.Body))
+        Assert.Contains("&lt;b&gt;" & strTag, r.Body)
+        Assert.Contains("Hub &lt;i&gt;", r.Body)
 
         Dim ds As DataSet = SearchAssets("tbl_Assets.AssetDisplayID Like '" & strTag & "%'", 101)
         Assert.Equal(2, ds.Tables(0).Rows.Count)
