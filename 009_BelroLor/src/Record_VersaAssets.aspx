@@ -63,7 +63,7 @@
         <asp:Literal ID="ltSysMsg" runat="server" />
         <asp:DataGrid ID="dgAssets" runat="server" AutoGenerateColumns="false" CssClass="table" OnItemDataBound="CheckAsset">
             <Columns>
-                <asp:BoundColumn DataField="AssetDisplayID" HeaderText="Asset ID" />
+                <asp:TemplateColumn HeaderText="Asset ID"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetID" HeaderText="No." />
                 <asp:TemplateColumn HeaderText="Last Updated"><ItemTemplate><asp:Label ID="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
@@ -72,7 +72,7 @@
         </asp:DataGrid>
         <asp:DataGrid ID="dgTemplateAssets" runat="server" AutoGenerateColumns="false" CssClass="table" OnItemDataBound="CheckTemplateAsset">
             <Columns>
-                <asp:BoundColumn DataField="AssetDisplayID" HeaderText="Asset ID" />
+                <asp:TemplateColumn HeaderText="Asset ID"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetID" HeaderText="No." />
                 <asp:TemplateColumn HeaderText="Last Updated"><ItemTemplate><asp:Label ID="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
