@@ -29,9 +29,9 @@
                 <asp:BoundColumn DataField="AssetID" HeaderText="No." />
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="AssetDisplayID" HeaderText="Asset ID" />
+                <asp:TemplateColumn HeaderText="Asset ID"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetType" HeaderText="Type" />
-                <asp:BoundColumn DataField="SerialNumber" HeaderText="Serial No." />
+                <asp:TemplateColumn HeaderText="Serial No."><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("SerialNumber"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetStatus" HeaderText="Status" />
                 <asp:BoundColumn DataField="LastUpdated" HeaderText="Last Updated" />
                 <asp:TemplateColumn><ItemTemplate><a href="javascript:cmdRemoveLink(<%# Eval("AssetID") %>);">Remove</a></ItemTemplate></asp:TemplateColumn>
