@@ -28,13 +28,13 @@
             <Columns>
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate>&nbsp;</ItemTemplate></asp:TemplateColumn>
-                <asp:BoundColumn DataField="AssetDisplayID" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetType" />
-                <asp:BoundColumn DataField="Model" />
-                <asp:BoundColumn DataField="SerialNumber" />
-                <asp:BoundColumn DataField="AssignedTo" />
-                <asp:BoundColumn DataField="BOrg1" />
-                <asp:BoundColumn DataField="Location" />
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Model"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("SerialNumber"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssignedTo"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("BOrg1"))) %></ItemTemplate></asp:TemplateColumn>
+                <asp:TemplateColumn><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("Location"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetStatus" />
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
             </Columns>
