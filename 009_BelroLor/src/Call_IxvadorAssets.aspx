@@ -57,7 +57,7 @@
         <asp:Literal ID="ltSysMsg" runat="server" />
         <asp:DataGrid ID="dgAssets" runat="server" AutoGenerateColumns="false" CssClass="table" OnItemDataBound="CheckAsset">
             <Columns>
-                <asp:BoundColumn DataField="AssetDisplayID" HeaderText="Asset ID" />
+                <asp:TemplateColumn HeaderText="Asset ID"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="AssetID" HeaderText="No." />
                 <asp:TemplateColumn HeaderText="Last Updated"><ItemTemplate><asp:Label ID="lastdate" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="CallStatusTitle" HeaderText="Status" />
@@ -67,7 +67,7 @@
         <asp:DataGrid ID="dgCalls" runat="server" AutoGenerateColumns="false" CssClass="table" OnItemDataBound="CheckCall">
             <Columns>
                 <asp:BoundColumn DataField="CallID" />
-                <asp:BoundColumn DataField="AssetDisplayID" HeaderText="PC" />
+                <asp:TemplateColumn HeaderText="PC"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssetDisplayID"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn><ItemTemplate><asp:Label ID="callStatus" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Logged"><ItemTemplate><asp:Label ID="dateEntered" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="LastUpdated" />
