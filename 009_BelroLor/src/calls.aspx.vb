@@ -189,7 +189,7 @@ Public Class calls
 
         If IsNumeric(txtMarkAsRead.Value) Then
             intMarkAsReadStatus = txtMarkAsRead.Value
-            If intMarkAsReadStatus <> 0 Then MarkEmailsAsRead(intMarkAsReadStatus)
+            If intMarkAsReadStatus <> 0 AndAlso oSecurityCheck.CheckCall(intMarkAsReadStatus, intUserID) <> 0 Then MarkEmailsAsRead(intMarkAsReadStatus)
         End If
         If IsNumeric(hdnBulkDead.Value) Then
             MarkBulkDead()
