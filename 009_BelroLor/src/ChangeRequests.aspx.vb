@@ -175,7 +175,7 @@ Partial Class ChangeRequests
         'Mark items as read
         If IsNumeric(txtMarkAsRead.Value) Then
             intMarkAsRead = CInt(txtMarkAsRead.Value)
-            If intMarkAsRead <> 0 Then
+            If intMarkAsRead <> 0 AndAlso oSecurityCheck.CheckChangeRequest(intMarkAsRead, intLoggedInUserID) <> 0 Then
                 MarkEmailsAsRead(intMarkAsRead)
             End If
         End If
