@@ -506,6 +506,7 @@ Partial Class ChangeRequests
                 intSysReplication = CInt((2) ^ intSiteID)
                 hdnBulkDead.Value = ""
                 strSQL = "SELECT " +
+                    "tbl_ChangeRequests.QueueID, " +
                     "tbl_ChangeRequests.ChangeRequestID, " +
                     "tbl_ChangeRequests.ChangeRequestPID, " +
                     "tbl_ChangeRequests.Subject, " +
@@ -526,7 +527,7 @@ Partial Class ChangeRequests
                 Do While oDR.Read
                     intChangeRequestID =
                         CInt(oDR("ChangeRequestID"))
-
+                    If oSecurityCheck.IsQueueMember(CInt(oDR("QueueID"))) = False Then Continue Do
 
                     If Not IsDBNull(oDR("ChangeRequestPID")) Then
                         intPChangeRequestID = CInt(oDR("ChangeRequestPID"))
@@ -706,6 +707,7 @@ Partial Class ChangeRequests
                     intQueueID = CInt(oDR("QueueID"))
                     intChangeRequestID =
                         CInt(oDR("ChangeRequestID"))
+                    If oSecurityCheck.IsQueueMember(intQueueID) = False Then Continue Do
 
                     If Not IsDBNull(oDR("ChangeRequestPID")) Then
                         intPChangeRequestID = CInt(oDR("ChangeRequestPID"))
