@@ -1158,12 +1158,12 @@ Partial Class ChangeRequests
             End If
 
             If Not IsDBNull(oDataRowView("CUsername")) Then
-                If InStr(CStr(oDataRowView("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                If strVIPTag.Trim <> "" AndAlso InStr(CStr(oDataRowView("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                     strC = "<FONT COLOR=" + Chr(34) + strVIPColor + Chr(34) + "><b>" + strC + "</b></FONT>"
                 End If
             End If
             If Not IsDBNull(oDataRowView("RUsername")) Then
-                If InStr(CStr(oDataRowView("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                If strVIPTag.Trim <> "" AndAlso InStr(CStr(oDataRowView("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                     strR = "<FONT COLOR=" + Chr(34) + strVIPColor + Chr(34) + "><b>" + strR + "</b></FONT>"
                 End If
             End If
