@@ -1262,13 +1262,13 @@ Public Class custom_calls
                             End If
 
                             If IsDBNull(drv.Item("CUsername")) = False Then
-                                If InStr(CStr(drv.Item("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                                If strVIPTag.Trim <> "" AndAlso InStr(CStr(drv.Item("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                                     strRequestor1 = "<FONT COLOR=""" + strVIPColor + """><b>" + strRequestor1 + "</b></FONT>"
                                 End If
                             End If
 
                             If IsDBNull(drv.Item("RUsername")) = False Then
-                                If InStr(CStr(drv.Item("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                                If strVIPTag.Trim <> "" AndAlso InStr(CStr(drv.Item("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                                     strRequestor2 = "<FONT COLOR=""" + strVIPColor + """><b>" + strRequestor2 + "</b></FONT>"
                                 End If
                             End If
