@@ -1164,12 +1164,12 @@ Partial Public Class custom_changerequests
                             strRegRequestor = strRegRequestor & "&nbsp;" & HttpUtility.HtmlEncode(CType(objRowView("RLN"), String))
                         End If
                         If IsDBNull(objRowView("CUsername")) = False Then
-                            If InStr(CType(objRowView("CUsername"), String).Trim(), strVIPTag.Trim(), CompareMethod.Text) > 0 Then
+                            If strVIPTag.Trim() <> "" AndAlso InStr(CType(objRowView("CUsername"), String).Trim(), strVIPTag.Trim(), CompareMethod.Text) > 0 Then
                                 strCorpRequestor = "<FONT COLOR=""" & strVIPColor & """><b>" & strCorpRequestor & "</b></FONT>"
                             End If
                         End If
                         If IsDBNull(objRowView("RUsername")) = False Then
-                            If InStr(CType(objRowView("RUsername"), String).Trim(), strVIPTag.Trim(), CompareMethod.Text) > 0 Then
+                            If strVIPTag.Trim() <> "" AndAlso InStr(CType(objRowView("RUsername"), String).Trim(), strVIPTag.Trim(), CompareMethod.Text) > 0 Then
                                 strRegRequestor = "<FONT COLOR=""" & strVIPColor & """><b>" & strRegRequestor & "</b></FONT>"
                             End If
                         End If
