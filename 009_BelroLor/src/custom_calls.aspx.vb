@@ -261,7 +261,7 @@ Public Class custom_calls
 
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intSysUpdateID = CInt(txtMarkAsRead.Value)
-            If intSysUpdateID <> 0 Then MarkEmailsAsRead(intSysUpdateID)
+            If intSysUpdateID <> 0 AndAlso oSecurityCheck.CheckCall(intSysUpdateID, intLoggedInUserID) <> 0 Then MarkEmailsAsRead(intSysUpdateID)
         End If
 
         If IsNumeric(hdnBulkDead.Value) = True Then MarkBulkDead()
