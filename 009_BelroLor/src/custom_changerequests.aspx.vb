@@ -223,7 +223,7 @@ Partial Public Class custom_changerequests
 
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intMarkAsRead = CType(txtMarkAsRead.Value, Integer)
-            If intMarkAsRead <> 0 Then
+            If intMarkAsRead <> 0 AndAlso oSecurityCheck.CheckChangeRequest(intMarkAsRead, intUserID) <> 0 Then
                 MarkEmailsAsRead(intMarkAsRead)
             End If
         End If
