@@ -215,9 +215,10 @@ Partial Public Class CallsTests
     End Sub
 
     ' An agent outside queue 1 is refused another user's custom view, and a bulk close it posts from its own view
-    ' leaves queue 1's call open.
+    ' leaves queue 1's call open; its mark as read, posted from its own custom view or list, leaves the call's
+    ' history unread, which a member of queue 1 marks read.
     <Fact>
-    Public Sub CustomCalls_AgentOutsideTheQueue_NoOtherUsersViewNoBulkClose()
+    Public Sub CustomCalls_AgentOutsideTheQueue_NoOtherUsersViewNoBulkCloseNoMarkAsRead()
         Dim s = SignedIn()
         Dim intCallID = LogCall(s, "Custom bulk " & Guid.NewGuid.ToString("N").Substring(0, 8))
         Dim strUser = "cc" & Guid.NewGuid.ToString("N").Substring(0, 10)
@@ -235,9 +236,40 @@ Partial Public Class CallsTests
             Assert.True(own.Status = 200, own.Body)
             a.PostBack(own, New Dictionary(Of String, String) From {{"hdnBulkClose", intCallID.ToString}})
             Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT CallStatusID FROM tbl_Calls WHERE CallID = @p0", intCallID)))
+            Dim strUnread = "SELECT COUNT(*) FROM tbl_CallAudit WHERE CallID = @p0 AND IsUnRead = 1"
+            Assert.True(CInt(BelroLorFixture.Scalar("UPDATE tbl_CallAudit SET IsUnRead = 1 WHERE CallID = @p0; " & strUnread, intCallID)) > 0)
+            For Each strPage In {"custom_calls.aspx", "calls.aspx"}
+                Dim view = a.Get(strPage & "?userid=" & intAgentID.ToString)
+                Assert.True(view.Status = 200, view.Body)
+                Assert.True(a.PostBack(view, New Dictionary(Of String, String) From {{"txtMarkAsRead", intCallID.ToString}}).Status = 200, strPage)
+                Assert.True(CInt(BelroLorFixture.Scalar(strUnread, intCallID)) > 0, strPage)
+            Next
+            s.PostBack(s.Get("custom_calls.aspx?queueid=1&orderbyid=-10"), New Dictionary(Of String, String) From {{"txtMarkAsRead", intCallID.ToString}})
+            Assert.Equal(0, CInt(BelroLorFixture.Scalar(strUnread, intCallID)))
         Finally
             BelroLorFixture.Scalar("DELETE FROM tbl_UserLockout WHERE UserID = @p0", intAgentID)
             BelroLorFixture.Scalar("DELETE FROM tbl_Users WHERE UserID = @p0", intAgentID)
+        End Try
+    End Sub
+
+    ' With the VIP tag cleared no name in the custom view is marked as a VIP's (an empty tag is found in every
+    ' user name); the calls list marks none either.
+    <Fact>
+    Public Sub CustomCalls_EmptyVipTag_NoNameMarkedVip()
+        Dim s = SignedIn()
+        LogCall(s, "No VIP " & Guid.NewGuid.ToString("N").Substring(0, 8))
+        Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'VIPTag'"))
+        Dim strColor = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'VIPColor'"))
+        BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'' WHERE Name = N'VIPTag'")
+        Try
+            For Each strPage In {"custom_calls.aspx", "calls.aspx"}
+                Dim r = s.Get(strPage & "?queueid=1&orderbyid=-10")
+                Assert.True(r.Status = 200, r.Body)
+                Assert.Contains("Ann&nbsp;Lee", r.Body)
+                Assert.DoesNotContain("<FONT COLOR=""" & strColor & """><b>", r.Body)
+            Next
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = N'VIPTag'", strOld)
         End Try
     End Sub
 End Class
