@@ -41,10 +41,10 @@
         </table>
         <asp:DataGrid ID="dgActions" runat="server" AutoGenerateColumns="False" OnItemDataBound="CheckAction" CssClass="grid" Width="100%">
             <Columns>
-                <asp:BoundColumn DataField="ActionTitle" HeaderText="Title" />
+                <asp:TemplateColumn HeaderText="Title"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("ActionTitle"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="ActionStatus" HeaderText="Status" />
                 <asp:BoundColumn DataField="PercentComplete" HeaderText="%" />
-                <asp:BoundColumn DataField="AssignedTo" HeaderText="Assigned to" />
+                <asp:TemplateColumn HeaderText="Assigned to"><ItemTemplate><%# Server.HtmlEncode(Convert.ToString(Eval("AssignedTo"))) %></ItemTemplate></asp:TemplateColumn>
                 <asp:BoundColumn DataField="Risk" HeaderText="Risk" />
                 <asp:TemplateColumn HeaderText="Logged"><ItemTemplate><asp:Label ID="dateentered" runat="server" /></ItemTemplate></asp:TemplateColumn>
                 <asp:TemplateColumn HeaderText="Due"><ItemTemplate><asp:Label ID="datedue" runat="server" /></ItemTemplate></asp:TemplateColumn>
