@@ -185,7 +185,7 @@ Partial Class velverex_calls
     'NOW WORK IF WE NEED TO MARK EMAIL UPDATE AS READ
     If IsNumeric(txtMarkAsRead.Value) Then
       intMarkAsRead = CInt(txtMarkAsRead.Value)
-      If intMarkAsRead <> 0 Then
+      If intMarkAsRead <> 0 AndAlso oSecurityCheck.CheckCall(intMarkAsRead, intReqUserID) <> 0 Then
         MarkEmailsAsRead(intMarkAsRead)
         txtMarkAsRead.Value = "0"
       End If
