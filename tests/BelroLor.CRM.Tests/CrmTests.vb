@@ -545,6 +545,12 @@ Public Class CrmTests
                 Assert.DoesNotContain("Printer " & u.Username, page.Body)
                 Assert.Contains("No Records To Display", page.Body)
                 Dim emptyLog = CrmUser.Ok(u.Session.Get("velverex_action_log.aspx?contactidguid=" & u.ContactID.ToString))
+                ' Its mark as read, posted while not a member, leaves the call's e-mails unread.
+                Dim intUnread = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(ActionCount), 0) + 1 FROM tbl_CallAudit"))
+                BelroLorFixture.Scalar("INSERT INTO tbl_CallAudit (ActionCount, CallID, ActionID, ActionDate, Subject, SendMail, IsUnRead, Flag) VALUES (@p0, @p1, 19, GETDATE(), @p2, 0, 1, 0)",
+                    intUnread, intCallID, "Earlier " & u.Username)
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {{"txtMarkAsRead", intCallID.ToString}}))
+                Assert.True(CBool(BelroLorFixture.Scalar("SELECT IsUnRead FROM tbl_CallAudit WHERE ActionCount = @p0", intUnread)))
 
                 BelroLorFixture.Scalar("INSERT INTO tbl_QueueUsers (QueueID, UserID, SecProfileID) VALUES (1, @p0, 1)", u.UserID)
                 ' The list with no records, posted back now, shows the call.
