@@ -153,7 +153,7 @@ Partial Class custom_problems
         If intQueueID = 0 And intUserID <> 0 And intUserID <> intSecurityUserID And intCustomMode < 50 And oSecurityCheck.IsAdministrator = False Then Response.Redirect("denied.aspx")
         If IsNumeric(txtMarkAsRead.Value) = True Then
             intMarkAsReadID = CInt(txtMarkAsRead.Value)
-            If intMarkAsReadID <> 0 Then
+            If intMarkAsReadID <> 0 AndAlso oSecurityCheck.CheckProblem(intMarkAsReadID, intSecurityUserID) <> 0 Then
                 MarkEmailsAsRead(intMarkAsReadID)
             End If
         End If
