@@ -918,12 +918,12 @@ Partial Class custom_problems
                             If IsDBNull(objRowView.Item("RFN")) = False Then strContactName = strContactName & HttpUtility.HtmlEncode(CStr(objRowView.Item("RFN")))
                             If IsDBNull(objRowView.Item("RLN")) = False Then strContactName = strContactName & "&nbsp;" & HttpUtility.HtmlEncode(CStr(objRowView.Item("RLN")))
                             If IsDBNull(objRowView.Item("CUsername")) = False Then
-                                If InStr(CStr(objRowView.Item("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                                If strVIPTag.Trim <> "" AndAlso InStr(CStr(objRowView.Item("CUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                                     strRequestorName = "<FONT COLOR=""" & strVIPColor & """><b>" & strRequestorName & "</b></FONT>"
                                 End If
                             End If
                             If IsDBNull(objRowView.Item("RUsername")) = False Then
-                                If InStr(CStr(objRowView.Item("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
+                                If strVIPTag.Trim <> "" AndAlso InStr(CStr(objRowView.Item("RUsername")).Trim, strVIPTag.Trim, CompareMethod.Text) > 0 Then
                                     strContactName = "<FONT COLOR=""" & strVIPColor & """><b>" & strContactName & "</b></FONT>"
                                 End If
                             End If
