@@ -501,6 +501,7 @@ Partial Class custom_problems
         Dim strUpdate As String = String.Empty
 
         intSysReplication = 2 ^ intSiteID
+        strPerformedOn = Format(Now, "yyyy/MM/dd HH:mm:ss")
         hdnBulkDead.Value = ""
 
         strSQL = "SELECT tbl_Problems.QueueID, tbl_Problems.ProblemID, tbl_Problems.ProblemPID, tbl_Problems.Subject, tbl_Problems.DateEntered FROM tbl_Problems with (NOLOCK) " & _
@@ -528,7 +529,7 @@ Partial Class custom_problems
             strDate = oDateFormatTools.DisplayFormat(CDate(reader.Item("DateEntered")), True)
             If intPID = 0 And InStr(strCheckRIDs, intBulkDead.ToString, CompareMethod.Text) = 0 Then
                 'Perform Bulk Dead
-                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & Format(Now, "yyyy/MM/dd HH:mm:ss") & "' " & _
+                strUpdate = "UPDATE tbl_Problems Set SysReplication = " & intSysReplication.ToString & ", ProblemStatusID = 6, PerformedOn = '" & strPerformedOn & "' " & _
                 "WHERE ProblemID = " & intBulkDead.ToString
                 oDB.ExecuteNonQuery(CommandType.Text, strUpdate)
                 'Audit Entry
