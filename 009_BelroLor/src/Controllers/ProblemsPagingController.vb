@@ -1461,7 +1461,7 @@ Namespace Controllers
                                 Dim strNotes As String = String.Empty
                                 strNotes = oGlobalSettings.SysLabels("SysLabel33") & " Status changed from " & strStatusTitle & " to " & oGlobalSettings.SysProblemStatus(6) & " via bulk " & oGlobalSettings.SysProblemStatus(6) & "."
                                 oProblmeActionDetails.Update_AuditLog(intProblemID, 0, intSiteID, 130, intHDUserID, strNotes, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
-                                strSysMsg = strSysMsg & oGlobalSettings.SysLabels("SysLabel34") & ": " & intProblemID.ToString & "<br />" & "Status: " & strStatusTitle & "<br />" & "Subject: " & strSubject & "<br />" & "Logged Date: " & strDateEntered & "<br />" + "<br />"
+                                strSysMsg = strSysMsg & oGlobalSettings.SysLabels("SysLabel34") & ": " & intProblemID.ToString & "<br />" & "Status: " & strStatusTitle & "<br />" & "Subject: " & HttpUtility.HtmlEncode(strSubject) & "<br />" & "Logged Date: " & strDateEntered & "<br />" + "<br />"
                             Else
                                 If InStr(strProcessedMaster, intProblemID.ToString, CompareMethod.Text) = 0 And intProblemID > 0 Then strProcessedMaster = strProcessedMaster & intProblemID.ToString & ";"
                                 If InStr(strProcessedMaster, intPProblemID.ToString, CompareMethod.Text) = 0 And intPProblemID > 0 Then strProcessedMaster = strProcessedMaster & intPProblemID.ToString & ";"
