@@ -1632,7 +1632,7 @@ ByVal intKey3ID As Integer, ByVal strStatusIDs As String, ByVal intOrderByID As 
 
                                 objCRDetails.Update_AuditLog(intChangeRequestID, 0, intSiteID, 239, intHDUserID, strAuditMessage, "", "", "", "", strSubject, "", "", 0, 0, 1, 1, strGeoLocation)
 
-                                strSysMsg = strSysMsg + CStr(oGlobalSettings.SysLabels("SysLabel42")) + ": " + intChangeRequestID.ToString + "<br />Status: " + strStatus + "<br />Subject: " + strSubject + "<br />Logged Date: " + strEntered + "<br /><br />"
+                                strSysMsg = strSysMsg + CStr(oGlobalSettings.SysLabels("SysLabel42")) + ": " + intChangeRequestID.ToString + "<br />Status: " + strStatus + "<br />Subject: " + HttpUtility.HtmlEncode(strSubject) + "<br />Logged Date: " + strEntered + "<br /><br />"
                             Else
                                 If InStr(";" + strSearched, ";" + intChangeRequestID.ToString + ";", CompareMethod.Text) = 0 And intChangeRequestID > 0 Then
                                     strSearched = strSearched + intChangeRequestID.ToString + ";"
