@@ -158,6 +158,28 @@ Public Class ProblemsTests
         AssertAttachmentGrid("ProblemsPaging", "tbl_ProblemAuditAttach", "ProblemID", 4, intFirst, intSecond, intSecondCount)
     End Sub
 
+    ' The bulk dead of a record's menu (api/<controller>/MarkRecordAs, item 16, with the token the attachment manager
+    ' gives its script), on a record with a requester: the record is dead, and the message lists its subject as text.
+    Private Shared Sub AssertBulkDeadMessage(strController As String, strTable As String, strIDColumn As String, strStatusColumn As String,
+                                             intRecordTypeID As Integer, intRecordID As Integer, strSubject As String)
+        Dim s = SignedIn()
+        BelroLorFixture.Scalar("UPDATE " & strTable & " SET FirstName = N'Ann', LastName = N'Lee', Email = N'ann.lee@example.com' WHERE " & strIDColumn & " = @p0", intRecordID)
+        Dim mgr = Open(s, "attachmentmgr.aspx?recordtypeid=" & intRecordTypeID & "&recordid=" & intRecordID & "&attactioncount=0&updateguid=" & Guid.NewGuid.ToString)
+        Dim strToken = Regex.Match(mgr.Body, "var AuthToken = ""([^""]*)""").Groups(1).Value
+        Assert.NotEqual("", strToken)
+        Dim r = Ok(s.Send("api/" & strController & "/MarkRecordAs/" & Uri.EscapeDataString(strToken),
+            New Dictionary(Of String, String) From {{"RecordID", intRecordID.ToString}, {"ContextItem", "16"}, {"GeoLocation", ""}}))
+        Assert.Equal(6, CInt(BelroLorFixture.Scalar("SELECT " & strStatusColumn & " FROM " & strTable & " WHERE " & strIDColumn & " = @p0", intRecordID)))
+        Assert.Contains("Subject: " & Net.WebUtility.HtmlEncode(strSubject) & "<br />", r.Body)
+    End Sub
+
+    <Fact>
+    Public Sub ProblemBulkDead_MessageShowsTheSubjectAsText()
+        Dim intActionCount As Integer
+        Dim strSubject = "Tray <A4> empty " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        AssertBulkDeadMessage("ProblemsPaging", "tbl_Problems", "ProblemID", "ProblemStatusID", 4, LogProblem(strSubject, intActionCount), strSubject)
+    End Sub
+
     ' A change request as manage_changerequest_rich.aspx saves it past its gate, with an update's audit entry (comments).
     Private Shared Function LogChangeRequest(strSubject As String, intPriorityID As Integer, ByRef intActionCount As Integer) As Integer
         Dim oSystemTools As New SystemTools With {.ConnectionString = BelroLorFixture.ConnectionString}
@@ -182,6 +204,13 @@ Public Class ProblemsTests
         Dim intFirst = LogChangeRequest("Disk swap " & Guid.NewGuid.ToString("N").Substring(0, 8), 1, intFirstCount)
         Dim intSecond = LogChangeRequest("Fan swap " & Guid.NewGuid.ToString("N").Substring(0, 8), 1, intSecondCount)
         AssertAttachmentGrid("ChangeRequestsPaging", "tbl_ChangeRequestAuditAttach", "ChangeRequestID", 8, intFirst, intSecond, intSecondCount)
+    End Sub
+
+    <Fact>
+    Public Sub ChangeRequestBulkDead_MessageShowsTheSubjectAsText()
+        Dim intActionCount As Integer
+        Dim strSubject = "Rack <B2> move " & Guid.NewGuid.ToString("N").Substring(0, 8)
+        AssertBulkDeadMessage("ChangeRequestsPaging", "tbl_ChangeRequests", "ChangeRequestID", "ChangeRequestStatusID", 8, LogChangeRequest(strSubject, 1, intActionCount), strSubject)
     End Sub
 
     <Fact>
