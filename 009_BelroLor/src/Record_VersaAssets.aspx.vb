@@ -131,14 +131,14 @@ Partial Class Record_VersaAssets
                 Dim objProblem As New AlreRen.belroLor.Library.ProblemDetails
                 objProblem.ConnectionString = oGlobalSettings.ConnectionString
                 objProblem.ProblemID = intRecordID
-                If objProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, objProblem.QueueID) Then
-                    If Not objProfile.ManageProblems Then
-                        tblAssetHeader.Visible = False
-                    End If
-                End If
                 If objProblem.GetProblemDetails Then
                     If objProblem.ProblemStatusID = 9 Then
                         blnArchived = True
+                        tblAssetHeader.Visible = False
+                    End If
+                End If
+                If objProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, objProblem.QueueID) Then
+                    If Not objProfile.ManageProblems Then
                         tblAssetHeader.Visible = False
                     End If
                 End If
@@ -147,14 +147,14 @@ Partial Class Record_VersaAssets
                 Dim objChangeRequest As New AlreRen.belroLor.Library.ChangeRequestDetails
                 objChangeRequest.ConnectionString = oGlobalSettings.ConnectionString
                 objChangeRequest.ChangeRequestID = intRecordID
-                If objProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, objChangeRequest.QueueID) Then
-                    If Not objProfile.ManageChangeRequests Then
-                        tblAssetHeader.Visible = False
-                    End If
-                End If
                 If objChangeRequest.GetChangeRequestDetails Then
                     If objChangeRequest.ChangeRequestStatusID = 9 Then
                         blnArchived = True
+                        tblAssetHeader.Visible = False
+                    End If
+                End If
+                If objProfile.Get_UserSecurityProfile(oSecurityCheck.UserID, objChangeRequest.QueueID) Then
+                    If Not objProfile.ManageChangeRequests Then
                         tblAssetHeader.Visible = False
                     End If
                 End If
