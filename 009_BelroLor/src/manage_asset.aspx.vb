@@ -275,8 +275,8 @@ Partial Public Class manage_asset
 
         ' A blank or unparsable date is skipped, not cleared. The property then keeps the new
         ' object's default date.
-        If IsDate(txtPurchaseDate.Text) Then oAsset.PurchaseDate = CDate(txtPurchaseDate.Text)
-        If IsDate(txtSaleDate.Text) Then oAsset.SaleDate = CDate(txtSaleDate.Text)
+        If IsDate(oDateFormat.CorrectFormat(txtPurchaseDate.Text, True)) Then oAsset.PurchaseDate = CDate(oDateFormat.CorrectFormat(txtPurchaseDate.Text, True))
+        If IsDate(oDateFormat.CorrectFormat(txtSaleDate.Text, True)) Then oAsset.SaleDate = CDate(oDateFormat.CorrectFormat(txtSaleDate.Text, True))
 
         ' A price that is not numeric, including an empty one, is saved as 0.
         If IsNumeric(txtPurchasePrice.Text) Then
@@ -310,12 +310,12 @@ Partial Public Class manage_asset
 
         oAsset.WarrantyTypeID = CInt(lstWarrantyType.Value)
         oAsset.IsUnderWarranty = cboxWarranty.Checked
-        If IsDate(txtWarrantyStart.Text) Then oAsset.WarrantyStartDate = CDate(txtWarrantyStart.Text)
-        If IsDate(txtWarrantyExpiry.Text) Then oAsset.WarrantyExpiryDate = CDate(txtWarrantyExpiry.Text)
+        If IsDate(oDateFormat.CorrectFormat(txtWarrantyStart.Text, True)) Then oAsset.WarrantyStartDate = CDate(oDateFormat.CorrectFormat(txtWarrantyStart.Text, True))
+        If IsDate(oDateFormat.CorrectFormat(txtWarrantyExpiry.Text, True)) Then oAsset.WarrantyExpiryDate = CDate(oDateFormat.CorrectFormat(txtWarrantyExpiry.Text, True))
         oAsset.WarrantyDetails = txtWarrantyDetails.Text
 
-        If IsDate(txtLeaseStartDate.Text) Then oAsset.LeaseStartDate = CDate(txtLeaseStartDate.Text)
-        If IsDate(txtLeaseExpiryDate.Text) Then oAsset.LeaseExpiryDate = CDate(txtLeaseExpiryDate.Text)
+        If IsDate(oDateFormat.CorrectFormat(txtLeaseStartDate.Text, True)) Then oAsset.LeaseStartDate = CDate(oDateFormat.CorrectFormat(txtLeaseStartDate.Text, True))
+        If IsDate(oDateFormat.CorrectFormat(txtLeaseExpiryDate.Text, True)) Then oAsset.LeaseExpiryDate = CDate(oDateFormat.CorrectFormat(txtLeaseExpiryDate.Text, True))
         oAsset.LeasedFrom = txtLeasedFrom.Text
         oAsset.LeaseSchedule = txtLeaseSchedule.Text
 
