@@ -263,8 +263,9 @@ Public Class CreatedForms
                     If IsDBNull(objDataset.Tables(0).Rows(intRecords)(strCName)) = False Then
                         strQuestions(intIndex - 1) = objDataset.Tables(0).Rows(intRecords)(strCName)
                     Else
-                        ' A null field becomes an empty string before the conversions below.
-                        strQuestions(intIndex - 1) = ""
+                        ' A null field becomes an empty string, or "0" for a number or flag column,
+                        ' before the conversions below.
+                        strQuestions(intIndex - 1) = If(objDataset.Tables(0).Columns(intIndex).DataType Is GetType(String), "", "0")
                     End If
                 Next
                 Dim objQuestion As New FormServices
