@@ -54,6 +54,26 @@ Partial Public Class RecordsTests
         Assert.Contains("Error retrieving form details", s.Get("formedit.aspx?FormID=999999").Body)
     End Sub
 
+    ' A question whose number and flag columns are empty (NULL) is cloned with its form.
+    <Fact>
+    Public Sub Forms_ClonedWithAQuestionOfEmptyNumberAndFlagColumns()
+        Dim s = SignedIn()
+        Dim strName = Unique("Sparse")
+        Try
+            Submit(s, s.Get("formedit.aspx"), New Dictionary(Of String, String) From {{"txtName", strName}, {"txtDescription", "Few settings."}})
+            Dim intFormID = CInt(BelroLorFixture.Scalar("SELECT FormID FROM tbl_VFCTForms WHERE FormName = @p0", strName))
+            BelroLorFixture.Scalar("INSERT INTO tbl_VFCTQuestions (FormID, SeqOrder, Question, ResponseTypeID) VALUES (@p0, 1, N'Anything to add?', 2)", intFormID)
+            Dim list = s.Get("CreatedForms.aspx")
+            Assert.True(list.Status = 200, list.Body)
+            Dim cloned = s.PostBack(list, New Dictionary(Of String, String) From {{"hdnClone", "1"}, {"hdnFormID", intFormID.ToString}})
+            Assert.True(cloned.Status = 302, cloned.Body)
+            Assert.Equal("Anything to add?", CStr(BelroLorFixture.Scalar("SELECT q.Question FROM tbl_VFCTQuestions q JOIN tbl_VFCTForms f ON f.FormID = q.FormID WHERE f.FormName = @p0 AND f.FormID <> @p1", strName, intFormID)))
+        Finally
+            BelroLorFixture.Scalar("DELETE FROM tbl_VFCTQuestions WHERE FormID IN (SELECT FormID FROM tbl_VFCTForms WHERE FormName = @p0)", strName)
+            BelroLorFixture.Scalar("DELETE FROM tbl_VFCTForms WHERE FormName = @p0", strName)
+        End Try
+    End Sub
+
     ' A new form is recorded as created and updated by the administrator who saves it.
     <Fact>
     Public Sub Forms_SavedUnderTheAdministratorWhoSavesIt()
