@@ -1279,7 +1279,10 @@ Partial Class ManageCorrespondence
             InputString = Replace(InputString, "[BWEBSITE]", objAddress.WebSiteURL, , , vbTextCompare)
             InputString = Replace(InputString, "[BFTPSITE]", objAddress.FTPSiteURL, , , vbTextCompare)
 
-            objAddress.AddressNumber = 1
+            ' Address number 2 is the contact's home address; the cleared AddressID makes the read go
+            ' by number again.
+            objAddress.AddressID = Guid.Empty
+            objAddress.AddressNumber = 2
             objAddress.Get_AddressDetails()
 
             'Replace crm tags
