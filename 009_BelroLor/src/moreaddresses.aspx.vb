@@ -361,11 +361,12 @@ Public Class MoreAddresses
 
     End Sub
 
-    Public Function DetermineParentGroupID() As Integer
+    Public Function DetermineParentGroupID() As String
 
         Dim objContact As ContactDetails
         Dim objOrganization As OrganizationDetails
-        Dim intGroupID As Integer
+        ' The security profiles that own the parent record, as a comma list.
+        Dim strGroupIDs As String = ""
 
         If IsNumeric(hdnParentTypeID.Value) Then
 
@@ -376,6 +377,7 @@ Public Class MoreAddresses
                     objOrganization.ConnectionString = strConnect
                     objOrganization.OrganizationID = New Guid(hdnParentID.Value)
                     objOrganization.Get_OrganizationDetails(1)
+                    strGroupIDs = objSecurityProfile.GetCRMRecordSecurityProfiles(1, objOrganization.OrganizationID)
 
                     ' --- Contact - CRM_PARENTTYPE_CONTACT
                 Case 2
@@ -383,12 +385,13 @@ Public Class MoreAddresses
                     objContact.ConnectionString = strConnect
                     objContact.ContactID = New Guid(hdnParentID.Value)
                     objContact.Get_ContactDetails()
+                    strGroupIDs = objSecurityProfile.GetCRMRecordSecurityProfiles(2, objContact.ContactID)
 
             End Select
 
         End If
 
-        Return intGroupID
+        Return strGroupIDs
 
     End Function
 
