@@ -207,6 +207,38 @@ Public Class CrmTests
     End Sub
 
     <Fact>
+    Public Sub Correspondence_HomeAddressTags_FilledFromTheHomeAddress()
+        Using u As New CrmUser
+            ' The contact's business address (number 1) and home address (number 2).
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'1 Mill Lane' WHERE AddressID = @p0", u.AddressID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, Address1) VALUES (@p0, @p1, 2, 2, 2, N'7 Home Row')", Guid.NewGuid, u.ContactID)
+            Try
+                Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
+                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
+                    {"hdnSave", "1"}, {"selType", "4"}, {"lstMins", "05"}, {"hdnTo", u.Email},
+                    {"txtSubject", "Your addresses"}, {"txtHTMLDocument", "<p>Work: [BADDRESS1]; home: [HADDRESS1]</p>"}}))
+                Assert.Equal("<p>Work: 1 Mill Lane; home: 7 Home Row</p>", CStr(BelroLorFixture.Scalar("SELECT Message FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
+            Finally
+                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MoreAddresses_PrivateAddressShownToAMemberOfTheContactsProfile()
+        Using u As New CrmUser
+            ' A user who is no administrator, in the contact's profile (Administrator, which may view private records).
+            BelroLorFixture.Scalar("UPDATE tbl_Users SET UserType = 2 WHERE UserID = @p0", u.UserID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, AddressName, Address1, IsPrivate) VALUES (@p0, @p1, 2, 3, 1, N'Depot', N'9 Mill Lane', 1)", Guid.NewGuid, u.ContactID)
+            Dim strPage = "moreaddresses.aspx?ParentTypeID=2&ParentID=" & u.ContactID.ToString
+            Assert.Contains("9 Mill Lane", CrmUser.Ok(u.Session.Get(strPage)).Body)
+            ' Once the contact is outside the user's profiles, the private address shows as such.
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", u.ContactID)
+            Assert.DoesNotContain("9 Mill Lane", CrmUser.Ok(u.Session.Get(strPage)).Body)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CustomTabOfContacts_ShownOnTheContactAndSaved()
         Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'EnableCustomControls'"))
         Dim intTabID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(TabID), 0) + 1 FROM tbl_CustomControls"))
