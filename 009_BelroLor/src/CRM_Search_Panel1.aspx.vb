@@ -328,7 +328,9 @@ Partial Class CRM_Search_Panel1
             strKeyWordsArray(0) = strKeyWords
         End If
         ' Search areas arrive as comma-separated row numbers into strSearchAreas, such as "2,3".
-        strSearchAreasArray = Split(strReqSearchAreas, ",")
+        ' Empty entries are dropped; with no area left, no filter is built and Show_Contacts
+        ' lists the contacts as for an empty first letter.
+        strSearchAreasArray = Array.FindAll(Split(strReqSearchAreas, ","), Function(strArea As String) strArea <> "")
         intDim2 = UBound(strSearchAreasArray)
 
 #End Region
