@@ -128,6 +128,10 @@ Public Class CrmTests
             Assert.Contains(("cmdSelect(this, '', '" & strID & "'").ToLower, Net.WebUtility.HtmlDecode(results.Body).ToLower)
             Assert.Contains(strLast.ToLower & "@example.org", Net.WebUtility.HtmlDecode(results.Body).ToLower)
 
+            ' Posted with no search area, the panel still answers with its list.
+            PagesUser.Ok(u.Session.Send("CRM_Search_Panel1.aspx", New Dictionary(Of String, String) From {
+                {"txtFRM2Mode", "1"}, {"txtFRM2Rec", "0"}, {"txtFRM2KeyWords", strLast}, {"txtFRM2SearchAreas", ""}, {"txtFRM2SearchUsing", "1"}}))
+
             ' Chosen, it shows in the details panel with the requester commands of mode 1 (no e-mail recipients).
             Dim details = PagesUser.Ok(u.Session.Get("CRM_Search_Panel2.aspx?mode=1&rec=0&companyid=&contactid=" & strID & "&companynum=1"))
             Assert.Contains("Cy " & strLast, details.Body)
