@@ -252,7 +252,7 @@ Public Class versaContax_Search_Panel1
                 OLocal(0) = strKeyWords
             End If
 
-            RSelectedAreas = Split(strReqSearchAreas, ",")
+            RSelectedAreas = Array.FindAll(Split(strReqSearchAreas, ","), Function(strArea As String) strArea <> "")
             IMaxArea = UBound(RSelectedAreas)
             StrWLocal = ""
             For IA = 0 To IMaxArea
@@ -277,7 +277,7 @@ Public Class versaContax_Search_Panel1
             Next
         Else 'Exact match
 
-            RSelectedAreas = Split(strReqSearchAreas, ",")
+            RSelectedAreas = Array.FindAll(Split(strReqSearchAreas, ","), Function(strArea As String) strArea <> "")
             IMaxArea = UBound(RSelectedAreas)
 
             OLocal = Split(strKeyWords, ";")
