@@ -27,6 +27,11 @@ Public Class CrmLookupTests
             results = CrmUser.Ok(u.Session.Send("versaContax_Search_Panel1.aspx", New Dictionary(Of String, String) From {
                 {"txtFRM2KeyWords", u.Username & " nobody"}, {"txtFRM2SearchAreas", "3"}, {"txtFRM2SearchMode", "1"}, {"txtFRM2SearchUsing", "1"}}))
             Assert.DoesNotContain(u.ContactID.ToString, results.Body)
+            ' Posted with no search area, the panel still answers, in either search mode.
+            For Each strMode In {"1", "2"}
+                CrmUser.Ok(u.Session.Send("versaContax_Search_Panel1.aspx", New Dictionary(Of String, String) From {
+                    {"txtFRM2KeyWords", u.Username}, {"txtFRM2SearchAreas", ""}, {"txtFRM2SearchMode", strMode}, {"txtFRM2SearchUsing", "1"}}))
+            Next
             ' The chosen contact, with the call form's requester commands.
             Dim details = CrmUser.Ok(u.Session.Get("versaContax_Search_Panel2.aspx?mode=1&rec=0&companyid=" & u.OrganizationID.ToString &
                 "&contactid=" & u.ContactID.ToString & "&companynum=1"))
