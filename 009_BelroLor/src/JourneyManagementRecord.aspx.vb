@@ -400,7 +400,7 @@ Public Class JourneyManagementRecord
 
             intDateDiff = 0
             strTripDuration = String.Empty
-            intDateDiff = CInt(DateDiff(DateInterval.Second, datDepartureTime, datDestinationTime))
+            If Not IsDBNull(drv("DepartureTime")) And Not IsDBNull(drv("DestinationTime")) Then intDateDiff = CInt(DateDiff(DateInterval.Second, datDepartureTime, datDestinationTime))
             If intDateDiff > 0 Then
 
                 Dim intHours As Integer = 0, intMins As Integer = 0
