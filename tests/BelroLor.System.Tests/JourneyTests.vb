@@ -78,6 +78,11 @@ Public Class JourneyTests
                     {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
                 Assert.Contains("Acme &lt;b&gt;" & strTag & "&lt;/b&gt;", found.Body)
                 Assert.DoesNotContain("Acme <b>" & strTag, found.Body)
+                ' A leg with only one of its times is listed without a duration.
+                BelroLorFixture.Scalar("UPDATE tbl_ST_JourneyManagementRecordTrips SET DepartureTime = NULL WHERE RecordID = @p0", intRecordID)
+                Assert.DoesNotContain(" hrs ", PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
+                BelroLorFixture.Scalar("UPDATE tbl_ST_JourneyManagementRecordTrips SET DepartureTime = DestinationTime, DestinationTime = NULL WHERE RecordID = @p0", intRecordID)
+                Assert.DoesNotContain(" hrs ", PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
