@@ -250,9 +250,9 @@ Public Class JourneyManagementRecord
         oST_JourneyManagementRecordTrip.TripID = intTripID
 
         oST_JourneyManagementRecordTrip.DepartureLocationID = CInt(lstDepartureLocation.Value)
-        oST_JourneyManagementRecordTrip.DepartureTime = txtDepartureTime.Text
+        If txtDepartureTime.Text <> "" Then oST_JourneyManagementRecordTrip.DepartureTime = txtDepartureTime.Text
         oST_JourneyManagementRecordTrip.DestinationLocationID = CInt(lstDestinationLocation.Value)
-        oST_JourneyManagementRecordTrip.DestinationTime = txtArrivalTime.Text
+        If txtArrivalTime.Text <> "" Then oST_JourneyManagementRecordTrip.DestinationTime = txtArrivalTime.Text
 
         Return True
     End Function
