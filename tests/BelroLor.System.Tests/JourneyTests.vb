@@ -83,6 +83,15 @@ Public Class JourneyTests
                 Assert.DoesNotContain(" hrs ", PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
                 BelroLorFixture.Scalar("UPDATE tbl_ST_JourneyManagementRecordTrips SET DepartureTime = DestinationTime, DestinationTime = NULL WHERE RecordID = @p0", intRecordID)
                 Assert.DoesNotContain(" hrs ", PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
+                ' A leg is saved with its departure time or its arrival time left blank.
+                r = PagesUser.Ok(u.Session.PostBack(PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)), New Dictionary(Of String, String) From {
+                    {"lstDepartureLocation", (intFrom + 1).ToString}, {"lstDestinationLocation", intFrom.ToString},
+                    {"txtDepartureTime", ""}, {"txtArrivalTime", "12/20/2026 14:00"}, {"btnTripSave", "Save"}}))
+                PagesUser.Ok(u.Session.PostBack(r, New Dictionary(Of String, String) From {
+                    {"lstDepartureLocation", intFrom.ToString}, {"lstDestinationLocation", (intFrom + 1).ToString},
+                    {"txtDepartureTime", "12/21/2026 08:00"}, {"txtArrivalTime", ""}, {"btnTripSave", "Save"}}))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 2 AND DepartureTime IS NULL AND DestinationTime IS NOT NULL", intRecordID)))
+                Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 3 AND DepartureTime IS NOT NULL AND DestinationTime IS NULL", intRecordID)))
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
