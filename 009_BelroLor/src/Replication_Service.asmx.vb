@@ -382,11 +382,13 @@ Public Class ReplicationService
         Dim strSQL As String
         Dim intReturn As Integer
         Dim DestDBTableDataSet As New DataSet
+        Dim tran As SqlTransaction = Nothing
 
         objConnection.ConnectionString = strConnect
 
         Try
             objConnection.Open()
+            tran = objConnection.BeginTransaction()
 
             If Not System.Text.RegularExpressions.Regex.IsMatch(strTableName, "^[\w\.\[\]]+$") Then
                 Throw New ArgumentException("Invalid table name")
@@ -395,6 +397,7 @@ Public Class ReplicationService
             strSQL = "DELETE FROM " & strTableName
 
             Dim objCommand As New SqlCommand("", objConnection)
+            objCommand.Transaction = tran
             objCommand.CommandText = strSQL
 
             objCommand.ExecuteNonQuery()
@@ -403,6 +406,7 @@ Public Class ReplicationService
             strSQL = "SELECT * FROM " & strTableName
 
             Dim DestDbDataAdapter As New SqlDataAdapter(strSQL, objConnection)
+            DestDbDataAdapter.SelectCommand.Transaction = tran
             DestDbDataAdapter.Fill(DestDBTableDataSet)
 
             Dim table1 As DataTable = objSourceDBTableDataSet.Tables(0)
@@ -417,6 +421,7 @@ Public Class ReplicationService
 
             Dim sqlDBCommandBuilder As New SqlCommandBuilder(DestDbDataAdapter)
             intReturn = DestDbDataAdapter.Update(DestDBTableDataSet)
+            tran.Commit()
 
             DestDbDataAdapter.Dispose()
             DestDbDataAdapter = Nothing
@@ -425,6 +430,7 @@ Public Class ReplicationService
             objConnection = Nothing
 
         Catch e As Exception
+            If tran IsNot Nothing Then tran.Rollback()
             intReturn = -99
         End Try
 
