@@ -2,6 +2,9 @@
 ' datetools.asmx does the forms' date sums, ChartData (tmp_vdiWebAgent.asmx) answers queries, ReplicationService
 ' (Replication_Service.asmx) stores another site's entries; the shared pages (getstyle, junk3, alphafilter,
 ' colourpalette) answer.
+Imports System.Web.Services
+Imports System.Web.Services.Protocols
+
 <Collection("belrolor")>
 Public Class SharedServicesTests
     Public Sub New(fx As BelroLorFixture)
@@ -62,6 +65,38 @@ Public Class SharedServicesTests
             BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE Description = @p0", strText)
         End Try
     End Sub
+
+    ' Manage_DBRecords replaces a table's rows with another site's: a data set one column short fails (-99), and the
+    ' table keeps the rows it had.
+    <Fact>
+    Public Sub Replication_CopyFails_TableKeepsItsRows()
+        Dim strTable = "tbl_ReplTest" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        BelroLorFixture.Scalar("CREATE TABLE " & strTable & " (ItemID int NOT NULL PRIMARY KEY, Name nvarchar(50) NULL)")
+        Try
+            BelroLorFixture.Scalar("INSERT INTO " & strTable & " (ItemID, Name) VALUES (1, 'One'), (2, 'Two')")
+            Using u As New PagesUser
+                Dim p As New ReplicationProxy With {.Url = BelroLorSession.Url("Replication_Service.asmx"), .CookieContainer = u.Session.Cookies}
+                Dim ds As New DataSet
+                ds.Tables.Add("Items").Columns.Add("ItemID", GetType(Integer))
+                ds.Tables(0).Rows.Add(3)
+                Assert.Equal(-99, p.Manage_DBRecords(strTable, ds))
+                Assert.Equal("Two", CStr(BelroLorFixture.Scalar("SELECT Name FROM " & strTable & " WHERE ItemID = 2")))
+            End Using
+        Finally
+            BelroLorFixture.Scalar("DROP TABLE " & strTable)
+        End Try
+    End Sub
+
+    <WebServiceBinding(Name:="ReplicationServiceSoap", [Namespace]:="http://alreren.com/webservices/")>
+    Public Class ReplicationProxy
+        Inherits SoapHttpClientProtocol
+
+        <SoapDocumentMethod("http://alreren.com/webservices/Manage_DBRecords", RequestNamespace:="http://alreren.com/webservices/", ResponseNamespace:="http://alreren.com/webservices/",
+            Use:=Description.SoapBindingUse.Literal, ParameterStyle:=SoapParameterStyle.Wrapped)>
+        Public Function Manage_DBRecords(strTableName As String, objSourceDBTableDataSet As DataSet) As Integer
+            Return CInt(Invoke("Manage_DBRecords", New Object() {strTableName, objSourceDBTableDataSet})(0))
+        End Function
+    End Class
 
     <Fact>
     Public Sub SharedPages_Answer()
