@@ -120,7 +120,7 @@ Public Class DatabaseSettings
             Dim fOut As StreamWriter = Nothing
             Dim fIn As StreamReader = Nothing
             Try
-                fOut = New StreamWriter(Console.strBasePath & "\Backup\" & configName & "_" & configInfo.Name)
+                fOut = New StreamWriter(Console.strBasePath & "\Backup\" & configName & "_" & strTimeDate & "_" & configInfo.Name)
                 fIn = New StreamReader(configFile)
 
                 ' The copy is made line by line, so line endings are written as CRLF, with one after
@@ -136,7 +136,7 @@ Public Class DatabaseSettings
             fIn = Nothing
             fOut = Nothing
 
-            RecordDSNLog("A backup of '" & configName & "' config file has been created as '" & configName & "_" & configInfo.Name & "'.")
+            RecordDSNLog("A backup of '" & configName & "' config file has been created as '" & configName & "_" & strTimeDate & "_" & configInfo.Name & "'.")
             configInfo = Nothing
         End If
 
