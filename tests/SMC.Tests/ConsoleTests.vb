@@ -197,4 +197,25 @@ Public Class ConsoleTests
         Assert.Equal(3, Find(Of TabControl)(console, "TabControl1").TabCount)
         console.Close()
     End Sub
+
+    <Fact>
+    Public Sub ConfigFileAppliedTwice_KeepsTheBackupOfTheOriginal()
+        Dim strConfig As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".config")
+        File.WriteAllText(strConfig, "<configuration><connectionStrings><add name=""SqlServerConnectionString"" connectionString=""Server=original"" /></connectionStrings></configuration>")
+        Try
+            belroLor_SMC.Console.strBasePath = Folder
+            Dim settings As New belroLor_SMC.DatabaseSettings
+            belroLor_SMC.DatabaseSettings.strConnectionString = "Server=first"
+            Assert.True(settings.ModifyConfigFile(strConfig, "SqlServerConnectionString", "belroLor"))
+            Threading.Thread.Sleep(1100)
+            belroLor_SMC.DatabaseSettings.strConnectionString = "Server=second"
+            Assert.True(settings.ModifyConfigFile(strConfig, "SqlServerConnectionString", "belroLor"))
+            settings.Dispose()
+
+            Dim backups As String() = Directory.GetFiles(Path.Combine(Folder, "Backup"), "belroLor_*" & Path.GetFileName(strConfig))
+            Assert.Contains(backups, Function(f) File.ReadAllText(f).Contains("Server=original"))
+        Finally
+            File.Delete(strConfig)
+        End Try
+    End Sub
 End Class
