@@ -312,7 +312,6 @@ Public Class briteLio
         End If
 
         blnProcessing = False
-        blnCriticalError = False
     End Sub
 
 #End Region
