@@ -598,7 +598,7 @@ Partial Public Class dalvaRia
                 ' Determine if a confirmation email is required
                 '----------------------------------------------------------------
                 blnOpenConfirmation = False
-                If Not IsDBNull(objQDataSet.Tables(0).Rows(intQueueIndex).Item("OpenConfirmationOnAutoLog")) Then
+                If intQueueIndex <> -1 AndAlso Not IsDBNull(objQDataSet.Tables(0).Rows(intQueueIndex).Item("OpenConfirmationOnAutoLog")) Then
                     blnOpenConfirmation = objQDataSet.Tables(0).Rows(intQueueIndex).Item("OpenConfirmationOnAutoLog")
                 End If
                 ' Override call confirmation setting if custom call route file set it.
