@@ -284,6 +284,25 @@ Public Class MailInTests
     End Sub
 
     <Fact>
+    Public Sub NewMail_ToNoQueue_WhileTheDefaultQueueIsDisabled_IsNotLogged_AndTheServiceRunsOn()
+        ' DefaultQueue is 1, the Service Desk of a new database
+        MailInHost.Run("UPDATE tbl_Queues SET QueueStatus = 0 WHERE QueueID = 1")
+        Try
+            Dim strSubject = Unique("Addressed to no queue")
+            MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", "nobody@mailin.example", strSubject, "Anyone?"))
+
+            MailInService.Licensed(True)
+            Dim strLog = _svc.LogDuring(AddressOf _svc.Tick)
+
+            Assert.DoesNotContain("Unhandled Critical Error", strLog)
+            Assert.Equal(0, MailInHost.Rows("SELECT CallID FROM tbl_Calls WHERE Subject = @p", New SqlParameter("@p", strSubject)).Rows.Count)
+            Assert.Equal(0, MailInHost.Waiting())
+        Finally
+            MailInHost.Run("UPDATE tbl_Queues SET QueueStatus = 1 WHERE QueueID = 1")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub BounceWithoutACallTag_IsDroppedAsJunk()
         Dim strSubject = Unique("Undeliverable: your message")
         MailInHost.Deliver(MailInHost.NewMessage("Mail System", "postmaster@mailin.example", MailInHost.SupportAddress, strSubject, "Delivery failed."))
