@@ -92,12 +92,15 @@ Public Class CrmTests
     <Fact>
     Public Sub Correspondence_EmailToAContact_LeftForBriteLio()
         Using u As New CrmUser
+            ' The contact's business address (number 1) and home address (number 2).
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'1 Mill Lane' WHERE AddressID = @p0", u.AddressID)
+            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, Address1) VALUES (@p0, @p1, 2, 2, 2, N'7 Home Row')", Guid.NewGuid, u.ContactID)
             Try
                 Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
                 Assert.Contains(u.Email, page.Body)
                 CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
                     {"hdnSave", "1"}, {"selType", "4"}, {"lstMins", "05"}, {"hdnTo", u.Email},
-                    {"txtSubject", "Your order, [FIRSTNAME]"}, {"txtHTMLDocument", "<p>Dear [FIRSTNAME], it has shipped.</p>"}}))
+                    {"txtSubject", "Your order, [FIRSTNAME]"}, {"txtHTMLDocument", "<p>Dear [FIRSTNAME], it has shipped to [HADDRESS1], not [BADDRESS1].</p>"}}))
                 Using c As New SqlConnection(BelroLorFixture.ConnectionString)
                     c.Open()
                     Using cmd As New SqlCommand("SELECT SendMail, ActionID, MailTo, Subject, Message, Duration FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", c)
@@ -109,7 +112,7 @@ Public Class CrmTests
                             Assert.Equal(1, CInt(r("ActionID")))
                             Assert.Equal(u.Email, CStr(r("MailTo")))
                             Assert.Equal("Your order, Cora", CStr(r("Subject")))
-                            Assert.Equal("<p>Dear Cora, it has shipped.</p>", CStr(r("Message")))
+                            Assert.Equal("<p>Dear Cora, it has shipped to 7 Home Row, not 1 Mill Lane.</p>", CStr(r("Message")))
                             Assert.Equal(5, CInt(r("Duration")))
                         End Using
                     End Using
@@ -202,24 +205,6 @@ Public Class CrmTests
                                     "DELETE FROM tbl_VCRMRecordSecurity WHERE ParentID = @p0", "DELETE FROM tbl_VCRMContact WHERE ContactID = @p0"}
                     BelroLorFixture.Scalar(strSql, guidContactID)
                 Next
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub Correspondence_HomeAddressTags_FilledFromTheHomeAddress()
-        Using u As New CrmUser
-            ' The contact's business address (number 1) and home address (number 2).
-            BelroLorFixture.Scalar("UPDATE tbl_VCRMAddresses SET Address1 = N'1 Mill Lane' WHERE AddressID = @p0", u.AddressID)
-            BelroLorFixture.Scalar("INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, Address1) VALUES (@p0, @p1, 2, 2, 2, N'7 Home Row')", Guid.NewGuid, u.ContactID)
-            Try
-                Dim page = CrmUser.Ok(u.Session.Get("ManageCorrespondence.aspx?ContactID=" & u.ContactID.ToString))
-                CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
-                    {"hdnSave", "1"}, {"selType", "4"}, {"lstMins", "05"}, {"hdnTo", u.Email},
-                    {"txtSubject", "Your addresses"}, {"txtHTMLDocument", "<p>Work: [BADDRESS1]; home: [HADDRESS1]</p>"}}))
-                Assert.Equal("<p>Work: 1 Mill Lane; home: 7 Home Row</p>", CStr(BelroLorFixture.Scalar("SELECT Message FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)))
-            Finally
-                BelroLorFixture.Scalar("DELETE FROM tbl_VCRMCorrespondence WHERE ContactID = @p0", u.ContactID)
             End Try
         End Using
     End Sub

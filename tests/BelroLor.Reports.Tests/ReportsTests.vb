@@ -327,25 +327,6 @@ Public Class ReportsTests
         End Try
     End Sub
 
-    ' A parameters query that would change data is refused as the report's own query is: the call keeps its subject.
-    <Fact>
-    Public Sub ReportingDashboard_ParametersQueryKeyword_NotRun()
-        Dim s = SignedIn()
-        Dim intID = New Random().Next(800000000, 900000000)
-        BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, 1, 1, 2, 'Kept', GETDATE(), GETDATE())", intID)
-        Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
-            "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Parameters " & intID.ToString,
-            "<Report><ParametersQuery>UPDATE tbl_Calls SET Subject = 'Changed' WHERE CallID = " & intID.ToString & "</ParametersQuery>" &
-            "<Title>Parameters</Title><Query>SELECT 1 AS Num</Query></Report>"))
-        Try
-            s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
-            Assert.Equal("Kept", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intID)))
-        Finally
-            BelroLorFixture.Scalar("DELETE FROM tbl_Reports WHERE ReportID = @p0", intReportID)
-            BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intID)
-        End Try
-    End Sub
-
     ' The report list deletes a report with the token the reports page hands on, and not from a link without it.
     <Fact>
     Public Sub ReportList_Delete_OnlyWithTheReportsPageToken()
@@ -381,15 +362,21 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
-    Public Sub ReportingDashboard_KeywordBeforeALineBreak_NotRun()
+    Public Sub ReportingDashboard_KeywordBeforeALineBreak_OrInTheParametersQuery_NotRun()
         Dim s = SignedIn()
         Dim intID = New Random().Next(800000000, 900000000)
         BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, DueDate, DateEntered) VALUES (@p0, 1, 1, 1, 2, 'Kept', GETDATE(), GETDATE())", intID)
+        Dim strUpdate = "tbl_Calls SET Subject = 'Changed' WHERE CallID = " & intID.ToString
         Dim intReportID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_Reports (ReportName, Description, Report, ReportTypeID, Security, Status, CreatedBy, LastUpdated) " &
             "VALUES (@p0, @p0, @p1, 1, 2, 1, 0, GETDATE()); SELECT CAST(SCOPE_IDENTITY() AS int)", "Line break " & intID.ToString,
-            "<Report><Title>Line break</Title><Query>UPDATE" & vbLf & "tbl_Calls SET Subject = 'Changed' WHERE CallID = " & intID.ToString & "</Query></Report>"))
+            "<Report><Title>Line break</Title><Query>UPDATE" & vbLf & strUpdate & "</Query></Report>"))
         Try
             ' UPDATE followed by a line break is refused as one followed by a space is: the call keeps its subject.
+            s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
+            Assert.Equal("Kept", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intID)))
+            ' So is a parameters query that would change data, as the report's own query is.
+            BelroLorFixture.Scalar("UPDATE tbl_Reports SET Report = @p0 WHERE ReportID = @p1",
+                "<Report><ParametersQuery>UPDATE " & strUpdate & "</ParametersQuery><Title>Parameters</Title><Query>SELECT 1 AS Num</Query></Report>", intReportID)
             s.Get("reporting_dashboard.aspx?reportid=" & intReportID.ToString)
             Assert.Equal("Kept", CStr(BelroLorFixture.Scalar("SELECT Subject FROM tbl_Calls WHERE CallID = @p0", intID)))
         Finally
