@@ -832,7 +832,7 @@ Partial Class manage_action_rich
                         strSMTP_To = oTaskDetails1.AssignedToEmail
                     End If
 
-                    strBCC = oQueue.ANSubject() & " " & oGlobalSettings.ProblemTagPrefix & oTaskDetails1.RecordID.ToString() & oGlobalSettings.ProblemTagSuffix & " " & oGlobalSettings.TaskTagPrefix & oTaskDetails1.TaskID.ToString() & oGlobalSettings.TaskTagSuffix
+                    strBCC = oQueue.ANSubject() & " " & oGlobalSettings.ChangeRequestTagPrefix & oTaskDetails1.RecordID.ToString() & oGlobalSettings.ChangeRequestTagSuffix & " " & oGlobalSettings.TaskTagPrefix & oTaskDetails1.TaskID.ToString() & oGlobalSettings.TaskTagSuffix
                     strANBody = oQueue.ANMessage()
 
                     strBCC = oMailUtil.ParseActionMailText(oTaskDetails1, strBCC, intRegionID, 0, True)
