@@ -83,7 +83,7 @@ Public Class ReplicationService
             objConnection.Dispose()
             objConnection = Nothing
         Catch e As Exception
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnResult = False
             Return blnResult
         End Try
@@ -159,7 +159,7 @@ Public Class ReplicationService
                 objConnection = Nothing
 
             Catch e As Exception
-                tran.Rollback()
+                If tran IsNot Nothing Then tran.Rollback()
                 blnResult = False
                 Return blnResult
             End Try
@@ -367,7 +367,7 @@ Public Class ReplicationService
             objConnection.Dispose()
             objConnection = Nothing
         Catch e As Exception
-            tran.Rollback()
+            If tran IsNot Nothing Then tran.Rollback()
             blnResult = False
             Return blnResult
         End Try
