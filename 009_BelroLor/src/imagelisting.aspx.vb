@@ -105,7 +105,7 @@ Public Class ImageListing
     ''' </summary>
     Sub DeleteAllFromFolder(ByVal FolderID As Integer)
         Dim strDel As String
-        strSQL = "Select TypeID, ImageID From tbl_Images  Where LinkID = " & FolderID
+        strSQL = "Select TypeID, ImageID From tbl_Images  Where LinkedID = (Select LevelID From tbl_Images Where ImageID = " & FolderID & ")"
         Dim oData As Microsoft.Practices.EnterpriseLibrary.Data.Database
         oData = New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
         Dim oRst As SqlClient.SqlDataReader
@@ -115,8 +115,8 @@ Public Class ImageListing
                 DeleteAllFromFolder(oRst("ImageID"))
             End If
         End While
-        strDel = "Delete From tbl_Images Where ImageID = " & FolderID _
-        & ";Delete From tbl_Images Where LinkID = " & FolderID
+        strDel = "Delete From tbl_Images Where LinkedID = (Select LevelID From tbl_Images Where ImageID = " & FolderID & ")" _
+        & ";Delete From tbl_Images Where ImageID = " & FolderID
         oData.ExecuteNonQuery(CommandType.Text, strDel)
         oRst.Close()
         oRst = Nothing

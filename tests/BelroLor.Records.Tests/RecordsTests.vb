@@ -315,11 +315,16 @@ Partial Public Class RecordsTests
         Dim del = Submit(s, inside, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnImageID", intImageID.ToString}})
         Assert.True(del.Status = 200, del.Body)
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0", intImageID)))
-        ' A folder holding a picture (and no folder) is deleted with it.
+        ' A folder holding a picture and a folder with a picture of its own is deleted with them; each is linked
+        ' (LinkedID) to its folder's LevelID, as the listing reads them.
         Dim intFolderID = CInt(BelroLorFixture.Scalar("SELECT ImageID FROM tbl_Images WHERE LevelID = @p0 AND TypeID = 0", intLevelID))
-        BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, LinkID, Title, ImageName, Publish, DateEntered, LastUpdated) VALUES (1, 0, @p0, @p1, @p2, @p2, 1, GETDATE(), GETDATE())", intLevelID, intFolderID, strImage)
+        Dim intSubLevelID = intLevelID + 1000000
+        BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, Title, Publish, DateEntered, LastUpdated) VALUES (0, @p0, @p1, @p2, 1, GETDATE(), GETDATE())", intSubLevelID, intLevelID, strFolder)
+        For Each intLinkedID In {intLevelID, intSubLevelID}
+            BelroLorFixture.Scalar("INSERT INTO tbl_Images (TypeID, LevelID, LinkedID, Title, ImageName, Publish, DateEntered, LastUpdated) VALUES (1, 0, @p0, @p1, @p1, 1, GETDATE(), GETDATE())", intLinkedID, strImage)
+        Next
         Assert.True(Submit(s, top, New Dictionary(Of String, String) From {{"hdnDelete", "1"}, {"hdnImageID", intFolderID.ToString}}).Status = 200)
-        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0 OR LinkID = @p0", intFolderID)))
+        Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_Images WHERE ImageID = @p0 OR LinkedID IN (@p1, @p2)", intFolderID, intLevelID, intSubLevelID)))
     End Sub
 
     <Fact>
