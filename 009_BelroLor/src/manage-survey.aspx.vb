@@ -108,7 +108,7 @@ Public Class manage_survey
         divErrors.Visible = False
         'Security Check
         Dim oSecCheck As New SecurityCheck
-        oSecCheck.ConnectionString = strConnect
+        oSecCheck.ConnectionString = oGlobalSettings.ConnectionString
         If oSecCheck.RunCheck Then
             If Not oSecCheck.IsAdministrator Then
                 Response.Redirect("../../denied.aspx") 'redirect to access denied page

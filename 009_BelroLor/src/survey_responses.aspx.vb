@@ -40,7 +40,7 @@ Partial Class survey_responses
         strConnect = oGlobalSettings.IxvadorSurveyDSN
 
         Dim oSecurityCheck As New SecurityCheck
-        oSecurityCheck.ConnectionString = strConnect
+        oSecurityCheck.ConnectionString = oGlobalSettings.ConnectionString
 
         If oSecurityCheck.RunCheck Then
             If Not oSecurityCheck.IsAdministrator Then
