@@ -56,4 +56,42 @@ Partial Public Class RecordsTests
         Assert.Equal(0, CInt(BelroLorFixture.Scalar("SELECT MaxCharacters FROM tbl_VSCTQuestions WHERE FormID = @p0 AND Question = N'Anything else?'", intFormID)))
     End Sub
 
+    ' With the responses in a survey database of their own (IxvadorSurveyDSN), the administrator's rights are still
+    ' read from the application's database and the page lists that database's responses.
+    <Fact>
+    Public Sub SurveyResponses_InASurveyDatabaseOfTheirOwn_OpenToTheAdministrator()
+        Dim s = SignedIn()
+        Dim strDb = "belroLorSurveys" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Dim strOld = CStr(BelroLorFixture.Scalar("SELECT Value2 FROM tbl_ApplicationSettings WHERE Name = N'IxvadorSurveyDSN'"))
+        BelroLorFixture.Scalar("CREATE DATABASE [" & strDb & "]")
+        Try
+            Using c As New SqlClient.SqlConnection(BelroLorFixture.ConnectionString.Replace("Catalog=belroLor", "Catalog=" & strDb))
+                c.Open()
+                For Each strSQL In {"CREATE TABLE tbl_VSCTFormStatus (FormID int NULL, InstanceID int NULL, ResponseGUID nvarchar(255) NULL, ResponseID int NULL, DateEntered datetime NULL, LastUpdated datetime NULL)",
+                    "CREATE PROCEDURE sp_VSCT_Get_FormResponses_By_Page @ReqCriterias nvarchar(4000) = NULL, @SortBy int = NULL, @SortOrder int = NULL, @CurrentPage int = NULL, @PageSize int = NULL, @TotalRecords int = NULL OUTPUT AS " &
+                    "BEGIN SET @TotalRecords = (SELECT COUNT(*) FROM tbl_VSCTFormStatus); SELECT ResponseID, FormID, InstanceID, ResponseGUID, DateEntered, LastUpdated FROM tbl_VSCTFormStatus END"}
+                    Using cmd As New SqlClient.SqlCommand(strSQL, c)
+                        cmd.ExecuteNonQuery()
+                    End Using
+                Next
+            End Using
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value2 = @p0 WHERE Name = N'IxvadorSurveyDSN'", strDb)
+            Ok(Submit(s, Open(s, "manage_global_settings.aspx?typeid=1"), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
+            Assert.Contains("No responses yet.", Open(s, "survey_responses.aspx?formid=1").Body)
+            ' a response, kept with its GUID as the script set's text column holds it, opens by that GUID
+            Dim strGuid = Guid.NewGuid.ToString
+            Using c As New SqlClient.SqlConnection(BelroLorFixture.ConnectionString.Replace("Catalog=belroLor", "Catalog=" & strDb))
+                c.Open()
+                Using cmd As New SqlClient.SqlCommand("INSERT INTO tbl_VSCTFormStatus VALUES (1, 1, N'" & strGuid & "', 1, GETDATE(), GETDATE())", c)
+                    cmd.ExecuteNonQuery()
+                End Using
+            End Using
+            Assert.Contains(strGuid, Open(s, "survey_responses.aspx?formid=1").Body)
+        Finally
+            BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value2 = @p0 WHERE Name = N'IxvadorSurveyDSN'", strOld)
+            Submit(s, Open(s, "manage_global_settings.aspx?typeid=1"), New Dictionary(Of String, String) From {{"hdnReload", "1"}})
+            BelroLorFixture.Scalar("DROP DATABASE [" & strDb & "]")
+        End Try
+    End Sub
+
 End Class
