@@ -549,6 +549,25 @@ Partial Class velverex_calls
         intAlertLevel = 0
         ''IF STATUS IS NOT DEAD / COMPLETED / CANCELLED WORK OUT ALERT LEVEL BACK COLOR
         If intReqCallStatusID <> 3 And intReqCallStatusID <> 6 And intReqCallStatusID <> 8 Then
+          ''THE ALERT LEVELS AND COLOURS OF THE CALL'S QUEUE
+          oVisualAlerts.QueueID = 0
+          If IsDBNull(drwView("QueueID")) = False Then
+            oVisualAlerts.QueueID = CInt(drwView("QueueID"))
+          End If
+          If oVisualAlerts.GetVisualAlerts Then
+            strAlerts(1, 1) = oVisualAlerts.Alert1.ToString
+            strAlerts(1, 2) = oVisualAlerts.Alert1Colour
+            strAlerts(2, 1) = oVisualAlerts.Alert2.ToString
+            strAlerts(2, 2) = oVisualAlerts.Alert2Colour
+            strAlerts(3, 1) = oVisualAlerts.Alert3.ToString
+            strAlerts(3, 2) = oVisualAlerts.Alert3Colour
+            strAlerts(4, 1) = oVisualAlerts.Alert4.ToString
+            strAlerts(4, 2) = oVisualAlerts.Alert4Colour
+            strAlerts(5, 1) = oVisualAlerts.Alert5.ToString
+            strAlerts(5, 2) = oVisualAlerts.Alert5Colour
+          Else
+            Array.Clear(strAlerts, 0, strAlerts.Length)
+          End If
           For intCounter = 5 To 1 Step -1
             If IsNumeric(strAlerts(intCounter, 1)) And strAlerts(intCounter, 2) <> "" Then
               intQueueID = CInt(strAlerts(intCounter, 1))
