@@ -596,6 +596,26 @@ Public Class calls
 
                 'now run the logic that will decide what to display in the table 
                 If intCallStatusID <> 3 And intCallStatusID <> 6 Then
+                    'the alert levels and colours of the call's queue
+                    Me.oVisualAlerts.QueueID = 0
+                    If Not IsDBNull(dtrSource("QueueID")) Then
+                        Me.oVisualAlerts.QueueID = CType(dtrSource("QueueID"), Integer)
+                    End If
+                    If Me.oVisualAlerts.GetVisualAlerts Then
+                        strAlerts(1, 1) = Me.oVisualAlerts.Alert1.ToString
+                        strAlerts(1, 2) = Me.oVisualAlerts.Alert1Colour
+                        strAlerts(2, 1) = Me.oVisualAlerts.Alert2.ToString
+                        strAlerts(2, 2) = Me.oVisualAlerts.Alert2Colour
+                        strAlerts(3, 1) = Me.oVisualAlerts.Alert3.ToString
+                        strAlerts(3, 2) = Me.oVisualAlerts.Alert3Colour
+                        strAlerts(4, 1) = Me.oVisualAlerts.Alert4.ToString
+                        strAlerts(4, 2) = Me.oVisualAlerts.Alert4Colour
+                        strAlerts(5, 1) = Me.oVisualAlerts.Alert5.ToString
+                        strAlerts(5, 2) = Me.oVisualAlerts.Alert5Colour
+                    Else
+                        Array.Clear(strAlerts, 0, strAlerts.Length)
+                    End If
+
                     For intCtr = 5 To 1 Step -1
                         If IsNumeric(strAlerts(intCtr, 1)) And strAlerts(intCtr, 2) <> "" Then
                             intCrossVal = CType(strAlerts(intCtr, 1), Integer)

@@ -1,4 +1,4 @@
-' 010, the client portal: paging and the status filter of the call list, a call's attachments, a change
+' 010, the client portal: paging, the status filter and the alert colours of the call list, a call's attachments, a change
 ' request's history and approvals, hot news, staged attachments, and the client's own profile and CRM details.
 <Collection("portal")>
 Public Class PortalRecordsTests
@@ -62,6 +62,17 @@ Public Class PortalRecordsTests
         Dim current = s.PostBack("calls.aspx", closed.Body, New Dictionary(Of String, String) From {{"txtCallStatusID", "0"}, {"txtPageNum", "1"}})
         Assert.Contains("Open call " & _tag, current.Body)
         Assert.DoesNotContain("No Records To Display", current.Body)
+    End Sub
+
+    <Fact>
+    Public Sub CallList_ColoursAnOpenCallByItsQueuesAlert()
+        NewCall("Due soon " & _tag, 1)
+        PortalFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 5000, N'#ffcc00')")
+        Try
+            Assert.Contains("background-color: #ffcc00;", LoggedOn().Get("calls.aspx").Body)
+        Finally
+            PortalFixture.Scalar("DELETE FROM tbl_VisualAlerts WHERE QueueID = 1")
+        End Try
     End Sub
 
     <Fact>
