@@ -32,7 +32,7 @@ Partial Public Class dalvaRia
         Dim blnCustomRouteFound, blnCallLogged, blnNewCall, blnOpenConfirmation, blnRedirect, blnRouteOpenConfirmation, blnTaskUpdate As Boolean
         Dim intIndex, intActionID, intActionTypeID, intCallID, intLinkedCallID, intCallTypeID, intChangeRequestID, intDefaultQueueIndex, _
         intQueueIndex, intKey1, intKey2, intKey3, intMailboxQueueIndex, intCount, intPriorityID, intProblemID, intQueueID, intActionCount, _
-        intRecordID, intRecordTypeID, intRedirectQueueIndex, intRouteCallTypeID, intRouteGroupID, intRouteKey1, intRouteKey2, intRouteKey3, _
+        intRecordID, intRecordTypeID, intRedirectCallID, intRedirectQueueIndex, intRouteCallTypeID, intRouteGroupID, intRouteKey1, intRouteKey2, intRouteKey3, _
         intRoutePriorityID, intRouteQueueID, intRouteUserID, intNotify, intGroupID, intTaskID, intTimeShift, intUserID, intRow As Integer
         Dim objBP As BodyPartCollection
         Dim intBodyPart As Integer
@@ -369,6 +369,7 @@ Partial Public Class dalvaRia
                 If Check_SubjectForRedirectTag(strSubject, strRedirectTag) Then
                     blnNewCall = True
                     blnRedirect = True
+                    intRedirectCallID = intCallID
                 End If
             End If
         End If
@@ -557,7 +558,7 @@ Partial Public Class dalvaRia
                     ' Determine the queue to be used when logging a new call
                     If blnRedirect And intRedirectQueueIndex <> -1 Then
                         intQueueIndex = intRedirectQueueIndex
-                        intLinkedCallID = intCallID
+                        intLinkedCallID = intRedirectCallID
                         strSubject = "Redirect Call"
                     End If
 

@@ -70,6 +70,9 @@ Public Class MailInHost
 
         SupportQueueID = AddQueue("Mail Support", SupportAddress, "Support request received")
         BillingQueueID = AddQueue("Billing", "accounts@mailin.example", "Billing request received")
+        ' Mail whose subject holds [REDIRECT] becomes a new call in the Billing queue, linked to the call it names.
+        SetSetting("RedirectTag", "[REDIRECT]")
+        SetSetting("RedirectQueue", BillingQueueID.ToString)
         ' Rule: From contains "@billing.example" and the subject holds the word "invoice" -> Billing queue, priority 4.
         Dim intRuleID = CInt(Scalar("INSERT INTO tbl_RoutingRules (RuleName, RuleOrder, QueueID, GroupID, UserID, Key1, Key2, Key3, CallTypeID, PriorityID, OpenConfirmation, Status) " &
             "VALUES ('Invoices', 1, @q, 1, 0, 0, 0, 0, 2, 4, 1, 1); SELECT SCOPE_IDENTITY()", New SqlParameter("@q", BillingQueueID)))

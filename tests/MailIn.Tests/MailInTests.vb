@@ -122,6 +122,21 @@ Public Class MailInTests
         Assert.Equal(1, CallAudit(intCallID, 17).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub ReplyWithACallTag_AndTheRedirectTag_BecomesANewCallInTheRedirectQueue_LinkedToThatCall()
+        Dim intCallID = 80002
+        MailInHost.Run("INSERT INTO tbl_Calls (CallID, SiteID, QueueID, CallStatusID, PriorityID, Subject, Email, DueDate, DateEntered) " &
+                       "VALUES (@c, 1, @q, 1, 2, 'Open call', 'grace@navy.example', GETDATE(), GETDATE())",
+                       New SqlParameter("@c", intCallID), New SqlParameter("@q", MailInHost.SupportQueueID))
+        MailInHost.Deliver(MailInHost.NewMessage("Grace", "grace@navy.example", MailInHost.SupportAddress, "RE: Open call [CALL:" & intCallID & "] [REDIRECT]", "For billing."))
+
+        TickLicensed()
+
+        Dim dt = MailInHost.Rows("SELECT QueueID FROM tbl_Calls WHERE CallPID = @c", New SqlParameter("@c", intCallID))
+        Assert.Equal(1, dt.Rows.Count)
+        Assert.Equal(MailInHost.BillingQueueID, CInt(dt.Rows(0)("QueueID")))
+    End Sub
+
     <Theory>
     <InlineData("[TASK:", 81001, "INSERT INTO tbl_Actions (TaskID, SiteID, RecordID, RecordTypeID, ActionStatusID) VALUES (@id, 1, 80001, 1, 1)", "SELECT ActionID FROM tbl_ActionAudit WHERE TaskID = @id", 76)>
     <InlineData("[PROBLEM:", 81002, "INSERT INTO tbl_Problems (ProblemID, SiteID, QueueID, PriorityID, ProblemStatusID, DueDate) VALUES (@id, 1, 1, 2, 1, GETDATE())", "SELECT ActionID FROM tbl_ProblemAudit WHERE ProblemID = @id", 132)>
