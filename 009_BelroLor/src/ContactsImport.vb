@@ -38,8 +38,8 @@ Public Class ContactsImport
     ''' </summary>
     Dim _intLookupVia As Integer = 0
     ''' <summary>
-    ''' This is the security profile given to imported CRM contacts. A ContactOwner column may
-    ''' replace it during an import.
+    ''' This is the security profile given to imported CRM contacts. A row's ContactOwner cell may
+    ''' replace it for that row's contact.
     ''' </summary>
     Dim intDefaultCRMProfileID As Integer = 1
     ''' <summary>
@@ -462,6 +462,7 @@ Public Class ContactsImport
             'Create new contact security profile object 
             Dim objSecureProfile As New AlreRen.belroLor.Library.CRMSecurityProfile()
             objSecureProfile.ConnectionString = _strConnectionString
+            Dim intCRMProfileID As Integer = intDefaultCRMProfileID
 
             'Create new data check object
             Dim dc As New ContactDataCheck()
@@ -587,11 +588,10 @@ Public Class ContactsImport
                         Case "Notes"
                             _objDBContact.Notes = (sdi)
                         Case "ContactOwner"
-                            ' This writes the class field, not a per-row value. The profile found
-                            ' here stays in effect for every later row, and for later imports on
-                            ' this instance, until another ContactOwner value replaces it. An
-                            ' empty or unknown owner name sets it to 0.
-                            intDefaultCRMProfileID = LookupSecurityProfile(sdi)
+                            ' The profile found here is for this row's contact only. An empty or
+                            ' unknown owner name leaves it the default profile.
+                            intCRMProfileID = LookupSecurityProfile(sdi)
+                            If intCRMProfileID = 0 Then intCRMProfileID = intDefaultCRMProfileID
 
                             '####################################################################
                         Case "PrimaryAddress1"
@@ -774,7 +774,7 @@ Public Class ContactsImport
                             objBusinessDetail = Nothing
 
                             'Set the security profile value for the contact so they show up in the relevant velveRex searches and groups
-                            objSecureProfile.SetCRMRecordSecurityProfile(2, _objDBContact.ContactID, intDefaultCRMProfileID)
+                            objSecureProfile.SetCRMRecordSecurityProfile(2, _objDBContact.ContactID, intCRMProfileID)
 
                             If strContactID <> "" Then
                                 Logging.WriteToLogFile(_strDebugLogFileName, Now() & " >> " & strFirstName & " " & strLastName & " updated successfully!")
@@ -1518,8 +1518,8 @@ Public Class ContactsImport
 
     End Function
     ''' <summary>
-    ''' Matches the profile name after trimming. A result of 0 becomes the contact's security
-    ''' profile when used for ContactOwner.
+    ''' Matches the profile name after trimming. For ContactOwner, a result of 0 leaves the
+    ''' contact the default security profile.
     ''' </summary>
     Public Function LookupSecurityProfile(ByVal SecurityGroupOwner As String) As Integer
         Dim strSQL As String

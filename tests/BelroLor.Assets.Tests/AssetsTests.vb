@@ -281,6 +281,38 @@ Public Class AssetsTests
         Assert.Equal(200, Upload(s, s.Get("keysetImport.aspx"), "", New Byte() {}, New Dictionary(Of String, String) From {{"hdnPreview", "1"}, {"txtSheetName", "Sheet1"}}))
     End Sub
 
+    ' The CRM contacts import that ixvadorContaxImport runs on a sheet it has read: a contact whose ContactOwner cell
+    ' names a profile is owned by it; the next row's contact, with an empty cell, is owned by the default profile.
+    <Fact>
+    Public Sub ContactsImport_EachRowOwnedByItsOwnContactOwner()
+        Dim strTag = "imp" & DateTime.Now.Ticks.ToString.Substring(10)
+        Dim intProfileID = CInt(BelroLorFixture.Scalar("INSERT INTO tbl_VCRMSecurityProfiles (ProfileName, CanViewRecords, CanEditRecords) VALUES (@p0, 1, 1); SELECT CAST(SCOPE_IDENTITY() AS int)", "Owner " & strTag))
+        Dim intDefaultID = New GlobalSettings With {.ConnectionString = BelroLorFixture.ConnectionString}.DefaultCRMSecurityProfileID
+        Dim dsSheet As New DataSet, dsFields As New DataSet
+        dsSheet.Tables.Add(New DataTable)
+        dsFields.Tables.Add(New DataTable)
+        dsFields.Tables(0).Columns.Add("FieldName")
+        dsFields.Tables(0).Columns.Add("DBFieldName")
+        For Each strColumn In {"FirstName", "LastName", "ContactOwner"}
+            dsSheet.Tables(0).Columns.Add(strColumn)
+            dsFields.Tables(0).Rows.Add(strColumn, strColumn)
+        Next
+        dsSheet.Tables(0).Rows.Add("Ann", strTag, "Owner " & strTag)
+        dsSheet.Tables(0).Rows.Add("Ben", strTag, "")
+        Dim oImport As New BelroLor.ContactsImport(False, BelroLorFixture.ConnectionString, Path.Combine(Path.GetTempPath, strTag & ".log"), dsSheet, {"FirstName", "LastName", "ContactOwner"}, dsFields, False, LookupDetailsVia.FirstNameLastName)
+        Try
+            oImport.ImportCRMContacts()
+            For Each kv In {New With {.Name = "Ann", .ProfileID = intProfileID}, New With {.Name = "Ben", .ProfileID = intDefaultID}}
+                Assert.Equal(kv.ProfileID, CInt(BelroLorFixture.Scalar("SELECT SecProfileID FROM tbl_VCRMRecordSecurity r JOIN tbl_VCRMContact c ON c.ContactID = r.ParentID WHERE r.ParentTypeID = 2 AND c.FirstName = @p0 AND c.LastName = @p1", kv.Name, strTag)))
+            Next
+        Finally
+            For Each strTable In {"tbl_VCRMRecordSecurity WHERE ParentID", "tbl_VCRMContactOrganization WHERE ContactID", "tbl_VCRMAddresses WHERE ParentID", "tbl_VCRMContact WHERE ContactID"}
+                BelroLorFixture.Scalar("DELETE FROM " & strTable & " IN (SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0)", strTag)
+            Next
+            BelroLorFixture.Scalar("DELETE FROM tbl_VCRMSecurityProfiles WHERE SecProfileID = @p0", intProfileID)
+        End Try
+    End Sub
+
     ' manage_VersaAsset's save: a new asset gets the next number; an existing one is read back first and its changes
     ' go to its audit log, then it is saved.
     Private Function SaveVersaAsset(intAssetID As Integer, strDisplayID As String, strModel As String) As Integer
