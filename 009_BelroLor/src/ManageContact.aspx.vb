@@ -751,18 +751,10 @@ Partial Public Class ManageContact
         objContactDetails.ContactTypeID = CInt(selContactType.Items(selContactType.SelectedIndex).Value)
         objContactDetails.ContactMethodID = CInt(selPreferred.Items(selPreferred.SelectedIndex).Value)
 
-        If radNEmail.Checked Then
-            objContactDetails.DoNotEMail = True
-        End If
-        If radNMail.Checked Then
-            objContactDetails.DoNotMail = True
-        End If
-        If radNFax.Checked Then
-            objContactDetails.DoNotFax = True
-        End If
-        If radNPhone.Checked Then
-            objContactDetails.DoNotPhone = True
-        End If
+        objContactDetails.DoNotEMail = radNEmail.Checked
+        objContactDetails.DoNotMail = radNMail.Checked
+        objContactDetails.DoNotFax = radNFax.Checked
+        objContactDetails.DoNotPhone = radNPhone.Checked
         objContactDetails.TrackName = chkTrackName.Checked
         objContactDetails.TrackJob = chkTrackJob.Checked
         If txtDate.Value <> "" Then

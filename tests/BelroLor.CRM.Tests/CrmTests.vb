@@ -10,13 +10,16 @@ Public Class CrmTests
     <Fact>
     Public Sub BusinessInformation_FromItsDialog_SavedWithTheContact()
         Using u As New CrmUser
+            BelroLorFixture.Scalar("UPDATE tbl_VCRMContact SET DoNotEMail = 1 WHERE ContactID = @p0", u.ContactID)
             Dim strPage = "ManageContact.aspx?ContactID=" & u.ContactID.ToString
             Dim page = CrmUser.Ok(u.Session.Get(strPage))
             Assert.Contains("CmdBusinessInfo();", page.Body)
             Assert.Contains("name=""txtEmployeeID""", CrmUser.Ok(u.Session.Get("businessinfo.aspx")).Body)
-            ' the dialog's OK writes its fields into the contact page's hidden fields, saved with the contact
+            ' the dialog's OK writes its fields into the contact page's hidden fields, saved with the contact (whose
+            ' e-mail is switched from "Do not" back to "Allow" with them)
             CrmUser.Ok(u.Post(page, New Dictionary(Of String, String) From {
-                {"hdnEmployeeID", "E-42"}, {"hdnOrgLevel1", "Sales"}, {"hdnManagerName", "Max Boss"}, {"hdnManagerPhone", "0113 496 0000"}}))
+                {"hdnEmployeeID", "E-42"}, {"hdnOrgLevel1", "Sales"}, {"hdnManagerName", "Max Boss"}, {"hdnManagerPhone", "0113 496 0000"}, {"optEmail", "radAEmail"}}))
+            Assert.False(CBool(BelroLorFixture.Scalar("SELECT DoNotEMail FROM tbl_VCRMContact WHERE ContactID = @p0", u.ContactID)))
             page = CrmUser.Ok(u.Session.Get(strPage))
             Assert.Equal("E-42", CrmUser.Field(page, "hdnEmployeeID"))
             Assert.Equal("Sales", CrmUser.Field(page, "hdnOrgLevel1"))
