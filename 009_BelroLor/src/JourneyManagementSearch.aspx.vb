@@ -661,7 +661,7 @@ Partial Public Class JourneyManagementSearch
             End If
 
             'check for action pending that is overdue
-            If (DateDiff(DateInterval.Minute, Date.Now, DueDateVal) < 0) And (intData <> 1) And (intData <> 6) And (intData <> 7) And (intData <> 8) And (intData <> 9) Then
+            If (Not IsDBNull(rowView("DueDate"))) AndAlso (DateDiff(DateInterval.Minute, Date.Now, DueDateVal) < 0) And (intData <> 1) And (intData <> 6) And (intData <> 7) And (intData <> 8) And (intData <> 9) Then
                 lbl.Text = strDueDate & "<br /><b><font color=" & Chr(34) & "#FF0000" & Chr(34) & ">Overdue</font></b>"
             Else
                 lbl.Text = strDueDate

@@ -41,10 +41,13 @@ Public Class JourneyTests
                 ' The trip is found by its vehicle within its departure dates.
                 Dim search = PagesUser.Ok(u.Session.Get("JourneyManagementSearch.aspx"))
                 Assert.Contains(">" & (Now.Year + 1).ToString & "</option>", search.Body)
+                ' A journey without a due date is not marked overdue.
+                BelroLorFixture.Scalar("UPDATE tbl_Calls SET DueDate = NULL WHERE CallID = @p0", intRecordID)
                 Dim found = PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
                     {"txtKeywords", "1ABC234"}, {"lstSearchUsing", "2"}, {"lstSearchWithin", "5"}, {"lstStatus", "101"}, {"lstDateField", "1"},
                     {"startDate", "2026-12-01 00:00:00"}, {"endDate", "2026-12-31 23:59:59"}, {"txtPageNum", "1"}}))
                 Assert.Matches("Acme " & strTag & "[\s\S]*?Depot " & strTag & "[\s\S]*?Mine " & strTag, found.Body)
+                Assert.DoesNotContain("Overdue", found.Body)
                 ' A location's name is shown as typed, a tag in it as text.
                 BelroLorFixture.Scalar("UPDATE tbl_ST_Locations SET Location = @p0 WHERE LocationID = @p1", "Mine <b>" & strTag & "</b>", intFrom + 1)
                 Assert.Contains("Mine &lt;b&gt;" & strTag & "&lt;/b&gt;", PagesUser.Ok(u.Session.PostBack(search, New Dictionary(Of String, String) From {
