@@ -108,6 +108,7 @@ Public Class JourneyManagementRecord
         btnTripSave.Enabled = False
         btnTripCancel.Enabled = False
 		blnReadOnly = True
+		dgTrips.Columns(7).Visible = False
 		Return True
 	End Function
 

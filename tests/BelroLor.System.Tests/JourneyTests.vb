@@ -95,6 +95,9 @@ Public Class JourneyTests
                     {"txtDepartureTime", "12/21/2026 08:00"}, {"txtArrivalTime", ""}, {"btnTripSave", "Save"}}))
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 2 AND DepartureTime IS NULL AND DestinationTime IS NOT NULL", intRecordID)))
                 Assert.Equal(1, CInt(BelroLorFixture.Scalar("SELECT COUNT(*) FROM tbl_ST_JourneyManagementRecordTrips WHERE RecordID = @p0 AND SeqNum = 3 AND DepartureTime IS NOT NULL AND DestinationTime IS NULL", intRecordID)))
+                ' A closed journey's legs are listed without their edit and delete commands.
+                BelroLorFixture.Scalar("UPDATE tbl_Calls SET CallStatusID = 3 WHERE CallID = @p0", intRecordID)
+                Assert.DoesNotContain("edit1.gif", PagesUser.Ok(u.Session.Get("JourneyManagementRecord.aspx?recordid=" & intRecordID.ToString)).Body)
                 BelroLorFixture.Scalar("DELETE FROM tbl_QueueUsers WHERE UserID = @p0", u.UserID)
             End Using
         Finally
