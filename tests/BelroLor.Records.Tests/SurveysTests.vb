@@ -33,6 +33,9 @@ Partial Public Class RecordsTests
             Dim responses = s.Get("survey_responses.aspx?formid=" & intFormID)
             Assert.True(responses.Status = 200, responses.Body)
             Assert.Contains("No responses yet.", responses.Body)
+            Dim strGuid = Guid.NewGuid.ToString
+            BelroLorFixture.Scalar("INSERT INTO tbl_VSCTFormStatus (FormID, InstanceID, ResponseGUID, ResponseID, DateEntered, LastUpdated) VALUES (@p0, 1, @p1, 1, GETDATE(), GETDATE())", intFormID, strGuid)
+            Assert.Contains(strGuid, Ok(s.Get("survey_responses.aspx?formid=" & intFormID)).Body)
             ' an empty page number posts back as page 1
             Assert.True(s.PostBack(responses, New Dictionary(Of String, String) From {{"txtPageNum", ""}}).Status = 200)
         Next
@@ -67,7 +70,7 @@ Partial Public Class RecordsTests
         Try
             Using c As New SqlClient.SqlConnection(BelroLorFixture.ConnectionString.Replace("Catalog=belroLor", "Catalog=" & strDb))
                 c.Open()
-                For Each strSQL In {"CREATE TABLE tbl_VSCTFormStatus (FormID int NULL, InstanceID int NULL, ResponseGUID nvarchar(255) NULL, ResponseID int NULL, DateEntered datetime NULL, LastUpdated datetime NULL)",
+                For Each strSQL In {"CREATE TABLE tbl_VSCTFormStatus (FormID int NULL, InstanceID int NULL, ResponseGUID uniqueidentifier NULL, ResponseID int NULL, DateEntered datetime NULL, LastUpdated datetime NULL)",
                     "CREATE PROCEDURE sp_VSCT_Get_FormResponses_By_Page @ReqCriterias nvarchar(4000) = NULL, @SortBy int = NULL, @SortOrder int = NULL, @CurrentPage int = NULL, @PageSize int = NULL, @TotalRecords int = NULL OUTPUT AS " &
                     "BEGIN SET @TotalRecords = (SELECT COUNT(*) FROM tbl_VSCTFormStatus); SELECT ResponseID, FormID, InstanceID, ResponseGUID, DateEntered, LastUpdated FROM tbl_VSCTFormStatus END"}
                     Using cmd As New SqlClient.SqlCommand(strSQL, c)
@@ -78,15 +81,6 @@ Partial Public Class RecordsTests
             BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value2 = @p0 WHERE Name = N'IxvadorSurveyDSN'", strDb)
             Ok(Submit(s, Open(s, "manage_global_settings.aspx?typeid=1"), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
             Assert.Contains("No responses yet.", Open(s, "survey_responses.aspx?formid=1").Body)
-            ' a response, kept with its GUID as the script set's text column holds it, opens by that GUID
-            Dim strGuid = Guid.NewGuid.ToString
-            Using c As New SqlClient.SqlConnection(BelroLorFixture.ConnectionString.Replace("Catalog=belroLor", "Catalog=" & strDb))
-                c.Open()
-                Using cmd As New SqlClient.SqlCommand("INSERT INTO tbl_VSCTFormStatus VALUES (1, 1, N'" & strGuid & "', 1, GETDATE(), GETDATE())", c)
-                    cmd.ExecuteNonQuery()
-                End Using
-            End Using
-            Assert.Contains(strGuid, Open(s, "survey_responses.aspx?formid=1").Body)
         Finally
             BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value2 = @p0 WHERE Name = N'IxvadorSurveyDSN'", strOld)
             Submit(s, Open(s, "manage_global_settings.aspx?typeid=1"), New Dictionary(Of String, String) From {{"hdnReload", "1"}})

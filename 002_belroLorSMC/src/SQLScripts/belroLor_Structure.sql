@@ -3946,7 +3946,7 @@ GO
 CREATE TABLE [dbo].[tbl_VSCTFormStatus] (
 	[FormID] int NULL,
 	[InstanceID] int NULL,
-	[ResponseGUID] nvarchar(255) NULL,
+	[ResponseGUID] uniqueidentifier NULL,
 	[ResponseID] int NULL,
 	[DateEntered] datetime NULL,
 	[LastUpdated] datetime NULL
@@ -3991,7 +3991,7 @@ CREATE TABLE [dbo].[tbl_VSCTResponses] (
 	[LastUpdated] datetime NULL,
 	[QuestionID] int NULL,
 	[Response] nvarchar(255) NULL,
-	[ResponseGUID] nvarchar(255) NULL,
+	[ResponseGUID] uniqueidentifier NULL,
 	[ResponseIndex] int NULL
 )
 GO
