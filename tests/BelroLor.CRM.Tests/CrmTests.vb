@@ -555,7 +555,6 @@ Public Class CrmTests
 
     <Fact>
     Public Sub CallsOfAContact_ListedForAMemberOfTheirQueue()
-        Dim strOldUnits = CStr(BelroLorFixture.Scalar("SELECT Value1 FROM tbl_ApplicationSettings WHERE Name = N'AlertUnits'"))
         Using u As New CrmUser
             Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
             BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, ContactIDGUID, FirstName, LastName, DateEntered, DueDate) " &
@@ -581,8 +580,6 @@ Public Class CrmTests
                 Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
                 ' Open and due, the call's row takes its queue's first alert colour (alert times in minutes).
                 BelroLorFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 60, N'#ffcc00')")
-                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = N'0' WHERE Name = N'AlertUnits'")
-                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
                 Assert.Contains("background-color: #ffcc00;", CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString)).Body)
 
                 ' Their history: the e-mail sent on the call is listed, and "send again" sets SendMail for 012.
@@ -619,8 +616,6 @@ Public Class CrmTests
                 BelroLorFixture.Scalar("DELETE FROM tbl_CallAudit WHERE CallID = @p0", intCallID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_Calls WHERE CallID = @p0", intCallID)
                 BelroLorFixture.Scalar("DELETE FROM tbl_VisualAlerts WHERE QueueID = 1")
-                BelroLorFixture.Scalar("UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = N'AlertUnits'", strOldUnits)
-                CrmUser.Ok(u.Session.PostBack(CrmUser.Ok(u.Session.Get("sysinfo.aspx")), New Dictionary(Of String, String) From {{"hdnReload", "1"}}))
             End Try
         End Using
     End Sub
