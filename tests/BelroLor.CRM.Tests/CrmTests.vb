@@ -579,6 +579,7 @@ Public Class CrmTests
                 Assert.Contains("Printer " & u.Username, page.Body)
                 Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
                 ' Open and due, the call's row takes its queue's first alert colour (alert times in minutes).
+                BelroLorFixture.Scalar("DELETE FROM tbl_VisualAlerts WHERE QueueID = 1")
                 BelroLorFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 60, N'#ffcc00')")
                 Assert.Contains("background-color: #ffcc00;", CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString)).Body)
 

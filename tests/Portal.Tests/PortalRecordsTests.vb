@@ -67,6 +67,7 @@ Public Class PortalRecordsTests
     <Fact>
     Public Sub CallList_ColoursAnOpenCallByItsQueuesAlert()
         NewCall("Due soon " & _tag, 1)
+        PortalFixture.Scalar("DELETE FROM tbl_VisualAlerts WHERE QueueID = 1")
         PortalFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 5000, N'#ffcc00')")
         Try
             Assert.Contains("background-color: #ffcc00;", LoggedOn().Get("calls.aspx").Body)
