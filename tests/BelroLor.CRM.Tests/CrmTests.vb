@@ -558,7 +558,7 @@ Public Class CrmTests
         Using u As New CrmUser
             Dim intCallID = CInt(BelroLorFixture.Scalar("SELECT ISNULL(MAX(CallID), 0) + 1 FROM tbl_Calls"))
             BelroLorFixture.Scalar("INSERT INTO tbl_Calls (CallID, Subject, CallStatusID, QueueID, GroupID, UserID, PriorityID, ContactIDGUID, FirstName, LastName, DateEntered, DueDate) " &
-                "VALUES (@p0, @p1, 1, 1, 1, 0, 2, @p2, N'Cora', @p3, GETDATE(), GETDATE())", intCallID, "Printer " & u.Username, u.ContactID.ToString, u.Username)
+                "VALUES (@p0, @p1, 1, 1, 1, 0, 2, @p2, N'Cora', @p3, DATEADD(d, -1, GETDATE()), DATEADD(d, 1, GETDATE()))", intCallID, "Printer " & u.Username, u.ContactID.ToString, u.Username)
             Try
                 ' Not a member of the call's queue: the contact's calls list shows nothing.
                 Dim page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
@@ -578,9 +578,9 @@ Public Class CrmTests
                 page = CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString))
                 Assert.Contains("Printer " & u.Username, page.Body)
                 Assert.Equal("1", CrmUser.Field(page, "txtMaxPages"))
-                ' Open and due, the call's row takes its queue's first alert colour (alert times in minutes).
+                ' Open and half way to its due date, the call's row takes its queue's first alert colour (alert times as a percentage).
                 BelroLorFixture.Scalar("DELETE FROM tbl_VisualAlerts WHERE QueueID = 1")
-                BelroLorFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 60, N'#ffcc00')")
+                BelroLorFixture.Scalar("INSERT INTO tbl_VisualAlerts (QueueID, Alert1, Alert1Colour) VALUES (1, 25, N'#ffcc00')")
                 Assert.Contains("background-color: #ffcc00;", CrmUser.Ok(u.Session.Get("velverex_calls.aspx?contactidguid=" & u.ContactID.ToString)).Body)
 
                 ' Their history: the e-mail sent on the call is listed, and "send again" sets SendMail for 012.

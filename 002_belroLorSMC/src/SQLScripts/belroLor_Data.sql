@@ -46,7 +46,7 @@ INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Val
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (37, N'UseMasterCounters', N'', 3, 1, N'0', 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (38, N'EnableCustomScripts', N'', 3, 1, N'0', 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (39, N'MaxLogFileSize', N'', 1, 1, N'1024', 1)
-INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (40, N'AlertUnits', N'', 1, 1, N'0', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (40, N'AlertUnits', N'', 1, 1, N'1', 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (41, N'DefaultCRMSecurityProfileID', N'', 1, 1, N'1', 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (42, N'LogFilesRetentionDays', N'', 1, 1, N'30', 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, GroupID, Value1, Status) VALUES (43, N'EnableDead', N'', 3, 1, N'0', 1)
